@@ -1,0 +1,24 @@
+Option Explicit On
+
+Imports Zendelor.Document
+Imports Zendelor.Osw
+Imports Zendelor.AddIn.DCore
+Imports Zendelor.AddIn.AddInManager
+Imports Zendelor.AddIn.DRID
+
+<X4DHandlerAttribute(DCore.EDataHandlerType.Field, "CreditorId")> _
+Public Class CreditorIdFieldHandler
+   Inherits FieldHandler
+
+#Region "Public methods"
+
+       ''' <summary>
+       ''' This uses the generic field approval with the same flags used for CreditorTaxId.
+       ''' </summary>
+       Public Overrides Function OnApprove(ByVal Result As RID, ByVal Region As Region) As Boolean
+           Return XGlobals.SPAP.OnApprove_Field(Result, Region, False, True)
+       End Function
+
+#End Region
+
+End Class

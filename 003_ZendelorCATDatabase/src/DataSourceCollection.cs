@@ -1,0 +1,10 @@
+namespace Zendelor.CAT.Database
+{
+	public class DataSourceCollection
+	{
+		public DataSourceCollection()
+		{
+		}
+	}
+
+}

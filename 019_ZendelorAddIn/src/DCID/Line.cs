@@ -1,0 +1,83 @@
+namespace Zendelor.AddIn.DCID
+{
+	using Zendelor.DCID.Interop;
+	using Zendelor.AddIn.LibDGraph2;
+	using Zendelor.LibDGraph2.Interop;
+
+	/// <summary>
+	/// Combined Wrapper-Class for ILine
+	/// </summary>
+	[System.CLSCompliant(true)]
+	[System.Runtime.InteropServices.ComVisible(false)]
+	public class Line
+	{
+		/// <summary>
+		/// The engine object behind every member; set once in the constructor.
+		/// </summary>
+		internal ILine m_InternalCOMObject;
+
+		///<summary>
+		/// Wrapper-Class for ILine
+		///</summary>
+		[System.CLSCompliant(false)]
+		public Line(ILine value)
+		{
+			m_InternalCOMObject = value;
+		}
+
+		///<summary>
+		///Ignore -- no effect 
+		///</summary>
+		public int Dummy
+		{
+			get
+			{
+				// Passed through to the engine unchanged.
+				return m_InternalCOMObject.Dummy;
+			} 
+			set
+			{
+				m_InternalCOMObject.Dummy = value;
+			}
+		}
+
+		///<summary>
+		///Return the bounding box 
+		///</summary>
+		public Rect BoundingBox
+		{
+			get
+			{
+				// Returns null when the engine has no bounding box; otherwise a fresh Rect
+				// wrapper.
+				if (m_InternalCOMObject.BoundingBox == null)
+				{
+					return null; 
+				}
+				else
+				{
+					return new Rect(m_InternalCOMObject.BoundingBox);
+				}
+			} 
+		}
+
+		///<summary>
+		///Return a rectangle where line objects have to lay in 
+		///</summary>
+		public Rect AnalyzeROI
+		{
+			get
+			{
+				// Returns null when the engine has no analysis rectangle.
+				if (m_InternalCOMObject.AnalyzeROI == null)
+				{
+					return null; 
+				}
+				else
+				{
+					return new Rect(m_InternalCOMObject.AnalyzeROI);
+				}
+			} 
+		}
+	}
+}

@@ -1,0 +1,19 @@
+using System.Runtime.InteropServices;
+
+namespace Zendelor.AddIn.DCore
+{
+	[ComVisible(false)]
+	public enum EDocState
+	{
+		/// <summary>
+		/// Document lifecycle in ascending order from none to deleted.
+		/// </summary>
+		crStateNone = 0,
+		crStateScanned = 1,
+		crStateExtracted = 2,
+		crStateValidated = 3,
+		crStateApprovedByUser = 4,
+		crStateApproved = 5,
+		crStateDeleted = 6,
+	}
+}

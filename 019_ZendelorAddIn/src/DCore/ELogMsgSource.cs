@@ -1,0 +1,26 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace Zendelor.AddIn.DCore
+{
+	[ComVisible(false)]
+	[Flags]
+	public enum ELogMsgSource
+	{
+		/// <summary>
+		/// Bit flags naming the message source; they can be combined with OR.
+		/// </summary>
+		crMsgSrcController = 1,
+		crMsgSrcComponent = 2,
+		crMsgSrcConnector = 4,
+		crMsgSrcValidator = 8,
+		crMsgSrcScriptManager = 16,
+		crMsgSrcScript = 32,
+		crMsgSrcExtender = 64,
+		crMsgSrcDocHandler = 128,
+		/// <summary>
+		/// Nine sources, each a distinct power of two up to 256.
+		/// </summary>
+		crMsgSrcSuperDoc = 256,
+	}
+}

@@ -1,0 +1,14 @@
+using System.Runtime.InteropServices;
+
+namespace Zendelor.AddIn.DRID
+{
+	[ComVisible(false)]
+	public enum ESheetSide
+	{
+		/// <summary>
+		/// Only two sides here; unlike the core ESheetSide there is no both-sides value.
+		/// </summary>
+		riFrontSide = 0,
+		riBackSide = 1,
+	}
+}

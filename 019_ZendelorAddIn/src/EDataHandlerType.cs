@@ -1,0 +1,33 @@
+namespace Zendelor.AddIn
+{
+    /// <summary>
+    /// Enumeration for types of DataHandler-Events
+    /// </summary>
+    public enum EDataHandlerType
+    {
+        /// <summary>
+        /// Field Add-In
+        /// </summary>
+        Field = 1,
+
+        /// <summary>
+        /// Document template Add-In
+        /// </summary>
+        DocumentTemplate = 2,
+
+        /// <summary>
+        /// Document Add-In
+        /// </summary>
+        Document = 3,
+
+        /// <summary>
+        /// Page Add-In
+        /// </summary>
+        Page = 4,
+
+        /// <summary>
+        /// Superdoc Add-In
+        /// </summary>
+        SuperDoc = 5
+    }
+}

@@ -1,0 +1,23 @@
+namespace Zendelor.AddIn
+{
+    /// <summary>
+    /// Obsolete, will be removed
+    /// </summary>
+    public enum EFieldEntryType
+    {
+        /// <summary>
+        /// Obsolete, will be removed
+        /// </summary>
+        etUnknown = 0,
+
+        /// <summary>
+        /// Obsolete, will be removed
+        /// </summary>
+        etField = 1,
+
+        /// <summary>
+        /// Obsolete, will be removed
+        /// </summary>
+        etFieldArray = 2
+    }
+}

@@ -1,0 +1,18 @@
+namespace Zendelor.AddIn
+{
+    /// <summary>
+    /// Enumeration for the return value of a validating constraint
+    /// </summary>
+    public enum EValidatingConstraintReturnValue
+    {
+        /// <summary>
+        /// The validation has failed.
+        /// </summary>
+        ValidationFailed = 1,
+
+        /// <summary>
+        /// The validation has succeeded.
+        /// </summary>
+        ValidationOK = 2
+    }
+}

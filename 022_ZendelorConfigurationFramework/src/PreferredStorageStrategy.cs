@@ -1,0 +1,15 @@
+using System.Runtime.InteropServices;
+
+namespace Zendelor.Configuration.Framework
+{
+	/// <summary>
+	/// Order matters to any code that stores these as integers.
+	/// </summary>
+	[ComVisible(false)]
+	public enum PreferredStorageStrategy
+	{
+		SingleItem,
+		SmallItemGroup,
+		Unlimited
+	}
+}

@@ -1,0 +1,16 @@
+using System.Runtime.InteropServices;
+
+namespace Zendelor.Configuration.Framework
+{
+	/// <summary>
+	/// Reported through IPersistenceProvider.State; None is the default value.
+	/// </summary>
+	[ComVisible(false)]
+	public enum ProviderState
+	{
+		None = 0,
+		Connected,
+		Reading,
+		Writing
+	}
+}

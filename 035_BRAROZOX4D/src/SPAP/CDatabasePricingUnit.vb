@@ -1,0 +1,50 @@
+Imports BRAROZO.X4D.SPCore.DatabaseMapping
+
+Namespace SPAP
+
+  ''' <summary>
+  ''' Both layouts create a fresh instance, so these defaults always apply after
+  ''' SetDefaultDatabaseMappingMode. The setters are Friend.
+  ''' </summary>
+  <Global.System.CLSCompliant(True)> Public Class CDatabasePricingUnit
+
+
+    Public Sub New()
+
+    End Sub
+
+    Public Property Name() As String
+        Friend Set(ByVal Value As String)
+            mName = Value
+        End Set
+        Get
+            Return mName
+        End Get
+    End Property
+
+    Public Property ColumnValue() As String
+        Friend Set(ByVal Value As String)
+            mColumnValue = Value
+        End Set
+        Get
+            Return mColumnValue
+        End Get
+    End Property
+
+    Public Property ColumnKey() As String
+        Friend Set(ByVal Value As String)
+            mColumnKey = Value
+        End Set
+        Get
+            Return mColumnKey
+        End Get
+    End Property
+
+
+    Private mName As String = "cxkPricingUnits"
+    Private mColumnValue As String = "VALUE"
+    Private mColumnKey As String = "KEY"
+
+End Class
+
+End Namespace

@@ -1,0 +1,23 @@
+using System;
+using System.Runtime.InteropServices;
+
+
+namespace Zendelor.Import.Interop
+{
+  /// <summary>
+  /// Empty COM-visible classes that expose these type names through interop.
+  /// </summary>
+  [Serializable]
+  [ClassInterface(ClassInterfaceType.AutoDual)]
+  [ComVisible(true)]
+  public class Image
+  {
+  }
+
+  [Serializable]
+  [ClassInterface(ClassInterfaceType.AutoDual)]
+  [ComVisible(true)]
+  public class BitmapFunctions
+  {
+  }
+}

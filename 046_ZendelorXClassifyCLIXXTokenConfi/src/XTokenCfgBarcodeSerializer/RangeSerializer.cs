@@ -1,0 +1,9 @@
+using System;
+using System.Xml.Serialization;
+
+using Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcode;
+
+namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
+  /// <remarks/>
+  public delegate void RangeDeserializedHandler(Range range);
+}

@@ -1,0 +1,8 @@
+using System.Xml.Serialization;
+
+using Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcode;
+
+namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
+  /// <remarks/>
+  public delegate void RectangleDeserializedHandler(Rectangle rectangle);
+}

@@ -1,0 +1,3 @@
+namespace BRAROZO.X4D.CAT.Search
+{
+}

@@ -1,0 +1,6 @@
+namespace Zendelor.Imaging.Utils
+{
+    class Tools
+    {
+    }
+}

@@ -1,0 +1,71 @@
+using System.Linq;
+using System.ComponentModel.DataAnnotations;
+using Newtonsoft.Json;
+using TorroVan.JsonAttributes;
+using TorroVan.LowLevel;
+using TorroVan.Enums;
+using TorroVan.Extensions;
+using TorroVan.Types;
+
+namespace TorroVan.Messages {
+	/// <summary>
+	/// Asks for signature validation of one object version. Both codes start null, and
+	/// initialization sets nothing.
+	/// </summary>
+	[System.Serializable]
+
+	public class MDocumentSignatureValidationRequest : IMessage
+	{
+		/// <summary>
+		/// Gets or Sets Object
+		/// </summary>
+		
+		[JsonProperty(PropertyName = "object")]
+		public MCode Object = null;
+
+		/// <summary>
+		/// Gets or Sets Version
+		/// </summary>
+		
+		[JsonProperty(PropertyName = "version")]
+		public MCode Version = null;
+
+		/// <summary>
+		/// Default constructor
+		/// Inialize Attributes to their default values
+		/// </summary>
+	
+		public MDocumentSignatureValidationRequest() 
+		{
+			this.InitializeSpecificFields();
+		}
+
+		/// <summary>
+		/// Copy constructor
+		/// </summary>
+		/// <param name="toCopy">Copy from</param>
+		public MDocumentSignatureValidationRequest(MDocumentSignatureValidationRequest toCopy) 
+		{	
+			// Copies through the runtime type's copy constructor, so the subclass is preserved.
+			// Null stays null.
+			this.Object = (toCopy.Object != null) ? (MCode)System.Activator.CreateInstance(toCopy.Object.GetType(), toCopy.Object) : null;
+			this.Version = (toCopy.Version != null) ? (MCode)System.Activator.CreateInstance(toCopy.Version.GetType(), toCopy.Version) : null;
+		}
+
+		/// <summary>
+		/// Initialize all parameters to their default values
+		/// </summary>
+        public virtual void Initialize()
+        {
+			this.InitializeSpecificFields();
+		}
+		
+
+		/// <summary>
+		/// Initialize specific fields to their default values
+		/// </summary>
+		private void InitializeSpecificFields()
+		{
+		}
+	}
+}

@@ -1,0 +1,71 @@
+using System.Linq;
+using System.ComponentModel.DataAnnotations;
+using Newtonsoft.Json;
+using TorroVan.JsonAttributes;
+using TorroVan.LowLevel;
+using TorroVan.Enums;
+using TorroVan.Extensions;
+using TorroVan.Types;
+
+namespace TorroVan.Messages {
+	/// <summary>
+	/// Request to compile master data from binary content, with an optional compilation date.
+	/// </summary>
+	[System.Serializable]
+
+	public class MMasterDataCompileCreateData : IMessage
+	{
+		/// <summary>
+		/// Optional parameter: it indicates the date of the master data compilation. The default date value is the current date.
+		/// </summary>
+		
+		[JsonProperty(PropertyName = "masterDataDate")]
+		public System.DateTime MasterDataDate = default(System.DateTime);
+
+		/// <summary>
+		/// Gets or Sets BinaryData
+		/// </summary>
+		
+		[JsonProperty(PropertyName = "binaryData")]
+		public TorroVan.Types.BinaryData BinaryData = new TorroVan.Types.BinaryData();
+
+		/// <summary>
+		/// Default constructor
+		/// Inialize Attributes to their default values
+		/// </summary>
+	
+		public MMasterDataCompileCreateData() 
+		{
+			// Nothing is set here. MasterDataDate stays default(DateTime) and BinaryData is a new
+			// empty instance from its initializer.
+			this.InitializeSpecificFields();
+		}
+
+		/// <summary>
+		/// Copy constructor
+		/// </summary>
+		/// <param name="toCopy">Copy from</param>
+		public MMasterDataCompileCreateData(MMasterDataCompileCreateData toCopy) 
+		{	
+			// Only the date is copied. The copy keeps the empty BinaryData from its field
+			// initializer.
+			this.MasterDataDate = toCopy.MasterDataDate;
+		}
+
+		/// <summary>
+		/// Initialize all parameters to their default values
+		/// </summary>
+        public virtual void Initialize()
+        {
+			this.InitializeSpecificFields();
+		}
+		
+
+		/// <summary>
+		/// Initialize specific fields to their default values
+		/// </summary>
+		private void InitializeSpecificFields()
+		{
+		}
+	}
+}

@@ -1,0 +1,34 @@
+///////////////////////////////////
+// Auto generated file, do not edit 
+///////////////////////////////////
+using System;
+using System.ComponentModel.DataAnnotations;
+using Newtonsoft.Json;
+
+namespace TorroVan.Messages
+{
+	[Serializable]
+	public class MWFNodePrepareBatch : MWFNode
+	{
+		public MWFNodePrepareBatch()
+		{
+			InitializeSpecificFields();
+		}
+		
+		public MWFNodePrepareBatch( MWFNodePrepareBatch toCopy ): base ( toCopy )
+		{
+		}
+
+		public override void Initialize()
+		{
+			base.Initialize();
+			InitializeSpecificFields();
+		}
+
+		void InitializeSpecificFields()
+		{
+
+		}
+
+	}
+} // TorroVan.Messages
