@@ -203,10 +203,10 @@ namespace BRAROZO.X4D.OnlineHelp
 
                 this.SortIndex = int.Parse(HelpManager.GetStringValueFromXMLDocumemt(xmlDoc, HelpFileXMLKeys.HelpFileRoot + '/' + HelpFileXMLKeys.SortIndex, "0"));
 
-                // Both paths join with a backslash; the relative path is the help file's folder
-                // below the local root.
-                this.AbsoluteFilePath = Path.GetDirectoryName(xmlFile) + '\\' + HelpManager.GetStringValueFromXMLDocumemt(xmlDoc, HelpFileXMLKeys.HelpFileRoot + '/' + HelpFileXMLKeys.File, null);
-                this.FilePath = relativePath + '\\' + HelpManager.GetStringValueFromXMLDocumemt(xmlDoc, HelpFileXMLKeys.HelpFileRoot + '/' + HelpFileXMLKeys.File, null);
+                // Both paths join with the platform's separator; the relative path is the help
+                // file's folder below the local root.
+                this.AbsoluteFilePath = Path.GetDirectoryName(xmlFile) + Path.DirectorySeparatorChar + HelpManager.GetStringValueFromXMLDocumemt(xmlDoc, HelpFileXMLKeys.HelpFileRoot + '/' + HelpFileXMLKeys.File, null);
+                this.FilePath = relativePath + Path.DirectorySeparatorChar + HelpManager.GetStringValueFromXMLDocumemt(xmlDoc, HelpFileXMLKeys.HelpFileRoot + '/' + HelpFileXMLKeys.File, null);
                 this._availableInComponents = HelpManager.GetStringValuesFromXMLDocumemt(xmlDoc, HelpFileXMLKeys.HelpFileRoot + '/' + HelpFileXMLKeys.AvailableInComponent, HelpFileXMLKeys.NameAttr);
                 // Component names are lowercased here and compared against the lowercased
                 // component name, making the check case-insensitive.
@@ -253,9 +253,10 @@ namespace BRAROZO.X4D.OnlineHelp
         /// Order matters: files are synced into the local cache, then read, then reordered by the
         /// config, which needs the topics already loaded.
         /// </summary>
-        public HelpManager(string componentName, string rootPathRemote, string rootPathLocal = @"C:\ProgramData\Zendelor\DocumentationCache")
+        public HelpManager(string componentName, string rootPathRemote, string rootPathLocal = null)
         {
-            this.RootPathLocal = rootPathLocal;
+            // Without a cache folder, the machine-wide program data folder is used (C:\ProgramData on Windows).
+            this.RootPathLocal = rootPathLocal ?? Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Zendelor", "DocumentationCache");
             this.RootPathRemote = rootPathRemote;
             this.ComponentName = componentName;
             this.SynchronizeHelpFiles();
