@@ -2,8 +2,12 @@ using System;
 
 namespace Zendelor.Imaging.WindowsAPI
 {
-	static class GDI
+	public static class GDI
 	{
+		/// <summary>
+		/// gdi32 exists on Windows only; under Mono callers take a System.Drawing path instead.
+		/// </summary>
+		public static readonly bool Available = Environment.OSVersion.Platform != PlatformID.Unix;
 		[System.Runtime.InteropServices.DllImport("gdi32")]
 		public static extern IntPtr CreateSolidBrush(int crColor);
 		[System.Runtime.InteropServices.DllImport("gdi32")]
@@ -27,6 +31,8 @@ namespace Zendelor.Imaging.WindowsAPI
 		int nWidth, int nHeight, IntPtr hdcSrc, int nXSrc, int nYSrc, int dwRop);
 		[System.Runtime.InteropServices.DllImport("gdi32.dll")]
 		public static extern int SetStretchBltMode(IntPtr hdc, int iStretchMode);
+		[System.Runtime.InteropServices.DllImport("gdi32.dll")]
+		public static extern int SetStretchBltMode(IntPtr hdc, uint iStretchMode);
 		[System.Runtime.InteropServices.DllImport("gdi32.dll")]
 		public static extern bool BitBlt(IntPtr hdcDest, int nXDest, int nYDest,
 		int nWidth, int nHeight, IntPtr hdcSrc, int nXSrc, int nYSrc, TernaryRasterOperations dwRop);
@@ -73,6 +79,14 @@ namespace Zendelor.Imaging.WindowsAPI
 			MergePenNot = 14,
 			MergePen = 15,
 			White = 16
+		}
+		public enum GdiObjectTypes : int
+		{
+			NULL_PEN = 8
+		}
+		public enum StrechBltMode : uint
+		{
+			COLORONCOLOR = 3
 		}
 		public struct SIZE
 		{

@@ -3,14 +3,17 @@ using System;
 namespace Zendelor.Imaging.WindowsAPI
 {
     /// <summary>
-    /// Raw memory helpers from the Windows kernel and C runtime; lengths are in bytes and no bounds
-    /// are checked.
+    /// Raw memory helpers in the manner of the Windows kernel and C runtime (written in managed code,
+    /// as those DLLs are absent under Mono); lengths are in bytes and no bounds are checked.
     /// </summary>
     class Win32
     {
-        [System.Runtime.InteropServices.DllImport("KERNEL32.DLL")]
-        unsafe public static extern void CopyMemory(void* dest, void* src, int length);
-        [System.Runtime.InteropServices.DllImport("msvcrt.dll")]
-        public static extern IntPtr memset(IntPtr dest, int c, int count);
+        unsafe public static void CopyMemory(void* dest, void* src, int length) { Buffer.MemoryCopy(src, dest, length, length); }
+        unsafe public static IntPtr memset(IntPtr dest, int c, int count)
+        {
+            byte* p = (byte*)dest;
+            for (int i = 0; i < count; i++) p[i] = (byte)c;
+            return dest;
+        }
     }
 }

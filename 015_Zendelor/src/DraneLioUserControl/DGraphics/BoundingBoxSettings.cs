@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using Zendelor.DraneLioUserControl.DGraphics;
+using GDI32 = Zendelor.Imaging.WindowsAPI.GDI;
 
 namespace Zendelor.DraneLioUserControl.DGraphics
 {
@@ -126,10 +127,11 @@ namespace Zendelor.DraneLioUserControl.DGraphics
             _ropMode = rop2Mode;
 
             // Only one kind of fill exists at a time. Transparent gives a managed brush with
-            // alpha, and any other mode gives a native brush with no alpha.
+            // alpha, and any other mode gives a native brush with no alpha (none without gdi32,
+            // where Tools draws the mode from FillColor).
             if (rop2Mode == GDI32.Rop2.Transparent)
                 _fillBrush = new SolidBrush(Color.FromArgb(_alphaFillLevel, _fillColor));
-            else
+            else if (GDI32.Available)
                 _fillBrushGDI32 = GDI32.CreateSolidBrush(ColorTranslator.ToWin32(color));
 
             // If no border pen has been set yet, the border takes the fill colour.

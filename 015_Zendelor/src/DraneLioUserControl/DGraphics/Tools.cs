@@ -5,6 +5,7 @@ using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
 using System.IO;
 using Zendelor.DraneLioUserControl.Annotations;
+using GDI32 = Zendelor.Imaging.WindowsAPI.GDI;
 
 namespace Zendelor.DraneLioUserControl.DGraphics {
     public static class Tools {
@@ -61,6 +62,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
                             rect.Offset(1, 1);
                         }
 
+                        if (!GDI32.Available) { FillRop2(device, (!annBB.UseDefaultFillSettings) ? annBB : annListBB, rect); return; }
                         // While the HDC is held, the Graphics object must not be drawn on. Every
                         // GDI object selected below is put back before ReleaseHdc.
                         IntPtr hdc = device.GetHdc();
@@ -89,6 +91,18 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
             if (borderPen != null) {
                 device.DrawRectangle(borderPen, rectToDraw.Left, rectToDraw.Top, rectToDraw.Width, rectToDraw.Height);
             }
+        }
+
+        /// <summary>
+        /// The System.Drawing path of the raster-operation fill where gdi32 is absent (Mono). GDI+
+        /// only blends, so the fill colour is laid over half-transparent (opaque for CopyPen,
+        /// nothing for Nop); like GDI's Rectangle with the null pen it leaves out the right and
+        /// bottom edge.
+        /// </summary>
+        private static void FillRop2(Graphics device, BoundingBoxSettings bb, Rectangle rect) {
+            if (bb.Rop2Mode == GDI32.Rop2.Nop) return;
+            using (Brush brush = new SolidBrush(Color.FromArgb(bb.Rop2Mode == GDI32.Rop2.CopyPen ? 255 : 128, bb.FillColor)))
+                device.FillRectangle(brush, rect.Left, rect.Top, rect.Width - 1, rect.Height - 1);
         }
 
         /// <summary>
@@ -130,6 +144,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
                         rect.Inflate((int)-(borderWidth / 2.0f), (int)-(borderWidth / 2.0f));
                     }
 
+                    if (!GDI32.Available) { FillRop2(device, ann.BoundingBoxSettings, rect); return; }
                     // While the HDC is held, the Graphics object must not be used. The old ROP2
                     // mode, pen and brush are restored before release.
                     IntPtr hdc = device.GetHdc();

@@ -3,13 +3,20 @@ using System.Runtime.InteropServices;
 
 namespace Zendelor.DraneLioUserControl.DGraphics
 {
+    /// <summary>
+    /// CopyMemory and memset as the Windows kernel and C runtime give them, written in managed
+    /// code since those DLLs are absent under Mono.
+    /// </summary>
     internal class Win32
     {
-        [DllImport("KERNEL32.DLL")]
-        public unsafe static extern void CopyMemory(void* dest, void* src, int length);
+        public unsafe static void CopyMemory(void* dest, void* src, int length) { Buffer.MemoryCopy(src, dest, length, length); }
 
-        [DllImport("msvcrt.dll")]
-        public static extern IntPtr memset(IntPtr dest, int c, int count);
+        public unsafe static IntPtr memset(IntPtr dest, int c, int count)
+        {
+            byte* p = (byte*)dest;
+            for (int i = 0; i < count; i++) p[i] = (byte)c;
+            return dest;
+        }
     }
 
     internal class HelperFunctions

@@ -11,6 +11,7 @@ using Zendelor.DraneLioUserControl.BusinessEntities;
 // DraneLio Plugin
 using Zendelor.DraneLio.Plugin.Interface;
 using System.Reflection;
+using GDI32 = Zendelor.Imaging.WindowsAPI.GDI;
 
 namespace Zendelor.DraneLioUserControl.View
 {
@@ -635,6 +636,8 @@ namespace Zendelor.DraneLioUserControl.View
         /// <param name="reset"></param>
         public void LoadFromHBitmap(long lBitmap, bool reset)
         {
+            // Without gdi32 (Mono) there is no memory DC to show the handle; the loaded image stays.
+            if (!GDI32.Available) return;
             try
             {
                 // The old handle is kept so that it can be deleted after the new bitmap is
@@ -673,9 +676,9 @@ namespace Zendelor.DraneLioUserControl.View
         public void LoadDocument(Image image, long lBitmap)
         {
             IntPtr hbitmap = (IntPtr)lBitmap;
-            // A zero handle means no bitmap: the GDI state is cleared and only the image is
-            // loaded.
-            if (hbitmap != IntPtr.Zero)
+            // A zero handle (or no gdi32, as under Mono) means no bitmap: the GDI state is cleared
+            // and only the image is loaded.
+            if (hbitmap != IntPtr.Zero && GDI32.Available)
             {
                 _hBitmap = hbitmap;
 
