@@ -479,9 +479,8 @@ namespace TorroVan.SDK.Collections
                     throw new ImageNotFoundException();
                 }
 
-                // Returns path, not destPath, so a fallback default image would not be the path
-                // returned.
-                return path;
+                // destPath is the downloaded file or, failing a name, the default image.
+                return destPath;
             }
         }
 

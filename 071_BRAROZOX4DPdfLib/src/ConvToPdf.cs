@@ -45,6 +45,11 @@ namespace BRAROZO.X4D.PdfLib
                 }
             }
         }
+
+        /// <summary>
+        /// True renders each page at its own size; false (the default) fits every page into A4.
+        /// </summary>
+        public bool VariableFormat { get; set; }
         #endregion
 
         #region "Class Methods"
@@ -239,6 +244,7 @@ namespace BRAROZO.X4D.PdfLib
 
 
                 CGS651Parser parser = new CGS651Parser(srcfile, CONV_PATH, CONV_FILE_PATH);
+                parser.VariableFormat = this.VariableFormat;
 
                 int result = parser.Load();
                 if (result != 0)

@@ -8,6 +8,7 @@ using System.Xml;
 using TorroVan.Messages;
 
 using TorroVan.Services;
+using API = TorroVan.Services.API;
 
 
 namespace TorroVan.LowLevel

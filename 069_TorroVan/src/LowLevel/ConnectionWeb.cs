@@ -23,7 +23,7 @@ namespace TorroVan.LowLevel
     /// This class manages the web connector that is used to build TorroVanConnection objects.
     /// Directly calling the dynamic functions of this class should not be done by regular users rely on the TorroVan.API namespace instead.
     /// </summary>
-    public class ConnectionWeb : ConnectionBase, Connection
+    public partial class ConnectionWeb : ConnectionBase, Connection
     {
 
         // Private fields
@@ -1215,7 +1215,7 @@ namespace TorroVan.LowLevel
                                     CallList<T>(onInstance, serviceName, methodName, argsNames, argsTypes, args, res);
                                     return;
                                 }
-                                throw new TorroVan.TorroVanConnectionException(e);
+                                throw new TorroVanConnectionException(e);
                             }
                             else
                             {
@@ -1236,7 +1236,7 @@ namespace TorroVan.LowLevel
                         CallList<T>(onInstance, serviceName, methodName, argsNames, argsTypes, args, res);
                         return;
                     }
-                    throw new TorroVan.TorroVanConnectionException(e);
+                    throw new TorroVanConnectionException(e);
 
                 }
                 else
@@ -1251,7 +1251,7 @@ namespace TorroVan.LowLevel
                         CallList<T>(onInstance, serviceName, methodName, argsNames, argsTypes, args, res);
                         return;
                     }
-                    throw new TorroVan.TorroVanConnectionException(e);
+                    throw new TorroVanConnectionException(e);
                 }
             }
         }
@@ -1510,7 +1510,7 @@ namespace TorroVan.LowLevel
                                     CallSingle<T>(onInstance, serviceName, methodName, argsNames, argsTypes, args, res);
                                     return;
                                 }
-                                throw new TorroVan.TorroVanConnectionException(e);
+                                throw new TorroVanConnectionException(e);
                             }
                             else
                             {
@@ -1527,7 +1527,7 @@ namespace TorroVan.LowLevel
                         CallSingle<T>(onInstance, serviceName, methodName, argsNames, argsTypes, args, res);
                         return;
                     }
-                    throw new TorroVan.TorroVanConnectionException(e);
+                    throw new TorroVanConnectionException(e);
 
                 }
                 else
@@ -1539,7 +1539,7 @@ namespace TorroVan.LowLevel
                         CallSingle<T>(onInstance, serviceName, methodName, argsNames, argsTypes, args, res);
                         return;
                     }
-                    throw new TorroVan.TorroVanConnectionException(e);
+                    throw new TorroVanConnectionException(e);
                 }
             }
         }
@@ -1775,7 +1775,7 @@ namespace TorroVan.LowLevel
                                         CallNone(onInstance, serviceName, methodName, argsNames, argsTypes, args);
                                         return;
                                     }
-                                    throw new TorroVan.TorroVanConnectionException(e);
+                                    throw new TorroVanConnectionException(e);
                                 }
                                 else
                                 {
@@ -1793,7 +1793,7 @@ namespace TorroVan.LowLevel
                         CallNone(onInstance, serviceName, methodName, argsNames, argsTypes, args);
                         return;
                     }
-                    throw new TorroVan.TorroVanConnectionException(e);
+                    throw new TorroVanConnectionException(e);
 
                 }
                 else
@@ -1805,7 +1805,7 @@ namespace TorroVan.LowLevel
                         CallNone(onInstance, serviceName, methodName, argsNames, argsTypes, args);
                         return;
                     }
-                    throw new TorroVan.TorroVanConnectionException(e);
+                    throw new TorroVanConnectionException(e);
                 }
             }
         }

@@ -4,7 +4,6 @@ using System;
 using TorroVan.LowLevel;
 using System.Xml;
 using ZalmeZa.Tools;
-using ZalmeZa.HTTP;
 using System.Collections.Generic;
 using Newtonsoft.Json;
 

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using TorroVan.LowLevel;
-using TorroVan.LowLevel.Tools;
 using TorroVan.Tools;
 using Newtonsoft.Json;
 
@@ -14,7 +13,7 @@ namespace TorroVan.Messages
 	[Serializable]
 	[JsonConverter(typeof(TorroVan.JsonAttributes.JsonSubtypes), "sdstype")]
 	public abstract class
-	MAIProcessingData : IMessage
+	MAIProcessingData : RestMessage, IMessage
 	{
 		#region -=-=-=-=-=-=-=-=-=- Specific fields definition -=-=-=-=-=-=-=-=-=-
 		/// <summary>

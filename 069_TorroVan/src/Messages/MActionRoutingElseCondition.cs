@@ -1,6 +1,5 @@
 using System;
 using TorroVan.LowLevel;
-using TorroVan.LowLevel.Tools;
 using TorroVan.Tools;
 using Newtonsoft.Json;
 
@@ -12,7 +11,7 @@ namespace TorroVan.Messages
 	/// </summary>
 	[Serializable]
 	public class
-	MActionRoutingElseCondition : IMessage
+	MActionRoutingElseCondition : RestMessage, IMessage
 	{
 		#region -=-=-=-=-=-=-=-=-=- Specific fields definition -=-=-=-=-=-=-=-=-=-
 		// Javadoc ===============================================================

@@ -1,6 +1,5 @@
 using System;
 using TorroVan.LowLevel;
-using TorroVan.LowLevel.Tools;
 using TorroVan.Tools;
 using Newtonsoft.Json;
 

@@ -5,8 +5,6 @@ using TorroVan.LowLevel;
 using Newtonsoft.Json;
 using ZalmeZa.Tools;
 namespace TorroVan.Messages {
-using MCode = Types.NomenclatureCode;
-using MBinaryContentInfo = Types.BinaryDataInfo;
 using TBinaryData = Types.BinaryData;
 /// <summary>
 /// A note attached to a stored object. Type holds one of the TYPE_ codes below, and this class does

@@ -6,7 +6,6 @@ using TorroVan.LowLevel;
 using Newtonsoft.Json;
 using ZalmeZa.Tools;
 namespace TorroVan.Messages {
-using MCode = Types.NomenclatureCode;
 /// <summary>
 /// Path to a stored object: a Reference code followed by ordered path Elements. Element order is
 /// kept on both write and read.

@@ -5,7 +5,6 @@ using TorroVan.LowLevel;
 using Newtonsoft.Json;
 using ZalmeZa.Tools;
 namespace TorroVan.Messages {
-using MCode = Types.NomenclatureCode;
 /// <summary>
 /// Path for an object still to be created, together with the type of object to create. ObjectType
 /// may be null.

@@ -20,9 +20,6 @@ using TorroVan.LowLevel;
 using ZalmeZa.Tools;
 
 using Messages = System.Collections.Generic.IList<TorroVan.LowLevel.IMessage>;
-using RequestMessages = System.Collections.Generic.IList<TorroVan.LowLevel.IRequestMessage>;
-using ResponseMessages = System.Collections.Generic.IList<TorroVan.LowLevel.IResponseMessage>;
-using NotificationMessages = System.Collections.Generic.IList<TorroVan.LowLevel.INotificationMessage>;
 
 
 

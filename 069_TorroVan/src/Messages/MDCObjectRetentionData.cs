@@ -2,7 +2,6 @@ using System;
 using TorroVan.LowLevel;
 using System.Xml;
 using ZalmeZa.Tools;
-using ZalmeZa.AttributeTagging;
 using Newtonsoft.Json;
 
 namespace TorroVan.Messages

@@ -2,7 +2,6 @@ using System;
 using Newtonsoft.Json;
 using System.Xml;
 using TorroVan.LowLevel;
-using TorroVan.API;
 using ZalmeZa.Tools;
 
 #pragma warning disable 1591

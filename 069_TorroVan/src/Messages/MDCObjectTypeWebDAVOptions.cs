@@ -2,7 +2,6 @@
 using System;
 using System.Xml;
 using TorroVan.LowLevel;
-using TorroVan.MessageBase;
 using ZalmeZa.Tools;
 
 namespace TorroVan.Messages {

@@ -4,8 +4,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -15,7 +13,7 @@ namespace TorroVan.Messages {
 	/// </summary>
 	[System.Serializable]
 
-	public class MDocumentSignatureValidationInfo : IMessage
+	public class MDocumentSignatureValidationInfo : RestMessage, IMessage
 	{
 		/// <summary>
 		/// Gets or Sets Object

@@ -3,7 +3,6 @@ using System.Collections.Generic;
 using System;
 using System.Xml.Serialization;
 using System.Security.Cryptography;
-using TorroVan.SearchSupport;
 using TorroVan.LowLevel;
 using System.Xml;
 using Newtonsoft.Json;

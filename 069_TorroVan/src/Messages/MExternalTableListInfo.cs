@@ -1,7 +1,6 @@
 using System;
 using System.Xml.Serialization;
 using System.Security.Cryptography;
-using TorroVan.SearchSupport;
 using TorroVan.LowLevel;
 using System.Xml;
 using Newtonsoft.Json;

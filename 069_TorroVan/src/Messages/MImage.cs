@@ -24,6 +24,14 @@ namespace TorroVan.Messages
     /// </summary>
     public String Fullname;
 
+    /// <summary>Short name of the image, as the REST theme service lists it.</summary>
+    [JsonProperty(PropertyName = "name")]
+    public String Name;
+
+    /// <summary>Last change of the image on the server (REST theme service).</summary>
+    [JsonProperty(PropertyName = "lastModified")]
+    public DateTime LastModified;
+
     /// <summary>
     /// Field Data of message MImage
     /// </summary>
@@ -45,6 +53,8 @@ namespace TorroVan.Messages
     public MImage(MImage toCopy) : base()
     {
       Fullname = toCopy.Fullname;
+      Name = toCopy.Name;
+      LastModified = toCopy.LastModified;
     }
 
     public virtual void Initialize()

@@ -3,8 +3,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -14,7 +12,7 @@ namespace TorroVan.Messages {
 	/// </summary>
 	[System.Serializable]
 
-	public class MIndexCardAuthorityListEntrySearchCriteria : IMessage
+	public class MIndexCardAuthorityListEntrySearchCriteria : RestMessage, IMessage
 	{
 		/// <summary>
 		/// Gets or Sets AuthList

@@ -4,8 +4,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -14,7 +12,7 @@ namespace TorroVan.Messages {
 	/// </summary>
 	[System.Serializable]
 
-	public class MLDAPUserLicenseTypeConfiguration : IMessage
+	public class MLDAPUserLicenseTypeConfiguration : RestMessage, IMessage
 	{
 		/// <summary>
 		/// Gets or Sets Update

@@ -25,12 +25,12 @@ namespace TorroVan.Messages {
 		public MLTAACLRoleInstanceData(MLTAACLRoleInstanceData toCopy) {
 			// Each non-null code is rebuilt through the copy constructor of its own runtime type,
 			// so a subclass stays a subclass in the copy; a null stays null.
-			this.Role = ((toCopy.Role == null) ? null : ((TorroVan.Types.MCode)(System.Activator.CreateInstance(toCopy.Role.GetType(), new object[] {
-								(toCopy.Role as TorroVan.Types.MCode)}))));
-			this.User = ((toCopy.User == null) ? null : ((TorroVan.Types.MCode)(System.Activator.CreateInstance(toCopy.User.GetType(), new object[] {
-								(toCopy.User as TorroVan.Types.MCode)}))));
-			this.Group = ((toCopy.Group == null) ? null : ((TorroVan.Types.MCode)(System.Activator.CreateInstance(toCopy.Group.GetType(), new object[] {
-								(toCopy.Group as TorroVan.Types.MCode)}))));
+			this.Role = ((toCopy.Role == null) ? null : ((TorroVan.Messages.MCode)(System.Activator.CreateInstance(toCopy.Role.GetType(), new object[] {
+								(toCopy.Role as TorroVan.Messages.MCode)}))));
+			this.User = ((toCopy.User == null) ? null : ((TorroVan.Messages.MCode)(System.Activator.CreateInstance(toCopy.User.GetType(), new object[] {
+								(toCopy.User as TorroVan.Messages.MCode)}))));
+			this.Group = ((toCopy.Group == null) ? null : ((TorroVan.Messages.MCode)(System.Activator.CreateInstance(toCopy.Group.GetType(), new object[] {
+								(toCopy.Group as TorroVan.Messages.MCode)}))));
 		}
 		
 		public virtual void Initialize() {

@@ -3,8 +3,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -13,7 +11,7 @@ namespace TorroVan.Messages {
 	/// </summary>
 	[System.Serializable]
 
-	public class MLTARestoreData : IMessage
+	public class MLTARestoreData : RestMessage, IMessage
 	{
 		/// <summary>
 		/// Gets or Sets LtaId

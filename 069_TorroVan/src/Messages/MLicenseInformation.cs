@@ -3,8 +3,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -13,7 +11,7 @@ namespace TorroVan.Messages {
 	/// </summary>
 	[System.Serializable]
 
-	public class MLicenseInformation : IMessage
+	public class MLicenseInformation : RestMessage, IMessage
 	{
 		/// <summary>
 		/// The type of the loaded ISE license.&lt;br&gt;&lt;ul&gt;&lt;li&gt;&lt;i&gt;INVALID&lt;/i&gt;: The license is not valid for some reason. Usually ISE cannot start with an invalid license.&lt;/li&gt;&lt;li&gt;&lt;i&gt;DATABASE&lt;/i&gt;: The license is dedicated to a specific database.&lt;/li&gt;&lt;li&gt;&lt;i&gt;SERVER&lt;/i&gt;: The license is dedicated to any database on the ISE server instance.&lt;/li&gt;&lt;li&gt;&lt;i&gt;CLUSTER_DATABASE&lt;/i&gt;: The license is dedicated to a specific cluster database.&lt;/li&gt;&lt;li&gt;&lt;i&gt;CLUSTER_SERVER&lt;/i&gt;: The license is dedicated to any cluster database on the ISE server instance.&lt;/li&gt;&lt;/ul&gt;

@@ -4,8 +4,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -14,7 +12,7 @@ namespace TorroVan.Messages {
 	/// </summary>
 	[System.Serializable]
 
-	public class MLicenseRuntimeInformation : IMessage
+	public class MLicenseRuntimeInformation : RestMessage, IMessage
 	{
 		/// <summary>
 		/// Number of users bought for the current Oracle user. Always 0 for cluster license.<br/> <br/> Sybase specific: This value is 0 when the datapool connection is not yet established.

@@ -3,7 +3,6 @@ using System.Xml;
 using ZalmeZa;
 using Newtonsoft.Json;
 using System.Collections.Generic;
-using ZalmeZa.HelpersObvoVia;
 using Newtonsoft.Json.Linq;
 using ZalmeZa.Tools;
 using TorroVan;

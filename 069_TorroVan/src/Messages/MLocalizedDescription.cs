@@ -2,7 +2,6 @@ using System;
 using System.Xml;
 using ZalmeZa;
 using Newtonsoft.Json;
-using ZalmeZa.HelpersObvoVia;
 using Newtonsoft.Json.Linq;
 using ZalmeZa.Tools;
 using TorroVan;

@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using ZalmeZa.IO;
 using ZalmeZa.Tools;
 using TorroVan.LowLevel;
 using System.Xml;

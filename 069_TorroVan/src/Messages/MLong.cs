@@ -1,5 +1,4 @@
 using System;
-using ZalmeZa.IO;
 using ZalmeZa.Tools;
 using TorroVan.LowLevel;
 using System.Xml;

@@ -3,8 +3,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -13,7 +11,7 @@ namespace TorroVan.Messages {
 	/// </summary>
 	[System.Serializable]
 
-	public class MMasterDataCompileCreateData : IMessage
+	public class MMasterDataCompileCreateData : RestMessage, IMessage
 	{
 		/// <summary>
 		/// Optional parameter: it indicates the date of the master data compilation. The default date value is the current date.

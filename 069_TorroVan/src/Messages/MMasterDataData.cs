@@ -4,8 +4,6 @@ using System.ComponentModel.DataAnnotations;
 using Newtonsoft.Json;
 using TorroVan.JsonAttributes;
 using TorroVan.LowLevel;
-using TorroVan.Enums;
-using TorroVan.Extensions;
 using TorroVan.Types;
 
 namespace TorroVan.Messages {
@@ -16,7 +14,7 @@ namespace TorroVan.Messages {
 	[System.Serializable]
 	[JsonConverter(typeof(JsonSubtypes), "sdstype")]
 
-	public abstract class MMasterDataData : IMessage
+	public abstract class MMasterDataData : RestMessage, IMessage
 	{
 		/// <summary>
 		/// Gets or Sets Labels

@@ -94,12 +94,12 @@ namespace TorroVan.Messages
                   {
                       case "encryptionPassword":
                       {
-                             EncryptionPassword = Tools.XMLTools.ReadMandatoryStringInElement(context);
+                             EncryptionPassword = ZalmeZa.Tools.XMLTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                       case "encryptionStrength":
                       {
-                             EncryptionStrength = Tools.XMLTools.ReadMandatoryStringInElement(context);
+                             EncryptionStrength = ZalmeZa.Tools.XMLTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }
@@ -133,8 +133,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToXMLElem(SerializationContext context)
             {
-				Tools.XMLTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
-				Tools.XMLTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
+				ZalmeZa.Tools.XMLTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
+				ZalmeZa.Tools.XMLTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
             }
             #endregion
 
@@ -181,8 +181,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToJSONElem(SerializationContext context)
             {
-				Tools.JSONTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
-				Tools.JSONTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
+				ZalmeZa.Tools.JSONTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
+				ZalmeZa.Tools.JSONTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
             }
             #endregion
 
@@ -213,12 +213,12 @@ namespace TorroVan.Messages
                   {
                       case "encryptionPassword":
                       {
-                             EncryptionPassword = Tools.JSONTools.ReadMandatoryStringInElement(context);
+                             EncryptionPassword = ZalmeZa.Tools.JSONTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                       case "encryptionStrength":
                       {
-                             EncryptionStrength = Tools.JSONTools.ReadMandatoryStringInElement(context);
+                             EncryptionStrength = ZalmeZa.Tools.JSONTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }

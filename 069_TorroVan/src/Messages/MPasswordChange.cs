@@ -84,14 +84,14 @@ namespace TorroVan.Messages
                       {
                              // Optional on reading and on writing alike, so a missing oldPassword
                              // stays null and never counts as an error.
-                             OldPassword = Tools.XMLTools.ReadOptionalStringInElement(context);
+                             OldPassword = ZalmeZa.Tools.XMLTools.ReadOptionalStringInElement(context);
                             return true;
                       }
                       case "newPassword":
                       {
                              // Mandatory in both directions; XML and JSON must keep the same rule
                              // so that a message survives a round trip.
-                             NewPassword = Tools.XMLTools.ReadMandatoryStringInElement(context);
+                             NewPassword = ZalmeZa.Tools.XMLTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }
@@ -123,8 +123,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToXMLElem(SerializationContext context)
             {
-				Tools.XMLTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
-				Tools.XMLTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
+				ZalmeZa.Tools.XMLTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
+				ZalmeZa.Tools.XMLTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
             }
             #endregion
 
@@ -171,8 +171,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToJSONElem(SerializationContext context)
             {
-				Tools.JSONTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
-				Tools.JSONTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
+				ZalmeZa.Tools.JSONTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
+				ZalmeZa.Tools.JSONTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
             }
             #endregion
 
@@ -203,12 +203,12 @@ namespace TorroVan.Messages
                   {
                       case "oldPassword":
                       {
-                             OldPassword = Tools.JSONTools.ReadOptionalStringInElement(context);
+                             OldPassword = ZalmeZa.Tools.JSONTools.ReadOptionalStringInElement(context);
                             return true;
                       }
                       case "newPassword":
                       {
-                             NewPassword = Tools.JSONTools.ReadMandatoryStringInElement(context);
+                             NewPassword = ZalmeZa.Tools.JSONTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }

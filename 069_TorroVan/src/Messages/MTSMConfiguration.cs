@@ -3,7 +3,6 @@ using System.Xml;
 using System.Xml.Serialization;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
-using TorroVan.Enumerations;
 using ZalmeZa.Tools;
 using Newtonsoft.Json;
 

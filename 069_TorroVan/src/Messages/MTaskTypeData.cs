@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Xml;
 using TorroVan.LowLevel;
-using TorroVan.Utilities;
 
 namespace TorroVan.Messages
 {

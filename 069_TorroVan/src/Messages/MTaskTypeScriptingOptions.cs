@@ -1,6 +1,5 @@
 using System;
 using System.Xml;
-using TorroVan.Helpers;
 using TorroVan.LowLevel;
 using ZalmeZa.Tools;
 using Newtonsoft.Json;

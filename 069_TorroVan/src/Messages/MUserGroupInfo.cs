@@ -3,7 +3,6 @@ namespace TorroVan.Messages
     using System;
     using System.Xml;
 
-    using TorroVan.LowLevel.Tools;
     using TorroVan.LowLevel;
 
     using Newtonsoft.Json;

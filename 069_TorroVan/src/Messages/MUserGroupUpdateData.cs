@@ -4,7 +4,6 @@ namespace TorroVan.Messages
     using System.Xml;
     using System.Collections.Generic;
 
-    using TorroVan.LowLevel.Tools;
     using TorroVan.LowLevel;
 
     using Newtonsoft.Json;

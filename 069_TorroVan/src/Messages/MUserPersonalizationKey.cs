@@ -1,7 +1,6 @@
 using ZalmeZa.Tools;
 using System;
 using System.Xml;
-using ZalmeZa.HCIL;
 using Newtonsoft.Json;
 using TorroVan.LowLevel;
 

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Xml;
 
-using ZalmeZa.Spec;
 using ZalmeZa.Tools;
 using TorroVan.LowLevel;
 using Newtonsoft.Json;

@@ -8,7 +8,7 @@ using Newtonsoft.Json;
 namespace TorroVan.Messages
 {
 	[Serializable]
-	public class MWFSearchBaseData : TorroVan.LowLevel.IMessage
+	public class MWFSearchBaseData : RestMessage, TorroVan.LowLevel.IMessage
 	{
 		[JsonProperty(PropertyName = "paging")]
 		public MSearchPaging Paging;

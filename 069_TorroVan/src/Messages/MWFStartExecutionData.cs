@@ -8,7 +8,7 @@ using Newtonsoft.Json;
 namespace TorroVan.Messages
 {
 	[Serializable]
-	public class MWFStartExecutionData : TorroVan.LowLevel.IMessage
+	public class MWFStartExecutionData : RestMessage, TorroVan.LowLevel.IMessage
 	{
 		[JsonProperty(PropertyName = "workflow")]
 		public MCode Workflow;

@@ -8,7 +8,7 @@ using Newtonsoft.Json;
 namespace TorroVan.Messages
 {
 	[Serializable]
-	public class MWFUpdateForm : TorroVan.LowLevel.IMessage
+	public class MWFUpdateForm : RestMessage, TorroVan.LowLevel.IMessage
 	{
 		[JsonProperty(PropertyName = "code")]
 		public MCode Code;

@@ -2,7 +2,6 @@ namespace TorroVan.Messages
 {
 	using System;
 	using TorroVan.LowLevel;
-	using TorroVan.Protocoles;
 	using TorroVan.Types;
 	using Newtonsoft.Json;
 	using ZalmeZa.Tools;

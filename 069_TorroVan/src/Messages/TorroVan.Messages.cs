@@ -1,6 +1,5 @@
 using TorroVan.LowLevel;
 using TorroVan.Types;
-using TorroVan.Util;
 using Newtonsoft.Json;
 using System;
 using System.Collections;
@@ -338,7 +337,7 @@ namespace TorroVan.Messages
 	/// </summary>
 	/// <seealso cref="http://en.wikipedia.org/wiki/Basic_access_authentication"/>
 	[Serializable]
-	public class MCredentials: IMessage
+	public class MCredentials: RestMessage, IMessage
 	{
 		public MCredentials()
 		{
@@ -394,7 +393,7 @@ namespace TorroVan.Messages
 	/// carousel panel.
 	/// </summary>
 	[Serializable]
-	public class MDatabaseDashboardConfiguration: IMessage
+	public class MDatabaseDashboardConfiguration: RestMessage, IMessage
 	{
 		public MDatabaseDashboardConfiguration()
 		{
@@ -482,7 +481,7 @@ namespace TorroVan.Messages
 	/// Contains the display options to apply when a scanlet is used in loaded in the scan applet
 	/// </summary>
 	[Serializable]
-	public class MDatabaseScanAppletOptions: IMessage
+	public class MDatabaseScanAppletOptions: RestMessage, IMessage
 	{
 		/// <summary>
 		/// The constructor applies the scan defaults, and so does Initialize, so a reused instance
@@ -790,7 +789,7 @@ namespace TorroVan.Messages
 	/// type when copied.
 	/// </summary>
 	[Serializable]
-	public class MDatabaseSignatureOptions: IMessage
+	public class MDatabaseSignatureOptions: RestMessage, IMessage
 	{
 		public MDatabaseSignatureOptions()
 		{
@@ -828,7 +827,7 @@ namespace TorroVan.Messages
 	/// Task list options. By default, logically deleted objects are shown.
 	/// </summary>
 	[Serializable]
-	public class MDatabaseTasksOptions: IMessage
+	public class MDatabaseTasksOptions: RestMessage, IMessage
 	{
 		public MDatabaseTasksOptions()
 		{
@@ -865,7 +864,7 @@ namespace TorroVan.Messages
 	/// Carousel options for the welcome page, listing the buttons to show.
 	/// </summary>
 	[Serializable]
-	public class MDatabaseWelcomePageCarouselConfiguration: IMessage
+	public class MDatabaseWelcomePageCarouselConfiguration: RestMessage, IMessage
 	{
 		public MDatabaseWelcomePageCarouselConfiguration()
 		{
@@ -905,7 +904,7 @@ namespace TorroVan.Messages
 	/// null until it is set.
 	/// </summary>
 	[Serializable]
-	public class MDatabaseWelcomePageConfiguration: IMessage
+	public class MDatabaseWelcomePageConfiguration: RestMessage, IMessage
 	{
 		public MDatabaseWelcomePageConfiguration()
 		{
@@ -1051,7 +1050,7 @@ namespace TorroVan.Messages
 	/// This Json type allows to specify our intentions about how to personalize the personal data panel in the administration console.
 	/// </summary>
 	[Serializable]
-	public class MDatabaseWelcomePageMyWorkspaceConfiguration: IMessage
+	public class MDatabaseWelcomePageMyWorkspaceConfiguration: RestMessage, IMessage
 	{
 		/// <summary>
 		/// The constructor sets every My Workspace entry to visible. Copying transfers all thirteen
@@ -1203,7 +1202,7 @@ namespace TorroVan.Messages
 	/// Entries in the searches panel. Every entry is shown by default.
 	/// </summary>
 	[Serializable]
-	public class MDatabaseWelcomePageSearchesConfiguration: IMessage
+	public class MDatabaseWelcomePageSearchesConfiguration: RestMessage, IMessage
 	{
 		public MDatabaseWelcomePageSearchesConfiguration()
 		{

@@ -5,7 +5,6 @@ using System.Collections.Generic;
 
 using Newtonsoft.Json;
 
-using TorroVan.Exceptions;
 using TorroVan.Messages;
 
 namespace TorroVan.Services

@@ -1,5 +1,4 @@
 using Newtonsoft.Json;
-using TorroVan.Exceptions;
 using TorroVan.Messages;
 
 namespace TorroVan.Services

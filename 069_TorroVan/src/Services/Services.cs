@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using TorroVan.Exceptions;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
@@ -1443,6 +1442,15 @@ namespace TorroVan.Services {
         /// <param name="lastModified">if not empty, returns only images that changed after this date</param>
         /// <returns>All images.</returns>
         IList<MImage> LoadAllImages(MDate lastModified);
+        /// <summary>
+        /// Lists the theme images (name and last change) through the REST theme service.
+        /// </summary>
+        IList<MImage> SearchImages();
+        /// <summary>
+        /// Downloads the file of a theme image through the REST theme service.
+        /// </summary>
+        /// <param name="imageName">name of the image.</param>
+        TorroVan.Types.BinaryData DownloadImage(MString imageName);
     }
 
     /// <summary>

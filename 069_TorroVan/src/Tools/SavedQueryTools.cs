@@ -1,6 +1,4 @@
-using TorroVan.Lang;
 using TorroVan.Messages;
-using TorroVan.Locale;
 
 using TorroVan.Services;
 

@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using TorroVan.Messages;
-using TorroVan.Lang;
 
 namespace TorroVan.Tools
 {

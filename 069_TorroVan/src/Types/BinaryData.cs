@@ -112,5 +112,8 @@ namespace TorroVan.Types
         private string backingFilePath;
         private bool managed;
 
+        /// <summary>Name of the file the data came from or is sent as (REST uploads and downloads).</summary>
+        public string OriginalFileName { get; set; }
+
     }
 }

@@ -670,5 +670,25 @@ namespace TorroVan.Services.API
 			  __result);
 			return __result;
 		}
+
+		/// <summary>
+		/// Lists the theme images with their names and last change dates (REST).
+		/// </summary>
+		public static System.Collections.Generic.IList<TorroVan.Messages.MImage> SearchImages(Connection connection)
+		{
+			return connection.SendGet<System.Collections.Generic.IList<TorroVan.Messages.MImage>>(
+				"/database/code({database})/theme/image",
+				new string[] { }, new IMessage[] { }, new string[] { }, new IMessage[] { });
+		}
+
+		/// <summary>
+		/// Downloads the file of a theme image (REST).
+		/// </summary>
+		public static TorroVan.Types.BinaryData DownloadImage(TorroVan.Messages.MString imageName, Connection connection)
+		{
+			return connection.SendGet<TorroVan.Types.BinaryData>(
+				"/database/code({database})/theme/image/code({image})/file",
+				new string[] { "image" }, new IMessage[] { imageName }, new string[] { }, new IMessage[] { });
+		}
 	}
 }

@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Xml.Serialization;
 using TorroVan.LowLevel;
-using TorroVan.Common;
 using TorroVan.Messages;
 
 namespace TorroVan.Services.API {

@@ -1,7 +1,6 @@
 using System;
 using System.Xml.Serialization;
 using TorroVan.LowLevel;
-using TorroVan.Common;
 using TorroVan.Messages;
 
 namespace TorroVan.Services.API {

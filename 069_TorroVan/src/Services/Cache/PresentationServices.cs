@@ -462,6 +462,14 @@ namespace TorroVan.Services.Cache {
 		public System.Collections.Generic.IList<TorroVan.Messages.MImage> LoadAllImages(TorroVan.Messages.MDate lastModified) {
 			return this.themeService.LoadAllImages(lastModified);
 		}
+		
+		public System.Collections.Generic.IList<TorroVan.Messages.MImage> SearchImages() {
+			return this.themeService.SearchImages();
+		}
+		
+		public TorroVan.Types.BinaryData DownloadImage(TorroVan.Messages.MString imageName) {
+			return this.themeService.DownloadImage(imageName);
+		}
 	}
 	
 	/// <summary>

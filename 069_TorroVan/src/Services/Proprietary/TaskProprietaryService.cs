@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using ITaskService = TorroVan.Services.API.ITaskService;
+using IService = TorroVan.Services.IService;
+using ITaskService = TorroVan.Services.ITaskService;
 
 namespace TorroVan.Services.Proprietary
 {

@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using ITaskTypeService = TorroVan.Services.API.ITaskTypeService;
+using IService = TorroVan.Services.IService;
+using ITaskTypeService = TorroVan.Services.ITaskTypeService;
 
 namespace TorroVan.Services.Proprietary
 {

@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IThemeService = TorroVan.Services.API.IThemeService;
+using IService = TorroVan.Services.IService;
+using IThemeService = TorroVan.Services.IThemeService;
 
 namespace TorroVan.Services.Proprietary
 {
@@ -143,6 +143,18 @@ internal class ThemeProprietaryService : IThemeService,IService
 				 lastModified
 				,dcc
 			);
+	}
+
+
+	public IList<MImage> SearchImages()
+	{
+		return TorroVan.Services.API.Theme.SearchImages(dcc);
+	}
+
+
+	public TorroVan.Types.BinaryData DownloadImage(MString imageName)
+	{
+		return TorroVan.Services.API.Theme.DownloadImage(imageName, dcc);
 	}
 
 

@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IThesaurusService = TorroVan.Services.API.IThesaurusService;
+using IService = TorroVan.Services.IService;
+using IThesaurusService = TorroVan.Services.IThesaurusService;
 
 namespace TorroVan.Services.Proprietary
 {

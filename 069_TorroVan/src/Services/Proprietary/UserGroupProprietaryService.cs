@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IUserGroupService = TorroVan.Services.API.IUserGroupService;
+using IService = TorroVan.Services.IService;
+using IUserGroupService = TorroVan.Services.IUserGroupService;
 
 namespace TorroVan.Services.Proprietary
 {

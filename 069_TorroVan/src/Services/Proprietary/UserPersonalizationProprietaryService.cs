@@ -1,8 +1,8 @@
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IUserPersonalizationService = TorroVan.Services.API.IUserPersonalizationService;
+using IService = TorroVan.Services.IService;
+using IUserPersonalizationService = TorroVan.Services.IUserPersonalizationService;
 
 namespace TorroVan.Services.Proprietary
 {

@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IUserService = TorroVan.Services.API.IUserService;
+using IService = TorroVan.Services.IService;
+using IUserService = TorroVan.Services.IUserService;
 
 namespace TorroVan.Services.Proprietary
 {

@@ -1,8 +1,8 @@
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IWebDAVService = TorroVan.Services.API.IWebDAVService;
+using IService = TorroVan.Services.IService;
+using IWebDAVService = TorroVan.Services.IWebDAVService;
 
 namespace TorroVan.Services.Proprietary
 {

@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IWorkflowExecutionService = TorroVan.Services.API.IWorkflowExecutionService;
+using IService = TorroVan.Services.IService;
+using IWorkflowExecutionService = TorroVan.Services.IWorkflowExecutionService;
 
 namespace TorroVan.Services.Proprietary
 {

@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IWorkflowService = TorroVan.Services.API.IWorkflowService;
+using IService = TorroVan.Services.IService;
+using IWorkflowService = TorroVan.Services.IWorkflowService;
 
 namespace TorroVan.Services.Proprietary
 {

@@ -2,8 +2,8 @@ using System.Collections.Generic;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 
-using IService = TorroVan.Services.API.IService;
-using IWorkflowTaskService = TorroVan.Services.API.IWorkflowTaskService;
+using IService = TorroVan.Services.IService;
+using IWorkflowTaskService = TorroVan.Services.IWorkflowTaskService;
 
 namespace TorroVan.Services.Proprietary
 {

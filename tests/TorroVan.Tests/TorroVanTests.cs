@@ -1,0 +1,121 @@
+using System;
+using System.IO;
+using System.Text;
+using TorroVan.LowLevel;
+using TorroVan.Messages;
+using TorroVan.Services;
+using TorroVan.Tools;
+using TorroVan.Types;
+using TorroVanServer;
+using Xunit;
+using Batch = TorroVan.Services.API.StandardImportBatch;
+
+namespace TorroVan.Tests
+{
+    public class TorroVanTests : IDisposable
+    {
+        private readonly StandInServer server = new StandInServer(Path.GetTempPath());
+
+        public TorroVanTests()
+        {
+            server.AddDatabase("DEMO", "EN", "FR");
+            server.AddUser("DEMO", "admin");
+            server.Start();
+        }
+
+        public void Dispose()
+        {
+            server.Dispose();
+        }
+
+        private IServiceFactory Open(string user)
+        {
+            return APIFactory.CreateFactoryFactory(new ConnectionInformations(server.Url, "DEMO", user, "secret", null, false, "EN", false), 10000, false);
+        }
+
+        [Fact]
+        public void OpenSession_LogsInAndBindsTheDatabase()
+        {
+            IServiceFactory factory = Open("admin");
+
+            Assert.True(factory.IsConnected);
+            Assert.IsType<ConnectionWeb>(factory.Connection);
+            Assert.Equal("DEMO", factory.Session.getDatabaseName());
+        }
+
+        [Fact]
+        public void RemoteCall_FillsTheResultMessage()
+        {
+            MDatabaseInfo info = Open("admin").GetService<IDatabaseService>().Load(new MCode("DEMO"));
+
+            Assert.Equal("DEMO", info.Code.Code);
+            Assert.Equal(new[] { "EN", "FR" }, new[] { info.Languages[0].Language, info.Languages[1].Language });
+        }
+
+        [Fact]
+        public void Login_OfAnUnknownUser_IsAUserError()
+        {
+            UserException e = Assert.Throws<UserException>(() => Open("nobody"));
+            Assert.Contains("Unknown user", e.Message);
+        }
+
+        [Fact]
+        public void Call_TheServerCannotServe_IsASystemError()
+        {
+            IServiceFactory factory = Open("admin");
+
+            Assert.Throws<TorroVan.LowLevel.SystemException>(() => factory.Connection.CallNone(false, "Space", "purge", new string[0], new Type[0], new IMessage[0]));
+        }
+
+        [Fact]
+        public void StandardImportBatch_StagesADocumentFileOverRest()
+        {
+            Connection connection = Open("admin").Connection;
+            MCode batch = Batch.StartCreateBatch(new MSIBatchCreateData { Label = "Invoices" }, connection);
+            MCode unit = Batch.AddUnit(batch, new MSIUnitCreateData { Label = "Unit 1" }, connection);
+            MCode document = Batch.AddDocument(batch, unit, new MSIDocumentCreateData { Label = "Doc", FileName = "doc.txt" }, connection);
+            string path = Path.GetTempFileName();
+            File.WriteAllText(path, "scanned page");
+            BinaryData upload = new BinaryData { OriginalFileName = "doc.txt" };
+            upload.SetFromFile(path, true);
+
+            Batch.UploadDocument(batch, unit, document, upload, connection);
+            BinaryData download = Batch.DownloadDocument(batch, unit, document, connection);
+            MSIBatchInfo info = Batch.LoadBatchInfo(batch, connection);
+
+            using (StreamReader reader = new StreamReader(download.GetReadingStream()))
+                Assert.Equal("scanned page", reader.ReadToEnd());
+            Assert.Equal("doc.txt", download.OriginalFileName);
+            Assert.Equal(batch, info.Id);
+            Assert.Equal("Invoices", info.Label);
+            Assert.Equal("Creating", info.State.Value);
+        }
+
+        [Fact]
+        public void RestCall_OnAMissingItem_ThrowsTheServerError()
+        {
+            Connection connection = Open("admin").Connection;
+
+            TorroVanRestApiException e = Assert.Throws<TorroVanRestApiException>(() => Batch.LoadBatchInfo(new MCode("nope/1"), connection));
+            Assert.Equal(404, e.ResponseCode);
+            Assert.Equal("notfound", e.ServerError.Nature);
+        }
+
+        [Fact]
+        public void PathParameters_AreEncodedAndDecodedBack()
+        {
+            string encoded = TorroVanPathParameterCodec.EncodePathParameter("a/b_é", Encoding.UTF8);
+
+            Assert.Equal("a_2Fb___C3_A9", encoded);
+            Assert.Equal("a/b_é", TorroVanPathParameterCodec.DecodePathParameter(encoded, Encoding.UTF8));
+        }
+
+        [Fact]
+        public void QueryParameters_AreUrlEncodedJson()
+        {
+            string value = new TorroVanMessageSerializer().SerializeUrlParameter(new MSIBatchSearchCriteria { LabelContaining = "a b", State = new MState("Creating") }, true, Encoding.UTF8);
+
+            Assert.Equal("{\"labelContaining\":\"a b\",\"state\":\"Creating\"}", Uri.UnescapeDataString(value.Replace("+", " ")));
+        }
+    }
+}
