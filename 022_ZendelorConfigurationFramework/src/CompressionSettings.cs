@@ -11,5 +11,11 @@ namespace Zendelor.Configuration.Framework
 	{
 		Uncompressed = 0,
 		Zipped = 1,
+		GZip = Zipped,
+		uncompressed = Uncompressed,
+		NoCompression = Uncompressed,
+		Off = Uncompressed,
+		Unspecified = Zipped,
+		On = Zipped,
 	}
 }

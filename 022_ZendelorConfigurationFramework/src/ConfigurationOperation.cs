@@ -14,6 +14,7 @@ namespace Zendelor.Configuration.Framework
 		/// </summary>
 		Load = 0,
 		Create,
-		Save
+		Save,
+		Store = Save
 	}
 }

@@ -10,6 +10,13 @@ namespace Zendelor.Configuration.Framework
 	{
 		SingleItem,
 		SmallItemGroup,
-		Unlimited
+		Unlimited,
+		InMemory = SingleItem,
+		InMemoryOptimize1 = SmallItemGroup,
+		SeekableStream = Unlimited,
+		OneContainerOneItem = SingleItem,
+		OneContainerManyItems = SmallItemGroup,
+		OneStorageContainerPerItem = Unlimited,
+		serial = Unlimited
 	}
 }

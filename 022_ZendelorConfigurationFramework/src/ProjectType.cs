@@ -9,6 +9,11 @@ namespace Zendelor.Configuration.Framework
 	public enum ProjectType
 	{
 		Jalnevo,
-		SysCfg
+		SysCfg,
+		Designer = Jalnevo,
+		XCE = Jalnevo,
+		Server = SysCfg,
+		System = SysCfg,
+		XML = SysCfg
 	}
 }

@@ -11,6 +11,14 @@ namespace Zendelor.Configuration.Framework
 		None = 0,
 		Connected,
 		Reading,
-		Writing
+		Writing,
+		Initial = None,
+		NotInitialized = None,
+		RepositoryIdle = Connected,
+		RepositoryRoot = Connected,
+		ObjectReading = Reading,
+		DataAvailabe = Reading,
+		ObjectWriting = Writing,
+		CreateObject = Writing
 	}
 }

@@ -2,8 +2,6 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgWordSerializer {
     using System.IO;
     using System.Xml.Serialization;
     using System.Xml.Schema;
-    using Zendelor.XClassify.CLIX.Config.Serialize;
-    using Zendelor.XClassify.CLIX.Config.Serialize.CA;
     
     
     [System.Xml.Serialization.XmlTypeAttribute(AnonymousType=true)]

@@ -25,7 +25,7 @@ namespace Zendelor.XClassify.CLIX
 
         public XTokenTypeInputDataTypes InputDataTypes
         {
-            get { return XTokenTypeInputDataTypes.Database; }
+            get { return XTokenTypeInputDataTypes.Freetext; }
         }
 
         /// <summary>
@@ -39,12 +39,12 @@ namespace Zendelor.XClassify.CLIX
 
         public XTokenTypeBehaviourOptions BehaviourOptions
         {
-            get { return XTokenTypeBehaviourOptions.ConstraintRequirements; }
+            get { return XTokenTypeBehaviourOptions.DependsOnUniverse; }
         }
 
         public XTokenTypeDesignOptions DesignOptions
         {
-            get { return XTokenTypeDesignOptions.TypeMatchFile; }
+            get { return XTokenTypeDesignOptions.Configurable; }
         }
 
         /// <summary>
@@ -84,12 +84,12 @@ namespace Zendelor.XClassify.CLIX
 
         public XTokenDesignOptions DesignOptions
         {
-            get { return Zendelor.XClassify.CLIX.Config.XToken.XTokenDesignOptions.DefaultFile; }
+            get { return Zendelor.XClassify.CLIX.Config.XToken.XTokenDesignOptions.Configurable; }
         }
 
         public XTokenMatchOptions MatchOptions
         {
-            get { return XTokenMatchOptions.IdenticCaseMatchCamsensitive; }
+            get { return XTokenMatchOptions.MultiplePages; }
         }
 
         #endregion

@@ -16,12 +16,12 @@ namespace Zendelor.XClassify.CLIX
 
         public XTokenDesignOptions DesignOptions
         {
-            get { return Zendelor.XClassify.CLIX.Config.XToken.XTokenDesignOptions.DefaultFile; }
+            get { return Zendelor.XClassify.CLIX.Config.XToken.XTokenDesignOptions.Configurable; }
         }
 
         public XTokenMatchOptions MatchOptions
         {
-            get { return XTokenMatchOptions.FuzzyCaseMatchCamsensitive; }
+            get { return XTokenMatchOptions.MultiplePages; }
         }
 
         #endregion

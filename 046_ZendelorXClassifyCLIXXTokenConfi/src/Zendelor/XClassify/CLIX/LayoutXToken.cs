@@ -26,7 +26,7 @@ namespace Zendelor.XClassify.CLIX {
         
         public Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeInputDataTypes InputDataTypes {
             get {
-                return Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeInputDataTypes.ICRPDF;
+                return Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeInputDataTypes.Fingerprint;
             }
         }
 
@@ -41,7 +41,7 @@ namespace Zendelor.XClassify.CLIX {
 
         public Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions BehaviourOptions {
             get {
-                return (Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions.CanDoExport | Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions.CanDoImport | Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions.CanDoCleanUp);
+                return (Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions.GeneratesXTokens | Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions.XTokensCreatable | Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions.DependsOnUniverse);
             }
         }
 

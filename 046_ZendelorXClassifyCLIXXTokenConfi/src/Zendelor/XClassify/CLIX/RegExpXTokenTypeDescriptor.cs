@@ -17,7 +17,7 @@ namespace Zendelor.XClassify.CLIX {
     /// page data.
     /// </summary>
     public Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeInputDataTypes InputDataTypes {
-      get { return XTokenTypeInputDataTypes.XTokenTypeInputDataPageBitmapText; }
+      get { return XTokenTypeInputDataTypes.Freetext; }
     }
 
     /// <summary>
@@ -28,11 +28,11 @@ namespace Zendelor.XClassify.CLIX {
     }
 
     public Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeBehaviourOptions BehaviourOptions {
-      get { return XTokenTypeBehaviourOptions.XTokenTypeBehaviourOptionStandardMatch; }
+      get { return XTokenTypeBehaviourOptions.None; }
     }
 
     public Zendelor.XClassify.CLIX.Config.XToken.XTokenTypeDesignOptions DesignOptions {
-      get { return XTokenTypeDesignOptions.XTokenTypeDesignOptionVisual; }
+      get { return XTokenTypeDesignOptions.Configurable; }
     }
 
     public IXTokenDescriptor GetXTokenDescriptor() {
@@ -57,11 +57,11 @@ namespace Zendelor.XClassify.CLIX {
     }
 
     public Zendelor.XClassify.CLIX.Config.XToken.XTokenDesignOptions DesignOptions {
-      get { return XTokenDesignOptions.XTokenDesignOptionCapacity; }
+      get { return XTokenDesignOptions.Configurable; }
     }
 
     public Zendelor.XClassify.CLIX.Config.XToken.XTokenMatchOptions MatchOptions {
-      get { return XTokenMatchOptions.XTokenMatchOptionCoordinates; }
+      get { return XTokenMatchOptions.SingleRegion; }
     }
   }
 }

@@ -48,7 +48,7 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenTypeInputDataTypes.XTTIDT_Image;
+				return XTokenTypeInputDataTypes.Image;
 			}
 		}
 
@@ -67,7 +67,7 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenTypeBehaviourOptions.XTTBO_TrainMultiPage;
+				return XTokenTypeBehaviourOptions.GeneratesXTokens;
 			}
 		}
 
@@ -75,7 +75,7 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenTypeDesignOptions.XTTDO_DisallowCloning;
+				return XTokenTypeDesignOptions.None;
 			}
 		}
 
@@ -114,18 +114,18 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenDesignOptions.XTDO_DisallowCloning;
+				return XTokenDesignOptions.None;
 			}
 		}
 
 		/// <summary>
-		/// Flags combined, so a barcode token can be used for both positive and negative matches.
+		/// A barcode token may be found in several regions of the document.
 		/// </summary>
 		public Zendelor.XClassify.CLIX.Config.XToken.XTokenMatchOptions MatchOptions
 		{
 			get
 			{
-				return XTokenMatchOptions.XTMO_Positive | XTokenMatchOptions.XTMO_Negative;
+				return XTokenMatchOptions.MultipleRegions;
 			}
 		}
 
@@ -169,7 +169,7 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenTypeInputDataTypes.XTTIDT_Page;
+				return XTokenTypeInputDataTypes.ImageAttributes;
 			}
 		}
 
@@ -185,7 +185,7 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenTypeBehaviourOptions.XTTBO_TrainMultiPage;
+				return XTokenTypeBehaviourOptions.GeneratesXTokens;
 			}
 		}
 
@@ -193,7 +193,7 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenTypeDesignOptions.XTTDO_DisallowCloning;
+				return XTokenTypeDesignOptions.None;
 			}
 		}
 
@@ -232,18 +232,18 @@ namespace Zendelor.XClassify.CLIX
 		{
 			get
 			{
-				return XTokenDesignOptions.XTDO_DisallowCloning;
+				return XTokenDesignOptions.None;
 			}
 		}
 
 		/// <summary>
-		/// Only positive matching is offered here, unlike the barcode descriptor.
+		/// One page is matched at a time, unlike the barcode descriptor.
 		/// </summary>
 		public Zendelor.XClassify.CLIX.Config.XToken.XTokenMatchOptions MatchOptions
 		{
 			get
 			{
-				return XTokenMatchOptions.XTMO_Positive;
+				return XTokenMatchOptions.SinglePage;
 			}
 		}
 

@@ -1,0 +1,105 @@
+using System;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using Zendelor.Configuration.Framework;
+using Zendelor.Configuration.ProviderXFS;
+using Xunit;
+
+public class PersistProviderXFSTests : IDisposable
+{
+    readonly string _root = Path.Combine(Path.GetTempPath(), "xfs_" + Guid.NewGuid().ToString("N"));
+
+    public void Dispose()
+    {
+        if (Directory.Exists(_root)) Directory.Delete(_root, true);
+    }
+
+    // Created the way the storage manager does: by type name from the assembly "ProviderXFS".
+    static IPersistenceProvider CreateProvider()
+    {
+        Assembly a = Assembly.Load("ProviderXFS");
+        object o = a.CreateInstance("Zendelor.Configuration.ProviderXFS.PersistProviderXFS", false,
+            BindingFlags.Default, null, new object[] { new object[0] }, null, null);
+        return (IPersistenceProvider)o;
+    }
+
+    [Fact]
+    public void ObjectWrittenWithGZipHeaderIsReadBack()
+    {
+        string obj = Path.Combine(_root, "universe");
+        var p = CreateProvider();
+        p.SetRepositoryRoot(_root);
+        p.CreateObject(obj);
+        var h = new ObjectHeader { managerFormat = 2, customFormat = 3, compressionSettings = CompressionSettings.GZip, storageStrategy = PreferredStorageStrategy.serial };
+        p.WriteHeader(h);
+        p.WriteItem("root::name", new byte[] { 1, 2, 3 }, 3);
+        p.WriteItem("root::guid", new byte[] { 9, 8 }, 2);
+        p.CloseObject();
+
+        Assert.True(File.Exists(Path.Combine(obj, "root.xcc")));
+        Assert.True(p.ObjectExists(obj));
+        p.OpenObject(obj);
+        ObjectHeader read = p.GetHeader();
+        Assert.Equal(CompressionSettings.GZip, read.compressionSettings);
+        Assert.Equal(PreferredStorageStrategy.serial, read.storageStrategy);
+        Assert.Equal(2, read.managerFormat);
+        Assert.Equal(3, read.customFormat);
+        Assert.Equal(new[] { "root::name", "root::guid" }, p.GetItemList().ToArray());
+        Assert.Equal(new byte[] { 9, 8 }, p.GetItemData("root::guid"));
+        Assert.Equal(new byte[] { 1, 2, 3 }, p.GetItemData("root::name"));
+        Assert.Equal(ProviderState.ObjectReading, p.State);
+        p.CloseObject();
+        p.CloseStorage();
+    }
+
+    [Fact]
+    public void UncompressedHeaderStaysUncompressed()
+    {
+        string obj = Path.Combine(_root, "plain");
+        var p = CreateProvider();
+        p.SetRepositoryRoot(_root);
+        p.CreateObject(obj);
+        p.WriteHeader(new ObjectHeader { compressionSettings = CompressionSettings.uncompressed });
+        p.CloseObject();
+        p.OpenObject(obj);
+        Assert.Equal(CompressionSettings.Uncompressed, p.GetHeader().compressionSettings);
+        Assert.False(p.ItemsExist());
+        p.CloseObject();
+    }
+
+    [Fact]
+    public void ItemBeforeHeaderIsRefused()
+    {
+        var p = CreateProvider();
+        p.SetRepositoryRoot(_root);
+        p.CreateObject(Path.Combine(_root, "o"));
+        Assert.Throws<InvalidOperationException>(() => p.WriteItem("a", new byte[1], 1));
+        p.CloseObject();
+    }
+
+    [Fact]
+    public void OpeningBeforeRepositoryRootOrMissingObjectFails()
+    {
+        var p = CreateProvider();
+        Assert.Throws<InvalidOperationException>(() => p.OpenObject(_root));
+        p.SetRepositoryRoot(_root);
+        Assert.False(p.ObjectExists(Path.Combine(_root, "none")));
+        Assert.Throws<IOException>(() => p.OpenObject(Path.Combine(_root, "none")));
+    }
+
+    [Fact]
+    public void RemovedObjectNoLongerExists()
+    {
+        string obj = Path.Combine(_root, "gone");
+        var p = CreateProvider();
+        p.SetRepositoryRoot(_root);
+        p.CreateObject(obj);
+        p.WriteHeader(new ObjectHeader());
+        p.WriteItem("x", new byte[] { 1 }, 1);
+        p.CloseObject();
+        p.RemoveObject(obj);
+        Assert.False(p.ObjectExists(obj));
+        Assert.Equal(-1, p.GetObjectSize(obj));
+    }
+}
