@@ -6,6 +6,7 @@ using Zendelor.LibDGraph2.Interop;
 
 namespace Zendelor.DCID.Interop
 {
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000001")]
     public interface IAmount
     {
         Rect AnalyzeROI { get; set; }
@@ -21,6 +22,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000002")]
     public interface IAmountTemplate
     {
     }
@@ -32,6 +34,7 @@ namespace Zendelor.DCID.Interop
         internal AmountTemplateImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000003")]
     public interface IAnchorPoint
     {
         int Index { get; set; }
@@ -57,6 +60,7 @@ namespace Zendelor.DCID.Interop
         public EAnchor SignificantRegion { get { return Get<EAnchor>("SignificantRegion"); } set { Set("SignificantRegion", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000004")]
     public interface IAnchorPoints : IEnumerable
     {
         void Clear();
@@ -87,6 +91,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IAnchorPoint this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000005")]
     public interface IBaseConfiguration
     {
         ICATFunctionDefinitions CATFunctionDefinitions { get; set; }
@@ -122,6 +127,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000006")]
     public interface IBlock
     {
         Rect AnalyzeROI { get; set; }
@@ -137,6 +143,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000007")]
     public interface IBlockTemplate
     {
     }
@@ -148,6 +155,7 @@ namespace Zendelor.DCID.Interop
         internal BlockTemplateImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000008")]
     public interface ICATFunction
     {
         void Assign(CATFunction p0);
@@ -157,7 +165,7 @@ namespace Zendelor.DCID.Interop
         ICATParameters Parameters { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000001"), CoClass(typeof(CATFunctionClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000009"), CoClass(typeof(CATFunctionClass))]
     public interface CATFunction : ICATFunction { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CATFunction")]
@@ -167,11 +175,11 @@ namespace Zendelor.DCID.Interop
         internal CATFunctionClass(DNodeClass node) : base(node) { }
         public void Assign(CATFunction p0) { AssignFrom(p0); }
         public void Clear() { ClearData(); }
-        public void CreateParameter(bool IsPlaceholder, string Value) { throw new NotImplementedException("ICATFunction.CreateParameter"); }
         public string Name { get { return Get<string>("Name"); } set { Set("Name", value); } }
         public ICATParameters Parameters { get { return Get<ICATParameters>("Parameters"); } set { Set("Parameters", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000A")]
     public interface ICATFunctionDefinition
     {
         ICATParameterDefinitions CATParameterDefinitions { get; set; }
@@ -191,6 +199,7 @@ namespace Zendelor.DCID.Interop
         public ECATFunctionType Type { get { return Get<ECATFunctionType>("Type"); } set { Set("Type", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000B")]
     public interface ICATFunctionDefinitions : IEnumerable
     {
         int Count { get; }
@@ -215,6 +224,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public ICATFunctionDefinition this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000C")]
     public interface ICATFunctions : IEnumerable
     {
         void Clear();
@@ -245,6 +255,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public CATFunction this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000D")]
     public interface ICATParameter
     {
         void Assign(ICATParameter p0);
@@ -264,6 +275,7 @@ namespace Zendelor.DCID.Interop
         public string Value { get { return Get<string>("Value"); } set { Set("Value", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000E")]
     public interface ICATParameterDefinition
     {
         string Description { get; set; }
@@ -283,6 +295,7 @@ namespace Zendelor.DCID.Interop
         public ECATParameterType Type { get { return Get<ECATParameterType>("Type"); } set { Set("Type", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000F")]
     public interface ICATParameterDefinitions : IEnumerable
     {
         int Count { get; }
@@ -307,6 +320,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public ICATParameterDefinition this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000010")]
     public interface ICATParameters : IEnumerable
     {
         int Count { get; }
@@ -329,6 +343,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public ICATParameter this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000011")]
     public interface ICID
     {
         void Backup(string SrcFilePath, string DstFilePath, bool SrcIsSplitted);
@@ -341,7 +356,7 @@ namespace Zendelor.DCID.Interop
         Script GlobalScript { get; set; }
         IGlobalScripts GlobalScripts { get; set; }
         EPersistFormat LoadFromBuffer(ref byte[] blobBuffer, EPersistFormat eInputFormat = default(EPersistFormat));
-        void LoadFromFile(string fileName, EPersistFormat eInputFormat);
+        EPersistFormat LoadFromFile(string fileName, EPersistFormat eInputFormat);
         void LoadFromGraph(DGraph p0);
         IPageTypeSets PageTypeSets { get; set; }
         IPageTypes PageTypes { get; set; }
@@ -353,7 +368,7 @@ namespace Zendelor.DCID.Interop
         DGraph SaveToGraph();
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000002"), CoClass(typeof(CIDClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000012"), CoClass(typeof(CIDClass))]
     public interface CID : ICID { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CID")]
@@ -361,7 +376,6 @@ namespace Zendelor.DCID.Interop
     {
         public CIDClass() { }
         internal CIDClass(DNodeClass node) : base(node) { }
-        public void Backup(string SrcFilePath, string DstFilePath, bool SrcIsSplitted) { throw new NotImplementedException("ICID.Backup"); }
         public IBaseConfiguration BaseConfiguration { get { return Get<IBaseConfiguration>("BaseConfiguration"); } set { Set("BaseConfiguration", value); } }
         public void Clear() { ClearData(); }
         public IControl Control { get { return Get<IControl>("Control"); } set { Set("Control", value); } }
@@ -370,21 +384,18 @@ namespace Zendelor.DCID.Interop
         public IDocuments Documents { get { return Get<IDocuments>("Documents"); } set { Set("Documents", value); } }
         public Script GlobalScript { get { return Get<Script>("GlobalScript"); } set { Set("GlobalScript", value); } }
         public IGlobalScripts GlobalScripts { get { return Get<IGlobalScripts>("GlobalScripts"); } set { Set("GlobalScripts", value); } }
-        public EPersistFormat LoadFromBuffer(ref byte[] blobBuffer, EPersistFormat eInputFormat = default(EPersistFormat)) { throw new NotImplementedException("ICID.LoadFromBuffer"); }
-        public void LoadFromFile(string fileName, EPersistFormat eInputFormat) { throw new NotImplementedException("ICID.LoadFromFile"); }
-        public void LoadFromGraph(DGraph p0) { throw new NotImplementedException("ICID.LoadFromGraph"); }
         public IPageTypeSets PageTypeSets { get { return Get<IPageTypeSets>("PageTypeSets"); } set { Set("PageTypeSets", value); } }
         public IPageTypes PageTypes { get { return Get<IPageTypes>("PageTypes"); } set { Set("PageTypes", value); } }
         public IPages Pages { get { return Get<IPages>("Pages"); } set { Set("Pages", value); } }
         public IProcessInfos ProcessInfos { get { return Get<IProcessInfos>("ProcessInfos"); } set { Set("ProcessInfos", value); } }
         public IRegionTemplates RegionTemplates { get { return Get<IRegionTemplates>("RegionTemplates"); } set { Set("RegionTemplates", value); } }
-        public byte[] SaveToBuffer(EPersistFormat eFormat) { throw new NotImplementedException("ICID.SaveToBuffer"); }
-        public void SaveToFile(string cidPath, EPersistFormat eFormat) { throw new NotImplementedException("ICID.SaveToFile"); }
-        public DGraph SaveToGraph() { throw new NotImplementedException("ICID.SaveToGraph"); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000013")]
     public interface ICheckBoxGroup
     {
+        IRect AnalyzeROI { get; set; }
+        IRect BoundingBox { get; set; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -392,8 +403,11 @@ namespace Zendelor.DCID.Interop
     {
         internal CheckBoxGroupImpl() { }
         internal CheckBoxGroupImpl(DNodeClass node) : base(node) { }
+        public IRect AnalyzeROI { get { return Get<IRect>("AnalyzeROI"); } set { Set("AnalyzeROI", value); } }
+        public IRect BoundingBox { get { return Get<IRect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000014")]
     public interface ICheckScheme
     {
         void Assign(ICheckScheme p0);
@@ -409,6 +423,7 @@ namespace Zendelor.DCID.Interop
         public bool VerifyApproval { get { return Get<bool>("VerifyApproval"); } set { Set("VerifyApproval", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000015")]
     public interface IConstraint
     {
         CATFunction CATFunction { get; set; }
@@ -423,7 +438,7 @@ namespace Zendelor.DCID.Interop
         EConstraintType Type { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000003"), CoClass(typeof(ConstraintClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000016"), CoClass(typeof(ConstraintClass))]
     public interface Constraint : IConstraint { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Constraint")]
@@ -443,6 +458,7 @@ namespace Zendelor.DCID.Interop
         public EConstraintType Type { get { return Get<EConstraintType>("Type"); } set { Set("Type", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000017")]
     public interface IConstraints : IEnumerable
     {
         void Assign(IConstraints p0);
@@ -475,6 +491,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public Constraint this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000018")]
     public interface IControl
     {
         string CIDVersion { get; set; }
@@ -489,7 +506,7 @@ namespace Zendelor.DCID.Interop
         int TraceLevel { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000004"), CoClass(typeof(ControlClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000019"), CoClass(typeof(ControlClass))]
     public interface Control : IControl { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Control")]
@@ -509,6 +526,7 @@ namespace Zendelor.DCID.Interop
         public int TraceLevel { get { return Get<int>("TraceLevel"); } set { Set("TraceLevel", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001A")]
     public interface ICustomDocLevel
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -521,7 +539,7 @@ namespace Zendelor.DCID.Interop
         void set_CustomNode(string key, DGraph value);
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000005"), CoClass(typeof(CustomDocLevelClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001B"), CoClass(typeof(CustomDocLevelClass))]
     public interface CustomDocLevel : ICustomDocLevel { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CustomDocLevel")]
@@ -539,6 +557,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001C")]
     public interface ICustomDocLevels : IEnumerable
     {
         void Clear();
@@ -569,13 +588,14 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public CustomDocLevel this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001D")]
     public interface ICustomRegion
     {
         Rect AnalyzeROI { get; set; }
         Rect BoundingBox { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000006"), CoClass(typeof(CustomRegionClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001E"), CoClass(typeof(CustomRegionClass))]
     public interface CustomRegion : ICustomRegion { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CustomRegion")]
@@ -587,13 +607,14 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001F")]
     public interface ICustomRegionTemplate
     {
         string[] Links { get; set; }
         string ProgID { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000007"), CoClass(typeof(CustomRegionTemplateClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000020"), CoClass(typeof(CustomRegionTemplateClass))]
     public interface CustomRegionTemplate : ICustomRegionTemplate { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CustomRegionTemplate")]
@@ -605,6 +626,7 @@ namespace Zendelor.DCID.Interop
         public string ProgID { get { return Get<string>("ProgID"); } set { Set("ProgID", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000021")]
     public interface IDBLayout
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -614,7 +636,7 @@ namespace Zendelor.DCID.Interop
         void set_CustomNode(string key, DGraph value);
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000008"), CoClass(typeof(DBLayoutClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000022"), CoClass(typeof(DBLayoutClass))]
     public interface DBLayout : IDBLayout { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DBLayout")]
@@ -629,6 +651,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000023")]
     public interface IDTDecision
     {
     }
@@ -640,6 +663,7 @@ namespace Zendelor.DCID.Interop
         internal DTDecisionImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000024")]
     public interface IDTDecisionAnchorPoints
     {
         IAnchorPoints AnchorPoints { get; set; }
@@ -673,6 +697,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000025")]
     public interface IDTDecisionCombination
     {
         bool AutomaticOrientation { get; set; }
@@ -704,6 +729,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000026")]
     public interface IDTDecisionCommonKey
     {
         bool AutomaticOrientation { get; set; }
@@ -751,6 +777,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000027")]
     public interface IDTDecisionCustom
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -768,6 +795,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000028")]
     public interface IDTDecisionLayout
     {
         bool AutomaticOrientation { get; set; }
@@ -799,6 +827,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000029")]
     public interface IDTFeature
     {
     }
@@ -810,6 +839,7 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002A")]
     public interface IDTFeatureMatch
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -828,7 +858,6 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureMatchImpl() { }
         internal DTFeatureMatchImpl(DNodeClass node) : base(node) { }
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
-        public object FeatureMatchData { get { return Get<object>("FeatureMatchData"); } set { Set("FeatureMatchData", value); } }
         public EFeatureMatchType MatchType { get { return Get<EFeatureMatchType>("MatchType"); } set { Set("MatchType", value); } }
         public string Name { get { return Get<string>("Name"); } set { Set("Name", value); } }
         public void Rename(string Name) { RenameTo(Name); }
@@ -837,6 +866,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002B")]
     public interface IDTFeatureMatchData
     {
     }
@@ -848,6 +878,7 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureMatchDataImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002C")]
     public interface IDTFeatureMatchGreyTone
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -869,6 +900,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002D")]
     public interface IDTFeatureMatchImageSize
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -890,21 +922,21 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002E")]
     public interface IDTFeatureMatchIterator
     {
-        IDTFeatureMatch CurrentItem { get; set; }
+        IDTFeatureMatch CurrentItem { get; }
         void Next();
+        void Reset();
     }
 
     [ClassInterface(ClassInterfaceType.None)]
-    internal partial class DTFeatureMatchIteratorImpl : CidObject, IDTFeatureMatchIterator
+    internal partial class DTFeatureMatchIteratorImpl : CidIterator<IDTFeatureMatch>, IDTFeatureMatchIterator
     {
-        internal DTFeatureMatchIteratorImpl() { }
-        internal DTFeatureMatchIteratorImpl(DNodeClass node) : base(node) { }
-        public IDTFeatureMatch CurrentItem { get { return Get<IDTFeatureMatch>("CurrentItem"); } set { Set("CurrentItem", value); } }
-        public void Next() { throw new NotImplementedException("IDTFeatureMatchIterator.Next"); }
+        internal DTFeatureMatchIteratorImpl(IEnumerable items) : base(items) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002F")]
     public interface IDTFeatureMatchObjectShape
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -930,6 +962,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000030")]
     public interface IDTFeatureMatchTextKey
     {
         double Confidence { get; set; }
@@ -967,6 +1000,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000031")]
     public interface IDTFeatureMatchTextLine
     {
         double Confidence { get; set; }
@@ -1006,13 +1040,14 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000032")]
     public interface IDTFeatureMatches : IEnumerable
     {
         int Count { get; }
         IDTFeatureMatch Create(string Name, EFeatureMatchType MatchType);
         IDTFeatureMatch Item(object Index);
         Keyed<object, bool> ItemExists { get; }
-        IDTFeatureMatchIterator Iterator { get; set; }
+        IDTFeatureMatchIterator Iterator { get; }
         void Remove(string Name);
         IDTFeatureMatch get_Item(object Index);
         bool get_ItemExists(object Index);
@@ -1027,13 +1062,14 @@ namespace Zendelor.DCID.Interop
         public IDTFeatureMatch Create(string Name, EFeatureMatchType MatchType) { var item = NewItem(Name, "MatchType", MatchType); return item; }
         public IDTFeatureMatch Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
-        public IDTFeatureMatchIterator Iterator { get { return Get<IDTFeatureMatchIterator>("Iterator"); } set { Set("Iterator", value); } }
+        public IDTFeatureMatchIterator Iterator { get { return new DTFeatureMatchIteratorImpl(this); } }
         public void Remove(string Name) { RemoveItem(Name); }
         public IDTFeatureMatch get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IDTFeatureMatch this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000033")]
     public interface IDTFeaturesAnchorPoints
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1049,6 +1085,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000034")]
     public interface IDTFeaturesCombination
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1064,6 +1101,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000035")]
     public interface IDTFeaturesCommonKey
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1081,6 +1119,7 @@ namespace Zendelor.DCID.Interop
         public string[] TextKeys { get { return Get<string[]>("TextKeys"); } set { Set("TextKeys", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000036")]
     public interface IDTFeaturesDecisionCustom
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1096,6 +1135,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000037")]
     public interface IDTFeaturesLayout
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1113,6 +1153,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000038")]
     public interface IDTRegionParameter
     {
     }
@@ -1124,6 +1165,7 @@ namespace Zendelor.DCID.Interop
         internal DTRegionParameterImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000039")]
     public interface IDTRegionParameterTemplate
     {
     }
@@ -1135,6 +1177,7 @@ namespace Zendelor.DCID.Interop
         internal DTRegionParameterTemplateImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003A")]
     public interface IDataEvent
     {
         string Comment { get; set; }
@@ -1149,7 +1192,7 @@ namespace Zendelor.DCID.Interop
         string Tag { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000009"), CoClass(typeof(DataEventClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003B"), CoClass(typeof(DataEventClass))]
     public interface DataEvent : IDataEvent { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DataEvent")]
@@ -1169,6 +1212,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003C")]
     public interface IDataEvents : IEnumerable
     {
         void Clear();
@@ -1183,7 +1227,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] DataEvent this[object Index] { get; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000A"), CoClass(typeof(DataEventsClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003D"), CoClass(typeof(DataEventsClass))]
     public interface DataEvents : IDataEvents { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DataEvents")]
@@ -1202,6 +1246,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public DataEvent this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003E")]
     public interface IDate
     {
         Rect AnalyzeROI { get; set; }
@@ -1209,7 +1254,7 @@ namespace Zendelor.DCID.Interop
         string Format { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000B"), CoClass(typeof(DateClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003F"), CoClass(typeof(DateClass))]
     public interface Date : IDate { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Date")]
@@ -1222,12 +1267,13 @@ namespace Zendelor.DCID.Interop
         public string Format { get { return Get<string>("Format"); } set { Set("Format", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000040")]
     public interface IDateTemplate
     {
         string Format { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000C"), CoClass(typeof(DateTemplateClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000041"), CoClass(typeof(DateTemplateClass))]
     public interface DateTemplate : IDateTemplate { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DateTemplate")]
@@ -1238,6 +1284,7 @@ namespace Zendelor.DCID.Interop
         public string Format { get { return Get<string>("Format"); } set { Set("Format", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000042")]
     public interface IDecimal
     {
         Rect AnalyzeROI { get; set; }
@@ -1248,7 +1295,7 @@ namespace Zendelor.DCID.Interop
         int Precision { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000D"), CoClass(typeof(DecimalClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000043"), CoClass(typeof(DecimalClass))]
     public interface Decimal : IDecimal { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Decimal")]
@@ -1264,6 +1311,7 @@ namespace Zendelor.DCID.Interop
         public int Precision { get { return Get<int>("Precision"); } set { Set("Precision", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000044")]
     public interface IDecimalTemplate
     {
         int MaxPrecision { get; set; }
@@ -1271,7 +1319,7 @@ namespace Zendelor.DCID.Interop
         int Precision { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000E"), CoClass(typeof(DecimalTemplateClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000045"), CoClass(typeof(DecimalTemplateClass))]
     public interface DecimalTemplate : IDecimalTemplate { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DecimalTemplate")]
@@ -1284,6 +1332,7 @@ namespace Zendelor.DCID.Interop
         public int Precision { get { return Get<int>("Precision"); } set { Set("Precision", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000046")]
     public interface IDesignerPlugIn
     {
         string Description { get; set; }
@@ -1294,7 +1343,7 @@ namespace Zendelor.DCID.Interop
         EDesignerPlugInType Type { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000000F"), CoClass(typeof(DesignerPlugInClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000047"), CoClass(typeof(DesignerPlugInClass))]
     public interface DesignerPlugIn : IDesignerPlugIn { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DesignerPlugIn")]
@@ -1310,6 +1359,7 @@ namespace Zendelor.DCID.Interop
         public EDesignerPlugInType Type { get { return Get<EDesignerPlugInType>("Type"); } set { Set("Type", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000048")]
     public interface IDesignerPlugIns : IEnumerable
     {
         void Clear();
@@ -1324,7 +1374,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] DesignerPlugIn this[object Index] { get; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000010"), CoClass(typeof(DesignerPlugInsClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000049"), CoClass(typeof(DesignerPlugInsClass))]
     public interface DesignerPlugIns : IDesignerPlugIns { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DesignerPlugIns")]
@@ -1343,6 +1393,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public DesignerPlugIn this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004A")]
     public interface IDocument
     {
         void AddPage(string Name);
@@ -1380,7 +1431,7 @@ namespace Zendelor.DCID.Interop
         void set_CustomNode(string key, DGraph value);
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000011"), CoClass(typeof(DocumentClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004B"), CoClass(typeof(DocumentClass))]
     public interface Document : IDocument { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Document")]
@@ -1388,7 +1439,6 @@ namespace Zendelor.DCID.Interop
     {
         public DocumentClass() { }
         internal DocumentClass(DNodeClass node) : base(node) { }
-        public void AddPage(string Name) { throw new NotImplementedException("IDocument.AddPage"); }
         public bool AllowAttachments { get { return Get<bool>("AllowAttachments"); } set { Set("AllowAttachments", value); } }
         public bool ChangedByClient { get { return Get<bool>("ChangedByClient"); } set { Set("ChangedByClient", value); } }
         public IConstraints Constraints { get { return Get<IConstraints>("Constraints"); } set { Set("Constraints", value); } }
@@ -1396,33 +1446,24 @@ namespace Zendelor.DCID.Interop
         public IDocumentInfos DocumentInfos { get { return Get<IDocumentInfos>("DocumentInfos"); } set { Set("DocumentInfos", value); } }
         public IDocumentParameters DocumentParameters { get { return Get<IDocumentParameters>("DocumentParameters"); } set { Set("DocumentParameters", value); } }
         public string FallbackPage { get { return Get<string>("FallbackPage"); } set { Set("FallbackPage", value); } }
-        public object GetBackPages(int lSheets, int lSheetIndex) { throw new NotImplementedException("IDocument.GetBackPages"); }
-        public object GetFrontPages(int lSheets, int lSheetIndex) { throw new NotImplementedException("IDocument.GetFrontPages"); }
-        public int GetMaxSheets() { throw new NotImplementedException("IDocument.GetMaxSheets"); }
-        public int GetMinSheets() { throw new NotImplementedException("IDocument.GetMinSheets"); }
-        public void LoadFromBuffer(byte[] p0) { throw new NotImplementedException("IDocument.LoadFromBuffer"); }
-        public void LoadFromString(string sInfo) { throw new NotImplementedException("IDocument.LoadFromString"); }
         public bool Modified { get { return Get<bool>("Modified"); } set { Set("Modified", value); } }
         public string Name { get { return Get<string>("Name"); } set { Set("Name", value); } }
         public bool OverrideConstraints { get { return Get<bool>("OverrideConstraints"); } set { Set("OverrideConstraints", value); } }
         public IPages Pages { get { return Get<IPages>("Pages"); } set { Set("Pages", value); } }
         public IDocumentParts Parts { get { return Get<IDocumentParts>("Parts"); } set { Set("Parts", value); } }
         public IRegions Regions { get { return Get<IRegions>("Regions"); } set { Set("Regions", value); } }
-        public void RemovePage(string Name) { throw new NotImplementedException("IDocument.RemovePage"); }
         public void Rename(string NewName) { RenameTo(NewName); }
         public object Root { get { return Get<object>("Root"); } set { Set("Root", value); } }
-        public byte[] SaveToBuffer() { throw new NotImplementedException("IDocument.SaveToBuffer"); }
-        public string SaveToString() { throw new NotImplementedException("IDocument.SaveToString"); }
         public IScripts Scripts { get { return Get<IScripts>("Scripts"); } set { Set("Scripts", value); } }
         public bool Selected { get { return Get<bool>("Selected"); } set { Set("Selected", value); } }
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
-        public IDocumentTemplate Template { get { return Get<IDocumentTemplate>("Template"); } set { Set("Template", value); } }
         public IVerifyDocument VerifyParameter { get { return Get<IVerifyDocument>("VerifyParameter"); } set { Set("VerifyParameter", value); } }
         public bool Videocoding { get { return Get<bool>("Videocoding"); } set { Set("Videocoding", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004C")]
     public interface IDocumentInfo
     {
         string Name { get; set; }
@@ -1431,7 +1472,7 @@ namespace Zendelor.DCID.Interop
         string Value { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000012"), CoClass(typeof(DocumentInfoClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004D"), CoClass(typeof(DocumentInfoClass))]
     public interface DocumentInfo : IDocumentInfo { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DocumentInfo")]
@@ -1445,6 +1486,7 @@ namespace Zendelor.DCID.Interop
         public string Value { get { return Get<string>("Value"); } set { Set("Value", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004E")]
     public interface IDocumentInfos : IEnumerable
     {
         void Clear();
@@ -1458,7 +1500,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] DocumentInfo this[object Index] { get; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000013"), CoClass(typeof(DocumentInfosClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004F"), CoClass(typeof(DocumentInfosClass))]
     public interface DocumentInfos : IDocumentInfos { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DocumentInfos")]
@@ -1476,6 +1518,21 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public DocumentInfo this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000050")]
+    public interface IDocumentIterator
+    {
+        Document CurrentItem { get; }
+        void Next();
+        void Reset();
+    }
+
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DocumentIteratorImpl : CidIterator<Document>, IDocumentIterator
+    {
+        internal DocumentIteratorImpl(IEnumerable items) : base(items) { }
+    }
+
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000051")]
     public interface IDocumentParameter
     {
         string Name { get; set; }
@@ -1495,6 +1552,7 @@ namespace Zendelor.DCID.Interop
         public string Value { get { return Get<string>("Value"); } set { Set("Value", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000052")]
     public interface IDocumentParameters : IEnumerable
     {
         void Clear();
@@ -1523,14 +1581,18 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IDocumentParameter this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000053")]
     public interface IDocumentParts
     {
         void Clear();
-        int Count { get; set; }
-        int Create(int IndexBefore);
-        void GetEnumerator();
+        int Count { get; }
+        int Create(int IndexBefore = -1);
+        IEnumerator GetEnumerator();
+        IPageLinks Item(int Index);
         void Move(int Index, int NewIndex);
         void Remove(int Index);
+        IPageLinks get_Item(int Index);
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IPageLinks this[int Index] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -1538,14 +1600,9 @@ namespace Zendelor.DCID.Interop
     {
         internal DocumentPartsImpl() { }
         internal DocumentPartsImpl(DNodeClass node) : base(node) { }
-        public void Clear() { ClearData(); }
-        public int Count { get { return Get<int>("Count"); } set { Set("Count", value); } }
-        public int Create(int IndexBefore) { throw new NotImplementedException("IDocumentParts.Create"); }
-        public void GetEnumerator() { throw new NotImplementedException("IDocumentParts.GetEnumerator"); }
-        public void Move(int Index, int NewIndex) { throw new NotImplementedException("IDocumentParts.Move"); }
-        public void Remove(int Index) { throw new NotImplementedException("IDocumentParts.Remove"); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000054")]
     public interface IDocumentTemplate
     {
         IConstraints Constraints { get; set; }
@@ -1577,6 +1634,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000055")]
     public interface IDocumentTemplates : IEnumerable
     {
         void Clear();
@@ -1588,7 +1646,7 @@ namespace Zendelor.DCID.Interop
         void Remove(string Name);
         IDocumentTemplate get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] IDocumentTemplate this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] bool this[string Name] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -1604,9 +1662,10 @@ namespace Zendelor.DCID.Interop
         public void Remove(string Name) { RemoveItem(Name); }
         public IDocumentTemplate get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public IDocumentTemplate this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public bool this[string Name] { get { return Exists(Name); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000056")]
     public interface IDocuments : IEnumerable
     {
         void Clear();
@@ -1615,7 +1674,7 @@ namespace Zendelor.DCID.Interop
         void ImportItem(IDocument p0);
         Document Item(object Index);
         Keyed<object, bool> ItemExists { get; }
-        object Iterator { get; set; }
+        IDocumentIterator Iterator { get; }
         void Remove(string Name);
         Document get_Item(object Index);
         bool get_ItemExists(object Index);
@@ -1632,13 +1691,14 @@ namespace Zendelor.DCID.Interop
         public void ImportItem(IDocument p0) { ImportCopy(p0); }
         public Document Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
-        public object Iterator { get { return Get<object>("Iterator"); } set { Set("Iterator", value); } }
+        public IDocumentIterator Iterator { get { return new DocumentIteratorImpl(this); } }
         public void Remove(string Name) { RemoveItem(Name); }
         public Document get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public Document this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000057")]
     public interface IFormats
     {
         IStringFormats Amount { get; set; }
@@ -1668,6 +1728,7 @@ namespace Zendelor.DCID.Interop
         public IStringFormats Zipcode { get { return Get<IStringFormats>("Zipcode"); } set { Set("Zipcode", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000058")]
     public interface IGlobalParameter
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -1687,6 +1748,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000059")]
     public interface IGlobalScripts
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -1706,6 +1768,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005A")]
     public interface IHistory : IEnumerable
     {
         void Clear();
@@ -1727,13 +1790,13 @@ namespace Zendelor.DCID.Interop
         public void Clear() { ClearItems(); }
         public IVersion Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
-        public void Push() { throw new NotImplementedException("IHistory.Push"); }
         public void Remove(int Index) { RemoveItem(Index); }
         public IVersion get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IVersion this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005B")]
     public interface ILanguage
     {
         string Name { get; set; }
@@ -1751,6 +1814,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005C")]
     public interface ILanguages : IEnumerable
     {
         void Clear();
@@ -1779,6 +1843,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public ILanguage this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005D")]
     public interface ILine
     {
         Rect AnalyzeROI { get; set; }
@@ -1796,6 +1861,7 @@ namespace Zendelor.DCID.Interop
         public int Dummy { get { return Get<int>("Dummy"); } set { Set("Dummy", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005E")]
     public interface ILineTemplate
     {
     }
@@ -1807,6 +1873,7 @@ namespace Zendelor.DCID.Interop
         internal LineTemplateImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005F")]
     public interface IMark
     {
         Rect AnalyzeROI { get; set; }
@@ -1822,6 +1889,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000060")]
     public interface IMarkTemplate
     {
     }
@@ -1833,6 +1901,7 @@ namespace Zendelor.DCID.Interop
         internal MarkTemplateImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000061")]
     public interface IMasterDataColumn
     {
         string DisplayName { get; set; }
@@ -1852,6 +1921,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000062")]
     public interface IMasterDataColumns : IEnumerable
     {
         void Clear();
@@ -1880,6 +1950,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IMasterDataColumn this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000063")]
     public interface IMasterDataTable
     {
         string DisplayName { get; set; }
@@ -1903,6 +1974,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000064")]
     public interface IMasterDataTables : IEnumerable
     {
         void Clear();
@@ -1931,6 +2003,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IMasterDataTable this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000065")]
     public interface IMatchParameter
     {
         bool Completion { get; set; }
@@ -1964,6 +2037,7 @@ namespace Zendelor.DCID.Interop
         public EMatchParameterType Type { get { return Get<EMatchParameterType>("Type"); } set { Set("Type", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000066")]
     public interface IMatchParameters : IEnumerable
     {
         void Clear();
@@ -1992,6 +2066,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IMatchParameter this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000067")]
     public interface IPage
     {
         bool Backpage { get; set; }
@@ -2010,6 +2085,7 @@ namespace Zendelor.DCID.Interop
         string Tag { get; set; }
         DGraph get_CustomNode(string key);
         void set_CustomNode(string key, DGraph value);
+        [System.Runtime.CompilerServices.IndexerName("CustomNodeEntry")] DGraph this[string Name] { get; set; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -2019,11 +2095,9 @@ namespace Zendelor.DCID.Interop
         internal PageImpl(DNodeClass node) : base(node) { }
         public bool Backpage { get { return Get<bool>("Backpage"); } set { Set("Backpage", value); } }
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
-        public IDocumentTemplate DocumentTemplate { get { return Get<IDocumentTemplate>("DocumentTemplate"); } set { Set("DocumentTemplate", value); } }
         public byte[] FingerPrint { get { return Get<byte[]>("FingerPrint"); } set { Set("FingerPrint", value); } }
         public string[] Images { get { return Get<string[]>("Images"); } set { Set("Images", value); } }
         public string Name { get { return Get<string>("Name"); } set { Set("Name", value); } }
-        public IPageType PageType { get { return Get<IPageType>("PageType"); } set { Set("PageType", value); } }
         public IRegions Regions { get { return Get<IRegions>("Regions"); } set { Set("Regions", value); } }
         public int Registration { get { return Get<int>("Registration"); } set { Set("Registration", value); } }
         public void Rename(string NewName) { RenameTo(NewName); }
@@ -2033,8 +2107,10 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
+        [System.Runtime.CompilerServices.IndexerName("CustomNodeEntry")] public DGraph this[string Name] { get { return get_CustomNode(Name); } set { set_CustomNode(Name, value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000068")]
     public interface IPageLink
     {
         int MaxOccurrences { get; set; }
@@ -2050,10 +2126,10 @@ namespace Zendelor.DCID.Interop
         internal PageLinkImpl(DNodeClass node) : base(node) { }
         public int MaxOccurrences { get { return Get<int>("MaxOccurrences"); } set { Set("MaxOccurrences", value); } }
         public int MinOccurrences { get { return Get<int>("MinOccurrences"); } set { Set("MinOccurrences", value); } }
-        public IPage Page { get { return Get<IPage>("Page"); } set { Set("Page", value); } }
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000069")]
     public interface IPageLinks : IEnumerable
     {
         IPageLink Add(string Name);
@@ -2098,6 +2174,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPageLink this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006A")]
     public interface IPageType
     {
         void ChangeDecisionType(EDecisionType DecisionType);
@@ -2127,17 +2204,12 @@ namespace Zendelor.DCID.Interop
     {
         internal PageTypeImpl() { }
         internal PageTypeImpl(DNodeClass node) : base(node) { }
-        public void ChangeDecisionType(EDecisionType DecisionType) { throw new NotImplementedException("IPageType.ChangeDecisionType"); }
-        public void ChangeFeaturesType(EFeatureType FeatureType) { throw new NotImplementedException("IPageType.ChangeFeaturesType"); }
         public IPageTypeCollection Children { get { return Get<IPageTypeCollection>("Children"); } set { Set("Children", value); } }
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
-        public object Decision { get { return Get<object>("Decision"); } set { Set("Decision", value); } }
         public EDecisionType DecisionType { get { return Get<EDecisionType>("DecisionType"); } set { Set("DecisionType", value); } }
         public EFeatureType FeatureType { get { return Get<EFeatureType>("FeatureType"); } set { Set("FeatureType", value); } }
-        public object Features { get { return Get<object>("Features"); } set { Set("Features", value); } }
         public string ImageName { get { return Get<string>("ImageName"); } set { Set("ImageName", value); } }
         public bool IsAssigned { get { return Get<bool>("IsAssigned"); } set { Set("IsAssigned", value); } }
-        public void MoveDecision(string sDestPageType) { throw new NotImplementedException("IPageType.MoveDecision"); }
         public string Name { get { return Get<string>("Name"); } set { Set("Name", value); } }
         public int ReferenceCount { get { return Get<int>("ReferenceCount"); } set { Set("ReferenceCount", value); } }
         public void Rename(string NewName) { RenameTo(NewName); }
@@ -2149,6 +2221,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006B")]
     public interface IPageTypeCollection : IEnumerable
     {
         void Add(string Name);
@@ -2177,12 +2250,12 @@ namespace Zendelor.DCID.Interop
         public IPageType Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public void Remove(string Name) { RemoveItem(Name); }
-        public void SetDefaultItem(string newVal) { throw new NotImplementedException("IPageTypeCollection.SetDefaultItem"); }
         public IPageType get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPageType this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006C")]
     public interface IPageTypeSet
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -2210,6 +2283,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006D")]
     public interface IPageTypeSets : IEnumerable
     {
         void Clear();
@@ -2240,6 +2314,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPageTypeSet this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006E")]
     public interface IPageTypes : IEnumerable
     {
         int Count { get; }
@@ -2251,7 +2326,7 @@ namespace Zendelor.DCID.Interop
         void SetDecisionTreeRoot(string Name);
         IPageType get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] IPageType this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] bool this[string Name] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -2264,12 +2339,12 @@ namespace Zendelor.DCID.Interop
         public IPageType Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public void Remove(string Name) { RemoveItem(Name); }
-        public void SetDecisionTreeRoot(string Name) { throw new NotImplementedException("IPageTypes.SetDecisionTreeRoot"); }
         public IPageType get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public IPageType this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public bool this[string Name] { get { return Exists(Name); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006F")]
     public interface IPages : IEnumerable
     {
         void Clear();
@@ -2298,6 +2373,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPage this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000070")]
     public interface IProcessInfo
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -2329,6 +2405,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000071")]
     public interface IProcessInfos : IEnumerable
     {
         void Clear();
@@ -2357,6 +2434,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IProcessInfo this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000072")]
     public interface IRect
     {
         void Assign(Rect p0);
@@ -2373,7 +2451,7 @@ namespace Zendelor.DCID.Interop
         int Width();
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000014"), CoClass(typeof(RectClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000073"), CoClass(typeof(RectClass))]
     public interface Rect : IRect { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Rect")]
@@ -2385,16 +2463,13 @@ namespace Zendelor.DCID.Interop
         public int Bottom { get { return Get<int>("Bottom"); } set { Set("Bottom", value); } }
         public void Clear() { ClearData(); }
         public Rect Copy() { return (Rect)CopyObject(); }
-        public void GetCoordinates(ref int plLeft, ref int plTop, ref int plRight, ref int plBottom) { throw new NotImplementedException("IRect.GetCoordinates"); }
-        public int Height() { throw new NotImplementedException("IRect.Height"); }
         public bool IsEmpty { get { return Get<bool>("IsEmpty"); } set { Set("IsEmpty", value); } }
         public int Left { get { return Get<int>("Left"); } set { Set("Left", value); } }
         public int Right { get { return Get<int>("Right"); } set { Set("Right", value); } }
-        public void SetCoordinates(int left, int top, int right, int bottom) { throw new NotImplementedException("IRect.SetCoordinates"); }
         public int Top { get { return Get<int>("Top"); } set { Set("Top", value); } }
-        public int Width() { throw new NotImplementedException("IRect.Width"); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000074")]
     public interface IRegion
     {
         string AlternativeRegion { get; set; }
@@ -2447,13 +2522,13 @@ namespace Zendelor.DCID.Interop
         public int RotationDegree { get { return Get<int>("RotationDegree"); } set { Set("RotationDegree", value); } }
         public ICATFunctions Semantics { get { return Get<ICATFunctions>("Semantics"); } set { Set("Semantics", value); } }
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
-        public IRegionTemplate Template { get { return Get<IRegionTemplate>("Template"); } set { Set("Template", value); } }
         public IRegionTemplateLink TemplateLink { get { return Get<IRegionTemplateLink>("TemplateLink"); } set { Set("TemplateLink", value); } }
         public IValidationScheme ValidationScheme { get { return Get<IValidationScheme>("ValidationScheme"); } set { Set("ValidationScheme", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000075")]
     public interface IRegionTemplate
     {
         ICheckScheme CheckScheme { get; set; }
@@ -2503,6 +2578,21 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000076")]
+    public interface IRegionTemplateIterator
+    {
+        IRegionTemplate CurrentItem { get; }
+        void Next();
+        void Reset();
+    }
+
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class RegionTemplateIteratorImpl : CidIterator<IRegionTemplate>, IRegionTemplateIterator
+    {
+        internal RegionTemplateIteratorImpl(IEnumerable items) : base(items) { }
+    }
+
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000077")]
     public interface IRegionTemplateLink
     {
         bool IsDocumentRegion { get; set; }
@@ -2521,24 +2611,23 @@ namespace Zendelor.DCID.Interop
         public int MaxOccurrences { get { return Get<int>("MaxOccurrences"); } set { Set("MaxOccurrences", value); } }
         public int MinOccurrences { get { return Get<int>("MinOccurrences"); } set { Set("MinOccurrences", value); } }
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
-        public IRegionTemplate Template { get { return Get<IRegionTemplate>("Template"); } set { Set("Template", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000078")]
     public interface IRegionTemplateLinkIterator
     {
-        IRegionTemplateLink CurrentItem { get; set; }
+        IRegionTemplateLink CurrentItem { get; }
         void Next();
+        void Reset();
     }
 
     [ClassInterface(ClassInterfaceType.None)]
-    internal partial class RegionTemplateLinkIteratorImpl : CidObject, IRegionTemplateLinkIterator
+    internal partial class RegionTemplateLinkIteratorImpl : CidIterator<IRegionTemplateLink>, IRegionTemplateLinkIterator
     {
-        internal RegionTemplateLinkIteratorImpl() { }
-        internal RegionTemplateLinkIteratorImpl(DNodeClass node) : base(node) { }
-        public IRegionTemplateLink CurrentItem { get { return Get<IRegionTemplateLink>("CurrentItem"); } set { Set("CurrentItem", value); } }
-        public void Next() { throw new NotImplementedException("IRegionTemplateLinkIterator.Next"); }
+        internal RegionTemplateLinkIteratorImpl(IEnumerable items) : base(items) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000079")]
     public interface IRegionTemplateLinks : IEnumerable
     {
         IRegionTemplateLink Add(string Name);
@@ -2546,10 +2635,11 @@ namespace Zendelor.DCID.Interop
         int Count { get; }
         IRegionTemplateLink Item(object Index);
         Keyed<object, bool> ItemExists { get; }
+        IRegionTemplateLinkIterator Iterator { get; }
         void Remove(string Name);
         IRegionTemplateLink get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] IRegionTemplateLink this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] bool this[string Name] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -2561,12 +2651,14 @@ namespace Zendelor.DCID.Interop
         public void Clear() { ClearItems(); }
         public IRegionTemplateLink Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
+        public IRegionTemplateLinkIterator Iterator { get { return new RegionTemplateLinkIteratorImpl(this); } }
         public void Remove(string Name) { RemoveItem(Name); }
         public IRegionTemplateLink get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public IRegionTemplateLink this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public bool this[string Name] { get { return Exists(Name); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007A")]
     public interface IRegionTemplates : IEnumerable
     {
         void Clear();
@@ -2574,7 +2666,7 @@ namespace Zendelor.DCID.Interop
         IRegionTemplate Create(string Name, ERegionType Type);
         IRegionTemplate Item(object Index);
         Keyed<object, bool> ItemExists { get; }
-        object Iterator { get; set; }
+        IRegionTemplateIterator Iterator { get; }
         void Remove(string Name);
         IRegionTemplate get_Item(object Index);
         bool get_ItemExists(object Index);
@@ -2587,16 +2679,17 @@ namespace Zendelor.DCID.Interop
         internal RegionTemplatesImpl() { }
         internal RegionTemplatesImpl(DNodeClass node) : base(node) { }
         public void Clear() { ClearItems(); }
-        public IRegionTemplate Create(string Name, ERegionType Type) { var item = NewItem(Name, "Type", Type); return item; }
+        public IRegionTemplate Create(string Name, ERegionType Type) { var item = NewItem(Name, "RegionType", Type); return item; }
         public IRegionTemplate Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
-        public object Iterator { get { return Get<object>("Iterator"); } set { Set("Iterator", value); } }
+        public IRegionTemplateIterator Iterator { get { return new RegionTemplateIteratorImpl(this); } }
         public void Remove(string Name) { RemoveItem(Name); }
         public IRegionTemplate get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IRegionTemplate this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007B")]
     public interface IRegions : IEnumerable
     {
         void Clear();
@@ -2625,6 +2718,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IRegion this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007C")]
     public interface IScript
     {
         void Assign(Script p0);
@@ -2637,7 +2731,7 @@ namespace Zendelor.DCID.Interop
         string Text { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000015"), CoClass(typeof(ScriptClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007D"), CoClass(typeof(ScriptClass))]
     public interface Script : IScript { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Script")]
@@ -2655,6 +2749,22 @@ namespace Zendelor.DCID.Interop
         public string Text { get { return Get<string>("Text"); } set { Set("Text", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007E")]
+    public interface IScriptClassIDocumentTemplateIterator
+    {
+    }
+
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007F"), CoClass(typeof(ScriptClassIDocumentTemplateIteratorClass))]
+    public interface ScriptClassIDocumentTemplateIterator : IScriptClassIDocumentTemplateIterator { }
+
+    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.ScriptClassIDocumentTemplateIterator")]
+    public partial class ScriptClassIDocumentTemplateIteratorClass : CidObject, ScriptClassIDocumentTemplateIterator, IScriptClassIDocumentTemplateIterator
+    {
+        public ScriptClassIDocumentTemplateIteratorClass() { }
+        internal ScriptClassIDocumentTemplateIteratorClass(DNodeClass node) : base(node) { }
+    }
+
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000080")]
     public interface IScripting
     {
         IDataEvents DataEvents { get; set; }
@@ -2672,6 +2782,7 @@ namespace Zendelor.DCID.Interop
         public ILanguages Languages { get { return Get<ILanguages>("Languages"); } set { Set("Languages", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000081")]
     public interface IScripts : IEnumerable
     {
         void Clear();
@@ -2700,6 +2811,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public Script this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000082")]
     public interface IStringFormat
     {
         string Description { get; set; }
@@ -2723,6 +2835,7 @@ namespace Zendelor.DCID.Interop
         public EStringFormat Type { get { return Get<EStringFormat>("Type"); } set { Set("Type", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000083")]
     public interface IStringFormats : IEnumerable
     {
         void Clear();
@@ -2751,6 +2864,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IStringFormat this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000084")]
     public interface ISuperTable
     {
         Rect AnalyzeROI { get; set; }
@@ -2766,6 +2880,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000085")]
     public interface ISuperTableTemplate
     {
     }
@@ -2777,6 +2892,7 @@ namespace Zendelor.DCID.Interop
         internal SuperTableTemplateImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000086")]
     public interface ITable
     {
         Rect AnalyzeROI { get; set; }
@@ -2792,6 +2908,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000087")]
     public interface ITableRow
     {
         Rect AnalyzeROI { get; set; }
@@ -2807,6 +2924,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000088")]
     public interface ITableRowTemplate
     {
     }
@@ -2818,6 +2936,7 @@ namespace Zendelor.DCID.Interop
         internal TableRowTemplateImpl(DNodeClass node) : base(node) { }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000089")]
     public interface ITableTemplate
     {
         string[] Columns { get; set; }
@@ -2831,6 +2950,7 @@ namespace Zendelor.DCID.Interop
         public string[] Columns { get { return Get<string[]>("Columns"); } set { Set("Columns", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008A")]
     public interface IValidationScheme
     {
         bool AllowEmpty { get; set; }
@@ -2862,6 +2982,7 @@ namespace Zendelor.DCID.Interop
         public bool UseBuiltinRule { get { return Get<bool>("UseBuiltinRule"); } set { Set("UseBuiltinRule", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008B")]
     public interface IVerifyBase
     {
         bool AllowGroupConfirmation { get; set; }
@@ -2899,6 +3020,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008C")]
     public interface IVerifyDocument
     {
         IRegion GetRegionByField(IVerifyField p0);
@@ -2911,11 +3033,11 @@ namespace Zendelor.DCID.Interop
     {
         internal VerifyDocumentImpl() { }
         internal VerifyDocumentImpl(DNodeClass node) : base(node) { }
-        public IRegion GetRegionByField(IVerifyField p0) { throw new NotImplementedException("IVerifyDocument.GetRegionByField"); }
         public IVerifyGroups Groups { get { return Get<IVerifyGroups>("Groups"); } set { Set("Groups", value); } }
         public IVerifyGroups LocalGroups { get { return Get<IVerifyGroups>("LocalGroups"); } set { Set("LocalGroups", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008D")]
     public interface IVerifyDocumentTemplate
     {
         IVerifyGroups Groups { get; set; }
@@ -2929,6 +3051,7 @@ namespace Zendelor.DCID.Interop
         public IVerifyGroups Groups { get { return Get<IVerifyGroups>("Groups"); } set { Set("Groups", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008E")]
     public interface IVerifyField
     {
         EVerifyFieldAlignment Alignment { get; set; }
@@ -2972,7 +3095,6 @@ namespace Zendelor.DCID.Interop
         public string Info { get { return Get<string>("Info"); } set { Set("Info", value); } }
         public string Name { get { return Get<string>("Name"); } set { Set("Name", value); } }
         public Rect ROI { get { return Get<Rect>("ROI"); } set { Set("ROI", value); } }
-        public IRegionTemplate RegionTemplate { get { return Get<IRegionTemplate>("RegionTemplate"); } set { Set("RegionTemplate", value); } }
         public void Rename(string NewName) { RenameTo(NewName); }
         public int Separator1 { get { return Get<int>("Separator1"); } set { Set("Separator1", value); } }
         public int Separator2 { get { return Get<int>("Separator2"); } set { Set("Separator2", value); } }
@@ -2986,6 +3108,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008F")]
     public interface IVerifyFields : IEnumerable
     {
         void Clear();
@@ -3009,13 +3132,13 @@ namespace Zendelor.DCID.Interop
         public IVerifyField Create(string Name, string RegionName) { var item = NewItem(Name, "RegionName", RegionName); return item; }
         public IVerifyField Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
-        public void MoveIn(IVerifyField p0) { throw new NotImplementedException("IVerifyFields.MoveIn"); }
         public void Remove(string Name) { RemoveItem(Name); }
         public IVerifyField get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IVerifyField this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000090")]
     public interface IVerifyGroup
     {
         int CaptionFontSize { get; set; }
@@ -3053,6 +3176,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000091")]
     public interface IVerifyGroups : IEnumerable
     {
         void Clear();
@@ -3083,6 +3207,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IVerifyGroup this[object Index] { get { return ItemAt(Index); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000092")]
     public interface IVerifyRegion
     {
         string CharacterFilter { get; set; }
@@ -3098,6 +3223,7 @@ namespace Zendelor.DCID.Interop
         public int MaxLength { get { return Get<int>("MaxLength"); } set { Set("MaxLength", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000093")]
     public interface IVersion
     {
         string Description { get; set; }
@@ -3117,6 +3243,7 @@ namespace Zendelor.DCID.Interop
         public int Revision { get { return Get<int>("Revision"); } set { Set("Revision", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000094")]
     public interface IWord
     {
         Rect AnalyzeROI { get; set; }
@@ -3132,6 +3259,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000095")]
     public interface IWordTemplate
     {
     }
@@ -3226,6 +3354,7 @@ namespace Zendelor.DCID.Interop
             Register(typeof(DocumentInfo), n => new DocumentInfoClass(n));
             Register(typeof(IDocumentInfos), n => new DocumentInfosClass(n));
             Register(typeof(DocumentInfos), n => new DocumentInfosClass(n));
+            Register(typeof(IDocumentIterator), n => new DocumentIteratorImpl(n));
             Register(typeof(IDocumentParameter), n => new DocumentParameterImpl(n));
             Register(typeof(IDocumentParameters), n => new DocumentParametersImpl(n));
             Register(typeof(IDocumentParts), n => new DocumentPartsImpl(n));
@@ -3263,6 +3392,7 @@ namespace Zendelor.DCID.Interop
             Register(typeof(Rect), n => new RectClass(n));
             Register(typeof(IRegion), n => new RegionImpl(n));
             Register(typeof(IRegionTemplate), n => new RegionTemplateImpl(n));
+            Register(typeof(IRegionTemplateIterator), n => new RegionTemplateIteratorImpl(n));
             Register(typeof(IRegionTemplateLink), n => new RegionTemplateLinkImpl(n));
             Register(typeof(IRegionTemplateLinkIterator), n => new RegionTemplateLinkIteratorImpl(n));
             Register(typeof(IRegionTemplateLinks), n => new RegionTemplateLinksImpl(n));
@@ -3270,6 +3400,8 @@ namespace Zendelor.DCID.Interop
             Register(typeof(IRegions), n => new RegionsImpl(n));
             Register(typeof(IScript), n => new ScriptClass(n));
             Register(typeof(Script), n => new ScriptClass(n));
+            Register(typeof(IScriptClassIDocumentTemplateIterator), n => new ScriptClassIDocumentTemplateIteratorClass(n));
+            Register(typeof(ScriptClassIDocumentTemplateIterator), n => new ScriptClassIDocumentTemplateIteratorClass(n));
             Register(typeof(IScripting), n => new ScriptingImpl(n));
             Register(typeof(IScripts), n => new ScriptsImpl(n));
             Register(typeof(IStringFormat), n => new StringFormatImpl(n));

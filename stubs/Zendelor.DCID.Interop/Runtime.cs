@@ -213,6 +213,31 @@ namespace Zendelor.DCID.Interop
 
         public virtual IEnumerator GetEnumerator() { return Node.m_Children.GetEnumerator(); }
 
+        // ---- links to named items of the CID ----
+        internal static DNodeClass FindItem(object collection, string name)
+        {
+            var c = collection as CidObject;
+            if (c == null || string.IsNullOrEmpty(name)) return null;
+            foreach (var n in c.Node.m_Children)
+                if (n.m_Type == "ITEM" && string.Equals(CidCollection<object>.NameOf(n), name, StringComparison.OrdinalIgnoreCase)) return n;
+            return null;
+        }
+
+        /// <summary>The item that the name stored in keyProp names, looked up in a collection of the CID.</summary>
+        internal T LinkGet<T>(string keyProp, Func<ICID, object> collection)
+        {
+            var cid = Cid;
+            if (cid == null) return default(T);
+            var n = FindItem(collection(cid), Get<string>(keyProp));
+            return n == null ? default(T) : Wrap<T>(n);
+        }
+
+        internal void LinkSet(string keyProp, object value)
+        {
+            var o = value as CidObject;
+            Set(keyProp, o == null ? "" : CidCollection<object>.NameOf(o.Node) ?? "");
+        }
+
         // ---- common operations ----
         /// <summary>Renames the object; inside a collection the new name must be free.</summary>
         internal void RenameTo(string newName)
@@ -305,11 +330,18 @@ namespace Zendelor.DCID.Interop
         internal T NewItem(string name, params object[] namesAndValues)
         {
             if (name != null && Find(name) != null) throw new ArgumentException("An item named " + name + " exists already.");
-            var n = Node.AddChild("ITEM");
+            int at = -1;
+            for (int i = 0; i + 1 < namesAndValues.Length; i += 2)
+                if ((string)namesAndValues[i] == "IndexBefore" && namesAndValues[i + 1] is int ib && ib >= 0)
+                {
+                    var items = ItemNodes;
+                    at = ib < items.Count ? Node.m_Children.IndexOf(items[ib]) : -1;
+                }
+            var n = Node.AddChild("ITEM", at);
             var item = Wrap<T>(n);
             if (name != null) Write(n.AddChild("Name"), typeof(string), name);
             for (int i = 0; i + 1 < namesAndValues.Length; i += 2)
-                if (namesAndValues[i + 1] != null && !(namesAndValues[i + 1] is System.Reflection.Missing))
+                if ((string)namesAndValues[i] != "IndexBefore" && namesAndValues[i + 1] != null && !(namesAndValues[i + 1] is System.Reflection.Missing))
                     Write(n.AddChild((string)namesAndValues[i]), namesAndValues[i + 1].GetType(), namesAndValues[i + 1]);
             return item;
         }
@@ -377,5 +409,24 @@ namespace Zendelor.DCID.Interop
                 m_Set(key, value);
             }
         }
+    }
+}
+
+namespace Zendelor.DCID.Interop
+{
+    /// <summary>Walks a snapshot of a collection: CurrentItem is null after the last item.</summary>
+    public abstract class CidIterator<T> : CidObject
+    {
+        private readonly List<T> m_Items = new List<T>();
+        private int m_Pos;
+
+        internal protected CidIterator(IEnumerable items) : base(new DGraphClass().RootNode)
+        {
+            foreach (T t in items) m_Items.Add(t);
+        }
+
+        public T CurrentItem { get { return m_Pos < m_Items.Count ? m_Items[m_Pos] : default(T); } }
+        public void Next() { if (m_Pos < m_Items.Count) m_Pos++; }
+        public void Reset() { m_Pos = 0; }
     }
 }

@@ -6,6 +6,7 @@ using System.Runtime.InteropServices;
 namespace Zendelor.LibDGraph2.Interop
 {
     /// <summary>A node of a graph: type name, attributes, one typed value and ordered children.</summary>
+    [ComImport, Guid("5B0C1D52-7D0E-4E8B-9C61-0F3A2B1D4E11")]
     public interface IDNode : IEnumerable
     {
         string Type { get; set; }
@@ -67,6 +68,7 @@ namespace Zendelor.LibDGraph2.Interop
     public interface DNode : IDNode { }
 
     /// <summary>An ordered list of nodes.</summary>
+    [ComImport, Guid("5B0C1D52-7D0E-4E8B-9C61-0F3A2B1D4E12")]
     public interface IDNodeCollection : IEnumerable
     {
         int Count { get; }
@@ -75,6 +77,7 @@ namespace Zendelor.LibDGraph2.Interop
     }
 
     /// <summary>Walks a node list.</summary>
+    [ComImport, Guid("5B0C1D52-7D0E-4E8B-9C61-0F3A2B1D4E14")]
     public interface IDIterator
     {
         DNode CurrentNode { get; }
@@ -89,6 +92,7 @@ namespace Zendelor.LibDGraph2.Interop
     public interface DNodeCollection : IDNodeCollection { }
 
     /// <summary>A graph: a root node and its descendants, persisted as XML or binary, plain or zipped.</summary>
+    [ComImport, Guid("5B0C1D52-7D0E-4E8B-9C61-0F3A2B1D4E13")]
     public interface IDGraph
     {
         DNode Root { get; }
