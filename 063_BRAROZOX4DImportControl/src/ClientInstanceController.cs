@@ -112,7 +112,7 @@ namespace BRAROZO.X4D.Import.Control
 						string stacktrace = null;
 
 						XmlNode errorTypeNode = c.Attributes.GetNamedItem("ErrorType");
-						XmlNode stacktraceNode = c.Attributes.GetNamedItem("StackTrace");
+						XmlNode stacktraceNode = c.SelectSingleNode("Stacktrace");
 
 						if (errorTypeNode != null)
 							errortype = errorTypeNode.InnerText;
@@ -120,7 +120,7 @@ namespace BRAROZO.X4D.Import.Control
 						if (stacktraceNode != null)
 							stacktrace = stacktraceNode.InnerText;
 
-						msg = c.InnerText;
+						msg = stacktraceNode != null ? c.InnerText.Substring(0, c.InnerText.Length - stacktraceNode.InnerText.Length) : c.InnerText;
 
 						_ctrl._FireErrorEvent(errortype, msg, stacktrace);
 

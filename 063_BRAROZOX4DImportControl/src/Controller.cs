@@ -19,7 +19,9 @@ namespace BRAROZO.X4D.Import.Control
 		{
 			Success = 0,
 			PermanentError = 1,
-			TemporaryError = 2
+			TemporaryError = 2,
+			// The worker's spellings.
+			Succeeded = Success, Failed = PermanentError, Unknown = TemporaryError
 		}
 		/// <summary>
 		/// Written into the Version attribute of every outgoing ImportControl root element.

@@ -200,9 +200,9 @@ namespace BRAROZO.X4D.Import.Configuration
        
         private void WaitForDebugger()
         {
-            // The process waits for a debugger only when "DEBUG" appears anywhere in the command
-            // line. The wait is 20 polls of one second, up to about 20 seconds per construction.
-            if (System.Environment.CommandLine.ToUpper().Contains("DEBUG"))
+            // The process waits for a debugger only when "DEBUG" appears in an argument (not in the
+            // program's path). The wait is 20 polls of one second, up to about 20 seconds per construction.
+            if (System.Environment.GetCommandLineArgs().Skip(1).Any(a => a.ToUpper().Contains("DEBUG")))
             {
                 int timeout = 0;
                 while (timeout < 20)
@@ -833,7 +833,7 @@ namespace BRAROZO.X4D.Import.Configuration
                 }
 
                 byte[] temp = (byte[])m_oBuf;
-                EPersistFormat format = mConfiguration.LoadFromBuffer(ref temp);
+                EPersistFormat format = mConfiguration.LoadFromBuffer(temp);
                 // Any format other than DGRAPH_BINARY counts as a corrupt configuration.
                 if (format == EPersistFormat.DGRAPH_BINARY)
                 {

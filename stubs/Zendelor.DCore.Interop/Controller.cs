@@ -412,10 +412,11 @@ namespace Zendelor.DCore.Interop
             catch (IOException) { }
         }
 
-        /// <summary>Kilobytes used below the root.</summary>
+        /// <summary>Percent of the data space used: the store is a folder, so its space is the drive that holds the root.</summary>
         public int GetDataSpaceUsage()
         {
-            return (int)Math.Min(int.MaxValue, new DirectoryInfo(profile.Root).GetFiles("*", SearchOption.AllDirectories).Sum(f => f.Length) / 1024);
+            var drive = new DriveInfo(Path.GetPathRoot(Path.GetFullPath(profile.Root)));
+            return drive.TotalSize == 0 ? 0 : (int)((drive.TotalSize - drive.AvailableFreeSpace) * 100 / drive.TotalSize);
         }
     }
 

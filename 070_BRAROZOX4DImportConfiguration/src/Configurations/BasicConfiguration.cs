@@ -14,6 +14,7 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations {
     ///Grundlegende Konfigurationsklasse, die für jeden Eingangskanal zur Anwendung kommt.
     ///</summary>
     public abstract class BasicConfiguration {
+        public const string NODEID_ATTRIBUTE = "NodeId";
         private Guid _id;
         private DateTime _timeStamp;
         private int _clientId;
@@ -226,7 +227,7 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations {
         }
 
         internal void SaveAsDNode(DNode node) {
-            node.set_Attribute("NodeId", _NodeId);
+            node.set_Attribute(NODEID_ATTRIBUTE, _NodeId);
             node.set_Attribute("Id", Id.ToString());
             node.set_Attribute("type", GetType().Name);
             node.CreateDescendant("ConfigurationFormatVersion").SetValueInt(1);

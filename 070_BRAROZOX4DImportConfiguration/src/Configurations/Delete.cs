@@ -15,7 +15,9 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
     {
         DeleteNever = 0,
         DeleteAfterImport = 1,
-        DeleteMinAge = 2 
+        DeleteMinAge = 2,
+        // The worker's spellings; old batches are removed by age before new ones are imported.
+        AfterImport = DeleteAfterImport, BeforeImport = DeleteMinAge
     }
     /// <summary>
     /// Same numbers as DeleteMode without DeleteMinAge, so casts between the two keep their

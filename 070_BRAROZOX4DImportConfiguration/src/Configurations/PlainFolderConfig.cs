@@ -13,9 +13,9 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
         /// The values are not consecutive (2 and 7 are skipped), so the numbers are kept explicit
         /// and must not be renumbered.
         /// </summary>
-        public enum ImageTypes { All = 0, BMP = 1, GIF = 3, JPG = 4, PNG = 5, TIF = 6, PDF = 8 }
-        public enum Qualities { Best = 0, High = 1, Medium = 2, Low = 3 }
-        public enum BinModes { Simple = 0, Extended = 1 }
+        public enum ImageTypes { All = 0, ALL = All, BMP = 1, GIF = 3, JPG = 4, PNG = 5, TIF = 6, PDF = 8 }
+        public enum Qualities { Best = 0, High = 1, Medium = 2, Low = 3, Q_100 = Best, Q_75 = High, Q_50 = Medium, Q_25 = Low }
+        public enum BinModes { Simple = 0, Extended = 1, VBinDirect = Simple, Q3 = Extended }
         public readonly Property ImageFormats = new Property("Import_PlainFolder_ImageTypes", typeof(ImageTypes), true, null, null, ImageTypes.All);
 
         public readonly Property ImportAsColorImage = new Property("Import_PlainFolder_ImportAsColorImage", typeof(bool), true, null, null, true);
@@ -31,6 +31,8 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
 
         public readonly Property MinutesToWait = new Property("Import_PlainFolder_MinutesToWait", typeof(int), true, null, null, 3);
 
+        public PlainFolderConfig(string NodeId) : this(NodeId, null) { }
+        public PlainFolderConfig() : this(null, null) { }
 
         public PlainFolderConfig(string NodeId,object InitializationParameter)
             : base(NodeId, InitializationParameter)

@@ -23,6 +23,9 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
 
         public readonly Property ReportMissingSignals = new Property("Import_Standard_ReportMissingSignals", typeof(bool), true, null, null, false);
 
+        public StandardImportConfig(string NodeId) : this(NodeId, null) { }
+        public StandardImportConfig() : this(null, null) { }
+
         public StandardImportConfig(string NodeId, object InitializationParameter)
             : base(NodeId, InitializationParameter)
         {

@@ -18,6 +18,9 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
 
         public readonly Property addin = new Property("Import_VSTA_Addin", typeof(string), true, null, null, null);
 
+        public VSTAAddInConfig(string NodeId) : this(NodeId, null) { }
+        public VSTAAddInConfig() : this(null, null) { }
+
         public VSTAAddInConfig(string NodeId, object InitializationParameter)
             : base(NodeId, InitializationParameter)
         {

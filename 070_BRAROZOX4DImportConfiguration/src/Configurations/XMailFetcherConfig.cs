@@ -16,6 +16,9 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
 
         public readonly Property ImportMailBody = new Property("Import_XMail_ImportMailBody", typeof(bool), true, null, null, false);
 
+        public XMailFetcherConfig(string NodeId) : this(NodeId, null) { }
+        public XMailFetcherConfig() : this(null, null) { }
+
         public XMailFetcherConfig(string NodeId, object InitializationParameter)
             : base(NodeId, InitializationParameter)
         {

@@ -1,4 +1,4 @@
-namespace BRAROZO.ALRITO.WomComm
+namespace BRAROZO.X4D.WomComm
 {
 
 	/// <summary>

@@ -4,7 +4,7 @@ using System.Collections.Generic;
 using System.Text;
 using Timer = System.Threading.Timer;
 
-namespace BRAROZO.ALRITO.WomComm
+namespace BRAROZO.X4D.WomComm
 {
 	using Trace = System.Diagnostics.Debug;
 

@@ -1,6 +1,6 @@
 using System.Runtime.CompilerServices;
 
-namespace BRAROZO.ALRITO.WomComm {
+namespace BRAROZO.X4D.WomComm {
     using DCoreController = Zendelor.DCore.Interop.Controller;
 	using Guid = System.Guid;
 

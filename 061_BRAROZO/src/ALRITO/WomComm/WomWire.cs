@@ -5,7 +5,7 @@ using Timer = System.Threading.Timer;
 using Encoding = System.Text.Encoding;
 using System.Diagnostics;
 
-namespace BRAROZO.ALRITO.WomComm {
+namespace BRAROZO.X4D.WomComm {
 
 	using ConfigurationRepository = Zendelor.WOM.Interop.ConfigurationRepository;
 	using ConfigurationRepositoryClass = Zendelor.WOM.Interop.ConfigurationRepositoryClass;

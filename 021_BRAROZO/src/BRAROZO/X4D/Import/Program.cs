@@ -119,6 +119,10 @@ namespace BRAROZO.X4D.Import
                 if (mScheduler.Init(mConfig.ImportConfigurations) == Zendelor.Import.Interop.EIMPORTSCRIPTRESULT.ISCR_RESULT_ERROR)
                     return Exit(-1);
 
+                // A signal left by a run that ended inside an import: that batch is rolled back, any other state is cleared.
+                if (Connection.ScriptImportTools.Signal.State == (int)ESTATE.eImpImporting) mScheduler.OnRollBack();
+                else if (Connection.ScriptImportTools.Signal.State != (int)ESTATE.eImpNoState) mScheduler.OnResumeImport();
+
                 mScheduler.ActivateOnGetBatchList();
             }
             catch (Exception e)
@@ -223,7 +227,8 @@ namespace BRAROZO.X4D.Import
                             Logging.LogWarning("Low space in database for importing batches.");
                         }
 
-                        ImportResult = mScheduler.OnImportBatch(Next.Id);
+                        try { ImportResult = mScheduler.OnImportBatch(Next.Id); }
+                        catch (Exception) { mScheduler.OnImportError(-1, Next.Id); throw; }
                     }
                     else
                         ImportResult = Zendelor.Import.Interop.EIMPORTSCRIPTRESULT.ISCR_RESULT_NOBATCH;

@@ -33,7 +33,14 @@ namespace Zendelor.Import.Interop
 		 eSuccess		= 1,
 		 eFailed		= 2,
 		 eRetryLater	= 3,
-		 eImportError	= 4
+		 eImportError	= 4,
+		 // The worker's spellings, joined by meaning; "no batch" has no counterpart.
+		 IMSCRIPT_OK = eSuccess, SCR_OK = eSuccess, IMPORTSCRIPT_OK = eSuccess, IMPORT_OK = eSuccess, ISCR_RESULT_SUCCESS = eSuccess,
+		 EIMPORTSCRIPTRESULT_DONE_OK = eSuccess, EIMPORTSCRIPTRESULT_IMPORTED = eSuccess,
+		 IMSCRIPT_ERROR = eImportError, IMPORTSCRIPT_ERROR = eImportError, IMPORT_ERROR = eImportError, ISCR_RESULT_ERROR = eImportError,
+		 EIMPORTSCRIPTRESULT_DONE_ERROR = eImportError, EIMPORTSCRIPTRESULT_ERROR = eImportError,
+		 IMPORTSCRIPT_FAILED = eFailed, IMPORTSCRIPT_RESTART = eRetryLater, EIMPORTSCRIPTRESULT_NOTIMPORTED = eRetryLater,
+		 ISCR_RESULT_NOBATCH = 5, EIMPORTSCRIPTRESULT_NO_MORE_BATCHES = ISCR_RESULT_NOBATCH
 	}
 
 	[Serializable]
@@ -51,6 +58,8 @@ namespace Zendelor.Import.Interop
 		/// <summary>
 		/// Shares its first seven values with EFIELDNAME and adds eImpBatchId = 20.
 		/// </summary>
-		eImpBatchId         = 20
+		eImpBatchId         = 20,
+		// The worker's spellings: the batch id and the channel id that SetValue stores as sParam1.
+		SG_INFO = eImpBatchId, SG_COMPANY = eImpSParam1, SG_CLIENT = eImpSParam1
 	}
 }

@@ -32,9 +32,7 @@ namespace Zendelor.Import.Interop
         public bool SetValue( string BatchId = "", ESTATE State = ESTATE.eImpNoState, string sParam1 = "", string sParam2 = "",
                               int lParam1 = -1, int lParam2 = -1 )
         {
-            // Only the status is kept; the batch id and the extra parameters are accepted but not
-            // used.
-            pState = State;
+            Store( BatchId, State, sParam1, sParam2, lParam1, lParam2 );
 
             // Always true, since nothing here can fail.
             return ( true );

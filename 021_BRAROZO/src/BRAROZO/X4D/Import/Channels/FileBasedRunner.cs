@@ -293,9 +293,9 @@ namespace BRAROZO.X4D.Import.Channels {
           if (!bOne) {
             foreach (string batchSignalFile in batchSignalFileList) {
               string tS = batchSignalFile;
-              // Otherwise the source is the first file whose path contains "\<id>.", with the
+              // Otherwise the source is the first file whose path contains "<separator><id>.", with the
               // match ignoring case.
-              if (tS.ToLower().Contains("\\" + tBatchID.ToLower() + ".")) {
+              if (tS.ToLower().Contains(Path.DirectorySeparatorChar + tBatchID.ToLower() + ".")) {
                 BatchSignalFile = tS;
                 break;
               }

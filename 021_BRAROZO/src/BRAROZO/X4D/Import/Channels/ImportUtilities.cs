@@ -196,7 +196,7 @@ namespace BRAROZO.X4D.Import.Channels
             FileStream fs = new FileStream(ImageFileName, FileMode.Open, FileAccess.Read);
             // Warning: This could be a security hole when feeding malicious
             // image files to the following functions!
-            Image img = System.Drawing.Image.FromStream(fs);
+            System.Drawing.Image img = System.Drawing.Image.FromStream(fs);
             String DocPropertyJpeg = "FJpegImage";
             int FrameCount = img.GetFrameCount(FrameDimension.Page);            
             byte[] FSize; 

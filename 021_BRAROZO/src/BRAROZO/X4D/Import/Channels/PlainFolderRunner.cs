@@ -5,8 +5,6 @@ using System.IO;
 using Zendelor.Import.Interop;
 using Zendelor.DCore.Interop;
 using BRAROZO.X4D.Import.Common;
-using BRAROZO.X4D.ImportStatistic;
-using BRAROZO.X4D.Import.XWC;
 
 namespace BRAROZO.X4D.Import.Channels
 {

@@ -271,6 +271,7 @@ namespace BRAROZO.X4D.Import.Channels
                     SetState(impCfg, parts[1], ESTATE.ES_IMPORTED);
                     SetState(impCfg, parts[1], ESTATE.ES_NONE);
                     impCfg.IncBatchCounter(1);
+                    Connection.ScriptImportTools.Signal.Delete();
                     // ready ... 
                     if (impCfg.DeleteMode == DeleteMode.AfterImport)
                         return impCfg.DeleteBatch(parts[1]);

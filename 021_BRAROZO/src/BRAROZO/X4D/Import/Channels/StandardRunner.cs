@@ -808,6 +808,8 @@ namespace BRAROZO.X4D.Import.Channels
             IntPtr hFindFile;
             bool exists;
             sFolder = UnQualifyPath(sFolder);
+            // kernel32 is not there off Windows: the framework's check serves.
+            if (Environment.OSVersion.Platform == PlatformID.Unix) return Directory.Exists(sFolder);
             hFindFile = FindFirstFile(sFolder, out findFileData);
             // True only if the handle is valid and the found entry carries the directory bit, so a
             // file with that name returns false.

@@ -404,7 +404,7 @@ namespace BRAROZO.X4D.Import.Channels
           // A file found in the color subfolder is the color version; the black-and-white version
           // is looked for under the same name one folder up and, if missing, the color file is
           // used alone.
-          if (dname.EndsWith("\\" + CCOLORPATH))
+          if (dname.EndsWith(Path.DirectorySeparatorChar + CCOLORPATH))
           {
             dname = dname.Substring(0, dname.Length - (CCOLORPATH.Length + 1));
             wfile = Path.Combine(dname, Path.GetFileName(cfile));

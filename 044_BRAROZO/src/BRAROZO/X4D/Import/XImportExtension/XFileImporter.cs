@@ -158,8 +158,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                 // One work folder per controller instance, with the id padded to five digits. For
                 // example, instance 7 uses "...\Work00007\". An existing folder is wiped so
                 // leftovers from an earlier run are not reused.
-                this.WorkPath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData)
-                + "\\Zendelor\\XImportExtension\\Work"
+                this.WorkPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Zendelor", "XImportExtension", "Work")
                 + ((DCInterop._Config)((DCInterop._Controller)Application).Config).InstanceId.ToString("00000")
                 + System.IO.Path.DirectorySeparatorChar;
                 if (System.IO.Directory.Exists(WorkPath)) DeleteDirectory(WorkPath);
@@ -754,7 +753,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
 
                     ms = new MemoryStream();
                     // save the image as Tiff
-                    m.Save(ms, this.encinfo, this.encParms);
+                    Ccitt4Tiff.Save(m, ms, this.encinfo, this.encParms);
                     // attach to the superdoc
                     ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FScanImage", ms.ToArray());
 
@@ -850,7 +849,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                         encParms.Param[0] = encparmCompLZW;
                     }
                     // save the image as Tiff
-                    n.Save(ms, encinfo, encParms);
+                    Ccitt4Tiff.Save(n, ms, encinfo, encParms);
 
                     // The restore is needed so the next page's FScanImage or RScanImage is again
                     // saved with CCITT4.
@@ -966,7 +965,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
 
                     ms = new MemoryStream();
                     // save the image as Tiff
-                    m.Save(ms, this.encinfo, this.encParms);
+                    Ccitt4Tiff.Save(m, ms, this.encinfo, this.encParms);
                     // attach to the superdoc
 
                     ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RScanImage", ms.ToArray());
@@ -1054,7 +1053,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                         encParms.Param[0] = encparmCompLZW;
                     }
                     // save the image as Tiff
-                    n.Save(ms, encinfo, encParms);
+                    Ccitt4Tiff.Save(n, ms, encinfo, encParms);
 
                     encParms.Param[0] = encparmComp;
 

@@ -18,7 +18,9 @@ namespace BRAROZO.X4D.Import.XImportExtension
         RearEXTTIFF = 64,
         RearJPEG = 128,
         FrontEXTRAW = 256,
-        RearEXTRAW = 512
+        RearEXTRAW = 512,
+        // The worker's spellings: a binary page, or a binary page with its colour twin, or the colour page alone.
+        FT_TIFF_CCITT4 = FrontTIFF, xTIF = FrontTIFF, FT_IMAGE_COLOR = FrontTIFF | FrontEXTJPEG, xTIFColor = FrontTIFF | FrontEXTJPEG, xTIFColorCoverPage = FrontEXTJPEG
     }
 
     /// <summary>
@@ -27,6 +29,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
     public enum eXBinMode
     {
         Simple = 1,
-        Extended = 2
+        Extended = 2,
+        X_BIN_DIRECT = Simple, X_BIN_Q3 = Extended
     }
 }

@@ -3,7 +3,7 @@ using System;
 using System.Linq;
 using System.Text;
 using System.Drawing;
-using System.Windows.Media.Imaging;
+using BRAROZO.X4D.Import.XImportExtension.Codecs;
 using System.IO;
 using System.Threading;
 using BRAROZO.X4D.PdfLib;
@@ -442,8 +442,8 @@ namespace BRAROZO.X4D.Import.XImportExtension
 
           for (int i = 0; i < iCount; i++)
           {
-            System.Windows.Media.Imaging.BitmapFrame img = decoder.Frames[i];
-            System.Windows.Media.Imaging.TiffBitmapEncoder encoder = new TiffBitmapEncoder();
+            BitmapFrame img = decoder.Frames[i];
+            TiffBitmapEncoder encoder = new TiffBitmapEncoder();
             encoder.Compression = TiffCompressOption.Lzw;
             encoder.Frames.Add(img);
             string str = basenme + "." + i + ".tif";

@@ -1,0 +1,56 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using Microsoft.Win32;
+using Zendelor.DCore.Interop;
+
+namespace BRAROZO.X4D.Import.Common.Tests
+{
+    /// <summary>A file-system DCore profile in a temporary root, with a document model holding the page image properties.</summary>
+    internal static class DCoreProfile
+    {
+        public static string Create(out string root)
+        {
+            root = Path.Combine(Path.GetTempPath(), "imptest" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(Path.Combine(root, "Config"));
+            string props = "";
+            foreach (string p in new[] { "FScanImage", "FScanPath", "FExtImage", "FExtPath", "FDocText", "RScanImage", "RExtImage", "RExtPath", "RDocText" })
+                props += "<Property Name=\"" + p + "\"/>";
+            File.WriteAllText(Path.Combine(root, "Config", "Config.xml"),
+                "<Config><DocLevels Count=\"3\"><Level Index=\"0\">" + props + "</Level><Level Index=\"1\">" + props + "</Level><Level Index=\"2\">" + props + "</Level></DocLevels></Config>");
+            string name = "T" + Guid.NewGuid().ToString("N");
+            using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Import\" + name))
+            {
+                k.SetValue("Connector", "ConnectorFS.Connector");
+                using (RegistryKey cp = k.CreateSubKey("ConnectorProfile")) cp.SetValue("Root", root);
+            }
+            return @"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Import\" + name;
+        }
+
+        public static Controller Connect(out string root)
+        {
+            Controller c = new ControllerClass();
+            c.Attach(Create(out root));
+            c.Connect(7);
+            return c;
+        }
+
+        /// <summary>A grey page with dark text-like bars, saved in the given format.</summary>
+        public static string WritePage(string folder, string name, ImageFormat format)
+        {
+            string file = Path.Combine(folder, name);
+            using (Bitmap b = new Bitmap(200, 120, PixelFormat.Format24bppRgb))
+            {
+                b.SetResolution(200, 200);
+                using (Graphics g = Graphics.FromImage(b))
+                {
+                    g.Clear(Color.FromArgb(230, 230, 220));
+                    for (int y = 10; y < 110; y += 20) g.FillRectangle(Brushes.Black, 10, y, 150, 6);
+                }
+                b.Save(file, format);
+            }
+            return file;
+        }
+    }
+}
