@@ -3,9 +3,7 @@ using System.IO;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 
-using Zendelor.Trace;
 using Zendelor.LibDGraph2.Interop;
-using Zendelor.Configuration.Utilities;
 using Zendelor.Configuration.Framework;
 
 namespace Zendelor.Configuration.XClassify
@@ -184,7 +182,7 @@ namespace Zendelor.Configuration.XClassify
 	            }
 	            // Releases the COM graph explicitly; on this path it is released only after every
 	            // entry has been read.
-	            System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgDesignerCfg);
+	            if (System.Runtime.InteropServices.Marshal.IsComObject(dgDesignerCfg)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgDesignerCfg);
             }
             return new ReadOnlyCollection<string>(listProjects);
         }
@@ -217,7 +215,7 @@ namespace Zendelor.Configuration.XClassify
                     {
                         nodeProjectInfoDesignerCfg.RemoveFromGraph(true);
                     }
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgDesignerCfg);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(dgDesignerCfg)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgDesignerCfg);
                 }
             }
             catch(Exception ex)
@@ -265,7 +263,7 @@ namespace Zendelor.Configuration.XClassify
                     // path returns before any write.
                     dgDesignerCfg.WriteFormattedXML = true;
                     dgDesignerCfg.SaveToXMLFile(designerCfgFilePath);
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgDesignerCfg);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(dgDesignerCfg)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgDesignerCfg);
                 }
             }
             catch(Exception ex)
@@ -525,7 +523,7 @@ namespace Zendelor.Configuration.XClassify
                 if (_persistenceManager != null)
                 {
                     _persistenceManager.CloseStorage();
-                    _persistenceManager.Dispose();
+                    ((IDisposable)_persistenceManager).Dispose();
                     _persistenceManager = null;
                 }
             }

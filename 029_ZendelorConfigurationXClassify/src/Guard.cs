@@ -122,10 +122,11 @@ namespace Zendelor.Configuration.XClassify
       currentFolder = Environment.SystemDirectory;
       // extend directory up to its parent, e.g. if SysDir is C:\WINDOWS\system32
       // limit dir will be C:\WINDOWS
-      DirectoryInfo _d2 = new DirectoryInfo(currentFolder);
+      // Mono reports no system directory; then there is none to protect.
+      DirectoryInfo _d2 = string.IsNullOrEmpty(currentFolder) ? null : new DirectoryInfo(currentFolder);
       // Widening to the parent protects the whole Windows folder, not only system32.
-      currentFolder = _d2.Parent.FullName;
-      if (structPath.StartsWith(currentFolder, StringComparison.InvariantCultureIgnoreCase))
+      currentFolder = _d2 == null ? null : _d2.Parent.FullName;
+      if (currentFolder != null && structPath.StartsWith(currentFolder, StringComparison.InvariantCultureIgnoreCase))
       {
         errmsg = "can not delete the directory within the system directory";
         folder = currentFolder;

@@ -778,7 +778,7 @@ namespace Zendelor.Configuration.XClassify
 					
 				// Releases the COM wrapper at once instead of waiting for garbage collection.
 				// custNode must not be used after this.
-				Marshal.FinalReleaseComObject(custNode);
+				if (Marshal.IsComObject(custNode)) Marshal.FinalReleaseComObject(custNode);
 				custNode = null;
 			}
 
@@ -810,7 +810,7 @@ namespace Zendelor.Configuration.XClassify
                         recoConfigInfos.Add(new RecoConfigInfo(node_name, node_display, node_version));
                 }
 
-                Marshal.FinalReleaseComObject(custNode);
+                if (Marshal.IsComObject(custNode)) Marshal.FinalReleaseComObject(custNode);
                 custNode = null;
             }
 
@@ -859,7 +859,7 @@ namespace Zendelor.Configuration.XClassify
                         break;
                 }
 
-                Marshal.FinalReleaseComObject(custNode);
+                if (Marshal.IsComObject(custNode)) Marshal.FinalReleaseComObject(custNode);
                 custNode = null;
             }
 
@@ -1002,10 +1002,10 @@ namespace Zendelor.Configuration.XClassify
                     // surrounding classifier node.
                     reco = ((IDNode)((IDNode)xclsfNode).GetDescendant("DReco/DCLASSIFIER")).CloneSubGraph();
                     buf = ((IDGraph)reco).SaveToXMLBuffer();
-                    Marshal.FinalReleaseComObject(reco);
+                    if (Marshal.IsComObject(reco)) Marshal.FinalReleaseComObject(reco);
                 }
 					
-                Marshal.FinalReleaseComObject(custNode);
+                if (Marshal.IsComObject(custNode)) Marshal.FinalReleaseComObject(custNode);
                 custNode = null;
             }
 
@@ -1048,7 +1048,7 @@ namespace Zendelor.Configuration.XClassify
 
                 if (_CID != null)
                 {
-                    Marshal.FinalReleaseComObject(_CID);
+                    if (Marshal.IsComObject(_CID)) Marshal.FinalReleaseComObject(_CID);
                     _CID = null;
                 }
 

@@ -3,10 +3,10 @@ using System.Collections.Generic;
 using System.IO;
 using System.Runtime.InteropServices;
 using System.Threading;
-using WOM = Zendelor.WOM.Interop;
 
 namespace Zendelor.Configuration.ProviderWOM
 {
+  using WOM = Zendelor.WOM.Interop;
   /// <summary>
   /// common properties for one WOM server
   /// server name is undefined when server is local 

@@ -485,7 +485,7 @@ namespace Zendelor.XClassify.DocClassifier
 						{
 							Zendelor.DCore.Interop.SuperDoc page = superDoc.Children[cc];
 
-							if (page.Kind == 0/*dknPage*/ && page.State != 6/*dstDeleted*/)
+							if (page.Kind == 0/*dknPage*/ && (int)page.State != 6/*dstDeleted*/)
 								cv++;
 						}
 						if(cv == 0)
@@ -498,7 +498,7 @@ namespace Zendelor.XClassify.DocClassifier
 						{
 							Zendelor.DCore.Interop.SuperDoc page = superDoc.Children[cc];
 
-							if (page.Kind == 0/*dknPage*/ && page.State != 6/*dstDeleted*/)
+							if (page.Kind == 0/*dknPage*/ && (int)page.State != 6/*dstDeleted*/)
 							{
 								if (page.UserPropertySize[onFF] < 1)
 									throw new InvalidDataException(onFF + " on page Id=" + page.Id + " is empty");

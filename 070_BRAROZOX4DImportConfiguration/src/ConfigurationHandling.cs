@@ -833,7 +833,7 @@ namespace BRAROZO.X4D.Import.Configuration
                 }
 
                 byte[] temp = (byte[])m_oBuf;
-                EPersistFormat format = mConfiguration.LoadFromBuffer(temp);
+                EPersistFormat format = mConfiguration.LoadFromBuffer(ref temp);
                 // Any format other than DGRAPH_BINARY counts as a corrupt configuration.
                 if (format == EPersistFormat.DGRAPH_BINARY)
                 {

@@ -40,7 +40,7 @@ namespace Zendelor.DCID.Interop
         int Index { get; set; }
         Rect ObjectMaxSize { get; set; }
         Rect ObjectMinSize { get; set; }
-        object ObjectPixel { get; set; }
+        TRange ObjectPixel { get; set; }
         Rect ObjectSize { get; set; }
         Rect ROI { get; set; }
         EAnchor SignificantRegion { get; set; }
@@ -54,7 +54,7 @@ namespace Zendelor.DCID.Interop
         public int Index { get { return Get<int>("Index"); } set { Set("Index", value); } }
         public Rect ObjectMaxSize { get { return Get<Rect>("ObjectMaxSize"); } set { Set("ObjectMaxSize", value); } }
         public Rect ObjectMinSize { get { return Get<Rect>("ObjectMinSize"); } set { Set("ObjectMinSize", value); } }
-        public object ObjectPixel { get { return Get<object>("ObjectPixel"); } set { Set("ObjectPixel", value); } }
+        public TRange ObjectPixel { get { return Get<TRange>("ObjectPixel"); } set { Set("ObjectPixel", value); } }
         public Rect ObjectSize { get { return Get<Rect>("ObjectSize"); } set { Set("ObjectSize", value); } }
         public Rect ROI { get { return Get<Rect>("ROI"); } set { Set("ROI", value); } }
         public EAnchor SignificantRegion { get { return Get<EAnchor>("SignificantRegion"); } set { Set("SignificantRegion", value); } }
@@ -203,7 +203,7 @@ namespace Zendelor.DCID.Interop
     public interface ICATFunctionDefinitions : IEnumerable
     {
         int Count { get; }
-        ICATFunctionDefinition Create(string p0, string p1);
+        ICATFunctionDefinition Create(string Name, string Description);
         ICATFunctionDefinition Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         ICATFunctionDefinition get_Item(object Index);
@@ -216,7 +216,7 @@ namespace Zendelor.DCID.Interop
     {
         internal CATFunctionDefinitionsImpl() { }
         internal CATFunctionDefinitionsImpl(DNodeClass node) : base(node) { }
-        public ICATFunctionDefinition Create(string p0, string p1) { var item = NewItem(p0, "p1", p1); return item; }
+        public ICATFunctionDefinition Create(string Name, string Description) { var item = NewItem(Name, "Description", Description); return item; }
         public ICATFunctionDefinition Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public ICATFunctionDefinition get_Item(object Index) { return ItemAt(Index); }
@@ -229,11 +229,11 @@ namespace Zendelor.DCID.Interop
     {
         void Clear();
         int Count { get; }
-        CATFunction Create(int p0);
+        CATFunction Create(int IndexBefore);
         CATFunction Item(object Index);
         Keyed<object, bool> ItemExists { get; }
-        void Move(int p0, int p1);
-        void Remove(int p0);
+        void Move(int Index, int NewIndex);
+        void Remove(int Index);
         CATFunction get_Item(object Index);
         bool get_ItemExists(object Index);
         [System.Runtime.CompilerServices.IndexerName("Entry")] CATFunction this[object Index] { get; }
@@ -245,11 +245,11 @@ namespace Zendelor.DCID.Interop
         internal CATFunctionsImpl() { }
         internal CATFunctionsImpl(DNodeClass node) : base(node) { }
         public void Clear() { ClearItems(); }
-        public CATFunction Create(int p0) { var item = NewItem(null, "p0", p0); return (CATFunction)(object)item; }
+        public CATFunction Create(int IndexBefore) { var item = NewItem(null, "IndexBefore", IndexBefore); return (CATFunction)(object)item; }
         public CATFunction Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
-        public void Move(int p0, int p1) { MoveItem(p0, p1); }
-        public void Remove(int p0) { RemoveItem(p0); }
+        public void Move(int Index, int NewIndex) { MoveItem(Index, NewIndex); }
+        public void Remove(int Index) { RemoveItem(Index); }
         public CATFunction get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public CATFunction this[object Index] { get { return ItemAt(Index); } }
@@ -299,7 +299,7 @@ namespace Zendelor.DCID.Interop
     public interface ICATParameterDefinitions : IEnumerable
     {
         int Count { get; }
-        ICATParameterDefinition Create(string p0, ECATParameterType p1, string p2);
+        ICATParameterDefinition Create(string Name, ECATParameterType Type, string Description);
         ICATParameterDefinition Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         ICATParameterDefinition get_Item(object Index);
@@ -312,7 +312,7 @@ namespace Zendelor.DCID.Interop
     {
         internal CATParameterDefinitionsImpl() { }
         internal CATParameterDefinitionsImpl(DNodeClass node) : base(node) { }
-        public ICATParameterDefinition Create(string p0, ECATParameterType p1, string p2) { var item = NewItem(p0, "p1", p1, "p2", p2); return item; }
+        public ICATParameterDefinition Create(string Name, ECATParameterType Type, string Description) { var item = NewItem(Name, "Type", Type, "Description", Description); return item; }
         public ICATParameterDefinition Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public ICATParameterDefinition get_Item(object Index) { return ItemAt(Index); }
@@ -356,7 +356,7 @@ namespace Zendelor.DCID.Interop
         Script GlobalScript { get; set; }
         IGlobalScripts GlobalScripts { get; set; }
         EPersistFormat LoadFromBuffer(ref byte[] blobBuffer, EPersistFormat eInputFormat = default(EPersistFormat));
-        EPersistFormat LoadFromFile(string fileName, EPersistFormat eInputFormat);
+        EPersistFormat LoadFromFile(string FileName, EPersistFormat eInputFormat);
         void LoadFromGraph(DGraph p0);
         IPageTypeSets PageTypeSets { get; set; }
         IPageTypes PageTypes { get; set; }
@@ -364,7 +364,7 @@ namespace Zendelor.DCID.Interop
         IProcessInfos ProcessInfos { get; set; }
         IRegionTemplates RegionTemplates { get; set; }
         byte[] SaveToBuffer(EPersistFormat eFormat);
-        void SaveToFile(string cidPath, EPersistFormat eFormat);
+        void SaveToFile(string FileName, EPersistFormat eFormat);
         DGraph SaveToGraph();
     }
 
@@ -438,14 +438,11 @@ namespace Zendelor.DCID.Interop
         EConstraintType Type { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000016"), CoClass(typeof(ConstraintClass))]
-    public interface Constraint : IConstraint { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Constraint")]
-    public partial class ConstraintClass : CidObject, Constraint, IConstraint
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class ConstraintImpl : CidObject, IConstraint
     {
-        public ConstraintClass() { }
-        internal ConstraintClass(DNodeClass node) : base(node) { }
+        internal ConstraintImpl() { }
+        internal ConstraintImpl(DNodeClass node) : base(node) { }
         public CATFunction CATFunction { get { return Get<CATFunction>("CATFunction"); } set { Set("CATFunction", value); } }
         public string DisplayName { get { return Get<string>("DisplayName"); } set { Set("DisplayName", value); } }
         public int Index { get { return Get<int>("Index"); } set { Set("Index", value); } }
@@ -458,40 +455,40 @@ namespace Zendelor.DCID.Interop
         public EConstraintType Type { get { return Get<EConstraintType>("Type"); } set { Set("Type", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000017")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000016")]
     public interface IConstraints : IEnumerable
     {
         void Assign(IConstraints p0);
         void Clear();
         int Count { get; }
         IConstraint Create(string Name, int IndexBefore);
-        Constraint Item(object Index);
+        IConstraint Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         void Move(int Index, int NewIndex);
         void Remove(int Index);
-        Constraint get_Item(object Index);
+        IConstraint get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] Constraint this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IConstraint this[object Index] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
-    internal partial class ConstraintsImpl : CidCollection<Constraint>, IConstraints
+    internal partial class ConstraintsImpl : CidCollection<IConstraint>, IConstraints
     {
         internal ConstraintsImpl() { }
         internal ConstraintsImpl(DNodeClass node) : base(node) { }
         public void Assign(IConstraints p0) { AssignFrom(p0); }
         public void Clear() { ClearItems(); }
         public IConstraint Create(string Name, int IndexBefore) { var item = NewItem(Name, "IndexBefore", IndexBefore); return item; }
-        public Constraint Item(object Index) { return ItemAt(Index); }
+        public IConstraint Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public void Move(int Index, int NewIndex) { MoveItem(Index, NewIndex); }
         public void Remove(int Index) { RemoveItem(Index); }
-        public Constraint get_Item(object Index) { return ItemAt(Index); }
+        public IConstraint get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public Constraint this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public IConstraint this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000018")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000017")]
     public interface IControl
     {
         string CIDVersion { get; set; }
@@ -506,14 +503,11 @@ namespace Zendelor.DCID.Interop
         int TraceLevel { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000019"), CoClass(typeof(ControlClass))]
-    public interface Control : IControl { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Control")]
-    public partial class ControlClass : CidObject, Control, IControl
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class ControlImpl : CidObject, IControl
     {
-        public ControlClass() { }
-        internal ControlClass(DNodeClass node) : base(node) { }
+        internal ControlImpl() { }
+        internal ControlImpl(DNodeClass node) : base(node) { }
         public string CIDVersion { get { return Get<string>("CIDVersion"); } set { Set("CIDVersion", value); } }
         public string Client { get { return Get<string>("Client"); } set { Set("Client", value); } }
         public IVersion CurrentVersion { get { return Get<IVersion>("CurrentVersion"); } set { Set("CurrentVersion", value); } }
@@ -526,7 +520,7 @@ namespace Zendelor.DCID.Interop
         public int TraceLevel { get { return Get<int>("TraceLevel"); } set { Set("TraceLevel", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000018")]
     public interface ICustomDocLevel
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -539,14 +533,11 @@ namespace Zendelor.DCID.Interop
         void set_CustomNode(string key, DGraph value);
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001B"), CoClass(typeof(CustomDocLevelClass))]
-    public interface CustomDocLevel : ICustomDocLevel { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CustomDocLevel")]
-    public partial class CustomDocLevelClass : CidObject, CustomDocLevel, ICustomDocLevel
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class CustomDocLevelImpl : CidObject, ICustomDocLevel
     {
-        public CustomDocLevelClass() { }
-        internal CustomDocLevelClass(DNodeClass node) : base(node) { }
+        internal CustomDocLevelImpl() { }
+        internal CustomDocLevelImpl(DNodeClass node) : base(node) { }
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
         public string DisplayName { get { return Get<string>("DisplayName"); } set { Set("DisplayName", value); } }
         public int Index { get { return Get<int>("Index"); } set { Set("Index", value); } }
@@ -557,76 +548,70 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000019")]
     public interface ICustomDocLevels : IEnumerable
     {
         void Clear();
         int Count { get; }
         ICustomDocLevel Create(string Name, int IndexBefore);
-        CustomDocLevel Item(object Index);
+        ICustomDocLevel Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         void Move(int Index, int NewIndex);
         void Remove(int Index);
-        CustomDocLevel get_Item(object Index);
+        ICustomDocLevel get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] CustomDocLevel this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] ICustomDocLevel this[object Index] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
-    internal partial class CustomDocLevelsImpl : CidCollection<CustomDocLevel>, ICustomDocLevels
+    internal partial class CustomDocLevelsImpl : CidCollection<ICustomDocLevel>, ICustomDocLevels
     {
         internal CustomDocLevelsImpl() { }
         internal CustomDocLevelsImpl(DNodeClass node) : base(node) { }
         public void Clear() { ClearItems(); }
         public ICustomDocLevel Create(string Name, int IndexBefore) { var item = NewItem(Name, "IndexBefore", IndexBefore); return item; }
-        public CustomDocLevel Item(object Index) { return ItemAt(Index); }
+        public ICustomDocLevel Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public void Move(int Index, int NewIndex) { MoveItem(Index, NewIndex); }
         public void Remove(int Index) { RemoveItem(Index); }
-        public CustomDocLevel get_Item(object Index) { return ItemAt(Index); }
+        public ICustomDocLevel get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public CustomDocLevel this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public ICustomDocLevel this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001D")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001A")]
     public interface ICustomRegion
     {
         Rect AnalyzeROI { get; set; }
         Rect BoundingBox { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001E"), CoClass(typeof(CustomRegionClass))]
-    public interface CustomRegion : ICustomRegion { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CustomRegion")]
-    public partial class CustomRegionClass : CidObject, CustomRegion, ICustomRegion
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class CustomRegionImpl : CidObject, ICustomRegion
     {
-        public CustomRegionClass() { }
-        internal CustomRegionClass(DNodeClass node) : base(node) { }
+        internal CustomRegionImpl() { }
+        internal CustomRegionImpl(DNodeClass node) : base(node) { }
         public Rect AnalyzeROI { get { return Get<Rect>("AnalyzeROI"); } set { Set("AnalyzeROI", value); } }
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001F")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001B")]
     public interface ICustomRegionTemplate
     {
         string[] Links { get; set; }
         string ProgID { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000020"), CoClass(typeof(CustomRegionTemplateClass))]
-    public interface CustomRegionTemplate : ICustomRegionTemplate { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.CustomRegionTemplate")]
-    public partial class CustomRegionTemplateClass : CidObject, CustomRegionTemplate, ICustomRegionTemplate
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class CustomRegionTemplateImpl : CidObject, ICustomRegionTemplate
     {
-        public CustomRegionTemplateClass() { }
-        internal CustomRegionTemplateClass(DNodeClass node) : base(node) { }
+        internal CustomRegionTemplateImpl() { }
+        internal CustomRegionTemplateImpl(DNodeClass node) : base(node) { }
         public string[] Links { get { return Get<string[]>("Links"); } set { Set("Links", value); } }
         public string ProgID { get { return Get<string>("ProgID"); } set { Set("ProgID", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000021")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001C")]
     public interface IDBLayout
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -636,14 +621,11 @@ namespace Zendelor.DCID.Interop
         void set_CustomNode(string key, DGraph value);
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000022"), CoClass(typeof(DBLayoutClass))]
-    public interface DBLayout : IDBLayout { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DBLayout")]
-    public partial class DBLayoutClass : CidObject, DBLayout, IDBLayout
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DBLayoutImpl : CidObject, IDBLayout
     {
-        public DBLayoutClass() { }
-        internal DBLayoutClass(DNodeClass node) : base(node) { }
+        internal DBLayoutImpl() { }
+        internal DBLayoutImpl(DNodeClass node) : base(node) { }
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
         public IMasterDataTables MasterDataTables { get { return Get<IMasterDataTables>("MasterDataTables"); } set { Set("MasterDataTables", value); } }
         public IMatchParameters MatchParameters { get { return Get<IMatchParameters>("MatchParameters"); } set { Set("MatchParameters", value); } }
@@ -651,7 +633,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000023")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001D")]
     public interface IDTDecision
     {
     }
@@ -663,7 +645,7 @@ namespace Zendelor.DCID.Interop
         internal DTDecisionImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000024")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001E")]
     public interface IDTDecisionAnchorPoints
     {
         IAnchorPoints AnchorPoints { get; set; }
@@ -697,7 +679,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000025")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000001F")]
     public interface IDTDecisionCombination
     {
         bool AutomaticOrientation { get; set; }
@@ -729,7 +711,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000026")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000020")]
     public interface IDTDecisionCommonKey
     {
         bool AutomaticOrientation { get; set; }
@@ -777,7 +759,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000027")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000021")]
     public interface IDTDecisionCustom
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -795,7 +777,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000028")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000022")]
     public interface IDTDecisionLayout
     {
         bool AutomaticOrientation { get; set; }
@@ -827,7 +809,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000029")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000023")]
     public interface IDTFeature
     {
     }
@@ -839,7 +821,7 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000024")]
     public interface IDTFeatureMatch
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -866,7 +848,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002B")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000025")]
     public interface IDTFeatureMatchData
     {
     }
@@ -878,11 +860,11 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureMatchDataImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000026")]
     public interface IDTFeatureMatchGreyTone
     {
         Keyed<string, DGraph> CustomNode { get; }
-        object GreyTone { get; set; }
+        TRange GreyTone { get; set; }
         Rect ROI { get; set; }
         DGraph get_CustomNode(string key);
         void set_CustomNode(string key, DGraph value);
@@ -894,18 +876,18 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureMatchGreyToneImpl() { }
         internal DTFeatureMatchGreyToneImpl(DNodeClass node) : base(node) { }
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
-        public object GreyTone { get { return Get<object>("GreyTone"); } set { Set("GreyTone", value); } }
+        public TRange GreyTone { get { return Get<TRange>("GreyTone"); } set { Set("GreyTone", value); } }
         public Rect ROI { get { return Get<Rect>("ROI"); } set { Set("ROI", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002D")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000027")]
     public interface IDTFeatureMatchImageSize
     {
         Keyed<string, DGraph> CustomNode { get; }
-        object ImageHeight { get; set; }
-        object ImageWidth { get; set; }
+        TRange ImageHeight { get; set; }
+        TRange ImageWidth { get; set; }
         DGraph get_CustomNode(string key);
         void set_CustomNode(string key, DGraph value);
     }
@@ -916,13 +898,13 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureMatchImageSizeImpl() { }
         internal DTFeatureMatchImageSizeImpl(DNodeClass node) : base(node) { }
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
-        public object ImageHeight { get { return Get<object>("ImageHeight"); } set { Set("ImageHeight", value); } }
-        public object ImageWidth { get { return Get<object>("ImageWidth"); } set { Set("ImageWidth", value); } }
+        public TRange ImageHeight { get { return Get<TRange>("ImageHeight"); } set { Set("ImageHeight", value); } }
+        public TRange ImageWidth { get { return Get<TRange>("ImageWidth"); } set { Set("ImageWidth", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002E")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000028")]
     public interface IDTFeatureMatchIterator
     {
         IDTFeatureMatch CurrentItem { get; }
@@ -936,13 +918,13 @@ namespace Zendelor.DCID.Interop
         internal DTFeatureMatchIteratorImpl(IEnumerable items) : base(items) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002F")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000029")]
     public interface IDTFeatureMatchObjectShape
     {
         Keyed<string, DGraph> CustomNode { get; }
         Rect ObjectMaxSize { get; set; }
         Rect ObjectMinSize { get; set; }
-        object ObjectPixel { get; set; }
+        TRange ObjectPixel { get; set; }
         Rect ROI { get; set; }
         DGraph get_CustomNode(string key);
         void set_CustomNode(string key, DGraph value);
@@ -956,13 +938,13 @@ namespace Zendelor.DCID.Interop
         public Keyed<string, DGraph> CustomNode { get { return new Keyed<string, DGraph>(get_CustomNode, set_CustomNode); } }
         public Rect ObjectMaxSize { get { return Get<Rect>("ObjectMaxSize"); } set { Set("ObjectMaxSize", value); } }
         public Rect ObjectMinSize { get { return Get<Rect>("ObjectMinSize"); } set { Set("ObjectMinSize", value); } }
-        public object ObjectPixel { get { return Get<object>("ObjectPixel"); } set { Set("ObjectPixel", value); } }
+        public TRange ObjectPixel { get { return Get<TRange>("ObjectPixel"); } set { Set("ObjectPixel", value); } }
         public Rect ROI { get { return Get<Rect>("ROI"); } set { Set("ROI", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000030")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002A")]
     public interface IDTFeatureMatchTextKey
     {
         double Confidence { get; set; }
@@ -1000,7 +982,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000031")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002B")]
     public interface IDTFeatureMatchTextLine
     {
         double Confidence { get; set; }
@@ -1014,7 +996,7 @@ namespace Zendelor.DCID.Interop
         string[] TextLines { get; set; }
         bool TrueOnEmpty { get; set; }
         bool TrueOnNotEmpty { get; set; }
-        object WordCount { get; set; }
+        TRange WordCount { get; set; }
         DGraph get_CustomNode(string key);
         void set_CustomNode(string key, DGraph value);
     }
@@ -1035,12 +1017,12 @@ namespace Zendelor.DCID.Interop
         public string[] TextLines { get { return Get<string[]>("TextLines"); } set { Set("TextLines", value); } }
         public bool TrueOnEmpty { get { return Get<bool>("TrueOnEmpty"); } set { Set("TrueOnEmpty", value); } }
         public bool TrueOnNotEmpty { get { return Get<bool>("TrueOnNotEmpty"); } set { Set("TrueOnNotEmpty", value); } }
-        public object WordCount { get { return Get<object>("WordCount"); } set { Set("WordCount", value); } }
+        public TRange WordCount { get { return Get<TRange>("WordCount"); } set { Set("WordCount", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000032")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002C")]
     public interface IDTFeatureMatches : IEnumerable
     {
         int Count { get; }
@@ -1069,7 +1051,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IDTFeatureMatch this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000033")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002D")]
     public interface IDTFeaturesAnchorPoints
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1085,7 +1067,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000034")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002E")]
     public interface IDTFeaturesCombination
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1101,7 +1083,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000035")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000002F")]
     public interface IDTFeaturesCommonKey
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1119,7 +1101,7 @@ namespace Zendelor.DCID.Interop
         public string[] TextKeys { get { return Get<string[]>("TextKeys"); } set { Set("TextKeys", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000036")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000030")]
     public interface IDTFeaturesDecisionCustom
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1135,7 +1117,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000037")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000031")]
     public interface IDTFeaturesLayout
     {
         IDTFeatureMatches FeatureMatches { get; set; }
@@ -1153,7 +1135,7 @@ namespace Zendelor.DCID.Interop
         public string MatchExpression { get { return Get<string>("MatchExpression"); } set { Set("MatchExpression", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000038")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000032")]
     public interface IDTRegionParameter
     {
     }
@@ -1165,7 +1147,7 @@ namespace Zendelor.DCID.Interop
         internal DTRegionParameterImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000039")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000033")]
     public interface IDTRegionParameterTemplate
     {
     }
@@ -1177,7 +1159,7 @@ namespace Zendelor.DCID.Interop
         internal DTRegionParameterTemplateImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000034")]
     public interface IDataEvent
     {
         string Comment { get; set; }
@@ -1192,14 +1174,11 @@ namespace Zendelor.DCID.Interop
         string Tag { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003B"), CoClass(typeof(DataEventClass))]
-    public interface DataEvent : IDataEvent { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DataEvent")]
-    public partial class DataEventClass : CidObject, DataEvent, IDataEvent
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DataEventImpl : CidObject, IDataEvent
     {
-        public DataEventClass() { }
-        internal DataEventClass(DNodeClass node) : base(node) { }
+        internal DataEventImpl() { }
+        internal DataEventImpl(DNodeClass node) : base(node) { }
         public string Comment { get { return Get<string>("Comment"); } set { Set("Comment", value); } }
         public bool CustomEvent { get { return Get<bool>("CustomEvent"); } set { Set("CustomEvent", value); } }
         public string Description { get { return Get<string>("Description"); } set { Set("Description", value); } }
@@ -1212,41 +1191,38 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000035")]
     public interface IDataEvents : IEnumerable
     {
         void Clear();
         int Count { get; }
         IDataEvent Create(string Name, int IndexBefore);
-        DataEvent Item(object Index);
+        IDataEvent Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         void Move(int Index, int NewIndex);
         void Remove(int Index);
-        DataEvent get_Item(object Index);
+        IDataEvent get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] DataEvent this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IDataEvent this[object Index] { get; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003D"), CoClass(typeof(DataEventsClass))]
-    public interface DataEvents : IDataEvents { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DataEvents")]
-    public partial class DataEventsClass : CidCollection<DataEvent>, DataEvents, IDataEvents
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DataEventsImpl : CidCollection<IDataEvent>, IDataEvents
     {
-        public DataEventsClass() { }
-        internal DataEventsClass(DNodeClass node) : base(node) { }
+        internal DataEventsImpl() { }
+        internal DataEventsImpl(DNodeClass node) : base(node) { }
         public void Clear() { ClearItems(); }
         public IDataEvent Create(string Name, int IndexBefore) { var item = NewItem(Name, "IndexBefore", IndexBefore); return item; }
-        public DataEvent Item(object Index) { return ItemAt(Index); }
+        public IDataEvent Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public void Move(int Index, int NewIndex) { MoveItem(Index, NewIndex); }
         public void Remove(int Index) { RemoveItem(Index); }
-        public DataEvent get_Item(object Index) { return ItemAt(Index); }
+        public IDataEvent get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public DataEvent this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public IDataEvent this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003E")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000036")]
     public interface IDate
     {
         Rect AnalyzeROI { get; set; }
@@ -1254,37 +1230,31 @@ namespace Zendelor.DCID.Interop
         string Format { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003F"), CoClass(typeof(DateClass))]
-    public interface Date : IDate { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Date")]
-    public partial class DateClass : CidObject, Date, IDate
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DateImpl : CidObject, IDate
     {
-        public DateClass() { }
-        internal DateClass(DNodeClass node) : base(node) { }
+        internal DateImpl() { }
+        internal DateImpl(DNodeClass node) : base(node) { }
         public Rect AnalyzeROI { get { return Get<Rect>("AnalyzeROI"); } set { Set("AnalyzeROI", value); } }
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
         public string Format { get { return Get<string>("Format"); } set { Set("Format", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000040")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000037")]
     public interface IDateTemplate
     {
         string Format { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000041"), CoClass(typeof(DateTemplateClass))]
-    public interface DateTemplate : IDateTemplate { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DateTemplate")]
-    public partial class DateTemplateClass : CidObject, DateTemplate, IDateTemplate
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DateTemplateImpl : CidObject, IDateTemplate
     {
-        public DateTemplateClass() { }
-        internal DateTemplateClass(DNodeClass node) : base(node) { }
+        internal DateTemplateImpl() { }
+        internal DateTemplateImpl(DNodeClass node) : base(node) { }
         public string Format { get { return Get<string>("Format"); } set { Set("Format", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000042")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000038")]
     public interface IDecimal
     {
         Rect AnalyzeROI { get; set; }
@@ -1295,14 +1265,11 @@ namespace Zendelor.DCID.Interop
         int Precision { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000043"), CoClass(typeof(DecimalClass))]
-    public interface Decimal : IDecimal { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Decimal")]
-    public partial class DecimalClass : CidObject, Decimal, IDecimal
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DecimalImpl : CidObject, IDecimal
     {
-        public DecimalClass() { }
-        internal DecimalClass(DNodeClass node) : base(node) { }
+        internal DecimalImpl() { }
+        internal DecimalImpl(DNodeClass node) : base(node) { }
         public Rect AnalyzeROI { get { return Get<Rect>("AnalyzeROI"); } set { Set("AnalyzeROI", value); } }
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
         public int MaxPrecision { get { return Get<int>("MaxPrecision"); } set { Set("MaxPrecision", value); } }
@@ -1311,7 +1278,7 @@ namespace Zendelor.DCID.Interop
         public int Precision { get { return Get<int>("Precision"); } set { Set("Precision", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000044")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000039")]
     public interface IDecimalTemplate
     {
         int MaxPrecision { get; set; }
@@ -1319,20 +1286,17 @@ namespace Zendelor.DCID.Interop
         int Precision { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000045"), CoClass(typeof(DecimalTemplateClass))]
-    public interface DecimalTemplate : IDecimalTemplate { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DecimalTemplate")]
-    public partial class DecimalTemplateClass : CidObject, DecimalTemplate, IDecimalTemplate
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DecimalTemplateImpl : CidObject, IDecimalTemplate
     {
-        public DecimalTemplateClass() { }
-        internal DecimalTemplateClass(DNodeClass node) : base(node) { }
+        internal DecimalTemplateImpl() { }
+        internal DecimalTemplateImpl(DNodeClass node) : base(node) { }
         public int MaxPrecision { get { return Get<int>("MaxPrecision"); } set { Set("MaxPrecision", value); } }
         public int MinPrecision { get { return Get<int>("MinPrecision"); } set { Set("MinPrecision", value); } }
         public int Precision { get { return Get<int>("Precision"); } set { Set("Precision", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000046")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003A")]
     public interface IDesignerPlugIn
     {
         string Description { get; set; }
@@ -1343,14 +1307,11 @@ namespace Zendelor.DCID.Interop
         EDesignerPlugInType Type { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000047"), CoClass(typeof(DesignerPlugInClass))]
-    public interface DesignerPlugIn : IDesignerPlugIn { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DesignerPlugIn")]
-    public partial class DesignerPlugInClass : CidObject, DesignerPlugIn, IDesignerPlugIn
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DesignerPlugInImpl : CidObject, IDesignerPlugIn
     {
-        public DesignerPlugInClass() { }
-        internal DesignerPlugInClass(DNodeClass node) : base(node) { }
+        internal DesignerPlugInImpl() { }
+        internal DesignerPlugInImpl(DNodeClass node) : base(node) { }
         public string Description { get { return Get<string>("Description"); } set { Set("Description", value); } }
         public string DisplayName { get { return Get<string>("DisplayName"); } set { Set("DisplayName", value); } }
         public int Index { get { return Get<int>("Index"); } set { Set("Index", value); } }
@@ -1359,41 +1320,38 @@ namespace Zendelor.DCID.Interop
         public EDesignerPlugInType Type { get { return Get<EDesignerPlugInType>("Type"); } set { Set("Type", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000048")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003B")]
     public interface IDesignerPlugIns : IEnumerable
     {
         void Clear();
         int Count { get; }
         IDesignerPlugIn Create(int IndexBefore);
-        DesignerPlugIn Item(object Index);
+        IDesignerPlugIn Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         void Move(int Index, int NewIndex);
         void Remove(int Index);
-        DesignerPlugIn get_Item(object Index);
+        IDesignerPlugIn get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] DesignerPlugIn this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IDesignerPlugIn this[object Index] { get; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000049"), CoClass(typeof(DesignerPlugInsClass))]
-    public interface DesignerPlugIns : IDesignerPlugIns { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DesignerPlugIns")]
-    public partial class DesignerPlugInsClass : CidCollection<DesignerPlugIn>, DesignerPlugIns, IDesignerPlugIns
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DesignerPlugInsImpl : CidCollection<IDesignerPlugIn>, IDesignerPlugIns
     {
-        public DesignerPlugInsClass() { }
-        internal DesignerPlugInsClass(DNodeClass node) : base(node) { }
+        internal DesignerPlugInsImpl() { }
+        internal DesignerPlugInsImpl(DNodeClass node) : base(node) { }
         public void Clear() { ClearItems(); }
         public IDesignerPlugIn Create(int IndexBefore) { var item = NewItem(null, "IndexBefore", IndexBefore); return item; }
-        public DesignerPlugIn Item(object Index) { return ItemAt(Index); }
+        public IDesignerPlugIn Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public void Move(int Index, int NewIndex) { MoveItem(Index, NewIndex); }
         public void Remove(int Index) { RemoveItem(Index); }
-        public DesignerPlugIn get_Item(object Index) { return ItemAt(Index); }
+        public IDesignerPlugIn get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public DesignerPlugIn this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public IDesignerPlugIn this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003C")]
     public interface IDocument
     {
         void AddPage(string Name);
@@ -1408,8 +1366,6 @@ namespace Zendelor.DCID.Interop
         object GetFrontPages(int lSheets, int lSheetIndex);
         int GetMaxSheets();
         int GetMinSheets();
-        void LoadFromBuffer(byte[] p0);
-        void LoadFromString(string sInfo);
         bool Modified { get; set; }
         string Name { get; set; }
         bool OverrideConstraints { get; set; }
@@ -1418,9 +1374,6 @@ namespace Zendelor.DCID.Interop
         IRegions Regions { get; set; }
         void RemovePage(string Name);
         void Rename(string NewName);
-        object Root { get; set; }
-        byte[] SaveToBuffer();
-        string SaveToString();
         IScripts Scripts { get; set; }
         bool Selected { get; set; }
         string Tag { get; set; }
@@ -1431,14 +1384,11 @@ namespace Zendelor.DCID.Interop
         void set_CustomNode(string key, DGraph value);
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004B"), CoClass(typeof(DocumentClass))]
-    public interface Document : IDocument { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Document")]
-    public partial class DocumentClass : CidObject, Document, IDocument
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DocumentImpl : CidObject, IDocument
     {
-        public DocumentClass() { }
-        internal DocumentClass(DNodeClass node) : base(node) { }
+        internal DocumentImpl() { }
+        internal DocumentImpl(DNodeClass node) : base(node) { }
         public bool AllowAttachments { get { return Get<bool>("AllowAttachments"); } set { Set("AllowAttachments", value); } }
         public bool ChangedByClient { get { return Get<bool>("ChangedByClient"); } set { Set("ChangedByClient", value); } }
         public IConstraints Constraints { get { return Get<IConstraints>("Constraints"); } set { Set("Constraints", value); } }
@@ -1453,7 +1403,6 @@ namespace Zendelor.DCID.Interop
         public IDocumentParts Parts { get { return Get<IDocumentParts>("Parts"); } set { Set("Parts", value); } }
         public IRegions Regions { get { return Get<IRegions>("Regions"); } set { Set("Regions", value); } }
         public void Rename(string NewName) { RenameTo(NewName); }
-        public object Root { get { return Get<object>("Root"); } set { Set("Root", value); } }
         public IScripts Scripts { get { return Get<IScripts>("Scripts"); } set { Set("Scripts", value); } }
         public bool Selected { get { return Get<bool>("Selected"); } set { Set("Selected", value); } }
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
@@ -1463,7 +1412,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003D")]
     public interface IDocumentInfo
     {
         string Name { get; set; }
@@ -1472,67 +1421,61 @@ namespace Zendelor.DCID.Interop
         string Value { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004D"), CoClass(typeof(DocumentInfoClass))]
-    public interface DocumentInfo : IDocumentInfo { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DocumentInfo")]
-    public partial class DocumentInfoClass : CidObject, DocumentInfo, IDocumentInfo
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DocumentInfoImpl : CidObject, IDocumentInfo
     {
-        public DocumentInfoClass() { }
-        internal DocumentInfoClass(DNodeClass node) : base(node) { }
+        internal DocumentInfoImpl() { }
+        internal DocumentInfoImpl(DNodeClass node) : base(node) { }
         public string Name { get { return Get<string>("Name"); } set { Set("Name", value); } }
         public void Rename(string NewName) { RenameTo(NewName); }
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
         public string Value { get { return Get<string>("Value"); } set { Set("Value", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004E")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003E")]
     public interface IDocumentInfos : IEnumerable
     {
         void Clear();
         int Count { get; }
         IDocumentInfo Create(string Name);
-        DocumentInfo Item(object Index);
+        IDocumentInfo Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         void Remove(string Name);
-        DocumentInfo get_Item(object Index);
+        IDocumentInfo get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] DocumentInfo this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IDocumentInfo this[object Index] { get; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004F"), CoClass(typeof(DocumentInfosClass))]
-    public interface DocumentInfos : IDocumentInfos { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.DocumentInfos")]
-    public partial class DocumentInfosClass : CidCollection<DocumentInfo>, DocumentInfos, IDocumentInfos
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DocumentInfosImpl : CidCollection<IDocumentInfo>, IDocumentInfos
     {
-        public DocumentInfosClass() { }
-        internal DocumentInfosClass(DNodeClass node) : base(node) { }
+        internal DocumentInfosImpl() { }
+        internal DocumentInfosImpl(DNodeClass node) : base(node) { }
         public void Clear() { ClearItems(); }
         public IDocumentInfo Create(string Name) { var item = NewItem(Name); return item; }
-        public DocumentInfo Item(object Index) { return ItemAt(Index); }
+        public IDocumentInfo Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public void Remove(string Name) { RemoveItem(Name); }
-        public DocumentInfo get_Item(object Index) { return ItemAt(Index); }
+        public IDocumentInfo get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public DocumentInfo this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public IDocumentInfo this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000050")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000003F")]
     public interface IDocumentIterator
     {
-        Document CurrentItem { get; }
+        IDocument CurrentItem { get; }
         void Next();
         void Reset();
     }
 
     [ClassInterface(ClassInterfaceType.None)]
-    internal partial class DocumentIteratorImpl : CidIterator<Document>, IDocumentIterator
+    internal partial class DocumentIteratorImpl : CidIterator<IDocument>, IDocumentIterator
     {
         internal DocumentIteratorImpl(IEnumerable items) : base(items) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000051")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000040")]
     public interface IDocumentParameter
     {
         string Name { get; set; }
@@ -1552,7 +1495,7 @@ namespace Zendelor.DCID.Interop
         public string Value { get { return Get<string>("Value"); } set { Set("Value", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000052")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000041")]
     public interface IDocumentParameters : IEnumerable
     {
         void Clear();
@@ -1581,7 +1524,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IDocumentParameter this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000053")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000042")]
     public interface IDocumentParts
     {
         void Clear();
@@ -1602,7 +1545,7 @@ namespace Zendelor.DCID.Interop
         internal DocumentPartsImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000054")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000043")]
     public interface IDocumentTemplate
     {
         IConstraints Constraints { get; set; }
@@ -1634,7 +1577,21 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000055")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000044")]
+    public interface IDocumentTemplateIterator
+    {
+        IDocumentTemplate CurrentItem { get; }
+        void Next();
+        void Reset();
+    }
+
+    [ClassInterface(ClassInterfaceType.None)]
+    internal partial class DocumentTemplateIteratorImpl : CidIterator<IDocumentTemplate>, IDocumentTemplateIterator
+    {
+        internal DocumentTemplateIteratorImpl(IEnumerable items) : base(items) { }
+    }
+
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000045")]
     public interface IDocumentTemplates : IEnumerable
     {
         void Clear();
@@ -1642,7 +1599,7 @@ namespace Zendelor.DCID.Interop
         IDocumentTemplate Create(string Name);
         IDocumentTemplate Item(object Index);
         Keyed<object, bool> ItemExists { get; }
-        object Iterator { get; set; }
+        IDocumentTemplateIterator Iterator { get; }
         void Remove(string Name);
         IDocumentTemplate get_Item(object Index);
         bool get_ItemExists(object Index);
@@ -1658,47 +1615,47 @@ namespace Zendelor.DCID.Interop
         public IDocumentTemplate Create(string Name) { var item = NewItem(Name); return item; }
         public IDocumentTemplate Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
-        public object Iterator { get { return Get<object>("Iterator"); } set { Set("Iterator", value); } }
+        public IDocumentTemplateIterator Iterator { get { return new DocumentTemplateIteratorImpl(this); } }
         public void Remove(string Name) { RemoveItem(Name); }
         public IDocumentTemplate get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
         [System.Runtime.CompilerServices.IndexerName("Entry")] public bool this[string Name] { get { return Exists(Name); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000056")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000046")]
     public interface IDocuments : IEnumerable
     {
         void Clear();
         int Count { get; }
         IDocument Create(string Name, string TemplateName);
         void ImportItem(IDocument p0);
-        Document Item(object Index);
+        IDocument Item(object Index);
         Keyed<object, bool> ItemExists { get; }
         IDocumentIterator Iterator { get; }
         void Remove(string Name);
-        Document get_Item(object Index);
+        IDocument get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] Document this[object Index] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IDocument this[object Index] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
-    internal partial class DocumentsImpl : CidCollection<Document>, IDocuments
+    internal partial class DocumentsImpl : CidCollection<IDocument>, IDocuments
     {
         internal DocumentsImpl() { }
         internal DocumentsImpl(DNodeClass node) : base(node) { }
         public void Clear() { ClearItems(); }
         public IDocument Create(string Name, string TemplateName) { var item = NewItem(Name, "TemplateName", TemplateName); return item; }
         public void ImportItem(IDocument p0) { ImportCopy(p0); }
-        public Document Item(object Index) { return ItemAt(Index); }
+        public IDocument Item(object Index) { return ItemAt(Index); }
         public Keyed<object, bool> ItemExists { get { return new Keyed<object, bool>(get_ItemExists, null); } }
         public IDocumentIterator Iterator { get { return new DocumentIteratorImpl(this); } }
         public void Remove(string Name) { RemoveItem(Name); }
-        public Document get_Item(object Index) { return ItemAt(Index); }
+        public IDocument get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public Document this[object Index] { get { return ItemAt(Index); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public IDocument this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000057")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000047")]
     public interface IFormats
     {
         IStringFormats Amount { get; set; }
@@ -1728,7 +1685,7 @@ namespace Zendelor.DCID.Interop
         public IStringFormats Zipcode { get { return Get<IStringFormats>("Zipcode"); } set { Set("Zipcode", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000058")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000048")]
     public interface IGlobalParameter
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -1748,7 +1705,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000059")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000049")]
     public interface IGlobalScripts
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -1768,7 +1725,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004A")]
     public interface IHistory : IEnumerable
     {
         void Clear();
@@ -1796,7 +1753,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IVersion this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005B")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004B")]
     public interface ILanguage
     {
         string Name { get; set; }
@@ -1814,7 +1771,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004C")]
     public interface ILanguages : IEnumerable
     {
         void Clear();
@@ -1843,7 +1800,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public ILanguage this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005D")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004D")]
     public interface ILine
     {
         Rect AnalyzeROI { get; set; }
@@ -1861,7 +1818,7 @@ namespace Zendelor.DCID.Interop
         public int Dummy { get { return Get<int>("Dummy"); } set { Set("Dummy", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005E")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004E")]
     public interface ILineTemplate
     {
     }
@@ -1873,7 +1830,7 @@ namespace Zendelor.DCID.Interop
         internal LineTemplateImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005F")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000004F")]
     public interface IMark
     {
         Rect AnalyzeROI { get; set; }
@@ -1889,7 +1846,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000060")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000050")]
     public interface IMarkTemplate
     {
     }
@@ -1901,7 +1858,7 @@ namespace Zendelor.DCID.Interop
         internal MarkTemplateImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000061")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000051")]
     public interface IMasterDataColumn
     {
         string DisplayName { get; set; }
@@ -1921,7 +1878,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000062")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000052")]
     public interface IMasterDataColumns : IEnumerable
     {
         void Clear();
@@ -1950,7 +1907,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IMasterDataColumn this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000063")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000053")]
     public interface IMasterDataTable
     {
         string DisplayName { get; set; }
@@ -1974,7 +1931,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000064")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000054")]
     public interface IMasterDataTables : IEnumerable
     {
         void Clear();
@@ -2003,7 +1960,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IMasterDataTable this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000065")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000055")]
     public interface IMatchParameter
     {
         bool Completion { get; set; }
@@ -2037,7 +1994,7 @@ namespace Zendelor.DCID.Interop
         public EMatchParameterType Type { get { return Get<EMatchParameterType>("Type"); } set { Set("Type", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000066")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000056")]
     public interface IMatchParameters : IEnumerable
     {
         void Clear();
@@ -2066,7 +2023,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IMatchParameter this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000067")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000057")]
     public interface IPage
     {
         bool Backpage { get; set; }
@@ -2110,7 +2067,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("CustomNodeEntry")] public DGraph this[string Name] { get { return get_CustomNode(Name); } set { set_CustomNode(Name, value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000068")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000058")]
     public interface IPageLink
     {
         int MaxOccurrences { get; set; }
@@ -2129,7 +2086,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000069")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000059")]
     public interface IPageLinks : IEnumerable
     {
         IPageLink Add(string Name);
@@ -2174,7 +2131,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPageLink this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005A")]
     public interface IPageType
     {
         void ChangeDecisionType(EDecisionType DecisionType);
@@ -2221,7 +2178,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006B")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005B")]
     public interface IPageTypeCollection : IEnumerable
     {
         void Add(string Name);
@@ -2255,7 +2212,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPageType this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005C")]
     public interface IPageTypeSet
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -2283,7 +2240,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006D")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005D")]
     public interface IPageTypeSets : IEnumerable
     {
         void Clear();
@@ -2314,7 +2271,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPageTypeSet this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006E")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005E")]
     public interface IPageTypes : IEnumerable
     {
         int Count { get; }
@@ -2344,7 +2301,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public bool this[string Name] { get { return Exists(Name); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006F")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000005F")]
     public interface IPages : IEnumerable
     {
         void Clear();
@@ -2373,7 +2330,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IPage this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000070")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000060")]
     public interface IProcessInfo
     {
         Keyed<string, DGraph> CustomNode { get; }
@@ -2405,7 +2362,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000071")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000061")]
     public interface IProcessInfos : IEnumerable
     {
         void Clear();
@@ -2434,7 +2391,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IProcessInfo this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000072")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000062")]
     public interface IRect
     {
         void Assign(Rect p0);
@@ -2446,12 +2403,12 @@ namespace Zendelor.DCID.Interop
         bool IsEmpty { get; set; }
         int Left { get; set; }
         int Right { get; set; }
-        void SetCoordinates(int left, int top, int right, int bottom);
+        void SetCoordinates(int lLeft, int lTop, int lRight, int lBottom);
         int Top { get; set; }
         int Width();
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000073"), CoClass(typeof(RectClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000063"), CoClass(typeof(RectClass))]
     public interface Rect : IRect { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Rect")]
@@ -2469,7 +2426,7 @@ namespace Zendelor.DCID.Interop
         public int Top { get { return Get<int>("Top"); } set { Set("Top", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000074")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000064")]
     public interface IRegion
     {
         string AlternativeRegion { get; set; }
@@ -2485,7 +2442,7 @@ namespace Zendelor.DCID.Interop
         EPageAffinityMode PageAffinity { get; set; }
         bool RecoActive { get; set; }
         bool ReferenceExists { get; set; }
-        ICheckBoxGroup RegionParameter { get; set; }
+        object RegionParameter { get; set; }
         ERegionType RegionType { get; set; }
         void Rename(string NewName);
         int RotationDegree { get; set; }
@@ -2516,7 +2473,6 @@ namespace Zendelor.DCID.Interop
         public EPageAffinityMode PageAffinity { get { return Get<EPageAffinityMode>("PageAffinity"); } set { Set("PageAffinity", value); } }
         public bool RecoActive { get { return Get<bool>("RecoActive"); } set { Set("RecoActive", value); } }
         public bool ReferenceExists { get { return Get<bool>("ReferenceExists"); } set { Set("ReferenceExists", value); } }
-        public ICheckBoxGroup RegionParameter { get { return Get<ICheckBoxGroup>("RegionParameter"); } set { Set("RegionParameter", value); } }
         public ERegionType RegionType { get { return Get<ERegionType>("RegionType"); } set { Set("RegionType", value); } }
         public void Rename(string NewName) { RenameTo(NewName); }
         public int RotationDegree { get { return Get<int>("RotationDegree"); } set { Set("RotationDegree", value); } }
@@ -2528,7 +2484,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000075")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000065")]
     public interface IRegionTemplate
     {
         ICheckScheme CheckScheme { get; set; }
@@ -2566,7 +2522,6 @@ namespace Zendelor.DCID.Interop
         public EPageAffinityMode PageAffinity { get { return Get<EPageAffinityMode>("PageAffinity"); } set { Set("PageAffinity", value); } }
         public bool RecoActive { get { return Get<bool>("RecoActive"); } set { Set("RecoActive", value); } }
         public ERegionKind RegionKind { get { return Get<ERegionKind>("RegionKind"); } set { Set("RegionKind", value); } }
-        public object RegionParameter { get { return Get<object>("RegionParameter"); } set { Set("RegionParameter", value); } }
         public ERegionType RegionType { get { return Get<ERegionType>("RegionType"); } set { Set("RegionType", value); } }
         public void Rename(string NewName) { RenameTo(NewName); }
         public IScripts Scripts { get { return Get<IScripts>("Scripts"); } set { Set("Scripts", value); } }
@@ -2578,7 +2533,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000076")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000066")]
     public interface IRegionTemplateIterator
     {
         IRegionTemplate CurrentItem { get; }
@@ -2592,7 +2547,7 @@ namespace Zendelor.DCID.Interop
         internal RegionTemplateIteratorImpl(IEnumerable items) : base(items) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000077")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000067")]
     public interface IRegionTemplateLink
     {
         bool IsDocumentRegion { get; set; }
@@ -2613,7 +2568,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000078")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000068")]
     public interface IRegionTemplateLinkIterator
     {
         IRegionTemplateLink CurrentItem { get; }
@@ -2627,7 +2582,7 @@ namespace Zendelor.DCID.Interop
         internal RegionTemplateLinkIteratorImpl(IEnumerable items) : base(items) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000079")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000069")]
     public interface IRegionTemplateLinks : IEnumerable
     {
         IRegionTemplateLink Add(string Name);
@@ -2639,7 +2594,7 @@ namespace Zendelor.DCID.Interop
         void Remove(string Name);
         IRegionTemplateLink get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] bool this[string Name] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IRegionTemplateLink this[object Index] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -2655,10 +2610,10 @@ namespace Zendelor.DCID.Interop
         public void Remove(string Name) { RemoveItem(Name); }
         public IRegionTemplateLink get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public bool this[string Name] { get { return Exists(Name); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public IRegionTemplateLink this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006A")]
     public interface IRegionTemplates : IEnumerable
     {
         void Clear();
@@ -2689,7 +2644,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IRegionTemplate this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007B")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006B")]
     public interface IRegions : IEnumerable
     {
         void Clear();
@@ -2718,7 +2673,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IRegion this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006C")]
     public interface IScript
     {
         void Assign(Script p0);
@@ -2731,7 +2686,7 @@ namespace Zendelor.DCID.Interop
         string Text { get; set; }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007D"), CoClass(typeof(ScriptClass))]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006D"), CoClass(typeof(ScriptClass))]
     public interface Script : IScript { }
 
     [ClassInterface(ClassInterfaceType.None), ProgId("DCID.Script")]
@@ -2749,22 +2704,7 @@ namespace Zendelor.DCID.Interop
         public string Text { get { return Get<string>("Text"); } set { Set("Text", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007E")]
-    public interface IScriptClassIDocumentTemplateIterator
-    {
-    }
-
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007F"), CoClass(typeof(ScriptClassIDocumentTemplateIteratorClass))]
-    public interface ScriptClassIDocumentTemplateIterator : IScriptClassIDocumentTemplateIterator { }
-
-    [ClassInterface(ClassInterfaceType.None), ProgId("DCID.ScriptClassIDocumentTemplateIterator")]
-    public partial class ScriptClassIDocumentTemplateIteratorClass : CidObject, ScriptClassIDocumentTemplateIterator, IScriptClassIDocumentTemplateIterator
-    {
-        public ScriptClassIDocumentTemplateIteratorClass() { }
-        internal ScriptClassIDocumentTemplateIteratorClass(DNodeClass node) : base(node) { }
-    }
-
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000080")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006E")]
     public interface IScripting
     {
         IDataEvents DataEvents { get; set; }
@@ -2782,7 +2722,7 @@ namespace Zendelor.DCID.Interop
         public ILanguages Languages { get { return Get<ILanguages>("Languages"); } set { Set("Languages", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000081")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000006F")]
     public interface IScripts : IEnumerable
     {
         void Clear();
@@ -2811,7 +2751,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public Script this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000082")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000070")]
     public interface IStringFormat
     {
         string Description { get; set; }
@@ -2835,7 +2775,7 @@ namespace Zendelor.DCID.Interop
         public EStringFormat Type { get { return Get<EStringFormat>("Type"); } set { Set("Type", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000083")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000071")]
     public interface IStringFormats : IEnumerable
     {
         void Clear();
@@ -2864,7 +2804,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IStringFormat this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000084")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000072")]
     public interface ISuperTable
     {
         Rect AnalyzeROI { get; set; }
@@ -2880,7 +2820,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000085")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000073")]
     public interface ISuperTableTemplate
     {
     }
@@ -2892,7 +2832,7 @@ namespace Zendelor.DCID.Interop
         internal SuperTableTemplateImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000086")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000074")]
     public interface ITable
     {
         Rect AnalyzeROI { get; set; }
@@ -2908,7 +2848,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000087")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000075")]
     public interface ITableRow
     {
         Rect AnalyzeROI { get; set; }
@@ -2924,7 +2864,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000088")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000076")]
     public interface ITableRowTemplate
     {
     }
@@ -2936,7 +2876,7 @@ namespace Zendelor.DCID.Interop
         internal TableRowTemplateImpl(DNodeClass node) : base(node) { }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000089")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000077")]
     public interface ITableTemplate
     {
         string[] Columns { get; set; }
@@ -2950,7 +2890,7 @@ namespace Zendelor.DCID.Interop
         public string[] Columns { get { return Get<string[]>("Columns"); } set { Set("Columns", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008A")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000078")]
     public interface IValidationScheme
     {
         bool AllowEmpty { get; set; }
@@ -2982,7 +2922,7 @@ namespace Zendelor.DCID.Interop
         public bool UseBuiltinRule { get { return Get<bool>("UseBuiltinRule"); } set { Set("UseBuiltinRule", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008B")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000079")]
     public interface IVerifyBase
     {
         bool AllowGroupConfirmation { get; set; }
@@ -3020,7 +2960,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008C")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007A")]
     public interface IVerifyDocument
     {
         IRegion GetRegionByField(IVerifyField p0);
@@ -3037,7 +2977,7 @@ namespace Zendelor.DCID.Interop
         public IVerifyGroups LocalGroups { get { return Get<IVerifyGroups>("LocalGroups"); } set { Set("LocalGroups", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008D")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007B")]
     public interface IVerifyDocumentTemplate
     {
         IVerifyGroups Groups { get; set; }
@@ -3051,7 +2991,7 @@ namespace Zendelor.DCID.Interop
         public IVerifyGroups Groups { get { return Get<IVerifyGroups>("Groups"); } set { Set("Groups", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008E")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007C")]
     public interface IVerifyField
     {
         EVerifyFieldAlignment Alignment { get; set; }
@@ -3108,7 +3048,7 @@ namespace Zendelor.DCID.Interop
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000008F")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007D")]
     public interface IVerifyFields : IEnumerable
     {
         void Clear();
@@ -3138,7 +3078,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IVerifyField this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000090")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007E")]
     public interface IVerifyGroup
     {
         int CaptionFontSize { get; set; }
@@ -3176,7 +3116,7 @@ namespace Zendelor.DCID.Interop
         public string Tag { get { return Get<string>("Tag"); } set { Set("Tag", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000091")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-00000000007F")]
     public interface IVerifyGroups : IEnumerable
     {
         void Clear();
@@ -3207,7 +3147,7 @@ namespace Zendelor.DCID.Interop
         [System.Runtime.CompilerServices.IndexerName("Entry")] public IVerifyGroup this[object Index] { get { return ItemAt(Index); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000092")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000080")]
     public interface IVerifyRegion
     {
         string CharacterFilter { get; set; }
@@ -3223,7 +3163,7 @@ namespace Zendelor.DCID.Interop
         public int MaxLength { get { return Get<int>("MaxLength"); } set { Set("MaxLength", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000093")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000081")]
     public interface IVersion
     {
         string Description { get; set; }
@@ -3243,7 +3183,7 @@ namespace Zendelor.DCID.Interop
         public int Revision { get { return Get<int>("Revision"); } set { Set("Revision", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000094")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000082")]
     public interface IWord
     {
         Rect AnalyzeROI { get; set; }
@@ -3259,7 +3199,7 @@ namespace Zendelor.DCID.Interop
         public Rect BoundingBox { get { return Get<Rect>("BoundingBox"); } set { Set("BoundingBox", value); } }
     }
 
-    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000095")]
+    [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000083")]
     public interface IWordTemplate
     {
     }
@@ -3295,20 +3235,14 @@ namespace Zendelor.DCID.Interop
             Register(typeof(CID), n => new CIDClass(n));
             Register(typeof(ICheckBoxGroup), n => new CheckBoxGroupImpl(n));
             Register(typeof(ICheckScheme), n => new CheckSchemeImpl(n));
-            Register(typeof(IConstraint), n => new ConstraintClass(n));
-            Register(typeof(Constraint), n => new ConstraintClass(n));
+            Register(typeof(IConstraint), n => new ConstraintImpl(n));
             Register(typeof(IConstraints), n => new ConstraintsImpl(n));
-            Register(typeof(IControl), n => new ControlClass(n));
-            Register(typeof(Control), n => new ControlClass(n));
-            Register(typeof(ICustomDocLevel), n => new CustomDocLevelClass(n));
-            Register(typeof(CustomDocLevel), n => new CustomDocLevelClass(n));
+            Register(typeof(IControl), n => new ControlImpl(n));
+            Register(typeof(ICustomDocLevel), n => new CustomDocLevelImpl(n));
             Register(typeof(ICustomDocLevels), n => new CustomDocLevelsImpl(n));
-            Register(typeof(ICustomRegion), n => new CustomRegionClass(n));
-            Register(typeof(CustomRegion), n => new CustomRegionClass(n));
-            Register(typeof(ICustomRegionTemplate), n => new CustomRegionTemplateClass(n));
-            Register(typeof(CustomRegionTemplate), n => new CustomRegionTemplateClass(n));
-            Register(typeof(IDBLayout), n => new DBLayoutClass(n));
-            Register(typeof(DBLayout), n => new DBLayoutClass(n));
+            Register(typeof(ICustomRegion), n => new CustomRegionImpl(n));
+            Register(typeof(ICustomRegionTemplate), n => new CustomRegionTemplateImpl(n));
+            Register(typeof(IDBLayout), n => new DBLayoutImpl(n));
             Register(typeof(IDTDecision), n => new DTDecisionImpl(n));
             Register(typeof(IDTDecisionAnchorPoints), n => new DTDecisionAnchorPointsImpl(n));
             Register(typeof(IDTDecisionCombination), n => new DTDecisionCombinationImpl(n));
@@ -3332,33 +3266,23 @@ namespace Zendelor.DCID.Interop
             Register(typeof(IDTFeaturesLayout), n => new DTFeaturesLayoutImpl(n));
             Register(typeof(IDTRegionParameter), n => new DTRegionParameterImpl(n));
             Register(typeof(IDTRegionParameterTemplate), n => new DTRegionParameterTemplateImpl(n));
-            Register(typeof(IDataEvent), n => new DataEventClass(n));
-            Register(typeof(DataEvent), n => new DataEventClass(n));
-            Register(typeof(IDataEvents), n => new DataEventsClass(n));
-            Register(typeof(DataEvents), n => new DataEventsClass(n));
-            Register(typeof(IDate), n => new DateClass(n));
-            Register(typeof(Date), n => new DateClass(n));
-            Register(typeof(IDateTemplate), n => new DateTemplateClass(n));
-            Register(typeof(DateTemplate), n => new DateTemplateClass(n));
-            Register(typeof(IDecimal), n => new DecimalClass(n));
-            Register(typeof(Decimal), n => new DecimalClass(n));
-            Register(typeof(IDecimalTemplate), n => new DecimalTemplateClass(n));
-            Register(typeof(DecimalTemplate), n => new DecimalTemplateClass(n));
-            Register(typeof(IDesignerPlugIn), n => new DesignerPlugInClass(n));
-            Register(typeof(DesignerPlugIn), n => new DesignerPlugInClass(n));
-            Register(typeof(IDesignerPlugIns), n => new DesignerPlugInsClass(n));
-            Register(typeof(DesignerPlugIns), n => new DesignerPlugInsClass(n));
-            Register(typeof(IDocument), n => new DocumentClass(n));
-            Register(typeof(Document), n => new DocumentClass(n));
-            Register(typeof(IDocumentInfo), n => new DocumentInfoClass(n));
-            Register(typeof(DocumentInfo), n => new DocumentInfoClass(n));
-            Register(typeof(IDocumentInfos), n => new DocumentInfosClass(n));
-            Register(typeof(DocumentInfos), n => new DocumentInfosClass(n));
+            Register(typeof(IDataEvent), n => new DataEventImpl(n));
+            Register(typeof(IDataEvents), n => new DataEventsImpl(n));
+            Register(typeof(IDate), n => new DateImpl(n));
+            Register(typeof(IDateTemplate), n => new DateTemplateImpl(n));
+            Register(typeof(IDecimal), n => new DecimalImpl(n));
+            Register(typeof(IDecimalTemplate), n => new DecimalTemplateImpl(n));
+            Register(typeof(IDesignerPlugIn), n => new DesignerPlugInImpl(n));
+            Register(typeof(IDesignerPlugIns), n => new DesignerPlugInsImpl(n));
+            Register(typeof(IDocument), n => new DocumentImpl(n));
+            Register(typeof(IDocumentInfo), n => new DocumentInfoImpl(n));
+            Register(typeof(IDocumentInfos), n => new DocumentInfosImpl(n));
             Register(typeof(IDocumentIterator), n => new DocumentIteratorImpl(n));
             Register(typeof(IDocumentParameter), n => new DocumentParameterImpl(n));
             Register(typeof(IDocumentParameters), n => new DocumentParametersImpl(n));
             Register(typeof(IDocumentParts), n => new DocumentPartsImpl(n));
             Register(typeof(IDocumentTemplate), n => new DocumentTemplateImpl(n));
+            Register(typeof(IDocumentTemplateIterator), n => new DocumentTemplateIteratorImpl(n));
             Register(typeof(IDocumentTemplates), n => new DocumentTemplatesImpl(n));
             Register(typeof(IDocuments), n => new DocumentsImpl(n));
             Register(typeof(IFormats), n => new FormatsImpl(n));
@@ -3400,8 +3324,6 @@ namespace Zendelor.DCID.Interop
             Register(typeof(IRegions), n => new RegionsImpl(n));
             Register(typeof(IScript), n => new ScriptClass(n));
             Register(typeof(Script), n => new ScriptClass(n));
-            Register(typeof(IScriptClassIDocumentTemplateIterator), n => new ScriptClassIDocumentTemplateIteratorClass(n));
-            Register(typeof(ScriptClassIDocumentTemplateIterator), n => new ScriptClassIDocumentTemplateIteratorClass(n));
             Register(typeof(IScripting), n => new ScriptingImpl(n));
             Register(typeof(IScripts), n => new ScriptsImpl(n));
             Register(typeof(IStringFormat), n => new StringFormatImpl(n));

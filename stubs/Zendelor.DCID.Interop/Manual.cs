@@ -80,7 +80,7 @@ namespace Zendelor.DCID.Interop
         }
     }
 
-    public partial class DocumentClass
+    internal partial class DocumentImpl
     {
         public IDocumentTemplate Template
         {
@@ -144,7 +144,7 @@ namespace Zendelor.DCID.Interop
         {
             var g = new DGraphClass();
             g.LoadFromBuffer(p0);
-            var src = new DocumentClass(g.RootNode);
+            var src = new DocumentImpl(g.RootNode);
             AssignFrom(src);
         }
     }
@@ -413,6 +413,51 @@ namespace Zendelor.DCID.Interop
         {
             get { return LinkGet<IRegionTemplate>("RegionName", c => c.RegionTemplates); }
             set { LinkSet("RegionName", value); }
+        }
+    }
+}
+
+namespace Zendelor.DCID.Interop
+{
+    /// <summary>The region parameter object is of the kind the region type names.</summary>
+    internal static class RegionParameters
+    {
+        public static readonly Dictionary<ERegionType, Type> Templates = new Dictionary<ERegionType, Type>
+        {
+            { ERegionType.ciWord, typeof(IWordTemplate) }, { ERegionType.ciLine, typeof(ILineTemplate) },
+            { ERegionType.ciBlock, typeof(IBlockTemplate) }, { ERegionType.ciTableRow, typeof(ITableRowTemplate) },
+            { ERegionType.ciTable, typeof(ITableTemplate) }, { ERegionType.ciSuperTable, typeof(ISuperTableTemplate) },
+            { ERegionType.ciAmount, typeof(IAmountTemplate) }, { ERegionType.ciDate, typeof(IDateTemplate) },
+            { ERegionType.ciMark, typeof(IMarkTemplate) }, { ERegionType.ciCustomRegion, typeof(ICustomRegionTemplate) },
+            { ERegionType.ciDecimal, typeof(IDecimalTemplate) },
+        };
+
+        public static readonly Dictionary<ERegionType, Type> Regions = new Dictionary<ERegionType, Type>
+        {
+            { ERegionType.ciWord, typeof(IWord) }, { ERegionType.ciLine, typeof(ILine) },
+            { ERegionType.ciBlock, typeof(IBlock) }, { ERegionType.ciTableRow, typeof(ITableRow) },
+            { ERegionType.ciTable, typeof(ITable) }, { ERegionType.ciSuperTable, typeof(ISuperTable) },
+            { ERegionType.ciAmount, typeof(IAmount) }, { ERegionType.ciDate, typeof(IDate) },
+            { ERegionType.ciMark, typeof(IMark) }, { ERegionType.ciCustomRegion, typeof(ICustomRegion) },
+            { ERegionType.ciDecimal, typeof(IDecimal) }, { ERegionType.ciCheckBoxGroup, typeof(ICheckBoxGroup) },
+        };
+    }
+
+    internal partial class RegionTemplateImpl
+    {
+        public object RegionParameter
+        {
+            get { Type t; return RegionParameters.Templates.TryGetValue(RegionType, out t) ? Wrap(t, Child("RegionParameter", true)) : null; }
+            set { Write(Child("RegionParameter", true), typeof(object), value); }
+        }
+    }
+
+    internal partial class RegionImpl
+    {
+        public object RegionParameter
+        {
+            get { Type t; return RegionParameters.Regions.TryGetValue(RegionType, out t) ? Wrap(t, Child("RegionParameter", true)) : null; }
+            set { Write(Child("RegionParameter", true), typeof(object), value); }
         }
     }
 }

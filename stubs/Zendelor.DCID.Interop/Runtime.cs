@@ -104,6 +104,8 @@ namespace Zendelor.DCID.Interop
             if (t == typeof(byte[])) return n.GetValueBlob();
             if (t.IsEnum) return Enum.ToObject(t, n.GetValueInt());
             if (t == typeof(DGraph) || t == typeof(IDGraph)) return ReadGraph(n);
+            if (t == typeof(TRange))
+                return new TRange { Min = (double)Read(typeof(double), ChildOf(n, "Min", false)), Max = (double)Read(typeof(double), ChildOf(n, "Max", false)) };
             if (t.IsArray || (t == typeof(object) && n.HasAttribute("array")))
             {
                 var et = t.IsArray ? t.GetElementType() : typeof(object);
@@ -133,6 +135,13 @@ namespace Zendelor.DCID.Interop
                 return;
             }
             if (value is IDGraph) { WriteGraph(n, (IDGraph)value); return; }
+            if (value is TRange)
+            {
+                var r = (TRange)value;
+                n.AddChild("Min").SetValueDouble(r.Min);
+                n.AddChild("Max").SetValueDouble(r.Max);
+                return;
+            }
             if (value is Enum) { n.SetValueInt(Convert.ToInt32(value, CultureInfo.InvariantCulture)); return; }
             if (value is Array && !(value is byte[]))
             {
@@ -394,6 +403,13 @@ namespace Zendelor.DCID.Interop
 
 namespace Zendelor.DCID.Interop
 {
+    /// <summary>A range of values.</summary>
+    public struct TRange
+    {
+        public double Min;
+        public double Max;
+    }
+
     /// <summary>Gives X[key] (C#) and X(key) (VB) for the keyed properties get_X/set_X.</summary>
     public sealed class Keyed<TKey, TValue>
     {

@@ -117,6 +117,13 @@ namespace Zendelor.LibDGraph2.Interop
         public void LoadFromZippedXMLBuffer(byte[] blobBuffer) { Load(GraphPersist.Unzip(blobBuffer, out _), EPersistFormat.pfXML); }
         public void LoadFromZippedBinaryBuffer(byte[] blobBuffer) { Load(GraphPersist.Unzip(blobBuffer, out _), EPersistFormat.pfBinary); }
 
+        // The interop passes buffers by reference; the callers use both forms.
+        public EPersistFormat LoadFromBuffer(ref byte[] blobBuffer) { return LoadFromBuffer(blobBuffer); }
+        public void LoadFromXMLBuffer(ref byte[] blobBuffer) { LoadFromXMLBuffer(blobBuffer); }
+        public void LoadFromBinaryBuffer(ref byte[] blobBuffer) { LoadFromBinaryBuffer(blobBuffer); }
+        public void LoadFromZippedXMLBuffer(ref byte[] blobBuffer) { LoadFromZippedXMLBuffer(blobBuffer); }
+        public void LoadFromZippedBinaryBuffer(ref byte[] blobBuffer) { LoadFromZippedBinaryBuffer(blobBuffer); }
+
         public string LoadFromZippedXMLFile(string sZipArchiveFileName)
         {
             string name;

@@ -122,15 +122,15 @@ namespace Zendelor.LibDGraph2.Interop
         int RemoveDescendants(string sPath, bool compress = false);
         void TransferNode(DNode pMove, DNode pFather, int pIndex);
 
-        EPersistFormat LoadFromBuffer(byte[] blobBuffer);
+        EPersistFormat LoadFromBuffer(ref byte[] blobBuffer);
         EPersistFormat LoadFromFile(string sFileName);
-        void LoadFromXMLBuffer(byte[] blobBuffer);
+        void LoadFromXMLBuffer(ref byte[] blobBuffer);
         void LoadFromXMLFile(string sXmlFileName);
-        void LoadFromBinaryBuffer(byte[] blobBuffer);
+        void LoadFromBinaryBuffer(ref byte[] blobBuffer);
         void LoadFromBinaryFile(string sBinaryFileName);
-        void LoadFromZippedXMLBuffer(byte[] blobBuffer);
+        void LoadFromZippedXMLBuffer(ref byte[] blobBuffer);
         string LoadFromZippedXMLFile(string sZipArchiveFileName);
-        void LoadFromZippedBinaryBuffer(byte[] blobBuffer);
+        void LoadFromZippedBinaryBuffer(ref byte[] blobBuffer);
         string LoadFromZippedBinaryFile(string sZipArchiveFileName);
         void LoadFromDumpedZippedBinaryBufferFile(string sDumpedZipFileName);
         void LoadFromDumpedZippedXMLBufferFile(string sDumpedZipFileName);

@@ -16,6 +16,8 @@ namespace Zendelor.Scripting.Interop
     [ComImport, Guid("42C642C1-97E1-11CF-978F-00A02463E06F")]
     public interface IDictionary : IEnumerable
     {
+        [System.Runtime.CompilerServices.IndexerName("Item")]
+        object this[object Key] { get; set; }
         int Count { get; }
         CompareMethod CompareMode { get; set; }
         void Add(ref object Key, ref object Item);
@@ -67,6 +69,13 @@ namespace Zendelor.Scripting.Interop
             int i = IndexOf(Key);
             if (i >= 0) m_Items[i] = pRetItem;
             else { m_Keys.Add(Key); m_Items.Add(pRetItem); }
+        }
+
+        [System.Runtime.CompilerServices.IndexerName("Item")]
+        public object this[object Key]
+        {
+            get { return get_Item(ref Key); }
+            set { set_Item(ref Key, ref value); }
         }
 
         public int Count { get { return m_Keys.Count; } }

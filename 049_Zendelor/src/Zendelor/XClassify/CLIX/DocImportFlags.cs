@@ -8,6 +8,7 @@ namespace Zendelor.XClassify.CLIX
 	[Flags]
     public enum DocImportFlags 
 	{
+		None = 0x000,
 		/// <summary>
 		/// Flags combine bitwise; the next option should use 0x004.
 		/// </summary>

@@ -353,7 +353,7 @@ namespace BRAROZO.X4D.Import.Channels
             if (SuperDoc.get_UserPropertySize("UnregisteredProperties") > 0)
             {
                 byte[] buffer = (byte[])SuperDoc.get_UserProperty("UnregisteredProperties");
-                graph.LoadFromZippedBinaryBuffer(buffer);
+                graph.LoadFromZippedBinaryBuffer(ref buffer);
             }
 
             foreach (string propertyName in Properties.Keys)
