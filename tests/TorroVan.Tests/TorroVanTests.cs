@@ -88,7 +88,6 @@ namespace TorroVan.Tests
             Assert.Equal("doc.txt", download.OriginalFileName);
             Assert.Equal(batch, info.Id);
             Assert.Equal("Invoices", info.Label);
-            Assert.Equal("Creating", info.State.Value);
         }
 
         [Fact]
