@@ -1,5 +1,5 @@
 // Stand-in for the capture engine's DCore runtime interop (Zendelor.DCore.Interop): the Controller every program attaches to,
-// with its jobs and queues kept as files (Queues/<queue>/<job>.xml, Queues/_private/<id>/<message>.xml) below the profile's root.
+// with its jobs and queues kept as files (Queues/<queue>/<job>.xml, Queues/_private/<id>/<message>.xml) below the profile's root. With the WOM connector the private queues are the WOM stand-in's queues.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -313,6 +313,7 @@ namespace Zendelor.DCore.Interop
         public int CreatePrivateQueue(string QueueName)
         {
             CheckConnected();
+            if (OverWom) { int q = -1; new Zendelor.WOM.Interop.ConfigurationRepositoryClass().CreateQueue(ConnectionHandle, Zendelor.WOM.Interop.EQUEUETYPE.EQ_TYPE_PRIVATE, -1, 0, QueueName, QueueName, null, ref q); return q; }
             string dir = profile.PrivateQueueDirectory;
             foreach (string d in Directory.GetDirectories(dir))
             {
@@ -334,6 +335,7 @@ namespace Zendelor.DCore.Interop
 
         public int GetPrivateQueueId(string QueueName)
         {
+            if (OverWom) return WomQueues().Where(q => q.sName == QueueName).Select(q => q.lId).DefaultIfEmpty(-1).First();
             foreach (string d in Directory.GetDirectories(profile.PrivateQueueDirectory))
             {
                 string nf = Path.Combine(d, "name");
@@ -345,6 +347,12 @@ namespace Zendelor.DCore.Interop
         public string SendQueueMessage(int TargetQueueId, int SendQueueId, string CorrelationId, int Priority, object Data)
         {
             CheckConnected();
+            if (OverWom)
+            {
+                var m = new Zendelor.WOM.Interop.TCONTROLMESSAGE { vBody = Data, sTargetQueue = WomQueueInternalId(TargetQueueId), sResponseQueue = WomQueueInternalId(SendQueueId) };
+                new Zendelor.WOM.Interop.SystemClass().SendControlMessage(ConnectionHandle, ref m);
+                return Store.NewId();
+            }
             string d = Path.Combine(profile.PrivateQueueDirectory, TargetQueueId.ToString());
             if (!Directory.Exists(d)) throw new ArgumentException("Queue " + TargetQueueId + " does not exist");
             var x = new XElement("Message", new XAttribute("Sender", SendQueueId), new XAttribute("CorrelationId", CorrelationId ?? ""),
@@ -358,11 +366,19 @@ namespace Zendelor.DCore.Interop
         public bool ReceiveQueueMessage(int QueueId, int TimeOut, ref int SendQueueId, ref string CorrelationId, ref string Note, ref DateTime Sent, ref object Data)
         {
             CheckConnected();
-            string d = Path.Combine(profile.PrivateQueueDirectory, QueueId.ToString());
-            if (!Directory.Exists(d)) throw new ArgumentException("Queue " + QueueId + " does not exist");
+            string d = OverWom ? null : Path.Combine(profile.PrivateQueueDirectory, QueueId.ToString());
+            if (d != null && !Directory.Exists(d)) throw new ArgumentException("Queue " + QueueId + " does not exist");
             DateTime until = DateTime.Now.AddMilliseconds(Math.Max(0, TimeOut));
             do
             {
+                var m = new Zendelor.WOM.Interop.TCONTROLMESSAGE();
+                if (d == null && new Zendelor.WOM.Interop.SystemClass().ReceiveControlMessage(ConnectionHandle, QueueId, 0, ref m))
+                {
+                    SendQueueId = WomQueues().Where(q => q.sInternalId == m.sResponseQueue).Select(q => q.lId).DefaultIfEmpty(-1).First();
+                    CorrelationId = ""; Note = ""; Sent = m.dtSent; Data = m.vBody;
+                    return true;
+                }
+                if (d == null) { if (DateTime.Now < until) Thread.Sleep(50); continue; }
                 foreach (string f in Directory.GetFiles(d, "*.msg").OrderBy(x => x, StringComparer.Ordinal))
                 {
                     string claimed = f + ".taken" + ConnectionHandle;
@@ -379,6 +395,15 @@ namespace Zendelor.DCore.Interop
                 if (DateTime.Now < until) Thread.Sleep(50);
             } while (DateTime.Now < until);
             return false;
+        }
+
+        /// <summary>With the WOM connector the private queues are the workflow server's queues, shared with its other clients.</summary>
+        private bool OverWom { get { return profile.ConnectorType == "WOM"; } }
+        private static Zendelor.WOM.Interop.TQUEUEINFO[] WomQueues() { Zendelor.WOM.Interop.TQUEUEINFO[] q = null; new Zendelor.WOM.Interop.ConfigurationRepositoryClass().GetQueueList(0, ref q); return q; }
+        private static string WomQueueInternalId(int Id)
+        {
+            foreach (var q in WomQueues()) if (q.lId == Id) return q.sInternalId;
+            throw new ArgumentException("Queue " + Id + " does not exist");
         }
 
         // --- log and statistics ------------------------------------------------------------------------------------

@@ -276,4 +276,10 @@ namespace Zendelor.DCore.Interop
 		crNone = 0,
 		crForceReload = 1,
 	}
+	/// <summary>Levels of a SuperDoc (SuperDoc.Level): a sheet holds the front and rear page, a document the sheets.</summary>
+	public enum ESuperDocLevel
+	{
+		eSuperDocLevel_Sheet = 0,
+		eSuperDocLevel_Document = 1,
+	}
 }

@@ -5,11 +5,14 @@ using System.Drawing.Imaging;
 using System.IO;
 using System.Linq;
 using System.Threading;
+using System.Threading.Tasks;
+using BRAROZO.X4D.Import.Common;
 using BRAROZO.X4D.Import.Configuration;
 using BRAROZO.X4D.Import.Configuration.Configurations;
 using Microsoft.Win32;
 using Xunit;
 using Zendelor.DCore.Interop;
+using Zendelor.WOM.Interop;
 
 namespace BRAROZO.X4D.Import.Tests
 {
@@ -18,31 +21,35 @@ namespace BRAROZO.X4D.Import.Tests
     {
         static readonly string Bin = Path.GetDirectoryName(new Uri(typeof(WorkerTests).Assembly.CodeBase).LocalPath);
 
-        static string Store(Func<BasicConfiguration> channel)
+        /// <summary>A store holding one channel for the given profile; signal, if given, is the import signal a stopped run left ({0} = the channel's id).</summary>
+        static string Store(Func<BasicConfiguration> channel, string profile = "Profile_FS", string signal = null)
         {
             string root = Path.Combine(Path.GetTempPath(), "impworker" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(root, "Config"));
-            string props = string.Concat("BatchId ClientId Subset FScanImage FScanPath FExtImage FExtPath FJpegImage FDocText ImportLocale".Split(' ').Select(p => "<Property Name=\"" + p + "\"/>"));
+            string props = string.Concat("BatchId ClientId Subset FScanImage FScanPath FExtImage FExtPath FJpegImage FDocText ImportLocale Subject OriginalMessage".Split(' ').Select(p => "<Property Name=\"" + p + "\"/>"));
             File.WriteAllText(Path.Combine(root, "Config", "Config.xml"), "<Config><DocLevels Count=\"4\">"
                 + string.Concat(Enumerable.Range(0, 4).Select(i => "<Level Index=\"" + i + "\">" + props + "</Level>")) + "</DocLevels></Config>");
-            using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Import\Profile_FS"))
+            bool wom = profile == "Profile_WOM";
+            using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Import\" + profile))
             {
-                k.SetValue("Connector", "ConnectorFS.Connector");
+                k.SetValue("Connector", wom ? "ConnectorWOM.Connector" : "ConnectorFS.Connector");
+                k.SetValue("ConnectorType", wom ? "WOM" : "FS");
                 using (RegistryKey cp = k.CreateSubKey("ConnectorProfile")) cp.SetValue("Root", root);
             }
             Controller c = new ControllerClass();
-            c.Attach(@"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Import\Profile_FS");
+            c.Attach(@"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Import\" + profile);
             c.Connect(-1);
             BasicConfiguration conf = channel();
             conf.SetPropertyValue(conf.Enabled, true);
             conf.SetPropertyValue(conf.MapId, new MapIdClass(c.Config.InstanceId));
             conf.Commit();
             new ConfigurationHandling(c.Connector.ConnectionHandle, c).AddImportConfiguration(conf);
+            if (signal != null) c.Config.SetGlobalParameter("ImportSignal" + c.Config.InstanceId, string.Format(signal, conf.Id));
             c.Disconnect();
             return root;
         }
 
-        static string[] RunWorker(string root, int jobs)
+        static string[] RunWorker(string root, int jobs, string profile = "Profile_FS", Action whileRunning = null)
         {
             string cpf = Path.Combine(root, "CommonFiles");
             string converter = Path.Combine(cpf, "Zendelor", "XDocFormat", "converter");
@@ -50,7 +57,7 @@ namespace BRAROZO.X4D.Import.Tests
             File.Copy(Path.Combine(Bin, "gsdll64.dll"), Path.Combine(converter, "gsdll64.dll"));
             string registry = Bin;
             while (!Directory.Exists(Path.Combine(registry, "stubs", "registry"))) registry = Path.GetDirectoryName(registry);
-            ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, "BRAROZO.X4D.Import.exe") + "\" /profile=Profile_FS /NOGUI") { UseShellExecute = false };
+            ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, "BRAROZO.X4D.Import.exe") + "\" /profile=" + profile + " /NOGUI") { UseShellExecute = false };
             psi.EnvironmentVariables["MONO_REGISTRY_PATH"] = Path.Combine(registry, "stubs", "registry");
             psi.EnvironmentVariables["ZENDELOR_DCORE_ROOT"] = root;
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
@@ -58,6 +65,8 @@ namespace BRAROZO.X4D.Import.Tests
             string qwfc = Path.Combine(root, "Queues", "QWFC");
             using (Process worker = Process.Start(psi))
             {
+                try { if (whileRunning != null) whileRunning(); }
+                finally { if (whileRunning != null) File.WriteAllText(Path.Combine(root, "disconnect.all"), ""); }
                 for (int i = 0; i < 120 && (!Directory.Exists(qwfc) || Directory.GetFiles(qwfc, "*.xml").Length < jobs); i++) Thread.Sleep(500);
                 File.WriteAllText(Path.Combine(root, "disconnect.all"), "");
                 if (!worker.WaitForExit(30000)) worker.Kill();
@@ -111,6 +120,125 @@ namespace BRAROZO.X4D.Import.Tests
             Assert.Equal(2, RunWorker(root, 2).Length);
             Assert.True(File.Exists(Path.Combine(input, "scan1.imported")));
             Assert.True(File.Exists(Path.Combine(input, "doc1.imported")));
+        }
+
+        /// <summary>A standard batch folder Data/&lt;name&gt; of one page with its signal file; returns the input root.</summary>
+        static string StdBatch(string input, string name, string signal)
+        {
+            string doc = Path.Combine(input, "Data", name, "U00000001", "D00000001");
+            Directory.CreateDirectory(doc);
+            Directory.CreateDirectory(Path.Combine(input, "Signal"));
+            Page(Path.Combine(doc, "P00000001FX.tif"), 60, 40);
+            File.WriteAllText(Path.Combine(input, "Data", name, "para.dat"), "<BatchId>" + name + "</BatchId>\r\n");
+            File.WriteAllText(Path.Combine(input, "Signal", name + "." + signal), "");
+            return input;
+        }
+
+        static StandardImportConfig StdChannel(string input)
+        {
+            var s = new StandardImportConfig("std");
+            s.SetPropertyValue(s.ImportPath, new DirectoryInfo(input));
+            return s;
+        }
+
+        static string Documents(string root)
+        {
+            return string.Concat(Directory.GetFiles(Path.Combine(root, "Documents"), "*", SearchOption.AllDirectories).Select(File.ReadAllText));
+        }
+
+        [Fact]
+        public void Worker_ImportsMailBatchIntoQWFC()
+        {
+            string input = Path.Combine(Path.GetTempPath(), "mailin" + Guid.NewGuid().ToString("N"));
+            string mail = Path.Combine(input, "Data", "M1");
+            Directory.CreateDirectory(Path.Combine(mail, "original"));
+            Directory.CreateDirectory(Path.Combine(input, "Signal"));
+            File.WriteAllText(Path.Combine(mail, "Mail.ind"), "From: Alice <alice@example.org>\r\nTo: import@example.org\r\nCc:\r\nSubject: Invoice 42\r\n");
+            File.WriteAllText(Path.Combine(mail, "Mail.msg"), "the original message");
+            Page(Path.Combine(mail, "invoice.tif"), 60, 40);
+            File.WriteAllText(Path.Combine(input, "Signal", "M1.converted"), "");
+            string root = Store(() => { var m = new XMailFetcherConfig("mail"); m.SetPropertyValue(m.ImportPath, new DirectoryInfo(input)); return m; });
+
+            Assert.Single(RunWorker(root, 1));
+            Assert.True(File.Exists(Path.Combine(input, "Signal", "M1.imported")));
+            string docs = Documents(root);
+            Assert.Contains("Invoice 42", docs);
+            Assert.Contains(Convert.ToBase64String(System.Text.Encoding.ASCII.GetBytes("the original message")), docs);
+            Assert.Contains("FScanImage", docs);
+        }
+
+        [Fact]
+        public void Worker_DeletesBatchesMarkedForDeletion()
+        {
+            string input = StdBatch(StdBatch(Path.Combine(Path.GetTempPath(), "delin" + Guid.NewGuid().ToString("N")), "B0", "delete"), "B1", "scanned");
+            string root = Store(() => StdChannel(input));
+
+            Assert.Single(RunWorker(root, 1));
+            Assert.False(Directory.Exists(Path.Combine(input, "Data", "B0")));
+            Assert.False(File.Exists(Path.Combine(input, "Signal", "B0.delete")));
+            Assert.True(Directory.Exists(Path.Combine(input, "Data", "B1")));
+        }
+
+        [Fact]
+        public void Worker_RollsBackBatchLeftInImportAndImportsIt()
+        {
+            string input = StdBatch(Path.Combine(Path.GetTempPath(), "rbin" + Guid.NewGuid().ToString("N")), "B1", "importing");
+            string root = Store(() => StdChannel(input), signal: "B1\t2\t{0}\t\t-1\t-1");
+
+            Assert.Single(RunWorker(root, 1));
+            Assert.True(File.Exists(Path.Combine(input, "Signal", "B1.imported")));
+            Assert.False(File.Exists(Path.Combine(input, "Signal", "B1.importing")));
+        }
+
+        [Fact]
+        public void Worker_SendsNoImportedBatchToTrashWhenTheNextOneFails()
+        {
+            string input = StdBatch(StdBatch(Path.Combine(Path.GetTempPath(), "trin" + Guid.NewGuid().ToString("N")), "B1", "scanned"), "B2", "scanned");
+            File.WriteAllText(Path.Combine(input, "Data", "B2", "para.dat"), "not a tag line\r\n");
+            string root = Store(() => StdChannel(input));
+
+            Assert.Single(RunWorker(root, 1));
+            for (int i = 0; i < 40 && !File.Exists(Path.Combine(input, "Signal", "B2.import_error")); i++) Thread.Sleep(250);
+            Assert.True(File.Exists(Path.Combine(input, "Signal", "B2.import_error")));
+            string trash = Path.Combine(root, "Queues", "QTrash");
+            Assert.False(Directory.Exists(trash) && Directory.GetFiles(trash, "*.xml").Length > 0);
+        }
+
+        [Fact]
+        public void Worker_ServesRemoteControlOverItsQueuesWithTheWomProfile()
+        {
+            string input = StdBatch(Path.Combine(Path.GetTempPath(), "rcin" + Guid.NewGuid().ToString("N")), "B1", "scanned");
+            File.AppendAllText(Path.Combine(input, "Data", "B1", "para.dat"), "<ClientId>1</ClientId>\r\n");   // outside FS mode a batch names its client
+            string root = Store(() => { var s = StdChannel(input); s.SetPropertyValue(s.AutoRun, false); return s; }, "Profile_WOM");
+            Environment.SetEnvironmentVariable("ZENDELOR_DCORE_ROOT", root);
+            string[] jobs = RunWorker(root, 1, "Profile_WOM", () =>
+            {
+                TCONNECTIONINFO info = new TCONNECTIONINFO();
+                new Access().OpenConnection(Environment.MachineName, "ImportConsole", "1", 0, 0, ref info);
+                string listening = null;
+                for (int i = 0; i < 120 && listening == null; i++)
+                {
+                    TQUEUEINFO[] queues = null;
+                    new ConfigurationRepositoryClass().GetQueueList(info.lId, ref queues);
+                    listening = queues.Select(q => q.sName).FirstOrDefault(n => n.StartsWith("WomComm|Import|"));
+                    if (listening == null) Thread.Sleep(500);
+                }
+                Control.ClientInstanceController client = new Control.Controller(info.lId).Register(listening.Substring("WomComm|Import|".Length));
+                ManualResetEvent attached = new ManualResetEvent(false);
+                client.Attached += (s, e) => attached.Set();
+                client.Attach();
+                Assert.True(attached.WaitOne(60000));
+                Task<BatchList> list = Task.Run(() => client.GetListOfBatches());
+                Assert.True(list.Wait(60000));
+                Assert.Equal(1, list.Result.Count);
+                Assert.EndsWith("|B1", list.Result[0].Id);
+                client.ImportBatch(list.Result[0].Id);
+                string qwfc = Path.Combine(root, "Queues", "QWFC");
+                for (int i = 0; i < 120 && (!Directory.Exists(qwfc) || Directory.GetFiles(qwfc, "*.xml").Length == 0); i++) Thread.Sleep(500);
+            });
+
+            Assert.Single(jobs);
+            Assert.True(File.Exists(Path.Combine(input, "Signal", "B1.imported")));
         }
     }
 }

@@ -12,6 +12,8 @@ namespace BRAROZO.X4D.Import
   class ImportEvents
   {
     private string AddIn = null;
+    // The script manager may offer FireCompEvent more than once; the event data is (name, ref result, ref arguments).
+    private static readonly Type[] FireCompEventSignature = { typeof(string), typeof(object).MakeByRefType(), typeof(object).MakeByRefType() };
 
     public ImportEvents(string AddInName, string GUID)
     {
@@ -73,7 +75,7 @@ namespace BRAROZO.X4D.Import
       eventData[2] = new Object[] { };	  // optional argument (In net there is only one optional argument for all events!)
 
       MethodInfo mi;
-      mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent");
+      mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent", FireCompEventSignature);
       object mierg = mi.Invoke(Globals.mController.ScriptManager, eventData);
       // FireCompEvent writes the handler's result back into the argument array, so slot 1 is read
       // after the call.
@@ -93,7 +95,7 @@ namespace BRAROZO.X4D.Import
       eventData[2] = new Object[] { BatchId };
 
       MethodInfo mi;
-      mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent");
+      mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent", FireCompEventSignature);
       mi.Invoke(Globals.mController.ScriptManager, eventData);
       return (EIMPORTSCRIPTRESULT)eventData[1];
     }
@@ -109,7 +111,7 @@ namespace BRAROZO.X4D.Import
       eventData[2] = new Object[] { };
 
       MethodInfo mi;
-      mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent");
+      mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent", FireCompEventSignature);
       mi.Invoke(Globals.mController.ScriptManager, eventData);
       // The array always has three elements, so this check never returns early.
       if (eventData.Count<object>() < 3)
@@ -166,7 +168,7 @@ namespace BRAROZO.X4D.Import
         throw (new Exception("Unhandled script Error:\r\n" + ErrNumber + Id));
       EIMPORTSCRIPTRESULT Result = EIMPORTSCRIPTRESULT.IMPORT_ERROR;
       object[] args = new object[3] { AddIn + "OnImportError", Result, new Object[] { ErrNumber, Id } };
-      MethodInfo mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent");
+      MethodInfo mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent", FireCompEventSignature);
       mi.Invoke(Globals.mController.ScriptManager, args);
       return (EIMPORTSCRIPTRESULT)args[1];
     }

@@ -10,6 +10,8 @@ using Microsoft.VisualBasic.Devices;
 
 using Microsoft.Win32;
 
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("BRAROZO.X4D.Import.Tests")]
+
 namespace BRAROZO.X4D.Import
 {
     /// <summary>

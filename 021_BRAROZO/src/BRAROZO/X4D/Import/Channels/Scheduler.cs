@@ -56,7 +56,10 @@ namespace BRAROZO.X4D.Import.Channels
         /// <returns> true if successful </returns>		
         internal static bool SendJob(string Queue, SuperDoc Super, int Command)
         {
-            return Globals.mController.SendJob(Queue, Super, Command);
+            // A sent batch is no longer the script tools' current batch, so a later error cannot send it to QTrash too.
+            if (!Globals.mController.SendJob(Queue, Super, Command)) return false;
+            Connection.ScriptImportTools.Dispose();
+            return true;
         }
 
 
@@ -538,6 +541,8 @@ namespace BRAROZO.X4D.Import.Channels
                 {
                     AbstractRunner config = myImportModules[configId];
                     SetState(config, parts[1], ESTATE.ES_ERROR, "Error in Import on Batch: " + Id + " ErrorNumber: " + ErrNumber + "!");
+                    // A script channel hands the error on to its script's OnImportError.
+                    if (config is VSTAAddInRunner) ((VSTAAddInRunner)config).BatchError(ErrNumber, parts[1]);
                 }
             }
             // do return respond signal error correct to indiviual and default autorestart procedure
