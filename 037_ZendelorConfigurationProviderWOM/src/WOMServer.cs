@@ -105,7 +105,7 @@ namespace Zendelor.Configuration.ProviderWOM
       }
       WOM.System wm = Microsoft.VisualBasic.Interaction.CreateObject("WOM.System", _serverName) as WOM.System;
       int flags = (int)wm.GetServerParameter("Features");
-      Marshal.FinalReleaseComObject(wm);
+      if (Marshal.IsComObject(wm)) Marshal.FinalReleaseComObject(wm);
       // Bit 4 of the server features turns on multi-client mode, which is the only case where the
       // Clients table is read.
       _multiClient = (flags & 4) == 4;
@@ -230,13 +230,13 @@ namespace Zendelor.Configuration.ProviderWOM
       }
       // The COM objects are released in every case, even for an external connection.
       _connId = 0;
-      if (_womAccess != null)
+      if (_womAccess != null && Marshal.IsComObject(_womAccess))
         Marshal.FinalReleaseComObject(_womAccess);
       _womAccess = null;
-      if (_womConfig != null)
+      if (_womConfig != null && Marshal.IsComObject(_womConfig))
         Marshal.FinalReleaseComObject(_womConfig);
       _womConfig = null;
-      if (_womMsg != null)
+      if (_womMsg != null && Marshal.IsComObject(_womMsg))
         Marshal.FinalReleaseComObject(_womMsg);
       _womMsg = null;
     }
@@ -300,10 +300,10 @@ namespace Zendelor.Configuration.ProviderWOM
               try
               {
                 PersistProviderWOM.trace(csFunction, "prepare reconnect...");
-                if (_womAccess != null)
+                if (_womAccess != null && Marshal.IsComObject(_womAccess))
                   Marshal.FinalReleaseComObject(_womAccess);
                 _womAccess = null;
-                if (_womConfig != null)
+                if (_womConfig != null && Marshal.IsComObject(_womConfig))
                   Marshal.FinalReleaseComObject(_womConfig);
                 _womConfig = null;
               }

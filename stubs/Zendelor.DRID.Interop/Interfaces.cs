@@ -133,7 +133,7 @@ namespace Zendelor.DRID.Interop
         RegionIndexer Item { get; }
         ItemExistsFlags ItemExists { get; }
         IRegion Create(string name, object regionType);
-        IRegion get_Item(string name);
+        IRegion get_Item(object name);
         bool get_ItemExists(string name);
         void Remove(object key);
         void Clear();

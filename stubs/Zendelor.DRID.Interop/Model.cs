@@ -283,7 +283,7 @@ namespace Zendelor.DRID.Interop
             return r;
         }
         internal void Add(IRegion region) { ((Region)region).parent = owner; items.Add(region); }
-        public IRegion get_Item(string name) { return this[name]; }
+        public IRegion get_Item(object name) { return this[name]; }
         public bool get_ItemExists(string name) { return Find(name) >= 0; }
         public void Remove(object key) { int i = key is string ? Find((string)key) : Convert.ToInt32(key); if (i >= 0) items.RemoveAt(i); }
         public void Clear() { items.Clear(); }

@@ -100,10 +100,65 @@ namespace Zendelor.Export.Interop
             get { if (pages.Count == 0) throw new InvalidOperationException("No image loaded"); return pages[0]; }
         }
 
-        internal static System.Drawing.Image Open(string fileName) { return System.Drawing.Image.FromStream(new MemoryStream(System.IO.File.ReadAllBytes(fileName))); }
-        internal static int PageCount(System.Drawing.Image img)
+        internal static int Depth(System.Drawing.Bitmap bmp) { return System.Drawing.Image.GetPixelFormatSize(bmp.PixelFormat); }
+        internal static bool IsTiff(byte[] b) { return b.Length > 4 && ((b[0] == 'I' && b[1] == 'I' && b[2] == 42) || (b[0] == 'M' && b[1] == 'M' && b[3] == 42)); }
+
+        /// <summary>The pages of an image file's bytes with their depth in bits; TIFF pages are read with LibTiff, others with System.Drawing.</summary>
+        internal static List<KeyValuePair<System.Drawing.Bitmap, int>> Pages(byte[] bytes, int first = 0, int count = -1)
         {
-            return img.FrameDimensionsList.Contains(FrameDimension.Page.Guid) ? img.GetFrameCount(FrameDimension.Page) : 1;
+            var result = new List<KeyValuePair<System.Drawing.Bitmap, int>>();
+            if (IsTiff(bytes))
+            {
+                using (var tif = BitMiracle.LibTiff.Classic.Tiff.ClientOpen("image", "r", new MemoryStream(bytes), new TiffStream()))
+                {
+                    if (tif == null) throw new InvalidDataException("Not a TIFF file");
+                    int n = tif.NumberOfDirectories();
+                    if (first < 0 || first >= n) throw new ArgumentOutOfRangeException("lPage");
+                    for (int p = first; p < (count < 0 ? n : Math.Min(n, first + count)); p++)
+                    {
+                        tif.SetDirectory((short)p);
+                        int w = tif.GetField(TiffTag.IMAGEWIDTH)[0].ToInt(), h = tif.GetField(TiffTag.IMAGELENGTH)[0].ToInt();
+                        var f = tif.GetField(TiffTag.BITSPERSAMPLE); int bps = f == null ? 1 : f[0].ToInt();
+                        f = tif.GetField(TiffTag.SAMPLESPERPIXEL); int spp = f == null ? 1 : f[0].ToInt();
+                        var raster = new int[w * h];
+                        if (!tif.ReadRGBAImageOriented(w, h, raster, Orientation.TOPLEFT)) throw new InvalidDataException("Unreadable TIFF page " + p);
+                        var bmp = new System.Drawing.Bitmap(w, h, PixelFormat.Format32bppArgb);
+                        var data = bmp.LockBits(new Rectangle(0, 0, w, h), ImageLockMode.WriteOnly, PixelFormat.Format32bppArgb);
+                        var px = new int[w * h];
+                        for (int i = 0; i < px.Length; i++) { int v = raster[i]; px[i] = (BitMiracle.LibTiff.Classic.Tiff.GetA(v) << 24) | (BitMiracle.LibTiff.Classic.Tiff.GetR(v) << 16) | (BitMiracle.LibTiff.Classic.Tiff.GetG(v) << 8) | BitMiracle.LibTiff.Classic.Tiff.GetB(v); }
+                        Marshal.Copy(px, 0, data.Scan0, px.Length);
+                        bmp.UnlockBits(data);
+                        f = tif.GetField(TiffTag.XRESOLUTION); float xr = f == null ? 0 : f[0].ToFloat();
+                        f = tif.GetField(TiffTag.YRESOLUTION); float yr = f == null ? 0 : f[0].ToFloat();
+                        if (xr > 0 && yr > 0) bmp.SetResolution(xr, yr);
+                        result.Add(new KeyValuePair<System.Drawing.Bitmap, int>(bmp, spp == 1 && (bps == 1 || bps == 8) ? bps : 24));
+                    }
+                }
+                return result;
+            }
+            using (var img = System.Drawing.Image.FromStream(new MemoryStream(bytes)))
+            {
+                int n = img.FrameDimensionsList.Contains(FrameDimension.Page.Guid) ? img.GetFrameCount(FrameDimension.Page) : 1;
+                if (first < 0 || first >= n) throw new ArgumentOutOfRangeException("lPage");
+                for (int p = first; p < (count < 0 ? n : Math.Min(n, first + count)); p++)
+                {
+                    if (n > 1) img.SelectActiveFrame(FrameDimension.Page, p);
+                    var bmp = (System.Drawing.Bitmap)img;
+                    int depth = Depth(bmp) == 1 || Depth(bmp) == 8 ? Depth(bmp) : 24;
+                    result.Add(new KeyValuePair<System.Drawing.Bitmap, int>(Convert(bmp, depth), depth));
+                }
+            }
+            return result;
+        }
+        internal static int PageCount(byte[] bytes)
+        {
+            if (!IsTiff(bytes)) return Pages(bytes).Count;
+            using (var tif = BitMiracle.LibTiff.Classic.Tiff.ClientOpen("image", "r", new MemoryStream(bytes), new TiffStream())) return tif.NumberOfDirectories();
+        }
+        internal static short FormatOf(byte[] b)
+        {
+            if (IsTiff(b)) return 1;
+            using (var img = System.Drawing.Image.FromStream(new MemoryStream(b))) return FormatOf(img);
         }
         /// <summary>Format codes of InfoFormat: 1 TIFF, 2 JPEG, 3 BMP, 4 PNG, 5 GIF, 0 other.</summary>
         internal static short FormatOf(System.Drawing.Image img)
@@ -141,24 +196,20 @@ namespace Zendelor.Export.Interop
             return dst;
         }
 
-        internal short Load(Func<System.Drawing.Image> open, short bits, int page, int count, bool append)
+        /// <summary>Loads count pages (-1: all) from page on, at the given depth (0: the file's), replacing or adding to the present ones.</summary>
+        internal short Load(byte[] bytes, short bits, int page, int count, bool append)
         {
             try
             {
-                using (var img = open())
+                var read = Pages(bytes, page, count);
+                if (!append) { pages.Clear(); loaded.Clear(); scale = 100; format = FormatOf(bytes); }
+                foreach (var p in read)
                 {
-                    int n = PageCount(img);
-                    if (page < 0 || page >= n) return -1;
-                    int last = count < 0 ? n : Math.Min(n, page + count);
-                    if (!append) { pages.Clear(); loaded.Clear(); scale = 100; format = FormatOf(img); }
-                    for (int p = page; p < last; p++)
-                    {
-                        if (n > 1) img.SelectActiveFrame(FrameDimension.Page, p);
-                        var bmp = Convert((System.Drawing.Bitmap)img, bits);
-                        pages.Add(bmp); loaded.Add((System.Drawing.Bitmap)bmp.Clone());
-                    }
-                    return 0;
+                    var bmp = Convert(p.Key, bits == 0 ? p.Value : bits);
+                    p.Key.Dispose();
+                    pages.Add(bmp); loaded.Add(Convert(bmp, Depth(bmp)));
                 }
+                return 0;
             }
             catch (Exception) { return -1; }
         }
@@ -242,11 +293,13 @@ namespace Zendelor.Export.Interop
         {
             var bytes = vBuffer as byte[];
             if (bytes == null) return -1;
-            return image.Load(() => System.Drawing.Image.FromStream(new MemoryStream(bytes)), iBitsPerPixel, lPage, lPages, bLoadAppend);
+            return image.Load(bytes, iBitsPerPixel, lPage, lPages, bLoadAppend);
         }
         public short LoadFromFile(string sFileName, short iBitsPerPixel = 0, int lPage = 0, int lPages = -1, bool bLoadAppend = false)
         {
-            return image.Load(() => ImageClass.Open(sFileName), iBitsPerPixel, lPage, lPages, bLoadAppend);
+            byte[] bytes;
+            try { bytes = System.IO.File.ReadAllBytes(sFileName); } catch (Exception) { return -1; }
+            return image.Load(bytes, iBitsPerPixel, lPage, lPages, bLoadAppend);
         }
         public short SaveAsPDFFile(string sFileName, bool bLowMemUsage = false, bool bUseDPI = false) { return image.Save(sFileName, () => image.Pdf(bUseDPI)); }
         public object SaveAsPDFArray(bool bLowMemUsage = false, bool bUseDPI = false) { return image.Pdf(bUseDPI); }
@@ -298,10 +351,35 @@ namespace Zendelor.Export.Interop
         {
             int d = ((iDegree % 360) + 360) % 360;
             if (d % 90 != 0 || image.pages.Count == 0) return -1;
-            var flip = d == 90 ? RotateFlipType.Rotate90FlipNone : d == 180 ? RotateFlipType.Rotate180FlipNone : d == 270 ? RotateFlipType.Rotate270FlipNone : RotateFlipType.RotateNoneFlipNone;
-            foreach (var p in image.pages) p.RotateFlip(flip);
-            foreach (var p in image.loaded) p.RotateFlip(flip);
+            for (int i = 0; i < image.pages.Count; i++) { image.pages[i] = Turn(image.pages[i], d); image.loaded[i] = Turn(image.loaded[i], d); }
             return 0;
+        }
+        /// <summary>The page turned clockwise by d degrees, pixel by pixel, at its depth.</summary>
+        private static System.Drawing.Bitmap Turn(System.Drawing.Bitmap page, int d)
+        {
+            if (d == 0) return page;
+            using (var src = ImageClass.Convert(page, 24))
+            {
+                int w = src.Width, h = src.Height, dw = d == 180 ? w : h, dh = d == 180 ? h : w;
+                var dst = new System.Drawing.Bitmap(dw, dh, PixelFormat.Format24bppRgb);
+                dst.SetResolution(d == 180 ? page.HorizontalResolution : page.VerticalResolution, d == 180 ? page.VerticalResolution : page.HorizontalResolution);
+                var sd = src.LockBits(new Rectangle(0, 0, w, h), ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb);
+                var dd = dst.LockBits(new Rectangle(0, 0, dw, dh), ImageLockMode.WriteOnly, PixelFormat.Format24bppRgb);
+                var a = new byte[sd.Stride * h]; var b = new byte[dd.Stride * dh];
+                Marshal.Copy(sd.Scan0, a, 0, a.Length);
+                for (int y = 0; y < h; y++)
+                    for (int x = 0; x < w; x++)
+                    {
+                        int nx = d == 90 ? h - 1 - y : d == 180 ? w - 1 - x : y, ny = d == 90 ? x : d == 180 ? h - 1 - y : w - 1 - x;
+                        Buffer.BlockCopy(a, y * sd.Stride + x * 3, b, ny * dd.Stride + nx * 3, 3);
+                    }
+                Marshal.Copy(b, 0, dd.Scan0, b.Length);
+                src.UnlockBits(sd); dst.UnlockBits(dd);
+                int depth = ImageClass.Depth(page);
+                page.Dispose();
+                if (depth != 1 && depth != 8) return dst;
+                using (dst) return ImageClass.Convert(dst, depth);
+            }
         }
     }
 

@@ -320,13 +320,13 @@ namespace Zendelor.Export.Interop
         /// <summary>Bits per pixel of the image file, -1 if it is no readable image.</summary>
         public int GetImageFormatInfo(string FileName)
         {
-            try { using (var img = ImageClass.Open(FileName)) return System.Drawing.Image.GetPixelFormatSize(img.PixelFormat); }
+            try { var p = ImageClass.Pages(File.ReadAllBytes(FileName), 0, 1)[0]; p.Key.Dispose(); return p.Value; }
             catch (Exception) { return -1; }
         }
         /// <summary>Number of pages of the image file, -1 if it is no readable image.</summary>
         public short GetImagePageCount(string FileName)
         {
-            try { using (var img = ImageClass.Open(FileName)) return (short)ImageClass.PageCount(img); }
+            try { return (short)ImageClass.PageCount(File.ReadAllBytes(FileName)); }
             catch (Exception) { return -1; }
         }
 

@@ -1,7 +1,10 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Runtime.InteropServices;
 using System.Text;
+using Zendelor.DCore.Interop;
+using Zendelor.XClassify.CLIX.XTokenConfig;
 using Zendelor.XClassify.DocClassifier;
 using Zendelor.XClassify.Interface;
 using Xunit;
@@ -64,6 +67,72 @@ public class DocClassifierTests : IDisposable
         {
             COMException x = Assert.ThrowsAny<COMException>(() => dc.Initialize(Universe.Connect(_root)));
             Assert.Contains("XClassifyEngine", x.Message);
+        }
+    }
+
+    static void Page(SuperDoc doc, string text, EDocKind kind = EDocKind.crKindRegular, EDocState state = EDocState.crStateScanned)
+    {
+        SuperDoc p = doc.CreateChild();
+        p.Kind = kind;
+        p.State = state;
+        p.UserProperty["FFreeText"] = Encoding.UTF8.GetBytes(text);
+    }
+
+    [Fact]
+    public void SuperDocIsClassifiedByItsLivePages()
+    {
+        using (DocClassifier dc = new DocClassifier())
+        {
+            dc.LoadClassifier(Universe.Create(_root));
+            SuperDoc doc = new SuperDocClass { Level = 1 };
+            string letter = string.Join(" ", new string[5].Select(_ => "dear sir kind regards yours sincerely"));
+            Page(doc, "invoice total amount due");
+            Page(doc, letter, state: EDocState.crStateDeleted);
+            Page(doc, letter, kind: EDocKind.crKindAttachment);
+            Assert.Equal("Invoice", dc.ClassifySuperDocByFreetext(doc));
+        }
+    }
+
+    [Fact]
+    public void SuperDocWithoutLivePagesIsRefused()
+    {
+        using (DocClassifier dc = new DocClassifier())
+        {
+            dc.LoadClassifier(Universe.Create(_root));
+            SuperDoc doc = new SuperDocClass { Level = 1 };
+            Page(doc, "invoice", state: EDocState.crStateDeleted);
+            Assert.Contains("deleted pages", Assert.ThrowsAny<COMException>(() => dc.ClassifySuperDocByFreetext(doc)).Message);
+        }
+    }
+
+    [Fact]
+    public void DumpKeepsDeletedPagesButNoAttachments()
+    {
+        using (DocClassifier dc = new DocClassifier())
+        {
+            SuperDoc doc = new SuperDocClass { Level = 1 };
+            Page(doc, "one");
+            Page(doc, "two", state: EDocState.crStateDeleted);
+            Page(doc, "attached", kind: EDocKind.crKindAttachment);
+            string dft = Path.Combine(_root, "doc.dft");
+            Directory.CreateDirectory(_root);
+            File.WriteAllText(dft, "old");
+            dc.DumpDocumentFreeText(doc, dft);
+            Assert.Equal("one\ftwo", File.ReadAllText(dft));
+        }
+    }
+
+    [Fact]
+    public void DatabaseXTokenNeedsTheMasterDataFolder()
+    {
+        string uni = Universe.Create(_root, dd => dd.CLIX.XTokenServer.CreateXToken(5,
+            XTokenConfigFactory.XTokenConfigurationToXmlString(5, false, XTokenConfigFactory.CreateXTokenConfiguration(5, false))));
+        using (DocClassifier dc = new DocClassifier())
+        {
+            Assert.Contains("CATDB2", Assert.ThrowsAny<COMException>(() => dc.LoadClassifier(uni)).Message);
+            Directory.CreateDirectory(Path.Combine(_root, "x4d_db"));
+            dc.LoadClassifier(uni);
+            Assert.Equal("Invoice", dc.ClassifyDocumentByDocFreetext(Encoding.UTF8.GetBytes("amount due")));
         }
     }
 }

@@ -9,7 +9,7 @@ using Zendelor.DCore.Interop;
 internal static class Universe
 {
     /// <summary>Two classes, Invoice and Letter, trained from one text each; returns the universe path.</summary>
-    public static string Create(string root)
+    public static string Create(string root, Action<DDRoot> more = null)
     {
         foreach (string[] d in new[] { new[] { "Invoice", "invoice number total amount due payable" }, new[] { "Letter", "dear sir kind regards yours sincerely" } })
         {
@@ -23,6 +23,7 @@ internal static class Universe
         using (DDRoot dd = new DDRoot("U", uni, sm))
         {
             dd.CLIX.TrainSet.InsertTree(Path.Combine(root, "train"));
+            if (more != null) more(dd);
             dd.Save();
         }
         return uni;
