@@ -376,6 +376,7 @@ namespace Zendelor.DRecoResult.Interop
         public double Probability { get { return 1.0; } }
     }
 
+    // Named only by using-aliases in 050_DContextEngine/src/Finders/Item.cs (Line, Items, _Strings.IEnumerator); no member is used.
     public interface ILine { }
     public interface Line : ILine { }
     public interface Items { }
