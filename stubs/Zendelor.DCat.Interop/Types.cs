@@ -30,7 +30,7 @@ namespace Zendelor.DCat.Interop
     }
 
     /// <summary>CAT list helpers (lists are space-separated, elements with blanks in braces) and function calls into bound databases.
-    /// Evaluating CAT script text needs the engine's interpreter, which is not here.</summary>
+    /// Eval runs the commands of the master-data compiler package "dbm" (Dbm.cs); other CAT script text needs the engine's interpreter, which is not here.</summary>
     public partial class Interp
     {
         private readonly List<IDatabase> bound = new List<IDatabase>();
@@ -39,7 +39,7 @@ namespace Zendelor.DCat.Interop
         public string LogPath { get; private set; }
         public int InstanceId { get; private set; }
         internal void Bind(IDatabase db) { if (!bound.Contains(db)) bound.Add(db); }
-        public int Eval(string script) { throw new NotSupportedException("CAT script evaluation needs the capture engine's interpreter"); }
+        public int Eval(string script) { return EvalCommand(script); }
         public void Clear() { Result = null; }
         public object SplitList(string strlist) { return Split(strlist).Cast<object>().ToArray(); }
         public string MergeList(object array) { return string.Join(" ", ((System.Collections.IEnumerable)array).Cast<object>().Select(o => Quote(Convert.ToString(o)))); }

@@ -33,7 +33,7 @@ namespace Zendelor.DCore.Interop
 
         internal void SetClient(int id)
         {
-            if (GetClientNameById(id) == null) throw new ArgumentException("Client " + id + " does not exist");
+            if (id != 0 && GetClientNameById(id) == null) throw new ArgumentException("Client " + id + " does not exist");
             clientId = id;
         }
 

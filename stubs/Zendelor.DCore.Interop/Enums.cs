@@ -15,7 +15,7 @@ namespace Zendelor.DCore.Interop
 		crcfProfileParams = 512,
 		crcfStatistics = 1024,
 		// spellings of other callers
-		eMultiClientProfile = crcfMultiClient, eSingleClientProfile = 2048, eSupportQueueApi = 4096,
+		eMultiClientProfile = crcfMultiClient, eSingleClientProfile = crcfMultiClient, eSupportQueueApi = 4096,
 	}
 	public enum ECoreErrors
 	{

@@ -11,7 +11,8 @@ using System.Diagnostics;
 using System.Threading;
 
 using BRAROZO.X4D.DBTools;
-using BRAROZO.X4D.DBTools.Xml;
+using static BRAROZO.X4D.DBTools.Xml;
+using Document = BRAROZO.X4D.DBTools.Xml.Document;
 
 using Zendelor.DCat.Interop;
 using Zendelor.ComCat2.Interop;
@@ -145,6 +146,14 @@ namespace BRAROZO.X4D.DBManager
         {
             sTxt = sTxt.TrimEnd('\n');
             LogDebug(null, sTxt);
+        }
+        /// <summary>
+        /// The compiler's output callback (OutputFct): a null-terminated text handed on to LogFct.
+        /// </summary>
+        private unsafe void AuxLogFct(byte* sTxt)
+        {
+            if (sTxt != null)
+                LogFct(Marshal.PtrToStringAnsi((IntPtr)sTxt));
         }
         /// <summary>
         /// Sends the compiler's output to AuxLogFct, or turns it off, and returns the LogDepth for
@@ -887,11 +896,11 @@ namespace BRAROZO.X4D.DBManager
             }
             finally
             {
-                if (oDataBase != null)
+                if (oDataBase != null && Marshal.IsComObject(oDataBase))
                     Marshal.FinalReleaseComObject(oDataBase);
-                if (oConfig != null)
+                if (oConfig != null && Marshal.IsComObject(oConfig))
                     Marshal.FinalReleaseComObject(oConfig);
-                if (oGlb != null)
+                if (oGlb != null && Marshal.IsComObject(oGlb))
                     Marshal.FinalReleaseComObject(oGlb);
                 LogDebug(LOG_ENTERLEAVE, "RunUpdateCat2", "leave");
             }
@@ -2721,7 +2730,7 @@ namespace BRAROZO.X4D.DBManager
                 string sRes, sServer;
                 Utils.Error oError = Utils.LocalPathFromUNC(out sRes, out sServer, sPath);
                 sRes = Utils.ToPath(sRes);
-                if (oError != Utils.Error.None)
+                if (oError != Utils.Error.Success)
                 {
                     string sHint = Utils.FormatMessage(oError);
                     sHint += " \"" + Utils.ToDos(sPath) + "\"";
@@ -2900,7 +2909,7 @@ namespace BRAROZO.X4D.DBManager
             }
             finally
             {
-                if (oNodeDGRaph != null)
+                if (oNodeDGRaph != null && Marshal.IsComObject(oNodeDGRaph))
                     Marshal.FinalReleaseComObject(oNodeDGRaph);
                 LogDebug(LOG_ENTERLEAVE, "GetCustomNodeXml", "leave");
             }
@@ -2942,6 +2951,8 @@ namespace BRAROZO.X4D.DBManager
         private bool _bBreak;
         private int _iCatVer;
         private const string csTraceName = "Worker";
+        // Debug level of the enter/leave lines, the same as Eval and Apply use in DCoreBase.
+        private const int LOG_ENTERLEAVE = 6;
         private const string _sPrefix = ".DBMgr-";
         internal const string GlbPar_ListenQueue = _sPrefix + "ListenQueue";
         internal const string GlbPar_Share = _sPrefix + "Share";

@@ -451,7 +451,7 @@ namespace BRAROZO.X4D.DBTools {
         // object goes away now rather than whenever the wrapper gets collected. Detach and
         // Disconnect must come before it, because after this call the wrapper can no longer be
         // used.
-        Marshal.FinalReleaseComObject(ctr);
+        if (Marshal.IsComObject(ctr)) Marshal.FinalReleaseComObject(ctr);
         ctr = null;
 
         // The double collect/wait pass finalizes wrappers left behind by the release above, then
@@ -597,7 +597,7 @@ namespace BRAROZO.X4D.DBTools {
         }
         // Feature flags are a bit mask, so any overlapping bit counts as supported. Passing a
         // combined value tests for "any of", not "all of".
-        return (_ctr.Connector.ConnectorFeatures&feature)!=0;
+        return ((EConnectorFeatures)_ctr.Connector.ConnectorFeatures & feature)!=0;
       }
       catch (System.Exception ex) {
         LogException(ex,"ConnectorFeatureExists",false);

@@ -213,6 +213,24 @@ namespace BRAROZO.X4D.DBTools
         {
             IntPtr ptr = IntPtr.Zero;
 
+            // Netapi32 exists on Windows only. Elsewhere the share is looked up where Windows keeps
+            // its share table: HKLM\SYSTEM\CurrentControlSet\Services\LanmanServer\Shares, one
+            // multi-string value per share with a "Path=<folder>" line.
+            if (Environment.OSVersion.Platform == PlatformID.Unix)
+            {
+                using (Microsoft.Win32.RegistryKey oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"SYSTEM\CurrentControlSet\Services\LanmanServer\Shares"))
+                {
+                    string[] asInfo = (oKey == null ? null : oKey.GetValue(sShare) as string[]) ?? new string[0];
+                    foreach (string sInfo in asInfo)
+                        if (sInfo.StartsWith("Path=", StringComparison.OrdinalIgnoreCase))
+                        {
+                            sLocal = sInfo.Substring(5);
+                            return Error.Success;
+                        }
+                    return Error.NetNameNotFound;
+                }
+            }
+
             try
             {
                 Error eRes = (Error)NetShareGetInfo(sServer, sShare, 2, ref ptr);

@@ -1,0 +1,179 @@
+// Stand-in for the capture engine's DCat interop (Zendelor.DCat.Interop): the interpreter's commands of the master-data
+// compiler package "dbm" (Cat-DB-1), which the DB manager drives: source tables are CSV files <table>.csv (first line the
+// column names, separated by ';', ',' or tab) in the source path; they compile into <destpath>/Database.xml, the file format
+// Database.Init loads.
+using System;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Text;
+using System.Xml.Linq;
+
+namespace Zendelor.DCat.Interop
+{
+    public partial class Interp
+    {
+        private readonly Dictionary<string, string> vars = new Dictionary<string, string>();
+        private readonly HashSet<string> packages = new HashSet<string>();
+        private readonly Dictionary<string, string> paths = new Dictionary<string, string>();
+        private List<string[]> layout = new List<string[]>();
+        private string srcDb;
+
+        /// <summary>Runs one command line; 0 on success with the answer in Result, 1 with the error text in Result.</summary>
+        private int EvalCommand(string script)
+        {
+            try { Result = Command(Words(script)); return 0; }
+            catch (Exception e) { Result = "ERROR: " + e.Message; return 1; }
+        }
+
+        private string Command(List<string> w)
+        {
+            if (w.Count == 0) return "";
+            string cmd = w[0];
+            if (cmd == "set")
+            {
+                if (w.Count > 2) vars[w[1]] = w[2];
+                string v;
+                if (!vars.TryGetValue(w[1], out v)) throw new ArgumentException("can't read \"" + w[1] + "\": no such variable");
+                return v;
+            }
+            if (cmd == "cat_version") return typeof(Interp).Assembly.GetName().Version.ToString();
+            if (cmd == "cat_package")
+            {
+                if (w[1] != "dbm") throw new ArgumentException("can't find package " + w[1]);
+                packages.Add(w[1]);
+                return "";
+            }
+            if (cmd == srcDb && w.Count > 1 && w[1] == "delete") { srcDb = null; return ""; }
+            if (!cmd.StartsWith("dbm_") || !packages.Contains("dbm")) throw new ArgumentException("invalid command name \"" + cmd + "\"");
+            switch (cmd)
+            {
+                case "dbm_set_sourcepath": case "dbm_set_destpath": case "dbm_set_tmppath":
+                    paths[cmd.Substring(8, cmd.Length - 12)] = w[1];
+                    return "";
+                case "dbm_create_src_db":
+                    if (!Directory.Exists(Path_("source"))) throw new DirectoryNotFoundException("source path " + Path_("source") + " not found");
+                    srcDb = "db";
+                    return srcDb;
+                case "dbm_check_src":
+                    layout = Split(w[1]).Select(t => Split(t).ToArray()).ToList();
+                    foreach (string[] t in layout)
+                    {
+                        string[] head = Csv.Header(Csv.File(Path_("source"), t[0]));
+                        var missing = t.Skip(1).Where(c => !head.Contains(c, StringComparer.OrdinalIgnoreCase)).ToList();
+                        if (missing.Count > 0) throw new ArgumentException("table " + t[0] + " lacks the columns " + string.Join(" ", missing));
+                    }
+                    return "";
+                case "dbm_run_update":
+                    if (w[1] != srcDb) throw new ArgumentException("invalid source database " + w[1]);
+                    return RunUpdate(w.Count > 2 && w[2] == "1");
+            }
+            throw new ArgumentException("invalid command name \"" + cmd + "\"");
+        }
+
+        private string Path_(string which)
+        {
+            string p;
+            if (!paths.TryGetValue(which, out p) || p == "") throw new ArgumentException(which + " path not set");
+            return p;
+        }
+
+        /// <summary>Compiles every table of the checked layout when one of its CSV files is newer than the output (or on rebuild).</summary>
+        private string RunUpdate(bool rebuild)
+        {
+            string dst = Path_("dest");
+            Directory.CreateDirectory(dst);
+            Directory.CreateDirectory(Path_("tmp"));
+            string outFile = Path.Combine(dst, "Database.xml");
+            DateTime built = File.Exists(outFile) ? File.GetLastWriteTimeUtc(outFile) : DateTime.MinValue;
+            if (!rebuild && layout.All(t => File.GetLastWriteTimeUtc(Csv.File(Path_("source"), t[0])) <= built))
+                return "no table changed";
+            var db = new XElement("Database");
+            var summary = new List<string>();
+            foreach (string[] t in layout)
+            {
+                int errors;
+                db.Add(Csv.Compile(Csv.File(Path_("source"), t[0]), t[0], t.Skip(1).ToArray(), out errors));
+                summary.Add(errors > 0 ? string.Format("{0} ({1} errors)", t[0], errors) : t[0]);
+            }
+            string tmp = Path.Combine(Path_("tmp"), "Database.xml");
+            db.Save(tmp);
+            if (File.Exists(outFile)) File.Delete(outFile);
+            File.Move(tmp, outFile);
+            vars["dbm_globals(summary)"] = string.Join(" ", summary);
+            return "updated tables: " + string.Join(" ", layout.Select(t => t[0]));
+        }
+
+        /// <summary>Words of a command line: blanks separate, braces group, a backslash escapes the next character.</summary>
+        private static List<string> Words(string s)
+        {
+            var l = new List<string>();
+            int i = 0;
+            while (i < s.Length)
+            {
+                if (char.IsWhiteSpace(s[i])) { i++; continue; }
+                var b = new StringBuilder();
+                if (s[i] == '{')
+                {
+                    int depth = 1; i++;
+                    for (; i < s.Length && (depth > 1 || s[i] != '}'); i++) { if (s[i] == '{') depth++; else if (s[i] == '}') depth--; b.Append(s[i]); }
+                    i++;
+                }
+                else if (s[i] == '[')
+                {
+                    // [list a b ...] builds a list of its (braced) words
+                    int depth = 0, j = i;
+                    for (; j < s.Length; j++) { if (s[j] == '[') depth++; else if (s[j] == ']' && --depth == 0) break; }
+                    var inner = Words(s.Substring(i + 1, j - i - 1));
+                    if (inner.Count == 0 || inner[0] != "list") throw new ArgumentException("invalid command name \"" + (inner.Count > 0 ? inner[0] : "") + "\"");
+                    b.Append(string.Join(" ", inner.Skip(1).Select(x => "{" + x + "}")));
+                    i = j + 1;
+                }
+                else
+                    for (; i < s.Length && !char.IsWhiteSpace(s[i]); i++)
+                    {
+                        if (s[i] == '\\' && i + 1 < s.Length) { i++; b.Append(s[i] == 'n' ? '\n' : s[i] == 't' ? '\t' : s[i] == 'r' ? '\r' : s[i]); }
+                        else b.Append(s[i]);
+                    }
+                l.Add(b.ToString());
+            }
+            return l;
+        }
+    }
+
+    /// <summary>Master-data source tables as CSV files.</summary>
+    internal static class Csv
+    {
+        public static string File(string dir, string table)
+        {
+            string f = Path.Combine(dir, table + ".csv");
+            if (!System.IO.File.Exists(f)) throw new FileNotFoundException("missing source file for table " + table, f);
+            return f;
+        }
+
+        public static char Separator(string line) { return line.IndexOf(';') >= 0 ? ';' : line.IndexOf('\t') >= 0 ? '\t' : ','; }
+
+        public static string[] Header(string file)
+        {
+            string line = System.IO.File.ReadLines(file).FirstOrDefault() ?? "";
+            return line.Split(Separator(line)).Select(c => c.Trim()).ToArray();
+        }
+
+        /// <summary>The table as &lt;Table Name&gt;&lt;Row&gt;&lt;Col Name&gt;; a row whose field count differs from the header's is an error and left out.</summary>
+        public static XElement Compile(string file, string table, string[] columns, out int errors)
+        {
+            string[] lines = System.IO.File.ReadAllLines(file, Encoding.UTF8);
+            char sep = Separator(lines.Length > 0 ? lines[0] : "");
+            string[] head = Header(file);
+            var x = new XElement("Table", new XAttribute("Name", table));
+            errors = 0;
+            foreach (string line in lines.Skip(1).Where(l => l.Trim().Length > 0))
+            {
+                string[] f = line.Split(sep);
+                if (f.Length != head.Length) { errors++; continue; }
+                x.Add(new XElement("Row", columns.Select(c => new XElement("Col", new XAttribute("Name", c), f[Array.FindIndex(head, h => string.Equals(h, c, StringComparison.OrdinalIgnoreCase))]))));
+            }
+            return x;
+        }
+    }
+}
