@@ -19,8 +19,10 @@ public class DBManagerTests
     static readonly string Tmp = Path.Combine(Path.GetTempPath(), "dbm-tests-" + Guid.NewGuid().ToString("N"));
 
     // The registry (files under Mono) of this test run: the DBManager profiles, rooted by ZENDELOR_DCORE_ROOT.
+    // Everything of the run lies below Tmp, which goes when the run ends.
     static DBManagerTests()
     {
+        AppDomain.CurrentDomain.DomainUnload += (s, e) => { try { Directory.Delete(Tmp, true); } catch (IOException) { } };
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Path.Combine(Tmp, "registry"));
         foreach (string sProfile in new[] { "DBMgr_FS", "DBMgr_WOM" })
             using (RegistryKey k = Registry.LocalMachine.CreateSubKey(ProfileKey + sProfile))

@@ -215,7 +215,7 @@ namespace BRAROZO.X4D.DBTools
 
             // Netapi32 exists on Windows only. Elsewhere the share is looked up where Windows keeps
             // its share table: HKLM\SYSTEM\CurrentControlSet\Services\LanmanServer\Shares, one
-            // multi-string value per share with a "Path=<folder>" line.
+            // multi-string value per share with a "Path=<folder>" line (%VARIABLES% expanded).
             if (Environment.OSVersion.Platform == PlatformID.Unix)
             {
                 using (Microsoft.Win32.RegistryKey oKey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"SYSTEM\CurrentControlSet\Services\LanmanServer\Shares"))
@@ -224,7 +224,7 @@ namespace BRAROZO.X4D.DBTools
                     foreach (string sInfo in asInfo)
                         if (sInfo.StartsWith("Path=", StringComparison.OrdinalIgnoreCase))
                         {
-                            sLocal = sInfo.Substring(5);
+                            sLocal = Environment.ExpandEnvironmentVariables(sInfo.Substring(5));
                             return Error.Success;
                         }
                     return Error.NetNameNotFound;
