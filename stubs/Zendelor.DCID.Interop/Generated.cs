@@ -106,6 +106,8 @@ namespace Zendelor.DCID.Interop
         int Version { get; set; }
         DGraph get_CustomNode(string key);
         void set_CustomNode(string key, DGraph value);
+        /// <summary>The default member: baseConfig["name"] is the custom node.</summary>
+        DGraph this[string key] { get; set; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -125,6 +127,7 @@ namespace Zendelor.DCID.Interop
         public int Version { get { return Get<int>("Version"); } set { Set("Version", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
+        public DGraph this[string key] { get { return get_CustomNode(key); } set { set_CustomNode(key, value); } }
     }
 
     [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000006")]

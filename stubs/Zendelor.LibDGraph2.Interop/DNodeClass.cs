@@ -48,6 +48,8 @@ namespace Zendelor.LibDGraph2.Interop
             return -1;
         }
 
+        public string this[string sAttributeName] { get { return get_Attribute(sAttributeName); } set { set_Attribute(sAttributeName, value); } }
+
         public string get_Attribute(string sAttributeName)
         {
             int i = FindAttribute(sAttributeName);

@@ -23,6 +23,8 @@ namespace Zendelor.LibDGraph2.Interop
 
         string get_Attribute(string sAttributeName);
         void set_Attribute(string sAttributeName, string value);
+        /// <summary>The default member: node["name"] is the attribute.</summary>
+        string this[string sAttributeName] { get; set; }
         void GetAttributeByIndex(int Index, ref object vAttributeName, ref object vAttributeValue);
         void RemoveAttribute(string sName);
         void RemoveAllAttributes();
