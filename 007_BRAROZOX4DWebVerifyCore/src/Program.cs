@@ -77,11 +77,11 @@ namespace BRAROZO.X4D.WebVerify.Core
 
             public QueryParams(string uri) {
                 if (uri.Length > 0) {
-                    string param = uri.Substring(1);
+                    string param = uri.Substring(uri.IndexOf('?') + 1);
                     foreach (string item in param.Split('&')) {
                         var pair = item.Split('=');
                         string key = pair[0];
-                        string val = pair[1];
+                        string val = pair.Length > 1 ? pair[1] : "";
                         key = Uri.UnescapeDataString(key);
                         val = Uri.UnescapeDataString(val);
                         base[key] = val;
@@ -447,7 +447,7 @@ namespace BRAROZO.X4D.WebVerify.Core
                 byte[] data;
                 string mime;
 
-                new VerifyController.HelpController(VerifyController).GetHelpFile(path, out data, out mime);
+                VerifyController.HelpController.GetHelpFile(path, out data, out mime);
                 currentResponse.SetBLOB(data, mime);
 
             }
@@ -466,6 +466,7 @@ namespace BRAROZO.X4D.WebVerify.Core
 
 
         public void Disconnect() {
+            if (VerifyController.Platform == null) return; // never connected
 
             int connection = VerifyController.Platform.DCoreController.Connector.ConnectionHandle;
 

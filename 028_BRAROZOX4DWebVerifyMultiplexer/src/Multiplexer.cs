@@ -21,12 +21,14 @@ namespace BRAROZO.X4D.WebVerify.Multiplexer
     {
 
         static Regex regexConnId = new Regex(" Handle=\"([0-9]+)\"");
-        static string staticfilesdir = Path.GetFullPath(Path.GetDirectoryName(Assembly.GetExecutingAssembly().CodeBase.Substring(8).Replace("/", @"\")))+@"\";
+        static string staticfilesdir = Path.GetFullPath(Path.GetDirectoryName(new Uri(Assembly.GetExecutingAssembly().CodeBase).LocalPath)) + Path.DirectorySeparatorChar;
         public class WebVerifyConnectionEventArgs : EventArgs
         {
             public enum EState { 
                 Connected,
-                Disconnected
+                Disconnected,
+                Established = Connected,
+                Closed = Disconnected
             }
             public string MachineName { get; private set; }
             public int WomConnection { get; private set; }
@@ -627,7 +629,7 @@ namespace BRAROZO.X4D.WebVerify.Multiplexer
             string userLanguage = "en-US";
             if (qs.AllKeys.Contains("Lang")) {
                 userLanguage = qs["Lang"];
-            } else if (userLanguages.Count > 0) {
+            } else if (userLanguages != null && userLanguages.Count > 0) {
                 userLanguage = userLanguages[0];
             }
             return "uilanguage='" + HttpUtility.JavaScriptStringEncode(userLanguage) + "';";
@@ -710,9 +712,10 @@ namespace BRAROZO.X4D.WebVerify.Multiplexer
                         try
                         {
                             //static image redirection
-                            if (localfile.Contains(@"\img\"))
+                            string imgdir = Path.DirectorySeparatorChar + "img" + Path.DirectorySeparatorChar;
+                            if (localfile.Contains(imgdir))
                             {
-                                string redirectfilename = localfile.Replace(@"\img\", @"/img/" + webverifystyle + "/");
+                                string redirectfilename = localfile.Replace(imgdir, imgdir + webverifystyle + Path.DirectorySeparatorChar);
                                 if (File.Exists(redirectfilename)) {
                                     localfile = redirectfilename;
                                 }
@@ -777,7 +780,7 @@ namespace BRAROZO.X4D.WebVerify.Multiplexer
                                 int extconnId = -1;
                                 while (extconnId <= 1000000 || this._processes.ContainsKey(extconnId)) { extconnId = new Random().Next(); }
                                 result = System.Text.Encoding.UTF8.GetBytes(Encoding.UTF8.GetString(result).Replace("$$$", extconnId + ""));
-                                response.addHeader("Set-Cookie", "womconnid="+extconnId + ";" + "Max-Age:259200");
+                                response.addHeader("Set-Cookie", "womconnid="+extconnId + ";" + "Max-Age=259200");
                                 _processes[extconnId] = worker;
                                 worker.Exited += (e,l) => {
                                     _processes.Remove(extconnId);
@@ -933,7 +936,7 @@ namespace BRAROZO.X4D.WebVerify.Multiplexer
         public static long getParameterFromUrlAsInteger(string url, string paramname, long defaultValue = -1) {
             string rt = getParameterFromUrl(url, paramname);
             long wom_connection = defaultValue;
-            Int64.TryParse(rt, out wom_connection);
+            if (!Int64.TryParse(rt, out wom_connection)) wom_connection = defaultValue;
             return wom_connection;
         }
 

@@ -1,10 +1,10 @@
 using System;
 using System.Linq;
 using System.Net;
-using BRAROZO.ALRITO.WebVerify.Multiplexer;
-using BRAROZO.ALRITO.WebVerify.Core.Controller;
+using BRAROZO.X4D.WebVerify.Multiplexer;
+using BRAROZO.X4D.WebVerify.Core.Controller;
 
-namespace BRAROZO.ALRITO.WebVerify.Standalone
+namespace BRAROZO.X4D.WebVerify.Standalone
 {
     public class Program
     {

@@ -24,7 +24,7 @@ namespace Zendelor.DCat.Interop
     public static class DatabaseLookups
     {
         static Database Db(IDatabase db) { var d = db as Database; if (d == null) throw new NotSupportedException(db.GetType().Name + " offers no table lookups"); return d; }
-        public static object FullMatch(this IDatabase db, string table, object columns, object values, int flags, int maxnumber) { return Db(db).FullMatch(table, columns, values, flags, maxnumber); }
+        public static object FullMatch(this IDatabase db, string table, object columns, object values, object flags, int maxnumber) { return Db(db).FullMatch(table, columns, values, flags, maxnumber); }
         public static object MatchEntries(this IDatabase db, string table, object columns, object values) { return Db(db).MatchEntries(table, columns, values); }
         public static string Select(this IDatabase db, string table, string column, int rawid) { return Db(db).Select(table, column, rawid); }
     }
@@ -153,8 +153,8 @@ namespace Zendelor.DCat.Interop
         }
         public int CheckEntry(string table, string column, string value) { return ((object[])MatchEntry(table, column, value)).Length > 0 ? 1 : 0; }
         public int CheckEntries(string table, object columns, object values) { return ((object[])MatchEntries(table, columns, values)).Length > 0 ? 1 : 0; }
-        /// <summary>Rows whose columns contain the values (case-insensitive), at most maxnumber (0: all).</summary>
-        public object FullMatch(string table, object columns, object values, int flags, int maxnumber)
+        /// <summary>Rows whose columns contain the values (case-insensitive), at most maxnumber (0: all); the search modes (flags, one per column) are not told apart.</summary>
+        public object FullMatch(string table, object columns, object values, object flags, int maxnumber)
         {
             string[] c = Strings(columns), v = Strings(values);
             var t = Rows(table);
@@ -162,7 +162,7 @@ namespace Zendelor.DCat.Interop
             if (maxnumber > 0) hits = hits.Take(maxnumber);
             return hits.Cast<object>().ToArray();
         }
-        public int CheckSlowFullMatch(string table, object columns, object values, int flags, int maxnumber) { return ((object[])FullMatch(table, columns, values, flags, maxnumber)).Length > 0 ? 1 : 0; }
+        public int CheckSlowFullMatch(string table, object columns, object values, object flags, int maxnumber) { return ((object[])FullMatch(table, columns, values, flags, maxnumber)).Length > 0 ? 1 : 0; }
         public object Completions(string table, string column, string value, int maxnumber)
         {
             var r = Rows(table).Select(x => Cell(x, column)).Where(s => s.StartsWith(value ?? "", StringComparison.OrdinalIgnoreCase)).Distinct();

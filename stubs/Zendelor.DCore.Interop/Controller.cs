@@ -285,7 +285,7 @@ namespace Zendelor.DCore.Interop
 
         public DGraph GetJobList(object Filter) { return GetJobListByFilter(Filter, null, 0); }
 
-        /// <summary>The waiting jobs of the input queue as a DGraph: Job nodes with Id, DocId, Name, Priority, Command and user properties.</summary>
+        /// <summary>The waiting jobs of the input queue as a DGraph: Job nodes with the attribute Id and the children Id, DocId, Name, Priority, Command and user properties.</summary>
         public DGraph GetJobListByFilter(object Filter, object Sort, int MaxCount)
         {
             CheckConnected();
@@ -297,6 +297,7 @@ namespace Zendelor.DCore.Interop
                 var doc = DocStore.Load(this, -1, job.DocId, false);
                 if (doc == null || !Filters.Match(doc, Filter)) continue;
                 DNode jn = g.Root.CreateChild("Job");
+                jn.set_Attribute("Id", job.Id);
                 jn.CreateChild("Id").SetValueString(job.Id);
                 jn.CreateChild("DocId").SetValueString(doc.Id);
                 jn.CreateChild("Name").SetValueString(doc.Name ?? "");

@@ -48,7 +48,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Common
         /// </summary>
         /// <param name="ctr">Instance of the DCore controller.</param>
         /// <returns>Returns the license values of the dverify configuration in a dictionary.</returns>
-        public static Dictionary<string, Int32> GetLicense(Controller ctr)
+        public static Dictionary<string, Int32> GetLicense(Zendelor.DCore.Interop.Controller ctr)
         {
             Dictionary<string, Int32> returnValues = new Dictionary<string, Int32>();
 

@@ -128,7 +128,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                     }
                     else
                     {
-                        var localAppData = $@"{Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location)}\Verify.dgr";
+                        var localAppData = Path.Combine(Path.GetDirectoryName(System.Reflection.Assembly.GetEntryAssembly().Location), "Verify.dgr");
                         if (File.Exists(localAppData))
                         {
                             Logger.Instance.LogDebug("Configuration file found");

@@ -67,7 +67,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                                 "WebVerify", // Folder where Anywhere can find the configuration files
   
                                 _rootDirectory, // Specify the RootDirectory where Anywhere can find the online help files 
-                                @"C:\ProgramData\Zendelor\DocumentationCache" // Specify the DocumentationCache, where Anywhere will decompress documents temporarily. This also specifies 
+                                System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Zendelor", "DocumentationCache") // Specify the DocumentationCache, where Anywhere will decompress documents temporarily. This also specifies 
                                                // the PATH to be used in the web interface
                             );
                         }
@@ -231,8 +231,8 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 {
                     // Resolving both paths in full before the prefix check keeps ".." segments
                     // from reaching files outside the root.
-                    string combined = Path.GetFullPath(_rootDirectory + @"\" + path);
-                    string rootPrefix = Path.GetFullPath(_rootDirectory).TrimEnd('\\') + @"\";
+                    string combined = Path.GetFullPath(Path.Combine(_rootDirectory, path.TrimStart('/', '\\')));
+                    string rootPrefix = Path.GetFullPath(_rootDirectory).TrimEnd(Path.DirectorySeparatorChar) + Path.DirectorySeparatorChar;
                     //just to be sure:
                     if (combined.StartsWith(rootPrefix, StringComparison.OrdinalIgnoreCase))
                     {

@@ -37,7 +37,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
         /// </summary>
         private Logger()
         {
-            string outpath = Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + @"\BRAROZOJalnevo\WebVerify\";
+            string outpath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "BRAROZOJalnevo", "WebVerify") + Path.DirectorySeparatorChar;
 
             // Get log-path from Registry
 
@@ -48,7 +48,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 _logRootDir = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("SOFTWARE\\Zendelor\\Jalnevo\\DCore").GetValue("DefaultLogDir").ToString();
                 var dir1 = _logRootDir;
                 if (Directory.Exists(dir1))
-                    outpath = dir1 + @"\WebVerify\";
+                    outpath = Path.Combine(dir1, "WebVerify") + Path.DirectorySeparatorChar;
             }
             catch (Exception)
             {
@@ -64,7 +64,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                     var dir2 = _logRootDir;
 
                     if (Directory.Exists(dir2))
-                        outpath = dir2 + @"\WebVerify\";
+                        outpath = Path.Combine(dir2, "WebVerify") + Path.DirectorySeparatorChar;
                 }
                 catch (Exception)
                 {
@@ -227,7 +227,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
               v.Close();
         }
 
-        public interface TimeMeasurement { void Stop(); }
+        public interface TimeMeasurement : IDisposable { void Stop(); }
 
         private class TimeMeasurementImpl : TimeMeasurement
         {
@@ -249,6 +249,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 var caller = new System.Diagnostics.StackTrace().GetFrame(1).GetMethod().DeclaringType.Name + "." + new System.Diagnostics.StackTrace().GetFrame(1).GetMethod().Name;
                 Logger.Instance._Log(((_printCaller ? caller : "") + (string.IsNullOrEmpty(_desc) ? "" : "; " + _desc) + ": ").PadRight(65) + (tnow - _t).TotalMilliseconds + "ms", Logger.Severity.INFO, "  T");
             }
+            public void Dispose() { Stop(); }
         }
 
         public TimeMeasurement StartTimeMeasurement(string desc = null, bool printCaller = true)

@@ -9,6 +9,9 @@ using Zendelor.DCID.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.Verify.Interop;
 using Zendelor.DRecoResult.Interop;
+using Document = Zendelor.DCore.Interop.Document;
+using IRegion = Zendelor.DRID.Interop.IRegion;
+using ERegionType = Zendelor.DRID.Interop.ERegionType;
 using BRAROZO.X4D.WebVerify.Core.Scripting;
 using BRAROZO.X4D.WebVerify.Core.Data;
 using System.Threading;
@@ -159,12 +162,12 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             // The packaged profile list is read first. Any failure, including a missing file,
             // falls back to enumerating Verify profiles in the registry.
             string rootPath = System.Environment.GetFolderPath(System.Environment.SpecialFolder.CommonApplicationData);
-            rootPath += @"\Zendelor\Verify\Verify_profiles.zip";
+            rootPath = Path.Combine(rootPath, "Zendelor", "Verify", "Verify_profiles.zip");
             try
             {
-                XmlElement profileElem = CurrentResponse.CreateXMLElement("ProfileList");
                 IDGraph dg = new DGraphClass();
                 dg.LoadFromFile(rootPath);
+                XmlElement profileElem = CurrentResponse.CreateXMLElement("ProfileList");
                 foreach(IDNode dn in dg.Root.Children)
                 {
                     DNode dd = dn.GetDescendant("DisplayName");
@@ -197,7 +200,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                             // Only subkeys whose combined path contains "Verify" are listed. The
                             // DisplayName value is used when present; otherwise the subkey name is
                             // shown.
-                            if (tmpPath.Contains("Verify"))
+                            if (tmpPath.IndexOf("Verify", StringComparison.OrdinalIgnoreCase) >= 0) // Mono's registry keeps key names in lower case
                             {
                                 XmlElement profileEnElem = CurrentResponse.CreateXMLElement("Profile", profileElem);
 
@@ -220,7 +223,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                                 }
 
 
-                                profileEnElem.SetAttribute("Name", subKeyStr);
+                                profileEnElem.SetAttribute("Name", keyStr + "\\" + subKeyStr); // role\profile, as Attach and CheckFSLock read it below Profiles
                                 profileEnElem.SetAttribute("DisplayName", displayName);
                             }
                         }
@@ -673,7 +676,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             Platform.Invoke(()=> {
                 if (!JobController.HasNoJob)
                 {
-                    JobController.CancelJob();
+                    JobController.CancelJob(null);
                 }
             });
             Platform.Disconnect();

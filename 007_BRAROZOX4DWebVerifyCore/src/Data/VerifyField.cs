@@ -3,6 +3,8 @@ using Zendelor.DCID.Interop;
 using Zendelor.DCore.Interop;
 using Zendelor.DRecoResult.Interop;
 using Zendelor.DRID.Interop;
+using IRegion = Zendelor.DRID.Interop.IRegion;
+using IControl = BRAROZO.X4D.WebVerify.Core.InterfaceImpl.IControl;
 using Zendelor.LibDGraph2.Interop;
 using System;
 using System.Collections;
@@ -12,8 +14,6 @@ using BRAROZO.X4D.WebVerify.Core.InterfaceImpl;
 using BRAROZO.X4D.WebVerify.Core.Controller;
 using System.Drawing;
 using BRAROZO.X4D.WebVerify.Core.Common;
-using BRAROZO.X4D.WebVerify.Core.Data.BBox;
-using BRAROZO.X4D.WebVerify.Core.Common.Dictionary;
 
 namespace BRAROZO.X4D.WebVerify.Core.Data
 {

@@ -301,7 +301,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                     }
                     // The field state is returned even when there is no editable current field, as
                     // long as snippet mode is off.
-                    parentDocument.GetResult(CurrentResponse);
+                    parentDocument.GetResult(CurrentResponse, false);
                 }
             });
         }
@@ -351,7 +351,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                             PeekFieldAndApplyValues(x, y, ctrlKey, retValue, parentDocument);
                         }
 
-                        parentDocument.GetResult(CurrentResponse);
+                        parentDocument.GetResult(CurrentResponse, false);
 
                         _verifyController.JobController.GetCurrentSuperDocsState(CurrentResponse, parentDocument);
                     }

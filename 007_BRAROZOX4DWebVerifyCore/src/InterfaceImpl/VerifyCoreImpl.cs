@@ -9,6 +9,8 @@ using Zendelor.WOM.Interop;
 using Zendelor.LibDGraph2.Interop;
 using System.Collections.Generic;
 using Zendelor.DRID.Interop;
+using IRegion = Zendelor.DRID.Interop.IRegion;
+using Document = Zendelor.DCore.Interop.Document;
 
 namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
 {

@@ -35,6 +35,6 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
         //---------------------------------------------------------------------------
         public string Text { get; set; }
         //---------------------------------------------------------------------------
-        public IRect BoundingBox { get; set; }
+        public Zendelor.DRID.Interop.IRect BoundingBox { get; set; }
     }
 }

@@ -1,13 +1,12 @@
 using Zendelor.DRID.Interop;
 using Zendelor.Verify.Interop;
-using BRAROZO.ALRITO.WebVerify.Core.Controller;
-using BRAROZO.ALRITO.WebVerify.Core.Data;
-using BRAROZO.ALRITO.WebVerify.Core.Interfaces;
+using BRAROZO.X4D.WebVerify.Core.Controller;
+using BRAROZO.X4D.WebVerify.Core.Data;
 using System;
 using System.Collections;
 using System.Collections.Generic;
 
-namespace BRAROZO.ALRITO.WebVerify.Core.InterfaceImpl
+namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
 {
     /// <summary>
     /// Edit view exposed to scripts. It holds the controls created for verify fields, in insertion

@@ -1,13 +1,12 @@
 using Zendelor.Verify.Interop;
-using BRAROZO.ALRITO.WebVerify.Core.Data;
-using BRAROZO.ALRITO.WebVerify.Core.Interfaces;
+using BRAROZO.X4D.WebVerify.Core.Data;
 using System;
 using System.Runtime.InteropServices;
-using BRAROZO.ALRITO.WebVerify.Core.Controller;
+using BRAROZO.X4D.WebVerify.Core.Controller;
 using Zendelor.DCore.Interop;
 using Zendelor.DRecoResult.Interop;
 
-namespace BRAROZO.ALRITO.WebVerify.Core.InterfaceImpl
+namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
 {
     /// <summary>
     /// Rectangle handed to scripts. It is a remotable reference, so scripts see changes made to its

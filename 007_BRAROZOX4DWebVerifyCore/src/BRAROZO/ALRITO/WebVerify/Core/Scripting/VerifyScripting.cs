@@ -2,14 +2,14 @@ using Zendelor.DCore.Interop;
 using Zendelor.DRecoResult.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.Verify.Interop;
-using BRAROZO.ALRITO.WebVerify.Core.Controller;
-using BRAROZO.ALRITO.WebVerify.Core.Data;
-using BRAROZO.ALRITO.WebVerify.Core.InterfaceImpl;
+using BRAROZO.X4D.WebVerify.Core.Controller;
+using BRAROZO.X4D.WebVerify.Core.Data;
+using BRAROZO.X4D.WebVerify.Core.InterfaceImpl;
 using System;
 using System.Collections.Generic;
 using System.Linq;
 
-namespace BRAROZO.ALRITO.WebVerify.Core.Scripting
+namespace BRAROZO.X4D.WebVerify.Core.Scripting
 {
     public class VerifyScripting
     {
@@ -354,7 +354,7 @@ namespace BRAROZO.ALRITO.WebVerify.Core.Scripting
                                             var tableField = _verifyController.CurrentDocument.GetFieldByName(currentTableFieldName);
                                             // A group index of -1 means no group was current, and
                                             // group 0 is used instead.
-                                            _verifyController.CurrentDocument.SetCurrentFieldGroup(groupIndex == -1 ? 0 : groupIndex);
+                                            _verifyController.CurrentDocument.SetCurrentFieldGroup(groupIndex == -1 ? 0 : groupIndex, false);
                                             // If the table now has no rows, no cell is selected.
                                             // If rows were deleted, the row is clamped to the last
                                             // one. For example, row 5 in a table now holding 3
@@ -370,13 +370,13 @@ namespace BRAROZO.ALRITO.WebVerify.Core.Scripting
                                         }
                                         else
                                         {
-                                            _verifyController.CurrentDocument.SetCurrentFieldGroup(groupIndex == -1 ? 0 : groupIndex);
+                                            _verifyController.CurrentDocument.SetCurrentFieldGroup(groupIndex == -1 ? 0 : groupIndex, false);
                                             _verifyController.CurrentDocument.SetCurrentField(currentFieldName);
                                         }
                                     }
                                     else
                                     {
-                                        _verifyController.CurrentDocument.SetCurrentFieldGroup(groupIndex == -1 ? 0 : groupIndex, selectFirstField: true);
+                                        _verifyController.CurrentDocument.SetCurrentFieldGroup(groupIndex == -1 ? 0 : groupIndex, setFocusToFirstField: true);
                                     }
 
                                     // The page is restored by the id captured before the rebuild.

@@ -1,0 +1,201 @@
+using System;
+using System.IO;
+using System.Security;
+using System.Text;
+using System.Xml;
+using BRAROZO.X4D.WebVerify.Core;
+using Xunit;
+
+/// <summary>A Verify profile of its own in Mono's file registry, set before anything reads the registry.</summary>
+public class CoreFixture : IDisposable
+{
+    public readonly string Registry = Path.Combine(Path.GetTempPath(), "wvcore_" + Guid.NewGuid().ToString("N"));
+    public const string Profile = @"Verify\Verify_Core";
+
+    public CoreFixture()
+    {
+        string key = Path.Combine(Registry, "LocalMachine", "software", "zendelor", "jalnevo", "dcore", "profiles", "verify", "verify_core");
+        Values(key, "Connector", "ConnectorFS.Connector");
+        Values(Path.Combine(key, "connectorprofile"), "Root", Path.Combine(Registry, "root"), "Queue", "QVerify");
+        Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Registry);
+
+        // What the profile's administrator sets up: an (empty) component configuration and the help folder.
+        Directory.CreateDirectory(Path.Combine(Help, "css"));
+        File.WriteAllText(Path.Combine(Help, "css", "help.css"), "body{}");
+        File.WriteAllText(Path.Combine(Registry, "secret.css"), "no");
+        var c = new Zendelor.DCore.Interop.ControllerClass();
+        c.Attach(Profile);
+        c.Connect();
+        c.Config.SetGlobalParameter(".OnlineHelp-Path", Help);
+        var cfg = new Zendelor.LibDGraph2.Interop.DGraphClass();
+        cfg.Root.CreateDescendant("Keys");
+        c.Config.SetLocalConfigData(cfg.SaveToBinaryBuffer());
+        c.Disconnect();
+    }
+
+    public string Help { get { return Path.Combine(Registry, "help"); } }
+
+    static void Values(string dir, params string[] nv)
+    {
+        Directory.CreateDirectory(dir);
+        string xml = "<values>";
+        for (int i = 0; i < nv.Length; i += 2) xml += "<value name=\"" + nv[i] + "\" type=\"string\">" + SecurityElement.Escape(nv[i + 1]) + "</value>";
+        File.WriteAllText(Path.Combine(dir, "values.xml"), xml + "</values>");
+    }
+
+    public void Dispose() { try { Directory.Delete(Registry, true); } catch (Exception) { } }
+}
+
+// The worker's command interpreter (007 Program.InvokeMethod), in process.
+public class CoreTests : IClassFixture<CoreFixture>
+{
+    readonly CoreFixture fx;
+    public CoreTests(CoreFixture fx) { this.fx = fx; }
+
+    static XmlDocument Xml(Response r) { var d = new XmlDocument(); d.LoadXml(Encoding.UTF8.GetString(r.GetBlob())); return d; }
+    static string Attr(XmlDocument d, string xpath, string name) { return ((XmlElement)d.SelectSingleNode(xpath)).GetAttribute(name); }
+
+    [Fact] // the whole request URI, as 028 hands it on, keeps its first parameter; an item without '=' is empty
+    public void QueryParamsKeepFirstParameter()
+    {
+        var q = new Program.QueryParams("Connect?Profile=P%201&Lang=de-DE&Flag");
+        Assert.Equal("P 1", q["Profile"]);
+        Assert.Equal("de-DE", q["Lang"]);
+        Assert.Equal("", q["Flag"]);
+    }
+
+    [Fact] // UI strings from Strings.resx, English for a language without its own texts
+    public void UiStrings()
+    {
+        var d = Xml(new Program().InvokeMethod("GetUiStrings?Lang=de-DE"));
+        Assert.Equal("Cancel&Unlock", Attr(d, "/Root/I18N/Strings/String[@Key='MenuFileCanceljob']", "Value"));
+        Assert.Equal("de-DE", Attr(d, "/Root/I18N/Language", "LangName"));
+    }
+
+    [Fact] // job 7: the client event channel: an event fired on the server, fetched by its id; no id, no events
+    public void ClientEvents()
+    {
+        var p = new Program();
+        p.InvokeMethod("PushNoOp");
+        Assert.Equal("NoOp", Attr(Xml(p.InvokeMethod("GetEvents?EventId=1")), "/Root/Event", "EventName"));
+        Assert.Throws<Exception>(() => p.InvokeMethod("GetEvents"));
+    }
+
+    Program Connect()
+    {
+        var p = new Program();
+        var conn = Xml(p.InvokeMethod("Connect?Profile=" + Uri.EscapeDataString(CoreFixture.Profile) + "&Lang=en-US"));
+        Assert.Equal("$$$", Attr(conn, "/Root/Connection", "ExternalHandle"));
+        return p;
+    }
+
+    [Fact] // job 15: after connecting, the configuration carries the default menus and shortcuts
+    public void MenusAfterConnect()
+    {
+        var p = Connect();
+        p.InvokeMethod("AfterConnect");
+        var cfg = Xml(p.InvokeMethod("GetConfiguration"));
+        Assert.Equal("Finish &Deliver", Attr(cfg, "//Menu[@Command='SAVE_JOB']", "DisplayName"));
+        p.InvokeMethod("Disconnect");
+        Assert.True(p.IsDisconnected);
+    }
+
+    [Fact] // job 16: help files come from the folder the global parameter .OnlineHelp-Path names, never from outside it
+    public void HelpFiles()
+    {
+        var p = Connect();
+        var r = p.InvokeMethod("GetHelpFile?Path=" + Uri.EscapeDataString("/css/help.css"));
+        Assert.Equal("text/css", r.ContentType);
+        Assert.Equal("body{}", Encoding.UTF8.GetString(r.GetBlob()));
+        Assert.Empty(p.InvokeMethod("GetHelpFile?Path=" + Uri.EscapeDataString("/../secret.css")).GetBlob());
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 13: the document classes of the profile's project a document can be given
+    public void DocumentClasses()
+    {
+        var p = Connect();
+        Assert.NotNull(Xml(p.InvokeMethod("GetDocumentList")).SelectSingleNode("/Root/Documents"));
+        p.InvokeMethod("Disconnect");
+    }
+
+    /// <summary>
+    /// A connected worker with a job of one document and one page loaded, as GetJob leaves it once its licence check
+    /// has passed: the stand-in grants no licence, so the test does GetJob's steps before and after the check itself.
+    /// </summary>
+    Program BehindLicenceCheck(out Zendelor.DCore.Interop.SuperDoc doc, out Zendelor.DCore.Interop.SuperDoc page)
+    {
+        var c = new Zendelor.DCore.Interop.ControllerClass();
+        c.Attach(CoreFixture.Profile);
+        c.Connect();
+        var batch = c.CreateSuperDoc();
+        doc = batch.CreateChild();
+        page = doc.CreateChild();
+        var bmp = new System.Drawing.Bitmap(40, 20);
+        var png = new MemoryStream();
+        bmp.Save(png, System.Drawing.Imaging.ImageFormat.Png);
+        ((Zendelor.DCore.Interop.Sheet)page.ClassData).FrontPage.set_Image(Zendelor.DCore.Interop.EImageTag.vScanImage, png.ToArray());
+        c.SendJob("QVerify", batch, 0);
+        c.Disconnect();
+
+        var p = Connect();
+        var vc = (BRAROZO.X4D.WebVerify.Core.Controller.VerifyController)typeof(Program)
+            .GetField("VerifyController", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(p);
+        var batchId = new System.Collections.Hashtable { { "Id", batch.Id } };
+        vc.Platform.Invoke(() => Assert.True(vc.Platform.DCoreController.GetJobByFilter(batchId)));
+        vc.JobController.HasNoJob = false;
+        return p;
+    }
+
+    [Fact] // job 14 (behind the licence check): hide a document with a comment
+    public void UnitModeHideDocument()
+    {
+        Zendelor.DCore.Interop.SuperDoc doc, page;
+        var p = BehindLicenceCheck(out doc, out page);
+        var tree = Xml(p.InvokeMethod("DeleteDocument?DocId=" + doc.Id + "&Comment=blurred"));
+        var node = (XmlElement)tree.SelectSingleNode("//SuperDoc[@Id='" + doc.Id + "']");
+        Assert.Equal(((int)Zendelor.DCore.Interop.EDocState.edsIgnore).ToString(), node.GetAttribute("State"));
+        Assert.Equal("blurred", node.GetAttribute("VerifyComment"));
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 10 (behind the licence check): the page image as PNG, and a tile of it scaled to the asked size
+    public void PageImageAndTile()
+    {
+        Zendelor.DCore.Interop.SuperDoc doc, page;
+        var p = BehindLicenceCheck(out doc, out page);
+        var r = p.InvokeMethod("GetImage?DocId=" + page.Id + "&ImageSource=ScanImage");
+        Assert.Equal("image/png", r.ContentType);
+        using (var img = System.Drawing.Image.FromStream(new MemoryStream(r.GetBlob())))
+            Assert.Equal(new System.Drawing.Size(40, 20), img.Size);
+        r = p.InvokeMethod("GetImageTile?PageId=" + page.Id + "&ImageSource=ScanImage&SourceX1=0&SourceY1=0&SourceX2=40&SourceY2=20&TargetWidth=20&TargetHeight=10");
+        using (var img = System.Drawing.Image.FromStream(new MemoryStream(r.GetBlob())))
+            Assert.Equal(new System.Drawing.Size(20, 10), img.Size);
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 10: a page image kept as TIFF turns by a quarter (width and height swap)
+    public void RotateStoredImage()
+    {
+        byte[] tiff;
+        using (var bmp = new System.Drawing.Bitmap(40, 20))
+            tiff = BRAROZO.X4D.WebVerify.Core.Common.ImageProcessing.Instance.ImageToTiff(bmp);
+        byte[] turned = BRAROZO.X4D.WebVerify.Core.Common.ImageProcessing.Instance.RotateTiffImage(tiff, BRAROZO.X4D.WebVerify.Core.Common.ImageProcessing.RotationAngle.RightViaCW);
+        using (var img = System.Drawing.Image.FromStream(new MemoryStream(turned)))
+            Assert.Equal(new System.Drawing.Size(20, 40), img.Size);
+    }
+
+    [Fact]
+    public void UnknownCommandIsRefused()
+    {
+        Assert.Throws<InvalidDataException>(() => new Program().InvokeMethod("NoSuchCommand?x=1"));
+    }
+
+    [Fact] // a worker that never connected disconnects without an error
+    public void DisconnectWithoutConnection()
+    {
+        var p = new Program();
+        p.Disconnect();
+        Assert.True(p.InvokeMethod("Disconnect").IsTerminationFlagged);
+    }
+}
