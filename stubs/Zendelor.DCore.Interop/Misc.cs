@@ -24,9 +24,10 @@ namespace Zendelor.DCore.Interop
         /// <summary>A document tree passes when no document in it carries an error state.</summary>
         public bool EvaluateDocTree(SuperDoc SuperDoc) { return SuperDoc.ErrorState == EErrorState.crNoError && SuperDoc.children.All(c => EvaluateDocTree(c)); }
         public bool EvaluateAscendingTree(SuperDoc SuperDoc) { for (_SuperDoc d = SuperDoc; d != null; d = d.Parent) if (d.ErrorState != EErrorState.crNoError) return false; return true; }
+        /// <summary>Puts the document at the given state, below or above its own (a restored or re-split document goes back to neutral).</summary>
         public void PromoteDocState(SuperDoc SuperDoc, EDocState MaxState, EErrorState ErrorState, string ErrorDescription)
         {
-            if (SuperDoc.State < MaxState) SuperDoc.State = MaxState;
+            SuperDoc.State = MaxState;
             SuperDoc.ErrorState = ErrorState;
             SuperDoc.ErrorDescription = ErrorDescription;
         }

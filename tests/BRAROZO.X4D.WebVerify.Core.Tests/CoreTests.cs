@@ -15,7 +15,7 @@ public class CoreFixture : IDisposable
     public CoreFixture()
     {
         string key = Path.Combine(Registry, "LocalMachine", "software", "zendelor", "jalnevo", "dcore", "profiles", "verify", "verify_core");
-        Values(key, "Connector", "ConnectorFS.Connector");
+        Values(key, "Connector", "ConnectorFS.Connector", "DocLevelCount", "4"); // batch, folder, document, page
         Values(Path.Combine(key, "connectorprofile"), "Root", Path.Combine(Registry, "root"), "Queue", "QVerify");
         Environment.SetEnvironmentVariable("MONO_REGISTRY_PATH", Registry);
 
@@ -30,7 +30,25 @@ public class CoreFixture : IDisposable
         var cfg = new Zendelor.LibDGraph2.Interop.DGraphClass();
         cfg.Root.CreateDescendant("Keys");
         c.Config.SetLocalConfigData(cfg.SaveToBinaryBuffer());
+
+        // The project: document class Invoice, whose one verify group shows the field Vendor.
+        var cid = new Zendelor.DCID.Interop.CIDClass();
+        cid.RegionTemplates.Create("Vendor", Zendelor.DCID.Interop.ERegionType.ciWord);
+        var groups = cid.Documents.Create("Invoice", "").VerifyParameter.Groups;
+        var group = groups[groups.Create("Main", -1)];
+        group.FormatString = "Vendor";
+        group.Fields.Create("Vendor", "Vendor");
+        c.Config.CID = cid;
         c.Disconnect();
+
+        // Master data: the table Vendors compiled from a CSV file into the profile's database.
+        string src = Path.Combine(Registry, "masterdata");
+        Directory.CreateDirectory(src);
+        File.WriteAllText(Path.Combine(src, "Vendors.csv"), "Name;City\nAcme Ltd;Berlin\nZeta AG;Rome\n");
+        var cat = new Zendelor.DCat.Interop.InterpClass();
+        foreach (string cmd in new[] { "cat_package dbm", "dbm_set_sourcepath {" + src + "}", "dbm_set_destpath {" + Path.Combine(Registry, "root", "Db") + "}",
+            "dbm_set_tmppath {" + Path.Combine(Registry, "tmp") + "}", "dbm_create_src_db", "dbm_check_src {{Vendors Name City}}", "dbm_run_update db 1" })
+            Assert.Equal(0, cat.Eval(cmd));
     }
 
     public string Help { get { return Path.Combine(Registry, "help"); } }
@@ -123,18 +141,28 @@ public class CoreTests : IClassFixture<CoreFixture>
     /// A connected worker with a job of one document and one page loaded, as GetJob leaves it once its licence check
     /// has passed: the stand-in grants no licence, so the test does GetJob's steps before and after the check itself.
     /// </summary>
-    Program BehindLicenceCheck(out Zendelor.DCore.Interop.SuperDoc doc, out Zendelor.DCore.Interop.SuperDoc page)
+    Program BehindLicenceCheck(out Zendelor.DCore.Interop.SuperDoc doc, out Zendelor.DCore.Interop.SuperDoc page, bool recognised = false)
     {
         var c = new Zendelor.DCore.Interop.ControllerClass();
         c.Attach(CoreFixture.Profile);
         c.Connect();
         var batch = c.CreateSuperDoc();
-        doc = batch.CreateChild();
+        doc = batch.CreateChild().CreateChild();
         page = doc.CreateChild();
         var bmp = new System.Drawing.Bitmap(40, 20);
         var png = new MemoryStream();
         bmp.Save(png, System.Drawing.Imaging.ImageFormat.Png);
         ((Zendelor.DCore.Interop.Sheet)page.ClassData).FrontPage.set_Image(Zendelor.DCore.Interop.EImageTag.vScanImage, png.ToArray());
+        if (recognised)
+        {
+            // What recognition leaves: an Invoice result with the field Vendor, and the page's free text (one word).
+            var rid = new Zendelor.DRID.Interop.RIDClass { Name = "Invoice" };
+            ((Zendelor.DRID.Interop.IField)rid.Regions.Create("Vendor", Zendelor.DRID.Interop.ERegionType.riField)).Value.Text = "Acm";
+            doc.ClassData.Result = rid;
+            var text = new Zendelor.DRecoResult.Interop.PagesClass();
+            text.AddWord(0, text.AddReco(text.AddPage(40, 20, 300, 300), "FreeText"), "Acme", 0, 2, 2, 18, 10);
+            page.set_UserProperty("FFreeText", text.WriteBinaryBuffer());
+        }
         c.SendJob("QVerify", batch, 0);
         c.Disconnect();
 
@@ -147,8 +175,8 @@ public class CoreTests : IClassFixture<CoreFixture>
         return p;
     }
 
-    [Fact] // job 14 (behind the licence check): hide a document with a comment
-    public void UnitModeHideDocument()
+    [Fact] // job 14 (behind the licence check): hide a document with a comment, then restore it
+    public void UnitModeHideAndRestoreDocument()
     {
         Zendelor.DCore.Interop.SuperDoc doc, page;
         var p = BehindLicenceCheck(out doc, out page);
@@ -156,6 +184,61 @@ public class CoreTests : IClassFixture<CoreFixture>
         var node = (XmlElement)tree.SelectSingleNode("//SuperDoc[@Id='" + doc.Id + "']");
         Assert.Equal(((int)Zendelor.DCore.Interop.EDocState.edsIgnore).ToString(), node.GetAttribute("State"));
         Assert.Equal("blurred", node.GetAttribute("VerifyComment"));
+        tree = Xml(p.InvokeMethod("RestoreDocument?DocId=" + doc.Id));
+        Assert.Equal(((int)Zendelor.DCore.Interop.EDocState.edsNeutral).ToString(), Attr(tree, "//SuperDoc[@Id='" + doc.Id + "']", "State"));
+        p.InvokeMethod("Disconnect");
+    }
+
+    /// <summary>A recognised document of the job opened in the verifier, its first page current.</summary>
+    Program OpenRecognisedDocument(out BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc)
+    {
+        Zendelor.DCore.Interop.SuperDoc doc, page;
+        var p = BehindLicenceCheck(out doc, out page, true);
+        Assert.Equal("OK", Attr(Xml(p.InvokeMethod("SetCurrentDocument?DocId=" + doc.Id)), "/Root/Status", "value"));
+        vc = (BRAROZO.X4D.WebVerify.Core.Controller.VerifyController)typeof(Program)
+            .GetField("VerifyController", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(p);
+        return p;
+    }
+
+    [Fact] // job 9 (behind the licence check): the fields of the document, and a typed value going into its result
+    public void VerifyFields()
+    {
+        BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
+        var p = OpenRecognisedDocument(out vc);
+        var r = Xml(p.InvokeMethod("GetFieldContent?FieldName=Vendor&FieldText=Acme%20Ltd&RequestId=7"));
+        Assert.Equal("Acme Ltd", Attr(r, "/Root/Fields/Field[@name='Vendor']", "text"));
+        Assert.Equal("Acme Ltd", ((Zendelor.DRID.Interop.IField)vc.CurrentDocument.Result.Regions["Vendor"]).Value.Text);
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 11 (behind the licence check): a click on a word of the page puts it, with its box, into the current field
+    public void PickTextFromImage()
+    {
+        BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
+        var p = OpenRecognisedDocument(out vc);
+        Assert.Equal("Acme", Attr(Xml(p.InvokeMethod("PeekField?x=10&y=6")), "/Root/Fields/Field[@name='Vendor']", "text"));
+        var box = ((Zendelor.DRID.Interop.IField)vc.CurrentDocument.Result.Regions["Vendor"]).BoundingBox;
+        Assert.Equal(new[] { 2, 2, 18, 10 }, new[] { box.Left, box.Top, box.Right, box.Bottom });
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 12 (behind the licence check): the project script's search dialog, rows found in the master data, a row picked
+    public void DatabaseLookup()
+    {
+        BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
+        var p = OpenRecognisedDocument(out vc);
+        var scripts = vc.Platform.DCoreController.ScriptManager;
+        scripts.SetCompEventHandler("OnPrepareDBSearch", a => new object[] { "Vendors", new[] { "Name", "City" }, new[] { "", "" }, new[] { "0", "0" },
+            new[] { "False", "False" }, new[] { "False", "False" }, new[] { "False", "False" }, new[] { "Vendor", "City" }, false, 0, new[] { "100", "80" }, 10, new[] { "True", "True" } });
+        scripts.SetCompEventHandler("OnSelectRow", a => ((Zendelor.DRID.Interop.IField)a[0]).Value.Text =
+            vc.Platform.DCoreController.Utilities.CATDatabase.Select("Vendors", "Name", int.Parse((string)a[1])));
+
+        Assert.Equal("Vendor", Attr(Xml(p.InvokeMethod("PrepareDbSearch")), "/Root/DBDialogCfg/Columns/Column[@name='Name']", "displayname"));
+        var rows = Xml(p.InvokeMethod("GetDBData?FI_City=rom")).SelectNodes("/Root/DBDialogRows/Rows/row");
+        Assert.Equal(1, rows.Count);
+        Assert.Equal("Zeta AG", ((XmlElement)rows[0].SelectSingleNode("Column[@Name='Name']")).GetAttribute("Value"));
+        var picked = Xml(p.InvokeMethod("SelectDBRow?RowId=" + ((XmlElement)rows[0]).GetAttribute("id")));
+        Assert.Equal("Zeta AG", Attr(picked, "/Root/Fields/Field[@name='Vendor']", "text"));
         p.InvokeMethod("Disconnect");
     }
 

@@ -832,9 +832,9 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                 {
                     // State is compared and coded via an enum property of the RID (ERIDState) and the SuperDoc (EDocState) 
                     // You can't compare them directly as the mapping isnt one-by-one, so compare if they're "above/below" a certain limit:
-                    bool reevalResultState = ((VerifyDocument.Result.State > ERIDState.RIDState_computeddoubt)
+                    bool reevalResultState = (((int)VerifyDocument.Result.State > (int)ERIDState.RIDState_computeddoubt)
                                         && (VerifyDocument.SuperDoc.State <= EDocState.EDocState_partiallylocked));
-                    bool reevalResultState2 = ((VerifyDocument.Result.State < ERIDState.RIDState_computeddoubt)
+                    bool reevalResultState2 = (((int)VerifyDocument.Result.State < (int)ERIDState.RIDState_computeddoubt)
                                         && (VerifyDocument.SuperDoc.State >= EDocState.EDocState_partiallylocked));
                     if (reevalResultState || reevalResultState2)
                     {
