@@ -22,11 +22,12 @@ using Zendelor.MSVBVM60.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.LibDGraph2.Interop;
 using BRAROZO.X4D.FSController.Properties;
+using Document = Zendelor.DCore.Interop.Document;
 
 
 namespace BRAROZO.X4D.FSController
 {
-    public class FSController : ServiceBase
+    public partial class FSController : ServiceBase
     {
 
         private int mMapId = -1;
@@ -346,7 +347,7 @@ namespace BRAROZO.X4D.FSController
                 // graph. It is fetched again by path after the source graph has been saved.
                 dcBatch.Dispose();
 
-                dgSource = (DGraph)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("81B6EAA8-0C37-11D6-A68B-00105AC44498")));
+                dgSource = (DGraph)Activator.CreateInstance(typeof(DGraphClass));
                 dgSource.LoadFromFile(Sourcename);
 
                 BatchPath = Path.GetDirectoryName(Sourcename);
@@ -1078,7 +1079,7 @@ namespace BRAROZO.X4D.FSController
             string sFonction = "MyWorker";
             bool firstmsgok = false;
             int CheckComponentInterval = 1;
-            DateTime LastCheckComp = DateTime.Now;
+            DateTime LastCheckComp = DateTime.MinValue;
             bool isfirstorrestart = false;
             string QNext = string.Empty;
             string ResetValue = string.Empty;
@@ -1132,7 +1133,7 @@ namespace BRAROZO.X4D.FSController
                                         rk.SetValue("LicenseMode", 7, RegistryValueKind.DWord);
                                         rk.SetValue("LicenseFile", @"C:\Users\Public\Documents\JalnevoFS\cfg\Jalnevo.lic", RegistryValueKind.String);
                                     }
-                                    Ipspath = System.IO.Path.Combine(Ipspath, @"cfg\" + FSController.LicenseFile);
+                                    Ipspath = System.IO.Path.Combine(Ipspath, "cfg", FSController.LicenseFile);
                                     if (System.IO.Directory.Exists(System.IO.Path.GetDirectoryName(Ipspath)))
                                     {
                                         m_IPSConfigDir = System.IO.Path.GetDirectoryName(Ipspath);
@@ -1176,7 +1177,7 @@ namespace BRAROZO.X4D.FSController
                         try
                         {
                             mMapId = -1;
-                            mController = (Controller)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("680B88FA-6F9B-11D5-BD94-00105AD9E0AC")));
+                            mController = (Controller)Activator.CreateInstance(typeof(ControllerClass));
 
                             // For example, this gives
                             // \HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\FSController\FSController.
@@ -1589,7 +1590,7 @@ namespace BRAROZO.X4D.FSController
                             // Processes are matched by executable name and then filtered by their
                             // command line containing the working directory. Several installs that
                             // share an exe name are kept apart this way.
-                            Process[] procs = FilterProcesses(Process.GetProcessesByName(Path.GetFileNameWithoutExtension(exename)), workingdir);
+                            Process[] procs = FilterProcesses(GetProcessesByName(Path.GetFileNameWithoutExtension(exename)), workingdir);
                             if (name.Equals("Analyze", StringComparison.InvariantCultureIgnoreCase) ||
                                 name.Equals("Export", StringComparison.InvariantCultureIgnoreCase) ||
                                 shutdown)
@@ -1847,10 +1848,10 @@ namespace BRAROZO.X4D.FSController
             }
             catch
             {
-                // When the command line cannot be read, "/NOGUI" is returned. Such a process still
-                // counts as headless, but it fails the working-directory filter unless the
-                // directory string is contained in "/NOGUI".
-                return "/NOGUI";
+                // Without WMI the command line is read from /proc. When it cannot be read at all,
+                // "/NOGUI" is returned. Such a process still counts as headless, but it fails the
+                // working-directory filter unless the directory string is contained in "/NOGUI".
+                return ProcCommandLine(process.Id) ?? "/NOGUI";
             }
         }
 
@@ -1893,7 +1894,7 @@ namespace BRAROZO.X4D.FSController
                 }
                 else
                 {
-                    dg = (DGraph)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("81B6EAA8-0C37-11D6-A68B-00105AC44498")));
+                    dg = (DGraph)Activator.CreateInstance(typeof(DGraphClass));
                     dg.LoadFromZippedBinaryBuffer(ref CByte);
                     DNode dnRoot = dg.Root;
                     string Value = GetAttribute(dnRoot, AttrName);
@@ -1916,11 +1917,11 @@ namespace BRAROZO.X4D.FSController
                 // A batch with no such data starts from an empty graph.
                 if (CByte == null)
                 {
-                    dg = (DGraph)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("81B6EAA8-0C37-11D6-A68B-00105AC44498")));
+                    dg = (DGraph)Activator.CreateInstance(typeof(DGraphClass));
                 }
                 else
                 {
-                    dg = (DGraph)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("81B6EAA8-0C37-11D6-A68B-00105AC44498")));
+                    dg = (DGraph)Activator.CreateInstance(typeof(DGraphClass));
                     dg.LoadFromZippedBinaryBuffer(ref CByte);
                 }
                 dg.Root[Attrname] = value;
@@ -1947,7 +1948,7 @@ namespace BRAROZO.X4D.FSController
                 DNode dnQueueTable;
                 try
                 {
-                    mWorkflowGraph = (DGraph)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("81B6EAA8-0C37-11D6-A68B-00105AC44498")));
+                    mWorkflowGraph = (DGraph)Activator.CreateInstance(typeof(DGraphClass));
                     mWorkflowGraph = baseConfig["WFCFG"];
                     if (mWorkflowGraph == null)
                     {
@@ -2337,7 +2338,7 @@ namespace BRAROZO.X4D.FSController
                         {
                             if (System.IO.File.Exists(file))
                             {
-                                DGraph dg = (DGraph)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("81B6EAA8-0C37-11D6-A68B-00105AC44498")));
+                                DGraph dg = (DGraph)Activator.CreateInstance(typeof(DGraphClass));
                                 dg.LoadFromFile(file);
                                 // Jobs with RetryCount 10 or more move to the verify queue. Files
                                 // that fail to load, or have no RetryCount, are skipped silently.
@@ -2412,7 +2413,7 @@ namespace BRAROZO.X4D.FSController
                         RID r = ((Document)pchild1.ClassData).Result;
                         if (r == null)
                         {
-                            r = (RID)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("74583C60-42FF-11D5-BD92-00105AD9E0AC")));
+                            r = (RID)Activator.CreateInstance(typeof(RIDClass));
                             mController.DocHandler.CreateDocResult(r, "ConText_With_Positions");
                             ((Document)pchild1.ClassData).Result = r;
                         }

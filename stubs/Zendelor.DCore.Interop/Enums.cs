@@ -282,4 +282,12 @@ namespace Zendelor.DCore.Interop
 		eSuperDocLevel_Sheet = 0,
 		eSuperDocLevel_Document = 1,
 	}
+	/// <summary>Document levels by index, as Config's document-level queries take them: with four levels the batch is the top one.</summary>
+	public enum EDocLevel
+	{
+		crSheet = 0,
+		crDocument = 1,
+		crProject = 2,
+		crBatch = 3,
+	}
 }

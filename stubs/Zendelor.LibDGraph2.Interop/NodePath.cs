@@ -2,12 +2,13 @@
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.Linq;
 
 namespace Zendelor.LibDGraph2.Interop
 {
     /// <summary>
     /// Paths: segments split by '/'; a segment is a node type, '*' (any type), '.' or '..',
-    /// optionally followed by [n] (n-th child of that type, from 0) or [@NAME="value"].
+    /// optionally followed by [n] (n-th child of that type, from 0) and [@NAME="value"] tests, all of which must hold.
     /// A leading '/' starts at the graph's root; its first segment may name the root itself.
     /// </summary>
     internal static class NodePath
@@ -16,13 +17,12 @@ namespace Zendelor.LibDGraph2.Interop
         {
             public string Type;
             public int Nth = -1;
-            public string AttrName;
-            public string AttrValue;
+            public readonly List<KeyValuePair<string, string>> Attributes = new List<KeyValuePair<string, string>>();
 
             public bool Matches(DNodeClass n)
             {
                 if (Type != "*" && n.m_Type != Type) return false;
-                return AttrName == null || n.HasAttribute(AttrName) && n.get_Attribute(AttrName) == AttrValue;
+                return Attributes.All(a => n.HasAttribute(a.Key) && n.get_Attribute(a.Key) == a.Value);
             }
         }
 
@@ -43,8 +43,7 @@ namespace Zendelor.LibDGraph2.Interop
                     if (pred.StartsWith("@"))
                     {
                         int eq = pred.IndexOf('=');
-                        seg.AttrName = pred.Substring(1, eq - 1).Trim();
-                        seg.AttrValue = pred.Substring(eq + 1).Trim().Trim('"', '\'');
+                        seg.Attributes.Add(new KeyValuePair<string, string>(pred.Substring(1, eq - 1).Trim(), pred.Substring(eq + 1).Trim().Trim('"', '\'')));
                     }
                     else seg.Nth = int.Parse(pred, CultureInfo.InvariantCulture);
                     b = raw.IndexOf('[', e);
@@ -130,7 +129,7 @@ namespace Zendelor.LibDGraph2.Interop
                     for (; have < want; have++)
                     {
                         found = n.AddChild(s.Type);
-                        if (s.AttrName != null) found.set_Attribute(s.AttrName, s.AttrValue);
+                        foreach (var a in s.Attributes) found.set_Attribute(a.Key, a.Value);
                     }
                 }
                 n = found;
