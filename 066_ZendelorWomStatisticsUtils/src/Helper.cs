@@ -6,6 +6,7 @@ using System.Collections.Generic;
 using Microsoft.VisualBasic;
 using Zendelor.WOM.Interop;
 using Zendelor.WOMC.Interop;
+using Document = Zendelor.WOMC.Interop.Document;
 using Zendelor.LibDGraph2.Interop;
 using Zendelor.DCore.Interop;
 using Zendelor.DCID.Interop;
@@ -123,7 +124,7 @@ namespace Zendelor.WomStatistics.Utils
 			{
 				// always release old stats instance, if present
 				if (_womStatistics != null)
-					Marshal.ReleaseComObject(_womStatistics);
+					if (Marshal.IsComObject(_womStatistics)) Marshal.ReleaseComObject(_womStatistics);
 
 				_womStatistics = new StatisticsClass();
 
@@ -140,7 +141,7 @@ namespace Zendelor.WomStatistics.Utils
 				safeTrace("processConnection", "statistics not enabled");
 				// always release old stats instance, if present
 				if (_womStatistics != null)
-					Marshal.ReleaseComObject(_womStatistics);
+					if (Marshal.IsComObject(_womStatistics)) Marshal.ReleaseComObject(_womStatistics);
 
 				return;
 			}
@@ -641,7 +642,7 @@ namespace Zendelor.WomStatistics.Utils
 			// serialize the data structure into a binary buffer
 			byte[] buffer = dgraph.SaveToXMLBuffer();
 
-			System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgraph);
+			if (Marshal.IsComObject(dgraph)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgraph);
 			dgraph = null;
 
 			// hand it over to the WOM statistics engine
@@ -667,7 +668,7 @@ namespace Zendelor.WomStatistics.Utils
 					// since we never want to override a suppress setting not initiated by us
 					suppressStatistics = suppressNode.GetValueBool();
 				}
-				System.Runtime.InteropServices.Marshal.FinalReleaseComObject(personalConfigCustomNode);
+				if (Marshal.IsComObject(personalConfigCustomNode)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(personalConfigCustomNode);
 			}
 
 			// hardcoded detection of specific client name
@@ -694,7 +695,7 @@ namespace Zendelor.WomStatistics.Utils
 			if (personalConfigCustomNode != null)
 			{
 				statisticsNodeInCID = true;
-				System.Runtime.InteropServices.Marshal.FinalReleaseComObject(personalConfigCustomNode);
+				if (Marshal.IsComObject(personalConfigCustomNode)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(personalConfigCustomNode);
 			}
 		
 			return statisticsNodeInCID;
@@ -741,7 +742,7 @@ namespace Zendelor.WomStatistics.Utils
 			// write back updated custom node
 			cid.BaseConfiguration.set_CustomNode(csCidStatisticsCustomNode, customNodeContainer);
 
-			System.Runtime.InteropServices.Marshal.FinalReleaseComObject(customNodeContainer);
+			if (Marshal.IsComObject(customNodeContainer)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(customNodeContainer);
 		}
 
 		/// <summary>
@@ -776,7 +777,7 @@ namespace Zendelor.WomStatistics.Utils
 			}
 			finally
 			{
-				System.Runtime.InteropServices.Marshal.FinalReleaseComObject(statisticsTree);
+				if (Marshal.IsComObject(statisticsTree)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(statisticsTree);
 			}
 		}
 
@@ -798,7 +799,7 @@ namespace Zendelor.WomStatistics.Utils
 				{
 					suppressedFields = suppressNode.GetValueString().Trim();
 				}
-				System.Runtime.InteropServices.Marshal.FinalReleaseComObject(personalConfigCustomNode);
+				if (Marshal.IsComObject(personalConfigCustomNode)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(personalConfigCustomNode);
 			}
 	
 			processConnection(womConnectionId);
@@ -825,7 +826,7 @@ namespace Zendelor.WomStatistics.Utils
 			// serialize the data structure into a binary buffer
 			byte[] buffer = dgraph.SaveToXMLBuffer();
 
-			System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgraph);
+			if (Marshal.IsComObject(dgraph)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgraph);
 			dgraph = null;
 
 			// hand it over to the WOM statistics engine
@@ -1017,7 +1018,7 @@ namespace Zendelor.WomStatistics.Utils
 
 			DNode licenseKeyValue = licenseKey.GetDescendant("LV");
 			bool vectorEnabled = licenseKeyValue.GetValueBool();
-			System.Runtime.InteropServices.Marshal.FinalReleaseComObject(licenseRepository);
+			if (Marshal.IsComObject(licenseRepository)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(licenseRepository);
 
 			return vectorEnabled;
 		}
@@ -1033,16 +1034,16 @@ namespace Zendelor.WomStatistics.Utils
 				return;
 
 			if (_womSystem != null)
-				Marshal.ReleaseComObject(_womSystem);
+				if (Marshal.IsComObject(_womSystem)) Marshal.ReleaseComObject(_womSystem);
 
 			if (womCfgRep != null)
-				Marshal.ReleaseComObject(womCfgRep);
+				if (Marshal.IsComObject(womCfgRep)) Marshal.ReleaseComObject(womCfgRep);
 
 			if (_womStatistics != null)
-				Marshal.ReleaseComObject(_womStatistics);
+				if (Marshal.IsComObject(_womStatistics)) Marshal.ReleaseComObject(_womStatistics);
 
 			if (_womDocRep != null)
-				Marshal.ReleaseComObject(_womDocRep);
+				if (Marshal.IsComObject(_womDocRep)) Marshal.ReleaseComObject(_womDocRep);
 		}
 		#endregion
 

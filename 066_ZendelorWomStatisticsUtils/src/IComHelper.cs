@@ -4,6 +4,7 @@ using System.Runtime.InteropServices;
 using Zendelor.DCID.Interop;
 using Zendelor.DCore.Interop;
 using Zendelor.WOMC.Interop;
+using Document = Zendelor.WOMC.Interop.Document;
 
 namespace Zendelor.WomStatistics.Utils
 {

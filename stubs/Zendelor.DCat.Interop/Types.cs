@@ -18,6 +18,14 @@ namespace Zendelor.DCat.Interop
         string Result { get; }
         string TimeStamp { get; }
         void ReleaseInstance();
+        int CheckEntries(string table, object columns, object values);
+        int CheckEntry(string table, string column, string value);
+        int CheckSlowFullMatch(string table, object columns, object values, object flags, int maxnumber);
+        object Completions(string table, string column, string value, int maxnumber);
+        object FullMatch(string table, object columns, object values, object flags, int maxnumber);
+        object MatchEntries(string table, object columns, object values);
+        object MatchEntry(string table, string column, string value);
+        string Select(string table, string column, int rawid);
     }
 
     /// <summary>The lookups callers make on any IDatabase; they need this stand-in's Database behind it.</summary>
