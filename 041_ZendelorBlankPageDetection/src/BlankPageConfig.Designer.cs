@@ -575,8 +575,6 @@ namespace Zendelor.BlankPageDetection
 			// 
 			this.ImageList.ImageStream = ((System.Windows.Forms.ImageListStreamer)(resources.GetObject("ImageList.ImageStream")));
 			this.ImageList.TransparentColor = System.Drawing.Color.Transparent;
-			this.ImageList.Images.SetKeyName(0, "");
-			this.ImageList.Images.SetKeyName(1, "");
 			// 
 			// openFileDialog1
 			// 

@@ -809,7 +809,8 @@ namespace Zendelor.BlankPageDetection
 			EncoderParameter prm = new EncoderParameter(enc, (long) EncoderValue.CompressionCCITT4);
 			encParam.Param[0] = prm;
 			System.IO.MemoryStream ms = new MemoryStream();
-			bm.Save(ms, encoderInfo, encParam);
+			try { bm.Save(ms, encoderInfo, encParam); }
+			catch (NotImplementedException) { ms.SetLength(0); bm.Save(ms, ImageFormat.Png); } // libgdiplus writes no 1 bpp TIFF; PNG loads alike and keeps a resolution
 			blankPagePar.maskTiffG4 = ms.ToArray();
 			blankPagePar.luminanceThreshold = this._detectionParameterView.LuminanceThreshold;
 			blankPagePar.threshold = this._detectionParameterView.Threshold;
@@ -845,7 +846,7 @@ namespace Zendelor.BlankPageDetection
 
 			BlankPageImage blankImage = this._blankPageConfigPresenter.blankPageImages.blankImageList[no];
 			string rootFolder = this._blankPageConfigPresenter.blankPageImages.rootFolder;
-			string path = rootFolder + "\\" + blankImage.fileName;
+			string path = Path.Combine(rootFolder, blankImage.fileName.TrimStart('\\').Replace('\\', Path.DirectorySeparatorChar)); // also off Windows
 
 			parameter_ = new Zendelor.BlankPageDetection.DetectionParameter();
 			parameter_.Document = new Bitmap(path);

@@ -7,6 +7,7 @@ namespace Zendelor.BlankPageDetection
     public enum DetectionMethod
     {
         CountAllPixel = 0, // ignoriert maske vollständig
+        DetectWhitePage = CountAllPixel,
         /// <summary>
         /// Counts dark pixels only where the mask permits; needs a mask to have been loaded.
         /// </summary>

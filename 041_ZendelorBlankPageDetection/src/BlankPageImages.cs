@@ -203,7 +203,8 @@ namespace Zendelor.BlankPageDetection
             // FileMode.Create overwrites an existing file. The stream is not closed if Save
             // throws.
             FileStream fileStream = new FileStream(fileName, FileMode.Create);
-            bitmap.Save(fileStream, encoderTiff, myEncoderParameters);
+            try { bitmap.Save(fileStream, encoderTiff, myEncoderParameters); }
+            catch (NotImplementedException) { fileStream.SetLength(0); bitmap.Save(fileStream, ImageFormat.Png); } // libgdiplus writes no 1 bpp TIFF; PNG loads alike
             fileStream.Close();
         }
 

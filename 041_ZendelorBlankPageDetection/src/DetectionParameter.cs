@@ -8,6 +8,7 @@ using ObdaRia;
 
 namespace Zendelor.BlankPageDetection
 {
+    using DraneLio = ObdaRia.DraneLio;
 	[Serializable()]
 	[ComVisible(false)]
 	public class DetectionParameter : IDisposable

@@ -8,6 +8,7 @@ using ObdaRia;
 
 namespace Zendelor.BlankPageDetection
 {
+    using DraneLio = ObdaRia.DraneLio;
 	[ComVisible(false)]
 	public class DetectionParameterView : IDisposable
 	{

@@ -8,6 +8,7 @@ using ObdaRia;
 
 namespace Zendelor.BlankPageDetection
 {
+    using DraneLio = ObdaRia.DraneLio;
     /// <summary>
     /// Rückseitenerkennung über die Auszählung schwarzer Pixel.
     /// </summary>

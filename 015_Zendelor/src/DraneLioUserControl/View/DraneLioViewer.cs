@@ -34,7 +34,8 @@ namespace Zendelor.DraneLioUserControl.View
             TopLeft = 5,
             TopRight = 6,
             BottomLeft = 7,
-            BottomRight = 8
+            BottomRight = 8,
+            FitPage = WindowFit, FitHeight = VertikalFit, FitWidth = HorizontalFit
         }
 
         public enum ImageInterpolationMode
