@@ -4,7 +4,6 @@ using System.Collections;
 using System.Collections.Generic;
 using TorroVan.LowLevel;
 using ZalmeZa.Tools;
-using Tools = ZalmeZa.Tools;
 using Newtonsoft.Json;
 
 
@@ -13,6 +12,7 @@ using Newtonsoft.Json;
 ///</summary>
 namespace TorroVan.Messages
 {
+    using Tools = ZalmeZa.Tools;
       /// <summary>
       /// Request message for an overview document built from the selected codes; it extends
       /// MExtractionCreateData, so every read and write step runs the base class first and only
@@ -126,39 +126,39 @@ namespace TorroVan.Messages
                       }
                       case "group":
                       {
-                             Group = ZalmeZa.Tools.XMLTools.ReadMandatoryBoolInElement(context);
+                             Group = Tools.XMLTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "skipBlankValues":
                       {
-                             SkipBlankValues = ZalmeZa.Tools.XMLTools.ReadMandatoryBoolInElement(context);
+                             SkipBlankValues = Tools.XMLTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "generateOverview":
                       {
-                             GenerateOverview = ZalmeZa.Tools.XMLTools.ReadMandatoryBoolInElement(context);
+                             GenerateOverview = Tools.XMLTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "generateContent":
                       {
-                             GenerateContent = ZalmeZa.Tools.XMLTools.ReadMandatoryBoolInElement(context);
+                             GenerateContent = Tools.XMLTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "generateChildren":
                       {
-                             GenerateChildren = ZalmeZa.Tools.XMLTools.ReadMandatoryBoolInElement(context);
+                             GenerateChildren = Tools.XMLTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "encryptionOptions":
                       {
                              // ReadCompatibleObject is handed the declared type, which lets a
                              // derived options type come back from the stream.
-                             EncryptionOptions = (TorroVan.Messages.MPDFPasswordProtectionOptions) ZalmeZa.Tools.XMLTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
+                             EncryptionOptions = (TorroVan.Messages.MPDFPasswordProtectionOptions) Tools.XMLTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
                             return true;
                       }
                       case "pageLimit":
                       {
-                             PageLimit = ZalmeZa.Tools.XMLTools.ReadOptionalIntInElement(context);
+                             PageLimit = Tools.XMLTools.ReadOptionalIntInElement(context);
                             return true;
                       }
                   }
@@ -205,13 +205,13 @@ namespace TorroVan.Messages
 					item.WriteToXML(context, "code", typeof(TorroVan.Messages.MCode));
 				}
 				context.XmlTextWriter.WriteEndElement();
-				ZalmeZa.Tools.XMLTools.WriteMandatoryBoolInElement(Group, context, "group");
-				ZalmeZa.Tools.XMLTools.WriteMandatoryBoolInElement(SkipBlankValues, context, "skipBlankValues");
-				ZalmeZa.Tools.XMLTools.WriteMandatoryBoolInElement(GenerateOverview, context, "generateOverview");
-				ZalmeZa.Tools.XMLTools.WriteMandatoryBoolInElement(GenerateContent, context, "generateContent");
-				ZalmeZa.Tools.XMLTools.WriteMandatoryBoolInElement(GenerateChildren, context, "generateChildren");
-				ZalmeZa.Tools.XMLTools.WriteMessageInElement(EncryptionOptions, context, "encryptionOptions", typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
-				ZalmeZa.Tools.XMLTools.WriteOptionalIntInElement(PageLimit, context, "pageLimit");
+				Tools.XMLTools.WriteMandatoryBoolInElement(Group, context, "group");
+				Tools.XMLTools.WriteMandatoryBoolInElement(SkipBlankValues, context, "skipBlankValues");
+				Tools.XMLTools.WriteMandatoryBoolInElement(GenerateOverview, context, "generateOverview");
+				Tools.XMLTools.WriteMandatoryBoolInElement(GenerateContent, context, "generateContent");
+				Tools.XMLTools.WriteMandatoryBoolInElement(GenerateChildren, context, "generateChildren");
+				Tools.XMLTools.WriteMessageInElement(EncryptionOptions, context, "encryptionOptions", typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
+				Tools.XMLTools.WriteOptionalIntInElement(PageLimit, context, "pageLimit");
             }
             #endregion
 
@@ -268,13 +268,13 @@ namespace TorroVan.Messages
 					item.WriteToJSON(context, typeof(TorroVan.Messages.MCode));
 				}
 				context.JsonTextWriter.WriteEndArray();
-				ZalmeZa.Tools.JSONTools.WriteMandatoryBoolInElement(Group, context, "group");
-				ZalmeZa.Tools.JSONTools.WriteMandatoryBoolInElement(SkipBlankValues, context, "skipBlankValues");
-				ZalmeZa.Tools.JSONTools.WriteMandatoryBoolInElement(GenerateOverview, context, "generateOverview");
-				ZalmeZa.Tools.JSONTools.WriteMandatoryBoolInElement(GenerateContent, context, "generateContent");
-				ZalmeZa.Tools.JSONTools.WriteMandatoryBoolInElement(GenerateChildren, context, "generateChildren");
-				ZalmeZa.Tools.JSONTools.WriteMessageInElement(EncryptionOptions, context, "encryptionOptions", typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
-				ZalmeZa.Tools.JSONTools.WriteOptionalIntInElement(PageLimit, context, "pageLimit");
+				Tools.JSONTools.WriteMandatoryBoolInElement(Group, context, "group");
+				Tools.JSONTools.WriteMandatoryBoolInElement(SkipBlankValues, context, "skipBlankValues");
+				Tools.JSONTools.WriteMandatoryBoolInElement(GenerateOverview, context, "generateOverview");
+				Tools.JSONTools.WriteMandatoryBoolInElement(GenerateContent, context, "generateContent");
+				Tools.JSONTools.WriteMandatoryBoolInElement(GenerateChildren, context, "generateChildren");
+				Tools.JSONTools.WriteMessageInElement(EncryptionOptions, context, "encryptionOptions", typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
+				Tools.JSONTools.WriteOptionalIntInElement(PageLimit, context, "pageLimit");
             }
             #endregion
 
@@ -313,27 +313,27 @@ namespace TorroVan.Messages
                       }
                       case "group":
                       {
-                             Group = ZalmeZa.Tools.JSONTools.ReadMandatoryBoolInElement(context);
+                             Group = Tools.JSONTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "skipBlankValues":
                       {
-                             SkipBlankValues = ZalmeZa.Tools.JSONTools.ReadMandatoryBoolInElement(context);
+                             SkipBlankValues = Tools.JSONTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "generateOverview":
                       {
-                             GenerateOverview = ZalmeZa.Tools.JSONTools.ReadMandatoryBoolInElement(context);
+                             GenerateOverview = Tools.JSONTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "generateContent":
                       {
-                             GenerateContent = ZalmeZa.Tools.JSONTools.ReadMandatoryBoolInElement(context);
+                             GenerateContent = Tools.JSONTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "generateChildren":
                       {
-                             GenerateChildren = ZalmeZa.Tools.JSONTools.ReadMandatoryBoolInElement(context);
+                             GenerateChildren = Tools.JSONTools.ReadMandatoryBoolInElement(context);
                             return true;
                       }
                       case "encryptionOptions":
@@ -342,12 +342,12 @@ namespace TorroVan.Messages
 							// before the object reader runs, unlike the scalar fields, whose
 							// helpers do this themselves.
 							context.JsonTextReader.Read();
-                             EncryptionOptions = (TorroVan.Messages.MPDFPasswordProtectionOptions) ZalmeZa.Tools.JSONTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
+                             EncryptionOptions = (TorroVan.Messages.MPDFPasswordProtectionOptions) Tools.JSONTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MPDFPasswordProtectionOptions));
                             return true;
                       }
                       case "pageLimit":
                       {
-                             PageLimit = ZalmeZa.Tools.JSONTools.ReadOptionalIntInElement(context);
+                             PageLimit = Tools.JSONTools.ReadOptionalIntInElement(context);
                             return true;
                       }
                   }

@@ -2,7 +2,6 @@ using System;
 using System.Xml;
 using TorroVan.LowLevel;
 using ZalmeZa.Tools;
-using Tools = ZalmeZa.Tools;
 using Newtonsoft.Json;
 
 
@@ -11,6 +10,7 @@ using Newtonsoft.Json;
 ///</summary>
 namespace TorroVan.Messages
 {
+    using Tools = ZalmeZa.Tools;
       /// <summary>
       /// PDF password protection settings for a generated overview; both fields are mandatory in
       /// XML and JSON alike.
@@ -94,12 +94,12 @@ namespace TorroVan.Messages
                   {
                       case "encryptionPassword":
                       {
-                             EncryptionPassword = ZalmeZa.Tools.XMLTools.ReadMandatoryStringInElement(context);
+                             EncryptionPassword = Tools.XMLTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                       case "encryptionStrength":
                       {
-                             EncryptionStrength = ZalmeZa.Tools.XMLTools.ReadMandatoryStringInElement(context);
+                             EncryptionStrength = Tools.XMLTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }
@@ -133,8 +133,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToXMLElem(SerializationContext context)
             {
-				ZalmeZa.Tools.XMLTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
-				ZalmeZa.Tools.XMLTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
+				Tools.XMLTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
+				Tools.XMLTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
             }
             #endregion
 
@@ -181,8 +181,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToJSONElem(SerializationContext context)
             {
-				ZalmeZa.Tools.JSONTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
-				ZalmeZa.Tools.JSONTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
+				Tools.JSONTools.WriteMandatoryStringInElement(EncryptionPassword, context, "encryptionPassword");
+				Tools.JSONTools.WriteMandatoryStringInElement(EncryptionStrength, context, "encryptionStrength");
             }
             #endregion
 
@@ -213,12 +213,12 @@ namespace TorroVan.Messages
                   {
                       case "encryptionPassword":
                       {
-                             EncryptionPassword = ZalmeZa.Tools.JSONTools.ReadMandatoryStringInElement(context);
+                             EncryptionPassword = Tools.JSONTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                       case "encryptionStrength":
                       {
-                             EncryptionStrength = ZalmeZa.Tools.JSONTools.ReadMandatoryStringInElement(context);
+                             EncryptionStrength = Tools.JSONTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }

@@ -2,7 +2,6 @@ using System;
 using System.Xml;
 using TorroVan.LowLevel;
 using ZalmeZa.Tools;
-using Tools = ZalmeZa.Tools;
 using Newtonsoft.Json;
 
 
@@ -11,6 +10,7 @@ using Newtonsoft.Json;
 ///</summary>
 namespace TorroVan.Messages
 {
+    using Tools = ZalmeZa.Tools;
       /// <summary>
       /// Request to change a user's password; the old password may be left out, while the new one
       /// is mandatory.
@@ -84,14 +84,14 @@ namespace TorroVan.Messages
                       {
                              // Optional on reading and on writing alike, so a missing oldPassword
                              // stays null and never counts as an error.
-                             OldPassword = ZalmeZa.Tools.XMLTools.ReadOptionalStringInElement(context);
+                             OldPassword = Tools.XMLTools.ReadOptionalStringInElement(context);
                             return true;
                       }
                       case "newPassword":
                       {
                              // Mandatory in both directions; XML and JSON must keep the same rule
                              // so that a message survives a round trip.
-                             NewPassword = ZalmeZa.Tools.XMLTools.ReadMandatoryStringInElement(context);
+                             NewPassword = Tools.XMLTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }
@@ -123,8 +123,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToXMLElem(SerializationContext context)
             {
-				ZalmeZa.Tools.XMLTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
-				ZalmeZa.Tools.XMLTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
+				Tools.XMLTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
+				Tools.XMLTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
             }
             #endregion
 
@@ -171,8 +171,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToJSONElem(SerializationContext context)
             {
-				ZalmeZa.Tools.JSONTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
-				ZalmeZa.Tools.JSONTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
+				Tools.JSONTools.WriteOptionalStringInElement(OldPassword, context, "oldPassword");
+				Tools.JSONTools.WriteMandatoryStringInElement(NewPassword, context, "newPassword");
             }
             #endregion
 
@@ -203,12 +203,12 @@ namespace TorroVan.Messages
                   {
                       case "oldPassword":
                       {
-                             OldPassword = ZalmeZa.Tools.JSONTools.ReadOptionalStringInElement(context);
+                             OldPassword = Tools.JSONTools.ReadOptionalStringInElement(context);
                             return true;
                       }
                       case "newPassword":
                       {
-                             NewPassword = ZalmeZa.Tools.JSONTools.ReadMandatoryStringInElement(context);
+                             NewPassword = Tools.JSONTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                   }

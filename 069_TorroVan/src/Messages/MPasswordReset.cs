@@ -2,7 +2,6 @@ using System;
 using System.Xml;
 using TorroVan.LowLevel;
 using ZalmeZa.Tools;
-using Tools = ZalmeZa.Tools;
 using Newtonsoft.Json;
 
 
@@ -11,6 +10,7 @@ using Newtonsoft.Json;
 ///</summary>
 namespace TorroVan.Messages
 {
+    using Tools = ZalmeZa.Tools;
       /// <summary>
       /// Request for a password reset by mail, naming the database the account belongs to.
       /// </summary>
@@ -80,14 +80,14 @@ namespace TorroVan.Messages
                   {
                       case "mail":
                       {
-                             Mail = ZalmeZa.Tools.XMLTools.ReadMandatoryStringInElement(context);
+                             Mail = Tools.XMLTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                       case "database":
                       {
                              // Read as a compatible object, so an "sdstype" attribute can yield a
                              // subclass of MCode.
-                             Database = (TorroVan.Messages.MCode) ZalmeZa.Tools.XMLTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MCode));
+                             Database = (TorroVan.Messages.MCode) Tools.XMLTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MCode));
                             return true;
                       }
                   }
@@ -121,9 +121,9 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToXMLElem(SerializationContext context)
             {
-				ZalmeZa.Tools.XMLTools.WriteMandatoryStringInElement(Mail, context, "mail");
+				Tools.XMLTools.WriteMandatoryStringInElement(Mail, context, "mail");
 				// The helper is handed Database even when it is null.
-				ZalmeZa.Tools.XMLTools.WriteMessageInElement(Database, context, "database", typeof(TorroVan.Messages.MCode));
+				Tools.XMLTools.WriteMessageInElement(Database, context, "database", typeof(TorroVan.Messages.MCode));
             }
             #endregion
 
@@ -166,8 +166,8 @@ namespace TorroVan.Messages
 
             protected virtual void WriteToJSONElem(SerializationContext context)
             {
-				ZalmeZa.Tools.JSONTools.WriteMandatoryStringInElement(Mail, context, "mail");
-				ZalmeZa.Tools.JSONTools.WriteMessageInElement(Database, context, "database", typeof(TorroVan.Messages.MCode));
+				Tools.JSONTools.WriteMandatoryStringInElement(Mail, context, "mail");
+				Tools.JSONTools.WriteMessageInElement(Database, context, "database", typeof(TorroVan.Messages.MCode));
             }
             #endregion
 
@@ -198,7 +198,7 @@ namespace TorroVan.Messages
                   {
                       case "mail":
                       {
-                             Mail = ZalmeZa.Tools.JSONTools.ReadMandatoryStringInElement(context);
+                             Mail = Tools.JSONTools.ReadMandatoryStringInElement(context);
                             return true;
                       }
                       case "database":
@@ -206,7 +206,7 @@ namespace TorroVan.Messages
 							// Moves from the property name onto the nested object's start token
 							// before it is read.
 							context.JsonTextReader.Read();
-                             Database = (TorroVan.Messages.MCode) ZalmeZa.Tools.JSONTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MCode));
+                             Database = (TorroVan.Messages.MCode) Tools.JSONTools.ReadCompatibleObject(context, typeof(TorroVan.Messages.MCode));
                             return true;
                       }
                   }
