@@ -136,7 +136,10 @@ namespace PdfSharp
 			ZIP = 4,
 			JPEG = 5,
 			NONE = 6,
-			JBIG = 7
+			JBIG = 7,
+			// spellings of the writers in 039 and 013
+			cDEFAULT = DEFAULT, cG3 = G3, cG4 = G4, cLZW = LZW, cZIP = ZIP, cJPEG = JPEG, cNONE = NONE,
+			Default = DEFAULT, Zip = ZIP, Jpeg = JPEG, None = NONE
 		}
 		internal enum JPEGCOLORMODE
 		{
