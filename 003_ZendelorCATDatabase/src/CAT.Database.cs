@@ -195,6 +195,12 @@ namespace Zendelor.CAT.Database {
 		public bool FeatureEnabled(EFeature eFeature) {
 			return false;
 		}
+		/// <summary>
+		/// The engine's database object of a loaded dump; throws when none is loaded.
+		/// </summary>
+		public IntPtr InternalPointer {
+			get { return _oDbBase.InternalPointer; }
+		}
 
 		/// <summary>
 		/// Returns the the time at which the dump has been compiled

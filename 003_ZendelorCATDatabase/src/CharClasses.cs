@@ -1,7 +1,6 @@
 namespace Zendelor.CAT.Database {
     using System.Collections;
 	using Zendelor.CAT;
-	using Zendelor.CAT.ThinIntfs;
 
     // --------------------------------------------------------------------------
     // Data container for equality of chars e.g. (I = l), (C = K), ...

@@ -15,6 +15,12 @@ namespace Zendelor.CAT.Database
         Fuzzy,
         Sloppy,
         Risky,
-        Raw
+        Raw,
+        // the DCat2 spellings: Equal and Similar by meaning; a match at a word's begin, inside a word, at a word's end
+        Equal = Exact,
+        Similar = Medium,
+        WordBegin = 10,
+        WordMiddle = 11,
+        WordEnd = 12
     }
 }

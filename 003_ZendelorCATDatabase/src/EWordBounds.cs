@@ -11,5 +11,6 @@ namespace Zendelor.CAT.Database
         RespectBoth = 0, 
         IgnoreStop = 1, 
         IgnoreStart = 2,
+        None = RespectBoth,
     }
 }

@@ -45,7 +45,10 @@ namespace Zendelor.CAT.Database
 		/// replace each 'ú'with 'u' during comparison<br /></p>
 		/// An input like 'en cafe' should be matched with 'en café'.
 		/// </summary>
-		IgnoreAccents = 8
+		IgnoreAccents = 8,
+
+		/// <summary>The DCat2 spelling of UseStdClasses.</summary>
+		Regular = UseStdClasses
 	}
 	#endregion
 	#region ECompletionMode
@@ -56,6 +59,8 @@ namespace Zendelor.CAT.Database
 		No = 0,
 		Before = 1,
 		Behind = 2,
+		Exact = No,
+		FromStart = Behind,
 	}
 	#endregion
 
@@ -64,7 +69,13 @@ namespace Zendelor.CAT.Database
 		AtStringBound = 0,
 		AtWordBound = 1,
 		Inside = 2,
-		Outside = 3
+		Outside = 3,
+		// the match config's spellings: no completion on that side / completion / word bound / inside a word
+		eDontCare = AtStringBound,
+		eWhole = Outside,
+		eStart = AtWordBound,
+		eStop = AtWordBound,
+		eIgnore = Inside
 	}
 
 }

@@ -3,7 +3,6 @@ namespace Zendelor.CAT.Database {
     using System.Collections.Generic;
 	using Zendelor.CAT;
     using Zendelor.CAT.Wrap;
-    using Zendelor.CAT.ThinIntfs;
 
     // --------------------------------------------------------------------------
     // An Enumerator for 'key' and 'row' search

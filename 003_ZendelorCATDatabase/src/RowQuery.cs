@@ -1,7 +1,6 @@
 namespace Zendelor.CAT.Database {
     using System.Collections.Generic;
 	using Zendelor.CAT;
-	using Zendelor.CAT.ThinIntfs;
 
     // --------------------------------------------------------------------------
     // Contains all user presettings for a _DATABASE_ORIENTED_ 'row' search

@@ -1,6 +1,5 @@
 namespace Zendelor.CAT.Database {
 	using Zendelor.CAT;
-	using Zendelor.CAT.ThinIntfs;
 
     // --------------------------------------------------------------------------
     // Contains all user presettings for a _STRING_CONTENT_ORIENTED_ 'Table' search

@@ -1,6 +1,6 @@
 namespace Zendelor.CAT
 {
-   unsafe public sealed class FreeText : Zendelor.CAT.SealedDisposer
+   unsafe public sealed partial class FreeText : Zendelor.CAT.SealedDisposer
    {
       private cat.Jalnevo.FreeTxt* _pFreeText;
 

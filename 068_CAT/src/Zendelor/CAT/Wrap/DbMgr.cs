@@ -1,6 +1,6 @@
 namespace Zendelor.CAT.Wrap
 {
-   unsafe public class DbMgr
+   unsafe public partial class DbMgr
    {
       /// <summary>
       /// Holds no native state, so construction allocates nothing.

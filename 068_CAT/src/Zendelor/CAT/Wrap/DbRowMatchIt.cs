@@ -1,6 +1,6 @@
 namespace Zendelor.CAT.Wrap
 {
-   unsafe public sealed class DbRowMatchIt : Zendelor.CAT.SealedDisposer
+   unsafe public sealed partial class DbRowMatchIt : Zendelor.CAT.SealedDisposer
    {
       private cat.Db.RowMatchIt* _pDbRowMatchIt;
       /// <summary>

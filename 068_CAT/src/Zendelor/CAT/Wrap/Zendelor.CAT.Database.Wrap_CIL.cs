@@ -6,7 +6,7 @@ namespace Zendelor.CAT.Wrap
 	/// Owns one native database object, released by DeleteObjects; cache sizing is kept on the
 	/// managed side.
 	/// </summary>
-	public sealed class DbBase : SealedDisposer
+	public sealed partial class DbBase : SealedDisposer
 	{
 		private unsafe Db.Base* _pDbBase;
 

@@ -5,7 +5,7 @@ using cat;
 
 namespace Zendelor.CAT.Wrap
 {
-	public class Util
+	public partial class Util
 	{
 		/// <summary>
 		/// The message takes the form "method: text". The same text is also written to the debugger
@@ -56,7 +56,7 @@ namespace Zendelor.CAT.Wrap
 }
 namespace Zendelor.CAT.Wrap
 {
-	public sealed class DbKeyMatchIt : SealedDisposer
+	public sealed partial class DbKeyMatchIt : SealedDisposer
 	{
 		private unsafe Db.KeyMatchItOld* _pDbKeyMatchIt;
 

@@ -1,0 +1,83 @@
+using System;
+using System.IO;
+using System.Linq;
+using Xunit;
+using Zendelor.CAT;
+using Zendelor.CAT.Database;
+
+namespace Zendelor.CAT.Database.Tests
+{
+    public class DatabaseTests : IDisposable
+    {
+        private readonly string _share, _db;
+        public DatabaseTests() { _db = MasterData.Make(out _share); }
+        public void Dispose() { Directory.Delete(_share, true); }
+
+        [Fact]
+        public void OpensTheDumpWithItsTablesAndVersion()
+        {
+            using (var ds = new DataSet(_db))
+            {
+                ds.CacheAllColumns("64MB");
+                Assert.Equal(1, ds.DataVersion);
+                DataTable t = ds.Tables["vendors"];
+                Assert.Equal(3, t.Rows.Count);
+                Assert.Equal("Meier AG", t.Rows[1]["NAME"].ToString());
+                Assert.Throws<CatException>(() => ds.Tables["Customers"]);
+            }
+        }
+
+        [Fact]
+        public void RowQueryFindsRowsByStringRegexpAndFuzzyValue()
+        {
+            using (var ds = new DataSet(_db))
+            {
+                var q = new RowQuery(ds.Tables["Vendors"]);
+                q.AddFilterColumnByString("CITY", "berlin");
+                q.AddFilterColumnByRegexp("ID", "[13]");
+                Assert.Equal(new[] { 0, 2 }, q.ResultList().Select(r => r.Id).ToArray());
+
+                var f = new RowQuery(ds.Tables["Vendors"]);
+                f.AddFilterColumnByString("NAME", "Schmitd KG", EMatchQuality.TwoErrors);
+                Assert.Equal(new[] { 2 }, f.ResultList().Select(r => r.Id).ToArray());
+
+                var exact = new RowQuery(ds.Tables["Vendors"]);
+                exact.AddFilterColumnByString("NAME", "Schmitd KG");
+                Assert.Empty(exact.ResultList());
+            }
+        }
+
+        [Fact]
+        public void CompletesValuesAndFindsValuesInAText()
+        {
+            using (var ds = new DataSet(_db))
+            {
+                DataColumn name = ds.Tables["Vendors"].Columns["NAME"];
+                var c = new StringValueQuery(name, "me", ECompletionMode.Behind);
+                Assert.Equal(new[] { "Meier AG" }, c.ResultList().Select(v => v.ToString()).ToArray());
+
+                string text = "Invoice from Mueller GmbH, Berlin";
+                var t = new ValueQueryInText(name, text, EMatchQuality.Exact, ECharMode.IgnoreCase | ECharMode.ExpandUmlauts, EWordBounds.RespectBoth);
+                DataValue hit = t.ResultList().Single();
+                Assert.Equal("Müller GmbH", hit.ToString());
+                Assert.Equal("Mueller GmbH", hit.MatchDetail(text)[0].Value);
+            }
+        }
+
+        [Fact]
+        public void DataManagerBuildsAndMirrorsADumpFromCsv()
+        {
+            string csv = Path.Combine(_share, "Units.csv"), dump = Path.Combine(_share, "built"), mirror = Path.Combine(_share, "mirror");
+            File.WriteAllText(csv, "KEY;VALUE\nkg;Kilogramm\nst;Stück\n");
+            using (var m = new DataManager())
+            {
+                m.DumpDirectory = dump;
+                m.AddDataSource(csv, "Units", ';');
+                m.Build();
+            }
+            DataManager.Mirror(dump, mirror, 1, 0);
+            using (var ds = new DataSet(mirror))
+                Assert.Equal("Stück", ds.Tables["Units"].Rows[1]["VALUE"].ToString());
+        }
+    }
+}
