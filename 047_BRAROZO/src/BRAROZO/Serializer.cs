@@ -9,7 +9,7 @@ namespace BRAROZO
             /// <summary>
             /// Holds no resources; the dispose pattern is kept so callers can treat it like Node.
             /// </summary>
-            public class Serializer:IDisposable
+            public partial class Serializer:IDisposable
             {
 
                 public Serializer()
