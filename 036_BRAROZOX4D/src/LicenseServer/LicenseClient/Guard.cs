@@ -91,8 +91,8 @@ namespace BRAROZO.X4D.LicenseServer.LicenseClient
             }
 
             // bsp c:\program files ....
-            string baseFolder = new DirectoryInfo(Environment.SystemDirectory).Parent.FullName;
-            if (directory.StartsWith(baseFolder, StringComparison.InvariantCultureIgnoreCase))
+            string baseFolder = string.IsNullOrEmpty(Environment.SystemDirectory) ? null : new DirectoryInfo(Environment.SystemDirectory).Parent.FullName;
+            if (baseFolder != null && directory.StartsWith(baseFolder, StringComparison.InvariantCultureIgnoreCase))
             {
                 errmsg = "can not use the directory within the system directory";
                 folder = baseFolder;
