@@ -10,7 +10,7 @@ using global::BRAROZO.X4D.CAT.Internal;
 /// Static entry points for output routing, memory and object-count queries, and the argument and
 /// disposal checks used across the bridge.
 /// </summary>
-public class OutputHub
+public partial class OutputHub
 {
   private static Msg.OutputFct _fOutputFct = null;
 
