@@ -139,7 +139,7 @@ namespace BRAROZO.X4D.LineDetection
 			{
 				// A missing key falls back to None rather than keeping the previous type. This
 				// makes a read independent of the instance's earlier state.
-				if (!node.TryGetValue<int>("AnchorPointType", out indexTarget))
+				if (!node.TryGetValue("AnchorPointType", out indexTarget))
 				{
 					//To make instance of this class set to defaut value AnchorPointType explicitly
 					_AnchorPointType = AnchorPointDetection.AnchorPointType.None;

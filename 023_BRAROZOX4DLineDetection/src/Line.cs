@@ -134,7 +134,7 @@ namespace BRAROZO.X4D.LineDetection
 			{
 				int indexTarget;
 
-				if (!node.TryGetValue<int>("Direction", out indexTarget))
+				if (!node.TryGetValue("Direction", out indexTarget))
 				{
 					//To make instance of this class set to defaut value Direction explicitly
 					_Direction = AnchorPointDetection.LineDirections.undefined; 
@@ -146,26 +146,26 @@ namespace BRAROZO.X4D.LineDetection
 
 				// These reads use the backing fields, not the properties, so loading a line raises
 				// no BoundingBoxChanged.
-				if (!node.TryGetValue<int>("HEIGHT", out _Height))
+				if (!node.TryGetValue("HEIGHT", out _Height))
 				{
 					//To make instance of this class set to defaut value Height explicitly
 					_Height = 0;
 
 				}
 
-				if (!node.TryGetValue<int>("WIDTH", out _Width))
+				if (!node.TryGetValue("WIDTH", out _Width))
 				{
 					//To make instance of this class set to defaut value Width explicitly
 					_Width = 0;
 				}
 
-				if (!node.TryGetValue<int>("X", out _X))
+				if (!node.TryGetValue("X", out _X))
 				{
 					//To make instance of this class set to defaut value X explicitly
 					_X = 0;
 				}
 
-				if (!node.TryGetValue<int>("Y", out _Y))
+				if (!node.TryGetValue("Y", out _Y))
 				{
 					//To make instance of this class set to defaut value Y explicitly
 					_Y = 0;
@@ -264,7 +264,7 @@ namespace BRAROZO.X4D.LineDetection
 				{
 					// A single Node instance is passed by ref and reused for every index. Each
 					// Line finishes reading it before the next call refills it.
-					node.TryGetSubnode("Line", iCount, ref nodeTarget);
+					node.TryGetSubnode("Line", iCount, out nodeTarget);
 					line = new Line();
 					line.ReadValues(nodeTarget);
 					this.Add(line);

@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.InteropServices;
-using BRAROZO.X4D.Logging;
 using BRAROZO.X4D.Imaging;
 using BRAROZO.X4D.Imaging.Internal;
 

@@ -1,4 +1,3 @@
-using BRAROZO.X4D.Logging;
 using BRAROZO.X4D.Imaging;
 using BRAROZO.X4D.Imaging.Internal;
 

@@ -1,6 +1,5 @@
 using System;
 using System.Windows;
-using BRAROZO.X4D.Logging;
 using BRAROZO.X4D.Imaging;
 using BRAROZO.X4D.Imaging.Internal;
 
@@ -9,7 +8,7 @@ namespace BRAROZO.X4D.Imaging
     /// <summary>
     /// Static interface for image binarisation routines
     /// </summary>
-    public static unsafe class Binarisation
+    public static unsafe partial class Binarisation
     {
         /// <summary>
         /// Global Threshold fitting

@@ -8,7 +8,7 @@ namespace BRAROZO.X4D.Imaging
     /// <summary>
     /// Owns a reference-counted native byte buffer through a CharBufferHandle.
     /// </summary>
-    public class CharBuffer : IDisposable
+    public partial class CharBuffer : IDisposable
     {
         //
         // Constructor/destructor:

@@ -73,7 +73,7 @@ namespace BRAROZO.X4D.Imaging
         private double m_SigmaAngleDegree;
     }
 
-    internal static class ImageRotation
+    internal static partial class ImageRotation
     {
         static public double RadiansToDegree(double radians)
         {
