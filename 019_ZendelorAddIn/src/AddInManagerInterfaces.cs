@@ -4,14 +4,6 @@ using Microsoft.VisualStudio.Tools.Applications.Contract;
 using Microsoft.VisualStudio.Tools.Applications;
 using System.AddIn.Contract;
 using System.AddIn.Contract.Automation;
-using DCore;
-using DContextEngine;
-using DCat;
-using DFingerprintLib;
-using DRecoResultLib;
-using DStateManager;
-using DVSTAEventHandling;
-using ConfigurationInterface;
 
 namespace Zendelor.AddIn
 {

@@ -25,7 +25,9 @@ namespace Zendelor.AddIn
         ///               Das Objektfactory-Objekt
         ///           
         /// </summary>
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
         protected ObjectFactory m_ObjectFactory;
+#endif
 
         /// <summary>
         /// Gibt an  ob der Zugriff auf den Status des vorhergehenden Handlers zugelassen ist.
@@ -52,7 +54,9 @@ namespace Zendelor.AddIn
             m_Controller = null;
             m_DCoreWrapper = null;
             // Created once per application; Connect and Disconnect do not replace it.
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
             m_ObjectFactory = new ObjectFactory();
+#endif
             // Starts with access to the previous handler state disallowed until
             // SetPreviousHandlerState runs.
             ResetPreviousHandlerState();

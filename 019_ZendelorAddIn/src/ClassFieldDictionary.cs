@@ -186,16 +186,5 @@ namespace Zendelor.AddIn
         }
     }
 
-#pragma warning disable 1591
-    /// <summary>
-    /// The values start at 1, so a default(EFieldEntryType) of 0 matches none of the named members.
-    /// </summary>
-    public enum EFieldEntryType
-    {
-        etField = 1,
-        etFieldArray = 2,
-        etUnknown = 3
-    }
-#pragma warning restore 1591
 
 }

@@ -13,6 +13,10 @@ namespace Zendelor.AddIn
         /// <summary>
         /// Special debugging starts
         /// </summary>
-        SpecialDebugging = 2
+        SpecialDebugging = 2,
+
+        // Spellings of the data-script runtime (014).
+        ASM_NORMAL = Default,
+        ASM_SPECIALDEBUGGING_REMOTE = SpecialDebugging
     }
 }

@@ -13,6 +13,12 @@ namespace Zendelor.AddIn
         /// <summary>
         /// Constraint is generating new field values on the server side 
         /// </summary>
-        GeneratingConstraint = 1
+        GeneratingConstraint = 1,
+
+        // Spellings of the data-script runtime (014) and of the add-ins.
+        CT_VALIDATING = ValidatingConstraint,
+        CT_GENERATING = GeneratingConstraint,
+        Validating = ValidatingConstraint,
+        Generating = GeneratingConstraint
     }
 }

@@ -28,6 +28,11 @@ namespace Zendelor.AddIn
         /// <summary>
         /// Superdoc Add-In
         /// </summary>
-        SuperDoc = 5
+        SuperDoc = 5,
+
+        // Spellings of the data-script runtime (014); the page handler takes the page recognition events.
+        HT_DOCUMENTTEMPLATE = DocumentTemplate,
+        HT_DOCUMENT = Document,
+        HT_ADDINMANAGER = Page
     }
 }

@@ -317,6 +317,7 @@ namespace Zendelor.AddIn
 		}
 
 
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
 		public Zendelor.AddIn.ObjectFactory ObjectFactory 
 		{
 			get
@@ -333,6 +334,7 @@ namespace Zendelor.AddIn
 			}
 			
 		}
+#endif
 
 
 		protected virtual void OnStartup() { } 

@@ -24,7 +24,9 @@ namespace Zendelor.AddIn
         /// default outcome.
         /// </summary>
         Object PreviousHandlerResult { get; }
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
         ObjectFactory ObjectFactory { get; }
+#endif
     }
 
     /// <summary>

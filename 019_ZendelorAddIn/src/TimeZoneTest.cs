@@ -422,6 +422,7 @@ namespace Zendelor.AddIn
                 return temp_prop;
             }
         }
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
         public Zendelor.AddIn.ObjectFactory ObjectFactory
         {
             get
@@ -442,6 +443,7 @@ namespace Zendelor.AddIn
                 return cachedReturnValue;
             }
         }
+#endif
         protected virtual void OnStartup()
         {
         }

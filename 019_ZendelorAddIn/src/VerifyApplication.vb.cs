@@ -341,6 +341,7 @@ namespace Zendelor.AddIn
             }
         }
         
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
         public ObjectFactory ObjectFactory {
             get {
                 object[] objs = new object[0];
@@ -354,6 +355,7 @@ namespace Zendelor.AddIn
                 return retValue;
             }
         }
+#endif
         
         #region Event Handlers
         /// <summary>

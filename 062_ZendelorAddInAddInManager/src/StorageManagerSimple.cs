@@ -6,7 +6,7 @@ using System.IO;
 
 using Zendelor.LibDGraph2.Interop;
 using Zendelor.DCID.Interop;
-using Utils = Zendelor.AddIn.Utilities;
+using Utils = Zendelor.AddIn.AddInManager.Utils;
 
 namespace Zendelor.AddIn.AddInManager
 {

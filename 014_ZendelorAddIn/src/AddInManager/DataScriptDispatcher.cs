@@ -675,7 +675,7 @@ namespace Zendelor.AddIn.AddInManager
         /// Runs the named document check with managed arguments and enforces the return type
         /// declared by its constraint type.
         /// </summary>
-        public static Zendelor.AddIn.EConstraintReturnValue FireConstraintRemote(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, Zendelor.AddIn.DRID.RID Result, Zendelor.AddIn.FieldDictionary Fields)
+        public static Zendelor.AddIn.AddInManager.EConstraintReturnValue FireConstraintRemote(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, Zendelor.AddIn.DRID.RID Result, Zendelor.AddIn.FieldDictionary Fields)
         {
             if (!m_Initialized)
                 throw new Exception("Data script addin is not initialized");
@@ -726,7 +726,7 @@ namespace Zendelor.AddIn.AddInManager
                                 if (xdcha.Type == Zendelor.AddIn.EConstraintType.CT_GENERATING && ret.GetType() != typeof(Zendelor.AddIn.EGeneratingConstraintReturnValue))
                                     throw new Exception("Generating constraint handler must return an EGeneratingConstraintReturnValue");
 
-                                return (Zendelor.AddIn.EConstraintReturnValue)ret;
+                                return (Zendelor.AddIn.AddInManager.EConstraintReturnValue)ret;
                             }
                         }
                     }
@@ -739,7 +739,7 @@ namespace Zendelor.AddIn.AddInManager
             throw new Exception("No handler class for constraint (" + DocumentName + ", " + ConstraintName + ") found");
         }
 
-        public static Zendelor.AddIn.EConstraintReturnValue FireConstraintIntPtr
+        public static Zendelor.AddIn.AddInManager.EConstraintReturnValue FireConstraintIntPtr
             (
             Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName,
             string ConstraintName, IntPtr Result,
@@ -757,7 +757,7 @@ namespace Zendelor.AddIn.AddInManager
         /// <summary>
         /// Kept only for its signature. Any call ends in the exception below.
         /// </summary>
-        public static Zendelor.AddIn.EConstraintReturnValue FireConstraintIntPtr(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, IntPtr Result, Zendelor.AddIn.FieldDictionaryIntPtr Fields)
+        public static Zendelor.AddIn.AddInManager.EConstraintReturnValue FireConstraintIntPtr(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, IntPtr Result, Zendelor.AddIn.FieldDictionaryIntPtr Fields)
         {
             // Always throws. Callers must use the overload that takes the field arrays.
             throw new Exception("obsolete");
@@ -767,7 +767,7 @@ namespace Zendelor.AddIn.AddInManager
         /// Builds the RID and the field dictionary from host pointers, then runs the named document
         /// check as FireConstraintRemote does.
         /// </summary>
-        public static Zendelor.AddIn.EConstraintReturnValue FireConstraintIntPtr(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, IntPtr Result, string[] FieldNames, bool[] FieldType, int[][] FieldInPtr)
+        public static Zendelor.AddIn.AddInManager.EConstraintReturnValue FireConstraintIntPtr(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, IntPtr Result, string[] FieldNames, bool[] FieldType, int[][] FieldInPtr)
         {
             if (!m_Initialized)
                 throw new Exception("Data script addin is not initialized");
@@ -873,7 +873,7 @@ namespace Zendelor.AddIn.AddInManager
                                 if (xdcha.Type == Zendelor.AddIn.EConstraintType.CT_GENERATING && ret.GetType() != typeof(Zendelor.AddIn.EGeneratingConstraintReturnValue))
                                     throw new Exception("Generating constraint handler must return an EGeneratingConstraintReturnValue");
 
-                                return (Zendelor.AddIn.EConstraintReturnValue)ret;
+                                return (Zendelor.AddIn.AddInManager.EConstraintReturnValue)ret;
                             }
                         }
                     }

@@ -191,7 +191,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public Zendelor.AddIn.LibDGraph2.EPersistFormat LoadFromFile(string FileName, Zendelor.AddIn.LibDGraph2.EPersistFormat eInputFormat)
         {
-            return ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).LoadFromFile((FileName), (Zendelor.AddIn.LibDGraph2.EPersistFormat)eInputFormat);
+            return (Zendelor.AddIn.LibDGraph2.EPersistFormat)((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).LoadFromFile((FileName), (Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eInputFormat);
         }
 
         public Zendelor.AddIn.LibDGraph2.EPersistFormat LoadFromBuffer(byte[] blobBuffer, Zendelor.AddIn.LibDGraph2.EPersistFormat eInputFormat)
@@ -199,17 +199,17 @@ namespace Zendelor.AddIn.DCID
             // The interop signature takes the buffer by ref, so the local copy of the array
             // reference is passed, and a replacement array from the component is not seen by the
             // caller.
-            return ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).LoadFromBuffer(ref blobBuffer, (Zendelor.AddIn.LibDGraph2.EPersistFormat)eInputFormat);
+            return (Zendelor.AddIn.LibDGraph2.EPersistFormat)((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).LoadFromBuffer(ref blobBuffer, (Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eInputFormat);
         }
 
         public void SaveToFile(string FileName, Zendelor.AddIn.LibDGraph2.EPersistFormat eFormat)
         {
-            ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).SaveToFile((FileName), (Zendelor.AddIn.LibDGraph2.EPersistFormat)eFormat);
+            ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).SaveToFile((FileName), (Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eFormat);
         }
 
         public byte[] SaveToBuffer(Zendelor.AddIn.LibDGraph2.EPersistFormat eFormat)
         {
-            return ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).SaveToBuffer((Zendelor.AddIn.LibDGraph2.EPersistFormat)eFormat);
+            return ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).SaveToBuffer((Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eFormat);
         }
 
         public Zendelor.AddIn.LibDGraph2.DGraph SaveToGraph()

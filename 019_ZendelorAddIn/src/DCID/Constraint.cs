@@ -60,8 +60,8 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public EConstraintType Type
 		{
-			get { return m_InternalCOMObject.Type; }
-			set { m_InternalCOMObject.Type = value; }
+			get { return (Zendelor.AddIn.DCID.EConstraintType)m_InternalCOMObject.Type; }
+			set { m_InternalCOMObject.Type = (Zendelor.DCID.Interop.EConstraintType)value; }
 		}
 		
 		/// <summary>

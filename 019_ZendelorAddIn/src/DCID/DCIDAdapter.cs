@@ -344,11 +344,11 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        return this.m_InternalCOMObject.Type;
+        return (Zendelor.AddIn.DCID.EMatchParameterType)this.m_InternalCOMObject.Type;
       }
       set
       {
-        this.m_InternalCOMObject.Type = value;
+        this.m_InternalCOMObject.Type = (Zendelor.DCID.Interop.EMatchParameterType)value;
       }
     }
 
@@ -971,11 +971,11 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        return this.m_InternalCOMObject.ClassificationStrategy;
+        return (Zendelor.AddIn.DCID.EClassificationStrategy)this.m_InternalCOMObject.ClassificationStrategy;
       }
       set
       {
-        this.m_InternalCOMObject.ClassificationStrategy = value;
+        this.m_InternalCOMObject.ClassificationStrategy = (Zendelor.DCID.Interop.EClassificationStrategy)value;
       }
     }
 
@@ -1129,7 +1129,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        return this.m_InternalCOMObject.FeatureType;
+        return (Zendelor.AddIn.DCID.EFeatureType)this.m_InternalCOMObject.FeatureType;
       }
     }
 
@@ -1149,7 +1149,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        return this.m_InternalCOMObject.DecisionType;
+        return (Zendelor.AddIn.DCID.EDecisionType)this.m_InternalCOMObject.DecisionType;
       }
     }
 
@@ -1231,7 +1231,7 @@ namespace Zendelor.AddIn.DCID
     /// </summary>
     public void ChangeFeaturesType(EFeatureType FeatureType)
     {
-      this.m_InternalCOMObject.ChangeFeaturesType(FeatureType);
+      this.m_InternalCOMObject.ChangeFeaturesType((Zendelor.DCID.Interop.EFeatureType)FeatureType);
     }
 
     /// <summary>
@@ -1239,7 +1239,7 @@ namespace Zendelor.AddIn.DCID
     /// </summary>
     public void ChangeDecisionType(EDecisionType DecisionType)
     {
-      this.m_InternalCOMObject.ChangeDecisionType(DecisionType);
+      this.m_InternalCOMObject.ChangeDecisionType((Zendelor.DCID.Interop.EDecisionType)DecisionType);
     }
 
     /// <summary>
@@ -1370,7 +1370,7 @@ namespace Zendelor.AddIn.DCID
     /// </summary>
     public PageType Create(string Name, EFeatureType FeatureType)
     {
-      Interop.IPageType value = this.m_InternalCOMObject.Create(Name, FeatureType);
+      Interop.IPageType value = this.m_InternalCOMObject.Create(Name, (Zendelor.DCID.Interop.EFeatureType)FeatureType);
       if (value == null)
       {
         return null;
@@ -1490,7 +1490,7 @@ namespace Zendelor.AddIn.DCID
 
     public PageType Create(string Name, EFeatureType FeatureType)
     {
-      Interop.IPageType value = this.m_InternalCOMObject.Create(Name, FeatureType);
+      Interop.IPageType value = this.m_InternalCOMObject.Create(Name, (Zendelor.DCID.Interop.EFeatureType)FeatureType);
       if (value == null)
       {
         return null;

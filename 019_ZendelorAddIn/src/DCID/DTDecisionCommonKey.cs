@@ -161,11 +161,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return m_InternalCOMObject.RotationDetecting;
+                return (Zendelor.AddIn.DCID.EImageRotationDetecting)m_InternalCOMObject.RotationDetecting;
             }
             set
             {
-                m_InternalCOMObject.RotationDetecting = value;
+                m_InternalCOMObject.RotationDetecting = (Zendelor.DCID.Interop.EImageRotationDetecting)value;
             }
         }
 

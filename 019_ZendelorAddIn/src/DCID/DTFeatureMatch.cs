@@ -45,7 +45,7 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return m_InternalCOMObject.MatchType;
+                return (Zendelor.AddIn.DCID.EFeatureMatchType)m_InternalCOMObject.MatchType;
             }
         }
 

@@ -124,7 +124,7 @@ namespace Zendelor.AddIn.DCID
 			}
 		
 			///<summary>Set or retrieve value</summary>
-			public DGraph this[string Name]
+			public Zendelor.AddIn.LibDGraph2.DGraph this[string Name]
 			{
 				get
 				{

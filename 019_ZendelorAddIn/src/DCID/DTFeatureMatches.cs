@@ -108,7 +108,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public DTFeatureMatch Create(String Name, EFeatureMatchType MatchType)
         {
-            Zendelor.DCID.Interop.IDTFeatureMatch created = m_InternalCOMObject.Create(Name, MatchType);
+            Zendelor.DCID.Interop.IDTFeatureMatch created = m_InternalCOMObject.Create(Name, (Zendelor.DCID.Interop.EFeatureMatchType)MatchType);
             if (created == null)
             {
                 return null;

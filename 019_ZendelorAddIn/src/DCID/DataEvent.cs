@@ -83,8 +83,8 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public ECIDObjectType ObjectType
 		{
-			get { return m_InternalCOMObject.ObjectType; }
-			set { m_InternalCOMObject.ObjectType = value; }
+			get { return (Zendelor.AddIn.DCID.ECIDObjectType)m_InternalCOMObject.ObjectType; }
+			set { m_InternalCOMObject.ObjectType = (Zendelor.DCID.Interop.ECIDObjectType)value; }
 		}
 
 		/// <summary>

@@ -80,8 +80,8 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public EDesignerPlugInType Type
 		{
-			get { return m_InternalCOMObject.Type; }
-			set { m_InternalCOMObject.Type = value; }
+			get { return (Zendelor.AddIn.DCID.EDesignerPlugInType)m_InternalCOMObject.Type; }
+			set { m_InternalCOMObject.Type = (Zendelor.DCID.Interop.EDesignerPlugInType)value; }
 		}
 	}
 }

@@ -73,7 +73,7 @@ namespace Zendelor.AddIn.DCID
 			}
 		
 			///<summary>Retrieve value</summary>
-			public DGraph this[string Name]
+			public Zendelor.AddIn.LibDGraph2.DGraph this[string Name]
 			{
 				get
 				{

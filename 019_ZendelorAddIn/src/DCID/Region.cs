@@ -94,7 +94,7 @@ namespace Zendelor.AddIn.DCID
       get
       {
         Zendelor.AddIn.DCID.ERegionType temp;
-        temp = m_InternalCOMObject.RegionType;
+        temp = (Zendelor.AddIn.DCID.ERegionType)m_InternalCOMObject.RegionType;
         return temp;
       }
     }
@@ -269,10 +269,10 @@ namespace Zendelor.AddIn.DCID
       get
       {
         Zendelor.AddIn.DCID.EPageAffinityMode temp;
-        temp = m_InternalCOMObject.PageAffinity;
+        temp = (Zendelor.AddIn.DCID.EPageAffinityMode)m_InternalCOMObject.PageAffinity;
         return temp;
       }
-      set { m_InternalCOMObject.PageAffinity = value; }
+      set { m_InternalCOMObject.PageAffinity = (Zendelor.DCID.Interop.EPageAffinityMode)value; }
     }
     public System.Int32 RotationDegree
     {

@@ -88,7 +88,7 @@ namespace Zendelor.AddIn.DCID
       get
       {
         Zendelor.AddIn.DCID.ERegionType temp;
-        temp = m_InternalCOMObject.RegionType;
+        temp = (Zendelor.AddIn.DCID.ERegionType)m_InternalCOMObject.RegionType;
         return temp;
       }
     }
@@ -211,20 +211,20 @@ namespace Zendelor.AddIn.DCID
       get
       {
         Zendelor.AddIn.DCID.EPageAffinityMode temp;
-        temp = m_InternalCOMObject.PageAffinity;
+        temp = (Zendelor.AddIn.DCID.EPageAffinityMode)m_InternalCOMObject.PageAffinity;
         return temp;
       }
-      set { m_InternalCOMObject.PageAffinity = value; }
+      set { m_InternalCOMObject.PageAffinity = (Zendelor.DCID.Interop.EPageAffinityMode)value; }
     }
     public Zendelor.AddIn.DCID.ERegionKind RegionKind
     {
       get
       {
         Zendelor.AddIn.DCID.ERegionKind temp;
-        temp = m_InternalCOMObject.RegionKind;
+        temp = (Zendelor.AddIn.DCID.ERegionKind)m_InternalCOMObject.RegionKind;
         return temp;
       }
-      set { m_InternalCOMObject.RegionKind = value; }
+      set { m_InternalCOMObject.RegionKind = (Zendelor.DCID.Interop.ERegionKind)value; }
     }
 
     public void Rename(System.String NewName)

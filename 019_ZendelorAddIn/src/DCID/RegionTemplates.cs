@@ -84,7 +84,7 @@ namespace Zendelor.AddIn.DCID
     /// </summary>
     public RegionTemplate Create(System.String Name, Zendelor.AddIn.DCID.ERegionType Type)
     {
-      Zendelor.DCID.Interop.IRegionTemplate comObject = m_InternalCOMObject.Create(Name, Type);
+      Zendelor.DCID.Interop.IRegionTemplate comObject = m_InternalCOMObject.Create(Name, (Zendelor.DCID.Interop.ERegionType)Type);
       if (comObject == null)
       {
         return null;

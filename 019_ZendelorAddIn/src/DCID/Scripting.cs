@@ -51,10 +51,10 @@ namespace Zendelor.AddIn.DCID
       get
       {
         Zendelor.AddIn.DCID.ECIDScriptEncryptionMode temp;
-        temp = m_InternalCOMObject.EncryptionMode;
+        temp = (Zendelor.AddIn.DCID.ECIDScriptEncryptionMode)m_InternalCOMObject.EncryptionMode;
         return temp;
       }
-      set { m_InternalCOMObject.EncryptionMode = value; }
+      set { m_InternalCOMObject.EncryptionMode = (Zendelor.DCID.Interop.ECIDScriptEncryptionMode)value; }
     }
   }
 

@@ -59,7 +59,7 @@ namespace Zendelor.AddIn.DCID
       get
       {
         Zendelor.AddIn.DCID.EStringFormat temp;
-        temp = m_InternalCOMObject.Type;
+        temp = (Zendelor.AddIn.DCID.EStringFormat)m_InternalCOMObject.Type;
         return temp;
       }
     }

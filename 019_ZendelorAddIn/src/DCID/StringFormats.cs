@@ -84,7 +84,7 @@ namespace Zendelor.AddIn.DCID
     /// </summary>
     public StringFormat Create(System.String Name, Zendelor.AddIn.DCID.EStringFormat Type)
     {
-      Zendelor.DCID.Interop.IStringFormat comObject = m_InternalCOMObject.Create(Name, Type);
+      Zendelor.DCID.Interop.IStringFormat comObject = m_InternalCOMObject.Create(Name, (Zendelor.DCID.Interop.EStringFormat)Type);
       if (comObject == null)
       {
         return null;

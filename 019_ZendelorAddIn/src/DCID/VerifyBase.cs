@@ -74,8 +74,8 @@ namespace Zendelor.AddIn.DCID
 
         public EVerifyDateFieldFormat DateFieldFormat
         {
-            get { return this.m_InternalCOMObject.DateFieldFormat; }
-            set { this.m_InternalCOMObject.DateFieldFormat = value; }
+            get { return (Zendelor.AddIn.DCID.EVerifyDateFieldFormat)this.m_InternalCOMObject.DateFieldFormat; }
+            set { this.m_InternalCOMObject.DateFieldFormat = (Zendelor.DCID.Interop.EVerifyDateFieldFormat)value; }
         }
 
         public int EditFontSize

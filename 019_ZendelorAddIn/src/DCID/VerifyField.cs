@@ -47,8 +47,8 @@ namespace Zendelor.AddIn.DCID
 
         public EVerifyImageMode ImageMode
         {
-            get { return this.m_InternalCOMObject.ImageMode; }
-            set { this.m_InternalCOMObject.ImageMode = value; }
+            get { return (Zendelor.AddIn.DCID.EVerifyImageMode)this.m_InternalCOMObject.ImageMode; }
+            set { this.m_InternalCOMObject.ImageMode = (Zendelor.DCID.Interop.EVerifyImageMode)value; }
         }
 
         /// <summary>
@@ -136,14 +136,14 @@ namespace Zendelor.AddIn.DCID
 
         public EVerifyDateFieldFormat DateFieldFormat
         {
-            get { return this.m_InternalCOMObject.DateFieldFormat; }
-            set { this.m_InternalCOMObject.DateFieldFormat = value; }
+            get { return (Zendelor.AddIn.DCID.EVerifyDateFieldFormat)this.m_InternalCOMObject.DateFieldFormat; }
+            set { this.m_InternalCOMObject.DateFieldFormat = (Zendelor.DCID.Interop.EVerifyDateFieldFormat)value; }
         }
 
         public EVerifyFieldAlignment Alignment
         {
-            get { return this.m_InternalCOMObject.Alignment; }
-            set { this.m_InternalCOMObject.Alignment = value; }
+            get { return (Zendelor.AddIn.DCID.EVerifyFieldAlignment)this.m_InternalCOMObject.Alignment; }
+            set { this.m_InternalCOMObject.Alignment = (Zendelor.DCID.Interop.EVerifyFieldAlignment)value; }
         }
 
         public bool CaptionBold

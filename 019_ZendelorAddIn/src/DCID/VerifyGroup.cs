@@ -50,14 +50,14 @@ namespace Zendelor.AddIn.DCID
 
         public EVerifySplitterMode SplitterMode
         {
-            get { return this.m_InternalCOMObject.SplitterMode; }
-            set { this.m_InternalCOMObject.SplitterMode = value; }
+            get { return (Zendelor.AddIn.DCID.EVerifySplitterMode)this.m_InternalCOMObject.SplitterMode; }
+            set { this.m_InternalCOMObject.SplitterMode = (Zendelor.DCID.Interop.EVerifySplitterMode)value; }
         }
 
         public EVerifyImageMode ImageMode
         {
-            get { return this.m_InternalCOMObject.ImageMode; }
-            set { this.m_InternalCOMObject.ImageMode = value; }
+            get { return (Zendelor.AddIn.DCID.EVerifyImageMode)this.m_InternalCOMObject.ImageMode; }
+            set { this.m_InternalCOMObject.ImageMode = (Zendelor.DCID.Interop.EVerifyImageMode)value; }
         }
 
         public string FormatString

@@ -2,9 +2,7 @@ using System;
 using System.Runtime.InteropServices;
 using DContextEngine;
 using Zendelor.AddIn.DRID;
-using BRAROZO.X4D.Interface;
 using Zendelor.DCore.Interop;
-using DVSTAEventHandling;
 using System.Drawing;
 
 namespace Zendelor.AddIn.DContext 

@@ -226,7 +226,7 @@ namespace Zendelor.AddIn.DCore
             
             // Names not listed above are passed to the engine, but only when it reports the core
             // 340 feature set; older engines cannot answer the query.
-            if (((_Config)m_InternalCOMObject).SupportsFeature(ECoreFeature.eSupportsCore340))
+            if (((_Config)m_InternalCOMObject).SupportsFeature(Zendelor.DCore.Interop.ECoreFeature.eSupportsCore340))
               return ((_Config)m_InternalCOMObject).IsFeatureSupported(FeatureName);
 
             // Callers must expect this exception on older engines; the private check in Validator
@@ -237,7 +237,7 @@ namespace Zendelor.AddIn.DCore
         {
             // The value is normalised to a type the engine accepts before it crosses the COM
             // boundary.
-            return ((_Config)m_InternalCOMObject).SetUserParameter(TableName, RowId, ParameterName, DCore.Converter.EnsureAllowedObjectType(Value));
+            return ((_Config)m_InternalCOMObject).SetUserParameter(TableName, RowId, ParameterName, Converter.EnsureAllowedObjectType(Value));
         }
         public void DeleteUserParameterTableRow(string TableName, int RowId)
         {
@@ -279,7 +279,7 @@ namespace Zendelor.AddIn.DCore
         }
         public bool SupportsFeature(ECoreFeature RequestedFeature)
         {
-            return ((_Config)m_InternalCOMObject).SupportsFeature(RequestedFeature);
+            return ((_Config)m_InternalCOMObject).SupportsFeature((Zendelor.DCore.Interop.ECoreFeature)RequestedFeature);
         }
         public string GetComponentRoleDisplayName()
         {

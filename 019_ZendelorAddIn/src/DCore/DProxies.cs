@@ -7,8 +7,6 @@ using Zendelor.AddIn.DRID;
 using Zendelor.AddIn.DCID;
 using System.Runtime.InteropServices;
 using System.CodeDom.Compiler;
-using Zendelor.DVSTA.EventHandling;
-using Zendelor.X4D.AddInProxyLib.UserInterface;
 
 
 namespace Zendelor.AddIn.DCore
@@ -84,7 +82,7 @@ namespace Zendelor.AddIn.DCore
         {
             // The side is converted through int, so the wrapper enum and the native enum must keep
             // the same numeric values.
-            return this.m_InternalCOMObject.ModifySheet(Sheet == null ? null : Sheet.m_InternalCOMObject, NewPageType, (Zendelor.DCore.Interop.ESheetSide)(int)eSide);
+            return this.m_InternalCOMObject.ModifySheet(Sheet == null ? null : Sheet.m_InternalCOMObject, NewPageType, (int)eSide);
         }
 
         public bool ModifyDocType(RID DocRes, String NewDocType, bool bAssignFirst)
@@ -548,9 +546,9 @@ namespace Zendelor.AddIn.DCore
             return (byte[])this.m_InternalCOMObject.StringToUTF8(Value);
         }
 
-        public int CheckRegionBuiltins(ERegionType RegionType, string Value)
+        public int CheckRegionBuiltins(DCID.ERegionType RegionType, string Value)
         {
-            return this.m_InternalCOMObject.CheckRegionBuiltins((Zendelor.DCID.Interop.ERegionType)(int)RegionType, Value);
+            return Convert.ToInt32(this.m_InternalCOMObject.CheckRegionBuiltins((Zendelor.DCID.Interop.ERegionType)(int)RegionType, Value));
         }
 
         public string DateFromVariant(DateTime Value)
@@ -663,7 +661,7 @@ namespace Zendelor.AddIn.DCore
         /// Omitted FormatOptions becomes flag value 0, and null Options is passed to the native
         /// call as null.
         /// </summary>
-        public String FormatField(ERegionType RegionType, String Value, [Optional] EFormatFieldFlag FormatOptions, [Optional] IFormatFieldOptions Options)
+        public String FormatField(DCID.ERegionType RegionType, String Value, [Optional] EFormatFieldFlag FormatOptions, [Optional] IFormatFieldOptions Options)
         {
             return this.m_InternalCOMObject.FormatField((Zendelor.DCID.Interop.ERegionType)(int)RegionType, Value, (Zendelor.DCore.Interop.EFormatFieldFlag)(int)FormatOptions, Options == null ? null : Options.GetDCoreRepresentation());
         }

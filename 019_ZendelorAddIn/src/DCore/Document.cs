@@ -67,11 +67,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Document)m_InternalCOMObject).State;
+				return (Zendelor.AddIn.DCore.EDocState)((_Document)m_InternalCOMObject).State;
             }
             set
             {
-				((_Document)m_InternalCOMObject).State = value;
+				((_Document)m_InternalCOMObject).State = (Zendelor.DCore.Interop.EDocState)value;
             }
         }
 
@@ -79,11 +79,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Document)m_InternalCOMObject).ErrorState;
+				return (int)((_Document)m_InternalCOMObject).ErrorState;
             }
             set
             {
-				((_Document)m_InternalCOMObject).ErrorState = value;
+				((_Document)m_InternalCOMObject).ErrorState = (Zendelor.DCore.Interop.EErrorState)value;
             }
         }
 

@@ -66,11 +66,11 @@ namespace Zendelor.AddIn.DCore
             {
                 get
                 {
-                    return((byte[])((_Page)m_Owner.m_InternalCOMObject).get_Image(ImageTag));
+                    return((byte[])((_Page)m_Owner.m_InternalCOMObject).get_Image((Zendelor.DCore.Interop.EImageTag)ImageTag));
                 }
                 set
                 {
-                    ((_Page)m_Owner.m_InternalCOMObject).set_Image(ImageTag, value);
+                    ((_Page)m_Owner.m_InternalCOMObject).set_Image((Zendelor.DCore.Interop.EImageTag)ImageTag, value);
                 }
             }
         }
@@ -89,7 +89,7 @@ namespace Zendelor.AddIn.DCore
             {
                 get
                 {
-                    return ((_Page)m_Owner.m_InternalCOMObject).get_ImageType(ImageTag);
+                    return ((_Page)m_Owner.m_InternalCOMObject).get_ImageType((Zendelor.DCore.Interop.EImageTag)ImageTag);
                 }
             }
         }
@@ -150,7 +150,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Page)m_InternalCOMObject).SheetSide;
+				return (Zendelor.AddIn.DRID.ESheetSide)((_Page)m_InternalCOMObject).SheetSide;
             }
         }
     }

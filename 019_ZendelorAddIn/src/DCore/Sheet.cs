@@ -73,11 +73,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Sheet)m_InternalCOMObject).State;
+				return (Zendelor.AddIn.DCore.EDocState)((_Sheet)m_InternalCOMObject).State;
             }
             set
             {
-				((_Sheet)m_InternalCOMObject).State = value;
+				((_Sheet)m_InternalCOMObject).State = (Zendelor.DCore.Interop.EDocState)value;
             }
         }
 
@@ -85,11 +85,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Sheet)m_InternalCOMObject).ErrorState;
+				return (int)((_Sheet)m_InternalCOMObject).ErrorState;
             }
             set
             {
-				((_Sheet)m_InternalCOMObject).ErrorState = value;
+				((_Sheet)m_InternalCOMObject).ErrorState = (Zendelor.DCore.Interop.EErrorState)value;
             }
         }
 

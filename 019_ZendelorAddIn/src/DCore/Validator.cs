@@ -69,7 +69,7 @@ namespace Zendelor.AddIn.DCore
             /// </summary>
             public global::Zendelor.AddIn.DRID.EState EvaluateResult([System.Runtime.InteropServices.Optional] bool CompleteEvaluation)
             {
-                return ((_Validator)m_InternalCOMObject).EvaluateResult(CompleteEvaluation);
+                return (global::Zendelor.AddIn.DRID.EState)System.Convert.ToInt32(((_Validator)m_InternalCOMObject).EvaluateResult(CompleteEvaluation));
             }
 
             public bool EvaluateRegion(global::Zendelor.AddIn.DRID.Region Region, [System.Runtime.InteropServices.Optional] bool CompleteEvaluation)
@@ -84,12 +84,12 @@ namespace Zendelor.AddIn.DCore
 
             public void PromoteDocState(global::Zendelor.AddIn.DCore.SuperDoc SuperDoc, EDocState MaxState, EErrorState ErrorState, string ErrorDescription)
             {
-                ((_Validator)m_InternalCOMObject).PromoteDocState(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject, MaxState, (Zendelor.DCore.Interop.EErrorState)ErrorState, ErrorDescription);
+                ((_Validator)m_InternalCOMObject).PromoteDocState(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject, (Zendelor.DCore.Interop.EDocState)MaxState, (Zendelor.DCore.Interop.EErrorState)ErrorState, ErrorDescription);
             }
 
             public EDocState EvaluateDocTree(global::Zendelor.AddIn.DCore.SuperDoc SuperDoc)
             {
-                return ((_Validator)m_InternalCOMObject).EvaluateDocTree(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject);
+                return (EDocState)System.Convert.ToInt32(((_Validator)m_InternalCOMObject).EvaluateDocTree(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject));
             }
 
             public bool EvaluateAscendingTree(global::Zendelor.AddIn.DCore.SuperDoc SuperDoc)

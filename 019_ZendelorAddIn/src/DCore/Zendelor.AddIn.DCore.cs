@@ -217,7 +217,7 @@ namespace Zendelor.AddIn.DCore
             )
         {
             // The raw COM result is a variant and is turned into a string array by the Converter.
-            return Zendelor.AddIn.DCore.Converter.ConvertVariantToStringArray(m_InternalCOMObject.GetSuperDocList(DocLevel, FilterList.GetDCoreRepresentation(Filter), SortList.GetDCoreRepresentation(Sort), MaxDocs));
+            return Zendelor.AddIn.Converter.ConvertVariantToStringArray(m_InternalCOMObject.GetSuperDocList(DocLevel, FilterList.GetDCoreRepresentation(Filter), SortList.GetDCoreRepresentation(Sort), MaxDocs));
         }
 
         /// <exclude />
@@ -279,7 +279,7 @@ namespace Zendelor.AddIn.DCore
             ESwitchClientOptions Options
             )
         {
-            return m_InternalCOMObject.SwitchClient(ClientId, CIDVersion, Options);
+            return m_InternalCOMObject.SwitchClient(ClientId, CIDVersion, (int)Options);
         }
 
         /// <exclude />
@@ -338,7 +338,7 @@ namespace Zendelor.AddIn.DCore
         {
             // BlobValue is optional; when it is left out, the Optional attribute lets COM interop
             // supply its missing-value marker.
-            m_InternalCOMObject.ReportCustomStatisticEntry(Entity, EntityId, IntValue1, IntValue2, IntValue3, IntValue4, StringValue1, StringValue2, StringValue3, StringValue4, BlobValue);
+            m_InternalCOMObject.ReportCustomStatisticEntry((Zendelor.DCore.Interop.EStatisticEntity)Entity, EntityId.ToString(), IntValue1, IntValue2, IntValue3, IntValue4, StringValue1, StringValue2, StringValue3, StringValue4, BlobValue);
         }
 
         /// <exclude />
@@ -375,7 +375,7 @@ namespace Zendelor.AddIn.DCore
             SuperDoc SuperDoc
             )
         {
-            m_InternalCOMObject.LogMessage(MsgSource, MsgCategory, PackageName, FunctionName, MessageText, SuperDoc == null ? null : SuperDoc.m_InternalCOMObject);
+            m_InternalCOMObject.LogMessage((Zendelor.DCore.Interop.ELogMsgSource)MsgSource, (Zendelor.DCore.Interop.ELogMsgCategory)MsgCategory, PackageName, FunctionName, MessageText, SuperDoc == null ? null : SuperDoc.m_InternalCOMObject);
         }
 
         /// <exclude />
@@ -512,11 +512,11 @@ namespace Zendelor.AddIn.DCore
             get
             {
                 // Unlike ErrorState, State is passed through without a cast.
-                return m_InternalCOMObject.State;
+                return (Zendelor.AddIn.DCore.EDocState)m_InternalCOMObject.State;
             }
             set
             {
-                m_InternalCOMObject.State = value;
+                m_InternalCOMObject.State = (Zendelor.DCore.Interop.EDocState)value;
             }
         }
         /// <summary>The error state of the document</summary>
@@ -605,11 +605,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-                return m_InternalCOMObject.Kind;
+                return (Zendelor.AddIn.DCore.EDocKind)m_InternalCOMObject.Kind;
             }
             set
             {
-                m_InternalCOMObject.Kind = value;
+                m_InternalCOMObject.Kind = (Zendelor.DCore.Interop.EDocKind)value;
             }
         }
         /// <summary>The size of a property</summary>
@@ -678,7 +678,7 @@ namespace Zendelor.AddIn.DCore
             object CustomValues
             )
         {
-            m_InternalCOMObject.ReportStateChange(NewState, ChangedByUser, EditTime, IdleTime, CustomValue1, CustomValue2, CustomValue3, CustomValue4, CustomKeys, CustomValues);
+            m_InternalCOMObject.ReportStateChange((Zendelor.DCore.Interop.EStatisticsDocState)NewState, ChangedByUser, EditTime, IdleTime, CustomValue1, CustomValue2, CustomValue3, CustomValue4, CustomKeys, CustomValues);
         }
 
         /// <summary>All changes to the document (including changes to the children collection will be written back to the database.</summary>
@@ -782,7 +782,7 @@ namespace Zendelor.AddIn.DCore
                 {
                     // Values are passed through Converter.EnsureAllowedObjectType before being
                     // written, so the stored type can differ from what was assigned.
-                    m_Owner.m_InternalCOMObject.set_UserProperty(PropertyName, Zendelor.AddIn.DCore.Converter.EnsureAllowedObjectType(value));
+                    m_Owner.m_InternalCOMObject.set_UserProperty(PropertyName, Zendelor.AddIn.Converter.EnsureAllowedObjectType(value));
                 }
             }
 

@@ -41,7 +41,7 @@ namespace Zendelor.AddIn.DRID
         {
             get
             {
-                return this.m_InternalCOMObject.RegionType;
+                return (ERegionType)this.m_InternalCOMObject.RegionType;
             }
         }
     }

@@ -102,7 +102,7 @@ namespace Zendelor.AddIn.DRID
         {
             get
             {
-                return ((Zendelor.DRID.Interop.IRID)this.m_InternalDerivedCOMObject).ResultType;
+                return (EResultType)((Zendelor.DRID.Interop.IRID)this.m_InternalDerivedCOMObject).ResultType;
             }
             set
             {

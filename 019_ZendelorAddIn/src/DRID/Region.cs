@@ -106,7 +106,7 @@ namespace Zendelor.AddIn.DRID
         {
             get
             {
-                return this.m_InternalCOMObject.RegionType;
+                return (ERegionType)this.m_InternalCOMObject.RegionType;
             }
         }
 
@@ -114,7 +114,7 @@ namespace Zendelor.AddIn.DRID
         {
             get
             {
-                return this.m_InternalCOMObject.State;
+                return (EState)this.m_InternalCOMObject.State;
             }
             set
             {
@@ -126,7 +126,7 @@ namespace Zendelor.AddIn.DRID
         {
             get
             {
-                return this.m_InternalCOMObject.ErrorState;
+                return (EError)this.m_InternalCOMObject.ErrorState;
             }
             set
             {

@@ -91,7 +91,7 @@ namespace Zendelor.AddIn.DRID
         {
             get
             {
-                return this.m_InternalCOMObject.State;
+                return (int)this.m_InternalCOMObject.State;
             }
             set
             {

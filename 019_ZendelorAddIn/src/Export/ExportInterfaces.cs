@@ -750,7 +750,7 @@ namespace Zendelor.AddIn.Export
         public Zendelor.AddIn.Export.EExportSignalState GetState(string BatchId)
         {
             // The state enum is returned as the COM object reports it.
-            return this.m_InternalCOMObject.GetState(BatchId);
+            return (EExportSignalState)this.m_InternalCOMObject.GetState(BatchId);
         } //end GetState
 
         /// <summary>

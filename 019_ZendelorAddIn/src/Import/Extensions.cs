@@ -44,10 +44,10 @@ namespace Zendelor.AddIn.Import {
 		/// </summary>
 		public Zendelor.AddIn.Import.Extensions.BinarizationModes Binarization {
 			get {
-				return this.m_InternalCOMObject.Binarization;
+				return (Zendelor.AddIn.Import.Extensions.BinarizationModes)this.m_InternalCOMObject.Binarization;
 			}
 			set {
-				this.m_InternalCOMObject.Binarization = value;
+				this.m_InternalCOMObject.Binarization = (Zendelor.Import.Interop.Extensions.BinarizationModes)value;
 			}
 		}
 		
@@ -87,7 +87,7 @@ namespace Zendelor.AddIn.Import {
 		/// A null superdoc is passed on as null to the COM call instead of failing here.
 		/// </summary>
 		public void ImportPages(string Fullpath, Zendelor.AddIn.Import.Extensions.XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, bool append) {
-			this.m_InternalCOMObject.ImportPages(Fullpath, FileTypes, ((superdoc != null) 
+			this.m_InternalCOMObject.ImportPages(Fullpath, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((superdoc != null) 
 							? superdoc.m_InternalCOMObject
 							: null), append);
 		}
@@ -96,7 +96,7 @@ namespace Zendelor.AddIn.Import {
 		/// Same import as the path overload, reading pages from a stream.
 		/// </summary>
 		public void ImportPages(System.IO.Stream stream, Zendelor.AddIn.Import.Extensions.XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, bool append) {
-			this.m_InternalCOMObject.ImportPages(stream, FileTypes, ((superdoc != null) 
+			this.m_InternalCOMObject.ImportPages(stream, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((superdoc != null) 
 							? superdoc.m_InternalCOMObject
 							: null), append);
 		}
@@ -105,7 +105,7 @@ namespace Zendelor.AddIn.Import {
 		/// Same import as the path overload, reading pages from an in-memory buffer.
 		/// </summary>
 		public void ImportPages(byte[] buffer, Zendelor.AddIn.Import.Extensions.XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, bool append) {
-			this.m_InternalCOMObject.ImportPages(buffer, FileTypes, ((superdoc != null) 
+			this.m_InternalCOMObject.ImportPages(buffer, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((superdoc != null) 
 							? superdoc.m_InternalCOMObject
 							: null), append);
 		}

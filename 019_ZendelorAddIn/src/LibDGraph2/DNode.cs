@@ -145,7 +145,7 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return m_InternalCOMObject.DataTypeEnum;
+                return (Zendelor.AddIn.LibDGraph2.EDatatypes)m_InternalCOMObject.DataTypeEnum;
             }
         }
 		
@@ -266,7 +266,7 @@ namespace Zendelor.AddIn.LibDGraph2
 
         public byte GetValueChar()
         {
-            return m_InternalCOMObject.GetValueChar();
+            return (byte)m_InternalCOMObject.GetValueChar();
         }
 
         public double GetValueDouble()

@@ -17,7 +17,7 @@ namespace Zendelor.AddIn.Verify
         {
             // Each wrapper is registered under the "Control" label, including those made for
             // active cells and during enumeration.
-            DVSTAEventHandling.WrapperList.AddToList(value, "Control");
+            WrapperList.AddToList(value, "Control");
             m_InternalCOMObject = value;
         }
 

@@ -16,7 +16,7 @@ namespace Zendelor.AddIn.Verify
         [System.CLSCompliant(false)]
         public EditView(Zendelor.Verify.Interop.IEditView value)
         {
-            DVSTAEventHandling.WrapperList.AddToList(value, "EditView");
+            WrapperList.AddToList(value, "EditView");
             m_InternalCOMObject = value;
             // One existence indexer is kept per view, so ItemExists["name"] needs no separate
             // call.

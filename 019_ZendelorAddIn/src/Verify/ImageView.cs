@@ -15,7 +15,7 @@ namespace Zendelor.AddIn.Verify
         [System.CLSCompliant(false)]
         public ImageView(Zendelor.Verify.Interop.IImageView value)
         {
-            DVSTAEventHandling.WrapperList.AddToList(value, "ImageView");
+            WrapperList.AddToList(value, "ImageView");
             m_InternalCOMObject = value;
         }
 

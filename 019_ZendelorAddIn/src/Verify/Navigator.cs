@@ -15,7 +15,7 @@ namespace Zendelor.AddIn.Verify
         [System.CLSCompliant(false)]
         public Navigator(Zendelor.Verify.Interop.INavigator value)
         {
-            DVSTAEventHandling.WrapperList.AddToList(value, "Navigator");
+            WrapperList.AddToList(value, "Navigator");
             m_InternalCOMObject = value;
         }
 

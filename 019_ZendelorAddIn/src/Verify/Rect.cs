@@ -15,7 +15,7 @@ namespace Zendelor.AddIn.Verify
         [System.CLSCompliant(false)]
         public Rect(Zendelor.Verify.Interop.IRect value)
         {
-            DVSTAEventHandling.WrapperList.AddToList(value, "Rect");
+            WrapperList.AddToList(value, "Rect");
             m_InternalCOMObject = value;
         }
 

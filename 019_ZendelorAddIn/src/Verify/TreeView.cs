@@ -14,7 +14,7 @@ namespace Zendelor.AddIn.Verify
         [System.CLSCompliant(false)]
         public TreeView(Zendelor.Verify.Interop.ITreeView value)
         {
-            DVSTAEventHandling.WrapperList.AddToList(value, "TreeView");
+            WrapperList.AddToList(value, "TreeView");
             m_InternalCOMObject = value;
         }
 

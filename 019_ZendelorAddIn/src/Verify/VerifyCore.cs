@@ -23,7 +23,7 @@ namespace Zendelor.AddIn.Verify
         {
             // The wrapped object is registered with the shared wrapper list before being stored,
             // so every instance built here is tracked under the "VerifyCore" label.
-            DVSTAEventHandling.WrapperList.AddToList(value, "VerifyCore");
+            WrapperList.AddToList(value, "VerifyCore");
             m_InternalCOMObject = value;
             // This is always true inside the constructor, because the field initializer has just
             // set it to null; the index is built once per wrapper instance.
@@ -74,10 +74,10 @@ namespace Zendelor.AddIn.Verify
                 Zendelor.DCore.Interop.Document comObj;
                 // When the core is a real COM object its property is used as is; otherwise the
                 // value is passed through the marshal helper to get a usable COM reference first.
-                if (Zendelor.AddIn.DVSTAEventHandling.MarshalHelper.IsCOMObject(this.m_InternalCOMObject))
+                if (Zendelor.AddIn.MarshalHelper.IsCOMObject(this.m_InternalCOMObject))
                     comObj = this.m_InternalCOMObject.CurrentDocument;
                 else
-                    comObj = Zendelor.AddIn.DVSTAEventHandling.MarshalHelper.GetValidCOMObject<Zendelor.DCore.Interop.Document>(this.m_InternalCOMObject.CurrentDocument);
+                    comObj = Zendelor.AddIn.MarshalHelper.GetValidCOMObject<Zendelor.DCore.Interop.Document>(this.m_InternalCOMObject.CurrentDocument);
 
                 return new Zendelor.AddIn.DCore.Document(comObj);
             }
@@ -168,10 +168,10 @@ namespace Zendelor.AddIn.Verify
                 Zendelor.DRID.Interop.IRegion comObject;
                 // Same unwrapping rule as CurrentDocument: a non-COM core needs the marshal helper
                 // before the region can be wrapped.
-                if (Zendelor.AddIn.DVSTAEventHandling.MarshalHelper.IsCOMObject(this.m_InternalCOMObject))
+                if (Zendelor.AddIn.MarshalHelper.IsCOMObject(this.m_InternalCOMObject))
                     comObject = this.m_InternalCOMObject.CurrentRegion;
                 else
-                    comObject = Zendelor.AddIn.DVSTAEventHandling.MarshalHelper.GetValidCOMObject<Zendelor.DRID.Interop.IRegion>(this.m_InternalCOMObject.CurrentRegion);
+                    comObject = Zendelor.AddIn.MarshalHelper.GetValidCOMObject<Zendelor.DRID.Interop.IRegion>(this.m_InternalCOMObject.CurrentRegion);
 
                 return new Zendelor.AddIn.DRID.Region(comObject);
             }
@@ -186,10 +186,10 @@ namespace Zendelor.AddIn.Verify
 
                 Zendelor.DCore.Interop.Page comObject;
                 // Same unwrapping rule as CurrentDocument, applied to the current page.
-                if (Zendelor.AddIn.DVSTAEventHandling.MarshalHelper.IsCOMObject(this.m_InternalCOMObject))
+                if (Zendelor.AddIn.MarshalHelper.IsCOMObject(this.m_InternalCOMObject))
                     comObject = this.m_InternalCOMObject.CurrentPage;
                 else
-                    comObject = Zendelor.AddIn.DVSTAEventHandling.MarshalHelper.GetValidCOMObject<Zendelor.DCore.Interop.Page>(this.m_InternalCOMObject.CurrentPage);
+                    comObject = Zendelor.AddIn.MarshalHelper.GetValidCOMObject<Zendelor.DCore.Interop.Page>(this.m_InternalCOMObject.CurrentPage);
 
                 return new Zendelor.AddIn.DCore.Page(comObject);
             }

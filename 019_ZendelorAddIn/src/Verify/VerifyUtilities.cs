@@ -14,7 +14,7 @@ namespace Zendelor.AddIn.Verify
         [System.CLSCompliant(false)]
         public VerifyUtilities(Zendelor.Verify.Interop.IVerifyUtilities value)
         {
-            DVSTAEventHandling.WrapperList.AddToList(value, "VerifyUtilities");
+            WrapperList.AddToList(value, "VerifyUtilities");
             m_InternalCOMObject = value;
         }
 

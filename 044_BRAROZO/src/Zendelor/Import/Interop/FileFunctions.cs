@@ -9,7 +9,7 @@ namespace Zendelor.Import.Interop
     [Serializable]
     [ClassInterface(ClassInterfaceType.AutoDual)]
     [System.Runtime.InteropServices.ComVisible(true)]	    
-    public class FileFunctions
+    public partial class FileFunctions
     {   
     }
 }

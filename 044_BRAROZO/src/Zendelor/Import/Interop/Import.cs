@@ -14,7 +14,7 @@ namespace Zendelor.Import.Interop
     [Serializable]
     [ComVisible(true)]
     [ClassInterface(ClassInterfaceType.AutoDual)]
-    public class Import : IDisposable
+    public partial class Import : IDisposable
     {
         private ITalk talk;
         private SuperDoc currentBatch;
@@ -113,7 +113,7 @@ namespace Zendelor.Import.Interop
         }
     }
 
-    public static class Utils
+    public partial class Utils
     {
         /// <summary>The number of pages (frames) of an image file.</summary>
         public static int GetImgPageCount(string FileName)

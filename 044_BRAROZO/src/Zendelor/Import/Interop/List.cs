@@ -10,7 +10,7 @@ namespace Zendelor.Import.Interop
     [System.Serializable]
     [System.Runtime.InteropServices.ComVisible(true)]
     [ClassInterface(ClassInterfaceType.AutoDual)]
-    public class List
+    public partial class List
     {
     }
 }

@@ -10,14 +10,14 @@ namespace Zendelor.Import.Interop
   [Serializable]
   [ClassInterface(ClassInterfaceType.AutoDual)]
   [ComVisible(true)]
-  public class Image
+  public partial class Image
   {
   }
 
   [Serializable]
   [ClassInterface(ClassInterfaceType.AutoDual)]
   [ComVisible(true)]
-  public class BitmapFunctions
+  public partial class BitmapFunctions
   {
   }
 }

@@ -51,11 +51,13 @@ namespace Microsoft.VisualStudio.Tools.Applications.ProxyServices.Helper {
         
         [System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Maintainability", "CA1502:AvoidExcessiveComplexity", Justification="Generated code.")]
         private static object typeInfrastructureManager_ProxyResolve(object sender, ProxyResolveEventArgs e) {
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
             if ((e.ExpectedType.FullName == "Zendelor.AddIn.ObjectFactory")) {
                 // The proxy is bound to the remote adapter from the event arguments and to the
                 // shared map, so it can resolve further types it returns.
                 return new Zendelor.AddIn.ObjectFactory(e.Adapter, m_TypeInfrastructureManager);
             }
+#endif
             if ((e.ExpectedType.FullName == "Zendelor.AddIn.Verify.DBDialogConfig")) {
                 return new Zendelor.AddIn.Verify.DBDialogConfig(e.Adapter, m_TypeInfrastructureManager);
             }
@@ -129,8 +131,10 @@ namespace Microsoft.VisualStudio.Tools.Applications.ProxyServices.Helper {
             // ObjectFactory is registered here as non-proxiable, but ProxyResolve builds it as an
             // adapter-backed proxy. Both entries refer to the same full name, so a change to one
             // should be checked against the other.
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
             typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.ObjectFactory", typeof(NonProxiableType<AddIn.ObjectFactory>));
             typeInfrastructureManager.TypeToCanonicalNameMap.Add(typeof(AddIn.ObjectFactory), "DVSTAHostItems, Zendelor.AddIn.ObjectFactory");
+#endif
             typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.FieldDictionaryIntPtr", typeof(global::Zendelor.AddIn.FieldDictionaryIntPtr));
             typeInfrastructureManager.TypeToCanonicalNameMap.Add(typeof(AddIn.FieldDictionaryIntPtr), "DVSTAHostItems, Zendelor.AddIn.FieldDictionaryIntPtr");
             typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.EFieldEntryType", typeof(NonProxiableType<AddIn.EFieldEntryType>));
@@ -478,7 +482,7 @@ object retVal = typeof(global::Zendelor.Import.Interop.Import).GetProperty("Exte
         public bool SetValue([Optional()] string BatchId, [Optional()] global::Zendelor.AddIn.Import.EState State, [Optional()] string sParam1, [Optional()] string sParam2, int lParam1 = -1, int lParam2 = -1) {
             // The integer parameters default to -1 when left out, while omitted strings pass as
             // null and an omitted State passes as the first enum member.
-            return this.m_InternalCOMObject.SetValue(BatchId, State, sParam1, sParam2, lParam1, lParam2);
+            return this.m_InternalCOMObject.SetValue(BatchId, (BRAROZO.X4D.Import.Common.ESTATE)State, sParam1, sParam2, lParam1, lParam2);
         }
         /// <summary>
         /// (obsolete) The method returns the information on the ESignalAttribute selected by the comparison, 
@@ -491,7 +495,7 @@ object retVal = typeof(global::Zendelor.Import.Interop.Import).GetProperty("Exte
         public object GetValue(global::Zendelor.AddIn.Import.ESignalAttribute eAttribute) {
             // The value comes back as a plain object. Its runtime type depends on the attribute
             // asked for and must be cast by the caller.
-            return this.m_InternalCOMObject.GetValue(eAttribute);
+            return this.m_InternalCOMObject.GetValue((Zendelor.Import.Interop.ESIGNALATTRIBUTE)eAttribute);
         }
         /// <summary>
         /// (obsolete)
