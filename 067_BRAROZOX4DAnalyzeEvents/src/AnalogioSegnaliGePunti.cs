@@ -53,7 +53,7 @@ namespace BRAROZO.X4D.AnalyzeEvents
         private bool m_bDisposed;
         private IEnginePar m_IEnginePar;
         /// <summary>
-        /// Never assigned in the shown code, and not released by _Tidy.
+        /// Filled on first read of PreprocessingPars; released by _TidyNative.
         /// </summary>
         private PreprocessingPars m_PreprocessingPars;
         #endregion

@@ -44,8 +44,7 @@ namespace BRAROZO.X4D.AnalyzeEvents
         private unsafe CAEPageRecognitionArgs* m_pPageRecognitionArgs;
         private bool m_bDisposed;
         /// <summary>
-        /// Never assigned in the shown code, so the dispose branch in _Tidy only has effect if
-        /// other code sets it.
+        /// Filled on first read of ReaderPars; released by _Tidy.
         /// </summary>
         private ReaderPars m_ReaderPars;
         #endregion
