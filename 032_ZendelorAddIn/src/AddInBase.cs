@@ -1,6 +1,5 @@
 using System;
 using System.Collections.Generic;
-using Zendelor.Scripting.Context;
 using Zendelor.AddIn.AddInManager;
 
 using System.Runtime.InteropServices;
@@ -26,7 +25,7 @@ namespace Zendelor.AddIn
     {
         #region Private fields
         /// <summary>
-        /// Keyed by handler type name plus document name, for example "htDocument" followed by the
+        /// Keyed by handler type name plus document name, for example "Document" followed by the
         /// name, so a document and a template with the same name do not collide.
         /// </summary>
         Dictionary<string, DocumentInfo> m_DocumentsAndTemplates;
@@ -82,11 +81,13 @@ namespace Zendelor.AddIn
                 return m_PreviousHandlerResult;
             }
         }
+#if DCONTEXTENGINE // needs 050_DContextEngine, not in the build
 
         public ObjectFactory ObjectFactory
         {
             get { return m_ObjectFactory; }
         }
+#endif
         #endregion
 
         #region Events
@@ -128,18 +129,18 @@ namespace Zendelor.AddIn
 
                     foreach (Zendelor.DCID.Interop.IDocument currentDocument in ((Zendelor.DCID.Interop.ICID)this.m_Controller.Config.CID).Documents)
                     {
-                        DocumentInfo countDocInfo = new DocumentInfo(EDataHandlerType.htDocument, currentDocument.Name);
+                        DocumentInfo countDocInfo = new DocumentInfo(EDataHandlerType.Document, currentDocument.Name);
                         DocumentInfo infoDoc = null;
                         EDataHandlerType dataHandlerType;
 
-                        dataHandlerType = EDataHandlerType.htDocument;
+                        dataHandlerType = EDataHandlerType.Document;
                         if (m_DocumentsAndTemplates.ContainsKey(dataHandlerType.ToString() + currentDocument.Name))
                         {
                             infoDoc = m_DocumentsAndTemplates[dataHandlerType.ToString() + currentDocument.Name];
                         }
 
                         DocumentInfo infoTemplate = null;
-                        dataHandlerType = EDataHandlerType.htTemplate;
+                        dataHandlerType = EDataHandlerType.DocumentTemplate;
                         if (m_DocumentsAndTemplates.ContainsKey(dataHandlerType.ToString() + currentDocument.Template.Name))
                         {
                             infoTemplate = m_DocumentsAndTemplates[dataHandlerType.ToString() + currentDocument.Template.Name];

@@ -20,11 +20,13 @@ namespace Zendelor.AddIn
         {
             get;
         }
+#if DCONTEXTENGINE // needs 050_DContextEngine, not in the build
 
         ObjectFactory ObjectFactory
         {
             get;
         }
+#endif
 
         void OnAddInInitialized(EAddInStartMode StartMode);
     }

@@ -32,6 +32,7 @@ namespace Zendelor.AddIn
             this.App = App;
         }
 
+#if DCONTEXTENGINE // needs 050_DContextEngine, not in the build
 		[System.ComponentModel.EditorBrowsable(System.ComponentModel.EditorBrowsableState.Never)]
 		[System.ComponentModel.Browsable(false)]
         [Obsolete("Replaced by GetContextEngine")]
@@ -87,6 +88,7 @@ namespace Zendelor.AddIn
 
             return returnValue;
         }
+#endif
 
 
         /// <summary>
@@ -210,8 +212,8 @@ namespace Zendelor.AddIn
         /// <returns>An Instance of XClassify.Calssifier. The Engine is created only on the first time this method is called. At the second and following times, the existing instance of the XClassify.Classifier is returned back</returns>
         public XClassify.Classifier GetXClassifiyEngine()
         {
-            if (BaseApplication.m_XClassifyClassifier != null)
-                return BaseApplication.m_XClassifyClassifier;
+            if (m_XClassifyClassifier != null)
+                return m_XClassifyClassifier;
 
             Zendelor.AddIn.XClassify.Classifier classifier = new XClassify.Classifier(new global::Zendelor.XClassify.VSTA.Classifier());
             // Initialize receives an IUnknown pointer obtained through
@@ -220,7 +222,7 @@ namespace Zendelor.AddIn
             
             // The instance is cached only after Initialize returns. If Initialize throws, nothing
             // is cached and the next call tries again.
-            BaseApplication.m_XClassifyClassifier = classifier;            
+            m_XClassifyClassifier = classifier;            
 
             return classifier;
         }
@@ -342,6 +344,7 @@ namespace Zendelor.AddIn
             return new FieldDictionary();
         }
 
+#if DCONTEXTENGINE // needs 050_DContextEngine, not in the build
         /// <summary>
         /// returns a new instance of the DContext Table finder
         /// </summary>
@@ -376,6 +379,7 @@ namespace Zendelor.AddIn
         {
             return new DContext.FieldFinder(SuperDoc);
         }
+#endif
 
         /// <summary>
         /// returns a new instance of the Component FingerprintMatch. In ZENDELOR VSTA it has been replaced by CreateFingerprintEngine.

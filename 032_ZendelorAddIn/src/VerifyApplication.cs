@@ -72,11 +72,13 @@ namespace Zendelor.AddIn
                 return m_PreviousHandlerResult;
             }
         }
+#if DCONTEXTENGINE // needs 050_DContextEngine, not in the build
 
         public ObjectFactory ObjectFactory
         {
             get { return m_ObjectFactory; }
         }
+#endif
 
         #region IAddInApplication Members
 

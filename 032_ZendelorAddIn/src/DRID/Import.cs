@@ -209,6 +209,7 @@ namespace Zendelor.AddIn.Import
         }
       }
       
+#if IMPORTUTILS // the Import interop stand-in (044) has no Utils/DeleteBatch
       public Utils Utils
       {
         get {
@@ -219,6 +220,7 @@ namespace Zendelor.AddIn.Import
         }
       }
       
+#endif
       public Extensions Extensions
       {
         get {
@@ -282,10 +284,12 @@ namespace Zendelor.AddIn.Import
       {
         m_InternalCOMObject.SendLogMessage(sMessageText, MsgCategory, sFunctionName);
       }
+#if IMPORTUTILS // the Import interop stand-in (044) has no Utils/DeleteBatch
       public System.Boolean DeleteBatch()
       {
         return m_InternalCOMObject.DeleteBatch();
       }
+#endif
       public System.Boolean CommitBatch()
       {
         return m_InternalCOMObject.CommitBatch();
@@ -409,12 +413,12 @@ namespace Zendelor.AddIn.Import
       /// </summary>
       public System.Boolean SetValue([Optional] System.String BatchId, [Optional] EState State, [Optional] System.String sParam1, [Optional] System.String sParam2, System.Int32 lParam1 = -1, System.Int32 lParam2 = -1)
       {
-        return m_InternalCOMObject.SetValue(BatchId, State, sParam1, sParam2, lParam1, lParam2);
+        return m_InternalCOMObject.SetValue(BatchId, (BRAROZO.X4D.Import.Common.ESTATE)State, sParam1, sParam2, lParam1, lParam2);
       }
       
-      public object GetValue(Zendelor.AddIn.ESignalAttribute eAttribute)
+      public object GetValue(Zendelor.AddIn.Import.ESignalAttribute eAttribute)
       {
-        return m_InternalCOMObject.GetValue(eAttribute);
+        return m_InternalCOMObject.GetValue((Zendelor.Import.Interop.ESIGNALATTRIBUTE)eAttribute);
       }
       public void Delete()
       {
@@ -488,10 +492,10 @@ namespace Zendelor.AddIn.Import
       public BinarizationModes Binarization
       {
         get {
-          return m_InternalCOMObject.Binarization;
+          return (BinarizationModes)m_InternalCOMObject.Binarization;
         }
         set {
-          m_InternalCOMObject.Binarization = value;
+          m_InternalCOMObject.Binarization = (Zendelor.Import.Interop.Extensions.BinarizationModes)value;
         }
       }
 
@@ -502,15 +506,15 @@ namespace Zendelor.AddIn.Import
       /// </summary>
       public void ImportPages(System.String Fullpath, XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, System.Boolean append)
       {
-        m_InternalCOMObject.ImportPages(Fullpath, FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
+        m_InternalCOMObject.ImportPages(Fullpath, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
       }
       public void ImportPages(System.IO.Stream stream, XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, System.Boolean append)
       {
-        m_InternalCOMObject.ImportPages(stream, FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
+        m_InternalCOMObject.ImportPages(stream, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
       }
       public void ImportPages(System.Byte[] buffer, XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, System.Boolean append)
       {
-        m_InternalCOMObject.ImportPages(buffer, FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
+        m_InternalCOMObject.ImportPages(buffer, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
       }
 
       /// <summary>
@@ -596,6 +600,7 @@ namespace Zendelor.AddIn.Import
       }
 
       
+#if IMPORTPRINTERPDF // PrinterFunctions and PDFProperties stand only in 019's Import/ImportInterfaces.cs, whose other classes this file builds
       public PrinterFunctions Printer
       {
         get {
@@ -616,6 +621,7 @@ namespace Zendelor.AddIn.Import
           return new PDFProperties(m_InternalCOMObject.PDF);
         }
       }
+#endif
       
       public BitmapFunctions Bitmap
       {

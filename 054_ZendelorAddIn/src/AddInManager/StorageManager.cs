@@ -12,7 +12,7 @@ namespace Zendelor.AddIn.AddInManager
     /// This class handles the data storage of the addins on disk
     /// </summary>
     [ComVisible(false)]
-    public class StorageManager : AddInManager.StorageManagerSimple
+    public class StorageManager : global::Zendelor.AddIn.AddInManager.StorageManagerSimple
     {
         public StorageManager()
             : base()
@@ -31,7 +31,7 @@ namespace Zendelor.AddIn.AddInManager
             m_AddInList.Remove(AddInType.ToString() + AddInName);
             Disk_DeleteAddIn(AddInType, AddInName);
         }
-        public void RemoveAddIn(AddInManager.AddInEntry AddIn)
+        public void RemoveAddIn(global::Zendelor.AddIn.AddInManager.AddInEntry AddIn)
         {
             // Same key scheme as the overload above: type name followed by add-in name.
             m_AddInList.Remove(AddIn.AddInType.ToString() + AddIn.Name);
@@ -50,7 +50,7 @@ namespace Zendelor.AddIn.AddInManager
             Disk_RenameAddIn(myAddIn.AddInType, myAddIn.Name, NewName);
             myAddIn.Name = NewName;
         }
-        public void RenameAddIn(AddInManager.AddInEntry AddIn, string NewName)
+        public void RenameAddIn(global::Zendelor.AddIn.AddInManager.AddInEntry AddIn, string NewName)
         {
             // The disk rename runs first, so if it throws, the entry keeps its old name.
             Disk_RenameAddIn(AddIn.AddInType, AddIn.Name, NewName);
@@ -182,7 +182,7 @@ namespace Zendelor.AddIn.AddInManager
         /// </summary>
         private bool CheckFile(string newName, string AddInName, EAddInLanguage Language, EAddInType AddInType)
         {
-            if (Language == EAddInLanguage.VisualBasic)
+            if (Language == EAddInLanguage.VB)
             {
                 if (AddInType == EAddInType.Export)
                 {
