@@ -3,217 +3,73 @@
 namespace Zendelor.AddIn.DCore
 {
     [System.CLSCompliant(true)]
-    public class TableLayoutEnumerator : System.Collections.IEnumerator
+    public class TableLayoutEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public TableLayoutEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public TableLayoutEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (TableLayoutColumn)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (TableLayoutColumn)item; }
     }
 
     [System.CLSCompliant(true)]
-    public class ClientListEnumerator : System.Collections.IEnumerator
+    public class ClientListEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public ClientListEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public ClientListEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (ClientListItem)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (ClientListItem)item; }
     }
 
     [System.CLSCompliant(true)]
-    public class QueueInfoListEnumerator : System.Collections.IEnumerator
+    public class QueueInfoListEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public QueueInfoListEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public QueueInfoListEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (QueueInfoListItem)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (QueueInfoListItem)item; }
     }
 
     [System.CLSCompliant(true)]
-    public class RowElementsEnumerator : System.Collections.IEnumerator
+    public class RowElementsEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public RowElementsEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public RowElementsEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (RowElement)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (RowElement)item; }
     }
 
     [System.CLSCompliant(true)]
-    public class RevalidateRegionListEnumerator : System.Collections.IEnumerator
+    public class RevalidateRegionListEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public RevalidateRegionListEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public RevalidateRegionListEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (Zendelor.AddIn.DRID.Region)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (Zendelor.AddIn.DRID.Region)item; }
     }
 }
 
 namespace Zendelor.AddIn.Export
 {
     [System.CLSCompliant(true)]
-    public class ExportFilterListEnumerator : System.Collections.IEnumerator
+    public class ExportFilterListEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public ExportFilterListEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public ExportFilterListEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (ExportFilterListItem)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (ExportFilterListItem)item; }
     }
 
     [System.CLSCompliant(true)]
-    public class ExportFilterSignalListEnumerator : System.Collections.IEnumerator
+    public class ExportFilterSignalListEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public ExportFilterSignalListEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public ExportFilterSignalListEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (ExportFilterSignalListItem)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (ExportFilterSignalListItem)item; }
     }
 }
 
 namespace Zendelor.AddIn.Import
 {
     [System.CLSCompliant(true)]
-    public class ImportFilterListEnumerator : System.Collections.IEnumerator
+    public class ImportFilterListEnumerator : WrappingEnumerator
     {
-        System.Collections.IEnumerator m_Enumerator;
+        public ImportFilterListEnumerator(System.Collections.IEnumerator Enumerator) : base(Enumerator) { }
 
-        public ImportFilterListEnumerator(System.Collections.IEnumerator Enumerator)
-        {
-            m_Enumerator = Enumerator;
-        }
-
-        public object Current
-        {
-            get { return (ImportFilterListItem)m_Enumerator.Current; }
-        }
-
-        public bool MoveNext()
-        {
-            return m_Enumerator.MoveNext();
-        }
-
-        public void Reset()
-        {
-            m_Enumerator.Reset();
-        }
+        protected override object Wrap(object item) { return (ImportFilterListItem)item; }
     }
 }
 

@@ -29,22 +29,9 @@ namespace Zendelor.XClassify.DocClassifier
 	/// One classification hit as handed to script callers (Interface.IClassifier Ex methods).
 	/// </summary>
 	[ComVisible(false)]
-	public class MatchItemVSTA : Zendelor.XClassify.Interface.IMatchItem
+	public class MatchItemVSTA : MatchItem, Zendelor.XClassify.Interface.IMatchItem
 	{
-		private readonly string _engineName;
-		private readonly string _className;
-		private readonly double _confidence;
-
-		public MatchItemVSTA(string engineName, string className, double confidence)
-		{
-			_engineName = engineName;
-			_className = className;
-			_confidence = confidence;
-		}
-
-		public string EngineName { get { return _engineName; } }
-		public string ClassName { get { return _className; } }
-		public double Confidence { get { return _confidence; } }
+		public MatchItemVSTA(string engineName, string className, double confidence) : base(engineName, className, confidence) { }
 	}
 
 	/// <summary>
