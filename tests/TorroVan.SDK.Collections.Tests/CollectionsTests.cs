@@ -17,10 +17,7 @@ namespace TorroVan.SDK.Collections.Tests
         public CollectionsTests()
         {
             Directory.CreateDirectory(Path.Combine(folder, "theme"));
-            server = new StandInServer(Path.Combine(folder, "theme"));
-            server.AddDatabase("DEMO", "EN", "FR");
-            server.AddUser("DEMO", "admin");
-            server.Start();
+            server = StandInServer.Demo(Path.Combine(folder, "theme"), 0);
         }
 
         public void Dispose()

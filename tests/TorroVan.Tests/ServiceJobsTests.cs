@@ -17,14 +17,8 @@ namespace TorroVan.Tests
     /// <summary>The service jobs of the SDK, each through ConnectionWeb against the stand-in server.</summary>
     public class ServiceJobsTests : IDisposable
     {
-        private readonly StandInServer server = new StandInServer(Path.GetTempPath());
-
-        public ServiceJobsTests()
-        {
-            server.AddDatabase("DEMO", "EN");
-            server.AddUser("DEMO", "admin");
-            server.Start();
-        }
+        // Started as the program starts it (database DEMO, user admin, single sign-on as admin).
+        private readonly StandInServer server = StandInServer.Demo(Path.GetTempPath(), 0);
 
         public void Dispose()
         {
@@ -54,7 +48,6 @@ namespace TorroVan.Tests
         [Fact]
         public void SsoTicket_OpensASession_AndIsRenewedWhenTheServerEndsIt()
         {
-            server.SsoUser = "admin";
             Ticket ticket = SSOTools.GetTicketInformation(server.Url + "idx/DEMO/EN/api/url/ticket/create.dcw");
             Assert.True(SSOTools.IsAConnectionUsingSSO(server.Url));
             IServiceFactory factory = APIFactory.CreateFactoryFactory(new ConnectionInformations(server.Url, "DEMO", ticket.user, ticket.value, null, false, "EN", false), 10000, true);
@@ -182,6 +175,120 @@ namespace TorroVan.Tests
             Assert.Equal("weights", Text(nodes.Download(node)));
             Assert.Equal("Inactive", nodes.Load(node).State.Value);
             Assert.Equal(1, nodes.Count(new MAIProcessingSearchCriteria()).Value);
+        }
+
+        private static MCode NewDocument(IDCObjectService documents, MCode parent, string type)
+        {
+            return documents.Create(new MDCObjectPosition { Reference = parent, Position = "IN" },
+                new MDCObjectCreateData { Properties = new MDCObjectBaseProperties { ObjectType = new MCode(type) } });
+        }
+
+        [Fact]
+        public void DocumentSearch_GivesTheObjectsThatMeetItsFilter()
+        {
+            IDCObjectService documents = Open("admin").GetService<IDCObjectService>();
+            MCode folder = NewDocument(documents, new MCode("root"), "FOLDER");
+            MCode invoice = NewDocument(documents, folder, "INVOICE");
+            NewDocument(documents, folder, "CONTRACT");
+            NewDocument(documents, new MCode("root"), "INVOICE");
+            MDCObjectSearchFilterGroup filter = new MDCObjectSearchFilterGroup { Operator = MDCObjectSearchFilterGroup.OPERATOR_AND };
+            filter.Filters.Add(new MDCObjectSearchFilterOnParent { Parent = folder });
+            MDCObjectSearchFilterOnField type = new MDCObjectSearchFilterOnField { Field = new MCode("objectType"), Operator = MDCObjectSearchFilterOnField.OPERATOR_EQUALS };
+            type.Values.Add("INVOICE");
+            filter.Filters.Add(type);
+
+            MDCObjectSearchResultsShortInfo found = documents.SearchShortInfo(new MDCObjectUnifiedSearchCriteria { Filter = filter });
+
+            Assert.Equal(1, found.Size);
+            Assert.Equal(invoice.Code, found.Results.Single().Code.Code);
+        }
+
+        [Fact]
+        public void DocumentVersion_KeepsItsFile_AndNotesAreListed()
+        {
+            IDCObjectService documents = Open("admin").GetService<IDCObjectService>();
+            MCode document = NewDocument(documents, new MCode("root"), "INVOICE");
+            MDCObjectVersionCreateData data = new MDCObjectVersionCreateData { Data = new MBinaryContentCreateData { BaseInfo = new MBinaryContentBaseInfo { OriginalFileName = "scan.txt" } } };
+            data.Data.DataAsRawBinary = File("scan.txt", "first page");
+
+            MCode version = documents.AddVersion(document, data);
+            documents.AddTextualNote(document, new MDCObjectTextualNoteCreateData { Version = version, Text = "checked" });
+
+            MDCObjectFullVersionInfo download = documents.DownloadVersion(document, version);
+            Assert.Equal("first page", Text(download.Binary));
+            Assert.Equal("scan.txt", download.BinaryInfo.BaseInfo.OriginalFileName);
+            MDCObjectInfo info = documents.Load(document);
+            Assert.Equal(version.Code, info.RootVersion.Code.Code);
+            Assert.Equal("checked", info.Notes.Single().Text);
+        }
+
+        [Fact]
+        public void StandardImportBatch_TakesNoDocumentAfterCommit()
+        {
+            IStandardImportBatchService batches = Open("admin").GetService<IStandardImportBatchService>();
+            MCode batch = batches.StartCreateBatch(new MSIBatchCreateData { Label = "Invoices" });
+            batches.StartCreateBatch(new MSIBatchCreateData { Label = "Contracts" });
+            MCode unit = batches.AddUnit(batch, new MSIUnitCreateData { Label = "Unit 1" });
+
+            batches.UpdateBatch(batch, new MSIBatchUpdateData { Label = "Invoices May" });
+            batches.CommitBatch(batch);
+
+            Assert.Equal("Committed", batches.LoadBatchInfo(batch).State.Value);
+            Assert.Equal(1, batches.CountBatch(new MSIBatchSearchCriteria { LabelContaining = "may" }).Value);
+            TorroVanRestApiException refused = Assert.Throws<TorroVanRestApiException>(() => batches.AddDocument(batch, unit, new MSIDocumentCreateData { Label = "late.pdf" }));
+            Assert.Equal(409, refused.ResponseCode);
+            Assert.Throws<TorroVanRestApiException>(() => batches.CommitBatch(batch));
+        }
+
+        [Fact]
+        public void WorkflowGraphs_AreFoundByType_AndStartOnlyWhileActive()
+        {
+            IServiceFactory factory = Open("admin");
+            IWorkflowService workflows = factory.GetService<IWorkflowService>();
+            IWorkflowExecutionService executions = factory.GetService<IWorkflowExecutionService>();
+            MWFGraphCreateData review = new MWFGraphCreateData { Code = new MCode("REVIEW"), UniqueForObject = "A" };
+            review.ObjectTypes.Add(new MCode("INVOICE"));
+            workflows.CreateGraph(review);
+            workflows.CreateGraph(new MWFGraphCreateData { Code = new MCode("SIGN"), UniqueForObject = "A" });
+            MCode document = NewDocument(factory.GetService<IDCObjectService>(), new MCode("root"), "INVOICE");
+
+            IList<MWFGraphInfo> found = workflows.SearchGraph(new MWFGraphSearchCriteria { ObjectType = new MCode("INVOICE") });
+            workflows.Desactivate(new MCode("REVIEW"));
+
+            Assert.Equal("REVIEW", found.Single().Code.Code);
+            Assert.Throws<UserException>(() => executions.StartExecutionForObject(new MCode("REVIEW"), document));
+            workflows.Reactivate(new MCode("REVIEW"));
+            MCode execution = executions.StartExecutionForObject(new MCode("REVIEW"), document);
+            Assert.Equal(document.Code, executions.LoadExecution(execution).ObjectId.Code);
+        }
+
+        [Fact]
+        public void Task_IsAcceptedAdvancedAndFinishedInTurn()
+        {
+            ITaskService tasks = Open("admin").GetService<ITaskService>();
+            MCode task = tasks.Create(new MTaskCreateData { Type = new MCode("CHECK"), Object = new MCode("DOC1") });
+
+            Assert.Throws<UserException>(() => tasks.Finish(task, new MTaskMoveData()));
+            tasks.Accept(task, new MTaskData());
+            tasks.Progress(task, new MTaskData { Complete = MTaskData.COMPLETE_PERCENT_75 });
+            MTaskInfo info = tasks.Load(task);
+            tasks.Finish(task, new MTaskMoveData());
+
+            Assert.Equal("InProgress", info.State.Value);
+            Assert.Equal(75, info.Complete);
+            Assert.Equal("Finished", tasks.Load(task).State.Value);
+        }
+
+        [Fact]
+        public void DeactivatedUser_CannotLogIn()
+        {
+            IUserService users = Open("admin").GetService<IUserService>();
+            users.Create(new MUserCreateData { Code = new MCode("bob") });
+
+            users.Desactivate(new MCode("bob"));
+
+            Assert.Equal("Inactive", users.Load(new MCode("bob")).State.Value);
+            Assert.Contains("deactivated", Assert.Throws<UserException>(() => Open("bob")).Message);
         }
 
         [Fact]
