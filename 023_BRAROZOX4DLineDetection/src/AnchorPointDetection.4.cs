@@ -40,7 +40,45 @@ namespace BRAROZO.X4D.LineDetection
       Edge_left,            // positioned on a edge
       Edge_right,           // positioned on a edge
       Edge_top,             // positioned on a edge
-      None                  // no AnchorPoint type found
+      None,                 // no AnchorPoint type found
+
+      // The spellings of the designer's anchor-point registration (025 Utilities/AnchorPoints*.cs, GeometryAndMath.cs),
+      // one set per file, joined by what each file does with them (which partners it searches in which direction);
+      // the placeholders of a missing corner are None.
+      // AnchorPoints.cs
+      AnchorPoint_UpperLeftCorner = Corner_top_left, AnchorPoint_UpperRightCorner = Corner_top_right,
+      AnchorPoint_LowerLeftCorner = Corner_bottom_left, AnchorPoint_LowerRightCorner = Corner_bottom_right, AnchorPoint_Cross = Cross,
+      AnchorPoint_VerticalEdge_Middle = Edge_top, AnchorPoint_VerticalEdge_Left = Edge_left, AnchorPoint_VerticalEdge_Right = Edge_right,
+      AnchorPoint_HorizontalEdge = Edge_bottom, AnchorPoint_None = None,
+      // AnchorPoints.2.cs
+      IsTopLeftAnchorPoint = Corner_top_left, IsTopRightAnchorPoint = Corner_top_right, IsBottomLeftAnchorPoint = Corner_bottom_left,
+      IsBottomRightAnchorPoint = Corner_bottom_right, IsTopAnchorPoint = Edge_top, IsLeftAnchorPoint = Edge_left, IsRightAnchorPoint = Edge_right,
+      IsBottomAnchorPoint = Edge_bottom, IsCross = Cross,
+      // AnchorPoints.3.cs
+      top_left = Corner_top_left, top_right = Corner_top_right, bottom_left = Corner_bottom_left, bottom_right = Corner_bottom_right, cross = Cross,
+      edge_top = Edge_top, edge_left = Edge_left, edge_right = Edge_right, edge_bottom = Edge_bottom,
+      // AnchorPoints.4.cs
+      AnchorPoint_top_left = Corner_top_left, AnchorPoint_top_right = Corner_top_right, AnchorPoint_bottom_left = Corner_bottom_left,
+      AnchorPoint_bottom_right = Corner_bottom_right, AnchorPoint_cross = Cross, AnchorPoint_edge_top = Edge_top, AnchorPoint_edge_left = Edge_left,
+      AnchorPoint_edge_right = Edge_right, AnchorPoint_edge_bottom = Edge_bottom, AnchorPoint_edge_right_bottom = None,
+      // AnchorPoints.5.cs
+      PartnerTop = Edge_right, PartnerTopLeft = Corner_top_right, TopLeft = Edge_bottom, BottomLeft = Corner_bottom_left, PartnerBottomLeft = Cross,
+      PartnerRight = Edge_left, PartnerLeft = Edge_top, PartnerBottom = Corner_top_left, BOTTOM = None,
+      // AnchorPoints.6.cs
+      Edge_Top = Cross, Edge_Bottom_Right = Edge_top, Edge_Right = Edge_right, Edge_Left = Edge_bottom, Edge_Bottom_Left = Corner_bottom_left,
+      Edge_Top_Left = Edge_left, Edge_Bottom = Corner_top_left, Edge_Top_Right = Corner_bottom_right, Undefined = None,
+      // AnchorPoints.7.cs
+      Angle_left = Corner_top_left, Angle_right = Corner_top_right, Angle_top = Corner_bottom_left, Angle_bottom = Corner_bottom_right,
+      DoublePeak_right = Edge_top, DoublePeak_bot = Edge_left, DoublePeak_left = Edge_right, DoublePeak_top = Edge_bottom,
+      // AnchorPoints.CompleteAnchorPointListReference.cs
+      Vertical_Left_Down = Cross, T_Structure_Left_Missing = Edge_right, Vertical_Right_Down = Edge_bottom, T_Structure_Right_Missing = Corner_bottom_right,
+      T_Structure_Bottom_Missing = Edge_top, Vertical_Left_Top = Edge_left, T_Structure_Top_Missing = Corner_top_left, Empty = None,
+      // ALRITO AnchorPoints.cs
+      PNP_ANCHOR_RIGHT_BOTTOM = Edge_right, PNP_ANCHOR_RIGHT_TOP = Corner_top_right, PNP_ANCHOR_LEFT_BOTTOM = Cross, PNP_ANCHOR_LEFT_TOP = Edge_left,
+      PNP_ANCHOR_NON_SYMMETRY_LEFT_BOTTOM_RIGHT_TOP = Edge_top, PNP_ANCHOR_NON_SYMMETRY_LEFT_TOP_RIGHT_BOTTOM = Corner_top_left,
+      PNP_ANCHOR_BOTTOM_LEFT = Edge_bottom, PNP_ANCHOR_TOP_LEFT = Corner_bottom_right, PNP_ANCHOR_CORNER = None,
+      // GeometryAndMath.cs
+      NOT_DETECTED = None
     }
 
     /// <summary>
@@ -50,7 +88,8 @@ namespace BRAROZO.X4D.LineDetection
     {
       horizontal,       // refers to horizontal lines
       vertical,         // refers to vertical lines
-      undefined         // line direction not supported
+      undefined,        // line direction not supported
+      Horizontal = horizontal, Vertical = vertical, None = undefined, notDefined = undefined // the designer's spellings (025)
     }
 
     /// <summary>

@@ -150,14 +150,15 @@ namespace BRAROZO.X4D.LineDetection
 				}
 
 				node.TryGetSubnode("HorizontalLine", out nodeTarget);
-				// Line.ReadValues writes its fields directly, so BoundingBoxChanged is not raised
-				// and ReferencePoint is not recomputed by this read.
+				// Line.ReadValues writes its fields directly, so BoundingBoxChanged is not raised;
+				// ReferencePoint is recomputed once both lines are read.
 				_HorizontalLine.ReadValues(nodeTarget);
 
 				node.TryGetSubnode("VerticalLine", out nodeTarget);
 				// Any exception from either line is caught below. A failure on the horizontal line
 				// skips reading the vertical one.
 				_VerticalLine.ReadValues(nodeTarget);
+				UpdateReferencePoint();
 			}
 			catch (Exception e)
 			{

@@ -174,6 +174,12 @@ namespace BRAROZO.X4D.CAT.Internal
 			return sTxt;
 		}
 
+		/// <summary>The message alone (no method to name), as Exception(string) words it.</summary>
+		public static string ExTxt(string sMsg)
+		{
+			return Msg.ExTxt(null, null, sMsg);
+		}
+
 		/// <summary>Returns an exception with enriched message</summary>
 		public static ApplicationException Exception(string sMethod, string sSubNameSpace, string sMsg)
 		{

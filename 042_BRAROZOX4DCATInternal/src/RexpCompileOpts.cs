@@ -69,6 +69,23 @@ namespace BRAROZO.X4D.CAT.Internal
 	    UseCounters		= 0x040000,
 
 		/// <summary>For internal use only.</summary>
-		Debug			= 0x40000000
+		Debug			= 0x40000000,
+
+		// The names the CAT library (057) uses for the same options.
+		NoCase			= IgnoreCase,
+		Comments		= IgnorePatternWhitespace,
+		IgnoreSpace		= IgnoreInputWhitespace,
+		ExpandUml		= ExpandUmlauts,
+		WithWord		= StartAtWord,
+		WithWordEnd		= StopAtWord,
+		WithLin			= StartAtSeg,
+		WithLinEnd		= StopAtSeg,
+		AtSep			= StartAtSep,
+		AtSepEnd		= StopAtSep,
+		WithTran		= StartAtInput,
+		WithTranEnd		= StopAtInput,
+
+		/// <summary>Compile for matching with errors ("jungle" of alternatives).</summary>
+		JungleRexp		= 0x080000
 	}
 }

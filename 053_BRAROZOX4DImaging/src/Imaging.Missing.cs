@@ -14,6 +14,7 @@ namespace BRAROZO.X4D.Imaging
     {
         B_ALIGN_1_LE_L2R, B_ALIGN_1_LE_R2L, B_ALIGN_2_LE_L2R, B_ALIGN_2_LE_R2L, B_ALIGN_2_BE_L2R, B_ALIGN_2_BE_R2L, B_ALIGN_4_LE_L2R,
         G_ALIGN_1_L2R, G_ALIGN_1_LE_L2R, G_ALIGN_2_LE_L2R, G_ALIGN_4_L2R, G_ALIGN_4_LE_L2R,
-        BlackWhite = B_ALIGN_1_LE_L2R, DPA_UINT8_C1 = G_ALIGN_1_L2R, GrayScale = B_ALIGN_4_LE_L2R, GrayScale2 = G_ALIGN_1_L2R
+        BlackWhite = B_ALIGN_1_LE_L2R, DPA_UINT8_C1 = G_ALIGN_1_L2R, GrayScale = B_ALIGN_4_LE_L2R, GrayScale2 = G_ALIGN_1_L2R,
+        DraneLio2_PixelArrayFormat_BlackAsOne = B_ALIGN_1_LE_L2R, DraneLio2_PixelArrayFormat_White = B_ALIGN_1_LE_L2R, Format8BppPixels = G_ALIGN_1_L2R
     }
 }

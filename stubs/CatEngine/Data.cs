@@ -1,5 +1,6 @@
 // Stand-in for the native CAT engine's settings tree (cat::Data, cat::Data::Base, cat::StrBase) behind the Serializer
-// assembly (047_BRAROZO): a tree of named, typed values and subnodes that round-trips through a binary buffer.
+// assembly (047_BRAROZO): a tree of named, typed values and subnodes that round-trips through a binary buffer,
+// the binary graph that the designer keeps in a DGraph custom node (stubs/Zendelor.LibDGraph2.Interop reads and writes it).
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -21,7 +22,7 @@ namespace cat
 	/// <summary>One node of a settings tree: named entries (values of type int, bool, double, string, int[4], or subnodes) in the order they were added.</summary>
 	public sealed class DataTree
 	{
-		private const uint Magic = 0x44544143; // "CATD"
+		private const uint Magic = 0x42324744; // "DG2B"
 		private enum Kind : byte { Node = 0, Int = 1, Bool = 2, Double = 3, String = 4, Int4 = 5 }
 
 		private readonly List<KeyValuePair<string, object>> _entries = new List<KeyValuePair<string, object>>();
@@ -69,7 +70,7 @@ namespace cat
 				{
 					w.Write(Magic);
 					w.Write((byte)1);
-					Write(w, this);
+					Write(w, "", this);
 				}
 				return ms.ToArray();
 			}
@@ -85,7 +86,8 @@ namespace cat
 					if (r.ReadUInt32() != Magic) throw new InvalidDataException("Buffer holds no settings tree.");
 					int version = r.ReadByte();
 					if (version != 1) throw new InvalidDataException("Unknown settings tree version " + version);
-					return Read(r);
+					r.ReadString();
+					return (DataTree)ReadNode(r);
 				}
 			}
 			catch (EndOfStreamException e) { throw new InvalidDataException("Settings tree buffer is truncated.", e); }
@@ -102,48 +104,56 @@ namespace cat
 			throw new ArgumentException("Unsupported value type " + (v == null ? "null" : v.GetType().Name));
 		}
 
-		private static void Write(BinaryWriter w, DataTree n)
+		// The buffer is a binary graph of the LibDGraph2 layout, so a graph custom node stores and returns it as it is:
+		// node = type (the entry name), attribute count (0), value type, value, child count, children.
+		// A subnode is an empty-valued node; an int[4] is a 16-byte blob.
+		private static readonly byte[] GraphType = { 0, 1, 6, 3, 5, 8 }; // by Kind: empty, int, bool, double, string, blob
+
+		private static void Write(BinaryWriter w, string name, object v)
 		{
-			w.Write(n._entries.Count);
-			foreach (var e in n._entries)
+			w.Write(name);
+			w.Write(0);
+			var k = KindOf(v);
+			w.Write(GraphType[(int)k]);
+			switch (k)
 			{
-				w.Write(e.Key);
-				var k = KindOf(e.Value);
-				w.Write((byte)k);
-				switch (k)
-				{
-					case Kind.Node: Write(w, (DataTree)e.Value); break;
-					case Kind.Int: w.Write((int)e.Value); break;
-					case Kind.Bool: w.Write((bool)e.Value); break;
-					case Kind.Double: w.Write((double)e.Value); break;
-					case Kind.String: w.Write((string)e.Value); break;
-					case Kind.Int4: foreach (int i in (int[])e.Value) w.Write(i); break;
-				}
+				case Kind.Int: w.Write((int)v); break;
+				case Kind.Bool: w.Write((bool)v); break;
+				case Kind.Double: w.Write((double)v); break;
+				case Kind.String: w.Write((string)v); break;
+				case Kind.Int4: w.Write(16); foreach (int i in (int[])v) w.Write(i); break;
 			}
+			var n = v as DataTree;
+			w.Write(n == null ? 0 : n._entries.Count);
+			if (n != null) foreach (var e in n._entries) Write(w, e.Key, e.Value);
 		}
 
-		private static DataTree Read(BinaryReader r)
+		private static object ReadNode(BinaryReader r)
 		{
-			var n = new DataTree();
+			for (int a = r.ReadInt32(); a > 0; a--) { r.ReadString(); r.ReadString(); }
+			object v;
+			switch (r.ReadByte())
+			{
+				case 0: v = new DataTree(); break;
+				case 1: v = r.ReadInt32(); break;
+				case 3: v = r.ReadDouble(); break;
+				case 5: v = r.ReadString(); break;
+				case 6: v = r.ReadBoolean(); break;
+				case 8:
+					if (r.ReadInt32() != 16) throw new InvalidDataException("Blob in settings tree is no int[4].");
+					v = new[] { r.ReadInt32(), r.ReadInt32(), r.ReadInt32(), r.ReadInt32() }; break;
+				default: throw new InvalidDataException("Unknown entry type in settings tree.");
+			}
 			int count = r.ReadInt32();
 			if (count < 0) throw new InvalidDataException("Negative entry count.");
 			for (int i = 0; i < count; i++)
 			{
 				string name = r.ReadString();
-				object v;
-				switch ((Kind)r.ReadByte())
-				{
-					case Kind.Node: v = Read(r); break;
-					case Kind.Int: v = r.ReadInt32(); break;
-					case Kind.Bool: v = r.ReadBoolean(); break;
-					case Kind.Double: v = r.ReadDouble(); break;
-					case Kind.String: v = r.ReadString(); break;
-					case Kind.Int4: v = new[] { r.ReadInt32(), r.ReadInt32(), r.ReadInt32(), r.ReadInt32() }; break;
-					default: throw new InvalidDataException("Unknown entry type in settings tree.");
-				}
-				n._entries.Add(new KeyValuePair<string, object>(name, v));
+				var n = v as DataTree;
+				if (n == null) throw new InvalidDataException("A value node has children.");
+				n._entries.Add(new KeyValuePair<string, object>(name, ReadNode(r)));
 			}
-			return n;
+			return v;
 		}
 	}
 }

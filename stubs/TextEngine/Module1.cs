@@ -68,8 +68,8 @@ public static unsafe class aux
 {
 	/// <summary>First page of a region: a start beyond the page count (or a negative one) is clamped to the count.</summary>
 	public static uint FtxtRegion(uint uPageBeg, uint uPageCnt) { return Math.Min(uPageBeg, uPageCnt); }
-	/// <summary>End (exclusive) of a region: an end beyond the page count (or a negative one) means all pages.</summary>
-	public static uint FtxtRegionEnd(uint uPageEnd, uint uPageCnt) { return Math.Min(uPageEnd, uPageCnt); }
+	/// <summary>End (exclusive) of a region: 0 (no count given), an end beyond the page count or a negative one mean all pages.</summary>
+	public static uint FtxtRegionEnd(uint uPageEnd, uint uPageCnt) { return uPageEnd == 0 ? uPageCnt : Math.Min(uPageEnd, uPageCnt); }
 	/// <summary>The text an engine string holds.</summary>
 	public static string StrText(Str* p) { return ((StrModel)Heap.Get(p)).Text; }
 	public static uint StrLength(string s) { return (uint)s.Length; }

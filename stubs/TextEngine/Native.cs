@@ -79,11 +79,15 @@ namespace TextEngine
 		public void SetVal(string sType, string v) { Cur.SetAttributeValue("type", sType); Cur.Value = v ?? ""; }
 		public void AddAttribute(string sName, string sVal) { Cur.SetAttributeValue(sName, sVal); }
 		public string ToXml(bool bIndent) { return Root.ToString(bIndent ? SaveOptions.None : SaveOptions.DisableFormatting); }
-		public void Load(XElement e) { Root = e; Cur = e; }
+		public void Load(XElement e) { Root = e; Cur = e; _ids.Clear(); }
+		private readonly List<XElement> _ids = new List<XElement>();
+		/// <summary>A number for a node, valid while the tree lives (see Node).</summary>
+		public int Id(XElement e) { int i = _ids.IndexOf(e); if (i < 0) { _ids.Add(e); i = _ids.Count - 1; } return i; }
+		public XElement Node(int i) { return _ids[i]; }
 	}
 
-	/// <summary>The engine's recognised pages (TextEngine::Pages): the text of each page.</summary>
-	public sealed class PagesModel
+	/// <summary>The engine's recognised pages (TextEngine::Pages): the text of each page (the plain form), or pages with their recognitions (see Text.cs).</summary>
+	public sealed partial class PagesModel
 	{
 		public List<string> Texts = new List<string>();
 		public void Dump(Stream s)
@@ -93,20 +97,13 @@ namespace TextEngine
 			foreach (string t in Texts) w.Write(t);
 			w.Flush();
 		}
-		public void Load(Stream s)
-		{
-			BinaryReader r = new BinaryReader(s);
-			int n = r.ReadInt32();
-			Texts.Clear();
-			for (int i = 0; i < n; i++) Texts.Add(r.ReadString());
-		}
+		public void Load(Stream s) { Read(s); }
 	}
 
-	/// <summary>A free text (TextEngine::Ftxt): the text of pages joined by form feeds, its data and id.</summary>
-	public sealed class FtxtModel
+	/// <summary>A free text (TextEngine::Ftxt): its data and id (the text itself, see Text.cs).</summary>
+	public sealed partial class FtxtModel
 	{
 		public static string Reject = "~";
-		public string Text = "";
 		public int Id;
 		public object Data;
 	}
@@ -119,5 +116,7 @@ namespace TextEngine
 	{
 		public List<int[]> Items = new List<int[]>();
 		public int Pos;
+		/// <summary>Result objects of the items (matches of a regular expression).</summary>
+		public List<object> Infos = new List<object>();
 	}
 }

@@ -218,12 +218,13 @@ namespace Zendelor.DCID.Interop
         COREGION_DATE = ciDate, ERT_Date = ciDate, ERegTypeDate = ciDate, VREG_Y_FIELD_DATE = ciDate, cEREGIONTYPE_DATE = ciDate, eDate = ciDate, evrtDate = ciDate, rtDate = ciDate, sgRegionDate = ciDate, vDateField = ciDate,
         ERegTypeTime = ciDate, ERegTypeTimepoint = ciDate, RR_TIME = ciDate,
         ERT_Amount = ciAmount, VREG_Y_FIELD_AMOUNT = ciAmount, evrtAmount = ciAmount, rtAmount = ciAmount, vAmountField = ciAmount, RR_CURRENCY = ciAmount,
-        ERT_QUAN = ciDecimal, ERegTypeNumber = ciDecimal, ERegTypeInteger = ciDecimal, RR_NUMERIC = ciDecimal, evrtNumber = ciDecimal, rtFloat = ciDecimal, sgRegionDecimal = ciDecimal, sgRegionNumber = ciDecimal,
+        ERT_QUAN = ciDecimal, ERegTypeNumber = ciDecimal, ERegTypeInteger = ciDecimal, RR_NUMERIC = ciDecimal, evrtNumber = ciDecimal, rtFloat = ciDecimal, sgRegionDecimal = ciDecimal,
         ERT_FreeText = ciWord, ERegTypeText = ciWord, TextField = ciWord, EditField = ciWord, rtField = ciWord, sgRegionFreeText = ciWord,
         MultilineEditField = ciBlock,
         ERT_Page = ciPage, ERT_Sheet = ciPage,
         RR_TABLE = ciTable, evrtTable = ciTable,
         CheckBoxField = ciCheckBoxGroup,
+        sgRegionNumber = 13, // a number field, which the search-field engine formats without a template's precision
     }
 
     public enum EStringFormat

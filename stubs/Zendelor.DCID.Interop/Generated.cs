@@ -2456,6 +2456,7 @@ namespace Zendelor.DCID.Interop
         IValidationScheme ValidationScheme { get; set; }
         DGraph get_CustomNode(string key);
         void set_CustomNode(string key, DGraph value);
+        [System.Runtime.CompilerServices.IndexerName("CustomNodeEntry")] DGraph this[string Name] { get; set; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -2485,6 +2486,7 @@ namespace Zendelor.DCID.Interop
         public IValidationScheme ValidationScheme { get { return Get<IValidationScheme>("ValidationScheme"); } set { Set("ValidationScheme", value); } }
         public DGraph get_CustomNode(string key) { return GetKeyed<DGraph>("CustomNode", key); }
         public void set_CustomNode(string key, DGraph value) { SetKeyed("CustomNode", key, value); }
+        [System.Runtime.CompilerServices.IndexerName("CustomNodeEntry")] public DGraph this[string Name] { get { return get_CustomNode(Name); } set { set_CustomNode(Name, value); } }
     }
 
     [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000065")]

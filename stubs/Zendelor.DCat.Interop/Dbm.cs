@@ -13,7 +13,8 @@ namespace Zendelor.DCat.Interop
 {
     public partial class Interp
     {
-        private readonly Dictionary<string, string> vars = new Dictionary<string, string>();
+        // a Tcl interpreter's predefined variable: the version of the Tcl command language its scripts are written in
+        private readonly Dictionary<string, string> vars = new Dictionary<string, string> { { "tcl_version", "8.6" } };
         private readonly HashSet<string> packages = new HashSet<string>();
         private readonly Dictionary<string, string> paths = new Dictionary<string, string>();
         private List<string[]> layout = new List<string[]>();

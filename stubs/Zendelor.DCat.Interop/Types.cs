@@ -131,13 +131,16 @@ namespace Zendelor.DCat.Interop
                 foreach (var t in XElement.Load(sourcefile).Elements("Table"))
                     tables[(string)t.Attribute("Name")] = t.Elements("Row").Select(r => r.Elements("Col").ToDictionary(c => (string)c.Attribute("Name"), c => c.Value, StringComparer.OrdinalIgnoreCase)).ToList();
                 TimeStamp = System.IO.File.GetLastWriteTimeUtc(sourcefile).ToString("o");
+                baseDirectory = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(sourcefile)), "x4d_db");
                 return 0;
             }
             catch (Exception e) { ErrorCode = 1; Result = e.Message; return 1; }
         }
-        /// <summary>Functions: "Select" {table, column, rowid}.</summary>
+        private string baseDirectory;
+        /// <summary>Functions: "Select" {table, column, rowid}; "GetBaseDirectory": the compiled (Cat-DB-2) dump beside the source file, &lt;dir&gt;/x4d_db.</summary>
         public int Apply(string fct, object parameters)
         {
+            if (fct == "GetBaseDirectory") { if (baseDirectory == null) { ErrorCode = 1; Result = "no database loaded"; return 1; } Result = baseDirectory; return 0; }
             var p = ((System.Collections.IEnumerable)parameters).Cast<object>().Select(Convert.ToString).ToArray();
             if (fct == "Select" && p.Length == 3) { Result = Select(p[0], p[1], int.Parse(p[2])); return 0; }
             ErrorCode = 1; Result = "unknown function " + fct;
@@ -161,12 +164,16 @@ namespace Zendelor.DCat.Interop
         }
         public int CheckEntry(string table, string column, string value) { return ((object[])MatchEntry(table, column, value)).Length > 0 ? 1 : 0; }
         public int CheckEntries(string table, object columns, object values) { return ((object[])MatchEntries(table, columns, values)).Length > 0 ? 1 : 0; }
-        /// <summary>Rows whose columns contain the values (case-insensitive), at most maxnumber (0: all); the search modes (flags, one per column) are not told apart.</summary>
+        /// <summary>Rows whose columns contain the values (case-insensitive), or equal them where the column's flag has bit 0x1 (equal), at most maxnumber (0: all); the other search modes are not told apart.</summary>
         public object FullMatch(string table, object columns, object values, object flags, int maxnumber)
         {
             string[] c = Strings(columns), v = Strings(values);
+            object[] f = flags is System.Collections.IEnumerable && !(flags is string) ? ((System.Collections.IEnumerable)flags).Cast<object>().ToArray() : new[] { flags };
+            Func<int, bool> equal = k => f.Length > 0 && f[Math.Min(k, f.Length - 1)] != null && (Convert.ToInt32(f[Math.Min(k, f.Length - 1)]) & 1) != 0;
             var t = Rows(table);
-            var hits = Enumerable.Range(0, t.Count).Where(i => c.Select((col, k) => Cell(t[i], col).IndexOf(v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase) >= 0).All(x => x));
+            var hits = Enumerable.Range(0, t.Count).Where(i => c.Select((col, k) => equal(k)
+                ? string.Equals(Cell(t[i], col), v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase)
+                : Cell(t[i], col).IndexOf(v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase) >= 0).All(x => x));
             if (maxnumber > 0) hits = hits.Take(maxnumber);
             return hits.Cast<object>().ToArray();
         }

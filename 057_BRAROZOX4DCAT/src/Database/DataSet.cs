@@ -1,4 +1,3 @@
-using BRAROZO.X4D.Glb;
 using BRAROZO.X4D.CAT.Internal;
 
 using System;

@@ -834,14 +834,14 @@ namespace BRAROZO.X4D.CAT.Database
         {
             // Options may have been set to null by the caller, so a fresh instance is created
             // before applying the choices.
-            if (this.Options == null) { this.Options = new BRAROZO.X4D.CAT.Options(); }
+            if (this.Options == null) { this.Options = new BRAROZO.X4D.CAT.Database.Options(); }
             this.Options.Init(iOptions);
             return this;
         }
         internal LookupColumn Init(RegexOptions oOptions)
         {
             // Replaces the whole options object, discarding the defaults set by AddMatchCol.
-            this.Options = new BRAROZO.X4D.CAT.Options(oOptions);
+            this.Options = new BRAROZO.X4D.CAT.Database.Options(oOptions);
             return this;
         }
         private void SetId(String sId)

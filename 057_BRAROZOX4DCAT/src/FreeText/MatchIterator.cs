@@ -23,7 +23,9 @@ namespace BRAROZO.X4D.CAT.FreeText
 		AtSeparator		= 4,
 		/// <summary>Completion-Suche, also nur am Ende. </summary>
 		///
-		Completion		= 10
+		Completion		= 10,
+		/// <summary>The search-field configurator's (033) spelling of word bounds.</summary>
+		Yes				= WithWord
 	}
 
 

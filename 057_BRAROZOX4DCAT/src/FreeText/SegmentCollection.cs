@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Drawing;
+using BRAROZO.X4D.CAT.Internal;
 
 
 namespace BRAROZO.X4D.CAT.FreeText

@@ -153,7 +153,7 @@ namespace BRAROZO.X4D.CAT.Iface
 					// not come out as one UTF-16 unit, are dropped without notice.
 					if( s.Length >= 2 )
 					{
-						Char c = new Char( s );
+						CAT.Char c = new CAT.Char( s );
 						if( c.ToString().Length == 1 )
 						{
 							string t = s.Substring( 1 );
@@ -208,21 +208,21 @@ namespace BRAROZO.X4D.CAT.Iface
 			switch( oColCfg.SearchMode )
 			{
 			case SearchMode.WholeText:
-				oOptions.Boundaries.Start = FreeText.Boundary.WithInput;
-				oOptions.Boundaries.Stop = FreeText.Boundary.WithInput;
+				oOptions.Boundaries.Start = CAT.FreeText.Boundary.WithInput;
+				oOptions.Boundaries.Stop = CAT.FreeText.Boundary.WithInput;
 				break;
 			case SearchMode.Completion:
-				oOptions.Boundaries.Start = FreeText.Boundary.WithInput;
-				oOptions.Boundaries.Stop = FreeText.Boundary.Completion;
+				oOptions.Boundaries.Start = CAT.FreeText.Boundary.WithInput;
+				oOptions.Boundaries.Stop = CAT.FreeText.Boundary.Completion;
 				break;
 			case SearchMode.WordWise:
-				oOptions.Boundaries.Start = FreeText.Boundary.AtSeparator;
-				oOptions.Boundaries.Stop = FreeText.Boundary.AtSeparator;
+				oOptions.Boundaries.Start = CAT.FreeText.Boundary.AtSeparator;
+				oOptions.Boundaries.Stop = CAT.FreeText.Boundary.AtSeparator;
 				break;
 			// Unknown search modes are treated as whole text.
 			default:
-				oOptions.Boundaries.Start = FreeText.Boundary.WithInput;
-				oOptions.Boundaries.Stop = FreeText.Boundary.WithInput;
+				oOptions.Boundaries.Start = CAT.FreeText.Boundary.WithInput;
+				oOptions.Boundaries.Stop = CAT.FreeText.Boundary.WithInput;
 				break;
 			}
 		}

@@ -1,4 +1,3 @@
-using BRAROZO.X4D.CAT.CIL.Linq;
 using BRAROZO.X4D.CAT.Extended;
 using BRAROZO.X4D.CAT.FreeText;
 using BRAROZO.X4D.CAT.Internal;

@@ -1,5 +1,4 @@
 using System.Collections.Generic;
-using BRAROZO.X4D.CAT.Base.Tls;
 
 using BRAROZO.X4D.CAT;
 using BRAROZO.X4D.CAT.FreeText;
@@ -7,9 +6,6 @@ using BRAROZO.X4D.CAT.RegularExpressions;
 using BRAROZO.X4D.CAT.Internal;
 using BRAROZO.X4D.CAT.Database;
 using BRAROZO.X4D.CAT.Extended;
-using BRAROZO.X4D.CAT.Imaging;
-using BRAROZO.X4D.CAT.PosTagger;
-using BRAROZO.X4D.CAT.ShapptrUtil;
 
 namespace BRAROZO.X4D.CAT.Search
 {

@@ -3,9 +3,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using sys = System;
 
-using BRAROZO.X4D.CAT.Base;
 using BRAROZO.X4D.CAT.Internal;
-using BRAROZO.X4D.CAT.Main;
 using RE = BRAROZO.X4D.CAT.RegularExpressions;
 using db = BRAROZO.X4D.CAT.Database;
 

@@ -6,7 +6,7 @@ using BRAROZO.X4D.CAT.RegularExpressions;
 
 namespace BRAROZO.X4D.CAT.Search
 {
-	public enum SearchType { Nothing, Rexp, Column, Date, Number }
+	public enum SearchType { Nothing, Rexp, Column, Date, Number, Regexp = Rexp, Column_Match = Column }
 	[Flags]
 	public enum SearchDirection
 	{
@@ -32,7 +32,11 @@ namespace BRAROZO.X4D.CAT.Search
 		LastPageOnly	= 1,
 		LastToFirst		= 2,
 		FirstToLast		= 3,
-		WholeDocument	= 4
+		WholeDocument	= 4,
+		// The spellings of the search-field configurator (033).
+		HOG				= WholeDocument,
+		OnlyFirstPage	= FirstPageOnly,
+		KeepLastRegion	= LastPageOnly
 	}
 	internal enum ESelection
 	{

@@ -1,6 +1,5 @@
 using BRAROZO.X4D.CAT.FreeText;
 using BRAROZO.X4D.CAT.Internal;
-using BRAROZO.X4D.CAT.CIL.Linq;
 using BRAROZO.X4D.CAT.Extended;
 using BRAROZO.X4D.CAT.Search;
 using System.Runtime.InteropServices.ComTypes;

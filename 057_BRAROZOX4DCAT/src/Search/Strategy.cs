@@ -1,4 +1,3 @@
-using BRAROZO.X4D.CAT.CIL.Linq;
 using System;
 using System.Runtime.InteropServices;
 using System.Runtime.InteropServices.ComTypes;

@@ -77,7 +77,7 @@ namespace BRAROZO.X4D.Design2
         /// in order, e.g. elements "A", "B", "C" give "ABC". The current instance is not changed;
         /// returns null on null input or on failure.
         /// </summary>
-        public xFuzzyString TransformFuzzyString(FreeTextBuilder.FuzzyString fuzzyString)
+        public xFuzzyString TransformFuzzyString(CAT.FreeTextBuilder.FuzzyString fuzzyString)
         {
             string text = string.Empty;
             xFuzzyString xFuzzyString = new xFuzzyString();

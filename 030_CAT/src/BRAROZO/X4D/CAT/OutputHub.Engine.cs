@@ -20,9 +20,3 @@ public partial class OutputHub
     return (long)(double.Parse(s.Trim(), NumberStyles.Float, CultureInfo.InvariantCulture) * iUnit);
   }
 }
-
-/// <summary>A rectangle in page coordinates: left, top, right, bottom.</summary>
-public class Box
-{
-  public int X0, Y0, X1, Y1;
-}

@@ -1,5 +1,5 @@
-using BRAROZO.ALRITO.Design2.OMR;
-using BRAROZO.ALRITO.Imaging;
+using BRAROZO.X4D.Design2.OMR;
+using BRAROZO.X4D.Imaging;
 using System;
 using System.Diagnostics;
 using System.Windows;

@@ -1,6 +1,6 @@
-using BRAROZO.ALRITO.Design2.OMR;
-using BRAROZO.ALRITO.Imaging;
-using BRAROZO.ALRITO.LineDetection;
+using BRAROZO.X4D.Design2.OMR;
+using BRAROZO.X4D.Imaging;
+using BRAROZO.X4D.LineDetection;
 using System;
 using System.Diagnostics;
 

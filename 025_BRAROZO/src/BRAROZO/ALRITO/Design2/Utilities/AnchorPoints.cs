@@ -3,11 +3,11 @@ using System.Collections.Generic;
 using System.Linq;
 
 
-using BRAROZO.ALRITO.Imaging;
-using BRAROZO.ALRITO.LineDetection;
+using BRAROZO.X4D.Imaging;
+using BRAROZO.X4D.LineDetection;
 
 
-namespace BRAROZO.ALRITO.Design2.Utilities
+namespace BRAROZO.X4D.Design2.Utilities
 {
     public partial class AnchorPoints
     {

@@ -620,9 +620,9 @@ namespace BRAROZO.X4D.Design2.CID_Helper
                     throw new Exception("RegionTemplateName is null or empty");
                 }
                 IRegionTemplateLinks regionTemplateLinks = documentTemplate.Regions;
-                // The link indexer works as an existence test. The engine's region template is
-                // removed only when the document template holds the link.
-                if (regionTemplateLinks[regionTemplateName])
+                // The engine's region template is removed only when the document template holds
+                // the link.
+                if (regionTemplateLinks.get_ItemExists(regionTemplateName))
                 {
                     regionTemplateLinks.Remove(regionTemplateName);
                     cid.RegionTemplates.Remove(regionTemplateName);

@@ -14,7 +14,7 @@ namespace BRAROZO.X4D.Design2.OMR
 
         #region Enums
         public enum ReasonForCreation { None, AddNewSingleZone, NewGroupZone, SelectionChanged };
-        public enum ResultOutputFormats { ConcatenateValues, SumUpValues };
+        public enum ResultOutputFormats { ConcatenateValues, SumUpValues, AllSeparatedBySemicolon = ConcatenateValues };
         #endregion
 
         private GroupZone.CheckRuleResults _CheckRuleResult = GroupZone.CheckRuleResults.None;

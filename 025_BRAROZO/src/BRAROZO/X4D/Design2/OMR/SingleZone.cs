@@ -430,7 +430,7 @@ namespace BRAROZO.X4D.Design2.OMR
       try
       {
         // A missing key turns noise removal off, unlike the constructor default of true.
-        if (!node.TryGetValue("PerformNoiseRemoval", ref _PerformNoiseRemoval))
+        if (!node.TryGetValue("PerformNoiseRemoval", out _PerformNoiseRemoval))
           _PerformNoiseRemoval = false;
 
         int boundingBoxBehaviourHelp;
@@ -480,16 +480,16 @@ namespace BRAROZO.X4D.Design2.OMR
         node.TryGetSubnode("Parameters", out parametersNode);
         _Parameters.ReadValues(parametersNode);
 
-        if (!node.TryGetValue("CheckBoxValue", ref _CheckBoxValue))
+        if (!node.TryGetValue("CheckBoxValue", out _CheckBoxValue))
           _CheckBoxValue = "";
 
-        if (!node.TryGetValue("GroupZoneName", ref _GroupZoneName))
+        if (!node.TryGetValue("GroupZoneName", out _GroupZoneName))
           _GroupZoneName = "";
 
-        if (!node.TryGetValue("Name", ref _Name))
+        if (!node.TryGetValue("Name", out _Name))
           _Name = "";
 
-        if (!node.TryGetValue("ReferenceImagePath", ref _ReferenceImagePath))
+        if (!node.TryGetValue("ReferenceImagePath", out _ReferenceImagePath))
           _ReferenceImagePath = "";
       }
       catch (Exception ex)

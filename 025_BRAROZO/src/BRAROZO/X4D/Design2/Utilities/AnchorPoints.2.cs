@@ -2,23 +2,11 @@ using System;
 using System.Windows;
 using System.Windows.Controls;
 
-using BRAROZO.Law;
-using BRAROZO.Law.PEXControlMean;
-using BRAROZO.Data;
-using BRAROZO.Data.LogFile;
-using BRAROZO.Images;
 using BRAROZO.X4D.LineDetection;
-using BRAROZO.MessageBoxes;
-using BRAROZO.Message;
 using BRAROZO.X4D.PEXParameters;
-using BRAROZO.SaveLoadFile;
-using BRAROZO.PathExpression;
-using BRAROZO.X4D.Design2.Dialogs;
 using BRAROZO.X4D.Serializer;
 using System.Xml.Serialization;
 using BRAROZO.X4D.CAT;
-using BRAROZO.X4D.PEXParameters.Windows;
-using BRAROZO.X4D.Design2.Dialogs.AutoDetectLines;
 
 namespace BRAROZO.X4D.Design2.Utilities
 {

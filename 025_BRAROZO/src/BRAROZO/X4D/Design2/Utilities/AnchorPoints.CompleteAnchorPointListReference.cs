@@ -4,7 +4,6 @@ using System.Linq;
 
 using BRAROZO.X4D.Design2.Utilities;
 using BRAROZO.X4D.LineDetection;
-using BRAROZO.X4D.LineDetection.IO;
 using BRAROZO.X4D.Imaging;
 using BRAROZO.X4D.PEXParameters;
 using BRAROZO.X4D.Serializer;

@@ -112,7 +112,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                 // 200x200 dpi it is 25 * 0.444 = 11.1, rounded to 11.
                 NumPixelNoiseRemoval = (int)Math.Round(NumPixelNoiseRemoval * ratio_x * ratio_y);
 
-                DEnhancement.DespecklePar despeckPar = (DEnhancement.DespecklePar)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("BDE3C992-CF90-11D6-B487-0001021FE4AE")));
+                DEnhancement.DespecklePar despeckPar = new DEnhancement.DespeckleParClass(); // the class registered under CLSID BDE3C992-CF90-11D6-B487-0001021FE4AE; Type.GetTypeFromCLSID does not exist under Mono
                 // The height and width limits span the whole page, so in practice only the pixel
                 // count limit decides what counts as a speck.
                 despeckPar.ObjectHeightMax = imageComplete.Height;
@@ -128,7 +128,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                 // The enhancement object is fed the black-as-one layout, and its result is read
                 // back into that same layout below.
                 arrayPixel = imageRect.GetPixelArray(PixelArrayFormat.DraneLio2_PixelArrayFormat_BlackAsOne);
-                DEnhancement.Enhancement x = (DEnhancement.Enhancement)Activator.CreateInstance(Type.GetTypeFromCLSID(new Guid("2904DB7E-2BA9-11D6-9B71-00105A3BEAF7")));
+                DEnhancement.Enhancement x = new DEnhancement.EnhancementClass(); // the class registered under CLSID 2904DB7E-2BA9-11D6-9B71-00105A3BEAF7
                 x.SetPixelArray(ref arrayPixel, imageRect.Width, imageRect.Height, (float)imageRect.XResolution, (float)imageRect.YResolution);
                 x.Despeckle(despeckPar);
                 // The returned size and resolution replace those of imageRect when the pixels are

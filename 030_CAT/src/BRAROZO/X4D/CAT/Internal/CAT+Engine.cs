@@ -42,16 +42,20 @@ public class Hndl : IDisposable
     Util.HndlCnt--;
   }
 
+  /// <summary>Throws once disposed; objects of the library built on Hndl (free texts, data sets) may hold no handle of their own.</summary>
   public string CheckDisposed(string sMethod)
   {
-    OutputHub.CheckDisposed(this, sMethod);
+    if (_bDisposed) throw new ObjectDisposedException(GetType().Name, Msg.Fct(sMethod, null));
     return sMethod;
   }
   public void Dispose() { Dispose(true); GC.SuppressFinalize(this); }
+  /// <summary>Releases what a derived object holds besides its handle (called once, on dispose).</summary>
+  protected virtual void CleanupUnmanagedObjects() { }
   protected virtual void Dispose(bool bDisposing)
   {
     if (_bDisposed) return;
     _bDisposed = true;
+    if (bDisposing) CleanupUnmanagedObjects();
     Release();
   }
   ~Hndl() { Dispose(false); }
@@ -96,7 +100,7 @@ public struct CorrInfo
 }
 
 /// <summary>Number text helpers of the engine: numbers are written and read in invariant form.</summary>
-public class Aux
+public partial class Aux
 {
   public static readonly NumberFormatInfo NumFmt = CultureInfo.InvariantCulture.NumberFormat;
   public static double StrToDbl(string s) { return double.Parse(s, NumberStyles.Float, NumFmt); }
@@ -145,17 +149,17 @@ public partial class Pages
 {
   internal PagesModel Model { get { return Target<PagesModel>(); } }
   public void Load(Stream pStream, bool bLeaveOpen) { Model.Load(pStream); if (!bLeaveOpen) pStream.Dispose(); }
-  public void Dump(Stream pStream, bool bLeaveOpen) { Model.Dump(pStream); if (!bLeaveOpen) pStream.Dispose(); }
+  public void Dump(Stream pStream, bool bLeaveOpen) { Model.Save(pStream); if (!bLeaveOpen) pStream.Dispose(); }
 }
 
 public partial class Ftxt
 {
-  private FtxtModel Model { get { return Target<FtxtModel>(); } }
+  internal FtxtModel Model { get { return Target<FtxtModel>(); } }
 
   /// <summary>The free text of all pages, one form feed between pages.</summary>
   public void Init(Pages pPages, string pReco, Data pData, int iId)
   {
-    Init(string.Join("\f", pPages.Model.Texts.ToArray()), pData, iId);
+    InitFrom(pPages, pReco, false, pData, iId);
   }
   public void Init(string pStr, Data pData, int iId)
   {
@@ -179,7 +183,7 @@ public partial class Ftxt
 
 public partial class MatchInfoArr
 {
-  int Count() { return Target<MatchList>().Items.Count; }
+  int Count() { return Target<global::System.Collections.Generic.List<MatchInfo>>().Count; }
 }
 
 public partial class Rexp0_MatchDetails

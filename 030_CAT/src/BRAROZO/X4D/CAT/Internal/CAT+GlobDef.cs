@@ -37,12 +37,12 @@ public class Util
   /// </summary>
   public unsafe static void Cvt (
     TextEngine.Box* oBox,
-    BRAROZO.X4D.CAT.Box pBox)
+    BRAROZO.X4D.CAT.Internal.Box pBox)
   {
     Module1.aak (oBox, pBox.X0, pBox.Y0, pBox.X1, pBox.Y1);
   }
   public unsafe static void Cvt (
-    BRAROZO.X4D.CAT.Box pBox,
+    BRAROZO.X4D.CAT.Internal.Box pBox,
     TextEngine.Box* oBox)
   {
     pBox.X0 = Module1.aao (oBox);

@@ -25,7 +25,7 @@ namespace BRAROZO.X4D.CAT.Internal
 
   } //class RunLenItHandle
   
-  public class RunLenIt: RunLenItHandle
+  public partial class RunLenIt: RunLenItHandle
   {
     public RunLenIt()
      {
@@ -45,7 +45,7 @@ namespace BRAROZO.X4D.CAT.Internal
 
   } //class DbBaseHandle
   
-  public class DbBase: DbBaseHandle
+  public partial class DbBase: DbBaseHandle
   {
     private long _iMaxMem;
     private unsafe TextEngine.Database.Base* m_pBase;
@@ -304,7 +304,7 @@ namespace BRAROZO.X4D.CAT.Internal
 
   } //class FtxtSetHandle
   
-  public class FtxtSet: FtxtSetHandle
+  public partial class FtxtSet: FtxtSetHandle
   {
     public FtxtSet()
      {
@@ -344,7 +344,7 @@ namespace BRAROZO.X4D.CAT.Internal
 
   } //class KeyMatchItHandle
   
-  public class KeyMatchIt: KeyMatchItHandle
+  public partial class KeyMatchIt: KeyMatchItHandle
   {
     public KeyMatchIt()
      {
@@ -364,7 +364,7 @@ namespace BRAROZO.X4D.CAT.Internal
 
   } //class Rexp0Handle
   
-  public class Rexp0: Rexp0Handle
+  public partial class Rexp0: Rexp0Handle
   {
     public Rexp0()
      {
@@ -499,7 +499,7 @@ namespace BRAROZO.X4D.CAT.Internal
 
   } //class TabMatchHandle
   
-  public class TabMatch: TabMatchHandle
+  public partial class TabMatch: TabMatchHandle
   {
     public TabMatch()
      {

@@ -1,4 +1,5 @@
 using BRAROZO.ALRITO.Design2.OMR.Constants;
+using BRAROZO.X4D.Design2.OMR;
 using System;
 using System.Globalization;
 using System.Windows.Controls;

@@ -3,7 +3,7 @@ using System.Globalization;
 using System.Linq;
 using System.Windows.Controls;
 
-using BRAROZO.X4D.Design2.OMR.Constants;
+using BRAROZO.ALRITO.Design2.OMR.Constants;
 
 namespace BRAROZO.X4D.Design2.OMR.PropertyValidation
 {

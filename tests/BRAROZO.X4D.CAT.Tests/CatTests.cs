@@ -1,0 +1,259 @@
+using System;
+using System.IO;
+using System.Linq;
+using BRAROZO.X4D.CAT.Database;
+using BRAROZO.X4D.CAT.RegularExpressions;
+using Xunit;
+using FT = BRAROZO.X4D.CAT.FreeText;
+
+namespace BRAROZO.X4D.CAT.Tests
+{
+	public class CatTests
+	{
+		[Fact]
+		public void FreeTextIsBuiltFromRecognitionAndSurvivesItsDftBuffer()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Invoice 4711", "Meier AG Berlin"));
+				byte[] dft = ft.WriteToBuffer();
+				using (var back = new FT.FreeText())
+				{
+					back.ReadFromBuffer(dft);
+					Assert.Equal("OCR1", back.CurrentRecoName);
+					Assert.Equal(1, back.PageCount);
+					FT.Page page = back.Pages[0];
+					Assert.Equal(2480, page.Width);
+					Assert.Equal(new[] { "Invoice 4711", "Meier AG Berlin" }, page.Lines.Select(l => l.Value).ToArray());
+					FT.FuzzyChar c = back.GetFuzzyChar("Invoice 4".Length);
+					Assert.Equal("7", c.Value);
+					Assert.Equal(new System.Drawing.Rectangle(190, 100, 10, 20), c.BoundingBox);
+				}
+			}
+		}
+
+		[Fact]
+		public void FuzzyRegexFindsMisrecognisedWordsWithTheirErrorsAndGroups()
+		{
+			using (var ft = new FT.FreeText())
+			using (var rx = new Regex())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("lnvoice No 4711 dated 12.03.2024"));
+				var exact = rx.Matches(ft, @"Invoice\s+No\s+(?<no>\d+)");
+				Assert.Empty(exact);
+
+				var opt = new RegularExpressions.Options();
+				opt.MaxDeviation._iGlb = 100;   // one error
+				var m = rx.Matches(ft, @"Invoice\s+No\s+(?<no>\d+)", opt);
+				Assert.Single(m);
+				Assert.Equal(1.0, m[0].Deviation);
+				Assert.Equal("lnvoice No 4711", m[0].Value);
+				Assert.Equal("Invoice No 4711", m[0].Correction);
+				Assert.Equal("4711", m[0].Groups["no"].Value);
+				Assert.Equal(new[] { "no" }, rx.GroupNames);
+			}
+		}
+
+		[Fact]
+		public void LookupFindsTheVendorRowWhoseNameIsInTheText()
+		{
+			string share, db = Inputs.MasterData(out share);
+			try
+			{
+				using (var ds = new DataSet())
+				using (var ft = new FT.FreeText())
+				{
+					ds.LoadFromDirectory(db);
+					ft.ReadFromAbstract(Inputs.Recognised("From: Meler AG", "Hamburg"));
+					var lookup = new Lookup(ds["Vendors"], ft);
+					LookupColumn col = lookup.AddMatchColumn("NAME", ColumnOptions.IgnoreCase);
+					col.Options.MaxDeviation._iGlb = 100;
+					lookup.AddMatchColumn("CITY");
+					RowMatch hit = lookup.Matches().Single();
+					Assert.Equal("2", hit.Row["ID"].ToString());
+					lookup.Dispose();
+				}
+			}
+			finally { Directory.Delete(share, true); }
+		}
+	
+		[Fact]
+		public void ManagerBuildsADumpFromCsvFilesThatADataSetReads()
+		{
+			string dir = Path.Combine(Path.GetTempPath(), "cat057_" + Path.GetRandomFileName()), src = Path.Combine(dir, "src"), db = Path.Combine(dir, "x4d_db");
+			Directory.CreateDirectory(src);
+			File.WriteAllText(Path.Combine(src, "Units.csv"), "KEY;VALUE\nkg;Kilogramm\nSt;Stück\n");
+			try
+			{
+				Manager.Build(db, src);
+				Assert.Equal(1, Manager.Version(db));
+				using (var ds = new DataSet())
+				{
+					ds.LoadFromDirectory(db);
+					Table t = ds["Units"];
+					Assert.Equal(2, t.Rows.Count);
+					Assert.Equal("Stück", t["VALUE"][1].ToString());
+				}
+				Manager.Update(db, src);
+				Assert.Equal(2, Manager.Version(db));
+			}
+			finally { Directory.Delete(dir, true); }
+		}
+
+		[Fact]
+		public void MasterDataFacadeLooksUpRowsThroughTheDCatDatabase()
+		{
+			string share, db = Inputs.MasterData(out share);
+			var dcat = new Zendelor.DCat2.Database();
+			try
+			{
+				Assert.Equal(0, dcat.Init(Path.GetDirectoryName(db)));
+				using (var md = new Iface.MasterData(dcat))
+				{
+					Assert.Equal(new[] { "Vendors" }, md.Tables);
+					Assert.Equal("Hamburg", md.Select("Vendors", "CITY", 1));
+					var name = new Iface.ColumnConfig("NAME", "Schmitt KG") { MatchMode = Iface.MatchMode.Safe };
+					Assert.Equal(new[] { 2 }, md.Lookup("Vendors", name));
+					Assert.Empty(md.Lookup("Vendors", new Iface.ColumnConfig("NAME", "Schmitt KG")));
+				}
+			}
+			finally { dcat.ReleaseInstance(); Directory.Delete(share, true); }
+		}
+
+		[Fact]
+		public void DateAndNumberSearchesReadValuesFromTheText()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				ft.InitWithString("Rechnung vom 3. März 2024, fällig 17.04.2024\nBetrag 1.234,50 EUR");
+				var dates = new Extended.DateSearch().Match(ft);
+				Assert.Equal(new[] { "2024-03-03", "2024-04-17" }, dates.Select(c => c.Result).ToArray());
+				Assert.Equal("3. März 2024", dates[0].Value);
+				var amounts = new Extended.NumberSearch { DecimalSeparator = ',', MinimalDecimals = 2 }.Match(ft);
+				Assert.Equal("1234.50", amounts.Single().Result);
+			}
+		}
+	
+		[Fact]
+		public void ConfiguredSearchFindsTheFieldAndKeepsItsConfigurationAsXml()
+		{
+			var cfg = new Search.Configuration();
+			var step = new Search.RexpSearch(@"Rechnungs?nummer\s*:?\s*(?<no>\d+)") { Options = new RegularExpressions.Options() };
+			step.Options.MaxDeviation._iGlb = 100;
+			cfg.SimpleSearchList.Add(step);
+			var back = new Search.Configuration();
+			back.SetConfiguration(cfg.GetConfiguration());
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Meier AG", "Rechnungsnumer: 4711"));
+				Search.SimpleSearchResult res = Search.Engine.DoSimpleSearches(back, ft, null);
+				Search.Capture c = res.CaptureStacks.Single().Captures.Single();
+				Assert.Equal("4711", c.Value);
+				Assert.Equal(1, c.LineIndex);
+				Assert.Equal(1.0, c.Deviation);
+			}
+		}
+	
+		[Fact]
+		public void DeviationCountsEditsAndSyntaxErrorsAreReported()
+		{
+			using (var rx = new Regex())
+			{
+				Assert.Equal(0, rx.Deviation("Rechnung", "Rechnung"));
+				Assert.Equal(2, rx.Deviation("Rechnnug", "Rechnung"));
+				Assert.Equal(1, rx.Deviation("lnvoice 42", @"Invoice \d+"));
+			}
+			Assert.Null(Regex.CheckSyntax(@"(?<no>\d+)-[A-Z]{2}"));
+			Assert.NotNull(Regex.CheckSyntax("(abc"));
+		}
+
+		[Fact]
+		public void WithinLineKeepsMatchesFromRunningIntoTheNextLine()
+		{
+			using (var ft = new FT.FreeText())
+			using (var rx = new Regex())
+			{
+				ft.InitWithString("Total\n100,00");
+				Assert.Single(rx.Matches(ft, @"Total\s+\d+,\d\d"));
+				Assert.Empty(rx.Matches(ft, @"Total\s+\d+,\d\d", RegularExpressions.RegexOptions.WithinLine));
+			}
+		}
+
+		[Fact]
+		public void LookupLeavesOutRowsOfAnExcludingColumn()
+		{
+			string share, db = Inputs.MasterData(out share);
+			try
+			{
+				using (var ds = new DataSet())
+				using (var ft = new FT.FreeText())
+				using (var lookup = new Lookup(ds.LoadAndGet(db)["Vendors"], ft))
+				{
+					ft.InitWithString("Lieferanten in Berlin, nicht Schmidt KG");
+					lookup.AddMatchColumn("CITY");
+					Assert.Equal(new[] { 0, 2 }, lookup.MatchingRowIndices());
+				}
+				using (var ds = new DataSet())
+				using (var ft = new FT.FreeText())
+				using (var lookup = new Lookup(ds.LoadAndGet(db)["Vendors"], ft))
+				{
+					ft.InitWithString("Lieferanten in Berlin, nicht Schmidt KG");
+					lookup.AddMatchColumn("CITY");
+					lookup.AddMatchColumn("NAME").Excluding = true;
+					Assert.Equal(new[] { 0 }, lookup.MatchingRowIndices());
+				}
+			}
+			finally { Directory.Delete(share, true); }
+		}
+
+		[Fact]
+		public void ColumnAndTableStrategiesFindMasterDataInTheText()
+		{
+			string share, db = Inputs.MasterData(out share);
+			try
+			{
+				using (var ds = new DataSet())
+				using (var ft = new FT.FreeText())
+				{
+					ds.LoadFromDirectory(db);
+					ft.ReadFromAbstract(Inputs.Recognised("Lieferant Meier AG", "Hamburg"));
+					var col = new Search.Configuration();
+					col.SimpleSearchList.Add(new Search.ColumnSearch("Vendors", "NAME"));
+					Search.Capture c = Search.Engine.DoSimpleSearches(col, ft, ds).CaptureStacks.Single().Captures.Single();
+					Assert.Equal("Meier AG", c.Result);
+					Assert.Equal(1, c.Index);   // the row
+
+					var tab = new Search.Configuration { SimpleLookup = new Search.TableSearch("Vendors") };
+					tab.SimpleLookup.Add("NAME"); tab.SimpleLookup.Add("CITY");
+					Search.CaptureStack row = Search.Engine.DoSimpleSearches(tab, ft, ds).CaptureStacks.Single();
+					Assert.Equal(1, row.RowIndex);
+					Assert.Equal(new[] { "Meier AG", "Hamburg" }, row.Captures.Select(x => x.Value).ToArray());
+				}
+			}
+			finally { Directory.Delete(share, true); }
+		}
+
+		[Fact]
+		public void SearchAreaLimitsTheConfiguredSearchToItsPartOfThePage()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Kunde 1001", "Rechnung 4711"));
+				Func<System.Drawing.Rectangle, bool, string> Found = (r, bPercent) =>
+				{
+					var cfg = new Search.Configuration { SearchArea = new FT.Region { Percent = bPercent } };
+					cfg.SearchArea.AddIncludingRectangle(r);
+					cfg.SimpleSearchList.Add(new Search.RexpSearch(@"\d{4}"));
+					return string.Join(",", Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.SelectMany(x => x.Captures).Select(c => c.Value));
+				};
+				Assert.Equal("1001,4711", Found(new System.Drawing.Rectangle(0, 0, 100, 100), true));   // the whole page
+				Assert.Equal("4711", Found(new System.Drawing.Rectangle(0, 125, 2480, 3000), false));    // below the first line (100..120 px)
+			}
+		}
+	}
+
+	internal static class DataSetLoad
+	{
+		internal static DataSet LoadAndGet(this DataSet ds, string dir) { ds.LoadFromDirectory(dir); return ds; }
+	}
+}
