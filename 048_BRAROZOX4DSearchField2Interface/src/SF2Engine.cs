@@ -24,7 +24,9 @@ namespace BRAROZO.X4D.SearchField2.Interface
         /// <summary>
         /// Search scope is only the table items and cells.
         /// </summary>
-        TableColumn
+        TableColumn,
+        // spellings of the search-field engine (033): scalars outside the document templates, template fields, table columns
+        SearchNoScope = None, SearchInPage = Aux, SearchInTableLookup = DocumentField, SearchInTableColumn = TableColumn
     };
 
     /// <summary>
@@ -64,7 +66,9 @@ namespace BRAROZO.X4D.SearchField2.Interface
         /// <summary>
         /// Search is finding any and all bar code values.
         /// </summary>
-        Barcode
+        Barcode,
+        // spellings of the search-field engine (033)
+        NoSearchtype = None, Regex = Regexp, WithDependencies = KeyValue
     };
 
     /// <summary>
@@ -125,27 +129,27 @@ namespace BRAROZO.X4D.SearchField2.Interface
         object GetSearchConfiguration(string searchName);
 
         /// <summary>
-        /// ridPtr and sdDocPtr are passed as int handles, so a caller must give a value the engine
+        /// ridPtr and sdDocPtr are passed as COM pointers (IUnknown, long so they hold 64-bit ones), so a caller must give a value the engine
         /// understands for the document.
         /// </summary>
-        bool SearchResultToRID(SearchResult searchResult, int ridPtr);
+        bool SearchResultToRID(SearchResult searchResult, long ridPtr);
 
         /// <summary>
         /// The targetField overload names the field to write to; the other overload passes no field
         /// name.
         /// </summary>
-        bool SearchResultToRID(SearchResult searchResult, int ridPtr, string targetField);
+        bool SearchResultToRID(SearchResult searchResult, long ridPtr, string targetField);
 
-        SearchResult ExecuteSearch(int sdDocPtr, string searchName);
+        SearchResult ExecuteSearch(long sdDocPtr, string searchName);
 
-        SearchResult ExecuteSearch(int sdDocPtr, string searchName, string regExp);
+        SearchResult ExecuteSearch(long sdDocPtr, string searchName, string regExp);
 
-        SearchResult ExecuteSearchWithInputValues(int sdDocPtr, string searchName, Dictionary<string, string> inputValues);
+        SearchResult ExecuteSearchWithInputValues(long sdDocPtr, string searchName, Dictionary<string, string> inputValues);
 
         /// <summary>
         /// This overload takes its input values from the document behind ridPtr instead of a
         /// dictionary.
         /// </summary>
-        SearchResult ExecuteSearchWithInputValues(int sdDocPtr, string searchName, int ridPtr);
+        SearchResult ExecuteSearchWithInputValues(long sdDocPtr, string searchName, long ridPtr);
     };
 }

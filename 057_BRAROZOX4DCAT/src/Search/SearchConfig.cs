@@ -32,11 +32,7 @@ namespace BRAROZO.X4D.CAT.Search
 		LastPageOnly	= 1,
 		LastToFirst		= 2,
 		FirstToLast		= 3,
-		WholeDocument	= 4,
-		// The spellings of the search-field configurator (033).
-		HOG				= WholeDocument,
-		OnlyFirstPage	= FirstPageOnly,
-		KeepLastRegion	= LastPageOnly
+		WholeDocument	= 4
 	}
 	internal enum ESelection
 	{

@@ -8,24 +8,28 @@ using Zendelor.DCore.Interop;
 using _Controller = Zendelor.DCore.Interop._Controller;
 using ELogMsgCategory = Zendelor.DCore.Interop.ELogMsgCategory;
 using Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities;
-using Zendelor.XClassify.Configurator.SearchFields2.VisualComponents;
 using SearchType = Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities.SearchType;
-using SearchType2 = BRAROZO.ALRITO.SearchField2.Interface.SearchType;
+using SearchType2 = BRAROZO.X4D.SearchField2.Interface.SearchType;
 using ERegionType = Zendelor.DCID.Interop.ERegionType;
+using IRect = Zendelor.DRID.Interop.IRect;
+using IRegion = Zendelor.DRID.Interop.IRegion;
+using DateSearch = BRAROZO.X4D.CAT.Search.DateSearch;
+using NumberSearch = BRAROZO.X4D.CAT.Search.NumberSearch;
+using BarcodeSearch = BRAROZO.X4D.CAT.Search.BarcodeSearch;
 using Zendelor.DRID.Interop;
 using Zendelor.DCID.Interop;
 using Zendelor.LibDGraph2.Interop;
-using BRAROZO.ALRITO.CAT.Search;
-using BRAROZO.ALRITO.CAT.Database;
-using BRAROZO.ALRITO.SearchField2.Interface;
-using BRAROZO.ALRITO.CAT;
+using BRAROZO.X4D.CAT.Search;
+using BRAROZO.X4D.CAT.Database;
+using BRAROZO.X4D.SearchField2.Interface;
+using BRAROZO.X4D.CAT;
 using System.Drawing;
-using BRAROZO.ALRITO.CAT.Extended;
-using BRAROZO.ALRITO.CAT.Internal;
-using BRAROZO.ALRITO.CAT.FreeText;
-using TalneNo.ALRITO.SearchFieldConfig.Settings;
+using BRAROZO.X4D.CAT.Extended;
+using BRAROZO.X4D.CAT.Internal;
+using BRAROZO.X4D.CAT.FreeText;
+using TalneNo.X4D.SearchFieldConfig.Settings;
 
-namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
+namespace BRAROZO.X4D.DCore.Extensions.SearchField2
 {
     [Guid("5A159B25-3442-4EEE-877D-345984D16FD5"),
     ClassInterface(ClassInterfaceType.None)]
@@ -457,7 +461,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
                     ConstraintInfo ci = new ConstraintInfo() { CtName = "EXTDR:SF2:" + regionName };
                     ci.Fields.Add(new FieldInfo(sf.Name, true, false));
 
-                    foreach (TalneNo.ALRITO.SearchFieldConfig.Settings.OutputField of in sf.PostProcessingSettings.OutputFields)
+                    foreach (TalneNo.X4D.SearchFieldConfig.Settings.OutputField of in sf.PostProcessingSettings.OutputFields)
                     {
                         // The search field is already the key member of the constraint and is
                         // never added again as a target.
@@ -1322,7 +1326,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
         /// <param name="fieldRid">pointer to result (document) to assign the result to</param>
         /// <returns>true:  a field was filled with values, false: nothing was assigned</returns>
         #endregion
-        public bool SearchResultToRID(SearchResult match, int ridPtr)
+        public bool SearchResultToRID(SearchResult match, long ridPtr)
         {
             if (match == null)
             {
@@ -1350,7 +1354,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
         /// <param name="targetField">name of the field, which the result should be assigned to</param>
         /// <returns>true:  a field was filled with values, false: nothing was assigned</returns>
         #endregion
-        public bool SearchResultToRID(SearchResult match, int ridPtr, string targetField)
+        public bool SearchResultToRID(SearchResult match, long ridPtr, string targetField)
         {
             if (match == null)
             {
@@ -1738,7 +1742,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
         /// <param name="searchName">if empty, return  the value; otherwise restart search and excute the search for the field; </param>
         /// <returns>search result</returns>
         #endregion
-        public SearchResult ExecuteSearch(int sdDocPtr, string searchName)
+        public SearchResult ExecuteSearch(long sdDocPtr, string searchName)
         {
             if (sdDocPtr == 0)
             {
@@ -1761,7 +1765,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
         /// <returns>search result</returns>
         #endregion
 
-        public SearchResult ExecuteSearch(int sdDocPtr, string searchName, string regExp)
+        public SearchResult ExecuteSearch(long sdDocPtr, string searchName, string regExp)
         {
             if (sdDocPtr == 0)
             {
@@ -1788,7 +1792,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
         /// <param name="inputValues">#</param>
         /// <returns>search result</returns>
         #endregion
-        public SearchResult ExecuteSearchWithInputValues(int sdDocPtr, string searchName, Dictionary<string, string> inputValues)
+        public SearchResult ExecuteSearchWithInputValues(long sdDocPtr, string searchName, Dictionary<string, string> inputValues)
         {
             if (sdDocPtr == 0)
             {
@@ -1798,7 +1802,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
             SuperDoc superDoc = (SuperDoc)Marshal.GetObjectForIUnknown((IntPtr)sdDocPtr);
             return executeSearchWithInputValues(superDoc, searchName, inputValues);
         }
-        public SearchResult ExecuteSearchWithInputValues(int sdDocPtr, string searchName, int ridPtr)
+        public SearchResult ExecuteSearchWithInputValues(long sdDocPtr, string searchName, long ridPtr)
         {
             if (sdDocPtr == 0)
             {
@@ -2021,7 +2025,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
             return true;
         }
 
-        private Dictionary<string, string> prepareInputValuesFromRID(BRAROZO.ALRITO.CAT.Search.Configuration search, SearchField sf, RID rid)
+        private Dictionary<string, string> prepareInputValuesFromRID(BRAROZO.X4D.CAT.Search.Configuration search, SearchField sf, RID rid)
         {
             try
             {
@@ -2087,18 +2091,18 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
             }
         }
 
-        private void prepareSearch(BRAROZO.ALRITO.CAT.Search.Configuration search, SearchField sf)
+        private void prepareSearch(BRAROZO.X4D.CAT.Search.Configuration search, SearchField sf)
         {
             prepareSearch(search, sf, null);
         }
 
-        private void prepareSearch(BRAROZO.ALRITO.CAT.Search.Configuration search, SearchField sf, Dictionary<string, string> inputValues)
+        private void prepareSearch(BRAROZO.X4D.CAT.Search.Configuration search, SearchField sf, Dictionary<string, string> inputValues)
         {
             // The configured search-area bounds are scaled by 100 into a percent rectangle,
             // because Percent is set below. For example, a start of 0.1 and an end of 0.6 give X =
             // 10 and Width = 50. The int casts truncate, so 0.255 becomes 25.
             Rectangle sarea = new Rectangle((int)(100 * sf.FieldConfig.HorizontalSearchAreaStart), (int)(100 * sf.FieldConfig.VerticalSearchAreaStart), (int)(100 * (sf.FieldConfig.HorizontalSearchAreaEnd - sf.FieldConfig.HorizontalSearchAreaStart)), (int)(100 * (sf.FieldConfig.VerticalSearchAreaEnd - sf.FieldConfig.VerticalSearchAreaStart)));
-            search.SearchArea = new BRAROZO.ALRITO.CAT.FreeText.Region();
+            search.SearchArea = new BRAROZO.X4D.CAT.FreeText.Region();
             search.SearchArea.Percent = true;
             search.SearchArea.AddIncludingRectangle(sarea);
 
@@ -2238,7 +2242,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
             {
                 trace(ELogMsgCategory.crMsgDebug, "Run", sf.Name);
 
-                BRAROZO.ALRITO.CAT.Search.Configuration search = sf.FieldConfig.GetActiveConfiguration();
+                BRAROZO.X4D.CAT.Search.Configuration search = sf.FieldConfig.GetActiveConfiguration();
                 if (verbose)
                 {
                     trace(ELogMsgCategory.crMsgDebug, "Run", "cfg:\r\n" + search.GetConfiguration());
@@ -2287,7 +2291,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
                     throw new Exception("Could not load freetext from SuperDoc " + sdDoc.Id);
                 }
 
-                BRAROZO.ALRITO.CAT.FreeText.FreeText ft = _ft.FreeText;
+                BRAROZO.X4D.CAT.FreeText.FreeText ft = _ft.FreeText;
                 if (sf.SearchType == SearchType.Regexp)
                 {
                     if (!string.IsNullOrEmpty(regExp))
@@ -2493,7 +2497,7 @@ namespace BRAROZO.ALRITO.DCore.Extensions.SearchField2
             internal _Controller ctr;
             internal DataSet GetCATDB5()
             {
-                BRAROZO.ALRITO.CAT.DCat2.Database db = ctr.Utilities.CATDatabase as BRAROZO.ALRITO.CAT.DCat2.Database;
+                BRAROZO.X4D.CAT.DCat2.Database db = ctr.Utilities.CATDatabase as BRAROZO.X4D.CAT.DCat2.Database;
                 DataSet ds = db.DataSet;
                 return ds;
             }

@@ -13,9 +13,7 @@ using Zendelor.DCID.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.Scripting.Interop;
 
-using BRAROZO.X4D.DCore.SearchField2.Interface;
 
-using BRAROZO.X4D.CAT.Base;
 
 namespace BRAROZO.X4D.DCore.Extensions.SearchField2
 {

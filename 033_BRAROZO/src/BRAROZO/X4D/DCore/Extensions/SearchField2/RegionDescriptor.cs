@@ -5,7 +5,7 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
         /// <summary>
         /// HelpRegion descriptors carry RegionType.None; the other kinds carry a value type.
         /// </summary>
-        public enum RegionKind { Scalar, Table, TableColumn, HelpRegion };
+        public enum RegionKind { Scalar, Table, TableColumn, HelpRegion, Field = Scalar };
 
         public enum RegionType { None, Regular, Date, Amount, Decimal };
 

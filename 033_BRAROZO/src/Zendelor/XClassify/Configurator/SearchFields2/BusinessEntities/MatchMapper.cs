@@ -14,6 +14,8 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
     using BRAROZO.X4D.CAT.Extended;
     using BRAROZO.X4D.CAT.FreeText;
     using BRAROZO.X4D.CAT.Database;
+    using Capture = BRAROZO.X4D.CAT.Search.Capture;
+    using CaptureCollection = BRAROZO.X4D.CAT.Search.CaptureCollection;
 
     /// <summary>
     /// (EXPERIMENTAL!) Integration of LookupRequest<> of SearchField2.Mapping with SimpleSearchObject/CaptureCollection of CAT.Search

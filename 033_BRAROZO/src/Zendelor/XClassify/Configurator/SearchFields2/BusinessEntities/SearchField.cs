@@ -1,12 +1,10 @@
 namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
 {
     using Zendelor.DCID.Interop;
-    using BRAROZO.Utilities;
     using BRAROZO.X4D.CAT;
     using BRAROZO.X4D.CAT.Search;
     using BRAROZO.X4D.DCore.Extensions.SearchField2;
-    using BRAROZO.X4D.DCore.Extensions.SearchField2.RegionDescriptor;
-    using BRAROZO.X4D.DCore.SearchField2.Interface;
+    using static BRAROZO.X4D.DCore.Extensions.SearchField2.RegionDescriptor;
     using TalneNo.X4D.SearchFieldConfig.Settings;
     using Zendelor.LibDGraph2.Interop;
     using System;
@@ -740,7 +738,7 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
                 // A missing configuration is created first; table columns keep the last region,
                 // other fields scan only the first page.
                 this.FieldConfig = new SearchFieldConfig(this, SearchType.None);
-                this.FieldConfig.ResetConfiguration(this._regionKind == RegionKind.TableColumn ? ScanMode.KeepLastRegion : ScanMode.OnlyFirstPage);
+                this.FieldConfig.ResetConfiguration(this._regionKind == RegionKind.TableColumn ? ScanMode.LastPageOnly : ScanMode.FirstPageOnly);
             }
 
             this.FieldConfig.ModifySearchType(searchType, searchTypeStep1, searchTypeStep2);

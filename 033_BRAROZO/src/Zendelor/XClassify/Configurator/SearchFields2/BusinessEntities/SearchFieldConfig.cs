@@ -158,10 +158,10 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
 
 			if (_searchType == SearchType.KeyValue)
 			{
-				// Each step is reset with ScanMode.HOG whatever searchMode is passed; only the
+				// Each step is reset with ScanMode.WholeDocument whatever searchMode is passed; only the
 				// outer configurations below take searchMode.
-				_searchStepConfigs[0].ResetConfiguration(ScanMode.HOG);
-				_searchStepConfigs[1].ResetConfiguration(ScanMode.HOG);
+				_searchStepConfigs[0].ResetConfiguration(ScanMode.WholeDocument);
+				_searchStepConfigs[1].ResetConfiguration(ScanMode.WholeDocument);
 			}
 
 			ConfigRegExpSearch.DocSearchMode = searchMode;
@@ -314,8 +314,8 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
 				// starts from defaults in every step type.
 				if (ConfigKeyValueSearch.SimpleSearchList.Count == 0)
 				{
-					_searchStepConfigs[0].ResetConfiguration(ScanMode.HOG);
-					_searchStepConfigs[1].ResetConfiguration(ScanMode.HOG);
+					_searchStepConfigs[0].ResetConfiguration(ScanMode.WholeDocument);
+					_searchStepConfigs[1].ResetConfiguration(ScanMode.WholeDocument);
 				}
 				SetStepSearchType(0, searchTypeStep1);
 				SetStepSearchType(1, searchTypeStep2);

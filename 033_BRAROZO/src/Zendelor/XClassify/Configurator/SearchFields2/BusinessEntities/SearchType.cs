@@ -64,6 +64,8 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
         /// <summary>
         /// Find barcodes of defined type
         /// </summary>
-        Barcode = 7
+        Barcode = 7,
+        // spelling of the verifier handler
+        Regex = Regexp
     }
 }

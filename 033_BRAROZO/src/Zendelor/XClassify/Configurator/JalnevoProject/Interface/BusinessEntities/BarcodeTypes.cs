@@ -11,6 +11,9 @@ namespace Zendelor.XClassify.Configurator.JalnevoProject.Interface.BusinessEntit
     [Flags]
     public enum BarcodeTypes
     {
+        // no type chosen, and a value that could not be read (reset to Any)
+        None = 0,
+        Error = -1,
         /// <summary>
         /// The Description text is the display name for each type.
         /// </summary>
