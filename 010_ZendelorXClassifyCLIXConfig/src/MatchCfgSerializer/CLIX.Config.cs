@@ -327,6 +327,10 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfo {
         [System.Xml.Serialization.XmlIgnoreAttribute()]
         [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)]
         public bool __RowIdSpecified;
+
+        /// <summary>The match's full XToken type (written by the newer schema the configurator's views read); left out when null.</summary>
+        [System.Xml.Serialization.XmlElementAttribute(ElementName="FullType", DataType="string", Namespace="http://schema.vendor.example/xclassify/config/TokenMatchInfo.xsd", IsNullable=false, Form=System.Xml.Schema.XmlSchemaForm.Qualified)]
+        public string FullType;
         
         /// <summary>
         /// Never returns null. A missing list is created on first access, and assigning null only

@@ -468,7 +468,7 @@ namespace FreeTextView
                 {
                     // Releases the COM object explicitly instead of waiting for finalization.
                     // _ftResult is nulled so it is never released twice.
-                    Marshal.ReleaseComObject(_ftResult);
+                    if (Marshal.IsComObject(_ftResult)) Marshal.ReleaseComObject(_ftResult);
                     _ftResult = null;
                 }
             }

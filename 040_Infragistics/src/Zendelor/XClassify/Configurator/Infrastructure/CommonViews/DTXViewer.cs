@@ -47,8 +47,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
         /// <summary>
         /// Retrieves system metrics.
         /// </summary>
-        [DllImport("user32.dll", EntryPoint = "GetSystemMetrics")]
-        private static extern int getSystemMetrics(int nIndex);
+        private static int getSystemMetrics(int nIndex)
+            => nIndex == SM_CXVSCROLL ? SystemInformation.VerticalScrollBarWidth : SystemInformation.HorizontalScrollBarHeight;
         /// <summary>
         /// Width of a vertical scrollbar.
         /// </summary>

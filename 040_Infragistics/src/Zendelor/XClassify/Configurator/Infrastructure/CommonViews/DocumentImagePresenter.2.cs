@@ -8,12 +8,11 @@ using Microsoft.Practices.CompositeUI;
 using Microsoft.Practices.CompositeUI.EventBroker;
 using Microsoft.Practices.CompositeUI.Utility;
 
-using Zendelor.X4D.Diagnostics;
 
 using Zendelor.XClassify.Configurator.Infrastructure.Interface;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.BusinessEntities;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEntities;
-using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEntities.DocImageViewEventArgs;
+using static Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEntities.DocImageViewEventArgs;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.Services;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.Services;
 

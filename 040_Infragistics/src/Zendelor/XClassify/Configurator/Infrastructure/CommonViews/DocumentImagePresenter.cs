@@ -156,7 +156,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
                 // because the caller receives null and could not release it.
                 if (ftResult.GetPageCount() <= 0)
                 {
-                    System.Runtime.InteropServices.Marshal.FinalReleaseComObject(ftResult);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(ftResult)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(ftResult);
                     ftResult = null;
                     return false;
                 }
@@ -190,7 +190,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 			if (_c == null || _c.cfg == null  || _project == null)
 				return new List<int>();
 
-			return Universe.GetXTokenTypesForVizOnDocImage();
+			return _project.GetXTokenTypesForVizOnDocImage();
         }
 
         internal List<TokenHitInfo> GetTokenList(IViewableDocument document, int tokenTypeId)

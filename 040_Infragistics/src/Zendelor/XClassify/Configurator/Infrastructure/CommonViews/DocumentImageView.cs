@@ -8,7 +8,7 @@ using Zendelor.XClassify.Configurator.Infrastructure.Interface.Services;
 using Microsoft.Practices.CompositeUI.SmartParts;
 using Microsoft.Practices.ObjectBuilder;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface;
-using Zendelor.XClassify.Module.Services;
+using Microsoft.Practices.CompositeUI;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.Properties;
 using Zendelor.XClassify.Configurator.XClassifyProject.BusinessEntities;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEntities;

@@ -1,4 +1,3 @@
-using DTXViewerPkg;
 
 namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 {

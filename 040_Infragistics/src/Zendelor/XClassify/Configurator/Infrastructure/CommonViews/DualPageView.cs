@@ -7,11 +7,6 @@ using Microsoft.Practices.ObjectBuilder;            /* [CreateNew] */
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.Services;  /* ITraceService */
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.BusinessEntities;
 using Zendelor.DRecoResult.Interop;                  /* Pages */
-using DTXViewerPkg;
-using Zendelor.XClassify.XClassifyProject.Engine;
-using Zendelor.XClassify.Configurator.Infrastructure.Interface.Services.CompositeApplicationServices;
-using Zendelor.XClassify.Configurator.Infrastructure.Interface.UiServices;
-using Zendelor.XClassify.Configurator.Services.Configuration;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.Properties;
 
 namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
@@ -442,7 +437,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 				    // below.
 				    if (_presenter.XTokenListAvailable(_document, -1))
 				    {
-                        XTokenClient.XTokenList xtokenlst = _presenter.GetTokenList(_document, -1);
+                        var xtokenlst = _presenter.GetTokenList(_document, -1);
                         dtxViewerLeft.LoadXTokenUniverseWords(xtokenlst);
                     }
 				}
@@ -458,7 +453,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
                 {
                     if (_presenter.XTokenListAvailable(_document, XTOKEN_TYPE_LAYOUT_LIST_WITH_GEOMETRIC_OUTLINE))
                     {
-                        XTokenClient.XTokenList xtokenlst = _presenter.GetTokenList(_document, XTOKEN_TYPE_LAYOUT_LIST_WITH_GEOMETRIC_OUTLINE);
+                        var xtokenlst = _presenter.GetTokenList(_document, XTOKEN_TYPE_LAYOUT_LIST_WITH_GEOMETRIC_OUTLINE);
                         dtxViewerLeft.LoadXTokens(xtokenlst, XTOKEN_TYPE_LAYOUT_LIST_WITH_GEOMETRIC_OUTLINE, Brushes.DarkBlue, new Pen(Color.DarkBlue, (float)2.0));
                     }
 				}

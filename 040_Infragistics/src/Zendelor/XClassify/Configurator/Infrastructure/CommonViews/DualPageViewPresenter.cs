@@ -6,7 +6,6 @@ using Microsoft.Practices.CompositeUI;
 using Microsoft.Practices.CompositeUI.EventBroker;
 using Microsoft.Practices.CompositeUI.Utility;
 
-using Zendelor.X4D.Diagnostics;
 
 using Zendelor.XClassify.Configurator.Infrastructure.Interface;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.BusinessEntities;
@@ -126,7 +125,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
                 }
                 else
                 {
-                    Marshal.FinalReleaseComObject(ftResult);
+                    if (Marshal.IsComObject(ftResult)) Marshal.FinalReleaseComObject(ftResult);
 
                     ftResult = null;
 

@@ -5,7 +5,6 @@ using Microsoft.Practices.ObjectBuilder;
 
 using Microsoft.Practices.CompositeUI.EventBroker;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.Services;
-using XClassify.Configurator.Infrastructure.Interface;
 using Microsoft.Practices.CompositeUI.Utility;
 using System.Xml;
 using System.Xml.XPath;

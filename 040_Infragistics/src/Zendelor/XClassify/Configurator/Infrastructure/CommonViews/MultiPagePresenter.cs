@@ -6,7 +6,6 @@ using Microsoft.Practices.CompositeUI.EventBroker;
 using Zendelor.XClassify.Configurator.XClassifyProject.BusinessEntities;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface;
 
-using XClassify.Configurator.Infrastructure.Interface;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEntities;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.Services;
 

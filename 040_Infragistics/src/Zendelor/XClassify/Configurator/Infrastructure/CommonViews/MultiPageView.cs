@@ -7,7 +7,6 @@ using System.Drawing.Drawing2D;
 using System.Runtime.InteropServices;
 using System.Threading;
 using System.Windows.Forms;
-using CLIX;
 using Leadtools;
 using Leadtools.Codecs;
 using Leadtools.WinForms;
@@ -17,9 +16,7 @@ using Microsoft.Practices.ObjectBuilder;
 using Zendelor.XClassify.Configurator.Infrastructure;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.Events;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface.Services;
-using Zendelor.XClassify.Configurator.Infrastructure.Interface.UIElements;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews;
-using Zendelor.XClassify.Infrastructure.Interface.DTO;
 
 namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 {

@@ -5,6 +5,7 @@ using System.IO;
 using System.Runtime.InteropServices;
 using Zendelor.DRecoResult.Interop;
 using Zendelor.XClassify.CLIX.Config;
+using TokenMatchInfo = Zendelor.XClassify.CLIX.Config.TokenMatchInfo;
 
 namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEntities
 {
@@ -417,7 +418,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 							page.Words.Add(word);
 							// Each Box is a COM object, released straight away so that one RCW per
 							// word does not pile up on large pages.
-							System.Runtime.InteropServices.Marshal.ReleaseComObject(box);
+							if (System.Runtime.InteropServices.Marshal.IsComObject(box)) System.Runtime.InteropServices.Marshal.ReleaseComObject(box);
 							box = null;
 						}
 					}

@@ -112,7 +112,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
     /// Fits the text path exactly to the scaled box, which stretches the glyphs to its width, and
     /// resets the transform afterwards.
     /// </summary>
-    public void DrawText(Graphics device, double zoomfactor, GraphicsPath textPath, FontFamily fontFamily, FontStyle fontStyle, StringFormat stringFormat, Brush brush, Brush backgroundBrush)
+    public void DrawText(Graphics device, double zoomfactor, GraphicsPath textPath, FontFamily fontFamily, FontStyle fontStyle, StringFormat stringFormat, Brush brush, Brush backgroundBrush = null)
     {
       if (_text.Length == 0)
         return;

@@ -18,7 +18,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.Services
     {
       IDocumentImageView abstractDocumentImageView;
       if (UseNewViewer)
-        abstractDocumentImageView = workItem.SmartParts.AddNew<DocumentImage2View>();
+        throw new System.NotSupportedException("The X4D viewer (DocumentImage2View) is not in this build.");
       else
         abstractDocumentImageView = workItem.SmartParts.AddNew<DocumentImageView>();
 

@@ -7,6 +7,7 @@ using System.Drawing;
 using Infragistics.Win;
 using Infragistics.Win.UltraWinExplorerBar;
 using Infragistics.Win.UltraWinListView;
+using Appearance = Infragistics.Win.Appearance;
 
 using System.Runtime.InteropServices;
 using System.Collections.Generic;

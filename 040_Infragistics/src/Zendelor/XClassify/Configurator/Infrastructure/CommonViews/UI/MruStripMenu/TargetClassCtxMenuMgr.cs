@@ -3,9 +3,7 @@ using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
 using System.Windows.Forms;
-using Links.Dev.CoreLib;
 using Zendelor.XClassify.Configurator.Infrastructure.Interface;
-using Zendelor.XClassify.Configurator.Infrastructure.Entity;
 using Infragistics.Win.UltraWinExplorerBar;
 using Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.MruStripMenu;
 
