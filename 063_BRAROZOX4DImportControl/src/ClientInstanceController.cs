@@ -112,7 +112,7 @@ namespace BRAROZO.X4D.Import.Control
 						string stacktrace = null;
 
 						XmlNode errorTypeNode = c.Attributes.GetNamedItem("ErrorType");
-						XmlNode stacktraceNode = c.SelectSingleNode("Stacktrace");
+						XmlNode stacktraceNode = c["Stacktrace"];
 
 						if (errorTypeNode != null)
 							errortype = errorTypeNode.InnerText;
@@ -227,8 +227,8 @@ namespace BRAROZO.X4D.Import.Control
 
 		internal void _FireProgressEvent(String batchId, Controller.BatchImportSuccessState successState)
 		{
-
-
+			if (Progress != null)
+				Progress(this, new ImportProgressEventArgs(batchId, successState));
 		}
 		internal void _FireProgressEvent(String batchId, int percentDone)
 		{

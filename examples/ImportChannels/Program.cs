@@ -1,5 +1,5 @@
 // Does the configurator's part for the import worker: stores a standard batch channel and a plain-folder channel
-// in the runtime's configuration. Usage: ImportChannels.exe <standard batch folder> <plain folder> [profile]
+// in the runtime's configuration, for the runtime's client. Usage: ImportChannels.exe <standard batch folder> <plain folder> [profile]
 using System.IO;
 using BRAROZO.X4D.Import.Configuration;
 using BRAROZO.X4D.Import.Configuration.Configurations;
@@ -21,6 +21,7 @@ static class Program
         foreach (BasicConfiguration conf in new BasicConfiguration[] { std, plain })
         {
             conf.SetPropertyValue(conf.Enabled, true);
+            conf.ClientId = c.Config.ClientId;
             conf.SetPropertyValue(conf.MapId, new MapIdClass(c.Config.InstanceId));
             conf.Commit();
             handling.AddImportConfiguration(conf);

@@ -36,6 +36,25 @@ namespace BRAROZO.X4D.Import.Common.Tests
             return c;
         }
 
+        /// <summary>A PDF with one page per size (width, height in points); page n shows the word "Pagen".</summary>
+        public static string WritePdf(string file, params int[] sizes)
+        {
+            var objs = new System.Collections.Generic.List<string> { "<< /Type /Catalog /Pages 2 0 R >>", "", "<< /Type /Font /Subtype /Type1 /BaseFont /Helvetica >>" };
+            string kids = "";
+            for (int i = 0; i < sizes.Length / 2; i++)
+            {
+                string content = "BT /F1 24 Tf 20 " + (sizes[2 * i + 1] - 60) + " Td (Page" + (i + 1) + ") Tj ET";
+                objs.Add("<< /Length " + content.Length + " >>\nstream\n" + content + "\nendstream");
+                objs.Add("<< /Type /Page /Parent 2 0 R /MediaBox [0 0 " + sizes[2 * i] + " " + sizes[2 * i + 1] + "] /Resources << /Font << /F1 3 0 R >> >> /Contents " + objs.Count + " 0 R >>");
+                kids += objs.Count + " 0 R ";
+            }
+            objs[1] = "<< /Type /Pages /Kids [" + kids + "] /Count " + sizes.Length / 2 + " >>";
+            string pdf = "%PDF-1.4\n", xref = "";
+            for (int i = 0; i < objs.Count; i++) { xref += pdf.Length.ToString("D10") + " 00000 n \n"; pdf += (i + 1) + " 0 obj\n" + objs[i] + "\nendobj\n"; }
+            File.WriteAllText(file, pdf + "xref\n0 " + (objs.Count + 1) + "\n0000000000 65535 f \n" + xref + "trailer\n<< /Size " + (objs.Count + 1) + " /Root 1 0 R >>\nstartxref\n" + pdf.Length + "\n%%EOF\n");
+            return file;
+        }
+
         /// <summary>A grey page with dark text-like bars, saved in the given format.</summary>
         public static string WritePage(string folder, string name, ImageFormat format)
         {

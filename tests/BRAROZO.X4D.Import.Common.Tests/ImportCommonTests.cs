@@ -1,4 +1,7 @@
+using System;
 using System.Collections.Generic;
+using System.Linq;
+using BRAROZO.X4D.DOCTEXT;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
@@ -37,6 +40,32 @@ namespace BRAROZO.X4D.Import.Common.Tests
                 Assert.Equal(BitMiracle.LibTiff.Classic.Compression.CCITTFAX4, (BitMiracle.LibTiff.Classic.Compression)scan.GetField(BitMiracle.LibTiff.Classic.TiffTag.COMPRESSION)[0].ToInt());
             using (Bitmap colour = Page(page, "FExtImage")) Assert.Equal(200, colour.Width);
             Assert.Equal(tif, page.get_UserProperty("FScanPath"));
+        }
+
+        [Fact]
+        public void XFileImporter_ImportsPdfPagesInOrderWithTheirTextLayer()
+        {
+            string root;
+            Controller c = DCoreProfile.Connect(out root);
+            string converter = Path.Combine(root, "cf", "Zendelor", "XDocFormat", "converter");
+            Directory.CreateDirectory(converter);
+            File.Copy(Path.Combine(Path.GetDirectoryName(typeof(XFileImporter).Assembly.Location), "gsdll64.dll"), Path.Combine(converter, "gsdll64.dll"));
+            Environment.SetEnvironmentVariable("CommonProgramFiles(x86)", Path.Combine(root, "cf"));
+            string pdf = DCoreProfile.WritePdf(Path.Combine(root, "five.pdf"), 300, 400, 500, 300, 200, 200, 612, 792, 400, 250);
+            SuperDoc doc = c.CreateSuperDoc().CreateChild();
+            using (XFileImporter importer = new XFileImporter())
+            {
+                importer.Initialize(c);
+                importer.ExtractText = true;
+                importer.ImportPages(pdf, XFileTypes.FrontTIFF, doc, true);
+            }
+            Assert.Equal(5, doc.Children.Count);
+            for (int i = 0; i < 5; i++)
+            {
+                DOCText text = new DOCText();
+                text.LoadFromBuffer((byte[])doc.Children[i].get_UserProperty("FDocText"));
+                Assert.Equal("Page" + (i + 1), text.Pages.Single().Lines.SelectMany(l => l.Words).Single().Value);
+            }
         }
 
         [Fact]

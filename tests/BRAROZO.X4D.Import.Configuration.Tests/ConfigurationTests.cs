@@ -81,5 +81,14 @@ namespace BRAROZO.X4D.Import.Configuration.Tests
             Assert.Equal(3, config.MinutesToWait.Value);
             Assert.Equal("Import_PlainFolder_MinutesToWait", config.MinutesToWait.getDisplayName("en"));
         }
+
+        [Fact]
+        public void AvailableChannelTypesAreListed()
+        {
+            var types = new ConfigurationHandling(NewConfigFile()).GetAllAvailableChannelTypes().Values;
+            Assert.Contains(typeof(PlainFolderConfig), types);
+            Assert.Contains(typeof(StandardImportConfig), types);
+            Assert.Contains(typeof(XMailFetcherConfig), types);
+        }
     }
 }

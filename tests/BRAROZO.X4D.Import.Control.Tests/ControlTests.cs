@@ -16,7 +16,12 @@ namespace BRAROZO.X4D.Import.Control.Tests
         public override event EventHandler<ImportProgressEventArgs> Progress;
         public override event EventHandler<ImportLogMessageEventArgs> LogMessage;
         public override event EventHandler<ImportReverseControlEventArgs> Disconnect;
-        public override void ImportBatch(string batchId) { lock (Imported) Imported.Add(batchId); }
+        public override void ImportBatch(string batchId)
+        {
+            if (batchId != "7|B1") throw new ArgumentException("no batch " + batchId);
+            lock (Imported) Imported.Add(batchId);
+            Progress(this, new ImportProgressEventArgs(batchId, Controller.BatchImportSuccessState.Succeeded));
+        }
         public override BatchList GetListOfBatches()
         {
             BatchList list = new BatchList();
@@ -31,22 +36,39 @@ namespace BRAROZO.X4D.Import.Control.Tests
     {
         static T Within<T>(Func<T> f) { Task<T> t = Task.Run(f); Assert.True(t.Wait(60000), "timed out"); return t.Result; }
 
-        [Fact]
-        public void ClientAttachesListsAndImportsBatchesOfARemoteInstance()
+        static readonly int WomConnId = Open();
+
+        static int Open()
         {
             string root;
             Globals.mController = DCoreProfile.Connect(out root);
             Environment.SetEnvironmentVariable("ZENDELOR_DCORE_ROOT", root);
             TCONNECTIONINFO info = new TCONNECTIONINFO();
             new Access().OpenConnection(Environment.MachineName, "ImportControlTest", "1", 0, 0, ref info);
+            return info.lId;
+        }
 
-            TestInstance server = new TestInstance();
-            new Controller(info.lId).Listen(server, "inst1");
-            ClientInstanceController client = new Controller(info.lId).Register("inst1");
+        /// <summary>A console attached to a listening TestInstance.</summary>
+        static ClientInstanceController Attached(out TestInstance server)
+        {
+            server = new TestInstance();
+            string inst = Guid.NewGuid().ToString("N");
+            new Controller(WomConnId).Listen(server, inst);
+            ClientInstanceController client = new Controller(WomConnId).Register(inst);
             ManualResetEvent attached = new ManualResetEvent(false);
             client.Attached += (s, e) => attached.Set();
             client.Attach();
             Assert.True(attached.WaitOne(60000));
+            return client;
+        }
+
+        [Fact]
+        public void ClientAttachesListsAndImportsBatchesOfARemoteInstance()
+        {
+            TestInstance server;
+            ClientInstanceController client = Attached(out server);
+            ImportProgressEventArgs done = null;
+            client.Progress += (s, e) => { if (e.IsFinished) done = e; };
 
             BatchList list = Within(() => client.GetListOfBatches());
             Assert.Equal(1, list.Count);
@@ -54,8 +76,30 @@ namespace BRAROZO.X4D.Import.Control.Tests
             Assert.Equal(ESTATE.eImpScanned, list[0].State);
 
             client.ImportBatch("7|B1");
-            Assert.True(Within(() => { while (server.Imported.Count == 0) Thread.Sleep(200); return true; }));
+            Assert.True(Within(() => { while (done == null) Thread.Sleep(200); return true; }));
             Assert.Equal("7|B1", server.Imported[0]);
+            Assert.Equal("7|B1", done.BatchId);
+            Assert.Equal(Controller.BatchImportSuccessState.Succeeded, done.SuccessState);
+
+            List<string> detached = new List<string>();
+            client.Detached += (s, e) => { lock (detached) detached.Add(e.Message); };
+            client.Detach();
+            Thread.Sleep(5000);   // past three keepalive ticks
+            Assert.Equal(new[] { "Detached by remote site" }, detached);
+        }
+
+        [Fact]
+        public void ImportErrorReachesTheConsoleWithItsStacktrace()
+        {
+            TestInstance server;
+            ClientInstanceController client = Attached(out server);
+            ImportErrorEventArgs error = null;
+            client.Error += (s, e) => error = e;
+
+            client.ImportBatch("7|B2");
+            Assert.True(Within(() => { while (error == null) Thread.Sleep(200); return true; }));
+            Assert.Equal("ArgumentException: no batch 7|B2", error.ErrorMessage);
+            Assert.Contains("TestInstance.ImportBatch", error.ErrorStackTrace);
         }
     }
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Collections.Generic;
 using System.Diagnostics;
 using System.Drawing;
 using System.Drawing.Imaging;
@@ -6,6 +7,10 @@ using System.IO;
 using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
+using System.Xml.Linq;
+using BitMiracle.LibTiff.Classic;
+using BRAROZO.X4D.DOCTEXT;
+using BRAROZO.X4D.Import.Common.Tests;
 using BRAROZO.X4D.Import.Common;
 using BRAROZO.X4D.Import.Configuration;
 using BRAROZO.X4D.Import.Configuration.Configurations;
@@ -120,6 +125,83 @@ namespace BRAROZO.X4D.Import.Tests
             Assert.Equal(2, RunWorker(root, 2).Length);
             Assert.True(File.Exists(Path.Combine(input, "scan1.imported")));
             Assert.True(File.Exists(Path.Combine(input, "doc1.imported")));
+        }
+
+        /// <summary>The pages of the batches in QWFC, in document order.</summary>
+        static List<SuperDoc> Pages(string root)
+        {
+            Controller c = new ControllerClass();
+            c.Attach(@"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Import\Profile_FS");
+            c.Connect(-1);
+            List<SuperDoc> pages = new List<SuperDoc>();
+            Action<SuperDoc> collect = null;
+            collect = d => { if (d.Level == 0) pages.Add(d); else for (int i = 0; i < d.Children.Count; i++) collect(d.Children[i]); };
+            foreach (string job in Directory.GetFiles(Path.Combine(root, "Queues", "QWFC"), "*.xml"))
+                collect(c.GetSuperDoc(3, (string)XElement.Load(job).Attribute("DocId")));
+            return pages;
+        }
+
+        [Fact]
+        public void Worker_ImportsPdfPagesInOrderWithTextAndDeletesTheFileAfterImport()
+        {
+            string input = Path.Combine(Path.GetTempPath(), "pdfin" + Guid.NewGuid().ToString("N"));
+            Directory.CreateDirectory(input);
+            string pdf = DCoreProfile.WritePdf(Path.Combine(input, "five.pdf"), 300, 400, 500, 300, 200, 200, 612, 792, 400, 250);
+            string root = Store(() =>
+            {
+                var p = new PlainFolderConfig("plain") { ClientId = 1 };   // the runtime's client, as the configurator stores it
+                p.SetPropertyValue(p.ImportPath, new DirectoryInfo(input));
+                p.SetPropertyValue(p.SignalCreationWaitTime, 0);
+                p.SetPropertyValue(p.DeleteMode, DeleteMode.AfterImport);
+                return p;
+            });
+
+            Assert.Single(RunWorker(root, 1));
+            List<SuperDoc> pages = Pages(root);
+            Assert.Equal(5, pages.Count);
+            for (int i = 0; i < 5; i++)
+            {
+                DOCText text = new DOCText();
+                text.LoadFromBuffer((byte[])pages[i].get_UserProperty("FDocText"));
+                Assert.Equal("Page" + (i + 1), text.Pages.Single().Lines.SelectMany(l => l.Words).Single().Value);
+            }
+            Assert.Empty(Directory.GetFiles(input));
+        }
+
+        [Fact]
+        public void Worker_ReformatsAMultiFrameScanIntoReadableLzwPages()
+        {
+            string input = StdBatch(Path.Combine(Path.GetTempPath(), "refin" + Guid.NewGuid().ToString("N")), "B1", "scanned");
+            using (Tiff t = Tiff.Open(Path.Combine(input, "Data", "B1", "U00000001", "D00000001", "P00000001FX.tif"), "w"))
+                for (int f = 0; f < 3; f++)
+                {
+                    t.SetField(TiffTag.IMAGEWIDTH, 40 + 10 * f);
+                    t.SetField(TiffTag.IMAGELENGTH, 30);
+                    t.SetField(TiffTag.SAMPLESPERPIXEL, 3);
+                    t.SetField(TiffTag.BITSPERSAMPLE, 8);
+                    t.SetField(TiffTag.PHOTOMETRIC, Photometric.RGB);
+                    t.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG);
+                    t.SetField(TiffTag.ROWSPERSTRIP, 30);
+                    t.SetField(TiffTag.SUBFILETYPE, FileType.PAGE);
+                    for (int y = 0; y < 30; y++) t.WriteScanline(Enumerable.Repeat((byte)(80 * f), 3 * (40 + 10 * f)).ToArray(), y);
+                    t.WriteDirectory();
+                }
+            string root = Store(() => { var s = StdChannel(input); s.SetPropertyValue(s.ReformatImages, true); return s; });
+
+            Assert.Single(RunWorker(root, 1));
+            List<SuperDoc> pages = Pages(root);
+            Assert.Equal(3, pages.Count);
+            for (int f = 0; f < 3; f++)
+            {
+                byte[] scan = (byte[])pages[f].get_UserProperty("FScanImage");
+                using (Tiff t = Tiff.ClientOpen("scan", "r", new MemoryStream(scan), new TiffStream()))
+                    Assert.Equal(Compression.LZW, (Compression)t.GetField(TiffTag.COMPRESSION)[0].ToInt());
+                using (Bitmap b = new Bitmap(new MemoryStream(scan)))
+                {
+                    Assert.Equal(40 + 10 * f, b.Width);
+                    Assert.Equal(80 * f, b.GetPixel(5, 5).R);
+                }
+            }
         }
 
         /// <summary>A standard batch folder Data/&lt;name&gt; of one page with its signal file; returns the input root.</summary>

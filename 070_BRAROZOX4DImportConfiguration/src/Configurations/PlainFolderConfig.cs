@@ -7,6 +7,7 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
     /// <summary>
     /// Import channel that watches a plain folder of image files and groups them into batches.
     /// </summary>
+    [System.Runtime.InteropServices.Guid("e5eb9b03-2805-5777-8bbe-7e2d6949d4b5")]
     public class PlainFolderConfig : FileBasedConfig
     {
         /// <summary>

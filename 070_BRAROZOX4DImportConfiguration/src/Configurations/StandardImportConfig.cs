@@ -7,6 +7,7 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
     /// Import channel that reads from a fixed folder layout, with separate data and signal
     /// subfolders and a job file per batch.
     /// </summary>
+    [System.Runtime.InteropServices.Guid("fe6417f1-af04-5207-b5c3-56bc95a964ab")]
     public class StandardImportConfig : FileBasedConfig
     {
         public readonly Property SignalInBatchFolder = new Property("Import_Standard_SignalInBatchFolder", typeof(bool), true, null, null, false);

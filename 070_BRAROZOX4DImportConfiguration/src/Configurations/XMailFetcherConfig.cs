@@ -6,6 +6,7 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
     /// <summary>
     /// Mail import channel. It reuses the Standard property names with mail-specific defaults.
     /// </summary>
+    [System.Runtime.InteropServices.Guid("0d4c2c31-2d36-52c2-8d3c-f333f194eca8")]
     public class XMailFetcherConfig : FileBasedConfig
     {
         public readonly Property DataFolder = new Property("Import_Standard_DataFolder", typeof(string), true, null, null, "Data");

@@ -179,6 +179,8 @@ namespace BRAROZO.X4D.WomComm
 			{
 				myTimer.Stop();
 			}
+			// A tick already running (the one that handed on a Detached reply) sends no keepalive afterwards.
+			KeepSilence();
 
 			DebPrint("Disconnection from nearqueue " + this.myQueue.InternalId, false);
 			if (this.farQueue != null)

@@ -6,6 +6,7 @@ using System.Linq;
 using System.Text;
 using System.Drawing;
 using System.Drawing.Imaging;
+using BitMiracle.LibTiff.Classic;
 
 using BRAROZO.X4D.Import.Properties;
 using BRAROZO.X4D.Import.Common;
@@ -68,7 +69,7 @@ namespace BRAROZO.X4D.Import.Channels
             if (Connection.useFileSystem) {
               CID CID = Globals.mController.Config.CID; 
               ClientName = CID.Control.Client;
-              ClientsById.Add(0, ClientName);
+              ClientsById.Add(Globals.mController.Config.ClientId, ClientName);
               return ClientsById;
             }
             object ClientList = Globals.mController.Config.GetClientList();
@@ -224,21 +225,49 @@ namespace BRAROZO.X4D.Import.Channels
             if (FrameCount > 1)
                 img.SelectActiveFrame(FrameDimension.Page, Page);
             // The TIFF encoding is always done, even when only the JPEG result is stored.
-            img.Save(ms, tifEncoder, eps);
-            // GetBuffer returns the stream's whole internal array, which can be longer than the
-            // written data, so trailing bytes may be stored.
+            SaveLzwTiff(img, ms);
             if (PageProperty != DocPropertyJpeg)
-                PageSD.set_UserProperty(PageProperty, ms.GetBuffer());
+                PageSD.set_UserProperty(PageProperty, ms.ToArray());
 
             //the jpeg encoder uses only the first page
             ms = new MemoryStream(); //MUST be new StreamBuffer
             img.Save(ms, jgpEncoder, jpegEp);
             if (PageProperty == DocPropertyJpeg)
-                PageSD.set_UserProperty(DocPropertyJpeg, ms.GetBuffer());
+                PageSD.set_UserProperty(DocPropertyJpeg, ms.ToArray());
 
             img.Dispose();
             img = null;
             fs.Close();
+        }
+
+        /// <summary>
+        /// Writes the active frame as an LZW TIFF with LibTiff: GDI+ on Mono writes the whole file whatever frame is
+        /// active and no LZW.
+        /// </summary>
+        private static void SaveLzwTiff(System.Drawing.Image img, Stream stream) {
+            using (Bitmap frame = new Bitmap(img))
+            using (Tiff tiff = Tiff.ClientOpen("page", "w", stream, new TiffStream())) {
+                BitmapData data = frame.LockBits(new Rectangle(0, 0, frame.Width, frame.Height), ImageLockMode.ReadOnly, PixelFormat.Format24bppRgb);
+                tiff.SetField(TiffTag.IMAGEWIDTH, frame.Width);
+                tiff.SetField(TiffTag.IMAGELENGTH, frame.Height);
+                tiff.SetField(TiffTag.SAMPLESPERPIXEL, 3);
+                tiff.SetField(TiffTag.BITSPERSAMPLE, 8);
+                tiff.SetField(TiffTag.PHOTOMETRIC, Photometric.RGB);
+                tiff.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG);
+                tiff.SetField(TiffTag.COMPRESSION, Compression.LZW);
+                tiff.SetField(TiffTag.ROWSPERSTRIP, frame.Height);
+                tiff.SetField(TiffTag.XRESOLUTION, (double)img.HorizontalResolution);
+                tiff.SetField(TiffTag.YRESOLUTION, (double)img.VerticalResolution);
+                tiff.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH);
+                byte[] row = new byte[frame.Width * 3];
+                for (int y = 0; y < frame.Height; y++) {
+                    System.Runtime.InteropServices.Marshal.Copy(data.Scan0 + y * data.Stride, row, 0, row.Length);
+                    for (int x = 0; x < row.Length; x += 3) { byte blue = row[x]; row[x] = row[x + 2]; row[x + 2] = blue; }
+                    tiff.WriteScanline(row, y);
+                }
+                tiff.WriteDirectory();
+                frame.UnlockBits(data);
+            }
         }
         #endregion BLOB functions
 

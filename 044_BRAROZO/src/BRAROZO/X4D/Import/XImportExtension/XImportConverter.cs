@@ -149,7 +149,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
         if (index >= m_files.Length)
           throw new System.IndexOutOfRangeException();
 
-        return new Bitmap(m_files[index]);
+        return DocTextTag.Read(m_files[index], new Bitmap(m_files[index]));
       }
     }
 
@@ -341,6 +341,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
           // Takes every .tif in the folder. Since the folder was just recreated, these are only
           // this conversion's pages, in file-name order.
           m_files = Directory.GetFiles(m_Workpath, "*.tif", SearchOption.TopDirectoryOnly);
+          Array.Sort(m_files, StringComparer.Ordinal);
         }
         else
         {
@@ -584,8 +585,6 @@ namespace BRAROZO.X4D.Import.XImportExtension
     /// </summary>
     private void InsertText(string filename, DOCText pdftext)
     {
-      MemoryStream mem = null;
-      Bitmap bitmap = null;
       byte[] buffer = null;
       DOCText pagetext = new DOCText();
       string basename = System.IO.Path.Combine(System.IO.Path.GetDirectoryName(filename), System.IO.Path.GetFileNameWithoutExtension(filename));
@@ -602,30 +601,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
           buffer = pagetext.ToByteBuffer();
           pagetext.Pages.Clear();
 
-          bitmap = new Bitmap(tifname);
-          // The first existing property is reused as a template, because a PropertyItem cannot be
-          // constructed directly. This needs the TIFF to carry at least one property.
-          System.Drawing.Imaging.PropertyItem prop = bitmap.PropertyItems[0];
-          // Tag 37500 is stored with type 1 (byte array) and holds the serialized text of this
-          // single page.
-          prop.Id = 37500;
-          prop.Type = 1;
-          prop.Len = buffer.Length;
-          prop.Value = buffer;
-          bitmap.SetPropertyItem(prop);
-
-          using (mem = new MemoryStream())
-          {
-            // The file is buffered in memory and the bitmap disposed before overwriting, because
-            // GDI+ keeps the source file locked while the Bitmap is open.
-            bitmap.Save(mem, System.Drawing.Imaging.ImageFormat.Tiff);
-            bitmap.Dispose();
-            using (FileStream strm = new FileStream(tifname, FileMode.Create, FileAccess.Write, FileShare.None))
-            {
-              buffer = mem.ToArray();
-              strm.Write(buffer, 0, buffer.Length);
-            }
-          }
+          DocTextTag.Write(tifname, buffer);
         }
       }
     }
