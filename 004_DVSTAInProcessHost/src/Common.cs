@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using System.Runtime.InteropServices;
 
 using Zendelor.AddIn;
+using AddInManager = Zendelor.AddIn.AddInManager;
 
 namespace DVSTAInProcessHost
 {

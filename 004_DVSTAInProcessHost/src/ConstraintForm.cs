@@ -9,6 +9,7 @@ namespace DVSTAInProcessHost
 	using Zendelor.DCID.Interop;
 	using EnvDTE;
 	using Zendelor.AddIn;
+	using EConstraintType = Zendelor.AddIn.EConstraintType;
 
 	/// <summary>
 	/// This identifies the handler the constraint belongs to: its handler type and the name of its

@@ -16,7 +16,7 @@ using EPersistFormat = Zendelor.LibDGraph2.Interop.EPersistFormat;
 
 namespace DVSTAInProcessHost
 {
-	public class InProcessHost : IInProcessHost
+	public partial class InProcessHost : IInProcessHost
 	{
 		#region Properties
 		internal HostAdapter m_HostAdapter;

@@ -166,7 +166,7 @@ namespace IPSxServiceApi
                 Log.TraceInformation("BRAROZOJalnevo client controller creation");
                 // Using reflection to create our COM object
                 Guid clsid = new Guid("680B88FA-6F9B-11D5-BD94-00105AD9E0AC");
-                DCore = (Controller)Activator.CreateInstance(Type.GetTypeFromCLSID(clsid));
+                DCore = new ControllerClass(); // the class registered under clsid; Type.GetTypeFromCLSID does not exist under Mono
                 // E.g.
                 // "\HKEY_LOCAL_MACHINE\Software\BRAROZOJalnevo\Jalnevo\DCore\Profiles\I4X\I4X_Service_WOM"
                 // for component 1.

@@ -61,7 +61,7 @@ namespace IPSxServiceApi
          do
          {
             if (xml.NodeType == XmlNodeType.Element && xml.Name.Equals("ManagedProject", StringComparison.InvariantCultureIgnoreCase))
-               new ManagedProject(xml, (IHierarchicalData) this);
+               new ManagedProject(xml, this);
          }
          while (xml.Read() && xml.Depth > depth);
       }

@@ -19,7 +19,7 @@ namespace IPSxServiceApi
     public class ManagedProjectTO : INotifyPropertyChanged
     {
         #region Fields
-        private BitmapImage _iconSource;
+        private object _iconSource; // a BitmapImage; typed object so that the class loads where WPF is missing (Mono)
         private string _sampleImage;
         #endregion
 
@@ -53,7 +53,7 @@ namespace IPSxServiceApi
                 // does not rebuild the image.
                 if (_iconSource != null)
                 {
-                    return _iconSource;
+                    return (BitmapImage)_iconSource;
                 }
 
                 string path;
@@ -82,7 +82,7 @@ namespace IPSxServiceApi
                     _iconSource = Application.Current.FindResource("CProjectImage") as BitmapImage;
                 }
 
-                return _iconSource;
+                return (BitmapImage)_iconSource;
             }
         }
 

@@ -2,7 +2,6 @@ namespace SentinelRMSDecode {
     using System;
     using System.Diagnostics;
     using System.Text;
-    using SentinelRMSDecode.Enums;
     using SentinelRMSDecode.Structs;
     using SentinelRMSDecode.Interface;
     using SentinelRMSDecode.RMSException;

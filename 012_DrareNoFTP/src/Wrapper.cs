@@ -5,6 +5,7 @@ using System.Linq;
 using System.Text;
 using Chilkat;
 using Renci.SshNet;
+using ErrorCode = DrareNo.Base.ErrorCode;
 
 namespace DrareNo.FTP
 {

@@ -33,6 +33,13 @@ namespace Zendelor.AddIn
         // Spellings of the data-script runtime (014); the page handler takes the page recognition events.
         HT_DOCUMENTTEMPLATE = DocumentTemplate,
         HT_DOCUMENT = Document,
-        HT_ADDINMANAGER = Page
+        HT_ADDINMANAGER = Page,
+        // spellings of the IDE plug-in (004)
+        e_Document = Document,
+        e_DocumentTemplate = DocumentTemplate,
+        DocumentTemplateHandler = DocumentTemplate,
+        e_PageGlobal = Page,
+        e_RegionTemplate = Field,
+        e_SuperDoc = SuperDoc
     }
 }

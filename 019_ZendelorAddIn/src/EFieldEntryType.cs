@@ -18,6 +18,8 @@ namespace Zendelor.AddIn
         /// <summary>
         /// Obsolete, will be removed
         /// </summary>
-        etFieldArray = 2
+        etFieldArray = 2,
+        // 035's spellings
+        egfeSingleField = etField, egfeMultipleFields = etFieldArray,
     }
 }

@@ -19,5 +19,7 @@ namespace Zendelor.AddIn
         /// Set the state of all the fields in relation to the Constraint to checked
         /// </summary>
         SetAllFieldsToChecked = 2,
+        // 035's spellings
+        ECR_Completed = DoNothing, exitConstraintsOK = DoNothing, exitConstraintsNoUpdate = DoNothing, grvOK = DoNothing, None = DoNothing, Succeeded = DoNothing, CALCULATED_BY_ADDIN = SetAllFieldsToChecked,
     }
 }

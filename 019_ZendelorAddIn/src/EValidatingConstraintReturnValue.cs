@@ -13,6 +13,9 @@ namespace Zendelor.AddIn
         /// <summary>
         /// The validation has succeeded.
         /// </summary>
-        ValidationOK = 2
+        ValidationOK = 2,
+        // 035's spellings
+        EValidatingConstraintReturnValueOK = ValidationOK, VALIDATED_BY_ADDIN = ValidationOK, VALIDATED_BY_API = ValidationOK, vcrvOK = ValidationOK,
+        EValidatingConstraintReturnValueWrong = ValidationFailed, vcrvSetInvalid = ValidationFailed,
     }
 }

@@ -596,7 +596,8 @@ namespace BRAROZO.X4D.WebVerify.Multiplexer
             catch (Exception) {
             }
             
-            if (proc != null && proc.ProcessName == "Multiplexer") {
+            // RunAs starts the worker through mono where Mono runs, so there the worker's process is named mono
+            if (proc != null && (proc.ProcessName == "Multiplexer" || (Type.GetType("Mono.Runtime") != null && proc.ProcessName.StartsWith("mono", StringComparison.Ordinal)))) {
                 throw new Exception("Verify profile '" + profileName + "' already running.");
             }
         }

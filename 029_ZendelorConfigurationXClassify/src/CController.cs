@@ -315,7 +315,7 @@ namespace Zendelor.Configuration.XClassify
                         cid.Control.CurrentVersion.Major = 0;
                         cid.Control.CurrentVersion.Minor = 0;
                         cid.Control.CurrentVersion.Revision = 1;
-                        string cfgInstanceFile = Path.Combine(projectDirectory, @"Jalnevo\Jalnevo_0_0_1.zip");
+                        string cfgInstanceFile = Path.Combine(projectDirectory, "Jalnevo", "Jalnevo_0_0_1.zip");
                         cid.SaveToFile(cfgInstanceFile, EPersistFormat.pexml | EPersistFormat.penetDGraph);
 
 	                    DGraph dgProject = new DGraphClass();
@@ -350,7 +350,7 @@ namespace Zendelor.Configuration.XClassify
                         JalnevoCID.BaseConfiguration.LanguageID = 1033;
 	                    JalnevoCID.Control.CurrentVersion.Revision = 1;
                         Utilities.SetSysCfgFlag(JalnevoCID, true);
-                        string cfgInstanceFile = Path.Combine(projectDirectory, @"Jalnevo\Jalnevo_0_0_1.zip");
+                        string cfgInstanceFile = Path.Combine(projectDirectory, "Jalnevo", "Jalnevo_0_0_1.zip");
 	                    JalnevoCID.SaveToFile(cfgInstanceFile, EPersistFormat.pexml | EPersistFormat.penetDGraph);
                         break;
 			        }

@@ -42,13 +42,13 @@ namespace Zendelor.Configuration.XClassify
       _CidFile =  GetProjectFile(_projectPath, dp);
 
       // Presence of Cfg\Project.zip marks the project as XCE; otherwise it stays XML.
-      if (File.Exists(Path.Combine(_projectPath, "Cfg\\Project.zip")))
+      if (File.Exists(Path.Combine(_projectPath, "Cfg", "Project.zip")))
         _projectType = ProjectType.XCE;
 
       refreshInfo();
 
       //Get Version from the project file name
-      string[] csa = _CidFile.Split(new char[]{'_','.'}, StringSplitOptions.RemoveEmptyEntries);
+      string[] csa = Path.GetFileName(_CidFile).Split(new char[]{'_','.'}, StringSplitOptions.RemoveEmptyEntries);
       _version = new Version();
       // Version is read only when there are exactly five parts, taking the second to fourth as
       // major, minor and revision; parsing stops at the first non-number.

@@ -6,7 +6,7 @@ namespace Zendelor.AddIn
 	/// This class is used by the AddIns to create an instance of different components of ZENDELOR 
 	/// DVCoreEngine. 
 	/// </summary>
-	public class ObjectFactory
+	public partial class ObjectFactory
 	{
         internal DCore.Controller App;
 
@@ -206,6 +206,7 @@ namespace Zendelor.AddIn
             return new LibDGraph2.DGraph(new global::Zendelor.LibDGraph2.Interop.DGraphClass());
         }
 
+#if !DVSTAPROXYLIB // the add-in side (019) has proxies of the classifier and the dialogue configuration, made by the host
         /// <summary>
         /// returns an instance of XClassify Engine.
         /// </summary>
@@ -226,6 +227,7 @@ namespace Zendelor.AddIn
 
             return classifier;
         }
+#endif
 
 
         /// <summary>
@@ -373,6 +375,14 @@ namespace Zendelor.AddIn
         }
 
         /// <summary>
+        /// returns a new instance of DContext.SolutionSupport.Invoices.IBANFinder (035's IBAN search and check)
+        /// </summary>
+        public DContext.SolutionSupport.Invoices.IBANFinder CreateIBANFinder()
+        {
+            return new DContext.SolutionSupport.Invoices.IBANFinder();
+        }
+
+        /// <summary>
         /// returns a new instance of FieldFinder
         /// </summary>
         public DContext.FieldFinder CreateFieldFinder(DCore.SuperDoc SuperDoc)
@@ -432,6 +442,7 @@ namespace Zendelor.AddIn
         }
 
 
+#if !DVSTAPROXYLIB // the add-in side (019) has proxies of the classifier and the dialogue configuration, made by the host
         /// <summary>
         /// Returns an instance of Verify.DBDialogConfig. In ZENDELOR VSTA it is replaced by VerifyApplication.CreateVerifyDBDialogConfig (e.g. Me.CreateVerifyDBDialogConfig() in VB.Net Verify AddIn).
         /// </summary>
@@ -445,6 +456,7 @@ namespace Zendelor.AddIn
             // callable from any stage.
             return new Zendelor.AddIn.Verify.DBDialogConfig();
         }
+#endif
 
         /// <summary>
         /// returns an instance of Import.BatchList. In ZENDELOR VSTA it is replaced by ImportApplication.CreateImportBatchList (e.g. Me.CreateImportBatchList() in VB.Net Import AddIn).

@@ -3,7 +3,6 @@ using System.Runtime.InteropServices;
 using Microsoft.VisualBasic;
 using System.Threading;
 using Zendelor;
-using RESULTLib;
 using Microsoft.VisualBasic.FileIO;
 
 // XML
@@ -12,7 +11,6 @@ using System.Drawing.Imaging;
 using PdfSharp.Drawing;
 using PdfSharp.Pdf;
 using PdfSharp.Pdf.IO;
-using DVSTAHostItems;
 using System.Security.Cryptography;
 
 using Zendelor.DCore;

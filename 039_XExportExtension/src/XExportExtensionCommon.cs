@@ -17,6 +17,8 @@ using Zendelor.AddIn.DRID;
 using Zendelor.AddIn.DCID;
 using Zendelor.AddIn.LibDGraph2;
 using Zendelor.DRecoResult.Interop;
+using Pages = Zendelor.DRecoResult.Interop.Pages;
+using Document = Zendelor.AddIn.DCID.Document;
 using System.Diagnostics;
 using System.Security.Principal;
 using System.Security.AccessControl;
@@ -550,7 +552,6 @@ namespace XExportExtension
                     sIID = "None";
                 }
 
-                SecurityIdentifier ownerSid = WindowsIdentity.GetCurrent().User;
                 m_ipcClientChannel = ChannelServices.GetChannel(name + "Channel" + sIID + "Client") as IpcChannel;
                 if (m_ipcClientChannel == null)
                 {
@@ -558,7 +559,9 @@ namespace XExportExtension
                     props["exclusiveAddressUse"] = false;
                     props["portName"] = name + "Channel" + sIID + "Client";
                     props["name"] = name + "Channel" + sIID + "Client";
-                    props["authorizedGroup"] = ownerSid.Translate(typeof(NTAccount)).Value;
+                    // the pipe's Windows access list: the owner's account (Mono's IPC channel has none)
+                    if (Environment.OSVersion.Platform == PlatformID.Win32NT)
+                        props["authorizedGroup"] = WindowsIdentity.GetCurrent().User.Translate(typeof(NTAccount)).Value;
 
                     BinaryServerFormatterSinkProvider provider = new BinaryServerFormatterSinkProvider();
                     provider.TypeFilterLevel = System.Runtime.Serialization.Formatters.TypeFilterLevel.Full;

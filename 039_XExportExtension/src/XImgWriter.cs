@@ -14,9 +14,6 @@ using System.Threading;
 
 using Zendelor.AddIn.DCore;
 using Zendelor.AddIn.DGraphics;
-using DYEL = Zendelor.AddIn.DYellow;
-using Zendelor.AddIn.DConversions;
-using DRR = Zendelor.AddIn.DRecoResult;
 
 
 namespace XExportExtension

@@ -1,10 +1,8 @@
 using System;
 using System.Runtime.InteropServices;
-using Zendelor.DSTAConst;
 using Microsoft.Win32;
 using System.Security.Permissions;
 using Zendelor.DCore.Interop;
-using XExportExtension.ExportBG;
 
 namespace XExportExtension
 {

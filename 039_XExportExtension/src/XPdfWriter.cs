@@ -1048,7 +1048,7 @@ namespace XExportExtension
                         if (!m_PDFA)
                         {
                             XCommon.log_debug2(gCtr, "ManagePDFDocument", "Generating non PDF/A document");
-                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Producer = "XPdfWriter";
+                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Elements.SetString("/Producer", "XPdfWriter");
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Creator = "XPdfWriter";
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Keywords = "";
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.JPEGQuality = m_jpegqual;
@@ -1067,7 +1067,7 @@ namespace XExportExtension
                         else
                         {
                             XCommon.log_debug2(gCtr, "ManagePDFDocument", "Generating PDF/A document");
-                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Producer = "EvvaTro " + (string)System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString();
+                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Elements.SetString("/Producer", "EvvaTro " + (string)System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString());
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Creator = "EvvaTro";
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.JPEGQuality = m_jpegqual;
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.UseJBIG2 = false;
@@ -1843,11 +1843,11 @@ namespace XExportExtension
                                 // reaches it, size 72 remains.
                                 for (int isize = 4; isize <= 72; isize += 2)
                                 {
-                                    fnt = new XFont("Arial Unicode MS", isize, XFontStyle.Regular, lfo);
+                                    fnt = new XFont("Arial Unicode MS", isize, XFontStyleEx.Regular, lfo);
                                     txtsize = gfx.MeasureString(word, fnt);
                                     if (txtsize.Width >= (oright - oleft) * scaleY)
                                     {
-                                        fnt = new XFont("Arial Unicode MS", isize - 1, XFontStyle.Regular, lfo);
+                                        fnt = new XFont("Arial Unicode MS", isize - 1, XFontStyleEx.Regular, lfo);
                                         break;
                                     }
                                 }
@@ -1872,11 +1872,11 @@ namespace XExportExtension
                         }
                         for (int isize = 4; isize <= 72; isize += 2)
                         {
-                            fnt = new XFont("Arial Unicode MS", isize, XFontStyle.Regular, lfo);
+                            fnt = new XFont("Arial Unicode MS", isize, XFontStyleEx.Regular, lfo);
                             txtsize = gfx.MeasureString(word, fnt);
                             if (txtsize.Width >= 100)
                             {
-                                fnt = new XFont("Arial Unicode MS", isize - 1, XFontStyle.Regular, lfo);
+                                fnt = new XFont("Arial Unicode MS", isize - 1, XFontStyleEx.Regular, lfo);
                                 break;
                             }
                         }

@@ -7,7 +7,6 @@ using PdfSharp.Pdf;
 using PdfSharp.Pdf.IO;
 using Zendelor.DCore.Interop;
 using System.Drawing.Imaging;
-using XExportExtension.ExportBG;
 using System.Security.Permissions;
 using Zendelor.DRecoResult.Interop;
 using PDFLinearize;

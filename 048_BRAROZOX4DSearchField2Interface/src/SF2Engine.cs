@@ -68,7 +68,9 @@ namespace BRAROZO.X4D.SearchField2.Interface
         /// </summary>
         Barcode,
         // spellings of the search-field engine (033)
-        NoSearchtype = None, Regex = Regexp, WithDependencies = KeyValue
+        NoSearchtype = None, Regex = Regexp, WithDependencies = KeyValue,
+        // spellings of the context engine (050)
+        RegularExpression = Regexp, SetOfAssignedColumnValues = ColumnMatch, BarcodeRectangle = Barcode
     };
 
     /// <summary>

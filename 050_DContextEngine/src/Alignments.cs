@@ -8,6 +8,7 @@ namespace DContextEngine
         Undefined = 0,
         Left = 1,
         Centered = 2,
-        Right = 3
+        Right = 3,
+        Default = Undefined // the add-in side's spelling (019)
     }
 }

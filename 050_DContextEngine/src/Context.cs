@@ -8,10 +8,12 @@ using Zendelor.DCID.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.LibDGraph2.Interop;
 using Zendelor.DRecoResult.Interop;
-using DContextEngine.SharedResources;
 using DContextEngine.SolutionSupport.Invoices;
 using BRAROZO.X4D.Context.Internal;
 using ERegionType = Zendelor.DCID.Interop.ERegionType;
+using IRect = Zendelor.DRID.Interop.IRect;
+using ITable = Zendelor.DRID.Interop.ITable;
+using IPages = Zendelor.DRecoResult.Interop.IPages;
 
 namespace DContextEngine
 {

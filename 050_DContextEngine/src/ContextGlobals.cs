@@ -12,13 +12,14 @@ using Zendelor.LibDGraph2.Interop;
 using Zendelor.Verify.Interop;
 
 using DContextEngine.Finders;
-using BRAROZO.X4D.CAT.Base;
 
 using ERegionType = Zendelor.DRID.Interop.ERegionType;
+using ITable = Zendelor.DRID.Interop.ITable;
+using IRegion = Zendelor.DRID.Interop.IRegion;
 
 namespace DContextEngine
 {
-    static class ContextGlobals
+    static partial class ContextGlobals
     {
         #region Internal Variables
         // constants relevant for some functions

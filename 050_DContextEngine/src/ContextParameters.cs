@@ -6,13 +6,10 @@ using System.Collections.Generic;
 using Zendelor.DRID.Interop;
 using Zendelor.Verify.Interop;
 using Zendelor.DCore.Interop;
-using Ocr = Zendelor.OCR.Interop;
 using Zendelor.DCat.Interop;
 using Zendelor.DCID.Interop;
 using Zendelor.DFingerprint.Interop;
 using Zendelor.LibDGraph2.Interop;
-using Zendelor.LibCRecoResult.Interop;
-using Zendelor.LibCRecoResult.Interop.Common;
 
 #endregion Using Directives
 

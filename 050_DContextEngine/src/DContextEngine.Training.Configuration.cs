@@ -11,6 +11,8 @@ using System.Linq;
 using Zendelor.DFingerprint.Interop;
 using SuperDoc = Zendelor.DCore.Interop.SuperDoc;
 using System.Drawing;
+using IRegion = Zendelor.DRID.Interop.IRegion;
+using ITable = Zendelor.DRID.Interop.ITable;
 
 
 namespace DContextEngine
@@ -665,7 +667,7 @@ namespace DContextEngine
                     new object[]{"CRED_ID", "=", TrainingAnchor}
                 };
 
-                int[] rows = ConvertTo.IntArray(Externals.WomDB.GetUserParameterRowList("CustomSearchFingerPrints", FindWhat, null, null));
+                int[] rows = ConvertTo.IntArray(Externals.WomDB.GetUserParameterRowList("CustomSearchFingerprints", FindWhat, null, null));
                 if (rows == null)
                     return;
 
@@ -1743,7 +1745,7 @@ namespace DContextEngine
         /// <param name="FieldName">Targetfield</param>
         /// <param name="TrainingAnchor">Full context</param>
         /// <returns>Returns if the field is trained or not</returns>
-        public static bool IsFieldTrained(string FieldName, string TrainingAnchor, bool Strict)
+        public static bool IsFieldTrained(string FieldName, string TrainingAnchor, bool Strict = false)
         {
             try
             {

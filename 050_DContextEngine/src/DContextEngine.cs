@@ -3,10 +3,10 @@ using Zendelor.DCore.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.DRecoResult.Interop;
 using System.Runtime.InteropServices;
-using BRAROZO.X4D.CAT.Semantics;
 using System.Collections.Generic;
 using BRAROZO.X4D.CAT.FreeText;
 using BRAROZO.X4D.CAT;
+using Char = System.Char;
 
 namespace DContextEngine
 {

@@ -13,12 +13,16 @@ using Zendelor.DRID.Interop;
 using Zendelor.DRecoResult.Interop;
 using Zendelor.LibDGraph2.Interop;
 using Zendelor.Verify.Interop;
+using ERegionType = Zendelor.DCID.Interop.ERegionType;
+using ITable = Zendelor.DRID.Interop.ITable;
+using IRegion = Zendelor.DRID.Interop.IRegion;
 
 using System.Web;
 
 using BRAROZO.X4D.CAT;
 using CatFreeText = BRAROZO.X4D.CAT.FreeText.FreeText;
 using CatPage = BRAROZO.X4D.CAT.FreeText.Page;
+using IControl = Zendelor.Verify.Interop.IControl;
 
 
 namespace DContextEngine
@@ -1288,7 +1292,7 @@ namespace DContextEngine
       }
 
 
-      internal static object GetUserParameterRowList(string TableName, object Filter, object Sort, object MaxRows)
+      internal static object GetUserParameterRowList(string TableName, object Filter, object Sort = null, object MaxRows = null)
       {
         // A null argument is passed as Type.Missing so that the COM call applies its own default.
         object FF = (Filter != null ? Filter : Type.Missing);

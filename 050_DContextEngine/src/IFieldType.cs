@@ -1,6 +1,5 @@
 using BRAROZO.X4D.CAT.FreeText;
 using BRAROZO.X4D.Context.Internal;
-using BRAROZO.X4D.Context.Internal.DAO;
 
 using Zendelor.DCID.Interop;
 using Zendelor.DCore.Interop;

@@ -213,7 +213,7 @@ namespace DContextEngine
 		/// f stays -1 when no pattern is configured, so the table lookup below runs on its own;
 		/// with a pattern, the lookup only runs when the pattern quality reached Qualitaet.
 		/// </summary>
-		internal static bool Value(Finders.@field wert, RegionDefinition Feldtyp, double Qualitaet)
+		internal static bool Value(@field wert, RegionDefinition Feldtyp, double Qualitaet)
 		{
 			try
 			{

@@ -596,7 +596,7 @@ namespace DContextEngine
         /// <summary>
         /// Fields built from recognition items always start on the front sheet side with lIndex 0.
         /// </summary>
-        public void Add(IRecoItem NewValue)
+        public void Add(Finders.IRecoItem NewValue)
         {
             @field f = new @field();
             f.value = NewValue.Value;

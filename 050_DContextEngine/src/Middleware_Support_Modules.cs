@@ -7,7 +7,6 @@ using Zendelor.DRID.Interop;
 using DRID = Zendelor.DRID;
 using BRAROZO.X4D.Context;
 using BRAROZO.X4D.CAT;
-using BRAROZO.X4D.CAT.Base;
 using System.Security.Cryptography;
 
 using System.Collections.Generic;

@@ -6,8 +6,7 @@ using DRID = Zendelor.DRID.Interop;
 using DC = BRAROZO.X4D.CAT;
 using DCore = Zendelor.DCore.Interop;
 using DCID = Zendelor.DCID.Interop;
-using DContextEngine.ContextInterface;
-using DContextEngine.Matching;
+using static DContextEngine.Matching;
 using DContextEngine.Finders;
 
 namespace DContextEngine

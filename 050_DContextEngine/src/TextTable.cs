@@ -1,5 +1,4 @@
 using System;
-using DContextEngine.ContextInterface;
 
 namespace DContextEngine
 {

@@ -44,7 +44,7 @@ namespace DContextEngine
         /// Returns the input unchanged unless some cleaned-up form matches as an amount or differs
         /// after trimming. With silent set, nothing is logged.
         /// </summary>
-        internal static string Amount(string v, bool silent)
+        internal static string Amount(string v, bool silent = false)
         {
             //Just try some simple things
 

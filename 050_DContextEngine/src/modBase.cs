@@ -6,6 +6,8 @@ using Zendelor.DRID.Interop;
 using Zendelor.DRecoResult.Interop;
 using System.Globalization;
 using DContextEngine.Finders;
+using ITable = Zendelor.DRID.Interop.ITable;
+using IRegion = Zendelor.DRID.Interop.IRegion;
 
 
 namespace DContextEngine
@@ -381,7 +383,7 @@ namespace DContextEngine
             
         }
 
-        static public void CheckIfDatabaseColumnExists(string tableName, string columnName, bool bAllowEmpty)
+        static public void CheckIfDatabaseColumnExists(string tableName, string columnName, bool bAllowEmpty = false)
         {
             try
             {

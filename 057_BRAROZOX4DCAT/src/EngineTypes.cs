@@ -7,7 +7,7 @@ using BRAROZO.X4D.CAT.Internal;
 namespace BRAROZO.X4D.CAT
 {
   /// <summary>A set of characters: a class such as "[a-z0-9]", or (IsSimple) the literal characters of a string.</summary>
-  public class CharSet
+  public partial class CharSet
   {
     private string _s;
     private bool _bClass;
@@ -51,7 +51,7 @@ namespace BRAROZO.X4D.CAT
   /// The errors a fuzzy match may have: globally (_iGlb, hundredths of an error; 100 = one error), in percent of the
   /// match length, and locally (per window of characters).
   /// </summary>
-  public class MaxDeviation
+  public partial class MaxDeviation
   {
     public int _iGlb, _iLoc, _iPercent, _iRescale;
     private static readonly int[] Pct = { 0, 10, 20, 20, 25, 30, 40, 40, 0 };

@@ -131,7 +131,7 @@ namespace Zendelor.AddIn.AddInManager
                             ExternalSourceDllPath = SourcePath;
 
                             SourcePath = Path.Combine(SourcePath, Entry.Name);
-                            SourcePath = Path.Combine(SourcePath, @"bin\X4D" + Entry.Name + "AddIn.dll");
+                            SourcePath = Path.Combine(SourcePath, "bin", "X4D" + Entry.Name + "AddIn.dll");
 
                             SourceDllPath = Path.Combine(SourceDllPath, Entry.Name);
                             SourceDllPath = Path.Combine(SourceDllPath, @"bin");

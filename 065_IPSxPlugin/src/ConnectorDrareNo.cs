@@ -12,7 +12,6 @@ using IPSxCore;
 using IPSxCore.Exceptions;
 using IPSxCore.Expression;
 using IPSxControls;
-using IPSxDesigner;
 using IPSxPlugin.Input;
 using IPSxServiceApi;
 using DrareNo.Api;

@@ -35,13 +35,13 @@ namespace Microsoft.VisualStudio.Tools.Applications
     public class TypeInfrastructureManager
     {
         readonly Dictionary<string, Type> m_NameToType = new Dictionary<string, Type>();
-        readonly Dictionary<Type, string> m_TypeToName = new Dictionary<Type, string>();
-        readonly Dictionary<string, string> m_Aliases = new Dictionary<string, string>();
+        readonly Dictionary<TypeDescription, string> m_TypeToName = new Dictionary<TypeDescription, string>();
+        readonly Dictionary<TypeDescription, TypeDescription> m_Aliases = new Dictionary<TypeDescription, TypeDescription>();
         readonly Dictionary<IContract, object> m_Proxies = new Dictionary<IContract, object>();
 
         public IDictionary<string, Type> CanonicalNameToTypeMap { get { return m_NameToType; } }
-        public IDictionary<Type, string> TypeToCanonicalNameMap { get { return m_TypeToName; } }
-        public IDictionary<string, string> TypeAliasMap { get { return m_Aliases; } }
+        public IDictionary<TypeDescription, string> TypeToCanonicalNameMap { get { return m_TypeToName; } }
+        public IDictionary<TypeDescription, TypeDescription> TypeAliasMap { get { return m_Aliases; } }
 
         public event ProxyResolveEventHandler ProxyResolve;
         public event ProxyResolveEventHandler ProxyUnresolved;
@@ -89,11 +89,20 @@ namespace Microsoft.VisualStudio.Tools.Applications
         public IContract Contract { get { return m_Contract; } }
         public TypeInfrastructureManager TypeInfrastructureManager { get { return m_Manager; } }
 
+        /// <summary>The type of the object behind the contract, whose members call across to it.</summary>
+        public new Type GetType()
+        {
+            RemoteObjectAdapter adapter = m_Contract as RemoteObjectAdapter;
+            if (adapter == null) return base.GetType();
+            RemoteCall.EnsureResolvable(adapter.TypeLocation);
+            return new RemoteType(adapter.Type, m_Manager);
+        }
+
         public void Dispose() { m_Contract = null; }
     }
 
     /// <summary>Offers a local object as a remote object contract.</summary>
-    public class RemoteObjectAdapter : IRemoteObjectContract
+    public class RemoteObjectAdapter : MarshalByRefObject, IRemoteObjectContract
     {
         readonly List<int> m_Tokens = new List<int>();
         int m_NextToken;
@@ -105,6 +114,17 @@ namespace Microsoft.VisualStudio.Tools.Applications
         public Type Type { get; private set; }
         public object Target { get; private set; }
         public TypeInfrastructureManager TypeInfrastructureManager { get; private set; }
+        /// <summary>Full name of the target's type, read without loading the type on the other side.</summary>
+        public string TypeName { get { return Type.FullName; } }
+        /// <summary>File of the assembly that declares the target's type.</summary>
+        public string TypeLocation { get { return Type.Assembly.Location; } }
+        public override object InitializeLifetimeService() { return null; }
+
+        /// <summary>Runs a member of the target in the target's domain (see RemoteCall).</summary>
+        public object InvokeMember(string name, string[] parameterTypes, object[] args, bool property)
+        {
+            return RemoteCall.InvokeOnTarget(Target, TypeInfrastructureManager, name, parameterTypes, args, property);
+        }
 
         public int AcquireLifetimeToken() { lock (m_Tokens) { m_Tokens.Add(++m_NextToken); return m_NextToken; } }
         public void RevokeLifetimeToken(int token) { lock (m_Tokens) { m_Tokens.Remove(token); } }
@@ -167,7 +187,7 @@ namespace Microsoft.VisualStudio.Tools.Applications.Contract
 
     public interface IHostItemProviderContract : IContract
     {
-        IContract GetHostObject(string primaryType, string primaryCookie);
+        IRemoteObjectContract GetHostObject(string primaryType, string primaryCookie);
     }
 }
 

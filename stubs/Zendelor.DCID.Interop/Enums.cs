@@ -216,15 +216,19 @@ namespace Zendelor.DCID.Interop
         ciCheckBoxGroup = 12,
         // spellings the callers use
         COREGION_DATE = ciDate, ERT_Date = ciDate, ERegTypeDate = ciDate, VREG_Y_FIELD_DATE = ciDate, cEREGIONTYPE_DATE = ciDate, eDate = ciDate, evrtDate = ciDate, rtDate = ciDate, sgRegionDate = ciDate, vDateField = ciDate,
-        ERegTypeTime = ciDate, ERegTypeTimepoint = ciDate, RR_TIME = ciDate,
+        RR_TIME = ciDate,
         ERT_Amount = ciAmount, VREG_Y_FIELD_AMOUNT = ciAmount, evrtAmount = ciAmount, rtAmount = ciAmount, vAmountField = ciAmount, RR_CURRENCY = ciAmount,
-        ERT_QUAN = ciDecimal, ERegTypeNumber = ciDecimal, ERegTypeInteger = ciDecimal, RR_NUMERIC = ciDecimal, evrtNumber = ciDecimal, rtFloat = ciDecimal, sgRegionDecimal = ciDecimal,
+        ERT_QUAN = ciDecimal, ERegTypeNumber = ciDecimal, RR_NUMERIC = ciDecimal, evrtNumber = ciDecimal, rtFloat = ciDecimal, sgRegionDecimal = ciDecimal,
         ERT_FreeText = ciWord, ERegTypeText = ciWord, TextField = ciWord, EditField = ciWord, rtField = ciWord, sgRegionFreeText = ciWord,
         MultilineEditField = ciBlock,
-        ERT_Page = ciPage, ERT_Sheet = ciPage,
+        ERT_Page = ciPage,
         RR_TABLE = ciTable, evrtTable = ciTable,
         CheckBoxField = ciCheckBoxGroup,
         sgRegionNumber = 13, // a number field, which the search-field engine formats without a template's precision
+        ERegTypeTime = 14, ERegTypeTimepoint = 15, ERegTypeInteger = 16, ERT_Sheet = 17, // region types of their own where 050 tells them apart from date, number and page
+        ciQuantity = 18, ciPercentRate = 19, // quantity and percent-rate columns of line-item tables (050)
+        ERT_AmountRegion = ciAmount, ERT_QuantityRegion = ciQuantity, ERT_DateRegion = ciDate, ERT_TextRegion = ciWord, RTNumeric = ciDecimal, Price = ciAmount,
+        IntegerLineItem = ERegTypeInteger, DateLineItemRect = ciDate, RectLineItemRect = ciCustomRegion,
     }
 
     public enum EStringFormat

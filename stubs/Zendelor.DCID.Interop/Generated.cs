@@ -1606,7 +1606,7 @@ namespace Zendelor.DCID.Interop
         void Remove(string Name);
         IDocumentTemplate get_Item(object Index);
         bool get_ItemExists(object Index);
-        [System.Runtime.CompilerServices.IndexerName("Entry")] bool this[string Name] { get; }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] IDocumentTemplate this[object Index] { get; }
     }
 
     [ClassInterface(ClassInterfaceType.None)]
@@ -1622,7 +1622,7 @@ namespace Zendelor.DCID.Interop
         public void Remove(string Name) { RemoveItem(Name); }
         public IDocumentTemplate get_Item(object Index) { return ItemAt(Index); }
         public bool get_ItemExists(object Index) { return Exists(Index); }
-        [System.Runtime.CompilerServices.IndexerName("Entry")] public bool this[string Name] { get { return Exists(Name); } }
+        [System.Runtime.CompilerServices.IndexerName("Entry")] public IDocumentTemplate this[object Index] { get { return ItemAt(Index); } }
     }
 
     [ComImport, Guid("7E1D0C00-0000-4000-8000-000000000046")]

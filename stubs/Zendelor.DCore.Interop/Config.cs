@@ -103,12 +103,13 @@ namespace Zendelor.DCore.Interop
             return p.Attribute("MaxSize") == null ? int.MaxValue : (int)p.Attribute("MaxSize");
         }
         public int DocPropertyMaxSize(EDocKind DocLevel, string PropertyName) { return DocPropertyMaxSize((int)DocLevel, PropertyName); }
-        /// <summary>The VB variant type of a property (8 = string when not given).</summary>
+        /// <summary>The VB variant type of a property (8 = string when not given; 8209, byte array, for the runtime's own sheet and result data).</summary>
         public dynamic DocPropertyType(int DocLevel, string PropertyName)
         {
             var p = PropertyDef(DocLevel, PropertyName);
-            if (p == null) throw new ArgumentException("Document property " + PropertyName + " is not defined on level " + DocLevel);
-            int vt = p.Attribute("VarType") == null ? 8 : (int)p.Attribute("VarType");
+            bool own = PropertyName == "Result" || PropertyName.StartsWith("Sheet.", StringComparison.Ordinal); // the runtime's results and page images, binary
+            if (p == null && !own) throw new ArgumentException("Document property " + PropertyName + " is not defined on level " + DocLevel);
+            int vt = own ? 8209 : p.Attribute("VarType") == null ? 8 : (int)p.Attribute("VarType");
             Type t = Type.GetType("Zendelor.MSVBVM60.Interop.VbVarType, Zendelor.MSVBVM60.Interop", false);
             return t == null ? (object)vt : Enum.ToObject(t, vt);
         }
@@ -244,7 +245,8 @@ namespace Zendelor.DCore.Interop
         public int AddUserParameterTableRow(string TableName, object Parameters)
         {
             var t = LoadTable(TableName);
-            int id = t.Elements("Row").Select(e => (int)e.Attribute("Id")).DefaultIfEmpty(0).Max() + 1;
+            int id = Math.Max((int?)t.Attribute("LastId") ?? 0, t.Elements("Row").Select(e => (int)e.Attribute("Id")).DefaultIfEmpty(0).Max()) + 1; // never reused
+            t.SetAttributeValue("LastId", id);
             var r = new XElement("Row", new XAttribute("Id", id));
             t.Add(r);
             if (Parameters != null) foreach (System.Collections.IList p in (object[])Parameters) SetCell(r, Convert.ToString(p[0]), p[1]);
@@ -278,8 +280,23 @@ namespace Zendelor.DCore.Interop
         }
         public object GetPrivateConfigData(string Name) { return ReadData("Private", Name); }
         public void SetPrivateConfigData(string Name, object Data, object Options = null) { WriteData("Private", Name, Data); }
-        /// <summary>XConfig objects are not kept by this runtime: always null.</summary>
-        public object GetXConfigObject(string Name, int Version) { return null; }
+        /// <summary>
+        /// The stored XConfig object of that name: the configuration saved with the XFS provider in Config/XConfig/&lt;name&gt; (for
+        /// "Classify" the project's classification universe), loaded through the configuration library (Zendelor.Configuration.XClassify)
+        /// and handed over in its ConfigRootWrapper; null when none is stored.
+        /// </summary>
+        public object GetXConfigObject(string Name, int Version)
+        {
+            string dir = Path.Combine(owner.profile.ConfigDirectory, "XConfig", Store.SafeName(Name));
+            if (!Directory.Exists(dir)) return null;
+            var lib = System.Reflection.Assembly.Load("Zendelor.Configuration.XClassify");
+            Type manager = lib.GetType("Zendelor.Configuration.XClassify.CManager", true);
+            object sm = Activator.CreateInstance(manager);
+            manager.GetMethod("OpenStorage").Invoke(sm, new object[] { "XFS", new object[0] });
+            manager.GetMethod("SetRepositoryRoot").Invoke(sm, new object[] { dir });
+            object root = Activator.CreateInstance(lib.GetType("Zendelor.Configuration.XClassify.DDRoot", true), dir, sm);
+            return Activator.CreateInstance(lib.GetType("Zendelor.Configuration.XClassify.ConfigRootWrapper", true), root);
+        }
         private string Tenant(int tenant) { return "Tenant" + tenant; }
         public object GetTenantComponentConfigurationData(int TenantId, string Name) { return ReadData(Tenant(TenantId), Name); }
         public void SetTenantComponentConfigurationData(int TenantId, string Name, string Description, object Data) { WriteData(Tenant(TenantId), Name, Data); }
@@ -290,10 +307,10 @@ namespace Zendelor.DCore.Interop
             File.Delete(f);
             return true;
         }
-        /// <summary>object[] of the stored names.</summary>
+        /// <summary>object[] of one entry per stored configuration: { name, description, creation time, size, modification time }.</summary>
         public object GetTenantComponentConfigurationList(int TenantId)
         {
-            return Directory.GetFiles(Path.GetDirectoryName(DataFile(Tenant(TenantId), "x")), "*.bin").Select(f => (object)Path.GetFileNameWithoutExtension(f)).ToArray();
+            return Directory.GetFiles(Path.GetDirectoryName(DataFile(Tenant(TenantId), "x")), "*.bin").Select(f => (object)new object[] { Path.GetFileNameWithoutExtension(f), "", File.GetCreationTime(f), (int)new FileInfo(f).Length, File.GetLastWriteTime(f) }).ToArray();
         }
 
         private static void SetCell(XElement r, string col, object v)

@@ -1,5 +1,6 @@
 // Stand-in for the capture engine's DCore runtime interop (Zendelor.DCore.Interop): the CID (project configuration) of the
-// current client, kept as the DGraph XML file Config/CID/<client id>.xml below the profile's root.
+// current client, kept as the DGraph XML file Config/CID/<client id>.xml below the profile's root; the FS edition keeps its one
+// project configuration in Config/Jalnevo.xml, the file the FS controller's profile names as CIDFile.
 using System;
 using System.IO;
 using Zendelor.LibDGraph2.Interop;
@@ -12,7 +13,14 @@ namespace Zendelor.DCore.Interop
         private string cidFile;
         private DateTime cidStamp;
 
-        private string CidFile { get { return Path.Combine(Store.Dir(Path.Combine(owner.profile.ConfigDirectory, "CID")), clientId + ".xml"); } }
+        private string CidFile
+        {
+            get
+            {
+                if (owner.profile.ConnectorType == "FS") return Path.Combine(owner.profile.ConfigDirectory, "Jalnevo.xml");
+                return Path.Combine(Store.Dir(Path.Combine(owner.profile.ConfigDirectory, "CID")), clientId + ".xml");
+            }
+        }
 
         /// <summary>The current client's CID: the stored one (read again when its file changed), else an empty one; setting it stores it.</summary>
         public Zendelor.DCID.Interop.CID CID
@@ -37,6 +45,7 @@ namespace Zendelor.DCore.Interop
                 string f = CidFile;
                 if (value == null) { if (File.Exists(f)) File.Delete(f); cid = null; return; }
                 Store.WriteAtomic(f, System.Text.Encoding.UTF8.GetString(value.SaveToGraph().SaveToXMLBuffer()));
+                File.SetLastWriteTimeUtc(f, DateTime.UtcNow); // a change of the file in place, which watchers of it see (the replacing rename is none)
                 cid = value; cidFile = f; cidStamp = File.GetLastWriteTimeUtc(f);
             }
         }

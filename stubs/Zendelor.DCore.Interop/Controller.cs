@@ -17,6 +17,7 @@ namespace Zendelor.DCore.Interop
         private object listener;
         private readonly Dictionary<string, object> extended = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         private string claimedJobFile;
+        internal readonly Dictionary<string, object[]> live = new Dictionary<string, object[]>();
         private static int handles;
 
         public string Name { get; private set; }
@@ -48,10 +49,12 @@ namespace Zendelor.DCore.Interop
         public PropertyIndexer<string, object> ExtendedProperty { get { return new PropertyIndexer<string, object>(get_ExtendedProperty, set_ExtendedProperty); } }
         public object get_ExtendedProperty(string Name)
         {
+            if (Name == "GetLcValueList") return new byte[0];   // the list of licensed parameters: empty
             if (Licence.IsLicenceQuery(Name)) return null;
             switch (Name)
             {
                 case "ConnectionHandle": return ConnectionHandle;
+                case "InterfaceVersion": return (short)11;   // the runtime's scripting interface version
                 case "CurrentDbPath": return profile == null ? null : Store.Dir(Path.Combine(profile.Root, "Db"));
                 case "ConnectorType": return profile == null ? null : profile.ConnectorType;
                 case "ConnectorVersion": return profile == null ? null : profile.ConnectorVersion;
@@ -71,8 +74,8 @@ namespace Zendelor.DCore.Interop
             Connector = new Connector { owner = this };
             ScriptManager = new ScriptManager();
             Utilities = new UtilitiesClass { owner = this };
-            Validator = new ValidatorClass();
-            DocHandler = new DocHandlerClass();
+            Validator = new ValidatorClass { owner = this };
+            DocHandler = new DocHandlerClass { owner = this };
         }
 
         public void Detach(string Reason = "")
@@ -84,6 +87,9 @@ namespace Zendelor.DCore.Interop
         public void Connect(int MapId = -1)
         {
             if (profile == null) throw new InvalidOperationException("Not attached");
+            using (var k = Microsoft.Win32.Registry.LocalMachine.OpenSubKey(@"Software\Zendelor\Jalnevo\DCore"))
+                if (k != null && Convert.ToInt32(k.GetValue("LicenseMode", 0)) == 7) // licensing by the licence file LicenseFile: refused, as every licence
+                    throw new InvalidOperationException("Invalid licence: the licence file " + k.GetValue("LicenseFile", "") + " grants no licence on this runtime");
             ConnectionHandle = Process_Id() * 1000 + Interlocked.Increment(ref handles);
             Config.InstanceId = MapId >= 0 ? MapId : 1;
             var ev = listener as _ICoreEvents2;
@@ -108,7 +114,7 @@ namespace Zendelor.DCore.Interop
         public SuperDoc CreateSuperDoc()
         {
             CheckConnected();
-            var d = new SuperDocClass { owner = this, Id = Store.NewId(), Level = Config.DocLevelCount - 1 };
+            var d = new SuperDocClass { owner = this, Id = DocStore.NewTopId(this), Level = Config.DocLevelCount - 1 };
             d.Name = d.Id;
             return d;
         }
@@ -136,11 +142,7 @@ namespace Zendelor.DCore.Interop
         {
             CheckConnected();
             var ids = new List<string>();
-            foreach (string f in Directory.GetFiles(profile.DocumentDirectory, "*.xml"))
-            {
-                var top = _SuperDoc.FromXml(XElement.Load(f), this, null);
-                Collect(top, DocLevel, Filter, ids);
-            }
+            foreach (var top in DocStore.All(this)) Collect(top, DocLevel, Filter, ids);
             return (MaxCount > 0 ? ids.Take(MaxCount) : ids).ToArray();
         }
 
@@ -169,6 +171,8 @@ namespace Zendelor.DCore.Interop
                 pn.set_Attribute("Name", p.Key);
                 pn.SetValueString(Convert.ToString(p.Value, System.Globalization.CultureInfo.InvariantCulture));
             }
+            var doc = d.classData as _Document;   // a document's recognition result goes along
+            if (doc != null && doc.Result != null) n.CreateChild("Result").SetValueString(Value.Rid(doc.Result));
             if (recursive) foreach (var c in d.children) SerializeInto(n.CreateChild("SuperDoc"), c, true);
         }
 
@@ -189,6 +193,7 @@ namespace Zendelor.DCore.Interop
                 ErrorState = (EErrorState)int.Parse(n.get_Attribute("ErrorState"))
             };
             foreach (DNode p in n.GetChildrenOfType("Property")) d.props[p.get_Attribute("Name")] = p.GetValueString();
+            foreach (DNode r in n.GetChildrenOfType("Result")) d.classData = new DocumentClass { SuperDoc = d, Result = Value.Rid(r.GetValueString()) };
             foreach (DNode c in n.GetChildrenOfType("SuperDoc")) d.children.Add(Deserialize(c, d));
             return d;
         }
@@ -411,7 +416,10 @@ namespace Zendelor.DCore.Interop
         /// <summary>Appends a line to Log/&lt;profile&gt;.log below the root (and to the trace).</summary>
         public void LogMessage(ELogMsgSource Source, ELogMsgCategory Category, string Module, string Function, string Message, object Extra = null)
         {
-            string line = string.Format("{0:yyyy-MM-dd HH:mm:ss.fff}\t{1}\t{2}\t{3}\t{4}\t{5}", DateTime.Now, Source, Category, Module, Function, Message);
+            // The source by its own name (the enum's other spellings share its values); a component's lines name the program's role.
+            string src = Source == ELogMsgSource.crMsgSrcComponent && profile != null ? profile.Role
+                : typeof(ELogMsgSource).GetFields().Where(f => f.IsLiteral && f.Name.StartsWith("crMsgSrc", StringComparison.Ordinal) && (int)f.GetValue(null) == (int)Source).Select(f => f.Name).DefaultIfEmpty(((int)Source).ToString()).First();
+            string line = string.Format("{0:yyyy-MM-dd HH:mm:ss.fff}\t{1}\t{2}\t{3}\t{4}\t{5}", DateTime.Now, src, Category, Module, Function, Message);
             System.Diagnostics.Trace.WriteLine(line);
             if (profile == null) return;
             string file = Path.Combine(profile.LogDirectory, Store.SafeName(profile.Role + "_" + profile.Name) + ".log");
@@ -506,6 +514,7 @@ namespace Zendelor.DCore.Interop
         public static object Cell(XElement row, string name)
         {
             var c = row.Elements("Cell").FirstOrDefault(e => string.Equals((string)e.Attribute("Name"), name, StringComparison.OrdinalIgnoreCase));
+            if (c == null && string.Equals(name, "Id", StringComparison.OrdinalIgnoreCase)) return (int?)row.Attribute("Id");   // the row id reads as column Id
             return c == null ? null : Value.FromXml(c);
         }
 

@@ -7,16 +7,77 @@ using Zendelor.DRID.Interop;
 
 namespace Zendelor.DCore.Interop
 {
-    /// <summary>Raises document states; rule evaluation belongs to the engine's scripts, which are not here.</summary>
+    /// <summary>
+    /// Evaluates results by the field rules of the CID (the validation scheme of the document class's region, else of its region
+    /// template: AllowEmpty, MinLength, MaxLength, Format, a string format's name or a regular expression) and raises document states.
+    /// A field that passes is approved (riApproved, which navigation skips), one that fails is validated with its error.
+    /// </summary>
     public partial class _Validator
     {
+        internal _Controller owner;
         public bool FieldsChanged { get; private set; }
         private RID result;
         public void SetResult(object Result) { result = (RID)Result; FieldsChanged = false; }
-        /// <summary>A region passes when it carries no error state.</summary>
-        public bool EvaluateRegion(object Region, bool CompleteEvaluation = true) { var r = Region as IRegion; return r != null && Convert.ToInt32(r.ErrorState) == 0; }
-        public bool EvaluateResult(bool CompleteEvaluation = true) { return result != null && EvaluateRegion(result); }
-        public bool RevalidateRegion(object Region) { FieldsChanged = true; return EvaluateRegion(Region); }
+        public bool EvaluateRegion(object Region, bool CompleteEvaluation = true)
+        {
+            var r = Region as IRegion;
+            if (r == null) return false;
+            if (Convert.ToInt32(r.State) >= (int)EState.STATE_INCOMPLETE) return Convert.ToInt32(r.ErrorState) == 0;
+            bool ok = true;
+            if (r is IField) ok = Check((IField)r);
+            else if (r.Children != null)
+            {
+                foreach (IRegion c in r.Children) ok &= EvaluateRegion(c, CompleteEvaluation);
+                r.ErrorState = ok ? EError.riNoError : EError.riDescendantsFaulty;
+            }
+            r.State = ok ? EState.riApproved : EState.riValidated;
+            return ok;
+        }
+
+        private bool Check(IField f)
+        {
+            var scheme = Scheme(f.Name);
+            string text = f.Value.Text ?? "", error = null;
+            EError code = EError.riNoError;
+            if (scheme != null)
+            {
+                if (text.Length == 0) { if (!scheme.AllowEmpty) { code = EError.riIsEmpty; error = "The field " + f.Name + " must not be empty"; } }
+                else if (text.Length < scheme.MinLength || (scheme.MaxLength > 0 && text.Length > scheme.MaxLength)) { code = EError.riFormatFailed; error = "The length of field " + f.Name + " is out of range"; }
+                else if (!string.IsNullOrEmpty(scheme.Format) && !System.Text.RegularExpressions.Regex.IsMatch(text, "^(?:" + Pattern(scheme.Format) + ")$"))
+                { code = EError.riFormatFailed; error = "The field " + f.Name + " does not match the format " + scheme.Format; }
+            }
+            f.ErrorState = code;
+            f.ErrorDescription = error ?? "";
+            return code == EError.riNoError;
+        }
+
+        /// <summary>The rule of a field of the current document class: its region's own scheme where it overrides, else its template's.</summary>
+        private Zendelor.DCID.Interop.IValidationScheme Scheme(string field)
+        {
+            var cid = owner == null || !owner.IsAttached ? null : owner.Config.CID;
+            if (cid == null) return null;
+            var doc = result == null || string.IsNullOrEmpty(result.Name) ? null : cid.Documents[result.Name];
+            var region = doc == null ? null : doc.Regions[field];
+            if (region != null && region.OverrideValidationScheme) return region.ValidationScheme;
+            var template = region != null && region.Template != null ? region.Template : cid.RegionTemplates[field];
+            return template == null ? null : template.ValidationScheme;
+        }
+
+        /// <summary>The regular expression of a string format of that name in the CID, else the text itself.</summary>
+        private string Pattern(string format)
+        {
+            var formats = owner.Config.CID.BaseConfiguration.Formats;
+            foreach (var p in typeof(Zendelor.DCID.Interop.IFormats).GetProperties())
+            {
+                var set = p.GetValue(formats) as Zendelor.DCID.Interop.IStringFormats;
+                var f = set == null ? null : set[format];
+                if (f != null && !string.IsNullOrEmpty(f.RegularExpression)) return f.RegularExpression;
+            }
+            return format;
+        }
+
+        public bool EvaluateResult(bool CompleteEvaluation = true) { return result != null && EvaluateRegion(result, CompleteEvaluation); }
+        public bool RevalidateRegion(object Region) { FieldsChanged = true; var r = Region as IRegion; if (r != null && Convert.ToInt32(r.State) < (int)EState.STATE_INCOMPLETE) r.State = EState.riNone; return EvaluateRegion(Region); }
         public bool RevalidateRegions(object Regions) { bool ok = true; foreach (object r in (System.Collections.IEnumerable)Regions) ok &= RevalidateRegion(r); return ok; }
         public bool NotifyTableContentDeleted(object Table) { FieldsChanged = true; return true; }
         public bool NotifyTableRowAdded(object Table) { FieldsChanged = true; return true; }
@@ -48,7 +109,26 @@ namespace Zendelor.DCore.Interop
         public bool TransferSheetData(object DocResSource, int SheetIndex, object DocResDest, int Index) { throw Missing("TransferSheetData"); }
         public bool SwapSheet(object DocRes, int SheetIndex) { throw Missing("SwapSheet"); }
         public bool CheckDocStructure(string DocType, ref string[] FrontTypes, ref string[] BackTypes, ref string[] GuessedFrontTypes, ref string[] GuessedBackTypes, ref EErrorState[] SheetErrors) { throw Missing("CheckDocStructure"); }
-        public bool BuildDocumentResult(object DocRes) { throw Missing("BuildDocumentResult"); }
+        internal _Controller owner;
+        /// <summary>Gives the document result the regions its document class defines in the CID, taken over from the sheets' page results where they hold them.</summary>
+        public bool BuildDocumentResult(object DocRes)
+        {
+            var rid = DocRes as RID;
+            if (rid == null) return false;
+            var doc = owner == null ? null : owner.Config.CID.Documents[rid.Name];
+            if (doc == null) return true;
+            foreach (Zendelor.DCID.Interop.IRegion def in doc.Regions)
+            {
+                if (rid.Regions.get_ItemExists(def.Name)) continue;
+                int t = (int)def.RegionType;
+                var made = rid.Regions.Create(def.Name, t == (int)Zendelor.DCID.Interop.ERegionType.ciTable || t == (int)Zendelor.DCID.Interop.ERegionType.ciSuperTable ? ERegionType.riTable : ERegionType.riField);
+                foreach (ISheet sh in rid.Sheets)
+                    foreach (var page in new[] { sh.Front, sh.Back })
+                        if (page != null && page.Regions.get_ItemExists(def.Name) && made is IField && page.Regions[def.Name] is IField) { ((IField)made).Assign((IField)page.Regions[def.Name]); goto next; }
+                next:;
+            }
+            return true;
+        }
         public bool RebuildSingleRegions(object DocRes) { throw Missing("RebuildSingleRegions"); }
         /// <summary>Carries the result's state over to the document: an erroneous result marks the document as failed validation.</summary>
         public bool TranslateResultState(object DocRes, SuperDoc SuperDoc)
@@ -163,7 +243,8 @@ namespace Zendelor.DCore.Interop
                 return DoubleFromString(Value, ref dflt, ref prec, ref noise).ToString("F" + Convert.ToInt32(Decimals), CultureInfo.InvariantCulture);
             return Value;
         }
-        public bool CheckRegionBuiltins(object RegionType, string Value) { return !string.IsNullOrEmpty(Value); }
+        /// <summary>0 when the value is usable for the region type, -1 when it is empty.</summary>
+        public int CheckRegionBuiltins(object RegionType, string Value) { return string.IsNullOrEmpty(Value) ? -1 : 0; }
         /// <summary>CID versions are stamped on a document as its user property "CIDVersion".</summary>
         public string CreateCIDVersionString(object CID) { return CID == null ? "" : Convert.ToString(CID.GetHashCode()); }
         public string GetCIDVersion(SuperDoc SuperDoc) { return Convert.ToString(SuperDoc.get_UserProperty("CIDVersion")); }

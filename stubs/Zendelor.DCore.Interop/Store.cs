@@ -79,6 +79,30 @@ namespace Zendelor.DCore.Interop
             return DateTime.UtcNow.ToString("yyyyMMddHHmmssfff") + "_" + System.Diagnostics.Process.GetCurrentProcess().Id + "_" + Interlocked.Increment(ref counter);
         }
 
+        /// <summary>The next document number of a root (the engine's object ids are numbers), counted in the file NextDocId below it.</summary>
+        public static int NewDocId(Profile p)
+        {
+            if (p == null) return Interlocked.Increment(ref counter);
+            string f = System.IO.Path.Combine(p.Root, "NextDocId"), lk = f + ".lock";
+            for (int i = 0; ; i++)
+            {
+                try { new FileStream(lk, FileMode.CreateNew).Dispose(); }
+                catch (IOException)
+                {
+                    if (i > 500 || File.GetLastWriteTimeUtc(lk) < DateTime.UtcNow.AddSeconds(-10)) { try { File.Delete(lk); } catch (IOException) { } }
+                    Thread.Sleep(10);
+                    continue;
+                }
+                try
+                {
+                    int n = (File.Exists(f) ? int.Parse(File.ReadAllText(f).Trim()) : 0) + 1;
+                    File.WriteAllText(f, n.ToString());
+                    return n;
+                }
+                finally { File.Delete(lk); }
+            }
+        }
+
         /// <summary>Writes a file so that readers in other processes never see half of it.</summary>
         public static void WriteAtomic(string path, string text)
         {

@@ -115,6 +115,7 @@ namespace Zendelor.DRID.Interop
         }
     }
 
+    [System.ComponentModel.TypeDescriptionProvider(typeof(ComClassNameProvider))]
     public class Region : IRegion
     {
         private readonly StringDictionary attributes = new StringDictionary();
@@ -269,7 +270,7 @@ namespace Zendelor.DRID.Interop
         {
             get
             {
-                if (key is string) { int i = Find((string)key); if (i < 0) throw new ArgumentException("Region not found: " + key); return items[i]; }
+                if (key is string) { int i = Find((string)key); return i < 0 ? null : items[i]; } // an unknown name gives null
                 return items[Convert.ToInt32(key)];
             }
         }

@@ -52,12 +52,13 @@ namespace Zendelor.WOM.Interop
             return null;
         }
 
-        /// <summary>An Attribute of Server.xml (Name, Key = the arguments joined by '|'); the licence key repository answers no licence.</summary>
+        /// <summary>An Attribute of Server.xml (Name, Key = the arguments joined by '|'); the licence key repository answers a licence that grants nothing (an empty key graph).</summary>
         public object GetApplicationAttribute(int ConnectionId, string Name, object Arguments)
         {
             var args = Arguments as global::System.Collections.IEnumerable;
             string key = Arguments == null ? "" : Arguments is string ? (string)Arguments : string.Join("|", args.Cast<object>().Select(Convert.ToString));
-            if (string.Equals(Name, "CollPropValue", StringComparison.OrdinalIgnoreCase) && key.StartsWith("LB", StringComparison.OrdinalIgnoreCase)) return null;
+            if (string.Equals(Name, "CollPropValue", StringComparison.OrdinalIgnoreCase) && key.StartsWith("LB", StringComparison.OrdinalIgnoreCase))
+                return Convert.ToBase64String(new Zendelor.LibDGraph2.Interop.DGraphClass().SaveToBinaryBuffer());
             var a = Server.Elements("Attribute").FirstOrDefault(e => (string)e.Attribute("Name") == Name && ((string)e.Attribute("Key") ?? "") == key);
             return a == null ? null : WomValue.FromXml(a);
         }
@@ -230,7 +231,9 @@ namespace Zendelor.WOM.Interop
                 try
                 {
                     var t = XElement.Load(f);
-                    int id = t.Elements("Row").Select(e => (int)e.Attribute("Id")).DefaultIfEmpty(0).Max() + 1;
+                    // ids are never reused: the table keeps the last one given (LastId)
+                    int id = Math.Max((int?)t.Attribute("LastId") ?? 0, t.Elements("Row").Select(e => (int)e.Attribute("Id")).DefaultIfEmpty(0).Max()) + 1;
+                    t.SetAttributeValue("LastId", id);
                     var r = new XElement("Row", new XAttribute("Id", id));
                     foreach (global::System.Collections.IList p in (global::System.Collections.IEnumerable)Values) SetCell(r, Convert.ToString(p[0]), p[1]);
                     t.Add(r);

@@ -29,7 +29,10 @@ namespace BRAROZO.X4D.FSController.Tests
             Directory.CreateDirectory(Path.Combine(Queues, "QConsole"));
             Directory.CreateDirectory(Path.Combine(root, "Config"));
             File.WriteAllText(Path.Combine(root, "Config", "Config.xml"),
-                "<Config><DocLevels Count='4'><Level Index='3' Name='Batch'><Property Name='VerifyComment' MaxSize='255' /></Level></DocLevels></Config>");
+                "<Config><DocLevels Count='4'><Level Index='3' Name='Batch'><Property Name='VerifyComment' MaxSize='255' /><Property Name='BatchId' MaxSize='40' /></Level>" +
+                "<Level Index='2'><Property Name='SourceId' /><Property Name='SplitTag' /><Property Name='SplitOut' VarType='11' /><Property Name='TargetId' VarType='3' /></Level>" +
+                "<Level Index='1'><Property Name='SourceId' /><Property Name='SplitTag' /><Property Name='SplitOut' VarType='11' /></Level>" +
+                "<Level Index='0'><Property Name='FScanImage' VarType='8209' /></Level></DocLevels></Config>");
             Profile(@"FSController\FSController", "QWFC");
             Profile(@"Import\Test", "");
             Profile(@"Analyze\Test", "QAnalyze");
@@ -169,6 +172,65 @@ namespace BRAROZO.X4D.FSController.Tests
             Assert.Equal(new[] { "B", "A", "" }, tags);
         }
 
+        [Fact] // job: cutting batches by split tags, the FS connector's batch files rewritten as graphs
+        public void ProjectMarkedToSplitOut_IsCutIntoANewBatchWithItsPages()
+        {
+            Workflow(r =>
+            {
+                r.CreateChild("WFTABLE");
+                r.CreateChild("BATCH_SPLITTING").CreateChild("BATCH_ID_RULE").SetValueString("$(BatchId)_cut");
+            });
+            Controller import = Connected(@"Import\Test");
+            SuperDoc batch = import.CreateSuperDoc();
+            batch["BatchId"] = "B7";
+            SuperDoc stay = batch.CreateChild(), cut = batch.CreateChild();
+            stay.CreateChild().CreateChild();
+            cut["SplitOut"] = true;
+            cut["SplitTag"] = "A";
+            cut.CreateChild().CreateChild()["FScanImage"] = new byte[] { 1, 2, 3 };
+            import.SendJob("QWFC", batch, 100);
+            FSController service = Start();
+            try
+            {
+                Assert.True(WaitFor(() => Directory.GetFiles(Path.Combine(Queues, "QConsole"), "*.xml").Length == 2));
+            }
+            finally
+            {
+                service.StopService();
+            }
+            Controller console = Connected(@"Analyze\Test");
+            SuperDoc source = console.GetSuperDoc(3, batch.Id, false), made = null;
+            foreach (string id in (object[])console.GetSuperDocList(3))
+                if (id != batch.Id) made = console.GetSuperDoc(3, id, false);
+            Assert.Equal(1, source.Children.Count);
+            Assert.Equal(stay.Id, source.Children[0].Id);
+            Assert.Equal("B7_cut", made["BatchId"]);
+            Assert.Equal(new byte[] { 1, 2, 3 }, made.Children[0].Children[0].Children[0]["FScanImage"]);
+            Assert.False((bool)made.Children[0]["SplitOut"]);
+        }
+
+        [Fact] // job: the workflow reloads when a CID is saved through the runtime (the file the profile's CIDFile names)
+        public void CidSavedThroughTheRuntime_ReloadsTheWorkflow()
+        {
+            Workflow(r => Add(Add(r.CreateChild("WFTABLE"), "RULE", "DocState", "*", "Queue", "*", "Result", "100"), "ACTION", "Type", "sendjob", "Queue", "QAnalyze", "Command", "1"));
+            FSController service = Start();
+            try
+            {
+                Thread.Sleep(2000);
+                Workflow(r => Add(Add(r.CreateChild("WFTABLE"), "RULE", "DocState", "*", "Queue", "*", "Result", "100"), "ACTION", "Type", "sendjob", "Queue", "QAnalyze", "Command", "2"));
+                Thread.Sleep(3000);
+                Controller import = Connected(@"Import\Test");
+                import.SendJob("QWFC", import.CreateSuperDoc(), 100);
+                Controller analyze = Connected(@"Analyze\Test");
+                Assert.True(WaitFor(() => analyze.GetJob()));
+                Assert.Equal(2, analyze.CurrentJob.Command);
+            }
+            finally
+            {
+                service.StopService();
+            }
+        }
+
         [Fact]
         public void ComponentFromItsRegistryEntry_IsStartedOnceAndKeptRunning()
         {
@@ -246,6 +308,29 @@ namespace BRAROZO.X4D.FSController.Tests
             {
                 Assert.Equal(7, k.GetValue("LicenseMode"));
             }
+        }
+
+        [Fact] // web mode with a key file: the licence file the runtime is given (LicenseMode 7) is refused at Connect, as every licence
+        public void WebModeWithAnEmptyIpsKeyFile_IsRefusedAtConnect()
+        {
+            string ips = Path.Combine(root, "IPS");
+            Directory.CreateDirectory(Path.Combine(ips, "cfg"));
+            File.WriteAllText(Path.Combine(ips, "cfg", "ipsfs.key"), "");
+            using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\I.R.I.S.\BRAROZOPowerscan 10"))
+            {
+                k.SetValue("X4D", ips);
+            }
+            string error = Path.Combine(ips, "cfg", "ipsfs.error");
+            FSController service = Start();
+            try
+            {
+                Assert.True(WaitFor(() => File.Exists(error)));
+            }
+            finally
+            {
+                service.StopService();
+            }
+            Assert.Contains("grants no licence", File.ReadAllText(error));
         }
     }
 }

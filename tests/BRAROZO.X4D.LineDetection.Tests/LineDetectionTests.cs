@@ -47,6 +47,8 @@ public class LineDetectionTests
             Assert.Equal(found[0].AnchorPointType, back[0].AnchorPointType);
             Assert.Equal(found[0].HorizontalLine.X, back[0].HorizontalLine.X);
             Assert.Equal(found[0].VerticalLine.Height, back[0].VerticalLine.Height);
+            Assert.NotEqual(0D, found[0].ReferencePoint.X);
+            Assert.Equal(found[0].ReferencePoint, back[0].ReferencePoint);
         }
     }
 }

@@ -32,12 +32,23 @@ public class CoreFixture : IDisposable
         c.Config.SetLocalConfigData(cfg.SaveToBinaryBuffer());
 
         // The project: document class Invoice, whose one verify group shows the field Vendor.
+        // The field rules: Vendor must be given and start with a capital letter.
         var cid = new Zendelor.DCID.Interop.CIDClass();
-        cid.RegionTemplates.Create("Vendor", Zendelor.DCID.Interop.ERegionType.ciWord);
+        var vendor = cid.RegionTemplates.Create("Vendor", Zendelor.DCID.Interop.ERegionType.ciWord).ValidationScheme;
+        vendor.AllowEmpty = false;
+        vendor.Format = "[A-Z][A-Za-z ]*";
         var groups = cid.Documents.Create("Invoice", "").VerifyParameter.Groups;
         var group = groups[groups.Create("Main", -1)];
         group.FormatString = "Vendor";
         group.Fields.Create("Vendor", "Vendor");
+        // A second document class, Receipt, whose one region is Total.
+        cid.RegionTemplates.Create("Total", Zendelor.DCID.Interop.ERegionType.ciWord);
+        var receipt = cid.Documents.Create("Receipt", "");
+        receipt.Regions.Create("Total", "Total");
+        groups = receipt.VerifyParameter.Groups;
+        group = groups[groups.Create("Main", -1)];
+        group.FormatString = "Total";
+        group.Fields.Create("Total", "Total");
         c.Config.CID = cid;
         c.Disconnect();
 
@@ -141,7 +152,7 @@ public class CoreTests : IClassFixture<CoreFixture>
     /// A connected worker with a job of one document and one page loaded, as GetJob leaves it once its licence check
     /// has passed: the stand-in grants no licence, so the test does GetJob's steps before and after the check itself.
     /// </summary>
-    Program BehindLicenceCheck(out Zendelor.DCore.Interop.SuperDoc doc, out Zendelor.DCore.Interop.SuperDoc page, bool recognised = false)
+    Program BehindLicenceCheck(out Zendelor.DCore.Interop.SuperDoc doc, out Zendelor.DCore.Interop.SuperDoc page, bool recognised = false, Action<Zendelor.DCore.Interop.SuperDoc> more = null)
     {
         var c = new Zendelor.DCore.Interop.ControllerClass();
         c.Attach(CoreFixture.Profile);
@@ -163,6 +174,7 @@ public class CoreTests : IClassFixture<CoreFixture>
             text.AddWord(0, text.AddReco(text.AddPage(40, 20, 300, 300), "FreeText"), "Acme", 0, 2, 2, 18, 10);
             page.set_UserProperty("FFreeText", text.WriteBinaryBuffer());
         }
+        if (more != null) more(doc.Parent);
         c.SendJob("QVerify", batch, 0);
         c.Disconnect();
 
@@ -239,6 +251,66 @@ public class CoreTests : IClassFixture<CoreFixture>
         Assert.Equal("Zeta AG", ((XmlElement)rows[0].SelectSingleNode("Column[@Name='Name']")).GetAttribute("Value"));
         var picked = Xml(p.InvokeMethod("SelectDBRow?RowId=" + ((XmlElement)rows[0]).GetAttribute("id")));
         Assert.Equal("Zeta AG", Attr(picked, "/Root/Fields/Field[@name='Vendor']", "text"));
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 14 (behind the licence check): merge the following documents into the first, up to a page that splits its document
+    public void UnitModeMergeDocumentsUntilPage()
+    {
+        Zendelor.DCore.Interop.SuperDoc doc, page, second = null, third = null;
+        var p = BehindLicenceCheck(out doc, out page, false, folder =>
+        {
+            second = folder.CreateChild(); second.CreateChild(); second.CreateChild();
+            third = folder.CreateChild(); third.CreateChild();
+        });
+        var tree = Xml(p.InvokeMethod("MergeDocumentsUntilPage?BeginDocId=" + doc.Id + "&EndPageId=" + second.Children[0].Id));
+        Assert.Equal(2, tree.SelectNodes("//SuperDoc[@Id='" + doc.Id + "']/SuperDoc").Count);
+        Assert.Null(tree.SelectSingleNode("//SuperDoc[@Id='" + second.Id + "']"));
+        Assert.Equal(1, tree.SelectNodes("//SuperDoc[@Id='" + third.Id + "']/SuperDoc").Count);
+        Assert.Equal(4, tree.SelectNodes("//SuperDoc[@Id='" + doc.Parent.Id + "']/SuperDoc/SuperDoc").Count);
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 13 (behind the licence check): a document given another class gets that class's fields
+    public void ReclassifyDocument()
+    {
+        BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
+        var p = OpenRecognisedDocument(out vc);
+        string id = vc.CurrentDocument.SuperDoc.Id;
+        var r = Xml(p.InvokeMethod("SetDocumentClass?Name=Receipt&DocId=" + id));
+        Assert.NotNull(r.SelectSingleNode("//Field[@name='Total']"));
+        Assert.Equal("Receipt", vc.CurrentDocument.Result.Name);
+        Assert.NotNull(vc.CurrentDocument.Result.Regions["Total"]);
+        p.InvokeMethod("Disconnect");
+    }
+
+    [Fact] // job 9 (behind the licence check): the next field that breaks its rule, past the fields that keep theirs
+    public void NextErroneousField()
+    {
+        Zendelor.DCore.Interop.SuperDoc doc, page, empty = null;
+        Zendelor.DRID.Interop.IField wrongFormat = null, valid = null;
+        var c = new Zendelor.DCore.Interop.ControllerClass();
+        c.Attach(CoreFixture.Profile);
+        Func<Zendelor.DCore.Interop.SuperDoc, string, Zendelor.DRID.Interop.IField> invoice = (folder, vendor) =>
+        {
+            // a recognised and validated Invoice document of one page
+            var d = folder.CreateChild(); d.CreateChild();
+            var rid = new Zendelor.DRID.Interop.RIDClass { Name = "Invoice" };
+            var f = (Zendelor.DRID.Interop.IField)rid.Regions.Create("Vendor", Zendelor.DRID.Interop.ERegionType.riField);
+            f.Value.Text = vendor;
+            d.ClassData.Result = rid;
+            c.Validator.SetResult(rid);
+            c.Validator.EvaluateResult(true);
+            if (vendor == "") empty = d;
+            return f;
+        };
+        var p = BehindLicenceCheck(out doc, out page, true, folder => { valid = invoice(folder, "Zeta AG"); invoice(folder, ""); wrongFormat = invoice(folder, "acme"); });
+        Assert.Equal(Zendelor.DRID.Interop.EError.riNoError, (Zendelor.DRID.Interop.EError)valid.ErrorState);
+        Assert.Equal(Zendelor.DRID.Interop.EError.riFormatFailed, (Zendelor.DRID.Interop.EError)wrongFormat.ErrorState);
+        Assert.Equal("OK", Attr(Xml(p.InvokeMethod("SetCurrentDocument?DocId=" + doc.Id)), "/Root/Status", "value"));
+        var next = Xml(p.InvokeMethod("GetNextErroneousField"));
+        Assert.Equal(empty.Id, Attr(next, "/Root/Field", "DocId"));
+        Assert.Equal("Vendor", Attr(next, "/Root/Field", "FieldName"));
         p.InvokeMethod("Disconnect");
     }
 

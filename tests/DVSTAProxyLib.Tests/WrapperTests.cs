@@ -19,6 +19,7 @@ public class WrapperTests
         var names = new List<string>();
         foreach (Region r in rid.Regions) names.Add(r.Name);
         Assert.Equal(new[] { "Total", "Date" }, names);
+        Assert.Null(rid.Regions["Missing"]); // an unknown name gives null
     }
 
     [Fact]

@@ -65,6 +65,21 @@ public class WomProviderTests : IDisposable
         Assert.Throws<ArgumentException>(() => Open("WOM", "Nowhere"));
     }
 
+    [Fact] // a removed object's data rows stay behind, so the id of its root row must not come back for the next object
+    public void ObjectStoredAfterTheNewestWasPurgedKeepsOnlyItsOwnItems()
+    {
+        WomServer.Prepare(_root);
+        using (IStorageManager sm = Open("WOM", "Main"))
+        {
+            Store(sm, "old", "first");
+            sm.PurgeProject("old");
+            Store(sm, "new", "second");
+            object id = sm.OpenProject("new");
+            Assert.Equal("second", sm.GetItemDataAsObject(id, "a::b"));
+            sm.CloseProject(id);
+        }
+    }
+
     [Fact]
     public void ObjectClosedWithoutHeaderIsDropped()
     {

@@ -64,6 +64,28 @@ public class StorageTests
             Utils.GetAddInTemplatePath("T", EAddInLanguage.VB, EAddInType.Import));
     }
 
+    [Fact] // a built add-in in <dir>/<type>/<name>/<name>/bin counts with its size
+    public void DeployInfoMeasuresTheBuiltAddIn()
+    {
+        var dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        var cid = (CID)new CIDClass();
+        var dg = new Zendelor.LibDGraph2.Interop.DGraph();
+        new AddInEntry(EAddInType.DataScript, "Inv").SaveToCustomNode(dg.CreateChild("AddIns"));
+        cid.BaseConfiguration.set_CustomNode("VSTA", dg);
+        var sm = new StorageManagerSimple { AddInDirectory = dir };
+        sm.SetCID(cid);
+        string dll = Path.Combine(Path.GetDirectoryName(Utils.GetDeployAssemblyPath(dir, EAddInType.DataScript, "Inv")), "Inv", "bin", "X4DInvAddIn.dll");
+        Directory.CreateDirectory(Path.GetDirectoryName(dll));
+        File.WriteAllBytes(dll, new byte[123]);
+        try
+        {
+            var info = sm.GetDeployInfo()[0];
+            Assert.Equal(dll, info.AssemblySourcePath);
+            Assert.Equal(123, info.AssemblySize);
+        }
+        finally { Directory.Delete(dir, true); }
+    }
+
     [Fact]
     public void StoreWithoutCidThrows()
     {

@@ -44,6 +44,19 @@ public class ProjectRoundTripTests : IDisposable
         }
     }
 
+    [Fact] // the version comes from the project file's name alone, also below a folder whose name holds '.' and '_'
+    public void ProjectInfoReadsTheVersionOfANewProject()
+    {
+        string root = Path.Combine(_root, "v1.2_data");
+        Directory.CreateDirectory(root);
+        using (CController ctl = new CController())
+        {
+            ctl.CreateProject("Sample", root, ProjectType.Server, "none");
+            IVersion v = ctl.GetProjectInfo(Path.Combine(root, "Sample")).Version;
+            Assert.Equal(new[] { 0, 0, 1 }, new[] { v.Major, v.Minor, v.Revision });
+        }
+    }
+
     [Fact]
     public void ObjectItemWrittenThroughXfsIsReadBack()
     {

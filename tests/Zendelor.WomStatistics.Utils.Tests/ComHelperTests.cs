@@ -155,10 +155,10 @@ public class ComHelperTests : IDisposable
     }
 
     [Fact]
-    public void LicenceCheckWithoutLicenceSectionFollowsTheHelpersRule()
+    public void LicenceThatGrantsNothingDisablesStatistics()
     {
         Table("ClientParameters", new XElement("Row", new XAttribute("Id", 1), Cell("ClientId", "int", 1), Cell("Name", "string", ".LicenseMapping"), Cell("Value", "string", "Lic1")));
-        // The stand-in's licence repository holds no licence; with no licence section the helper lets statistics run.
-        Assert.True(new Helper().IsStatisticsEnabledByLicense(1, 1));
+        // The stand-in's licence repository answers a licence without the key ProductionDB, so statistics stay off.
+        Assert.False(new Helper().IsStatisticsEnabledByLicense(1, 1));
     }
 }

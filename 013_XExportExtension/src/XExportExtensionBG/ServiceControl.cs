@@ -1518,7 +1518,7 @@ namespace XExportExtensionBG {
                         // adds XMP metadata plus an sRGB output intent.
                         if (m_PDFA == false) {
                             //http://www.adobe.com/support/techguides/acrobatsdk/imagingandcolor/jpeg2000/index.html
-                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Producer = "XPdfWriter";
+                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Elements.SetString("/Producer", "XPdfWriter");
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Creator = "XPdfWriter";
                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Keywords = "";
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.JPEGQuality = m_jpegqual;
@@ -1532,7 +1532,7 @@ namespace XExportExtensionBG {
                             }
                         } else {
 
-                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Producer = "EvvaTro " + string.Format("{0}", System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString());
+                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Elements.SetString("/Producer", "EvvaTro " + string.Format("{0}", System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString()));
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Creator = "EvvaTro";
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.JPEGQuality = m_jpegqual;
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.UseJBIG2 = false;
@@ -1804,10 +1804,10 @@ namespace XExportExtensionBG {
                             // whose width reaches the box width. If nothing reaches it, fnt stays
                             // at 72. If even size 4 is too wide, the result is 3.
                             for (int fsize = 4; fsize <= 72; fsize += 2) {
-                                fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", (double)fsize, PdfSharp.Drawing.XFontStyle.Regular, opt);
+                                fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", (double)fsize, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
                                 tstrsz = xgfx.MeasureString(value, fnt);
                                 if (tstrsz.Width >= ((right - left) * xd)) {
-                                    fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize - 1, PdfSharp.Drawing.XFontStyle.Regular, opt);
+                                    fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize - 1, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
                                     break;
                                 }
                             }
@@ -1827,10 +1827,10 @@ namespace XExportExtensionBG {
                             opt = new PdfSharp.Drawing.XPdfFontOptions(PdfSharp.Pdf.PdfFontEncoding.Unicode, PdfSharp.Pdf.PdfFontEmbedding.Default);
                         }
                         for (int fsize = 4; fsize <= 72; fsize += 2) {
-                            fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", (double)fsize, PdfSharp.Drawing.XFontStyle.Regular, opt);
+                            fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", (double)fsize, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
                             tstrsz = xgfx.MeasureString(value, fnt);
                             if (tstrsz.Width >= 100) {
-                                fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize - 1, PdfSharp.Drawing.XFontStyle.Regular, opt);
+                                fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize - 1, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
                                 break;
                             }
                         }

@@ -23,6 +23,12 @@ namespace Zendelor.AddIn.AddInManager
         /// <summary>
         /// Export Add-In
         /// </summary>
-        Export = 5
+        Export = 5,
+        // spellings of the IDE plug-in (004): the data-script add-in is the client's page add-in
+        Client = DataScript,
+        e_Page = DataScript,
+        ImportAddIn = Import,
+        VerifyAddIn = Verify,
+        ExportAddIn = Export
     }
 }

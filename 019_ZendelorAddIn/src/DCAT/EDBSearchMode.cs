@@ -36,6 +36,9 @@ namespace Zendelor.AddIn.DCAT
         /// <summary>
         /// WordWise mode, search terms are separated by the default delimiter
         /// </summary>
-        WordWise = 0x10
+        WordWise = 0x10,
+        // 035's spellings
+        EDBSearchIdentity = Exact, DBSearchEXACT_ABS = Exact, EXACT_MATCH = Exact, ExactMatch = Exact, eExact = Exact, emSME_FullMatch = Exact,
+        DBContains = Globbing, cDBContains = Globbing, ede_EndsWithLinks = Globbing, ede_MatchCaseFree = NoCase, DBOr = Fuzzy,
     }
 }

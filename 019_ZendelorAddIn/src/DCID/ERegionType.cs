@@ -21,5 +21,11 @@ namespace Zendelor.AddIn.DCID
 		ciMark = 9,
 		ciCustomRegion = 10,
 		ciDecimal = 11,
+		// 035's spellings
+		Amount = ciAmount, ERegionType_Amount = ciAmount, RTYPE_MONEY = ciAmount, eAmountField = ciAmount,
+		ERegionDate = ciDate, RTYPE_IDATE = ciDate, RT_DATE = ciDate,
+		ERegionType_Numeric = ciDecimal, RTYPE_DECIMAL = ciDecimal, RT_NUMBER = ciDecimal, eNumberField = ciDecimal, eRT_Number = ciDecimal,
+		RTYPE_STRING = ciWord, ftString = ciWord, e_rt_Text = ciWord,
+		EField = ciCustomRegion, Field = ciCustomRegion, REGION_TYPE_POSTCODE = ciCustomRegion, REGION_TYPE_ZIPCODE = ciCustomRegion, ERid = ciPage, rtLocal = ciBlock,
 	}
 }

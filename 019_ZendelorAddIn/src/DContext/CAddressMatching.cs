@@ -1,6 +1,5 @@
 using System;
 using System.Runtime.InteropServices;
-using Zendelor.DContextEngine;
 
 namespace Zendelor.AddIn.DContext
 {

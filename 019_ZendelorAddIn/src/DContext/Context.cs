@@ -5,6 +5,8 @@ using Microsoft.VisualStudio.Tools.Applications.Runtime;
 using Zendelor.AddIn.DCID;
 using Zendelor.AddIn.DRID;
 using Zendelor.AddIn.DCore;
+using ERegionType = Zendelor.AddIn.DCID.ERegionType;
+using Rect = Zendelor.AddIn.DRID.Rect;
 
 namespace Zendelor.AddIn.DContext
 {
@@ -175,7 +177,8 @@ namespace Zendelor.AddIn.DContext
 		{
 			Deactivated = -1,
 			Normal = 0,
-			SelectCreditorByTaxId = 1
+			SelectCreditorByTaxId = 1,
+			CREDITORSEARCH_On = Normal, // 035's spelling
 		}
 		public ECreditorSearchMode CreditorSearchMode
 		{
@@ -188,7 +191,8 @@ namespace Zendelor.AddIn.DContext
 		public enum EMode
 		{
 			Deactivated = -1,
-			Normal = 0
+			Normal = 0,
+			MODE_Off = Deactivated, ebmModeString = Normal, // 035's spellings
 		}
 		public EMode AddressSearchMode
 		{
@@ -250,7 +254,8 @@ namespace Zendelor.AddIn.DContext
 		{
 			 Raw = 0,
 			 RoundToTwoDigits = 1,
-			 AdjustPricingUnit = 2
+			 AdjustPricingUnit = 2,
+			 POSPRICE_OutputSinglePrices = AdjustPricingUnit, POSPRICE_OutputBothPrices = Raw, // 035's spellings
 		}
 		public EPosPriceOutputMode PosPriceOutputMode
 		{
@@ -378,7 +383,8 @@ namespace Zendelor.AddIn.DContext
 		{
 			UnchangedText = 0,
 			SegmentedText = 1,
-			EnhanceText = 2
+			EnhanceText = 2,
+			eTextEnhanceModeOff = UnchangedText, // 035's spelling
 		}
 		public ETextEnhanceMode TextEnhanceMode
 		{
@@ -423,22 +429,22 @@ namespace Zendelor.AddIn.DContext
 		{
 			// The engine call receives the derived COM object of the RID rather than its base
 			// object. The enum is cast by value, so both enums must keep the same numbering.
-			return this.m_InternalCOMObject.ReloadTrainedFieldsExt( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.ETrainingReloadMode)ReloadMode );
+			return this.m_InternalCOMObject.ReloadTrainedFieldsExt( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.Context.ETrainingReloadMode)ReloadMode );
 		}
 		
 		public bool ReloadTrainedFields(SuperDoc SuperDoc , RID result , ETrainingReloadMode ReloadMode )
 		{
-			return this.m_InternalCOMObject.ReloadTrainedFields( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.ETrainingReloadMode)ReloadMode );
+			return this.m_InternalCOMObject.ReloadTrainedFields( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.Context.ETrainingReloadMode)ReloadMode );
 		}
 		
 		public string CheckIfReloadFieldsAvailableExt(SuperDoc SuperDoc , RID result , ETrainingReloadMode ReloadMode )
 		{
-			return this.m_InternalCOMObject.CheckIfReloadFieldsAvailableExt( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.ETrainingReloadMode)ReloadMode );
+			return this.m_InternalCOMObject.CheckIfReloadFieldsAvailableExt( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.Context.ETrainingReloadMode)ReloadMode );
 		}
 		
 		public bool CheckIfReloadFieldsAvailable(SuperDoc SuperDoc , RID result , ETrainingReloadMode ReloadMode )
 		{
-			return this.m_InternalCOMObject.CheckIfReloadFieldsAvailable( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.ETrainingReloadMode)ReloadMode );
+			return this.m_InternalCOMObject.CheckIfReloadFieldsAvailable( SuperDoc==null ? null : SuperDoc.m_InternalCOMObject , result==null ? null : result.m_InternalDerivedCOMObject , (DContextEngine.Context.ETrainingReloadMode)ReloadMode );
 		}
 		
 		public bool CompletePageResult(SuperDoc superdoc, RID PageResult)
@@ -687,7 +693,10 @@ namespace Zendelor.AddIn.DContext
 		    /// </summary>
 		    Today = 1,
 		    SinceBatchCreation = 2,
-		    SinceLastVerify = 3
+		    SinceLastVerify = 3,
+		    // 035's spellings
+		    TrainingMode_All = All, TrainingMode_Today = Today, TrainingMode_SinceBatch = SinceBatchCreation, TrainingMode_LastVerifyRun = SinceLastVerify,
+		    TrainingReloadMode_CompleteDay = Today, TrainingReloadMode_SinceLastStatistic = SinceBatchCreation, TrainingReloadMode_SinceLastVerify = SinceLastVerify, e_trm_RespectRecogAreas = All,
 		}	
 		
 		

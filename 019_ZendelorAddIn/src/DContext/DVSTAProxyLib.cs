@@ -1491,7 +1491,7 @@ namespace Zendelor.AddIn.DContext
     /// property that can be set; every other value is read live from the engine item on each
     /// access.
     /// </summary>
-    internal class RecoItem : Zendelor.AddIn.DRID.IRecoItem
+    internal class RecoItem : IRecoItem
     {
         internal DContextEngine.Finders.IRecoItem m_InternalCOMObject;
         public RecoItem(DContextEngine.Finders.IRecoItem recoItem)
@@ -1522,7 +1522,7 @@ namespace Zendelor.AddIn.DContext
         /// The engine item is copied first and then wrapped, so the copy does not share state with
         /// this item.
         /// </summary>
-        public Zendelor.AddIn.DRID.IRecoItem Clone()
+        public IRecoItem Clone()
         {
             return new RecoItem(this.m_InternalCOMObject.Clone());                    
         }

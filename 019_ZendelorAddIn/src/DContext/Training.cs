@@ -120,7 +120,7 @@ namespace Zendelor.AddIn.DContext
         /// <param name="ReloadMode">Der Modus (<see cref="ETrainingReloadMode">ETrainingReloadMode</see>)</param>
         public static string ReloadTrainings(Zendelor.AddIn.DCore.SuperDoc DocSuperDoc, Zendelor.AddIn.DRID.RID Result, string TrainingAnchor, Context.ETrainingReloadMode ReloadMode)
         {
-            return DContextEngine.Training.ReloadTrainings(DocSuperDoc == null ? null : DocSuperDoc.m_InternalCOMObject, Result == null ? null : Result.m_InternalDerivedCOMObject, TrainingAnchor, ReloadMode);
+            return DContextEngine.Training.ReloadTrainings(DocSuperDoc == null ? null : DocSuperDoc.m_InternalCOMObject, Result == null ? null : Result.m_InternalDerivedCOMObject, TrainingAnchor, (DContextEngine.Context.ETrainingReloadMode)ReloadMode);
         }
 
         /// <summary>
@@ -159,7 +159,7 @@ namespace Zendelor.AddIn.DContext
         /// <param name="Alignment">Ein bestimmter Ausrichtungsparameter (<see cref="Alignments">Alignments</see>)</param>
         public static string TrainField(bool bregexp, String RelativeField, Context.Alignments Alignment)
         {
-            return DContextEngine.Training.TrainField(bregexp, RelativeField, Alignment);
+            return DContextEngine.Training.TrainField(bregexp, RelativeField, (DContextEngine.Alignments)Alignment);
         }
 
         /// <summary>
@@ -188,7 +188,7 @@ namespace Zendelor.AddIn.DContext
         {
             // Achtung: Der Polymorphismus kann hier nicht verwendet werden, da die Funktion TrainField beim COM-Server
             // mehrere Varianten hat, die sich dann nur im letzten Parameter unterscheiden.
-            return DContextEngine.Training.TrainField(field == null ? null : field.m_InternalDerivedCOMObject, bregexp, RelativeField, SheetSuperDoc == null ? null : SheetSuperDoc.m_InternalCOMObject, Alignment);
+            return DContextEngine.Training.TrainField(field == null ? null : field.m_InternalDerivedCOMObject, bregexp, RelativeField, SheetSuperDoc == null ? null : SheetSuperDoc.m_InternalCOMObject, (DContextEngine.Alignments)Alignment);
         }
 
         /// <summary>
@@ -201,7 +201,7 @@ namespace Zendelor.AddIn.DContext
         /// <param name="reloadMode">Der jeweilige Wert aus der Enum definiert den Modus bzw. die Art der Kontext-Suche.</param>
         public static String CheckIfReloadFieldsAvailableExt(SuperDoc superDoc, RID result, Context.ETrainingReloadMode reloadMode)
         {
-            return DContextEngine.Training.CheckIfReloadFieldsAvailableExt(superDoc == null ? null : superDoc.m_InternalCOMObject, result == null ? null : result.m_InternalDerivedCOMObject, reloadMode);
+            return DContextEngine.Training.CheckIfReloadFieldsAvailableExt(superDoc == null ? null : superDoc.m_InternalCOMObject, result == null ? null : result.m_InternalDerivedCOMObject, (DContextEngine.Context.ETrainingReloadMode)reloadMode);
         }
 
         #endregion

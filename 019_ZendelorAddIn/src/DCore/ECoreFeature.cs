@@ -43,6 +43,8 @@ namespace Zendelor.AddIn.DCore
         crFeatureStatistics = 12,
 
         // Support for private-queues
-        crFeaturePrivateQueues = 13
+        crFeaturePrivateQueues = 13,
+        // 035's spellings
+        Decimal = crFeatureDecimalField,
     }
 }

@@ -15,5 +15,9 @@ namespace Zendelor.AddIn.DCore
 		crStateApprovedByUser = 4,
 		crStateApproved = 5,
 		crStateDeleted = 6,
+		// spellings of the export writers (039)
+		Deleted = crStateDeleted, edsDeleted = crStateDeleted, dsDeleted = crStateDeleted, csDocDeleted = crStateDeleted,
+		// 035's spellings
+		eDocStateChecked = crStateValidated, eDocStateReported = crStateApproved, eDocStateDeleted = crStateDeleted, e_ds_Deleted = crStateDeleted, sDeleted = crStateDeleted,
 	}
 }

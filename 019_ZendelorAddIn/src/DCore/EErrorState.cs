@@ -22,5 +22,7 @@ namespace Zendelor.AddIn.DCore
 		crUserMustApprove = 11,
 		crRescan = 12,
 		crCut = 13,
+		// 035's spelling
+		esStapling = crCut,
 	}
 }

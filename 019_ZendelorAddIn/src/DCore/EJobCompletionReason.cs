@@ -10,5 +10,7 @@ namespace Zendelor.AddIn.DCore
 		/// </summary>
 		crcrNormal = 0,
 		crcrConfigurationError = 1,
+		// 035's spellings
+		eJobCompletionReasonOK = crcrNormal,
 	}
 }

@@ -22,5 +22,8 @@ namespace Zendelor.AddIn.DCore
 		/// Nine sources, each a distinct power of two up to 256.
 		/// </summary>
 		crMsgSrcSuperDoc = 256,
+		csLogMsgSrc_AddIn = crMsgSrcComponent, // the export writers' spelling (039),
+		// 035's spellings
+		LMS_ADDIN = crMsgSrcComponent, MsgSourceCOM = crMsgSrcComponent, erLMSAddIn = crMsgSrcComponent, eBooster = crMsgSrcScript, eScript2 = crMsgSrcScript, e_CI_RULE = crMsgSrcScript, logSuperDoc = crMsgSrcSuperDoc,
 	}
 }

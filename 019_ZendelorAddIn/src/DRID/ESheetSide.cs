@@ -10,5 +10,7 @@ namespace Zendelor.AddIn.DRID
 		/// </summary>
 		riFrontSide = 0,
 		riBackSide = 1,
+		// 035's spellings
+		eUndefined = riFrontSide, eSheetSideFront = riFrontSide, Sheet_Front = riFrontSide, eSS_None = riFrontSide, SS_FRONTPAGE = riFrontSide, SIDE_UNKNOWN = riFrontSide,
 	}
 }

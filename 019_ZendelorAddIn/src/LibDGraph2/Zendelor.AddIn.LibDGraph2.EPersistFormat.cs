@@ -13,5 +13,7 @@ namespace Zendelor.AddIn.LibDGraph2
 		pfBinary,
 		pfZipped = 256,
 		pfZippedBuffer = 512,
+		// 035's spellings
+		EPF_BINARY = pfBinary, ePFCraz = pfBinary, ePFINF = pfXML, ePFUnspecified = pfUnknown,
 	}
 }

@@ -106,5 +106,7 @@ namespace Zendelor.AddIn.Verify
 		vfKeyX = 88,
 		vfKeyY = 89,
 		vfKeyZ = 90,
+		// 035's spellings
+		None = vfKeyNone,
 	}
 }

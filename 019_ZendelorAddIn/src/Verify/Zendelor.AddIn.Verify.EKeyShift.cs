@@ -13,5 +13,7 @@ namespace Zendelor.AddIn.Verify
 		vfShift = 4,
 		vfControl = 8,
 		vfAlt = 16,
+		// 035's spellings
+		None = vfKeyShiftNone, Control = vfControl, KeyShift_CONTROL = vfControl, KeyShift_SHIFT = vfShift, KEY_SHIFT_UP = vfShift, KEY_SHIFT_DOUBLEBOX = vfAlt,
 	}
 }

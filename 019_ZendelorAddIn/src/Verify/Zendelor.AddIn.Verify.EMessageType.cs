@@ -11,5 +11,7 @@ namespace Zendelor.AddIn.Verify
 		vfWarningMessage,
 		vfInfoMessage,
 		vfEventMessage,
+		// 035's spellings
+		TEXT_WARNING = vfWarningMessage, mtError = vfErrorMessage,
 	}
 }

@@ -15,5 +15,7 @@ namespace Zendelor.AddIn.Verify
 		vfPrevDoc,
 		vfNextRow,
 		vfPrevRow,
+		// 035's spellings
+		NextField = vfNextField, NextInvalidField = vfNextField, PreviousField = vfPrevField, PreviousInvalidField = vfPrevField, NextGroup = vfNextGroup, PreviousGroup = vfPrevGroup,
 	}
 }

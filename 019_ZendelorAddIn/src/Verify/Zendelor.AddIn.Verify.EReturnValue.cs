@@ -9,5 +9,7 @@ namespace Zendelor.AddIn.Verify
 		vfCancel,
 		vfSilent,
 		vfNormal,
+		// 035's spellings
+		RET_OK = vfNormal, rYes = vfNormal, rCancel = vfCancel,
 	}
 }

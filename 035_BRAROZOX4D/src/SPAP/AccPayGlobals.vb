@@ -69,6 +69,17 @@ Namespace SPAP
 		''' </summary>
 		Friend Class Globals
 			Friend Shared SPAP As Context_AccPay = Nothing
+			' the field and database mappings are read through Globals as well
+			Friend Shared ReadOnly Property gFieldMapping As CFieldMapping_AccPay
+				Get
+					Return AccPayGlobals.gFieldMapping
+				End Get
+			End Property
+			Friend Shared ReadOnly Property gDatabaseMapping As CDatabaseMapping_AccPay
+				Get
+					Return AccPayGlobals.gDatabaseMapping
+				End Get
+			End Property
 		End Class
 
 	End Module

@@ -282,7 +282,7 @@ Namespace SPAP
         End Property
 
         <ComVisible(False)> _
-        Public Sub Connect(ByVal AppObject As Controller, ByVal ContextEngineObject As Context)
+        Public Sub Connect(ByVal AppObject As Controller, ByVal ContextEngineObject As Zendelor.AddIn.DContext.Context)
             Try
                 ' The flag is set before the Nothing check, so a call with no controller still
                 ' leaves it True.

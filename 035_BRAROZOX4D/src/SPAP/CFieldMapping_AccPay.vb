@@ -13,8 +13,6 @@ Namespace SPAP
 <ComClass(CFieldMapping_AccPay.ClassId, _
           CFieldMapping_AccPay.InterfaceId, _
           CFieldMapping_AccPay.EventsId)> _
-<Guid("A9544A4B-978E-476d-80C7-D3C0A883981E")> _
-<ClassInterface(ClassInterfaceType.None)> _
 <CLSCompliant(True)> _
 <ProgId("CFieldMapping_AccPay.CFieldMapping_AccPay")> _
 Public Class CFieldMapping_AccPay

@@ -144,7 +144,7 @@ Namespace SPAP
                 ' A non-empty allowed set wins outright: dust and replacements are then not
                 ' applied at all.
                 If m_AllowedChars <> "" Then
-                    FRes_CStr = Filter_AllowedChars(FRes_CStr, m_AllowedChars)
+                    FRes_CStr = Filter_AllowedChars(FRes_CStr, m_AllowedChars, "")
                 Else
                     FRes_CStr = Filter_DustChars(FRes_CStr, m_Dust)
                     FRes_CStr = Filter_ReplaceChars(FRes_CStr, m_Replacements)
@@ -156,7 +156,7 @@ Namespace SPAP
                 ' sub-search runs only with a booster set and a non-empty search string.
                 If Not m_XBooster Is Nothing And m_Find_CStr <> "" Then 'Es wird eine Attraktorsuche gefahren
                     Dim AttractorString As String = ""
-                    e_SearchRegExp(m_Find_CStr, FRes_CStr, AttractorString)
+                    e_SearchRegExp(m_Find_CStr, FRes_CStr, AttractorString, False, "")
                     ' If the pattern finds nothing, the filtered value is kept as it is, not
                     ' blanked.
                     If AttractorString <> "" Then FRes_CStr = AttractorString

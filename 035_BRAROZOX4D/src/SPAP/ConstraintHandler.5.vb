@@ -61,7 +61,7 @@ Partial Friend Class ConstraintHandler
         ' OrElse stops before IsEnabled is called with an empty name.
         If NetAmountFieldName = "" OrElse Not Globals.SPAP.Config.EnabledFields.IsEnabled(NetAmountFieldName) Then
             'Add In Fields that have to be checked MUST be enabled
-            Return EGeneratingConstraintReturnValue_DoNothing
+            Return EGeneratingConstraintReturnValue.DoNothing
         End If
 
 
@@ -129,9 +129,9 @@ Partial Friend Class ConstraintHandler
                 ' The US compares against debtor tax rates, and every other country against
                 ' creditor rates. ToUpper makes the country code case-insensitive.
                 If Globals.SPAP.Config.gl_Default_Country.ToUpper <> "US" Then
-                    asTaxRates = GetCreditorTaxRates(sCreditorID, sCompanyCode, "", False, False)
+                    asTaxRates = Utils.Document.GetCreditorTaxRates(sCreditorID, sCompanyCode, "", False, False)
                 Else
-                    asTaxRates = GetDebtorTaxRates(sCreditorID, sCompanyCode, False, False)
+                    asTaxRates = Utils.Document.GetDebtorTaxRates(sCreditorID, sCompanyCode, False, False)
                 End If
 
                 Dim lt As CLanguageTransformer
@@ -214,7 +214,7 @@ Partial Friend Class ConstraintHandler
 
         If Not Globals.SPAP.Config.EnabledFields.NetAmount1.isEnabled Or Not Globals.SPAP.Config.EnabledFields.GrossAmount.isEnabled Then
             'Add In Fields that have to be checked MUST be enabled
-            Return EGeneratingConstraintReturnValue_DoNothing
+            Return EGeneratingConstraintReturnValue.DoNothing
         End If
 
         log2Log("FieldConstrain_CheckGrossAmount", "Start", SupportLogEventType.NoiseEvent)
@@ -368,11 +368,11 @@ Partial Friend Class ConstraintHandler
         ' number, quantity or article text must also be enabled.
         If Not SPEnFlds.CreditorId.isEnabled Or Not SPEnFlds.PosOrderNumber.isEnabled Or Not SPEnFlds.PosOrderItem.isEnabled Then
             'Add In Fields that have to be checked MUST be enabled
-            Return EGeneratingConstraintReturnValue_DoNothing
+            Return EGeneratingConstraintReturnValue.DoNothing
         End If
         If Not SPEnFlds.PosArticleNumber.isEnabled And Not SPEnFlds.PosQuantity.isEnabled And Not SPEnFlds.PosArticleText.isEnabled Then
             'Add In Fields that have to be checked MUST be enabled
-            Return EGeneratingConstraintReturnValue_DoNothing
+            Return EGeneratingConstraintReturnValue.DoNothing
         End If
         SPEnFlds = Nothing
 
@@ -461,7 +461,7 @@ Partial Friend Class ConstraintHandler
                 sPosOrderItem = regPosOrderItem.Value.Text
 
                 ' Only the first row returned is used.
-                Dim Pidx() As Integer = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnCreditorId, gDatabaseMapping.PositionData.ColumnOrderNumber, gDatabaseMapping.PositionData.ColumnOrderItem, sCreditorID, sPosOrderNumber, sPosOrderItem, Config.eCondition.delLeadingZeros, Config.eCondition.delLeadingZeros, Config.eCondition.delLeadingZeros, 10)
+                Dim Pidx() As Integer = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnCreditorId, gDatabaseMapping.PositionData.ColumnOrderNumber, gDatabaseMapping.PositionData.ColumnOrderItem, sCreditorID, sPosOrderNumber, sPosOrderItem, Utils.Config.eCondition.delLeadingZeros, Utils.Config.eCondition.delLeadingZeros, Utils.Config.eCondition.delLeadingZeros, 10)
 
                 Dim res As Integer = -1
 

@@ -98,7 +98,7 @@ Namespace SPAP
     ''' Returns True only when at least one handler was subscribed. Callers can use this to tell
     ''' whether custom code ran or whether their own default should apply.
     ''' </summary>
-    Friend Function FireVerify_ReFormatRegionEvent(ByVal field As Zendelor.AddIn.DRID.Field, ByVal Regiontype As ERegionType) As Boolean
+    Friend Function FireVerify_ReFormatRegionEvent(ByVal field As Zendelor.AddIn.DRID.Field, ByVal Regiontype As DCID.ERegionType) As Boolean
         ' Verify_ReFormatRegionEventEvent is the delegate field that Visual Basic generates behind
         ' the event. It is Nothing when there are no subscribers.
         If Not IsNothing(Verify_ReFormatRegionEventEvent) Then
@@ -1562,7 +1562,7 @@ Namespace SPAP
                 Next
 
                 'this does the actual work, works in both VB and VBS
-                Dim dialogConfig As DBDialogConfig = DXBooster.ObjectFactory.CreateNewDBDialogConfig()
+                Dim dialogConfig As DBDialogConfig = CObj(DXBooster.ObjectFactory).CreateNewDBDialogConfig()
                 ' The configuration must hold at least two segments. Segment 0 supplies only its
                 ' first element.
                 dialogConfig.TableName = CType(segments(0)(0), String)

@@ -173,7 +173,7 @@ Partial Class DocumentHandler
                     Stemp.Alternatives.Add(simpleMatch)
                 Next
 
-                gSPCore.ApplySearchResultToField(Stemp, Result, gFieldMapping.CreditorIBAN)
+                gSPCore.ApplySearchResultToField(Stemp, Result, gFieldMapping.CreditorIBAN, False)
 
                 ' Exactly one found IBAN becomes the value. With several, they stay as
                 ' alternatives to choose from.
@@ -287,7 +287,7 @@ Partial Class DocumentHandler
 
                     If SearchResult IsNot Nothing Then
                         If Not SearchResult.IsEmpty Then
-                            gSPCore.ApplySearchResultToField(SearchResult, Result, gFieldMapping.OrderNumber)
+                            gSPCore.ApplySearchResultToField(SearchResult, Result, gFieldMapping.OrderNumber, False)
                         End If
                     End If
 
@@ -366,7 +366,7 @@ Partial Class DocumentHandler
         Dim CreditorIdByDatabaselink As String
         Dim foundDatabaseEntry As Boolean
 
-        CreditorIdByDocument = GetFieldValue(Result, gFieldMapping.CreditorId)
+        CreditorIdByDocument = Utils.Result.GetFieldValue(Result, gFieldMapping.CreditorId)
         If String.IsNullOrEmpty(CreditorIdByDocument) = False Then
             ' The loop walks backwards because alternatives are removed while iterating.
             For OrderNumberAlternativeIndex As Integer = OrderNumberResult.Alternatives.Count - 1 To 0 Step -1
@@ -431,7 +431,7 @@ Partial Class DocumentHandler
 
                 If SearchResult IsNot Nothing Then
                     If Not SearchResult.IsEmpty Then
-                        gSPCore.ApplySearchResultToField(SearchResult, Result, gFieldMapping.InvoiceNumber)
+                        gSPCore.ApplySearchResultToField(SearchResult, Result, gFieldMapping.InvoiceNumber, False)
                     End If
 
                     ' Unlike the order number, alternatives are only made unique when the search

@@ -89,7 +89,7 @@ Partial Friend Class DocumentHandler
                     ' With the built-in template the hit is only a keyword, so the date nearest to
                     ' it among dateValues is taken. A configured template yields the date itself.
                     If useFormerBooster Then
-                        RegionBestMatch = Document.GetNearestRegion(SearchResult, dateValues)
+                        RegionBestMatch = Utils.Document.GetNearestRegion(SearchResult, dateValues)
                         If RegionBestMatch IsNot Nothing Then DSFld = New DSValue(RegionBestMatch)
                     Else
                         DSFld = New DSValue(SearchResult)
@@ -121,7 +121,7 @@ Partial Friend Class DocumentHandler
                     For Each match In SearchResult.Alternatives
                         If useFormerBooster Then
                             Dim RegionBestMatch As Value
-                            RegionBestMatch = Document.GetNearestRegion(match, dateValues)
+                            RegionBestMatch = Utils.Document.GetNearestRegion(match, dateValues)
                             If RegionBestMatch IsNot Nothing Then DSFld = New DSValue(RegionBestMatch)
                         Else
                             DSFld = New DSValue(match)

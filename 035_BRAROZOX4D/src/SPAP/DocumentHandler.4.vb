@@ -64,7 +64,7 @@ Partial Friend Class DocumentHandler
                                 With Result.Regions(gFieldMapping.CreditorId).ToField.Alternatives.Create()
 
                                     .BoundingBox.SetCoordinates(oMatch.BoundingBox.Left, oMatch.BoundingBox.Top, oMatch.BoundingBox.Right, oMatch.BoundingBox.Bottom)
-                                    .SetSheetRef(oMatch.SheetIndex, ESheetSide.eSheetSideFront)
+                                    .SetSheetRef(oMatch.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.eSheetSideFront)
                                     ' The alternative's text is the creditor ID from the master
                                     ' row, while its box and sheet are those of the VAT match on
                                     ' the page.
@@ -93,7 +93,7 @@ Partial Friend Class DocumentHandler
     ''' number search runs in both cases.
     ''' </summary>
     Friend Sub Search4VatTaxTaxIdAndOwnTaxId(SuperDoc As SuperDoc, Result As RID_Result, VatIdList As List(Of SimpleMatch))
-        Dim oldMode As Context.ETextEnhanceMode = gContextEngine.TextEnhanceMode
+        Dim oldMode As Zendelor.AddIn.DContext.Context.ETextEnhanceMode = gContextEngine.TextEnhanceMode
         Dim owntaxreg As Boolean
         Dim taxreg As Boolean
         Dim rid_Field_Object As RID_Field
@@ -112,7 +112,7 @@ Partial Friend Class DocumentHandler
             ' failing restore is swallowed so that it does not replace an exception being
             ' rethrown.
             Try
-                gContextEngine.TextEnhanceMode = Context.ETextEnhanceMode.eTextEnhanceModeOff
+                gContextEngine.TextEnhanceMode = Zendelor.AddIn.DContext.Context.ETextEnhanceMode.eTextEnhanceModeOff
                 ' --------------------------------------------------------------
                 ' There might be a VatList already caluclated thru the additional
                 ' search for IBAN anmd BIC
@@ -155,7 +155,7 @@ Partial Friend Class DocumentHandler
                                     If matchTaxId.Length > 0 Then
                                         Dim vatAlternative As RID_Value = rid_Field_Object.Alternatives.Create()
                                         vatAlternative.Text = vatId.Value
-                                        vatAlternative.SetSheetRef(vatId.SheetIndex, ESheetSide.eSheetSideFront)
+                                        vatAlternative.SetSheetRef(vatId.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.eSheetSideFront)
                                         vatAlternative.BoundingBox.SetCoordinates(vatId.BoundingBox.Left, vatId.BoundingBox.Top, vatId.BoundingBox.Right, vatId.BoundingBox.Bottom)
                                         ' Own VAT IDs are removed from the list so that they
                                         ' cannot become creditor VAT candidates below. The list is
@@ -211,7 +211,7 @@ Partial Friend Class DocumentHandler
                                 If matchTaxId.Length = 0 Then
                                     Dim vatAlternative As RID_Value = rid_Field_Object.Alternatives.Create()
                                     vatAlternative.Text = vatId.Value
-                                    vatAlternative.SetSheetRef(vatId.SheetIndex, ESheetSide.eSheetSideFront)
+                                    vatAlternative.SetSheetRef(vatId.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.eSheetSideFront)
                                     vatAlternative.BoundingBox.SetCoordinates(vatId.BoundingBox.Left, vatId.BoundingBox.Top, vatId.BoundingBox.Right, vatId.BoundingBox.Bottom)
                                 End If
                             Next
@@ -360,7 +360,7 @@ Partial Friend Class DocumentHandler
             If bestMatch IsNot Nothing Then
                 Dim createdField As RID_Field = docResult.Regions(fieldName).ToField
                 createdField.BoundingBox.SetCoordinates(bestMatch.BoundingBox.Left, bestMatch.BoundingBox.Top, bestMatch.BoundingBox.Right, bestMatch.BoundingBox.Bottom)
-                createdField.SetSheetRef(bestMatch.SheetIndex, ESheetSide.eSheetSideFront)
+                createdField.SetSheetRef(bestMatch.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.eSheetSideFront)
                 createdField.Value.Text = bestMatch.Value
 
             End If
@@ -445,7 +445,7 @@ Partial Friend Class DocumentHandler
 
         '## MODELID 502266
         '## MODELID 502268
-        Dim extractedDates As RID_Field = gContextEngine.ExtractDateFields(SuperDoc, Result)
+        Dim extractedDates As RID_Field = gContextEngine.ExtractDateFields(SuperDoc, Result, 0)
         If Not extractedDates Is Nothing Then
             ' dateValues is ByRef and is only assigned when dates were extracted; otherwise the
             ' caller's value stays unchanged.

@@ -26,8 +26,8 @@ Namespace SPAP
                 End If
             Next
 
-            Dim footerSearch As Invoices.Footer = ObjectFactory.CreateFooter
-            Dim SearchParams As LibDGraph2.DGraph = ObjectFactory.CreateDGraph
+            Dim footerSearch As Invoices.Footer = DXBooster.ObjectFactory.CreateFooter
+            Dim SearchParams As LibDGraph2.DGraph = DXBooster.ObjectFactory.CreateDGraph
             Dim arrTaxRates() As String = Utils.Document.GetTaxRates(Result)
 
             ' With no tax rates, no search runs at all. Rates that fail to parse in invariant
@@ -178,7 +178,7 @@ Namespace SPAP
                 DirectCast(Result.Regions.Item(targetRegion).ToField, Zendelor.AddIn.DRID.Region).BoundingBox.Assign(DirectCast(footerResult.Regions.Item(footerRegion).ToField, Zendelor.AddIn.DRID.Region).BoundingBox)
                 Result.Regions.Item(targetRegion).ToField.Value.AssignEx(footerResult.Regions.Item(footerRegion).ToField.Value)
                 ' The side is set as unknown, whatever side the footer region had.
-                DirectCast(Result.Regions.Item(targetRegion).ToField, Zendelor.AddIn.DRID.Region).SetSheetRef(footerResult.Regions.Item(footerRegion).ToField.SheetIndex, ESheetSide.SIDE_UNKNOWN)
+                DirectCast(Result.Regions.Item(targetRegion).ToField, Zendelor.AddIn.DRID.Region).SetSheetRef(footerResult.Regions.Item(footerRegion).ToField.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.SIDE_UNKNOWN)
                 ' The text must parse as an invariant decimal, otherwise Convert.ToDecimal throws,
                 ' and an empty text throws too. Math.Round rounds half to even, so "1234.567"
                 ' becomes "1234.57" and "0.125" becomes "0.12".

@@ -127,7 +127,7 @@ Partial Friend Class DocumentHandler
         ' When archiving a document, DocId is needed in redirection vbs to load file into DCCS
         ' this routine vbs will only see the exported values!
         ' also the whole routine, and DCCS-server-Query will need the changes for Redirection.dox 
-        Dim rField As Field = ResultOut.Regions.Create(gFieldMapping.DocId, ERegionType.rtField).ToField
+        Dim rField As Field = ResultOut.Regions.Create(gFieldMapping.DocId, Zendelor.AddIn.DRID.ERegionType.rtField).ToField
         Dim dateStr As Date = CDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate"))
         If IsNothing(dateStr) = True Then dateStr = Now
         ' The fractional part of an OLE Automation date is the time of day as a share of 24 hours,
@@ -152,7 +152,7 @@ Partial Friend Class DocumentHandler
 
 
         ' EXPDATETIME is always written and confirmed, whatever the field configuration.
-        Dim expDateTime As Field = ResultOut.Regions.Create("EXPDATETIME", ERegionType.rtField).ToField
+        Dim expDateTime As Field = ResultOut.Regions.Create("EXPDATETIME", Zendelor.AddIn.DRID.ERegionType.rtField).ToField
         expDateTime.Value.Text = ExportFormat_ExpDateTime()
         expDateTime.State = EState.stConfirmed
 
@@ -198,29 +198,29 @@ Partial Friend Class DocumentHandler
         End If
 
         If PositionTableIsEnabledby_Config_gl_ExportDisabledFields_And_EnabledFields_TableOfPositionData Then
-            Dim tableTo As Table = ResultOut.Regions.Create(gFieldMapping.TableOfPositionData, ERegionType.rtTable).ToTable
+            Dim tableTo As Zendelor.AddIn.DRID.Table = ResultOut.Regions.Create(gFieldMapping.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.rtTable).ToTable
 
             ' Each column exists when all fields are exported or that position field is enabled.
             ' The row copies below fill only columns that exist.
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosOrderNumber.isEnabled Then tableTo.Columns.Create("ORDERNUMBER", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosOrderItem.isEnabled Then tableTo.Columns.Create("ORDERITEM", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosQuantity.isEnabled Then tableTo.Columns.Create("ORDERQUANTITY", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosQuantityUnit.isEnabled Then tableTo.Columns.Create("ORDERQUANTITYUNIT", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosSinglePrice.isEnabled Then tableTo.Columns.Create("ORDERSINGLENETAMOUNT", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosDiscountRate.isEnabled Then tableTo.Columns.Create("ORDERDISCOUNTRATE", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosDiscount.isEnabled Then tableTo.Columns.Create("ORDERDISCOUNT", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosExtraCharge.isEnabled Then tableTo.Columns.Create("ORDERSURCHARGE", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosPricingUnit.isEnabled Then tableTo.Columns.Create("ORDERPRICEUNIT", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosTotalNetAmount.isEnabled Then tableTo.Columns.Create("ORDERFULLNETAMOUNT", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosArticleText.isEnabled Then tableTo.Columns.Create("ORDERTEXT", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosArticleNumber.isEnabled Then tableTo.Columns.Create("ORDERMATNR", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosCostCenter.isEnabled Then tableTo.Columns.Create("ORDERCOSTCENTER", ERegionType.rtField)
-            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosGLAccount.isEnabled Then tableTo.Columns.Create("ORDERGLACCOUNT", ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosOrderNumber.isEnabled Then tableTo.Columns.Create("ORDERNUMBER", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosOrderItem.isEnabled Then tableTo.Columns.Create("ORDERITEM", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosQuantity.isEnabled Then tableTo.Columns.Create("ORDERQUANTITY", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosQuantityUnit.isEnabled Then tableTo.Columns.Create("ORDERQUANTITYUNIT", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosSinglePrice.isEnabled Then tableTo.Columns.Create("ORDERSINGLENETAMOUNT", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosDiscountRate.isEnabled Then tableTo.Columns.Create("ORDERDISCOUNTRATE", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosDiscount.isEnabled Then tableTo.Columns.Create("ORDERDISCOUNT", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosExtraCharge.isEnabled Then tableTo.Columns.Create("ORDERSURCHARGE", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosPricingUnit.isEnabled Then tableTo.Columns.Create("ORDERPRICEUNIT", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosTotalNetAmount.isEnabled Then tableTo.Columns.Create("ORDERFULLNETAMOUNT", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosArticleText.isEnabled Then tableTo.Columns.Create("ORDERTEXT", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosArticleNumber.isEnabled Then tableTo.Columns.Create("ORDERMATNR", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosCostCenter.isEnabled Then tableTo.Columns.Create("ORDERCOSTCENTER", Zendelor.AddIn.DRID.ERegionType.rtField)
+            If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.PosGLAccount.isEnabled Then tableTo.Columns.Create("ORDERGLACCOUNT", Zendelor.AddIn.DRID.ERegionType.rtField)
 
             ' When only gl_ExportDisabledFields turned the table on, it gets its columns but no
             ' rows.
             If Globals.SPAP.Config.EnabledFields.TableOfPositionData.isEnabled Then
-                Dim tableFrom As Table = ResultIn.Regions(gFieldMapping.TableOfPositionData).ToTable
+                Dim tableFrom As Zendelor.AddIn.DRID.Table = ResultIn.Regions(gFieldMapping.TableOfPositionData).ToTable
                 For Each rowFrom As Row In tableFrom.Rows
                     Dim rowTo As Row = tableTo.Rows.Create(-1)
 
@@ -288,7 +288,7 @@ Partial Friend Class DocumentHandler
     Private Sub ExportCopyFormatField(ByVal ResultIn As RID, ByVal FNameIn As String, ByVal ResultOut As RID, ByVal FNameOut As String, Optional ByVal fieldFormat As EFieldFormat = EFieldFormat.None)
         If Globals.SPAP.Config.gl_ExportDisabledFields OrElse Globals.SPAP.Config.EnabledFields.IsEnabled(FNameIn) Then
             If FNameIn = "" Then log_debug("CopyField", "no mapping for target " & FNameOut)
-            Dim fld As Field = ResultOut.Regions.Create(FNameOut, ERegionType.rtField).ToField
+            Dim fld As Field = ResultOut.Regions.Create(FNameOut, Zendelor.AddIn.DRID.ERegionType.rtField).ToField
             If FNameIn <> "" Then
                 ' The source region must exist in ResultIn. Alternatives are cleared so the export
                 ' carries only the chosen value.
@@ -311,14 +311,14 @@ Partial Friend Class DocumentHandler
                 Dim fldOut As Field
                 ' A target column that is not a plain field, or a source cell that is not one,
                 ' leaves the cell unchanged without an error.
-                If rowOut.Regions(fNameOut).RegionType = ERegionType.rtField Then
+                If rowOut.Regions(fNameOut).RegionType = Zendelor.AddIn.DRID.ERegionType.rtField Then
                     fldOut = rowOut.Regions(fNameOut).ToField
                 Else
                     fldOut = Nothing
                 End If
 
                 Dim fldIn As Field
-                If rowIn.Regions(fNameIn).RegionType = ERegionType.rtField Then
+                If rowIn.Regions(fNameIn).RegionType = Zendelor.AddIn.DRID.ERegionType.rtField Then
                     fldIn = rowIn.Regions(fNameIn).ToField
                 Else
                     fldIn = Nothing
@@ -364,7 +364,7 @@ Partial Friend Class DocumentHandler
         Dim strMonth As String = Nothing
         Dim strYear As String = Nothing
 
-        If CType(Field, Region).ToField.Value.Text = "" Then Exit Sub
+        If CType(Field, Zendelor.AddIn.DRID.Region).ToField.Value.Text = "" Then Exit Sub
         CoreApplication.Utilities.SplitDate(Field.Value.Text, strYear, strMonth, strDay)
 
         Dim d As String

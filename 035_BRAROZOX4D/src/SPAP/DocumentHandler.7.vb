@@ -25,7 +25,7 @@ Partial Class DocumentHandler
     Private Function ExportFormat_ExpDateTime() As String
         Dim currentTime As Date = Now
         ExportFormat_ExpDateTime = _
-            ExportLeftPad(CStr(Day(currentTime)), "0", 2) & "." & _
+            ExportLeftPad(CStr(DateAndTime.Day(currentTime)), "0", 2) & "." & _
             ExportLeftPad(CStr(Month(currentTime)), "0", 2) & "." & _
             CStr(Year(currentTime)) & " " & _
             ExportLeftPad(CStr(Hour(currentTime)), "0", 2) & ":" & _
@@ -192,7 +192,7 @@ Partial Class DocumentHandler
         ' Collects the value of every field in the row as alternatives and passes them to
         ' PeekFields as its last argument.
         Dim afl As Field = a1.Regions.Create("NegativList", Zendelor.AddIn.DRID.ERegionType.EField).ToField
-        Dim aflreg As Region
+        Dim aflreg As Zendelor.AddIn.DRID.Region
         Dim flreg As Field
         Dim fav As Value
 
@@ -241,7 +241,7 @@ Partial Class DocumentHandler
             If ResultOut.Regions.ItemExists(TargetRegionName) Then
                 Dim TargetRegion As Field = ResultOut.Regions.Item(TargetRegionName).ToField
                 Dim i As Integer
-                For Each sheet As Sheet In ResultIn.Sheets
+                For Each sheet As Zendelor.AddIn.DRID.Sheet In ResultIn.Sheets
                     Dim tf As Field
                     tf = gBooster.PeekFields(SuperDoc, sheet.Index, Zendelor.AddIn.DCID.ERegionType.ERid, 0, 0, 10000, 10000, " ", False, True, Nothing)
                     If tf IsNot Nothing Then

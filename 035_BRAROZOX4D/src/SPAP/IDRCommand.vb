@@ -75,32 +75,25 @@ Namespace SPAP
                 ' exception.
                 Select Case commandString
                     Case "GET_TRAINING_INFO"
-                        oCommand = New IDRCMDGetTrainingInfo
-                        Return oCommand.ProcessCommand(xmlCommandParams, sdDoc, Result)
+                        Return New SPCore.IDRCommand().ProcessData(commandString, xmlCommandParamsString, xmlCustomDataString, gSPCore, gDatabaseMapping.CreditorData.Name, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, "", "", "", "", "")
 
                     Case "SET_TRAINING"
-                        oCommand = New IDRCMDSetTraining
-                        Return oCommand.ProcessCommand(xmlCommandParams, sdDoc, Result)
+                        Return New SPCore.IDRCommand().ProcessData(commandString, xmlCommandParamsString, xmlCustomDataString, gSPCore, gDatabaseMapping.CreditorData.Name, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, "", "", "", "", "")
 
                     Case "REMOVE_TRAINING"
-                        oCommand = New IDRCMDRemoveTraining
-                        Return oCommand.ProcessCommand(xmlCommandParams, sdDoc, Result)
+                        Return New SPCore.IDRCommand().ProcessData(commandString, xmlCommandParamsString, xmlCustomDataString, gSPCore, gDatabaseMapping.CreditorData.Name, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, "", "", "", "", "")
 
                     Case "IS_TRAINED"
-                        oCommand = New IDRCMDIsTrained
-                        Return oCommand.ProcessCommand(xmlCommandParams, sdDoc, Result)
+                        Return New SPCore.IDRCommand().ProcessData(commandString, xmlCommandParamsString, xmlCustomDataString, gSPCore, gDatabaseMapping.CreditorData.Name, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, "", "", "", "", "")
 
                     Case "SET_TRAINING_TABLEFIELD"
-                        oCommand = New IDRCMDSetTrainingTableField
-                        Return oCommand.ProcessCommand(xmlCommandParams, sdDoc, Result)
+                        Return New SPCore.IDRCommand().ProcessData(commandString, xmlCommandParamsString, xmlCustomDataString, gSPCore, gDatabaseMapping.CreditorData.Name, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, "", "", "", "", "")
 
                     Case "REMOVE_TRAINING_TABLEFIELD"
-                        oCommand = New IDRCMDRemoveTrainingTableField
-                        Return oCommand.ProcessCommand(xmlCommandParams, sdDoc, Result)
+                        Return New SPCore.IDRCommand().ProcessData(commandString, xmlCommandParamsString, xmlCustomDataString, gSPCore, gDatabaseMapping.CreditorData.Name, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, "", "", "", "", "")
 
                     Case "IS_TRAINED_TABLEFIELD"
-                        oCommand = New IDRCMDIsTrainedTableField
-                        Return oCommand.ProcessCommand(xmlCommandParams, sdDoc, Result)
+                        Return New SPCore.IDRCommand().ProcessData(commandString, xmlCommandParamsString, xmlCustomDataString, gSPCore, gDatabaseMapping.CreditorData.Name, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, "", "", "", "", "")
 
                     Case "SET_DACTYLOGRAM"
                         oCommand = New IDRCMDSetDactylogram

@@ -275,7 +275,7 @@ Namespace SPAP
                 If Len(PagePropertyBarcode) > 0 Then
                     log_debug(MethodLogPhase, "Found on page level barcode " & PagePropertyBarcode)
                     If Not Regions.ItemExists(gFieldMapping.Barcode) Then
-                        BarcodeRegio = Regions.Create(gFieldMapping.Barcode).ToField
+                        BarcodeRegio = Regions.Create(gFieldMapping.Barcode, Zendelor.AddIn.DRID.ERegionType.riField).ToField
                         BarcodeRegio.State = EState.EStExcellent
                         BarcodeRegio.Value.Text = PagePropertyBarcode
 
@@ -299,7 +299,7 @@ Namespace SPAP
                 If Len(DocPropertyBarcode) > 0 AndAlso PageOfDoc = 1 Then 'Document barcode only allowed from first page in doc
                     log_debug(MethodLogPhase, "Found on doc level barcode " & DocPropertyBarcode)
                     If Not Regions.ItemExists(gFieldMapping.Barcode) Then
-                        DocLevelBarcode = Regions.Create(gFieldMapping.Barcode).ToField
+                        DocLevelBarcode = Regions.Create(gFieldMapping.Barcode, Zendelor.AddIn.DRID.ERegionType.riField).ToField
                         DocLevelBarcode.State = EState.EStExcellent
                         DocLevelBarcode.Value.Text = DocPropertyBarcode
                     Else
@@ -488,7 +488,7 @@ Namespace SPAP
                 If Regions.ItemExists(gFieldMapping.DocSplitId) Then
                     DocSplitID = Regions(gFieldMapping.DocSplitId).ToField
                 Else
-                    DocSplitID = Regions.Create(gFieldMapping.DocSplitId).ToField
+                    DocSplitID = Regions.Create(gFieldMapping.DocSplitId, Zendelor.AddIn.DRID.ERegionType.riField).ToField
                     DocSplitID.State = EState.EStExcellent
                 End If
                 ' Stored as the text 0 or 1.
@@ -644,7 +644,7 @@ Namespace SPAP
                 If Regions.ItemExists(gFieldMapping.DocSplitId) Then
                     DocSplitId = Regions(gFieldMapping.DocSplitId).ToField
                 Else
-                    DocSplitId = Regions.Create(gFieldMapping.DocSplitId).ToField
+                    DocSplitId = Regions.Create(gFieldMapping.DocSplitId, Zendelor.AddIn.DRID.ERegionType.riField).ToField
                     DocSplitId.State = EState.EStExcellent
                 End If
                 ' Comes from the last page handled by CheckReclassification in this handler. It
@@ -656,7 +656,7 @@ Namespace SPAP
                 ' text.
                 If Barcode_Reuse.Value.Text <> "" Or Regions.ItemExists(gFieldMapping.Barcode) Then
                     If Not Regions.ItemExists(gFieldMapping.Barcode) Then
-                        BarcodeRegio = Regions.Create(gFieldMapping.Barcode).ToField
+                        BarcodeRegio = Regions.Create(gFieldMapping.Barcode, Zendelor.AddIn.DRID.ERegionType.riField).ToField
                         ' This is the fromer if before the a region must be NS before it gets a value
                         BarcodeRegio.State = EState.EStExcellent
                     Else

@@ -66,7 +66,7 @@ Namespace SPAP
                         Dim Z_Field4 As Field = Result.Regions.Item(gFieldMapping.CreditorId).ToField
                         Dim Str_Creditor As String = Z_Field4.Value.Text
                         If Result.Regions.ItemExists(gFieldMapping.TableOfPositionData) Then
-                            Dim Z_Table2 As Table = Result.Regions.Item(gFieldMapping.TableOfPositionData).ToTable
+                            Dim Z_Table2 As Zendelor.AddIn.DRID.Table = Result.Regions.Item(gFieldMapping.TableOfPositionData).ToTable
                             Dim OrderNumerInItems As Boolean = False
                             ' An order reference is a non-empty header order number, or else any
                             ' row with a non-empty PosOrderNumber. An empty table counts as no
@@ -419,7 +419,7 @@ Namespace SPAP
                             Int_InvoiceCountry = -1
                         End If
                     Else
-                        Dim vatIdFinder As Invoices.VATIdFinder = ObjectFactory.CreateVATIdFinder()
+                        Dim vatIdFinder As Invoices.VATIdFinder = DXBooster.ObjectFactory.CreateVATIdFinder()
                         If vatIdFinder.Check(Region.Value.Text) Then
                             Int_InvoiceCountry = 1
                         Else
@@ -646,7 +646,7 @@ Namespace SPAP
             ' An empty IBAN passes. A value that fails ValidateIBAN returns False without setting
             ' a message. The second output of ValidateIBAN is not used.
             If Not String.IsNullOrEmpty(Region.Value.Text) Then
-                Dim z_validator As Invoices.IBANFinder = ObjectFactory.CreateIBANFinder()
+                Dim z_validator As Invoices.IBANFinder = DXBooster.ObjectFactory.CreateIBANFinder()
                 Dim dummy As String = String.Empty
                 If Not z_validator.ValidateIBAN(Region.Value.Text, dummy) Then
                     Return False

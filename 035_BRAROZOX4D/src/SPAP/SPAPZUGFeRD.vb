@@ -59,8 +59,8 @@ Friend Class SPAPZUGFeRD
 
                         Return True
                     Else
-                        If zugferdData.parserError IsNot Nothing Then
-                            modDebug.log_error("ImportZUGFeRDDataToRID", "ZUGFeRD data could not be read because of some error: " + zugferdData.parserError.ToString())
+                        If zugferdData.LastError IsNot Nothing Then
+                            modDebug.log_error("ImportZUGFeRDDataToRID", "ZUGFeRD data could not be read because of some error: " + zugferdData.LastError.ToString())
                         Else
                             modDebug.log_error("ImportZUGFeRDDataToRID", "ZUGFeRD data could not be read because of an unknown error!")
                         End If

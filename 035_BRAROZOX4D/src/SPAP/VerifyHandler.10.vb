@@ -703,7 +703,7 @@ Partial Class VerifyHandler
 #Region "Verify Reload Trained Fields"
 
     Private Sub VerInt_ReloadTrainedFieldsAll()
-        VerInt_ReloadTrainedFields()
+        VerInt_ReloadTrainedFields(Zendelor.AddIn.DContext.Context.ETrainingReloadMode.All)
     End Sub
 
 #End Region

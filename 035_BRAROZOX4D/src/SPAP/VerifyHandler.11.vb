@@ -207,13 +207,13 @@ Namespace SPAP
                         ' 72).
                         BFTRegion.Value.BoundingBox.SetCoordinates(System.Math.Min(BFTRegion.Value.BoundingBox.Left, item.Left), System.Math.Min(BFTRegion.Value.BoundingBox.Top, item.Top), System.Math.Max(BFTRegion.Value.BoundingBox.Right, item.Right), System.Math.Max(BFTRegion.Value.BoundingBox.Bottom, item.Bottom))
                     End If
-                    BFTRegion.SetSheetRef(nSheetIndex, ESheetSide.Sheet_Front)
+                    BFTRegion.SetSheetRef(nSheetIndex, Zendelor.AddIn.DRID.ESheetSide.Sheet_Front)
                 Else
                     ' Without Shift, or when the field is empty, both the text and the box are
                     ' replaced.
                     BFTRegion.Value.BoundingBox.SetCoordinates(item.Left, item.Top, item.Right, item.Bottom)
                     BFTRegion.Value.Text = item.Value
-                    BFTRegion.SetSheetRef(nSheetIndex, ESheetSide.Sheet_Front)
+                    BFTRegion.SetSheetRef(nSheetIndex, Zendelor.AddIn.DRID.ESheetSide.Sheet_Front)
                 End If
 
                 ' Reformatting comes first so that revalidation and redrawing see the final value.
@@ -268,7 +268,7 @@ Namespace SPAP
                 Dim BFTRegion = CVerifyCorePointer.VerifyCore.CurrentRegion.ToField()
                 Dim rt = CoreApplication.Config.CID.RegionTemplates.Item(BFTRegion.Name)
 
-                Dim R As Rect = Nothing
+                Dim R As Zendelor.AddIn.DRID.Rect = Nothing
                 ' The current box is copied so that the region's own box is not changed. Any
                 ' exception from PeekArea leaves pic as Nothing, and the line below then ends the
                 ' method.
@@ -311,10 +311,10 @@ Namespace SPAP
                         ' appended text stays inside the marked region.
                         BFTRegion.Value.BoundingBox.SetCoordinates(System.Math.Min(BFTRegion.Value.BoundingBox.Left, pic.Value.BoundingBox.Left), System.Math.Min(BFTRegion.Value.BoundingBox.Top, pic.Value.BoundingBox.Top), System.Math.Max(BFTRegion.Value.BoundingBox.Right, pic.Value.BoundingBox.Right), System.Math.Max(BFTRegion.Value.BoundingBox.Bottom, pic.Value.BoundingBox.Bottom))
                     End If
-                    BFTRegion.SetSheetRef(nSheetIndex, ESheetSide.Sheet_Front)
+                    BFTRegion.SetSheetRef(nSheetIndex, Zendelor.AddIn.DRID.ESheetSide.Sheet_Front)
                 Else
                     BFTRegion.Value.Assign(pic.Value)
-                    BFTRegion.SetSheetRef(nSheetIndex, ESheetSide.Sheet_Front)
+                    BFTRegion.SetSheetRef(nSheetIndex, Zendelor.AddIn.DRID.ESheetSide.Sheet_Front)
                 End If
 
                 ReFormatRegion(BFTRegion, rt.RegionType)

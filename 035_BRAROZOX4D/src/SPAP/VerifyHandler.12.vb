@@ -30,20 +30,20 @@ Namespace SPAP
 
 		Private Function ShowMessageBoxInformation(ByVal Nachricht As CLanguageTransformer, Optional ByVal Header As CLanguageTransformer = Nothing) As MsgBoxResult
 			If Header Is Nothing Then
-				Header = Config.GetErrorPattern(186, "Hinweis", "")
+				Header = Utils.Config.GetErrorPattern(186, "Hinweis", "")
 			End If
 			Return ShowMessageBox(Nachricht, MsgBoxStyle.Information, Header)
 		End Function
 
 		Private Function ShowMessageBoxInformation(ByVal Message As String, Optional ByVal Header As String = "") As MsgBoxResult
 			If Header = "" Then
-				Header = Config.GetErrorPattern(186, "Hinweis", "").Text
+				Header = Utils.Config.GetErrorPattern(186, "Hinweis", "").Text
 			End If
 			Return ShowMessageBox(Message, MsgBoxStyle.Information, Header)
 		End Function
 
 		Private Function ShowMessageBoxError(ByVal Nachricht As CLanguageTransformer) As MsgBoxResult
-			Return ShowMessageBox(Nachricht, MsgBoxStyle.Critical, Config.GetErrorPattern(181, "Warnung", ""))
+			Return ShowMessageBox(Nachricht, MsgBoxStyle.Critical, Utils.Config.GetErrorPattern(181, "Warnung", ""))
 		End Function
 
 		''' <summary>
@@ -62,12 +62,12 @@ Namespace SPAP
 				Case MsgBoxStyle.Question
 					options = CVerifyGUI.EVerifyMessageBoxOptions.Question
 			End Select
-			Dim answer As String = CVerifyGUI.MsgBox(CVerifyCorePointer.VerifyCore, Message.Text, Header.Text, New String() {Config.GetErrorPattern(243, "Ok", "").Text}, options)
+			Dim answer As String = CVerifyGUI.MsgBox(CVerifyCorePointer.VerifyCore, Message.Text, Header.Text, New String() {Utils.Config.GetErrorPattern(243, "Ok", "").Text}, options)
 			Try
 				CVerifyCorePointer.ImageView.Update()
 			Catch ex As Exception
 			End Try
-			If answer = Config.GetErrorPattern(243, "Ok", "").Text Then
+			If answer = Utils.Config.GetErrorPattern(243, "Ok", "").Text Then
 				result = MsgBoxResult.Ok
 			End If
 			Return result
@@ -84,12 +84,12 @@ Namespace SPAP
 				Case MsgBoxStyle.Question
 					options = CVerifyGUI.EVerifyMessageBoxOptions.Question
 			End Select
-			Dim answer As String = CVerifyGUI.MsgBox(CVerifyCorePointer.VerifyCore, Message, Header, New String() {Config.GetErrorPattern(243, "Ok", "").Text}, options)
+			Dim answer As String = CVerifyGUI.MsgBox(CVerifyCorePointer.VerifyCore, Message, Header, New String() {Utils.Config.GetErrorPattern(243, "Ok", "").Text}, options)
 			Try
 				CVerifyCorePointer.ImageView.Update()
 			Catch ex As Exception
 			End Try
-			If answer = Config.GetErrorPattern(243, "Ok", "").Text Then
+			If answer = Utils.Config.GetErrorPattern(243, "Ok", "").Text Then
 				result = MsgBoxResult.Ok
 			End If
 			Return result
@@ -279,28 +279,28 @@ Namespace SPAP
 		''' </summary>
 		Private Sub SetScriptCompletionsEnabled(ByVal RegionName As String, ByVal Value As Boolean)
 			If CVerifyCorePointer.EditView.ItemExists(RegionName) Then
-				Dim control As Verify.Control = CVerifyCorePointer.EditView(RegionName)
+				Dim control As Zendelor.AddIn.Verify.Control = CVerifyCorePointer.EditView(RegionName)
 				control.ScriptCompletionsEnabled = Value
 			End If
 		End Sub
 
 		Private Sub SetCustomDBEnabled(ByVal RegionName As String, ByVal Value As Boolean)
 			If CVerifyCorePointer.EditView.ItemExists(RegionName) Then
-				Dim control As Verify.Control = CVerifyCorePointer.EditView(RegionName)
+				Dim control As Zendelor.AddIn.Verify.Control = CVerifyCorePointer.EditView(RegionName)
 				control.CustomDBEnabled = Value
 			End If
 		End Sub
 
 		Private Sub SetReadOnly(ByVal RegionName As String, ByVal Value As Boolean)
 			If CVerifyCorePointer.EditView.ItemExists(RegionName) Then
-				Dim control As Verify.Control = CVerifyCorePointer.EditView(RegionName)
+				Dim control As Zendelor.AddIn.Verify.Control = CVerifyCorePointer.EditView(RegionName)
 				control.ReadOnly = Value
 			End If
 		End Sub
 
 		Private Sub SetCaption(ByVal RegionName As String, ByVal Value As String)
 			If CVerifyCorePointer.EditView.ItemExists(RegionName) Then
-				Dim control As Verify.Control = CVerifyCorePointer.EditView(RegionName)
+				Dim control As Zendelor.AddIn.Verify.Control = CVerifyCorePointer.EditView(RegionName)
 				control.Caption = Value
 			End If
 		End Sub

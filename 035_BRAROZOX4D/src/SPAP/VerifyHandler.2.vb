@@ -87,7 +87,7 @@ Partial Class VerifyHandler
                     Dim TheDate As Date = CoreApplication.Utilities.VariantFromDate(arr(i))
                     ' Rebuilds the date as day.month.year with dots and no zero padding, so day 5
                     ' of month 3 gives "5.3." followed by the year.
-                    arr(i) = Day(TheDate) & "." & Month(TheDate) & "." & Year(TheDate)
+                    arr(i) = DateAndTime.Day(TheDate) & "." & Month(TheDate) & "." & Year(TheDate)
                 ElseIf Field.Name = gFieldMapping.CreditorId Then
                     ' Only alternatives that start with the typed text, ignoring case, get the
                     ' creditor name added. With an empty field every alternative matches.

@@ -294,7 +294,7 @@ Partial Friend Class VerifyHandler
     Dim PosQy As Field = Nothing
     Dim PosTotNetAmn As Field = Nothing
 
-    Dim PosTable As Table = Nothing
+    Dim PosTable As Zendelor.AddIn.DRID.Table = Nothing
 
     Try
       If CVerifyCorePointer.GetActiveControl() = True Then
@@ -433,7 +433,7 @@ Partial Friend Class VerifyHandler
         TargetField.Value.Clear()
       End If
       ' The sheet reference follows the row's net total on both branches.
-      TargetField.SetSheetRef(RefField.SheetIndex, ESheetSide.eSS_None)
+      TargetField.SetSheetRef(RefField.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.eSS_None)
 
       AccPayGlobals.CoreApplication.Validator.RevalidateRegion(TargetField.ToRegion())
     Next
@@ -446,7 +446,7 @@ Partial Friend Class VerifyHandler
   ''' </summary>
   Private Sub VerInt_FunctionClearGroupOrColumn(ByVal SuperDoc As Zendelor.AddIn.DCore.SuperDoc, ByVal Result As DRID.RID)
     Dim CurrentField As Field = Nothing
-    Dim Table As Table = Nothing
+    Dim Table As Zendelor.AddIn.DRID.Table = Nothing
 
     If SuperDoc Is Nothing Then Exit Sub
 

@@ -51,7 +51,7 @@ Namespace SPAP
             ' Lookup needs a creditor at least found in the database. Otherwise message 311 is
             ' shown and nothing changes.
             If pTargetCreditorIdField.State < EState.FoundInDB Then
-                ShowMessageBoxError(Config.GetErrorPattern(311, "Lieferant ist nicht bestimmt!", ""))
+                ShowMessageBoxError(Utils.Config.GetErrorPattern(311, "Lieferant ist nicht bestimmt!", ""))
                 Exit Sub
             End If
 
@@ -83,7 +83,7 @@ Namespace SPAP
             ' Only order numbers at least found in the database count. With none, message 312 is
             ' shown and the table is left as it is.
             If pFieldDictionary.Count = 0 Then
-                ShowMessageBoxError(Config.GetErrorPattern(312, "Bitte mindestens eine gültige Bestellnummer angeben!", ""))
+                ShowMessageBoxError(Utils.Config.GetErrorPattern(312, "Bitte mindestens eine gültige Bestellnummer angeben!", ""))
                 Exit Sub
             End If
 
@@ -103,7 +103,7 @@ Namespace SPAP
 
                         If pActiveRegion.Parent.Name <> gFieldMapping.TableOfPositionData Then
                             If pActiveRegion.RowIndex > 1 Then
-                                ShowMessageBoxError(Config.GetErrorPattern(309, "Funktion nur in der ersten Positionszeile möglich!", ""))
+                                ShowMessageBoxError(Utils.Config.GetErrorPattern(309, "Funktion nur in der ersten Positionszeile möglich!", ""))
                                 CVerifyCorePointer.EditView.Update()
                                 Exit Sub
                             End If
@@ -113,7 +113,7 @@ Namespace SPAP
                         Dim idx() As Integer
                         ' The setting decides whether the typed creditor number and the database
                         ' value must agree on leading zeros. Only the first match is used.
-                        If Not gl_Creditor_Accept_Leading_Zeros Then
+                        If Not Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros Then
                             idx = gBooster.FullMatchIgnoreLeadingZeros(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnCreditorId, creditorId)
                         Else
                             idx = gBooster.FullMatchWithLeadingZeros(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnCreditorId, creditorId)
@@ -133,7 +133,7 @@ Namespace SPAP
 
                                 ' With the check enabled, a match must agree on both creditor and
                                 ' order number. Otherwise the order number alone decides.
-                                If gl_CheckCreditorOdernumber Then
+                                If Globals.SPAP.Config.gl_CheckCreditorOdernumber Then
                                     idx = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnCreditorId, gDatabaseMapping.PositionData.ColumnOrderNumber, creditorId, pTargetOrderNoField.Value.Text, 3, 3, 400)
                                 Else : idx = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnOrderNumber, pTargetOrderNoField.Value.Text, 3, 1000)
                                 End If
@@ -331,12 +331,12 @@ Namespace SPAP
 
                         If ActiveRegion.Parent.Name = gFieldMapping.TableOfPositionData Then
                             If ActiveRegion.RowIndex > 0 Then
-                                ShowMessageBoxError(Config.GetErrorPattern(309, "Funktion nur in der ersten Positionszeile möglich!", ""))
+                                ShowMessageBoxError(Utils.Config.GetErrorPattern(309, "Funktion nur in der ersten Positionszeile möglich!", ""))
                                 CVerifyCorePointer.EditView.Update()
                                 Exit Sub
                             End If
                         Else
-                            ShowMessageBoxError(Config.GetErrorPattern(309, "Funktion nur in der ersten Positionszeile möglich!", ""))
+                            ShowMessageBoxError(Utils.Config.GetErrorPattern(309, "Funktion nur in der ersten Positionszeile möglich!", ""))
                             CVerifyCorePointer.EditView.Update()
                             Exit Sub
                         End If
@@ -354,7 +354,7 @@ Namespace SPAP
 
 
                         gSPCore.ClearRowRegions(pRowPositionData)
-                        gSPCore.SetRowSheetRef(pRowPositionData, 0, ESheetSide.SS_FRONTPAGE)
+                        gSPCore.SetRowSheetRef(pRowPositionData, 0, Zendelor.AddIn.DRID.ESheetSide.SS_FRONTPAGE)
 
                         Dim pFoundField As DRID.Field = Nothing
 
@@ -370,7 +370,7 @@ Namespace SPAP
                         End If
 
                         If gSPCore.Row_GetRegion(pRowPositionData, gFieldMapping.PosQuantityUnit, pFoundField) Then
-                            pFoundField.Value.Text = gl_Default_PosQuantityUnit
+                            pFoundField.Value.Text = Globals.SPAP.Config.gl_Default_PosQuantityUnit
                         End If
 
                         If gSPCore.Row_GetRegion(pRowPositionData, gFieldMapping.PosSinglePrice, pFoundField) Then
@@ -403,7 +403,7 @@ Namespace SPAP
 
                             ' The article text comes from message pattern 310, with the given
                             ' German text as default.
-                            pFoundField.Value.Text = Config.GetErrorPattern(310, "Sammelposition für Beleg", "").Text
+                            pFoundField.Value.Text = Utils.Config.GetErrorPattern(310, "Sammelposition für Beleg", "").Text
 
                         End If
 
@@ -465,7 +465,7 @@ Namespace SPAP
 
                 ' When leading zeros are not accepted, they are stripped from the database
                 ' creditor number before it is written.
-                If Not gl_Creditor_Accept_Leading_Zeros Then
+                If Not Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros Then
                     gRegionMessages.Region_Set_Always(ActiveField2, String_DeleteLeadingZeros(ClearedNr), EState.ES_READ, EError.ER_READ, Nothing)
                 Else : gRegionMessages.Region_Set_Always(ActiveField2, ClearedNr, EState.ES_READ, EError.ER_READ, Nothing)
                 End If

@@ -101,7 +101,7 @@ Namespace SPAP
                         Dim RNNetAmount3 As Field = Nothing
                         Dim RNNetAmount4 As Field = Nothing
                         Dim RNCreditorId As Field = Nothing
-                        Dim TablePositionData As Table = Nothing
+                        Dim TablePositionData As Zendelor.AddIn.DRID.Table = Nothing
                         Select Case iField.Name
 
                             Case gFieldMapping.CreditorId
@@ -161,7 +161,7 @@ Namespace SPAP
                                         ' The row passed for |1~S| is the zero-based loop index.
                                         ' |2~R| and |3~R| take the region names of the line total
                                         ' and the goods value.
-                                        UserErrorText = Config.GetErrorPattern(ReturnCode, ErrCaption, i & "|" & gBooster.RegionNames(gFieldMapping.PosTotalNetAmount, gFieldMapping.PosTotalNetAmount) & "|" & gBooster.RegionNames(gFieldMapping.ValueOfGoods, gFieldMapping.ValueOfGoods))
+                                        UserErrorText = Utils.Config.GetErrorPattern(ReturnCode, ErrCaption, i & "|" & gBooster.RegionNames(gFieldMapping.PosTotalNetAmount, gFieldMapping.PosTotalNetAmount) & "|" & gBooster.RegionNames(gFieldMapping.ValueOfGoods, gFieldMapping.ValueOfGoods))
                                         ShowMessageBoxError(UserErrorText)
                                         ' Exit Sub still runs the Finally block, but it skips
                                         ' revalidation and the image update. One unreadable row
@@ -442,7 +442,7 @@ Namespace SPAP
                         ' The same data object is handed to each dialog instead of a new one per
                         ' call.
                         If FunctionCalculate_Values Is Nothing Then FunctionCalculate_Values = New CFrmREData
-                        If gBooster.ShowSimpleDialog(FunctionCalculate_Values, Config.GetErrorPattern(313, "Zu berechnen", ""), Config.GetErrorPattern(314, "Mathematische Formel", ""), Nothing, Config.GetErrorPattern(233, "Die Berechnung kennt Punkt vor Strich Rechnung. Inhalte von Regionen können mit @RegionenName@ als Platzhalter geholt werden (Keine Tabellenregion)", ""), Config.GetErrorPattern(243, "Ok", ""), Config.GetErrorPattern(244, "Abbruch", "")) Then
+                        If gBooster.ShowSimpleDialog(FunctionCalculate_Values, Utils.Config.GetErrorPattern(313, "Zu berechnen", ""), Utils.Config.GetErrorPattern(314, "Mathematische Formel", ""), Nothing, Utils.Config.GetErrorPattern(233, "Die Berechnung kennt Punkt vor Strich Rechnung. Inhalte von Regionen können mit @RegionenName@ als Platzhalter geholt werden (Keine Tabellenregion)", ""), Utils.Config.GetErrorPattern(243, "Ok", ""), Utils.Config.GetErrorPattern(244, "Abbruch", "")) Then
                             Dim ErrCaption As String = ""
                             If gBooster.Calculate(Result, FunctionCalculate_Values.FrmValueRE1, NewValue, ErrCaption) Then
                                 ' Formatting follows the target field's name rather than the fixed
@@ -452,7 +452,7 @@ Namespace SPAP
                             Else
                                 ' The text comes from the caption filled by Calculate, shown under
                                 ' code 0. The field is neither changed nor revalidated.
-                                ShowMessageBoxError(Config.GetErrorPattern(0, ErrCaption, ""))
+                                ShowMessageBoxError(Utils.Config.GetErrorPattern(0, ErrCaption, ""))
                             End If
                         End If
                     End If

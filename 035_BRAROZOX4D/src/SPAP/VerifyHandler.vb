@@ -233,7 +233,7 @@ Namespace SPAP
                                 log2Log("Verify_OnDocEnter", "Doc " & oDoc.Id & ":Workflow:" & sMessage, SupportLogEventType.DebugEvent)
                             End If
 
-                            If ShowBoosterMessageBoxYesNo(sMessage, Config.GetErrorPattern(400, "Ok", ""), Config.GetErrorPattern(401, "Löschen", ""), Config.GetErrorPattern(167, "Workflowinformation", "")) Then
+                            If ShowBoosterMessageBoxYesNo(sMessage, Utils.Config.GetErrorPattern(400, "Ok", ""), Utils.Config.GetErrorPattern(401, "Löschen", ""), Utils.Config.GetErrorPattern(167, "Workflowinformation", "")) Then
                                 If IfMarkedDocumentGo2NextDocument = True Then
                                     CVerifyCorePointer.Navigator.NextDocument()
                                     ' Leaving here skips the status comment, the company code, the
@@ -245,7 +245,7 @@ Namespace SPAP
                             Else
                                 gBooster.PatternStore2DocProperty(oDCoreSD, oRID, "SPMsg", "SplitOutReason", Nothing)
                                 oDCoreSD.UserProperty("SplitOut") = False
-                                ShowMessageBoxInformation(Config.GetErrorPattern(190, "Workflowmarkierung wurde entfernt", ""), gBooster.GetErrorPattern(167, "Workflowinformation", ""))
+                                ShowMessageBoxInformation(Utils.Config.GetErrorPattern(190, "Workflowmarkierung wurde entfernt", ""), gBooster.GetErrorPattern(167, "Workflowinformation", ""))
 
                             End If
                         End If
@@ -264,7 +264,7 @@ Namespace SPAP
                                 log2Log("Verify_OnDocEnter", "Doc " & oDoc.Id & ":Workflow:" & sMessage, SupportLogEventType.DebugEvent)
                             End If
 
-                            If ShowBoosterMessageBoxYesNo(sMessage, Config.GetErrorPattern(400, "Ok", ""), Config.GetErrorPattern(401, "Löschen", ""), Config.GetErrorPattern(167, "Workflowinformation", "")) Then
+                            If ShowBoosterMessageBoxYesNo(sMessage, Utils.Config.GetErrorPattern(400, "Ok", ""), Utils.Config.GetErrorPattern(401, "Löschen", ""), Utils.Config.GetErrorPattern(167, "Workflowinformation", "")) Then
                             Else
                                 gBooster.PatternStore2DocProperty(oDCoreSD, oRID, "SPMsg", "SplitOutReason", Nothing)
                             End If
@@ -279,7 +279,7 @@ Namespace SPAP
                         log2Log("Verify_OnDocEnter", "Doc " & oDoc.Id & ":VerifyComment:" & CStr(oDCoreSD.UserProperty("VerifyComment")), SupportLogEventType.DebugEvent)
                     End If
 
-                    If Not ShowBoosterMessageBoxYesNo(CStr(oDCoreSD.UserProperty("VerifyComment")), Config.GetErrorPattern(400, "Ok", ""), Config.GetErrorPattern(401, "Löschen", ""), Config.GetErrorPattern(166, "Dokument Statusmeldung", "")) Then
+                    If Not ShowBoosterMessageBoxYesNo(CStr(oDCoreSD.UserProperty("VerifyComment")), Utils.Config.GetErrorPattern(400, "Ok", ""), Utils.Config.GetErrorPattern(401, "Löschen", ""), Utils.Config.GetErrorPattern(166, "Dokument Statusmeldung", "")) Then
                         oDCoreSD.UserProperty("VerifyComment") = ""
                     End If
                 End If
@@ -562,7 +562,7 @@ Namespace SPAP
             Dim result As EReturnValue
             Try
                 oRegTemp = CoreApplication.Config.CID.RegionTemplates(CType(Field, Zendelor.AddIn.DRID.Region).Name)
-                If oRegTemp.RegionType = ERegionType.regTypeFloat Then
+                If oRegTemp.RegionType = Zendelor.AddIn.DRID.ERegionType.regTypeFloat Then
                     If Len(Trim(Field.Value.Text)) > 0 Then
                         If InStr(Field.Value.Text, ",") = 0 And InStr(Field.Value.Text, ".") = 0 And MyIsNumeric(Field.Value.Text) = True Then
                             ' CDec throws on text outside the Decimal range. The exception is

@@ -313,7 +313,7 @@ Friend Module modBase
         End Try
     End Function
 
-    Public Function GetOutputRegion(ByVal region As Row, ByVal fieldName As String) As Region
+    Public Function GetOutputRegion(ByVal region As Row, ByVal fieldName As String) As Zendelor.AddIn.DRID.Region
         Try
             GetOutputRegion = Nothing
             If region.Regions.ItemExists(fieldName) Then
@@ -345,7 +345,7 @@ Friend Module modBase
         End Try
     End Function
 
-    Public Function GetOutputRegionTable(ByVal region As RID, ByVal fieldName As String) As Table
+    Public Function GetOutputRegionTable(ByVal region As RID, ByVal fieldName As String) As Zendelor.AddIn.DRID.Table
         Try
             ' A region that exists but is not a table also yields Nothing.
             If region.Regions.ItemExists(fieldName) AndAlso region.Regions.Item(fieldName).RegionType = Zendelor.AddIn.DRID.ERegionType.ERegionTable Then
@@ -378,7 +378,7 @@ Friend Module modBase
         End Try
     End Sub
 
-    Public Sub CheckIfColumnExists(ByVal Table As Table, ByVal fieldName As String)
+    Public Sub CheckIfColumnExists(ByVal Table As Zendelor.AddIn.DRID.Table, ByVal fieldName As String)
         Try
             ' Names beginning with "ZZZZZ" are not checked, and neither is an empty name.
             If Len(fieldName) > 0 And Left(fieldName, 5) <> "ZZZZZ" Then
@@ -449,8 +449,9 @@ Friend Module modBase
 
     ''' <summary>
     ''' The five values are set in order. If one assignment throws, the earlier ones stay set.
+    ''' A value set with no state counts as validated, with no error.
     ''' </summary>
-    Public Sub tRegionSet(ByVal region As Field, ByVal value As String, ByVal state As EState, ByVal errorState As EError, ByVal errorDesc As String, ByVal conMessage As String)
+    Public Sub tRegionSet(ByVal region As Field, ByVal value As String, Optional ByVal state As EState = EState.riValidated, Optional ByVal errorState As EError = EError.riNoError, Optional ByVal errorDesc As String = "", Optional ByVal conMessage As String = "")
         Try
             region.Value.Text = value
             region.State = state
@@ -558,7 +559,7 @@ Friend Module modBase
         End Try
     End Function
 
-    Public Function tResult_GetRegion(ByVal result As RID, ByVal region_name As String) As Region
+    Public Function tResult_GetRegion(ByVal result As RID, ByVal region_name As String) As Zendelor.AddIn.DRID.Region
         Try
             If result.Regions.ItemExists(region_name) Then
                 Return (result.Regions.Item(region_name))
@@ -574,7 +575,7 @@ Friend Module modBase
         End Try
     End Function
 
-    Public Function tResult_GetRegion(ByVal result As Row, ByVal region_name As String) As Region
+    Public Function tResult_GetRegion(ByVal result As Row, ByVal region_name As String) As Zendelor.AddIn.DRID.Region
         Try
             If result.Regions.ItemExists(region_name) Then
                 Return (result.Regions.Item(region_name))
@@ -596,7 +597,7 @@ Friend Module modBase
     ''' here pass through without wrapping.
     ''' </summary>
     Public Function tResult_GetTableRegion(ByVal result As RID, ByVal tabname As String, ByVal Name As String, ByRef outobjs() As Field) As Boolean
-        Dim i As Integer, tab As Table, row As Row, tabRegion As Region
+        Dim i As Integer, tab As Zendelor.AddIn.DRID.Table, row As Row, tabRegion As Zendelor.AddIn.DRID.Region
         tResult_GetTableRegion = False
         i = -1
         tabRegion = tResult_GetRegion(result, tabname)

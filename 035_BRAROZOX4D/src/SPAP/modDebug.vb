@@ -238,7 +238,7 @@ Module modDebug
             If (gDebug And 4) <> 4 Then Exit Sub
             Dim func As String
             For Each func In dcPerfs.Keys
-                Dim act As Reporttype = dcPerfs(func)
+                Dim act As Reporttype = dcPerfs.Item(func)
                 If (act.v0 > 0) Then
                     ' The report goes through log_debug, so it reaches the core log only when bit
                     ' 1 of gDebug is also set.
@@ -271,7 +271,7 @@ Module modDebug
                 Return
             End If
 
-            rep = dcPerfs(func)
+            rep = dcPerfs.Item(func)
             ' A second start before the matching stop keeps the earlier start time, so repeated or
             ' nested starts are timed from the first start.
             If rep.v2 Then
@@ -279,7 +279,7 @@ Module modDebug
             End If
             rep.v2 = True
             rep.v3 = CoreApplication.Utilities.GetTimerTick()
-            dcPerfs(func) = rep
+            dcPerfs.Item(func) = rep
         Catch ex As Exception
             If IsNothing(ex.InnerException) Then
                 Throw New System.ApplicationException(ex.Message, ex)
@@ -298,7 +298,7 @@ Module modDebug
             If Not dcPerfs.ContainsKey(func) Then
                 Return
             End If
-            Dim rep As Reporttype = dcPerfs(func)
+            Dim rep As Reporttype = dcPerfs.Item(func)
             If rep.v2 = False Then
                 Return
             End If
@@ -310,7 +310,7 @@ Module modDebug
             ' v0 by one.
             tmp = CoreApplication.Utilities.TimerTickDiff(tmp, rep.v3)
             rep.v1 = rep.v1 + tmp
-            dcPerfs(func) = rep
+            dcPerfs.Item(func) = rep
         Catch ex As Exception
             If IsNothing(ex.InnerException) Then
                 Throw New System.ApplicationException(ex.Message, ex)

@@ -18,7 +18,7 @@ Friend Module modPeek
         Dim oFld As Rid.Field = Nothing
         Dim oFlds As Rid.Field = Nothing
         Try
-            Dim r As Rid.RID = ObjectFactory.CreateRID()
+            Dim r As Rid.RID = DXBooster.ObjectFactory.CreateRID()
             Dim oRec As Rid.Field = r.Regions.Create("Rec", Rid.ERegionType.REGION_TYPE_RECT).ToField
             Dim rct As Rid.Rect = oRec.BoundingBox
             rct.Top = y1
@@ -71,7 +71,7 @@ Friend Module modPeek
             Dim rgRightTopSite As CDic3Item = Nothing
             Dim iLastSelectedIndex As Integer = 0
             Dim dicMain As New Generic.Dictionary(Of Integer, CDic3Item) 'dictionary for main segments
-            Dim oRid As Rid.RID = ObjectFactory.CreateRID()
+            Dim oRid As Rid.RID = DXBooster.ObjectFactory.CreateRID()
             Dim dicTemp As New Generic.Dictionary(Of Integer, CDic3Item)
             For Each v As Rid.Value In oField.Alternatives
                 Dim bInsert As Boolean = True

@@ -454,7 +454,7 @@ Namespace SPConfig
     ''' so the registry holds the parameters of the whole tree by key.
     ''' </summary>
     Public Class ConfigParamCollection
-        Inherits KeyedCollectionEx(Of String, ConfigParam)
+        Inherits SPCore.KeyedCollectionEx(Of String, ConfigParam)
         Protected _sharedParamList As ConfigParamCollection
 
         ''' <summary>

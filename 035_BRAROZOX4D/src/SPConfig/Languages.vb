@@ -5,7 +5,7 @@ Namespace SPConfig
 ''' Collection of Language's
 ''' </summary>
 Public Class Languages
-    Inherits KeyedCollectionEx(Of String, Language)
+    Inherits SPCore.KeyedCollectionEx(Of String, Language)
     Public Sub New()
         'Nothing to do
     End Sub

@@ -6,7 +6,7 @@ Namespace SPConfig
 ''' </summary>
 ''' <remarks></remarks>
 Public Class TranslationSection
-    Inherits KeyedCollectionEx(Of String, TranslationElement)
+    Inherits SPCore.KeyedCollectionEx(Of String, TranslationElement)
 
     ''' <summary>
     ''' Values start at 1 and are the keys in TranslationSections; 0 is no section.

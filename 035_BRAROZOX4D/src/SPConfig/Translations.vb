@@ -6,7 +6,7 @@ Namespace SPConfig
 ''' </summary>
 ''' <remarks></remarks>
 Public Class Translations
-    Inherits KeyedCollectionEx(Of String, Translation)
+    Inherits SPCore.KeyedCollectionEx(Of String, Translation)
 
     ''' <summary>
     ''' Create new translations object

@@ -35,7 +35,7 @@ Friend Class CDeepDactylogram
 
     Private App As Controller
     Private ObjFactory As ObjectFactory
-    Private ContextEngine As Context
+    Private ContextEngine As Zendelor.AddIn.DContext.Context
     Private FingerprintMatch As FingerprintMatch
     ''' <summary>
     ''' Keyed 0..n-1 in load order, parallel to CachedFingerprints; rebuilt on every reload.
@@ -909,7 +909,7 @@ Friend Class CDeepDactylogram
     ''' <summary>
     ''' Every table, log and peek call goes through App, so it must be set.
     ''' </summary>
-    Public Sub New(ByVal App As Controller, ByVal ObjectFactory As ObjectFactory, ByVal ContextEngine As Context)
+    Public Sub New(ByVal App As Controller, ByVal ObjectFactory As ObjectFactory, ByVal ContextEngine As Zendelor.AddIn.DContext.Context)
         Me.App = App
         ObjFactory = ObjectFactory
         Me.ContextEngine = ContextEngine

@@ -274,7 +274,7 @@ Friend Class CPropertyContainer
             If Not App.CurrentJob Is Nothing Then
                 If App.Config.DocPropertyExists(SuperDoc.Level, BlobName) = True Then
                     If Not SuperDoc Is Nothing AndAlso SuperDoc.UserPropertySize(BlobName) > 0 Then
-                        Dim graph As DGraph = gObjectFactory.CreateDGraph
+                        Dim graph As DGraph = SPCore.gObjectFactory.CreateDGraph
                         graph.LoadFromZippedBinaryBuffer(CType(SuperDoc.UserProperty(BlobName), Byte()))
 
                         If graph.HasChildren = True Then
@@ -321,7 +321,7 @@ Friend Class CPropertyContainer
             If Not App.CurrentJob Is Nothing Then
                 If App.Config.DocPropertyExists(SuperDoc.Level, BlobName) = True Then
                     If Not SuperDoc Is Nothing Then
-                        Dim graph As DGraph = gObjectFactory.CreateDGraph
+                        Dim graph As DGraph = SPCore.gObjectFactory.CreateDGraph
                         Dim node As DNode
                         For Each key As String In Values.Keys
                             node = graph.CreateChild(key, False)

@@ -54,7 +54,7 @@ Public Class SPCore
     ''' Connect.
     ''' </summary>
     Friend Shared App As Controller = Nothing
-    Friend Shared gContextEngine As Context
+    Friend Shared gContextEngine As Zendelor.AddIn.DContext.Context
     Friend Shared gCatDB As Database
     Friend Shared gObjectFactory As ObjectFactory
     Public Property CID_ConfigNode As String = "XConfig"
@@ -63,11 +63,11 @@ Public Class SPCore
     Public Shared Property DatabaseMapping As DatabaseMapping.CDatabaseMapping = Nothing
 
 
-    Public Sub New(ByVal App As Controller, ByVal ObjectFactory As ObjectFactory, ByVal ContextEngine As Context, ByVal FieldMapping As FieldMapping.CFieldMapping, ByVal DatabaseMapping As DatabaseMapping.CDatabaseMapping)
+    Public Sub New(ByVal App As Controller, ByVal ObjectFactory As ObjectFactory, ByVal ContextEngine As Zendelor.AddIn.DContext.Context, ByVal FieldMapping As FieldMapping.CFieldMapping, ByVal DatabaseMapping As DatabaseMapping.CDatabaseMapping)
         Connect(App, ObjectFactory, ContextEngine, FieldMapping, DatabaseMapping)
     End Sub
 
-    Public Sub Connect(ByVal App As Controller, ByVal ObjectFactory As ObjectFactory, ByVal ContextEngine As Context, ByVal FieldMapping As FieldMapping.CFieldMapping, ByVal DatabaseMapping As DatabaseMapping.CDatabaseMapping)
+    Public Sub Connect(ByVal App As Controller, ByVal ObjectFactory As ObjectFactory, ByVal ContextEngine As Zendelor.AddIn.DContext.Context, ByVal FieldMapping As FieldMapping.CFieldMapping, ByVal DatabaseMapping As DatabaseMapping.CDatabaseMapping)
         ' Qualified with SPCore because the parameters of the same names hide the shared members.
         SPCore.App = App
         gObjectFactory = ObjectFactory
@@ -605,7 +605,7 @@ Public Class SPCore
     ''' <summary>
     ''' Every region in the row is treated as a field.
     ''' </summary>
-    Public Sub SetRowSheetRef(ByVal Row As DRID.Row, ByVal SheetIndex As Integer, ByVal SheetSide As ESheetSide)
+    Public Sub SetRowSheetRef(ByVal Row As DRID.Row, ByVal SheetIndex As Integer, ByVal SheetSide As DRID.ESheetSide)
         Try
             For Each curRegion As Zendelor.AddIn.DRID.Region In Row.Regions
                 Dim Field As Zendelor.AddIn.DRID.Field = curRegion.ToField

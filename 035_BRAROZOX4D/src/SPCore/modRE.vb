@@ -409,7 +409,7 @@ Module modRE
                         " RegExp=" & ReOp
             End If
 
-            If Interp.Apply(RexID, "define", ReOp) <> 0 Then
+            If Interp.Apply(RexID, New String() {"define", ReOp}) <> 0 Then
                 sErrorMsg = "gCatInterp Error: " & Interp.Result & _
                         " re=" & RexID & _
                         " RegExp=" & ReOp

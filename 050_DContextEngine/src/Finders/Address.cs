@@ -1,8 +1,6 @@
 using System;
 using System.Text.RegularExpressions;
-using DContextEngine.Externals;
-using BRAROZO.X4D.CAT.Base;
-using BRAROZO.X4D.DCore.SearchField2.Interface;
+using static DContextEngine.Externals;
 using Zendelor.DCat.Interop;
 using System.Collections.Generic;
 using Zendelor.DRID.Interop;

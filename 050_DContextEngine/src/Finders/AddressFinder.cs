@@ -10,9 +10,13 @@ using BRAROZO.X4D.CAT.Search;
 using BRAROZO.X4D.CAT.Database;
 
 using Rectangle = System.Drawing.Rectangle;
+using Char = System.Char;
+using CaptureCollection = BRAROZO.X4D.CAT.Search.CaptureCollection;
+using Capture = BRAROZO.X4D.CAT.Search.Capture;
 
 namespace DContextEngine.Finders
 {
+    using Line = BRAROZO.X4D.CAT.FreeText.Line;
     /// <summary>
     /// Finds zip code and city pairs on each page, adds the country, then takes street and company
     /// from the lines above the match.
@@ -220,7 +224,7 @@ namespace DContextEngine.Finders
             IRecoItem Country = ResultSet["COUNTRY"];
             int Line = Country.Line;
 
-            Page page = PageFT.Pages[0];
+            BRAROZO.X4D.CAT.FreeText.Page page = PageFT.Pages[0];
 
             List<IRecoItem> LinesToBeAssigned = new List<IRecoItem>();
 

@@ -12,7 +12,7 @@ namespace DContextEngine.Finders
         /// All method calls must be done by executing "DB.*".
         /// The call "DB" returns the DCat.Interop.Database instance.
         /// </summary>
-        public static class CatDB4Context
+        public static partial class CatDB4Context
         {
             private static Controller CoreApplication = null;
             internal static IDatabase gCatDB = null;

@@ -6,7 +6,6 @@ using System.Reflection;
 using Zendelor.DRID.Interop;
 using Zendelor.DRecoResult.Interop;
 using Zendelor.LibDGraph2.Interop;
-using BRAROZO.X4D.CAT.Hocr;
 
 namespace DContextEngine.Finders
 {

@@ -6,7 +6,6 @@ using System.Text.RegularExpressions;
 using System.Web;
 using System.Drawing;
 
-using BRAROZO.X4D.DCore.SearchField2.Interface;
 
 using Zendelor.DRID.Interop;
 using Zendelor.DCID.Interop;
@@ -390,7 +389,7 @@ namespace DContextEngine.Finders
             string Column = ChildItem.Name;
             string bufNeg = ChildItem.get_Attribute("Negation");
             bool Negation;
-            if (!fBoolean.TryParse(bufNeg, out Negation)) Negation = false;
+            if (!bool.TryParse(bufNeg, out Negation)) Negation = false;
 
             DNode ColItem = Item.GetDescendant(Column);
             string IgnoredChars = "";

@@ -12,6 +12,8 @@ using Zendelor.DCID.Interop;
 using Zendelor.DFingerprint.Interop;
 using Zendelor.Verify.Interop;
 using Zendelor.LibDGraph2.Interop;
+using ERegionType = Zendelor.DRID.Interop.ERegionType;
+using ITable = Zendelor.DRID.Interop.ITable;
 
 namespace DContextEngine.Finders
 {

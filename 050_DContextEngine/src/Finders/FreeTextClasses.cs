@@ -6,9 +6,9 @@ using BRAROZO.X4D.CAT;
 using BRAROZO.X4D.CAT.FreeText;
 using System.Drawing;
 using Zendelor.DRecoResult.Interop;
-using BRAROZO.X4D.DCore.SearchField2.Interface;
 
 namespace DContextEngine.Finders {
+    using Line = BRAROZO.X4D.CAT.FreeText.Line;
     /// <summary>
     /// Wraps a recognised full text and keeps, for each page, the sorted bottom edges of its text
     /// lines. These baselines are computed across all recognition engines.
@@ -244,7 +244,7 @@ namespace DContextEngine.Finders {
                 return -1;
             if (PageNumber < 0)
                 return -1;
-            Page p = this.FreeText.Pages[PageNumber];
+            BRAROZO.X4D.CAT.FreeText.Page p = this.FreeText.Pages[PageNumber];
             int overlapY = 0;
             int lineNo = -1;
             foreach (Line l in p.Lines) {
@@ -273,7 +273,7 @@ namespace DContextEngine.Finders {
                 return -1;
             if (PageNo < 0)
                 return -1;
-            Page p = this.FreeText.Pages[PageNo];
+            BRAROZO.X4D.CAT.FreeText.Page p = this.FreeText.Pages[PageNo];
             for (int i = 0; i < p.Lines.Count; ++i) {
                 Line line = p.Lines[i];
                 if (line.CommonLineIndex != LineNo)
@@ -328,7 +328,7 @@ namespace DContextEngine.Finders {
         #endregion
     }
 
-    class RecoItemClass: IRecoItemWithExtras {
+    partial class RecoItemClass: IRecoItemWithExtras {
         protected RecoItemClass() { 
             this._PageNo = null;
             this._Box = null;

@@ -50,12 +50,12 @@ namespace DContextEngine.Finders
         /// <summary>
         /// Per-column flags are exposed as BoolIndexer.
         /// </summary>
-        BRAROZO.X4D.CAT.BoolIndexer Required
+        BoolIndexer Required
         {
             get;
         }
 
-        BRAROZO.X4D.CAT.BoolIndexer FuzzyGeometrics
+        BoolIndexer FuzzyGeometrics
         {
             get;
         }

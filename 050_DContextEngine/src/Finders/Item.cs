@@ -14,9 +14,6 @@ using PrefixedConfigurations = System.Collections.Generic.Dictionary<string, Sys
 using ZendelorBoolIterator = System.Collections.Generic.IEnumerator<System.Boolean>;
 using SuperDoc = Zendelor.DCore.Interop.SuperDoc;
 using ERegionType = Zendelor.DCID.Interop.ERegionType;
-using X4DStateIO = BRAROZO.X4D.CAT.StateIO;
-using static DContextEngine.Utilities;
-using static BRAROZO.X4D.CAT.OptionIO;
 
 using System;
 using System.Web;

@@ -2,14 +2,15 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using BRAROZO.X4D.Context.Internal;
-using BRAROZO.X4D.Context.Internal.DAO;
 
 using Zendelor.DRecoResult.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.DCID.Interop;
 using Zendelor.LibDGraph2.Interop;
 using BRAROZO.X4D.CAT;
+using FreeText = BRAROZO.X4D.CAT.FreeText;
 using Zendelor.DCore.Interop;
+using ERegionType = Zendelor.DCID.Interop.ERegionType;
 
 
 namespace DContextEngine.Finders

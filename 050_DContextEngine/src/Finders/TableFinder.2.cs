@@ -1,20 +1,9 @@
 using Zendelor.DRID.Interop;
-using BRAROZO.X4D.DCore.Fuzzy.Interface;
-using BRAROZO.X4D.DCore.Brarozo.Charter.Interface;
-using BRAROZO.X4D.DCore.Oasis.Common.Operation;
-using BRAROZO.X4D.DCore.Oasis.Finding.Interface;
-using BRAROZO.X4D.DCore.Oasis.Predicate.Interface;
-using BRAROZO.X4D.DCore.SearchField2.Interface;
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using BRAROZO.X4D.DCore.Elimination;
-using BRAROZO.X4D.DCore.Brarozo.Matching.Reco;
 using System.Drawing;
-using BRAROZO.X4D.DCore.Oasis.Sorting.Object;
 using Zendelor.DCore.Interop;
-using BRAROZO.X4D.DCore.Oasis.Cell.Interface;
-using BRAROZO.X4D.DCore.Oasis.Reco.Object;
 using BRAROZO;
 
 namespace DContextEngine.Finders
@@ -320,7 +309,7 @@ namespace DContextEngine.Finders
                                     foundValues[regionName]++;
                                 break;
                             case CRegionType.DBLookup:
-                                BRAROZO.X4D.Topology.Interface.Topology1.Base.field f = new BRAROZO.X4D.Topology.Interface.Topology1.Base.field();
+                                @field f = new @field();
                                 f.value = value;
                                 if (Matching.Value(f, rd, 1.0))
                                     foundValues[regionName]++;

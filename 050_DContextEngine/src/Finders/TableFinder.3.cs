@@ -2,10 +2,7 @@ using System;
 using System.Linq;
 using System.Drawing;
 using System.Collections.Generic;
-using DContextEngine.Logics;
 
-using BRAROZO.X4D.DCore.Interface;
-using Zendelor.LibDGraph2.Interfaces;
 
 namespace DContextEngine.Finders
 {

@@ -5,9 +5,7 @@ using System.Drawing;
 using System.Linq;
 using System.Xml.Linq;
 using System.Xml.XPath;
-using DContextEngine.Container;
-using DContextEngine.Context;
-using DContextEngine.Extensions;
+using static DContextEngine.Context;
 using Zendelor.DCID.Interop;
 using Zendelor.DCore.Interop;
 using Zendelor.DFingerprint.Interop;
@@ -15,12 +13,11 @@ using Zendelor.DRecoResult.Interop;
 using Zendelor.DRID.Interop;
 using Zendelor.Verify.Interop;
 using BRAROZO.X4D.CAT;
-using BRAROZO.X4D.CAT.Base;
-using BRAROZO.X4D.PE.Interface;
 using BRAROZO.X4D.SearchField2.Interface;
 using Microsoft.VisualBasic;
 using Match = System.Text.RegularExpressions.Match;
 using Regex = System.Text.RegularExpressions.Regex;
+using ERegionType = Zendelor.DCID.Interop.ERegionType;
 namespace DContextEngine.Finders
 {
 	public partial class TableFinder : ITableFinder

@@ -6,7 +6,7 @@ using BRAROZO.X4D.CAT;
 using BRAROZO.X4D.CAT.Database;
 using BRAROZO.X4D.Context.Internal;
 using System.Text.RegularExpressions;
-using IRecoItem = DContextEngine.RecoItem;
+using IRecoItem = DContextEngine.Finders.IRecoItem;
 using System.Drawing;
 using Zendelor.DRecoResult.Interop;
 using Zendelor.DCore.Interop;
@@ -18,7 +18,8 @@ using Zendelor.Verify.Interop;
 using Zendelor.DFingerprint.Interop;
 using System.Xml.Linq;
 using Microsoft.VisualBasic;
-using DContextEngine.Extensions;
+using ERegionType = Zendelor.DCID.Interop.ERegionType;
+using FreeText = BRAROZO.X4D.CAT.FreeText;
 
 namespace DContextEngine.Finders
 {

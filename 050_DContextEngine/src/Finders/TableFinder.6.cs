@@ -5,7 +5,7 @@ using System.Linq;
 
 using Zendelor.DCore.Interop;
 using Zendelor.DRID.Interop;
-using Externals = BRAROZO.X4D.Context.Internal.Externals;
+using Externals = DContextEngine.Externals;
 using Context = BRAROZO.X4D.Context;
 using Zendelor.LibDGraph2.Interop;
 using Zendelor.DCat.Interop;
@@ -86,7 +86,7 @@ namespace DContextEngine.Finders
                         Logger.Log("Searching values for column "
                                 + aRegion.Name + " with Context SF2 Column mode for " + aRegion.Tabelle + "." + aRegion.KeyColumn);
                         Column =
-                            new DContextEngine.DBValues(
+                            new Finders.DBValues(
                                 RecoText,
                                 -1,
                                 -1,
@@ -113,7 +113,7 @@ namespace DContextEngine.Finders
                     case CRegionType.SF2Date:
                         Logger.Log("Searching values for column " + aRegion.Name + " with SF2");
 
-                        SearchResult sr = Context.Internal.SearchField.Result(_SuperDoc, Target, RegionName);
+                        SearchResult sr = BRAROZO.X4D.Context.Internal.SearchField.Result(_SuperDoc, Target, RegionName);
                         Column = new RecoItems(RecoText);
                         int prevSheetIndex = -1;
                         int prevLine = -1;
@@ -274,7 +274,7 @@ namespace DContextEngine.Finders
                 {
                     case CRegionType.Amount:
                         Logger.Log("Searching values for amount column");
-                        amounts = new Amounts(RecoText, -1, -1, RegBase.Currencies, DContextEngine.Amounts.NumberKind.RealAmounts, true);
+                        amounts = new Amounts(RecoText, -1, -1, RegBase.Currencies, Finders.Amounts.NumberKind.RealAmounts, true);
                         foreach (IRecoItem item in amounts)
                             Logger.Log("Found " + item.Value + " on page " + item.Page + " at line "
                                             + item.Line + " Index " + item.Index);
@@ -301,7 +301,7 @@ namespace DContextEngine.Finders
                         Logger.Log("Searching values for percentrate column");
                         percentrates = new Amounts(RecoText, -1, -1, 
                             new HashSet<String>() {"%"},
-                            DContextEngine.Amounts.NumberKind.PercentRates,
+                            Finders.Amounts.NumberKind.PercentRates,
                             true);
                         // The loop runs backwards so that Remove(i) does not shift entries that
                         // are still to be checked. Rates above 100 are discarded. Parsing uses the
@@ -318,7 +318,7 @@ namespace DContextEngine.Finders
                     case CRegionType.Quantity:
                         Logger.Log("Searching values for numeric column");
                         quantities = new Amounts(
-                                RecoText, -1, -1, RegBase.QuantityUnits, DContextEngine.Amounts.NumberKind.Other, true);
+                                RecoText, -1, -1, RegBase.QuantityUnits, Finders.Amounts.NumberKind.Other, true);
                         foreach (IRecoItem item in quantities)
                             Logger.Log("Found " + item.Value + " on page " + item.Page + " at line "
                                             + item.Line + " Index " + item.Index);
@@ -600,7 +600,7 @@ namespace DContextEngine.Finders
                 throw;
             }
         }
-        private void AddFoundRowsToWorkingResult(int SheetCounter, ItemTable oTable, TableItems PredefinedReferenceLine)
+        private void AddFoundRowsToWorkingResult(int SheetCounter, ItemTable oTable, TableItems PredefinedReferenceLine = null)
         {
             int GoodLines = 0;
             TableItems RefLine = null;
@@ -736,11 +736,11 @@ namespace DContextEngine.Finders
             if (!string.IsNullOrEmpty(CfgApp))
                 kCIDTable = kCIDTable + "." + CfgApp;
             kCIDTable = kCIDTable + "/";
-            DNode AboveRegions = BRAROZO.X4D.Context.Internal.Externals.CIDContextConfig(kCIDTable + "AboveRegions");
+            DNode AboveRegions = Externals.CIDContextConfig(kCIDTable + "AboveRegions");
             if (AboveRegions == null) AboveRegions = new DGraphClass().Root;
             foreach (DNode Above in AboveRegions.Children)
                 this.AboveRegions.Add(Above.Type);
-            DNode BelowRegions = BRAROZO.X4D.Context.Internal.Externals.CIDContextConfig(kCIDTable + "BelowRegions");
+            DNode BelowRegions = Externals.CIDContextConfig(kCIDTable + "BelowRegions");
             if (BelowRegions == null) BelowRegions = new DGraphClass().Root;
             foreach (DNode Below in BelowRegions.Children)
                 this.BelowRegions.Add(Below.Type);

@@ -6,9 +6,7 @@ using Zendelor.DRID.Interop;
 using BRAROZO.X4D;
 using BRAROZO.X4D.CAT.FreeText;
 using Zendelor.DCore.Interop;
-using BRAROZO.X4D.IDSearchField;
 using System.Diagnostics;
-using DContextEngine.Types;
 using System.Drawing;
 using Zendelor.DCat.Interop;
 using System.IO;
@@ -17,7 +15,6 @@ using Zendelor.DFingerprint.Interop;
 using Zendelor.Verify.Interop;
 using System.Xml.Linq;
 using Microsoft.VisualBasic;
-using BRAROZO.X4D.CAT.Base;
 using Zendelor.DRecoResult.Interop;
 using System.Windows;
 

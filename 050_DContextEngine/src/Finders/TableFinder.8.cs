@@ -3,11 +3,9 @@ using System.Drawing;
 using System.Collections.Generic;
 using System.Linq;
 using BRAROZO.X4D.CAT.FreeText;
-using COLLUTIL;
 
 using Segment = BRAROZO.X4D.CAT.FreeText.Segment;
 using Page = BRAROZO.X4D.CAT.FreeText.Page;
-using DContextEngine.Path;
 
 using VB = Microsoft.VisualBasic;
 using BRAROZO.X4D.Context.Internal;
@@ -473,7 +471,7 @@ namespace DContextEngine.Finders
 
             //Every required field needs at least one candidate
             bool Candidates = true;
-            for (int i = 0; i <= PreparedRegionDefinitions.UBound; i++)
+            for (int i = 0; i < PreparedRegionDefinitions.Count; i++)
             {
                 if (!PreparedRegionDefinitions[i].IsRequired)
                     continue;
@@ -666,10 +664,10 @@ namespace DContextEngine.Finders
 
                     foreach (string Identifier in RuleHelpers.Constraints.Keys)
                     {
-                        List<Strings.Pair> Vals = RuleHelpers.Constraints[Identifier];
+                        List<Pair> Vals = RuleHelpers.Constraints[Identifier];
                         for (int i = 0; i < Vals.Count; i++)
                         {
-                            Strings.Pair pval = Vals[i];
+                            Pair pval = Vals[i];
                             string r = pval.Value.Split('.')[0];
 
                             if (replacers.ContainsKey(r))

@@ -2,7 +2,6 @@ using Zendelor.DRecoResult.Interop;
 using Zendelor.DRID.Interop;
 using System;
 using System.Runtime.InteropServices;
-using BRAROZO.X4D.CAT.Hocr;
 using Zendelor.DCat.Interop;
 
 namespace DContextEngine.Finders

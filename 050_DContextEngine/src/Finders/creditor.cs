@@ -7,11 +7,8 @@ using DContextEngine.Finders;
 
 using BRAROZO.X4D.Context;
 using BRAROZO.X4D.Context.Internal;
-using BRAROZO.X4D.Context.Base;
 
 using BRAROZO.X4D.CAT;
-using BRAROZO.X4D.CAT.Base;
-using BRAROZO.X4D.DCore.SearchField2.Interface;
 
 using Zendelor.DRID.Interop;
 using Zendelor.LibDGraph2.Interop;

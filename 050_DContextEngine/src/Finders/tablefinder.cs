@@ -5,13 +5,8 @@ using Zendelor.DCore.Interop;
 using System.IO;
 using System.Linq;
 using Microsoft.VisualBasic;
-using DContextEngine.Cd2IDocApi;
 using BRAROZO.X4D.CAT;
-using Regions = BRAROZO.X4D.DCore.SearchField2.Interface.Regions;
-using Section = BRAROZO.X4D.DCore.SearchField2.Interface.Section;
-using SF2Verify = BRAROZO.X4D.DCore.SearchField2.Wernicke.SF2Verify;
 using DContextEngine.DesignerSupport;
-using BRAROZO.X4D.DCore.SearchField2.Wernicke;
 using BRAROZO.X4D.CAT.FreeText;
 
 namespace DContextEngine.Finders

@@ -1040,7 +1040,7 @@ namespace Zendelor.AddIn.AddInManager
                     }
 
                     //get user parameter "VSTADebugging"
-                    object obj = m_Controller.Config.GetUserParameterRowList("VSTADebugging", new object[] { new object[] { "ADDIN_TYPE", "=", m_AddIn.AddInType.ToString() } }, null, 1000);
+                    object obj = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", new object[] { new object[] { "ADDIN_TYPE", "=", m_AddIn.AddInType.ToString() } }, null, 1000));
                     object[] listRows = (System.Object[])obj;
 
                     SelectDebugHostForm form = new SelectDebugHostForm();

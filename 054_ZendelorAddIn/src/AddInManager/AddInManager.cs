@@ -8,7 +8,6 @@ using System.IO;
 using System.Reflection;
 using System.Threading;
 using AddIn = System.AddIn;
-using EnvDTE;
 using Zendelor.NamedPipes;
 using Zendelor.InterProcessComm;
 using Zendelor.AddIn;
@@ -16,6 +15,9 @@ using ImportConfigs = BRAROZO.X4D.Import.Configuration;
 using Config = BRAROZO.X4D.Import.Configuration.Configurations;
 namespace Zendelor.AddIn.AddInManager
 {
+   using DCore = Zendelor.DCore;
+   using DRID = Zendelor.DRID;
+   using Scripting = Zendelor.Scripting;
    [
    System.Runtime.InteropServices.ProgId("Zendelor.AddIn.AddInManager"),
    ClassInterface(ClassInterfaceType.None),
@@ -722,7 +724,7 @@ namespace Zendelor.AddIn.AddInManager
          else if (AddInType == EAddInType.EAddInTypeVALIDATION)
          {
             // there is only one datascript AddIn per Import Application (and thus per Controller and thus per ClientID
-            AddInKey = "DataScript";
+            AddInKey = AddInRuntimeEnvironment.GetAddInKey(AddInType, ClientID);
          }
          else
          {
@@ -932,6 +934,10 @@ namespace Zendelor.AddIn.AddInManager
                }
                m_PipeConnection.Disconnect();
             }
+         }
+         catch (ThreadAbortException)
+         {
+            // CleanUp stops the listener this way; that is no error
          }
          catch (System.Exception ex)
          {

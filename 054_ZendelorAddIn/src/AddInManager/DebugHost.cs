@@ -17,6 +17,7 @@ using Microsoft.VisualStudio.Tools.Applications.Adapter;
 using System.AddIn.Contract;
 namespace Zendelor.AddIn.AddInManager
 {
+    using DCore = Zendelor.DCore;
     /// <summary>
     /// Tracks one debug session for one add-in type and client: its row in the shared VSTADebugging
     /// table, the add-in loaded into the external debugger process and the remote object used to
@@ -172,7 +173,7 @@ namespace Zendelor.AddIn.AddInManager
                 ,new object[] { "DEBUG_URI", "<>", csWaitForNextInstanceAttach }
                 ,new object[] { "DEBUG_URI", "<>", csWaitForNextInstanceSpecial }};
 
-            object result = m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100);
+            object result = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));
 
 
             Process thisProcess = Process.GetCurrentProcess();
@@ -210,7 +211,7 @@ namespace Zendelor.AddIn.AddInManager
                 new object[] { "DEBUG_URI", "=", csWaitForNextInstanceAttach }
                 };
 
-            result = m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100);
+            result = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));
 
             if (result == null)
             {
@@ -219,7 +220,7 @@ namespace Zendelor.AddIn.AddInManager
                 new object[] { "DEBUG_URI", "=", csWaitForNextInstanceSpecial }
                 };
 
-                result = m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100);
+                result = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));
             }
 
 
@@ -362,7 +363,7 @@ namespace Zendelor.AddIn.AddInManager
                 // The row id is cleared before the lookup, so a second Disconnect does not find
                 // the same row.
                 m_DebugTableRowId = -1;
-                object rowList = m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100);
+                object rowList = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));
 
                 if (rowList != null)
                 {
@@ -478,7 +479,7 @@ namespace Zendelor.AddIn.AddInManager
                         new object[] { "ADDIN_TYPE", "=", m_AddInType.ToString() }
                     };
 
-                    object result = m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100);
+                    object result = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));
                     if (result != null)
                     {
                         object[] rows = (object[])result;
@@ -593,7 +594,7 @@ namespace Zendelor.AddIn.AddInManager
                         new object[] { "ADDIN_TYPE", "=", m_AddInType.ToString() }
                     };
 
-            object result = m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100);
+            object result = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));
             if (result != null)
             {
                 object[] rows = (object[])result;

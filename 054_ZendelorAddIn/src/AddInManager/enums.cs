@@ -11,6 +11,8 @@ namespace Zendelor.AddIn.AddInManager
         AllowCancel = 1,
         ForceCloseAsking = 2,
         SilentClose = 3,
+        // closes without asking and saves (AddInIDEEnvironment.CloseIDE)
+        ForceCloseNosave = SilentClose,
     }
 
     /// <summary>

@@ -9,7 +9,7 @@ namespace BRAROZO.X4D.CAT.Database
 {
     /// <summary>DataSet
     /// </summary>
-    public class DataSet : Hndl
+    public partial class DataSet : Hndl
     {
         /// <summary>
         /// Both load paths rebuild the table list, so Table objects taken before a reload are reset

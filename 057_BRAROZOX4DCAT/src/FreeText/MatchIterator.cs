@@ -25,7 +25,9 @@ namespace BRAROZO.X4D.CAT.FreeText
 		///
 		Completion		= 10,
 		/// <summary>The search-field configurator's (033) spelling of word bounds.</summary>
-		Yes				= WithWord
+		Yes				= WithWord,
+		// spellings of the context engine (050)
+		None = Anywhere, bDisabled = Anywhere, Word = WithWord, Recognized = WithSegment
 	}
 
 
@@ -46,7 +48,9 @@ namespace BRAROZO.X4D.CAT.FreeText
 		AllContainedSegments	= 6,
 		AllTouchingWords		= 8,
 		AllHalfContainedWords	= 9,
-		AllContainedWords		= 10
+		AllContainedWords		= 10,
+		// spellings of the context engine (050)
+		LineStart = AllTouchingChars, SubEntries = AllTouchingSegments
 	}
 
 

@@ -32,7 +32,9 @@ namespace BRAROZO.X4D.CAT.Search
 		LastPageOnly	= 1,
 		LastToFirst		= 2,
 		FirstToLast		= 3,
-		WholeDocument	= 4
+		WholeDocument	= 4,
+		// spellings of the context engine (050)
+		AllDocumentAreas = WholeDocument, Trigram = WholeDocument
 	}
 	internal enum ESelection
 	{

@@ -9,6 +9,7 @@ using BRAROZO.X4D.CAT.RegularExpressions;
 using DContextEngine.Finders;
 using DContextEngine;
 using Zendelor.DCore.Interop;
+using Char = System.Char;
 
 namespace DContextEngine.SolutionSupport.Invoices
 {

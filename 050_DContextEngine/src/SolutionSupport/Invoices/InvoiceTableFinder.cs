@@ -7,11 +7,13 @@ using Zendelor.DCore.Interop;
 using Zendelor.DRID.Interop;
 using DContextEngine.Finders;
 using DContextEngine.DesignerSupport;
-using BRAROZO.XFWK.CATBase;
+using ERegionType = Zendelor.DCID.Interop.ERegionType;
+using IRegion = Zendelor.DRID.Interop.IRegion;
+using ITable = Zendelor.DRID.Interop.ITable;
 
 namespace DContextEngine.SolutionSupport.Invoices
 {
-    public class InvoiceTableFinder : TableFinder, IInvoiceTableFinder
+    public class InvoiceTableFinder : Finders.TableFinder, IInvoiceTableFinder
     {
         private CFieldMapping Fieldmapping;				// Local field mapping
         private int TableSearchMode;
@@ -469,7 +471,7 @@ namespace DContextEngine.SolutionSupport.Invoices
                     if (SearchField.Required)
                         Mandatory++;
                 }
-                if (Mandatory < 2 && this.SearchConfig == "first_level")
+                if (Mandatory < 2 && this._SearchConfig == "first_level")
                     Mandatory = 2;
 
                 // With no required fields the threshold stays -1 and no row is removed.
@@ -1047,7 +1049,7 @@ namespace DContextEngine.SolutionSupport.Invoices
             }
         }
 
-        internal override Object GenerateTable(int SearchMode, TableBreakPoints Breakat, int BreakAtPage, TableItems PredefinedReferenceLine)
+        internal override Object GenerateTable(int SearchMode, TableBreakPoints Breakat, int BreakAtPage, TableItems PredefinedReferenceLine = null)
         {
             Object theTable = base.GenerateTable(SearchMode, Breakat, BreakAtPage, PredefinedReferenceLine);
             // Reclassifying the discount column has to run after the table is built, because it

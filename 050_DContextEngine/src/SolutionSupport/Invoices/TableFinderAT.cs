@@ -2,12 +2,8 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using DContextEngine.Finders;
-using DContextEngine.Finder;
 using Zendelor.DRID.Interop;
 using Zendelor.DCore.Interop;
-using DContextEngine.IndexSupport;
-using DContextEngine.FinderSupport;
-using DContextEngine.AdvancedFieldMappingSupport;
 using DContextEngine.DesignerSupport;
 using BRAROZO.X4D.CAT;
 using System.Linq.Expressions;
@@ -51,7 +47,7 @@ namespace DContextEngine.SolutionSupport.Invoices
                 }
                 else
                 {
-                    Rows = this.GenerateTable(0, TableBreakPoints.None, 0);
+                    Rows = (int)this.GenerateTable(0, TableBreakPoints.None, 0);
                 }
 
                 // A negative row count from GenerateTable skips both the extra lines and the field

@@ -2,17 +2,14 @@ using System;
 using System.Collections.Generic;
 using System.IO;
 using System.Diagnostics;
-using PrimA3.Base.Collections;
-using PrimA3.Base.Enhancements;
-using PrimA3.Base.IO;
-using PrimA3.Base.Utils;
-using PrimA3.GFX;
 using Zendelor;
 using DContextEngine.DesignerSupport;
 using DContextEngine.Finders;
 using Zendelor.DCore.Interop;
 using Zendelor.DCID.Interop;
 using Zendelor.DRID.Interop;
+using ERegionType = Zendelor.DCID.Interop.ERegionType;
+using ITable = Zendelor.DRID.Interop.ITable;
 
 namespace DContextEngine.SolutionSupport.Invoices
 {
@@ -147,7 +144,7 @@ namespace DContextEngine.SolutionSupport.Invoices
 
                 // A result below zero means no generic layout was found; the field weight step is
                 // then skipped. GenerateTableDienst runs in both cases with the row count.
-                int result = this.GenerateTable(1, TableBreakPoints.None, 0, null);
+                int result = (int)this.GenerateTable(1, TableBreakPoints.None, 0, null);
                 bool genericlayout = result >= 0;
                 this.GenerateTableDienst(Target, result);
                 if (genericlayout)

@@ -5,7 +5,6 @@ using BRAROZO.X4D.CAT;
 using Zendelor.DCore.Interop;
 using Zendelor.DRecoResult.Interop;
 using Zendelor.DRID.Interop;
-using BRAROZO.X4D.CAT.Parser;
 using Zendelor.LibDGraph2.Interop;
 using BRAROZO.X4D.CAT.Search;
 using BRAROZO.X4D.CAT.RegularExpressions;

@@ -82,7 +82,10 @@ namespace Zendelor.AddIn
         /// <summary>
         /// Used for special debugging. Linked VS.Net IDE is activated when attaching the debugger!
         /// </summary>
-        SpecialDebugging = 2
+        SpecialDebugging = 2,
+        // spellings of the add-in manager (054)
+        StartupMode_Designer = Default,
+        eDebug = SpecialDebugging
     }
 
     /// <summary>
@@ -126,7 +129,19 @@ namespace Zendelor.AddIn
         /// <summary>
         /// Handler for super documents
         /// </summary>
-        SuperDoc = 5
+        SuperDoc = 5,
+        // spellings of the add-in manager (054) and the IDE plug-in (004)
+        etDocument = Document,
+        etTemplate = DocumentTemplate,
+        e_Document = Document,
+        e_DocumentTemplate = DocumentTemplate,
+        e_PageGlobal = Page,
+        e_RegionTemplate = Field,
+        e_SuperDoc = SuperDoc,
+        /// <summary>
+        /// Documents of the DVCI extraction interface (054): handled by the handler without identifier
+        /// </summary>
+        etDocumentCIxtractInterface = 6
     }
 
     #endregion
@@ -149,7 +164,9 @@ namespace Zendelor.AddIn.AddInManager
         /// <summary>
         /// Configured for C# addins
         /// </summary>
-        CSharp = 2
+        CSharp = 2,
+        // spelling of the add-in manager (054)
+        VisualBasic = VB
     }
 
 
@@ -174,7 +191,21 @@ namespace Zendelor.AddIn.AddInManager
         /// <summary>
         /// Export Addin
         /// </summary> 
-        Export = 5
+        Export = 5,
+        // spellings of the add-in manager (054) and the IDE plug-in (004); script: the import worker's script
+        // channel, file management: the export, document handling: the verifier
+        etDataScript = DataScript,
+        aitDataScriptAddIn = DataScript,
+        EAddInTypeVALIDATION = DataScript,
+        etImport = Import,
+        EAddInTypeIMPORT = Import,
+        ImportAddIn = Import,
+        etVerify = Verify,
+        EAddInTypeDOCHANDLING = Verify,
+        VerifyAddIn = Verify,
+        etExport = Export,
+        EAddInTypeFILEMANAGEMENT = Export,
+        ExportAddIn = Export
     }
 
     /// <summary>
@@ -194,7 +225,14 @@ namespace Zendelor.AddIn.AddInManager
         /// <summary>
         /// Handler for export component Addins
         /// </summary> 
-        Export = 4
+        Export = 4,
+        // spellings of the add-in manager (054)
+        etImport = Import,
+        ECompHandlerSCRIPT = Import,
+        etVerify = Verify,
+        ECompHandlerDOCHANDLING = Verify,
+        etExport = Export,
+        ECompHandlerFILEMANAGEMENT = Export
     }
 
     /// <summary>

@@ -724,7 +724,7 @@ Namespace Global.BRAROZO.ALRITO.SPAP
           Return
         End If
 
-        Dim res As SearchResult = App.Utilities.ExecuteSearch(m_SuperDoc, "SPAPintSPAP@" & My.Resources.SPAPintValutaAnchor)
+        Dim res As SearchResult = App.Utilities.ExecuteSearch(m_SuperDoc, "SPAPintSPAP@" & BRAROZO.X4D.My.Resources.SPAPintValutaAnchor)
 
         If res Is Nothing OrElse res.IsEmpty Then
           Return
@@ -757,7 +757,7 @@ Namespace Global.BRAROZO.ALRITO.SPAP
     ''' </summary>
     Private Sub EnsureInternalRegion()
       Try
-        Dim Result As Region
+        Dim Result As Zendelor.AddIn.DRID.Region
         If m_Result.Regions.ItemExists(m_InternalRegionName) Then
           Result = m_Result.Regions.Item(m_InternalRegionName)
           m_createdInternal = False
@@ -1234,7 +1234,7 @@ Namespace Global.BRAROZO.ALRITO.SPAP
           LogMessage(sMethodLeft, oAlt.Text)
         End If
 
-        Dim oSheet As Sheet
+        Dim oSheet As Zendelor.AddIn.DRID.Sheet
         Dim x1, x2, y1, y2 As Integer
         Dim iAnker, iComment As Integer
 

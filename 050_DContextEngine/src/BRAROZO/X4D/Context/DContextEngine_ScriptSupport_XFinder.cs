@@ -8,7 +8,6 @@ using DContextEngine;
 using DCore = Zendelor.DCore;
 using DRID = Zendelor.DRID;
 using BRAROZO.X4D.CAT;
-using BRAROZO.X4D.CAT.Base;
 using System.IO;
 using System.Security.Cryptography;
 

@@ -321,7 +321,7 @@ namespace BRAROZO.X4D.Design2.CID_Helper
                     throw new Exception("DocumentTemplateName is null or empty");
                 }
                 IDocumentTemplates documentTemplates = cid.DocumentTemplates;
-                if (documentTemplates[documentTemplateName])
+                if (documentTemplates.get_ItemExists(documentTemplateName))
                 {
                     documentTemplates.Remove(documentTemplateName);
                 }

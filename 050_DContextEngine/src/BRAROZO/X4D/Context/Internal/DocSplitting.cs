@@ -6,7 +6,6 @@ using System.Collections.Generic;
 using System.Globalization;
 using System.Linq;
 using BRAROZO.X4D.CAT.FreeText;
-using BRAROZO.X4D.Meta;
 using DContextEngine.Finders;
 
 namespace BRAROZO.X4D.Context.Internal
@@ -289,7 +288,7 @@ namespace BRAROZO.X4D.Context.Internal
             foreach (var LF in LastFingerprints)
             {
                 int LF1Len = 0;
-                int Matched = BRAROZO.X4D.CAT.FreeText.FreeText.FingerprintMatch((byte[])Fingerprint, (byte[])LF, ref LF1Len, ref LF2Len);
+                int Matched = BRAROZO.X4D.CAT.FreeText.FreeText.FingerprintMatch((byte[])Fingerprint, (byte[])LF, out LF1Len, out LF2Len);
                 FPLength = LF2Len;
                 
                 // A zero length for the current fingerprint ends scoring after a single 0.0, since

@@ -608,17 +608,9 @@ namespace BRAROZO.X4D.Context.Internal
             break;
         case SearchType.SetOfAssignedColumnValues:
           return ExecuteColumnSearch(SearchName, SuperDoc);
-        case SearchType.ImageRectangle:
-            break;
         case SearchType.KeyValue:
           return BuildGeneralizedList(ExecuteKeyValueSearch(SearchName, SuperDoc));
-        case SearchType.VQD:
-            break;
-        case SearchType.Absent:
-            break;
         case SearchType.RegularExpression:
-            break;
-        case SearchType.CLADId:
             break;
       }
 
@@ -628,9 +620,9 @@ namespace BRAROZO.X4D.Context.Internal
 
     internal static SearchResult Result(SuperDoc SuperDoc, string RegionName)
     {
-      // The COM pointer is narrowed to int, which only holds a full address in a 32-bit process.
+      // The COM pointer goes to the engine as a long, wide enough for a 64-bit process.
       // The reference that GetIUnknownForObject adds is never released here.
-      var SuperDocPointer = (int)Marshal.GetIUnknownForObject(SuperDoc);
+      var SuperDocPointer = (long)Marshal.GetIUnknownForObject(SuperDoc);
       var CurrentSearch = Engine.ExecuteSearch(SuperDocPointer, RegionName);
 
       return CurrentSearch;
@@ -638,8 +630,8 @@ namespace BRAROZO.X4D.Context.Internal
 
     internal static SearchResult Result(SuperDoc SuperDoc, RID Result, string RegionName)
     {
-      var SuperDocPointer = (int)Marshal.GetIUnknownForObject(SuperDoc);
-      var RecoPointer = (int)Marshal.GetIUnknownForObject(Result);
+      var SuperDocPointer = (long)Marshal.GetIUnknownForObject(SuperDoc);
+      var RecoPointer = (long)Marshal.GetIUnknownForObject(Result);
       var CurrentSearch = Engine.ExecuteSearchWithInputValues(SuperDocPointer, RegionName, RecoPointer);
 
       return CurrentSearch;

@@ -8,7 +8,6 @@ using DCore = Zendelor.DCore;
 using DRID = Zendelor.DRID;
 using BRAROZO.X4D.Context;
 using BRAROZO.X4D.CAT;
-using BRAROZO.X4D.CAT.Base;
 using System.Security.Cryptography;
 
 namespace BRAROZO.X4D.ScriptingSupport.Verify.Context

@@ -1,0 +1,30 @@
+using System.Collections;
+using System.Runtime.Remoting;
+using System.Runtime.Remoting.Channels;
+using System.Runtime.Remoting.Channels.Ipc;
+using System.Runtime.Serialization.Formatters;
+using System.Threading;
+
+namespace XExportExtensionBG
+{
+    /// <summary>
+    /// The out-of-process server: <c>XExportExtensionBG.exe &lt;IID&gt; &lt;name&gt;</c> serves one ServiceControl as
+    /// <c>ipc://&lt;name&gt;Channel&lt;IID&gt;/&lt;name&gt;Control&lt;IID&gt;</c> until the host asks it to exit or goes away.
+    /// </summary>
+    static class Mainservice
+    {
+        internal static readonly ManualResetEvent Processend = new ManualResetEvent(false);
+
+        static void Main(string[] args)
+        {
+            string iid = args[0], name = args[1];
+            IDictionary props = new Hashtable();
+            props["portName"] = name + "Channel" + iid;
+            props["name"] = name + "Channel" + iid;
+            var provider = new BinaryServerFormatterSinkProvider { TypeFilterLevel = TypeFilterLevel.Full };
+            ChannelServices.RegisterChannel(new IpcChannel(props, new BinaryClientFormatterSinkProvider(), provider), false);
+            RemotingServices.Marshal(new ServiceControl(), name + "Control" + iid);
+            Processend.WaitOne();
+        }
+    }
+}

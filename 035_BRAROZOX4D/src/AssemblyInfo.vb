@@ -1,0 +1,3 @@
+Imports System.Runtime.CompilerServices
+
+<Assembly: InternalsVisibleTo("BRAROZO.X4D.Tests")>

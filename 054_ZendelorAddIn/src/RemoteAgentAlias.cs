@@ -1,0 +1,4 @@
+// 014's RemoteAgent lives in the add-in side assembly (DVSTAProxyLib), whose proxies share their full names with the
+// host items built here: that reference carries the alias proxylib, and only the agent is taken from it.
+extern alias proxylib;
+global using RemoteAgent = proxylib::Zendelor.AddIn.AddInManager.RemoteAgent;

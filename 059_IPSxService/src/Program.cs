@@ -1,0 +1,59 @@
+using System;
+using System.ServiceProcess;
+using System.Threading;
+using IPSxCore;
+using IPSxServiceApi;
+
+[assembly: System.Runtime.CompilerServices.InternalsVisibleTo("IPSxService.Tests")]
+
+namespace IPSxService
+{
+    /// <summary>The Windows service IPSxService: every SyncInterval seconds it synchronises the repository's projects and batches
+    /// with the project server named in the repository settings, or, in the Jalnevo edition, with the runtime's scan configurations.</summary>
+    public class IPSxService : ServiceBase
+    {
+        private Timer _timer;
+        private SynchronizeToServer _sync;
+        private int _running;
+
+        public IPSxService() { ServiceName = "IPSxService"; }
+
+        protected override void OnStart(string[] args)
+        {
+            SystemVariables.IsService = true;
+            _sync = new SynchronizeToServer();
+            if (SystemVariables.AppRootDir == "IPSxForJalnevo")
+                _sync.InitJalnevo();
+            else
+            {
+                ManagedProjectServiceFacade.SetRemoteService(true);
+                if (ManagedProjectServiceFacade.RemoteService == null)
+                    Log.TraceError("IPSxService: project server " + ManagedProjectServiceSettings.Settings.CurrentServer + " not available");
+                else
+                    _sync.Init(ManagedProjectServiceFacade.RemoteService, User.AutoSyncUser);
+            }
+            int seconds = ManagedProjectServiceSettings.Settings.SyncInterval;
+            _timer = new Timer(Tick, null, 0, seconds * 1000);
+        }
+
+        private void Tick(object state)
+        {
+            if (Interlocked.Exchange(ref _running, 1) == 1) return;
+            try { _sync.Run(); }
+            catch (Exception ex) { Log.TraceException(ex, "IPSxService"); }
+            finally { _running = 0; }
+        }
+
+        protected override void OnStop()
+        {
+            if (_timer != null) _timer.Dispose();
+            if (ManagedProjectServiceFacade.RemoteService != null) ManagedProjectServiceFacade.SetRemoteService(false);
+            DCoreAPI.Disconnect();
+        }
+
+        private static void Main()
+        {
+            ServiceBase.Run(new IPSxService());
+        }
+    }
+}

@@ -1,0 +1,24 @@
+// Stands in for the product WPF control library IPSxControls: its message box.
+using System.Windows;
+
+namespace IPSxControls
+{
+    public enum eMessageBoxButton { OK, OKCancel, YesNo, YesNoCancel }
+    public enum eMessageBoxImage { None, Information, Question, Warning, Error }
+    public enum eMessageBoxResult { None, OK, Cancel, Yes, No }
+
+    public static class CMessageBox
+    {
+        public static eMessageBoxResult Show(string text, string caption = "", eMessageBoxButton button = eMessageBoxButton.OK, eMessageBoxImage icon = eMessageBoxImage.None)
+        {
+            var r = MessageBox.Show(text, caption, (MessageBoxButton)button, (MessageBoxImage)(icon == eMessageBoxImage.Error ? 16 : icon == eMessageBoxImage.Warning ? 48 : icon == eMessageBoxImage.Question ? 32 : icon == eMessageBoxImage.Information ? 64 : 0));
+            switch (r) { case MessageBoxResult.OK: return eMessageBoxResult.OK; case MessageBoxResult.Cancel: return eMessageBoxResult.Cancel; case MessageBoxResult.Yes: return eMessageBoxResult.Yes; case MessageBoxResult.No: return eMessageBoxResult.No; }
+            return eMessageBoxResult.None;
+        }
+
+        public static eMessageBoxResult Show(Window owner, string text, string caption = "", eMessageBoxButton button = eMessageBoxButton.OK, eMessageBoxImage icon = eMessageBoxImage.None)
+        {
+            return Show(text, caption, button, icon);
+        }
+    }
+}

@@ -1,0 +1,440 @@
+// Stands in for the product's missing core IPSxCore: types and members written from their callers (bodies of members no job here runs throw NotImplementedException).
+using System;
+using System.Collections.Generic;
+using IPSxCore;
+using IPSxCore.Expression;
+
+namespace IPSxCore
+{
+    public partial class AppEvent
+    {
+    }
+    public partial class BatchDefinition : HierarchicalData
+    {
+        public virtual dynamic Upgrade(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Images { get; set; }
+        public dynamic IndexingType { get; set; }
+        public dynamic Fields { get; set; }
+        public dynamic IsDefault { get; set; }
+        public virtual dynamic OnProjectPathChanged(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class BatchDefinitionCollection : HierarchicalDataCollection<BatchDefinition>
+    {
+        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Read(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class BatchFieldsDefinition
+    {
+        public BatchFieldsDefinition(params object[] args) { }
+        public dynamic Children { get; set; }
+        public dynamic IndexingType { get; set; }
+        public dynamic Definition { get; set; }
+        public dynamic Parent { get; set; }
+    }
+    public partial class CDocumentOutputParameters
+    {
+    }
+    public partial class ConnectorDrareNoSettings
+    {
+    }
+    public partial class Core
+    {
+        public static dynamic Context { get; set; }
+    }
+    public partial class Crypto
+    {
+        public static dynamic Hash(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class CsEventHandler
+    {
+        public dynamic Target { get; set; }
+        public virtual dynamic Load(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Initialize(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class Culture
+    {
+        public static dynamic GetUserDefaultCulture(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Code { get; set; }
+    }
+    public partial class DataSourceContext
+    {
+        public static dynamic Instance { get; set; }
+    }
+    public partial class DataSourceExcelSettings
+    {
+    }
+    public partial class DocFile
+    {
+    }
+    public partial class ExternalFile
+    {
+        public dynamic PathOnDisk { get; set; }
+        public virtual dynamic RemoveCustomLink(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class Feature
+    {
+        public static dynamic HasAnyInvoice(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic HasInvoiceAdv(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic HasBackgroundProcessing(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic IsActivated(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic UpdateVolume(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class FeatureType
+    {
+        public static dynamic ServerAccess { get; set; }
+    }
+    public partial class Field
+    {
+    }
+    public partial class FieldCollection : List<Field>
+    {
+    }
+    public static partial class FileIO
+    {
+    }
+    public partial class Folder
+    {
+    }
+    public partial class GlobalContext
+    {
+        public static dynamic IsWatchedFolder { get; set; }
+        public static dynamic SendEvent(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Instance { get; set; }
+    }
+    public partial class GroupPermission
+    {
+        public dynamic Active { get; set; }
+        public dynamic PermissionId { get; set; }
+    }
+    public partial class HierarchicalData
+    {
+        public dynamic HasError { get; set; }
+        public virtual dynamic Update(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class HierarchicalDataCollection<T>
+    {
+    }
+    public partial class HistoryLogEntry
+    {
+        public dynamic ActivityRef { get; set; }
+        public dynamic UserRef { get; set; }
+        public dynamic UserName { get; set; }
+        public dynamic Start { get; set; }
+        public dynamic Status { get; set; }
+        public dynamic Comment { get; set; }
+    }
+    public partial interface IContext
+    {
+    }
+    public partial interface IHierarchicalData
+    {
+    }
+    public partial class IInterprocessCounter
+    {
+        public virtual dynamic Init(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic SetOn(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic SetOff(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class IPluginContext
+    {
+    }
+    public partial class IService
+    {
+    }
+    public partial class IdrsLanguage
+    {
+        public static dynamic Language { get; set; }
+    }
+    public partial class IdrsProgressWindow
+    {
+        public static dynamic Show(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Close(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class Image
+    {
+    }
+    public partial class ImageDefinition : HierarchicalData
+    {
+    }
+    public partial class ImageDefinitionCollection : HierarchicalDataCollection<ImageDefinition>
+    {
+        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Read(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Upgrade(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Cleanup(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class IndexingDefinition : HierarchicalData
+    {
+    }
+    public partial class IndexingType
+    {
+        public dynamic Fields { get; set; }
+    }
+    public partial class IndexingTypeCollection
+    {
+        public static dynamic DocumentTypes { get; set; }
+        public static dynamic ClearDefault(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic DefaultBatchType { get; set; }
+        public static dynamic DefaultDocumentType { get; set; }
+    }
+    public partial class InterprocessCounter : IInterprocessCounter
+    {
+    }
+    public partial class InvalidProjectVersionException : Exception
+    {
+        public InvalidProjectVersionException(params object[] args) { }
+    }
+    public partial class Item
+    {
+        public static dynamic Serialization { get; set; }
+    }
+    public partial class ItemType
+    {
+        public static dynamic Document { get; set; }
+        public static dynamic Batch { get; set; }
+    }
+    public partial class ItemWithFields
+    {
+    }
+    public partial class LockData
+    {
+        public virtual dynamic Read(params object[] args) { throw new NotImplementedException(); }
+        public dynamic IsOwned { get; set; }
+        public dynamic Owner { get; set; }
+    }
+    public enum LogLevel { Error }
+    public partial class Node
+    {
+        public dynamic Type { get; set; }
+        public dynamic Parent { get; set; }
+        public dynamic IsLocked { get; set; }
+        public dynamic IsCheckedIn { get; set; }
+        public dynamic Item { get; set; }
+        public virtual dynamic HasPages(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Pending { get; set; }
+        public static dynamic Master { get; set; }
+        public virtual dynamic HasChildren(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Children { get; set; }
+    }
+    public partial class ObservableCollectionEx<T> : System.Collections.ObjectModel.ObservableCollection<T>
+    {
+    }
+    public partial class OcrSettings
+    {
+        public static dynamic UserLanguage { get; set; }
+        public static dynamic ProjectLanguage { get; set; }
+    }
+    public partial class OutputDestination
+    {
+        public OutputDestination(params object[] args) { }
+        public dynamic Id { get; set; }
+        public dynamic Name { get; set; }
+        public dynamic DisplayName { get; set; }
+        public static dynamic AllDestinations { get; set; }
+        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class OutputFormat
+    {
+        public OutputFormat(params object[] args) { }
+        public dynamic Id { get; set; }
+        public static dynamic AllFormats { get; set; }
+        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Update(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class OutputSettings
+    {
+    }
+    public partial class PDFConverter
+    {
+    }
+    public partial class PageCollection
+    {
+    }
+    public partial class PageFieldsDefinition
+    {
+        public PageFieldsDefinition(params object[] args) { }
+        public dynamic Children { get; set; }
+        public dynamic IndexingType { get; set; }
+        public dynamic Parent { get; set; }
+    }
+    public partial class Parameters
+    {
+        public static dynamic Write(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Read(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic FindParameter(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic AddParameter(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic RemoveParameter(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic GetParameter(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Move(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic IndexOf(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic ContainsParameter(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class Plugin
+    {
+    }
+    public partial class PluginFactory
+    {
+    }
+    public partial class Progress
+    {
+        public static dynamic SetCompletion(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class ProjectClient
+    {
+        public const int BlockSize = 64 * 1024;
+    }
+    public partial class ScanningContext
+    {
+        public dynamic DirectoryName { get; set; }
+    }
+    public partial class ScriptType
+    {
+        public dynamic Path { get; set; }
+    }
+    public partial class ScriptTypes
+    {
+        public static dynamic Write(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Read(params object[] args) { throw new NotImplementedException(); }
+    }
+    public static partial class SecurityManager
+    {
+    }
+    public partial class Serialization
+    {
+        public static dynamic WriteToDisk { get; set; }
+    }
+    public partial class Settings
+    {
+    }
+    public partial class Statistics
+    {
+        public Statistics(params object[] args) { }
+    }
+    public partial class Storage
+    {
+        public static dynamic UpdatePaths(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Save(params object[] args) { throw new NotImplementedException(); }
+    }
+    public static partial class SystemVariables
+    {
+        public static dynamic ShowDocuments { get; set; }
+        public static dynamic UseJalnevoServer { get; set; }
+        public static dynamic ProjectId { get; set; }
+        public static dynamic GetDefaultSampleImage(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic CacheRootDirectory { get; set; }
+        public static dynamic CacheDirectory { get; set; }
+        public static dynamic GetProjectDirectory(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Reset(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic BinarizationSmoothing { get; set; }
+        public static dynamic BinarizationThreshold { get; set; }
+        public static dynamic BinarizationAdvanced { get; set; }
+        public static dynamic ScanAfterValidation { get; set; }
+        public static dynamic StrictIndexEvaluation { get; set; }
+        public static dynamic StrictIndexValidation { get; set; }
+        public static dynamic AllowSplitMergeInViewer { get; set; }
+        public static dynamic ShowOperationsInNavigation { get; set; }
+        public static dynamic FastMode { get; set; }
+        public static dynamic FieldsPanelRefresh { get; set; }
+        public static dynamic StreamThumbnails { get; set; }
+        public static dynamic ThumbnailsRendering { get; set; }
+        public static dynamic NoThumbnails { get; set; }
+        public static dynamic DisableRefactorInDesign { get; set; }
+        public static dynamic EnableDragAndDropOnFields { get; set; }
+        public static dynamic ShowLogs { get; set; }
+        public static dynamic SideName { get; set; }
+        public static dynamic SideIcon { get; set; }
+        public static dynamic ShowRename { get; set; }
+        public static dynamic ResetTypeOnSplit { get; set; }
+        public static dynamic ResetFieldsOnSplit { get; set; }
+        public static dynamic ResetTargetOnMerge { get; set; }
+        public static dynamic FingerPrintTimeOut { get; set; }
+        public static dynamic FingerPrintConfidence { get; set; }
+        public static dynamic CacheDataSource { get; set; }
+        public static dynamic SelectText { get; set; }
+        public static dynamic DeleteBatchOnExport { get; set; }
+        public static dynamic AutoSelect { get; set; }
+        public static dynamic RemoveTabs { get; set; }
+        public static dynamic AlwaysBinarize { get; set; }
+        public static dynamic AutoRotateAllImages { get; set; }
+        public static dynamic ImageSplitMultipageSeparation { get; set; }
+        public static dynamic CollisionHandlingAppend { get; set; }
+        public static dynamic PdfConverterExe { get; set; }
+        public static dynamic InputFileTimeout { get; set; }
+        public static dynamic OutputDocumentPdfThreadCount { get; set; }
+        public static dynamic OutputDocumentMaximumMemoryConsumption { get; set; }
+        public static dynamic OutputDocumentThreadMemoryUsage { get; set; }
+        public static dynamic OutputDocumentThreadMemoryUsageImageLoading { get; set; }
+        public static dynamic OutputImageResolution { get; set; }
+        public static dynamic FindFlow(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic FindConfig(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic UserCulture { get; set; }
+        public static dynamic GetProjectName(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic ExportAll { get; set; }
+        public static dynamic ExportValueNotKey { get; set; }
+        public static dynamic DateVariablesAsString { get; set; }
+        public static dynamic DisableEnhancedNaming { get; set; }
+        public static dynamic UsePhantomJsPdfConverter { get; set; }
+        public static dynamic SkipInvalidImages { get; set; }
+        public static dynamic DottedLineHighlights { get; set; }
+        public static dynamic PhantomJsDir { get; set; }
+        public static dynamic ShowPages { get; set; }
+        public static dynamic ShowBatches { get; set; }
+        public static dynamic UserName { get; set; }
+        public static dynamic ActivitySemaphore { get; set; }
+    }
+    public partial class TIFFConverter
+    {
+    }
+    public partial class TaskManager
+    {
+        public static int DefaultTasks { get; set; } = 4;
+    }
+    public partial class TypesContext
+    {
+        public static dynamic DefaultBatchType { get; set; }
+        public static dynamic DefaultDocumentType { get; set; }
+        public static dynamic SetIndexingTypes(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class UserException : Exception
+    {
+        public UserException(params object[] args) { }
+    }
+    public partial class UserSettings
+    {
+        public static UserSettings Current { get; set; } = new UserSettings();
+        public dynamic Strings { get; set; }
+        public dynamic LastProject { get; set; }
+        public string BinarizationSmoothing { get; set; }
+        public string BinarizationThreshold { get; set; }
+        public dynamic BinarizationAdvanced { get; set; }
+        public dynamic ScanAfterValidation { get; set; }
+        public dynamic StrictIndexEvaluation { get; set; }
+        public dynamic StrictIndexValidation { get; set; }
+        public dynamic AllowSplitMergeInViewer { get; set; }
+        public dynamic ShowOperationsInNavigation { get; set; }
+        public dynamic FastMode { get; set; }
+        public dynamic FieldsPanelRefresh { get; set; }
+        public dynamic StreamThumbnails { get; set; }
+        public dynamic ThumbnailsRendering { get; set; }
+        public dynamic NoThumbnails { get; set; }
+        public dynamic DisableRefactorInDesign { get; set; }
+        public dynamic EnableDragAndDropOnFields { get; set; }
+        public dynamic SideName { get; set; }
+        public dynamic SideIcon { get; set; }
+        public dynamic RulerUnit { get; set; }
+    }
+    public partial class VariableCollection
+    {
+    }
+    public partial class Zone
+    {
+        public Zone(params object[] args) { }
+        public static dynamic Temporary { get; set; }
+        public dynamic IsTemporary { get; set; }
+    }
+    public partial class ZoneCollection
+    {
+        public static dynamic IsImporting { get; set; }
+        public static dynamic Version { get; set; }
+    }
+}

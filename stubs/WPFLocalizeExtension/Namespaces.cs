@@ -1,0 +1,2 @@
+// Stands in for WPFLocalizeExtension (localisation front).
+namespace WPFLocalizeExtension.Engine { internal class _Ns { } }

@@ -1,0 +1,45 @@
+// The data-script add-in the tests load: an entry class as the data-script template makes it, one field handler and
+// one document handler with a constraint.
+extern alias addin;
+using System.AddIn.Contract.Collections;
+using addin::Zendelor.AddIn;
+using addin::Zendelor.AddIn.AddInManager;
+using addin::Zendelor.AddIn.DCore;
+using addin::Zendelor.AddIn.DRID;
+
+public class TestScriptApp : DataScriptApplication
+{
+    protected TestScriptApp(IRemoteArgumentArrayContract initArgs) : base(initArgs) { }
+    public void InitializeAddIn(EAddInStartMode StartMode) { DataScriptDispatcher.InitializeAddIn(typeof(TestScriptApp).Assembly, this, StartMode); }
+    public void UpdateHost() { DataScriptDispatcher.UpdateHost(typeof(TestScriptApp).Assembly, this); }
+    public void FreeWrapperRessources() { WrapperList.FreeWrapperList(); }
+}
+
+[X4DHandler(EDataHandlerType.Field, "Amount")]
+public class AmountFieldHandler : FieldHandler
+{
+    public override bool OnValidate(RID Result, Region Region)
+    {
+        string text = ((Field)Result.Regions[Region.Name]).Value.Text;
+        return decimal.TryParse(text, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, out _);
+    }
+}
+
+[X4DHandler(EDataHandlerType.Document, "Invoice")]
+public class InvoiceDocumentHandler : DocumentHandler
+{
+    [X4DConstraintHandler("GrossIsNetPlusVat", EConstraintType.ValidatingConstraint, 10)]
+    [X4DUseField("Net")]
+    [X4DUseField("Vat")]
+    [X4DUseField("Gross")]
+    public EValidatingConstraintReturnValue CheckGross(RID Result, FieldDictionary Fields)
+    {
+        decimal net = Amount(Fields, "Net"), vat = Amount(Fields, "Vat"), gross = Amount(Fields, "Gross");
+        return net + vat == gross ? EValidatingConstraintReturnValue.ValidationOK : EValidatingConstraintReturnValue.ValidationFailed;
+    }
+
+    static decimal Amount(FieldDictionary fields, string name)
+    {
+        return decimal.Parse(((Field)fields[name]).Value.Text, System.Globalization.CultureInfo.InvariantCulture);
+    }
+}

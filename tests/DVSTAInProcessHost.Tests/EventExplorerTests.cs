@@ -1,0 +1,123 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using System.Runtime.Remoting.Messaging;
+using System.Runtime.Remoting.Proxies;
+using System.Windows.Forms;
+using DVSTAInProcessHost;
+using EnvDTE;
+using EnvDTE80;
+using Microsoft.VisualStudio.Tools.Applications.DesignTime;
+using Xunit;
+using Zendelor.DCID.Interop;
+using Zendelor.NamedPipes;
+
+/// <summary>
+/// The script host IDE's part in these tests: objects of its automation model answering from a table of members.
+/// </summary>
+class IdeObject : RealProxy, System.Runtime.Remoting.IRemotingTypeInfo
+{
+    readonly Dictionary<string, Func<object[], object>> m_Members;
+    IdeObject(Type type, Dictionary<string, Func<object[], object>> members) : base(type) { m_Members = members; }
+
+    public static T Make<T>(params object[] nameValuePairs)
+    {
+        var members = new Dictionary<string, Func<object[], object>>();
+        for (int i = 0; i < nameValuePairs.Length; i += 2)
+        {
+            object v = nameValuePairs[i + 1];
+            members[(string)nameValuePairs[i]] = v as Func<object[], object> ?? (a => v);
+        }
+        return (T)new IdeObject(typeof(T), members).GetTransparentProxy();
+    }
+
+    public static T Collection<T>(params object[] items)
+    {
+        return Make<T>("GetEnumerator", (Func<object[], object>)(a => items.GetEnumerator()), "Count", items.Length);
+    }
+
+    public override IMessage Invoke(IMessage msg)
+    {
+        var call = (IMethodCallMessage)msg;
+        string name = call.MethodName.StartsWith("get_") ? call.MethodName.Substring(4) : call.MethodName;
+        Func<object[], object> member;
+        object result = m_Members.TryGetValue(name, out member) ? member(call.InArgs) : null;
+        var returnType = ((System.Reflection.MethodInfo)call.MethodBase).ReturnType;
+        if (result == null && returnType.IsValueType && returnType != typeof(void)) result = Activator.CreateInstance(returnType);
+        return new ReturnMessage(result, call.Args, call.ArgCount, call.LogicalCallContext, call);
+    }
+
+    public string TypeName { get; set; }
+    public bool CanCastTo(Type fromType, object o) { return true; }
+}
+
+public class EventExplorerTests
+{
+    static CodeClass HandlerClass(string attributeValue, params CodeElement[] members)
+    {
+        return IdeObject.Make<CodeClass>("Kind", vsCMElement.vsCMElementClass,
+            "Attributes", IdeObject.Collection<CodeElements>(IdeObject.Make<CodeAttribute>("Name", "X4DHandler", "Value", attributeValue)),
+            "Children", IdeObject.Collection<CodeElements>(members));
+    }
+
+    [Fact]
+    public void EventExplorer_ListsTheDocumentsAndEventsOfTheCidPushedByTheAddInManager()
+    {
+        string dir = Path.Combine(Path.GetTempPath(), "eventexplorer-" + Guid.NewGuid().ToString("N"));
+        string projectDir = Path.Combine(dir, "DataScript", "Invoice");
+        Directory.CreateDirectory(projectDir);
+        Environment.SetEnvironmentVariable("DVSTA_AddInManager_ProcessID", "t" + Guid.NewGuid().ToString("N"));
+        try
+        {
+            // the add-in's code as the IDE's code model shows it: a field handler and a document handler with a constraint
+            CodeFunction onValidate = IdeObject.Make<CodeFunction>("Name", "OnValidate", "Kind", vsCMElement.vsCMElementFunction, "Attributes", IdeObject.Collection<CodeElements>());
+            CodeFunction checkGross = IdeObject.Make<CodeFunction>("Name", "CheckGross", "Kind", vsCMElement.vsCMElementFunction,
+                "Attributes", IdeObject.Collection<CodeElements>(IdeObject.Make<CodeAttribute>("FullName", "Zendelor.AddIn.X4DConstraintHandlerAttribute", "Value", "\"GrossIsNetPlusVat\", EConstraintType.ValidatingConstraint, 10")));
+            FileCodeModel code = IdeObject.Make<FileCodeModel>("CodeElements", IdeObject.Collection<CodeElements>(
+                HandlerClass("EDataHandlerType.Field, \"Amount\"", (CodeElement)onValidate),
+                HandlerClass("EDataHandlerType.Document, \"Invoice\"", (CodeElement)checkGross)));
+            Project project = IdeObject.Make<Project>("FullName", Path.Combine(projectDir, "Invoice.vbproj"),
+                "ProjectItems", IdeObject.Collection<ProjectItems>(IdeObject.Make<ProjectItem>("Kind", EnvDTE.Constants.vsProjectItemKindPhysicalFile, "FileCodeModel", code)));
+            ScriptExplorer explorer = null;
+            DTE2 dte = IdeObject.Make<DTE2>("Windows", IdeObject.Make<Windows2>("CreateToolWindow2", (Func<object[], object>)(a =>
+            {
+                explorer = (ScriptExplorer)Activator.CreateInstance(typeof(ScriptExplorer).Assembly.GetType((string)a[2]));
+                return IdeObject.Make<Window>();
+            })));
+
+            System.Diagnostics.Trace.Listeners.Add(new System.Diagnostics.TextWriterTraceListener("/tmp/i17/trace.txt")); System.Diagnostics.Trace.AutoFlush = true;
+            var host = new InProcessHost();
+            host.Initialize(new HostAdapter((DTE)dte, project));
+            Assert.NotNull(explorer);
+
+            // the add-in manager pushes the client's CID as 054's IDEController.SetExternalCID does
+            CID cid = new CIDClass();
+            cid.DocumentTemplates.Create("InvoiceTemplate");
+            cid.RegionTemplates.Create("Amount", ERegionType.TextField);
+            cid.Documents.Create("Invoice", "InvoiceTemplate");
+            string file = Path.Combine(dir, "VSTA_CID.zip");
+            cid.SaveToFile(file, Zendelor.LibDGraph2.Interop.EPersistFormat.ftZipCID);
+            using (var pipe = new ClientPipeConnection("DVSTAIPHDataScriptPipe" + Environment.GetEnvironmentVariable("DVSTA_AddInManager_ProcessID"), "."))
+            {
+                pipe.Connect();
+                pipe.Write("Use CID [" + file + "]");
+            }
+
+            TreeView tree = explorer.Controls.OfType<TreeView>().Single();
+            for (int i = 0; i < 100 && tree.Nodes.Count < 6; i++) System.Threading.Thread.Sleep(100);
+            Assert.Equal(new[] { "Document templates", "Region templates", "Page - global", "Pages - individual", "Document definitions", "SuperDocs" },
+                tree.Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
+            Assert.Equal(new[] { "OnValidate" }, tree.Nodes["Region templates"].Nodes["Amount"].Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
+            TreeNode invoice = tree.Nodes["Document definitions"].Nodes["Invoice"];
+            Assert.Equal(new[] { "GrossIsNetPlusVat" }, invoice.Nodes["Constraints"].Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
+            Assert.Equal("ValidatingConstraint", invoice.Nodes["Constraints"].Nodes[0].ImageKey);
+            host.Shutdown();
+        }
+        finally
+        {
+            try { Directory.Delete(dir, true); } catch (IOException) { }
+        }
+    }
+}

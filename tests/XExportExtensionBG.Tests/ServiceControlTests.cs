@@ -1,0 +1,56 @@
+using System;
+using System.Collections;
+using System.Diagnostics;
+using System.IO;
+using System.Runtime.Remoting.Channels;
+using System.Runtime.Remoting.Channels.Ipc;
+using Microsoft.VisualBasic;
+using XExportExtension;
+using Xunit;
+
+public class ServiceControlTests : IDisposable
+{
+    private readonly string dir = Path.Combine(Path.GetTempPath(), "xexportbg-tests-" + Guid.NewGuid().ToString("N"));
+
+    public void Dispose()
+    {
+        try { Directory.Delete(dir, true); } catch { }
+    }
+
+    [Fact]
+    public void ImgWriter_out_of_process_writes_the_pages_through_the_server()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XImgWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.AddPages(file, Batch.Document(300, 400));
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { 300, 400 }, Batch.Widths(file));
+    }
+
+    [Fact]
+    public void Server_ends_when_its_host_process_is_gone()
+    {
+        string iid = "T" + Guid.NewGuid().ToString("N").Substring(0, 8);
+        Process server = Process.Start(new ProcessStartInfo(Path.Combine(AppContext.BaseDirectory, "anyCPU", "XExportExtensionBG.exe"), iid + " XExportTest") { UseShellExecute = false });
+        Process host = Process.Start(new ProcessStartInfo("sleep", "1") { UseShellExecute = false });
+        try
+        {
+            if (ChannelServices.GetChannel("XExportTestClient") == null)
+                ChannelServices.RegisterChannel(new IpcChannel(new Hashtable { ["portName"] = "XExportTestClient" + iid, ["name"] = "XExportTestClient" }, null, null), false);
+            var control = (IXExportInterface)Activator.GetObject(typeof(IXExportInterface), "ipc://XExportTestChannel" + iid + "/XExportTestControl" + iid);
+            for (int i = 0; ; i++)
+            {
+                try { control.SetServerPID(host.Id); break; }
+                catch when (i < 20) { System.Threading.Thread.Sleep(500); }
+            }
+            host.WaitForExit();
+            Assert.True(server.WaitForExit(30000));
+        }
+        finally
+        {
+            if (!server.HasExited) server.Kill();
+        }
+    }
+}

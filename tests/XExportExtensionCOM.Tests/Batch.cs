@@ -1,0 +1,57 @@
+using System;
+using System.Drawing;
+using System.Drawing.Imaging;
+using System.IO;
+using BitMiracle.LibTiff.Classic;
+using Microsoft.Win32;
+using Zendelor.DCore.Interop;
+
+/// <summary>An unlicensed controller and a document SuperDoc of scanned TIFF pages, made by the tests.</summary>
+internal static class Batch
+{
+    public static Controller Connect(string root)
+    {
+        Directory.CreateDirectory(Path.Combine(root, "Config"));
+        File.WriteAllText(Path.Combine(root, "Config", "Config.xml"), "<Config><Features><Feature Name=\"cfConfigurationAccess\"/></Features></Config>");
+        string name = "X" + Guid.NewGuid().ToString("N");
+        using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Export\" + name))
+        {
+            k.SetValue("Connector", "ConnectorFS.Connector");
+            using (RegistryKey cp = k.CreateSubKey("ConnectorProfile")) cp.SetValue("Root", root);
+        }
+        Controller c = new ControllerClass();
+        c.Attach(@"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Export\" + name);
+        c.Connect(1);
+        return c;
+    }
+
+    /// <summary>Pages of the given widths; a page's kind and state as given.</summary>
+    public static SuperDoc Document(params int[] widths)
+    {
+        SuperDoc doc = new SuperDocClass { Id = "D" + Guid.NewGuid().ToString("N"), Level = 1 };
+        foreach (int w in widths)
+        {
+            SuperDoc page = doc.CreateChild();
+            using (var bmp = new Bitmap(w, 200, PixelFormat.Format24bppRgb))
+            using (var ms = new MemoryStream())
+            {
+                bmp.SetResolution(100, 100);
+                using (Graphics g = Graphics.FromImage(bmp)) g.Clear(Color.White);
+                bmp.Save(ms, ImageFormat.Tiff);
+                page.UserProperty["FScanImage"] = ms.ToArray();
+            }
+        }
+        return doc;
+    }
+
+    /// <summary>The page widths of a TIFF file.</summary>
+    public static int[] Widths(string file)
+    {
+        using (Tiff t = Tiff.Open(file, "r"))
+        {
+            var w = new int[t.NumberOfDirectories()];
+            for (short i = 0; i < w.Length; i++) { t.SetDirectory(i); w[i] = t.GetField(TiffTag.IMAGEWIDTH)[0].ToInt(); }
+            return w;
+        }
+    }
+}

@@ -1,0 +1,67 @@
+using System;
+using System.IO;
+using Microsoft.VisualBasic;
+using Xunit;
+using Zendelor.DCore.Interop;
+
+public class WriterTests : IDisposable
+{
+    private readonly string dir = Path.Combine(Path.GetTempPath(), "xexport-tests-" + Guid.NewGuid().ToString("N"));
+
+    public void Dispose()
+    {
+        try { Directory.Delete(dir, true); } catch { }
+    }
+
+    private dynamic Writer(string progId)
+    {
+        dynamic w = Interaction.CreateObject(progId);
+        w.Initialize(Batch.Connect(Path.Combine(dir, "store")));
+        return w;
+    }
+
+    [Fact]
+    public void ImgWriter_writes_the_pages_of_a_document_as_a_multipage_tiff()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.AddPages(file, Batch.Document(300, 400, 500));
+        w.Close();
+        Assert.Equal(new[] { 300, 400, 500 }, Batch.Widths(file));
+    }
+
+    [Fact]
+    public void ImgWriter_leaves_out_attachments_and_deleted_pages()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        SuperDoc doc = Batch.Document(300, 400, 500);
+        doc.Children[1].Kind = EDocKind.crKindAttachment;
+        doc.Children[2].State = EDocState.crStateDeleted;
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.AddPages(file, doc);
+        w.Close();
+        Assert.Equal(new[] { 300 }, Batch.Widths(file));
+    }
+
+    [Fact]
+    public void ImgWriter_refuses_a_document_as_a_page()
+    {
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        Exception e = Assert.ThrowsAny<Exception>(() => { w.AddPage(Path.Combine(dir, "out.tif"), Batch.Document(300)); });
+        Assert.Contains("Not a Page superdoc", e.Message);
+    }
+
+    [Theory]
+    [InlineData("Zendelor.XExportExtension.XPdfWriter", "XExportPDF not licensed")]
+    [InlineData(null, "XExportXPS not licensed")]
+    public void Pdf_and_xps_writers_are_refused_without_a_licence(string progId, string message)
+    {
+        string file = Path.Combine(dir, "out");
+        // The XPS writer's type holds WPF types, which Mono cannot load for CreateObject's type scan: made directly.
+        dynamic w = progId != null ? Writer(progId) : new XExportExtension.XXpsWriter();
+        if (progId == null) w.Initialize(Batch.Connect(Path.Combine(dir, "store")));
+        Exception e = Assert.ThrowsAny<Exception>(() => { w.AddPages(file, Batch.Document(300)); });
+        Assert.Equal(message, e.Message);
+        Assert.False(File.Exists(file));
+    }
+}
