@@ -6,7 +6,7 @@ namespace XExportExtension
     /// The static setup, unload and module-ready calls used by InitIDRS are declared in another
     /// part of this class.
     /// </summary>
-    class IDRSSetup
+    partial class IDRSSetup
     {
 
     }

@@ -224,6 +224,7 @@ namespace IPSxServiceApi
         public InputType InputType { get { return _inputType; } set { _inputType = value; } }
         public dynamic DataSourceTypes { get; set; }
         public dynamic Operations { get; set; }
+        public virtual dynamic GetVariablesCustom(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ProjectManagerRemoteService : ManagedProjectRemoteService
     {

@@ -187,6 +187,7 @@ namespace Zendelor.AddIn
             {
                 return new int[0];
             }
+            if (inObject is int[]) return (int[])inObject;   // a SAFEARRAY of I4 arrives typed
 
             object[] cdObject;
             cdObject = (object[])inObject;

@@ -8,6 +8,12 @@ namespace IPSxCore
 {
     public partial class AppEvent
     {
+        public AppEvent(params object[] args) { }
+        public dynamic Exception { get; set; }
+        public dynamic Result { get; set; }
+        public dynamic IsHandled { get; set; }
+        public dynamic Sender { get; set; }
+        public dynamic Name { get; set; }
     }
     public partial class BatchDefinition : HierarchicalData
     {
@@ -31,15 +37,66 @@ namespace IPSxCore
         public dynamic Definition { get; set; }
         public dynamic Parent { get; set; }
     }
+    public partial class CDocumentOutput
+    {
+        public CDocumentOutput(params object[] args) { }
+        public dynamic WorkerThreadCount { get; set; }
+        public dynamic DocumentMaxMemoryConsumption { get; set; }
+        public dynamic WorkerThreadMemoryUsage { get; set; }
+        public dynamic WorkerThreadMemoryUsageImageLoading { get; set; }
+        public virtual dynamic Save(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
+    }
     public partial class CDocumentOutputParameters
     {
     }
+    public partial class CPdfOutputParameters
+    {
+        public dynamic BookHeadFootFilePath { get; set; }
+        public dynamic BookmarksMode { get; set; }
+    }
+    public partial class ConnectorDrareNoFactory
+    {
+        public static dynamic Instance { get; set; }
+    }
     public partial class ConnectorDrareNoSettings
     {
+        public dynamic UpdateUI { get; set; }
+        public dynamic External { get; set; }
+        public dynamic BaseDirectory { get; set; }
+        public dynamic ConfigData { get; set; }
+        public virtual dynamic WriteInput(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Target { get; set; }
+        public virtual dynamic GetErrorMessage(params object[] args) { throw new NotImplementedException(); }
+        public dynamic FormatId { get; set; }
+        public dynamic Input { get; set; }
+        public virtual dynamic GetTarget(params object[] args) { throw new NotImplementedException(); }
+        public dynamic EliminateCounter { get; set; }
+        public dynamic EliminateCounterForSingleDocument { get; set; }
+        public dynamic Filename { get; set; }
+        public dynamic ImageMode { get; set; }
+        public dynamic Delimiter { get; set; }
+        public virtual dynamic Disconnect(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Connect(params object[] args) { throw new NotImplementedException(); }
+        public dynamic ConfigFile { get; set; }
+        public virtual dynamic WriteConfig(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic GetConfigFile(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic GetMagicKey(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic IsRegistered(params object[] args) { throw new NotImplementedException(); }
+        public dynamic OAuthBased { get; set; }
+        public dynamic Token { get; set; }
+        public dynamic Config { get; set; }
+        public dynamic Folder { get; set; }
+        public dynamic FolderId { get; set; }
+        public dynamic Output { get; set; }
+        public dynamic OutputType { get; set; }
+        public dynamic PromptForSettings { get; set; }
+        public dynamic Connected { get; set; }
     }
     public partial class Core
     {
         public static dynamic Context { get; set; }
+        public virtual dynamic GetLastError(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Crypto
     {
@@ -60,11 +117,40 @@ namespace IPSxCore
     {
         public static dynamic Instance { get; set; }
     }
+    public partial class DataSourceExcel
+    {
+    }
     public partial class DataSourceExcelSettings
     {
+        public dynamic ColumnToHeader { get; set; }
+        public virtual dynamic OpenWorkbook(params object[] args) { throw new NotImplementedException(); }
+        public dynamic FirstLineIsHeader { get; set; }
+        public dynamic Message { get; set; }
+        public dynamic Sheet { get; set; }
+        public dynamic TextFile { get; set; }
+        public dynamic File { get; set; }
+        public dynamic Delimiter { get; set; }
+        public dynamic Column1 { get; set; }
+        public dynamic Column2 { get; set; }
+        public dynamic ColumnSelection { get; set; }
+        public virtual dynamic GetValuesProvider(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Values { get; set; }
+        public dynamic Criteria { get; set; }
+    }
+    public partial class DataSourceValuesProvider
+    {
+        public dynamic Values { get; set; }
     }
     public partial class DocFile
     {
+    }
+    public partial class ErrorCode
+    {
+        public static dynamic Ok { get; set; }
+    }
+    public partial class ErrorLevel
+    {
+        public static dynamic Error { get; set; }
     }
     public partial class ExternalFile
     {
@@ -91,9 +177,19 @@ namespace IPSxCore
     }
     public static partial class FileIO
     {
+        public static dynamic CopyFile(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Wait(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic TryWrite(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Folder
     {
+        public dynamic Fields { get; set; }
+        public dynamic Name { get; set; }
+        public dynamic IndexingType { get; set; }
+        public dynamic Kind { get; set; }
+        public dynamic Node { get; set; }
+        public dynamic Parent { get; set; }
+        public dynamic OutputPath { get; set; }
     }
     public partial class GlobalContext
     {
@@ -135,8 +231,12 @@ namespace IPSxCore
         public virtual dynamic SetOn(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic SetOff(params object[] args) { throw new NotImplementedException(); }
     }
+    public partial class IPSxCore
+    {
+    }
     public partial class IPluginContext
     {
+        public dynamic Stream { get; set; }
     }
     public partial class IService
     {
@@ -149,9 +249,17 @@ namespace IPSxCore
     {
         public static dynamic Show(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Close(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Instance { get; set; }
+    }
+    public partial class IgnoreException
+    {
+        public IgnoreException(params object[] args) { }
     }
     public partial class Image
     {
+        public dynamic IsOriginal { get; set; }
+        public dynamic Node { get; set; }
+        public dynamic PathOnDisk { get; set; }
     }
     public partial class ImageDefinition : HierarchicalData
     {
@@ -187,6 +295,7 @@ namespace IPSxCore
     public partial class Item
     {
         public static dynamic Serialization { get; set; }
+        public dynamic Node { get; set; }
     }
     public partial class ItemType
     {
@@ -195,6 +304,8 @@ namespace IPSxCore
     }
     public partial class ItemWithFields
     {
+        public dynamic Fields { get; set; }
+        public dynamic Kind { get; set; }
     }
     public partial class LockData
     {
@@ -202,7 +313,7 @@ namespace IPSxCore
         public dynamic IsOwned { get; set; }
         public dynamic Owner { get; set; }
     }
-    public enum LogLevel { Error }
+    public enum LogLevel { Error, High, Normal }
     public partial class Node
     {
         public dynamic Type { get; set; }
@@ -215,6 +326,7 @@ namespace IPSxCore
         public static dynamic Master { get; set; }
         public virtual dynamic HasChildren(params object[] args) { throw new NotImplementedException(); }
         public dynamic Children { get; set; }
+        public virtual dynamic ResetExportFlag(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ObservableCollectionEx<T> : System.Collections.ObjectModel.ObservableCollection<T>
     {
@@ -243,9 +355,22 @@ namespace IPSxCore
     }
     public partial class OutputSettings
     {
+        public dynamic Condition { get; set; }
+        public dynamic External { get; set; }
+        public dynamic PrimaryLanguage { get; set; }
+        public dynamic SecondaryLanguage { get; set; }
+        public dynamic ThirdLanguage { get; set; }
+        public dynamic FourthLanguage { get; set; }
+        public virtual dynamic CreateBookmarkConfig(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Threads { get; set; }
+        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
+        public dynamic ImageOnly { get; set; }
     }
     public partial class PDFConverter
     {
+        public dynamic Filename { get; set; }
+        public virtual dynamic GetPageCount(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic ConvertPDF(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class PageCollection
     {
@@ -271,13 +396,26 @@ namespace IPSxCore
     }
     public partial class Plugin
     {
+        public virtual dynamic SendEvent(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class PluginFactory
     {
     }
+    public partial class Processes
+    {
+        public static dynamic Instance { get; set; }
+    }
     public partial class Progress
     {
         public static dynamic SetCompletion(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Abort(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic SetPageIndex(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic Notify(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class ProgressPhase
+    {
+        public static dynamic eOutput { get; set; }
+        public static dynamic Created { get; set; }
     }
     public partial class ProjectClient
     {
@@ -314,6 +452,17 @@ namespace IPSxCore
     {
         public static dynamic UpdatePaths(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Save(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class StreamContext
+    {
+        public static dynamic StatusStop { get; set; }
+    }
+    public partial class StringExpression
+    {
+    }
+    public partial class Summary
+    {
+        public dynamic TemporaryFiles { get; set; }
     }
     public static partial class SystemVariables
     {
@@ -381,9 +530,18 @@ namespace IPSxCore
         public static dynamic ShowBatches { get; set; }
         public static dynamic UserName { get; set; }
         public static dynamic ActivitySemaphore { get; set; }
+        public static dynamic ApplicationName { get; set; }
+        public static dynamic TempDir { get; set; }
+        public static dynamic ProjectDirectory { get; set; }
+        public static dynamic UserDocuments { get; set; }
+        public static dynamic ImportOffice { get; set; }
     }
     public partial class TIFFConverter
     {
+        public dynamic Filename { get; set; }
+        public virtual dynamic GetPageCount(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic IsPageAllowed(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic ConvertTIFF(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class TaskManager
     {
@@ -423,8 +581,13 @@ namespace IPSxCore
         public dynamic SideIcon { get; set; }
         public dynamic RulerUnit { get; set; }
     }
+    public partial class Variable
+    {
+        public dynamic ShortName { get; set; }
+    }
     public partial class VariableCollection
     {
+        public dynamic this[object key] { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
     }
     public partial class Zone
     {

@@ -2,7 +2,8 @@
 // add-ins loaded into an application domain, the domain binding, the contract adapter base, the external debug
 // process, the IDE's design-time host interfaces and its DTE provider. An add-in is an assembly whose public class
 // implements IEntryPointContract and has a constructor taking IRemoteArgumentArrayContract; it gets the host context
-// (serving the context's host item provider) as argument 0. There is no IDE and no debugger process here.
+// (serving the context's host item provider) as argument 0, and is an entry point of the add-in where the provider
+// serves its host item. There is no IDE and no debugger process here.
 using System;
 using System.AddIn.Contract;
 using System.AddIn.Contract.Automation;
@@ -200,7 +201,11 @@ namespace Microsoft.VisualStudio.Tools.Applications
                 if (ctor == null) continue;
                 IEntryPointContract entry;
                 try { entry = (IEntryPointContract)ctor.Invoke(new object[] { new RemoteArgumentArray(new RemoteArgument(hostContext)) }); }
-                catch (TargetInvocationException e) { throw e.InnerException; }
+                catch (TargetInvocationException e)
+                {
+                    if (e.InnerException is ArgumentOutOfRangeException) continue;   // an entry point for a host item this context does not serve
+                    throw e.InnerException;
+                }
                 entry.Initialize();
                 entry.InitializeDataBindings();
                 entry.FinishInitialization();

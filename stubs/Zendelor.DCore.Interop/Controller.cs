@@ -72,7 +72,7 @@ namespace Zendelor.DCore.Interop
             Name = profile.Name;
             Config = new ConfigClass { owner = this };
             Connector = new Connector { owner = this };
-            ScriptManager = new ScriptManager();
+            ScriptManager = new ScriptManager { owner = this };
             Utilities = new UtilitiesClass { owner = this };
             Validator = new ValidatorClass { owner = this };
             DocHandler = new DocHandlerClass { owner = this };
@@ -596,11 +596,11 @@ namespace Zendelor.DCore.Interop
         private readonly Dictionary<string, object> values = new Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         public PropertyIndexer<string, object> ExtendedProperty { get { return new PropertyIndexer<string, object>(get_ExtendedProperty, set_ExtendedProperty); } }
         public object get_ExtendedProperty(string Name) { object v; return values.TryGetValue(Name, out v) ? v : null; }
-        public void set_ExtendedProperty(string Name, object Value) { values[Name] = Value; }
+        public void set_ExtendedProperty(string Name, object Value) { values[Name] = Value; if (Name == "Comp::ReloadImportVstaAddins") ReloadImportAddIns(); }
         private readonly Dictionary<string, Func<object[], object>> handlers = new Dictionary<string, Func<object[], object>>(StringComparer.OrdinalIgnoreCase);
         /// <summary>Registers a component-event handler (the scripts' part in the engine).</summary>
         public void SetCompEventHandler(string EventName, Func<object[], object> Handler) { handlers[EventName] = Handler; }
-        public bool CompEventHandlerExists(string EventName) { return handlers.ContainsKey(EventName); }
+        public bool CompEventHandlerExists(string EventName) { return handlers.ContainsKey(EventName) || AddInEventExists(EventName); }
         public bool FireCompEvent(string EventName, ref object Result, ref object[] Parameters)
         {
             object p = Parameters;
@@ -611,7 +611,7 @@ namespace Zendelor.DCore.Interop
         public bool FireCompEvent(string EventName, ref object Result, ref object Parameters)
         {
             Func<object[], object> h;
-            if (!handlers.TryGetValue(EventName, out h)) return false;
+            if (!handlers.TryGetValue(EventName, out h)) return FireAddInEvent(EventName, ref Result, ref Parameters);
             Result = h(Parameters as object[] ?? new[] { Parameters });
             return true;
         }

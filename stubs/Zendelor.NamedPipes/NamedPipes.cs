@@ -96,7 +96,7 @@ namespace Zendelor.NamedPipes
         void Create()
         {
             m_State = InterProcessConnectionState.Creating;
-            m_Stream = new NamedPipeServerStream(m_Name, PipeDirection.InOut, 1, PipeTransmissionMode.Byte, PipeOptions.None, m_InBuffer, m_OutBuffer);
+            m_Stream = new NamedPipeServerStream(m_Name, PipeDirection.InOut, NamedPipeServerStream.MaxAllowedServerInstances, PipeTransmissionMode.Byte, PipeOptions.None, m_InBuffer, m_OutBuffer);
             m_State = InterProcessConnectionState.Created;
         }
 

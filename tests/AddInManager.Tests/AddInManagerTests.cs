@@ -75,4 +75,88 @@ public class AddInManagerTests : IClassFixture<AddInFixture>
         }
         finally { manager.CleanUp(); }
     }
+
+    [Fact]
+    public void LoadingAnAddIn_RegistersADebugHostOfThisProcess()
+    {
+        Manager manager = f.CreateManager();
+        manager.Connect(f.Controller);
+        manager.LoadAddInsForComponentRole(EAddInType.DataScript, "Validation", 1);
+        object[] filter = { new object[] { "PROCESS_ID", "=", System.Diagnostics.Process.GetCurrentProcess().Id }, new object[] { "ADDIN_TYPE", "=", EAddInType.DataScript.ToString() } };
+        int[] rows = (int[])f.Controller.Config.GetUserParameterRowList("VSTADebugging", filter, null, 10);
+        Assert.Single(rows);
+        Assert.Equal("", f.Controller.Config.GetUserParameter("VSTADebugging", rows[0], "PIPE_ID"));
+        manager.CleanUp();
+    }
+
+    [Fact]
+    public void CreateAddIn_UnpacksTheLanguageTemplate_UnderTheNewName()
+    {
+        string templates = Path.Combine(f.Root, "Templates");
+        Directory.CreateDirectory(Path.Combine(templates, "VB"));
+        using (var zip = System.IO.Compression.ZipFile.Open(Path.Combine(templates, "VB", "DataScript.zip"), System.IO.Compression.ZipArchiveMode.Create))
+        {
+            Action<string, string> add = (name, text) => { using (var w = new StreamWriter(zip.CreateEntry(name).Open())) w.Write(text); };
+            zip.CreateEntry("DataScript/");             // a template holds its folders as entries of their own
+            zip.CreateEntry("DataScript/DataScript/");
+            add("DataScript/DataScript.sln", "Project(\"{F184B08F-C81C-45F6-A57F-5ABD9991F28F}\") = \"DataScript\", \"DataScript\\DataScript.vbproj\", \"{1}\"\r\nEndProject\r\n");
+            add("DataScript/DataScript/DataScript.vbproj", "<Project><PropertyGroup><AssemblyName>DataScript</AssemblyName></PropertyGroup></Project>");
+            add("DataScript/DataScript/DataScriptApp.designer.vb", "Imports Zendelor.AddIn\r\nPartial Public Class DataScriptApp\r\n    Inherits Zendelor.AddIn.DataScriptApplication\r\nEnd Class\r\n");
+        }
+        var storage = new StorageManager { AddInDirectory = Path.Combine(f.Root, "Created"), AddInTemplateDirectory = templates };
+        storage.SetCID(new CIDClass());
+
+        AddInEntry entry = storage.CreateAddIn(EAddInType.DataScript, EAddInLanguage.VB, "Orders");
+
+        string project = Path.Combine(f.Root, "Created", "DataScript", "Orders", "Orders", "Orders.vbproj");
+        Assert.Contains("<AssemblyName>X4DOrdersAddIn</AssemblyName>", File.ReadAllText(project));
+        Assert.Contains("\"Orders\", \"Orders\\Orders.vbproj\"", File.ReadAllText(Path.Combine(f.Root, "Created", "DataScript", "Orders", "Orders.sln")));
+        Assert.True(storage.ExistsAddIn(EAddInType.DataScript, "Orders"));
+        Assert.Equal("Roles can't be added to the DataScript addin", Assert.Throws<Exception>(() => storage.AddRoleToAddIn(EAddInType.DataScript, "Orders", "Validation")).Message);
+    }
+
+    [Fact]
+    public void StartIDE_OpensTheAddInsSolution_InTheScriptHostsIde()
+    {
+        Manager manager = f.CreateManager();
+        manager.Connect(f.Controller);
+        var addIn = new AddInEntry(EAddInType.DataScript, "Test");
+        Assert.Contains("nicht gefunden", Assert.Throws<Exception>(() => manager.StartIDE(addIn, "Default", false)).Message);
+        File.WriteAllText(Path.Combine(f.Root, "AddIns", "DataScript", "Test", "Test.sln"), "");
+        // the script host's IDE is not installed here
+        Assert.StartsWith("Loading of the VSTA IDE failed", Assert.Throws<Exception>(() => manager.StartIDE(addIn, "Default", false)).Message);
+        manager.CleanUp();
+    }
+
+    [Fact]
+    public void TheImportWorkersScriptChannel_ReachesItsImportAddIn_ThroughTheRuntimesScriptManager()
+    {
+        // an import channel of this instance that runs the import add-in "Orders", deployed for the controller's role
+        var channel = new BRAROZO.X4D.Import.Configuration.Configurations.VSTAAddInConfig("orders");
+        channel.SetPropertyValue(channel.Enabled, true);
+        channel.ClientId = f.Controller.Config.ClientId;
+        channel.SetPropertyValue(channel.MapId, new BRAROZO.X4D.Import.Configuration.Configurations.MapIdClass(f.Controller.Config.InstanceId));
+        channel.SetPropertyValue(channel.addin, "Orders");
+        channel.Commit();
+        new BRAROZO.X4D.Import.Configuration.ConfigurationHandling(f.Controller.Connector.ConnectionHandle, f.Controller).AddImportConfiguration(channel);
+        string deployed = Path.Combine(f.Root, "AddIns", "Import", "Orders", "X4DOrdersAddIn.dll");
+        Directory.CreateDirectory(Path.GetDirectoryName(deployed));
+        File.Copy(typeof(TestImportApp).Assembly.Location, deployed, true);
+        var repository = new DGraphClass();
+        DNode addIns = repository.Root.CreateChild("AddIns");
+        new AddInEntry(EAddInType.DataScript, "Test").SaveToCustomNode(addIns);
+        var orders = new AddInEntry(EAddInType.Import, "Orders");
+        orders.AddRole(f.Controller.ComponentRole);
+        orders.SaveToCustomNode(addIns);
+        f.Cid.BaseConfiguration.set_CustomNode("VSTA", repository);
+
+        // as the import worker's ImportEvents asks and fires (event names prefixed "<add-in>%%<channel id>%%")
+        string prefix = "Orders%%" + channel.Id + "%%";
+        Assert.True(f.Controller.ScriptManager.CompEventHandlerExists(prefix + "OnGetFirstBatch"));
+        Assert.False(f.Controller.ScriptManager.CompEventHandlerExists(prefix + "OnDeleteBatch"));
+        object result = null;
+        object parameters = new object[0];
+        Assert.True(f.Controller.ScriptManager.FireCompEvent(prefix + "OnGetFirstBatch", ref result, ref parameters));
+        Assert.Equal(new object[] { "B0815", "Orders of the day", "1" }, (object[])result);
+    }
 }

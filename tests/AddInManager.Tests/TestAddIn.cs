@@ -43,3 +43,18 @@ public class InvoiceDocumentHandler : DocumentHandler
         return decimal.Parse(((Field)fields[name]).Value.Text, System.Globalization.CultureInfo.InvariantCulture);
     }
 }
+
+/// <summary>The import add-in the tests load: the entry class as the import template makes it, with one event.</summary>
+public class TestImportApp : ImportApplication
+{
+    protected TestImportApp(IRemoteArgumentArrayContract initArgs) : base(initArgs) { }
+    public object FireComponentEventIntPtr(string EventName, object[] Parameters, string[] ParameterTypes)
+    {
+        return DataScriptDispatcher.FireComponentEventIntPtr(typeof(TestImportApp).Assembly, this, EventName, Parameters, ParameterTypes);
+    }
+    public void FreeWrapperRessources() { WrapperList.FreeWrapperList(); }
+    public override addin::Zendelor.AddIn.Import.BatchListItem OnGetFirstBatch()
+    {
+        return new addin::Zendelor.AddIn.Import.BatchListItem("B0815", "Orders of the day", addin::Zendelor.AddIn.Import.EState.eImpScanned);
+    }
+}

@@ -37,6 +37,9 @@ Friend Module BehindTheCheck
                 AccPayGlobals.Globals.SPAP.Config = SPAPConfigReader.readSPAPConfig(AccPayGlobals.gBooster, AccPayGlobals.gFieldMapping)
                 AccPayGlobals.gFieldMapping.ConsiderEnabledFields(AccPayGlobals.Globals.SPAP.Config)
                 CRegionTagManager.Regionname = AccPayGlobals.Globals.SPAP.Config.gl_RegionNameMessages
+                ' the training of the creditor id field, as SPAPCore sets it from the configuration
+                AccPayGlobals.gTraining = New SPTraining(AccPayGlobals.Globals.SPAP.Config.EnabledFields, AccPayGlobals.gBooster.GetXConfigValueString("Context:TrainingReferenceField", AccPayGlobals.gFieldMapping.CreditorId, "Training reference field", "1"))
+                AccPayGlobals.gFieldMapping.MainEntityId = AccPayGlobals.gTraining.referenceField
                 m_Ready = True
             End If
             Return Ctl

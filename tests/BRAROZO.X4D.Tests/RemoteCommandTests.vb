@@ -21,6 +21,27 @@ Public Class RemoteCommandTests
     End Sub
 
     <Fact>
+    Public Sub DactylogramCountIsAnsweredForTheCreditorOfTheDocument()
+        Dim App = BehindTheCheck.App()
+        ' the project's dactylogram table with two fingerprints of creditor 4711 and one of another creditor
+        Dim Tables As String = IO.Path.Combine(Host.Root, "Config", "UserTables")
+        IO.Directory.CreateDirectory(Tables)
+        IO.File.WriteAllText(IO.Path.Combine(Tables, "Dactylogram.xml"), "<UserTable><Column Name=""CLIENT_ID"" VarType=""3""/><Column Name=""CRED_ID""/></UserTable>")
+        For Each Creditor As String In {"4711", "4711", "0815"}
+            Dim Row As New Zendelor.AddIn.DCore.RowElements
+            Row.AddNewItem("CLIENT_ID", App.Config.ClientId)
+            Row.AddNewItem("CRED_ID", Creditor)
+            App.Config.AddUserParameterTableRow("Dactylogram", Row)
+        Next
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Reply = New DocumentHandler().OnExecuteCommand("GET_DACTYLOGRAM_COUNT", "<XML><PARAMS><CREDITORID>4711</CREDITORID></PARAMS></XML>", Batch(App, NewRid(M.CreditorId, "", SPCore.SPCore.FieldMapping.Dactylogram, "")))
+        Dim Xml As New Xml.XmlDocument
+        Xml.LoadXml(Reply)
+        Assert.True("0" = Xml.SelectSingleNode("XML/PARAMS/ERRORCODE").InnerText, Reply)
+        Assert.Equal("2", Xml.SelectSingleNode("XML/PARAMS/DACTYLOGRAM_COUNT").InnerText)
+    End Sub
+
+    <Fact>
     Public Sub ACommandWithoutItsDocumentIsAnsweredWithAnInvalidParamsReply()
         BehindTheCheck.App()
         Dim Reply = New DocumentHandler().OnExecuteCommand("GET_DACTYLOGRAM_COUNT", "<XML><PARAMS><CREDITORID>4711</CREDITORID></PARAMS></XML>", "")

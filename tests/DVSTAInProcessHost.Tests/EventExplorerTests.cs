@@ -87,7 +87,6 @@ public class EventExplorerTests
                 return IdeObject.Make<Window>();
             })));
 
-            System.Diagnostics.Trace.Listeners.Add(new System.Diagnostics.TextWriterTraceListener("/tmp/i17/trace.txt")); System.Diagnostics.Trace.AutoFlush = true;
             var host = new InProcessHost();
             host.Initialize(new HostAdapter((DTE)dte, project));
             Assert.NotNull(explorer);

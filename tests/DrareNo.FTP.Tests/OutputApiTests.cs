@@ -24,13 +24,13 @@ public class OutputApiTests : IDisposable
     }
 
     /// <summary>The host's part: loads the connector, configures one connection with a folder rule named by a field and a document rule.</summary>
-    private Output Connector(string connection, string folderOverwrite = "1", string documentOverwrite = "1")
+    private const string Rules = "<rule type=\"Folder\" path=\"/upload\" name=\"'B_' + Batch.Name\" overwrite=\"1\"/><rule type=\"Document\" name=\"filename\" overwrite=\"1\"/>";
+
+    private Output Connector(string connection, string rules = Rules)
     {
         var output = new Output();
         Assert.True(output.Load("DrareNo.FTP.dll"));
-        string config = "<config target=\"DrareNo.FTP.dll\"><connection " + connection + "><ruleset type=\"Invoice\">"
-            + "<rule type=\"Folder\" path=\"/upload\" name=\"'B_' + Batch.Name\" overwrite=\"" + folderOverwrite + "\"/>"
-            + "<rule type=\"Document\" name=\"filename\" overwrite=\"" + documentOverwrite + "\"/></ruleset></connection></config>";
+        string config = "<config target=\"DrareNo.FTP.dll\"><connection " + connection + "><ruleset type=\"Invoice\">" + rules + "</ruleset></connection></config>";
         Assert.True(output.Initialize(config, "", Path.Combine(dir, "trace.txt")));
         output.SetField("Batch.Name", "42");
         return output;
@@ -77,7 +77,8 @@ public class OutputApiTests : IDisposable
         {
             Assert.True(Connector(Ftp(server.Port)).AddObject("Invoice", "inv", Files));
             Assert.True(Connector(Ftp(server.Port)).AddObject("Invoice", "inv", Files));
-            Output refusing = Connector(Ftp(server.Port), folderOverwrite: "3", documentOverwrite: "0");
+            const string refuse = "<rule type=\"Document\" path=\"/upload/B_42\" name=\"filename\" overwrite=\"0\"/>";
+            Output refusing = Connector(Ftp(server.Port), refuse);
             Assert.False(refusing.AddObject("Invoice", "inv", Files));
             Assert.Equal("Document a.txt already exists", refusing.GetLastError().Message);
         }

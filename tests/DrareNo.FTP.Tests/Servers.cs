@@ -4,46 +4,40 @@ using System.IO;
 using System.Net;
 using System.Net.Sockets;
 using System.Threading;
-using System.Security.Claims;
-using System.Threading.Tasks;
-using FubarDev.FtpServer;
-using FubarDev.FtpServer.AccountManagement;
-using FubarDev.FtpServer.FileSystem.DotNet;
-using Microsoft.Extensions.DependencyInjection;
 
-/// <summary>An FTP server on 127.0.0.1 serving a folder to the user "ftpuser" with the password "secret".</summary>
+/// <summary>
+/// An FTP server on 127.0.0.1 (Debian's pyftpdlib) serving a folder to the user "ftpuser" with the password "secret";
+/// it answers SIZE in either transfer type, as the servers the connector was made for do.
+/// </summary>
 internal sealed class FtpServer : IDisposable
 {
-    private readonly ServiceProvider services;
-    private readonly IFtpServerHost host;
+    private readonly Process server;
     public readonly int Port = Servers.FreePort();
 
     public FtpServer(string root)
     {
-        var sc = new ServiceCollection();
-        sc.Configure<DotNetFileSystemOptions>(o => o.RootPath = root);
-        sc.Configure<FtpServerOptions>(o => { o.ServerAddress = "127.0.0.1"; o.Port = Port; });
-        sc.AddFtpServer(b => b.UseDotNetFileSystem());
-        sc.AddSingleton<IMembershipProvider, Member>();
-        services = sc.BuildServiceProvider();
-        host = services.GetRequiredService<IFtpServerHost>();
-        host.StartAsync(CancellationToken.None).Wait();
-    }
-
-    private class Member : IMembershipProvider
-    {
-        public Task<MemberValidationResult> ValidateUserAsync(string username, string password)
-        {
-            return Task.FromResult(username == "ftpuser" && password == "secret"
-                ? new MemberValidationResult(MemberValidationStatus.AuthenticatedUser, new ClaimsPrincipal(new ClaimsIdentity(new[] { new Claim(ClaimTypes.Name, username) }, "ftp")))
-                : new MemberValidationResult(MemberValidationStatus.InvalidLogin));
-        }
+        string script = Path.Combine(Path.GetDirectoryName(root), "ftpd.py");
+        File.WriteAllText(script, string.Join("\n",
+            "import sys",
+            "from pyftpdlib.authorizers import DummyAuthorizer",
+            "from pyftpdlib.handlers import FTPHandler",
+            "from pyftpdlib.servers import FTPServer",
+            "class Handler(FTPHandler):",
+            "    def ftp_SIZE(self, path):",
+            "        self._current_type = 'i'",
+            "        return FTPHandler.ftp_SIZE(self, path)",
+            "Handler.authorizer = DummyAuthorizer()",
+            "Handler.authorizer.add_user('ftpuser', 'secret', sys.argv[2], perm='elradfmwMT')",
+            "FTPServer(('127.0.0.1', int(sys.argv[1])), Handler).serve_forever()", ""));
+        server = Process.Start(new ProcessStartInfo("/usr/bin/python3", script + " " + Port + " " + root) { UseShellExecute = false, RedirectStandardError = true });
+        server.ErrorDataReceived += (s, e) => { };
+        server.BeginErrorReadLine();
+        Servers.Wait(Port);
     }
 
     public void Dispose()
     {
-        host.StopAsync(CancellationToken.None).Wait();
-        services.Dispose();
+        if (!server.HasExited) server.Kill();
     }
 }
 
@@ -66,13 +60,8 @@ internal sealed class SftpServer : IDisposable
             "ListenAddress 127.0.0.1", "Port " + Port, "HostKey " + Path.Combine(dir, "host"), "PidFile " + Path.Combine(dir, "sshd.pid"),
             "AuthorizedKeysFile " + Path.Combine(dir, "authorized_keys"), "PasswordAuthentication no", "KbdInteractiveAuthentication no",
             "PermitRootLogin prohibit-password", "StrictModes no", "UsePAM no", "Subsystem sftp internal-sftp -d " + root, ""));
-        sshd = Process.Start(new ProcessStartInfo("/usr/sbin/sshd", "-D -e -f " + config) { UseShellExecute = false, RedirectStandardError = true });
-        for (int i = 0; i < 50; i++)
-        {
-            try { using (new TcpClient("127.0.0.1", Port)) return; }
-            catch (SocketException) { Thread.Sleep(100); }
-        }
-        throw new InvalidOperationException("sshd did not start: " + sshd.StandardError.ReadToEnd());
+        sshd = Process.Start(new ProcessStartInfo("/usr/sbin/sshd", "-D -e -f " + config) { UseShellExecute = false });
+        Servers.Wait(Port);
     }
 
     public void Dispose()
@@ -90,6 +79,16 @@ internal static class Servers
         int port = ((IPEndPoint)l.LocalEndpoint).Port;
         l.Stop();
         return port;
+    }
+
+    public static void Wait(int port)
+    {
+        for (int i = 0; i < 100; i++)
+        {
+            try { using (new TcpClient("127.0.0.1", port)) return; }
+            catch (SocketException) { Thread.Sleep(100); }
+        }
+        throw new InvalidOperationException("no server on port " + port);
     }
 
     public static void Run(string file, string args)

@@ -27,7 +27,8 @@ public class RMSDKDecodeTests
         var ex = Assert.Throws<RMSLicenseDecodeException>(() => d.VLScgDecodeLicenseExt(handle, "4 FEATURE 1.0 * 12 31 2099 XYZ", sb, ref len, ref code));
         Assert.Equal(20u, ex.getErrorCode());
         Assert.EndsWith(":VLScgDecodeLicenseExt", ex.getErrorMessage());
-        Assert.Null(code.feature_name);
+        Assert.True(string.IsNullOrEmpty(code.feature_name));
+        Assert.Equal(0, len);
         d.VLScgCleanup(ref handle);
     }
 

@@ -715,9 +715,8 @@ Friend Module modBase
     End Function
 
     Public Function Is64BitOS() As Boolean
-        ' Prefixing "" on the second variable turns a missing value into an empty string. The
-        ' first variable has no such guard.
-        Dim cProcessorArchitecture As String = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE").ToUpper()
+        ' Prefixing "" turns a missing value into an empty string.
+        Dim cProcessorArchitecture As String = ("" & System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")).ToUpper()
         Dim cProcessorArchitectureW6432 As String = ("" & System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITEW6432")).ToUpper()
 
         'cProcessorArchitecture == 'AMD64 oder

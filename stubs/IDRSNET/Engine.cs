@@ -1,0 +1,43 @@
+// Stands in for the OCR/imaging SDK's .NET wrapper IDRSNET: the engine classes the IPSx parts name (recognition and output are the engine's and throw NotImplementedException here).
+using System;
+using System.Collections.Generic;
+
+namespace IDRSNET
+{
+    public partial class CAdvancedBinarize
+    {
+        public CAdvancedBinarize(params object[] args) { }
+        public virtual dynamic SetBrightness(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic SetContrast(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic SetSmoothingLevel(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic SetThreshold(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic ThresholdBinarization(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class CBinarize
+    {
+        public CBinarize(params object[] args) { }
+        public virtual dynamic ThresholdBinarization(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic AdaptiveBinarization(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class CIhqcParameters
+    {
+    }
+    public partial class CPage
+    {
+        public virtual dynamic SetBlackAndWhiteImage(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class CPageRecognition
+    {
+        public CPageRecognition(params object[] args) { }
+        public virtual dynamic CreateOCRParameters(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic ResetOCRParameters(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class CResize
+    {
+        public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class IPageSet
+    {
+    }
+}

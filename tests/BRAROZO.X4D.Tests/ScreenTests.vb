@@ -1,0 +1,72 @@
+Imports System.Windows.Forms
+Imports BRAROZO.X4D.SPAP
+Imports BRAROZO.ALRITO.SPAP
+
+''' <summary>The four screens, opened as the package opens them (under Xvfb).</summary>
+<Collection("Screens")>
+Public Class ScreenTests
+
+    ''' <summary>Once the modal window of type T is up, Act works it as the user would.</summary>
+    Private Shared Sub WhenShown(Of T As Form)(ByVal Act As Action(Of T))
+        Dim Tick As New Timer With {.Interval = 50}
+        AddHandler Tick.Tick, Sub()
+                                  Dim Found = Application.OpenForms.OfType(Of T)().FirstOrDefault()
+                                  If Found Is Nothing OrElse Not Found.Visible Then Return
+                                  Tick.Stop()
+                                  Act(Found)
+                              End Sub
+        Tick.Start()
+    End Sub
+
+    <Fact>
+    Public Sub SupportWindowOpensAndHides()
+        BehindTheCheck.App()
+        AccPayGlobals.gBooster.ShowSupportDialog()
+        Dim Support = Application.OpenForms.OfType(Of FrmSupport)().Single()
+        Assert.True(Support.Visible)
+        AccPayGlobals.gBooster.HideSupportDialog()
+        Assert.False(Support.Visible)
+    End Sub
+
+    <Fact>
+    Public Sub BoosterCommandWindowHandsBackWhatTheUserTyped()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim Values As CFrmREData = Nothing
+        WhenShown(Of FrmBoost)(Sub(F)
+                                   Assert.Equal("Berechnung", F.Text)
+                                   F.TextBoxInstruction1.Text = "@NetAmount1@*2"
+                                   F.BtnOk.PerformClick()
+                               End Sub)
+        Assert.True(B.ShowSimpleDialog(Values, B.GetErrorPattern(0, "Berechnung"), B.GetErrorPattern(0, "Formel"), Nothing, B.GetErrorPattern(0, "Punkt vor Strich"), B.GetErrorPattern(0, "Ok"), B.GetErrorPattern(0, "Abbruch")))
+        Assert.Equal("@NetAmount1@*2", Values.FrmValueRE1)
+    End Sub
+
+    <Fact>
+    Public Sub RegExpWindowOpensOnTheFieldText()
+        BehindTheCheck.App()
+        Dim Rid = NewRid("InvoiceNumber", "RE-2024-0815")
+        Dim Seen As String = Nothing
+        WhenShown(Of FrmRegExp)(Sub(F)
+                                    Seen = F.Text
+                                    F.Close()
+                                End Sub)
+        Assert.NotNull(AccPayGlobals.gBooster.ShowREDialog(Rid, Rid.Regions("InvoiceNumber").ToField(), Nothing))
+        Assert.NotNull(Seen)
+    End Sub
+
+    <Fact>
+    Public Sub NoteWindowTellsWhichButtonWasPressed()
+        Using Note As New SPCore.FrmNote
+            Note.FormTitel = "Hinweis"
+            Note.FormInformation = "Dokument auf Wiedervorlage"
+            Note.FormButtonOk = "Ok"
+            Note.FormButtonCancel = "Abbruch"
+            WhenShown(Of SPCore.FrmNote)(Sub(F) F.BtnCancel.PerformClick())
+            Note.ShowDialog()
+            Assert.False(Note.FormResult)
+            Assert.Equal("Hinweis", Note.Text)
+        End Using
+    End Sub
+
+End Class
