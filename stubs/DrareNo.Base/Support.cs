@@ -24,7 +24,7 @@ namespace DrareNo
         public ICException(Base.ErrorCode code, string message, Exception inner) : this(code, message, message, inner) { }
     }
 
-    public static class Logger
+    public static partial class Logger
     {
         public static void TraceVerbose(string message) { Trace.WriteLine(message); }
         public static void TraceException(Exception e) { Trace.WriteLine(e.ToString()); }

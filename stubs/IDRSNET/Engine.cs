@@ -19,6 +19,9 @@ namespace IDRSNET
         public virtual dynamic ThresholdBinarization(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic AdaptiveBinarization(params object[] args) { throw new NotImplementedException(); }
     }
+    public partial class CDocumentOutputParameters
+    {
+    }
     public partial class CIhqcParameters
     {
     }
@@ -33,6 +36,11 @@ namespace IDRSNET
         public virtual dynamic ResetOCRParameters(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
     }
+    public partial class CPdfOutputParameters : CDocumentOutputParameters
+    {
+        public dynamic BookHeadFootFilePath { get; set; }
+        public dynamic BookmarksMode { get; set; }
+    }
     public partial class CResize
     {
         public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
@@ -40,4 +48,5 @@ namespace IDRSNET
     public partial class IPageSet
     {
     }
+    public enum eBookmarksMode { eBookmarksNone, eBookmarksMapping }
 }

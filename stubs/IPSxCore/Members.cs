@@ -47,52 +47,6 @@ namespace IPSxCore
         public virtual dynamic Save(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
     }
-    public partial class CDocumentOutputParameters
-    {
-    }
-    public partial class CPdfOutputParameters
-    {
-        public dynamic BookHeadFootFilePath { get; set; }
-        public dynamic BookmarksMode { get; set; }
-    }
-    public partial class ConnectorDrareNoFactory
-    {
-        public static dynamic Instance { get; set; }
-    }
-    public partial class ConnectorDrareNoSettings
-    {
-        public dynamic UpdateUI { get; set; }
-        public dynamic External { get; set; }
-        public dynamic BaseDirectory { get; set; }
-        public dynamic ConfigData { get; set; }
-        public virtual dynamic WriteInput(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Target { get; set; }
-        public virtual dynamic GetErrorMessage(params object[] args) { throw new NotImplementedException(); }
-        public dynamic FormatId { get; set; }
-        public dynamic Input { get; set; }
-        public virtual dynamic GetTarget(params object[] args) { throw new NotImplementedException(); }
-        public dynamic EliminateCounter { get; set; }
-        public dynamic EliminateCounterForSingleDocument { get; set; }
-        public dynamic Filename { get; set; }
-        public dynamic ImageMode { get; set; }
-        public dynamic Delimiter { get; set; }
-        public virtual dynamic Disconnect(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Connect(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ConfigFile { get; set; }
-        public virtual dynamic WriteConfig(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic GetConfigFile(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic GetMagicKey(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic IsRegistered(params object[] args) { throw new NotImplementedException(); }
-        public dynamic OAuthBased { get; set; }
-        public dynamic Token { get; set; }
-        public dynamic Config { get; set; }
-        public dynamic Folder { get; set; }
-        public dynamic FolderId { get; set; }
-        public dynamic Output { get; set; }
-        public dynamic OutputType { get; set; }
-        public dynamic PromptForSettings { get; set; }
-        public dynamic Connected { get; set; }
-    }
     public partial class Core
     {
         public static dynamic Context { get; set; }
@@ -116,30 +70,6 @@ namespace IPSxCore
     public partial class DataSourceContext
     {
         public static dynamic Instance { get; set; }
-    }
-    public partial class DataSourceExcel
-    {
-    }
-    public partial class DataSourceExcelSettings
-    {
-        public dynamic ColumnToHeader { get; set; }
-        public virtual dynamic OpenWorkbook(params object[] args) { throw new NotImplementedException(); }
-        public dynamic FirstLineIsHeader { get; set; }
-        public dynamic Message { get; set; }
-        public dynamic Sheet { get; set; }
-        public dynamic TextFile { get; set; }
-        public dynamic File { get; set; }
-        public dynamic Delimiter { get; set; }
-        public dynamic Column1 { get; set; }
-        public dynamic Column2 { get; set; }
-        public dynamic ColumnSelection { get; set; }
-        public virtual dynamic GetValuesProvider(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Values { get; set; }
-        public dynamic Criteria { get; set; }
-    }
-    public partial class DataSourceValuesProvider
-    {
-        public dynamic Values { get; set; }
     }
     public partial class DocFile
     {
@@ -181,14 +111,12 @@ namespace IPSxCore
         public static dynamic Wait(params object[] args) { throw new NotImplementedException(); }
         public static dynamic TryWrite(params object[] args) { throw new NotImplementedException(); }
     }
-    public partial class Folder
+    public partial class Folder : Item
     {
         public dynamic Fields { get; set; }
-        public dynamic Name { get; set; }
         public dynamic IndexingType { get; set; }
         public dynamic Kind { get; set; }
         public dynamic Node { get; set; }
-        public dynamic Parent { get; set; }
         public dynamic OutputPath { get; set; }
     }
     public partial class GlobalContext
@@ -251,7 +179,7 @@ namespace IPSxCore
         public static dynamic Close(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Instance { get; set; }
     }
-    public partial class IgnoreException
+    public partial class IgnoreException : Exception
     {
         public IgnoreException(params object[] args) { }
     }
@@ -313,6 +241,10 @@ namespace IPSxCore
         public dynamic IsOwned { get; set; }
         public dynamic Owner { get; set; }
     }
+    public static partial class Log
+    {
+        public static LogLevel LogLevel { get; set; } = LogLevel.Normal;
+    }
     public enum LogLevel { Error, High, Normal }
     public partial class Node
     {
@@ -353,26 +285,13 @@ namespace IPSxCore
         public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic Update(params object[] args) { throw new NotImplementedException(); }
     }
-    public partial class OutputSettings
-    {
-        public dynamic Condition { get; set; }
-        public dynamic External { get; set; }
-        public dynamic PrimaryLanguage { get; set; }
-        public dynamic SecondaryLanguage { get; set; }
-        public dynamic ThirdLanguage { get; set; }
-        public dynamic FourthLanguage { get; set; }
-        public virtual dynamic CreateBookmarkConfig(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Threads { get; set; }
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ImageOnly { get; set; }
-    }
     public partial class PDFConverter
     {
         public dynamic Filename { get; set; }
         public virtual dynamic GetPageCount(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic ConvertPDF(params object[] args) { throw new NotImplementedException(); }
     }
-    public partial class PageCollection
+    public partial class PageCollection : IDRSNET.IPageSet
     {
     }
     public partial class PageFieldsDefinition

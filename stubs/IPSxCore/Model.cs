@@ -12,13 +12,15 @@ namespace IPSxCore
 
     public enum ImageType { Bitonal, Gray, Color }
 
-    public enum ImageSide { Front, Rear }
+    public enum ImageSide { None = -1, Front, Rear }
 
     /// <summary>The type of a field's values.</summary>
     public partial class FieldType
     {
-        public FieldType(BaseType baseType) { BaseType = baseType; }
+        public FieldType(BaseType baseType) { BaseType = baseType; Name = baseType.ToString(); }
         public BaseType BaseType { get; private set; }
+        /// <summary>The type's name, e.g. "TableField" for a table.</summary>
+        public string Name { get; set; }
     }
 
     public partial class FieldDescriptor

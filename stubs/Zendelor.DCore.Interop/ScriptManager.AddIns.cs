@@ -12,6 +12,7 @@ namespace Zendelor.DCore.Interop
     {
         internal _Controller owner;
         private object addInManager;
+        private bool addInsTried;
         private const int ScriptHandler = 1;      // EComponentHandlerType: the import (script) add-ins
         private const int ImportAddIn = 2;        // EAddInType.Import
 
@@ -19,14 +20,19 @@ namespace Zendelor.DCore.Interop
         {
             get
             {
-                if (addInManager == null && owner != null && owner.Config != null && owner.Config.CID != null)
+                if (!addInsTried && owner != null && owner.Config != null && owner.Config.CID != null)
                 {
-                    object m = Microsoft.VisualBasic.Interaction.CreateObject("Zendelor.AddIn.AddInManager");
-                    object storage = m.GetType().GetProperty("StorageManager").GetValue(m, null);
-                    storage.GetType().GetProperty("AddInDirectory").SetValue(storage, Path.Combine(owner.profile.Root, "AddIns"), null);
-                    Call(m, "Connect", owner);
-                    Call(m, "LoadAddInsForComponentRole", ImportAddIn, owner.ComponentRole, owner.Config.ClientId);
-                    addInManager = m;
+                    addInsTried = true;
+                    try
+                    {
+                        object m = Microsoft.VisualBasic.Interaction.CreateObject("Zendelor.AddIn.AddInManager");
+                        object storage = m.GetType().GetProperty("StorageManager").GetValue(m, null);
+                        storage.GetType().GetProperty("AddInDirectory").SetValue(storage, Path.Combine(owner.profile.Root, "AddIns"), null);
+                        Call(m, "Connect", owner);
+                        addInManager = m;
+                        Call(m, "LoadAddInsForComponentRole", ImportAddIn, owner.ComponentRole, owner.Config.ClientId);
+                    }
+                    catch (Exception) { }   // no add-in manager beside the program, or no import add-ins for the role: no script events
                 }
                 return addInManager;
             }

@@ -29,10 +29,13 @@ Friend Module BehindTheCheck
                 AccPayGlobals.gDatabaseMapping = New CDatabaseMapping_AccPay(AccPayGlobals.gContextEngine)
                 ' (its database mapping names the engine's tables, which exist only behind the engine's own licence check)
                 AccPayGlobals.gSPCore = New SPCore.SPCore(Ctl, DXBooster.ObjectFactory, AccPayGlobals.gContextEngine, AccPayGlobals.gFieldMapping, AccPayGlobals.gDatabaseMapping)
+                AccPayGlobals.gSPCore.CID_ConfigNode = "XConfig_AP_6"
+                AccPayGlobals.gSPCore.CID_LanguageNode = "XLanguage_AP_6"
                 AccPayGlobals.gDBooster = New DXBooster
                 AccPayGlobals.gDBooster.Connect(Ctl, AccPayGlobals.gContextEngine)
                 AccPayGlobals.gBooster = AccPayGlobals.gDBooster.XBooster
                 AccPayGlobals.gRegionMessages = New CRegionMessages
+                AccPayGlobals.gBooster.LoadXConfig()
                 ' and what the first batch start (OnJobEnter_CheckConfigAndAllocate) reads: the project's configuration (XConfig_AP_6)
                 AccPayGlobals.Globals.SPAP.Config = SPAPConfigReader.readSPAPConfig(AccPayGlobals.gBooster, AccPayGlobals.gFieldMapping)
                 AccPayGlobals.gFieldMapping.ConsiderEnabledFields(AccPayGlobals.Globals.SPAP.Config)
@@ -40,6 +43,7 @@ Friend Module BehindTheCheck
                 ' the training of the creditor id field, as SPAPCore sets it from the configuration
                 AccPayGlobals.gTraining = New SPTraining(AccPayGlobals.Globals.SPAP.Config.EnabledFields, AccPayGlobals.gBooster.GetXConfigValueString("Context:TrainingReferenceField", AccPayGlobals.gFieldMapping.CreditorId, "Training reference field", "1"))
                 AccPayGlobals.gFieldMapping.MainEntityId = AccPayGlobals.gTraining.referenceField
+                AccPayGlobals.gBooster.RegionName_TrainingId = AccPayGlobals.gTraining.referenceField
                 m_Ready = True
             End If
             Return Ctl

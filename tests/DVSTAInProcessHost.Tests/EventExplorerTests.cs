@@ -119,4 +119,26 @@ public class EventExplorerTests
             try { Directory.Delete(dir, true); } catch (IOException) { }
         }
     }
+
+    [Fact]
+    public void AddingAHandler_WritesItsClassIntoTheAddInsScriptFile()
+    {
+        var calls = new List<string>();
+        Func<string, Func<object[], object>> record = what => a => { calls.Add(what + "(" + string.Join(", ", a.Take(2).Select(x => Convert.ToString(x))) + ")"); return null; };
+        CodeClass created = IdeObject.Make<CodeClass>("AddBase", record("AddBase"), "AddAttribute", record("AddAttribute"));
+        ProjectItem script = IdeObject.Make<ProjectItem>("FileCodeModel", IdeObject.Make<FileCodeModel>("AddClass", (Func<object[], object>)(a => { record("AddClass")(a); return created; })));
+        Project project = IdeObject.Make<Project>("FullName", Path.Combine(Path.GetTempPath(), "DataScript", "Invoice", "Invoice.vbproj"),
+            "CodeModel", IdeObject.Make<CodeModel>("Language", CodeModelLanguageConstants.vsCMLanguageVB),
+            "ProjectItems", IdeObject.Make<ProjectItems>("GetEnumerator", (Func<object[], object>)(a => new object[0].GetEnumerator()),
+                "Item", (Func<object[], object>)(a => (string)a[0] == "DataScriptApp.vb" ? script : null)));
+        DTE2 dte = IdeObject.Make<DTE2>("Windows", IdeObject.Make<Windows2>("CreateToolWindow2", (Func<object[], object>)(a => IdeObject.Make<Window>())));
+        new InProcessHost().Initialize(new HostAdapter((DTE)dte, project));
+
+        // as the explorer's "add handler" menu asks the plug-in's helpers (internal to it)
+        object location = typeof(ScriptExplorer).Assembly.GetType("DVSTAInProcessHost.Utils").GetMethod("GetHandlerClassInCode")
+            .Invoke(null, new object[] { Zendelor.AddIn.EDataHandlerType.Field, "Net Amount", typeof(Zendelor.AddIn.AddInManager.FieldHandler), true });
+
+        Assert.NotNull(location);
+        Assert.Equal(new[] { "AddClass(NetAmountFieldHandler, 0)", "AddBase(Zendelor.AddIn.AddInManager.FieldHandler, -1)", "AddAttribute(X4DHandler, EDataHandlerType.Field, \"Net Amount\")" }, calls.ToArray());
+    }
 }

@@ -1,0 +1,44 @@
+Imports BRAROZO.X4D.SPAP
+
+''' <summary>The XBooster's post-processing rules per creditor, as the Verify menus store them and the invoice completion runs them.</summary>
+Public Class BoosterRuleTests
+
+    <Fact>
+    Public Sub ACreditorsExchangeRuleRunsOnItsInvoicesOnly()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CreditorId, "4711", M.InvoiceNumber, "2024-17", M.OrderNumber, "4500012345")
+        Dim Msg As String = ""
+        ' the user is on an invoice of creditor 4711: invoice and order number are swapped on this creditor's invoices
+        Assert.Equal(-1, B.GetClearingFieldInformation(Rid, Rid.Regions(M.InvoiceNumber)))
+        Assert.True(B.SetPipedXBoostField("7", "1", "Exchange", "", "", "", M.OrderNumber, "", M.InvoiceNumber, Msg))
+        Assert.True(B.IsXBoostField(Rid.Regions(M.InvoiceNumber)))
+        Assert.Contains(M.InvoiceNumber, B.GetXBoostFieldInformationOfCreditor(B.GetErrorPattern(157, "Nachbearbeitung für |1~S|2~S"), B.GetErrorPattern(158, "Keine Nachbearbeitung für |1~S")))
+
+        Assert.Equal(1, B.int_ExecuteBooster(Nothing, Rid, M.CreditorId, False))
+        Assert.Equal("4500012345", Rid.Regions(M.InvoiceNumber).ToField().Value.Text)
+        Assert.Equal("2024-17", Rid.Regions(M.OrderNumber).ToField().Value.Text)
+
+        Dim Other = NewRid(M.CreditorId, "0815", M.InvoiceNumber, "2024-17", M.OrderNumber, "4500012345")
+        Assert.Equal(0, B.int_ExecuteBooster(Nothing, Other, M.CreditorId, False))
+        Assert.Equal("2024-17", Other.Regions(M.InvoiceNumber).ToField().Value.Text)
+
+        B.int_ExecuteBooster(Nothing, Rid, M.CreditorId, False)
+        Assert.True(B.DeleteXBoostFields(Msg))
+        Assert.False(B.IsXBoostField(Rid.Regions(M.InvoiceNumber)))
+    End Sub
+
+    <Fact>
+    Public Sub RulesNeedAKnownCreditor()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CreditorId, "", M.InvoiceNumber, "2024-17")
+        Dim Msg As String = ""
+        B.GetClearingFieldInformation(Rid, Rid.Regions(M.InvoiceNumber))
+        Assert.False(B.SetPipedXBoostField("0", "1", "", "", "", "", M.InvoiceNumber, "", M.InvoiceNumber, Msg))
+        Assert.Equal("Bitte zuerst Lieferant bestimmen!", Msg)
+    End Sub
+
+End Class
