@@ -107,7 +107,7 @@ Public Class InvoiceDocumentTemplateHandler
            ' or is in any other state, keeps its state. Both conditions are evaluated because
            ' this uses And, not AndAlso.
            If tblPosData.Rows.Count = 0 And tblPosData.State = EState.Present Then tblPosData.State = EState.Edit
-           Return RetVal
+           Return Ret_
        End Function
 
        ''' <summary>

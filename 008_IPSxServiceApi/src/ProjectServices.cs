@@ -178,6 +178,10 @@ namespace IPSxServiceApi
     /// <summary>A project service on another machine: a session is opened, logged in and initialised before use.</summary>
     public partial class ManagedProjectRemoteService
     {
+        /// <summary>Why the last connection or log-in failed; empty when it did not.</summary>
+        public string ConnectionError { get; protected set; } = string.Empty;
+        /// <summary>The project services over the local copy of the server's configuration (&lt;repository&gt;/Server: its users, groups and permissions).</summary>
+        public ProjectManagerService ProjectManagerService { get; protected set; }
         public virtual bool Open() { return false; }
         public virtual bool Login(string userName, string password) { return false; }
         public virtual bool Init() { return false; }
@@ -197,7 +201,6 @@ namespace IPSxServiceApi
         public ProjectManagerRemoteService(ManagedProjectServer server) { _server = server; }
 
         public string CurrentUsername { get; private set; }
-        public string ConnectionError { get; private set; } = string.Empty;
 
         public static BasicHttpBinding Binding()
         {
@@ -228,7 +231,12 @@ namespace IPSxServiceApi
             return true;
         }
 
-        public override bool Init() { UpdateManagedProjects(); return true; }
+        public override bool Init()
+        {
+            UpdateManagedProjects();
+            ProjectManagerService = new ProjectManagerService(System.IO.Path.Combine(SystemVariables.DefaultRepositoryPath, "Server"));
+            return true;
+        }
 
         public override void Logout()
         {

@@ -12,10 +12,10 @@ namespace IPSxServiceApi
         public virtual dynamic SavePermissions(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic SaveGroups(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic TakeFootPrint(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Users { get; set; }
+        public UserCollection Users { get; set; } = new UserCollection();
         public virtual dynamic Attach(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Groups { get; set; }
-        public dynamic Permissions { get; set; }
+        public GroupCollection Groups { get; set; } = new GroupCollection();
+        public PermissionCollection Permissions { get; set; } = new PermissionCollection();
         public static dynamic Service { get; set; }
     }
     public partial class Activity : HierarchicalData
@@ -67,6 +67,9 @@ namespace IPSxServiceApi
     }
     public partial class GroupCollection : HierarchicalDataCollection<Group>
     {
+        public GroupCollection(params object[] args) { }
+        public virtual dynamic HasChangesDeep(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic TakeFootPrintDeep(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class IManagedProjectErrorDispatcher
     {
@@ -196,6 +199,7 @@ namespace IPSxServiceApi
     }
     public partial class PermissionCollection : HierarchicalDataCollection<Permission>
     {
+        public PermissionCollection(params object[] args) { }
     }
     public partial class Project
     {
@@ -248,6 +252,9 @@ namespace IPSxServiceApi
     }
     public partial class UserCollection : HierarchicalDataCollection<User>
     {
+        public UserCollection(params object[] args) { }
+        public virtual dynamic HasChangesDeep(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic TakeFootPrintDeep(params object[] args) { throw new NotImplementedException(); }
     }
     public enum UserStatus {  }
     public partial class Version : HierarchicalData

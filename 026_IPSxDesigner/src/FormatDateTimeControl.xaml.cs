@@ -1,4 +1,3 @@
-using IPSxApi.Annotations;
 using IPSxControls;
 using IPSxCore;
 using System;

@@ -4,6 +4,7 @@ using System.Windows.Controls;
 using System.Windows.Input;
 using System.Windows.Media;
 using IPSxCore;
+using Timer = IPSxCore.Timer;
 using System.ComponentModel;
 using System.IO;
 

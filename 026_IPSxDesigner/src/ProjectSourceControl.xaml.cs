@@ -3,6 +3,7 @@ using IPSxServiceApi;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
+using InputType = IPSxServiceApi.InputType;
 using Commands = IPSxControls.Commands;
 
 namespace IPSxDesigner

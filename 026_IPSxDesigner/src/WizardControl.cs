@@ -14,6 +14,7 @@ using System.Text;
 using System.Windows;
 using System.Windows.Controls;
 using System.Windows.Input;
+using InputType = IPSxServiceApi.InputType;
 using System.Windows.Media;
 using System.Windows.Media.Imaging;
 using System.Xml;

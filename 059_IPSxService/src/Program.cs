@@ -12,7 +12,7 @@ namespace IPSxService
     /// with the project server named in the repository settings, or, in the Jalnevo edition, with the runtime's scan configurations.</summary>
     public class IPSxService : ServiceBase
     {
-        private Timer _timer;
+        private System.Threading.Timer _timer;
         private SynchronizeToServer _sync;
         private int _running;
 
@@ -33,7 +33,7 @@ namespace IPSxService
                     _sync.Init(ManagedProjectServiceFacade.RemoteService, User.AutoSyncUser);
             }
             int seconds = ManagedProjectServiceSettings.Settings.SyncInterval;
-            _timer = new Timer(Tick, null, 0, seconds * 1000);
+            _timer = new System.Threading.Timer(Tick, null, 0, seconds * 1000);
         }
 
         private void Tick(object state)

@@ -57,8 +57,10 @@ class Program
         {
             string[] rows = File.ReadAllLines(csv).Where(r => r.Trim().Length > 0).ToArray();
             string[] columns = rows[0].Split(';');
+            string[] bad = rows.Skip(1).Where(r => r.Split(';').Length > columns.Length).ToArray();
+            foreach (string r in bad) Console.WriteLine("row skipped, more fields than the header: " + r);
             tables.Add(new XElement("Table", new XAttribute("Name", Path.GetFileNameWithoutExtension(csv)),
-                rows.Skip(1).Select(r => new XElement("Row", r.Split(';').Select((v, i) => new XElement("Col", new XAttribute("Name", columns[i]), v))))));
+                rows.Skip(1).Where(r => !bad.Contains(r)).Select(r => new XElement("Row", r.Split(';').Select((v, i) => new XElement("Col", new XAttribute("Name", columns[i]), v))))));
             new XElement("Database", tables.Elements()).Save(Path.Combine(db, Path.GetFileNameWithoutExtension(csv) + ".xml"));
         }
         tables.Save(Path.Combine(root, "Db", "Database.xml"));

@@ -18,6 +18,11 @@ static class Program
             Console.Error.WriteLine("usage: XClassifyHost <trainingFolder> <universeFolder> <document.txt>");
             return 2;
         }
+        if (Directory.Exists(args[1]))
+        {
+            Console.Error.WriteLine("the universe folder already exists, give a new one: " + args[1]);
+            return 1;
+        }
         IStorageManager sm = new CManager();
         sm.OpenStorage("XFS");
         sm.SetRepositoryRoot(args[1]);

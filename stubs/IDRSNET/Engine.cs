@@ -6,18 +6,9 @@ namespace IDRSNET
 {
     public partial class CAdvancedBinarize
     {
-        public CAdvancedBinarize(params object[] args) { }
-        public virtual dynamic SetBrightness(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic SetContrast(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic SetSmoothingLevel(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic SetThreshold(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic ThresholdBinarization(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class CBinarize
     {
-        public CBinarize(params object[] args) { }
-        public virtual dynamic ThresholdBinarization(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic AdaptiveBinarization(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class CDocumentOutputParameters
     {
@@ -27,7 +18,6 @@ namespace IDRSNET
     }
     public partial class CPage
     {
-        public virtual dynamic SetBlackAndWhiteImage(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class CPageRecognition
     {

@@ -7,7 +7,7 @@ namespace IPSxControls
     public enum eMessageBoxImage { None, Information, Question, Warning, Error }
     public enum eMessageBoxResult { None, OK, Cancel, Yes, No }
 
-    public static class CMessageBox
+    public static partial class CMessageBox
     {
         public static eMessageBoxResult Show(string text, string caption = "", eMessageBoxButton button = eMessageBoxButton.OK, eMessageBoxImage icon = eMessageBoxImage.None)
         {

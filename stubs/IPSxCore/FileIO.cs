@@ -138,6 +138,10 @@ namespace IPSxCore
         public static string DefaultRepositoryPath { get; set; } = Environment.GetEnvironmentVariable("IPSX_REPOSITORY")
             ?? Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "IPSx", "Repository");
         public static bool IsService { get; set; }
+        /// <summary>The folder of the current project, against which its relative paths resolve.</summary>
+        public static string ProjectDirectory { get; set; } = "";
+        public static string TempDir { get; set; } = Path.Combine(Path.GetTempPath(), "IPSx");
+        public static string ApplicationName { get; set; } = "IPSx";
         public static bool IsServer { get; set; }
         public static string ProjectName { get; set; }
         public static string InstallDir { get; set; } = AppDomain.CurrentDomain.BaseDirectory;

@@ -47,6 +47,12 @@ namespace IPSxCore
         public virtual dynamic Save(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
     }
+    public static partial class Converter
+    {
+        public static dynamic ConvertWords(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic ConvertCells(params object[] args) { throw new NotImplementedException(); }
+        public static dynamic ConvertSlides(params object[] args) { throw new NotImplementedException(); }
+    }
     public partial class Core
     {
         public static dynamic Context { get; set; }
@@ -78,10 +84,6 @@ namespace IPSxCore
     {
         public static dynamic Ok { get; set; }
     }
-    public partial class ErrorLevel
-    {
-        public static dynamic Error { get; set; }
-    }
     public partial class ExternalFile
     {
         public dynamic PathOnDisk { get; set; }
@@ -105,18 +107,29 @@ namespace IPSxCore
     public partial class FieldCollection : List<Field>
     {
     }
+    public partial class FieldDescriptor
+    {
+        public dynamic Count { get; set; }
+        public dynamic HasKeyValuePairs { get; set; }
+        public virtual dynamic GetValues(params object[] args) { throw new NotImplementedException(); }
+        public dynamic IsMultiValues { get; set; }
+        public dynamic IsMultiLines { get; set; }
+    }
+    public partial class FieldType
+    {
+    }
     public static partial class FileIO
     {
         public static dynamic CopyFile(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Wait(params object[] args) { throw new NotImplementedException(); }
         public static dynamic TryWrite(params object[] args) { throw new NotImplementedException(); }
     }
-    public partial class Folder : Item
+    public partial class Folder : ItemWithFields
     {
         public dynamic Fields { get; set; }
         public dynamic IndexingType { get; set; }
         public dynamic Kind { get; set; }
-        public dynamic Node { get; set; }
+        public new Item Parent { get { return base.Parent as Item; } set { base.Parent = value; } }
         public dynamic OutputPath { get; set; }
     }
     public partial class GlobalContext
@@ -164,7 +177,8 @@ namespace IPSxCore
     }
     public partial class IPluginContext
     {
-        public dynamic Stream { get; set; }
+        public StreamContext Stream { get; set; }
+        public dynamic ValuesProvider { get; set; }
     }
     public partial class IService
     {
@@ -220,17 +234,17 @@ namespace IPSxCore
     {
         public InvalidProjectVersionException(params object[] args) { }
     }
-    public partial class Item
+    public partial class Item : HierarchicalData
     {
         public static dynamic Serialization { get; set; }
-        public dynamic Node { get; set; }
+        public Node Node { get; set; }
     }
     public partial class ItemType
     {
         public static dynamic Document { get; set; }
         public static dynamic Batch { get; set; }
     }
-    public partial class ItemWithFields
+    public partial class ItemWithFields : Item
     {
         public dynamic Fields { get; set; }
         public dynamic Kind { get; set; }
@@ -257,8 +271,11 @@ namespace IPSxCore
         public static dynamic Pending { get; set; }
         public static dynamic Master { get; set; }
         public virtual dynamic HasChildren(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Children { get; set; }
-        public virtual dynamic ResetExportFlag(params object[] args) { throw new NotImplementedException(); }
+        public List<Node> Children { get; set; } = new List<Node>();
+        public bool IsDeleted { get; set; }
+        public dynamic Side { get; set; }
+        public virtual dynamic HasFixedName(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic GetAncestor(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ObservableCollectionEx<T> : System.Collections.ObjectModel.ObservableCollection<T>
     {
@@ -291,6 +308,12 @@ namespace IPSxCore
         public virtual dynamic GetPageCount(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic ConvertPDF(params object[] args) { throw new NotImplementedException(); }
     }
+    public partial class Page
+    {
+        public Node Node { get; set; }
+        public dynamic Guid { get; set; }
+        public dynamic IsAttached { get; set; }
+    }
     public partial class PageCollection : IDRSNET.IPageSet
     {
     }
@@ -316,6 +339,13 @@ namespace IPSxCore
     public partial class Plugin
     {
         public virtual dynamic SendEvent(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic ShowCancel(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic SendException(params object[] args) { throw new NotImplementedException(); }
+        public static PluginApplication Application { get; set; }
+    }
+    public partial class PluginApplication
+    {
+        public event Action<AppEvent> Event;
     }
     public partial class PluginFactory
     {
@@ -375,13 +405,34 @@ namespace IPSxCore
     public partial class StreamContext
     {
         public static dynamic StatusStop { get; set; }
+        public StreamGlobal Global { get; set; } = new StreamGlobal();
+        public virtual dynamic IsNewDocument(params object[] args) { throw new NotImplementedException(); }
+        public virtual dynamic AddImage(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Status { get; set; }
+        public virtual dynamic SetImage(params object[] args) { throw new NotImplementedException(); }
+        public dynamic DocumentCount { get; set; }
+    }
+    public partial class StreamGlobal
+    {
+        public Page Page { get; set; }
+        public dynamic PageIndex { get; set; }
+        public dynamic ImageTotalCount { get; set; }
+        public dynamic PageCount { get; set; }
+        public dynamic Caption { get; set; }
+        public virtual dynamic AddOutputDocument(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Image { get; set; }
+        public dynamic PendingDocument { get; set; }
     }
     public partial class StringExpression
     {
+        public StringExpression(params object[] args) { }
+        public dynamic Expression { get; set; }
     }
     public partial class Summary
     {
         public dynamic TemporaryFiles { get; set; }
+        public dynamic CreatedFiles { get; set; }
+        public virtual dynamic AddCreatedUrl(params object[] args) { throw new NotImplementedException(); }
     }
     public static partial class SystemVariables
     {
@@ -449,9 +500,6 @@ namespace IPSxCore
         public static dynamic ShowBatches { get; set; }
         public static dynamic UserName { get; set; }
         public static dynamic ActivitySemaphore { get; set; }
-        public static dynamic ApplicationName { get; set; }
-        public static dynamic TempDir { get; set; }
-        public static dynamic ProjectDirectory { get; set; }
         public static dynamic UserDocuments { get; set; }
         public static dynamic ImportOffice { get; set; }
     }

@@ -67,10 +67,16 @@ namespace IPSxCore
                 {
                     Type[] types;
                     try { types = a.GetTypes(); } catch (ReflectionTypeLoadException ex) { types = ex.Types.Where(t => t != null).ToArray(); }
-                    foreach (var t in types.Where(t => typeof(PluginFactory).IsAssignableFrom(t) && !t.IsAbstract && t.GetConstructor(Type.EmptyTypes) != null))
+                    foreach (var t in types)
                     {
-                        var f = (PluginFactory)Activator.CreateInstance(t);
-                        if (f.Name != null) found[f.Name] = f;
+                        // a type that cannot load here (it names a WPF type Mono lacks) is no factory this host can use
+                        try
+                        {
+                            if (!typeof(PluginFactory).IsAssignableFrom(t) || t.IsAbstract || t.GetConstructor(Type.EmptyTypes) == null) continue;
+                            var f = (PluginFactory)Activator.CreateInstance(t);
+                            if (f.Name != null) found[f.Name] = f;
+                        }
+                        catch (TypeLoadException) { }
                     }
                 }
                 return _factories = found;

@@ -231,7 +231,7 @@ namespace Zendelor.DCore.Interop
                 try { File.Move(f, claimed); } catch (IOException) { continue; } catch (UnauthorizedAccessException) { continue; }
                 var job = Jobs.Read(claimed);
                 var doc = DocStore.Load(this, -1, job.DocId, true);
-                if (doc == null) { File.Delete(claimed); continue; }
+                if (doc == null) { LogMessage(ELogMsgSource.crMsgSrcController, ELogMsgCategory.crMsgError, "Controller", "GetJobEx", "Job " + job.Id + " dropped: its document " + job.DocId + " does not exist"); File.Delete(claimed); continue; }
                 job.SuperDoc = doc;
                 CurrentJob = job;
                 claimedJobFile = claimed;

@@ -158,5 +158,9 @@ public class AddInManagerTests : IClassFixture<AddInFixture>
         object parameters = new object[0];
         Assert.True(f.Controller.ScriptManager.FireCompEvent(prefix + "OnGetFirstBatch", ref result, ref parameters));
         Assert.Equal(new object[] { "B0815", "Orders of the day", "1" }, (object[])result);
+        // from the second event on the add-in's own remote agent takes the call
+        result = null;
+        Assert.True(f.Controller.ScriptManager.FireCompEvent(prefix + "OnGetFirstBatch", ref result, ref parameters));
+        Assert.Equal("B0815", ((object[])result)[0]);
     }
 }

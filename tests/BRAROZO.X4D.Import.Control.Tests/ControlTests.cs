@@ -54,6 +54,11 @@ namespace BRAROZO.X4D.Import.Control.Tests
             server = new TestInstance();
             string inst = Guid.NewGuid().ToString("N");
             new Controller(WomConnId).Listen(server, inst);
+            return Attach(inst);
+        }
+
+        static ClientInstanceController Attach(string inst)
+        {
             ClientInstanceController client = new Controller(WomConnId).Register(inst);
             ManualResetEvent attached = new ManualResetEvent(false);
             client.Attached += (s, e) => attached.Set();
@@ -86,6 +91,29 @@ namespace BRAROZO.X4D.Import.Control.Tests
             client.Detach();
             Thread.Sleep(5000);   // past three keepalive ticks
             Assert.Equal(new[] { "Detached by remote site" }, detached);
+        }
+
+        [Fact]
+        public void ASecondConsoleIsRefusedAndTheInstanceStillListens()
+        {
+            string inst = Guid.NewGuid().ToString("N");
+            new Controller(WomConnId).Listen(new TestInstance(), inst);
+            ClientInstanceController first = Attach(inst);
+
+            ClientInstanceController second = new Controller(WomConnId).Register(inst);
+            string refused = null;
+            second.Detached += (s, e) => refused = e.Message;
+            second.Attach();
+            Assert.True(Within(() => { while (refused == null) Thread.Sleep(200); return true; }));
+            Assert.Equal("multiple connections are not allowed!", refused);
+
+            ManualResetEvent detached = new ManualResetEvent(false);
+            first.Detached += (s, e) => detached.Set();
+            first.Detach();
+            Assert.True(detached.WaitOne(60000));
+            Thread.Sleep(3000);
+            ClientInstanceController third = Attach(inst);
+            Assert.Equal(1, Within(() => third.GetListOfBatches()).Count);
         }
 
         [Fact]

@@ -1,5 +1,8 @@
 Imports BRAROZO.X4D.SPAP
 
+' one package per process, as in the engine: the tests share its globals and the forms' message loop, so they run one by one
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' The package as Context_AccPay.Reset leaves it once the licence check has passed. The runtime grants no licence, so
 ''' GetInstance is refused at the check; the tests then set up what Reset sets up behind it, in the same order.

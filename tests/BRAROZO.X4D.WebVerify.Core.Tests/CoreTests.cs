@@ -148,6 +148,23 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
+    [Fact] // job 8: without a licence GetJob is refused and gives the job back, so the next GetJob is refused the same way
+    public void GetJobWithoutLicenceIsRefusedEachTime()
+    {
+        var c = new Zendelor.DCore.Interop.ControllerClass();
+        c.Attach(CoreFixture.Profile);
+        c.Connect();
+        var batch = c.CreateSuperDoc();
+        batch.CreateChild().CreateChild().CreateChild();
+        c.SendJob("QVerify", batch, 0);
+        c.Disconnect();
+
+        var p = Connect();
+        for (int i = 0; i < 2; i++)
+            Assert.EndsWith("You need a license with enabled WebVerify feature!", Assert.Throws<Exception>(() => p.InvokeMethod("GetJob?JobId=-1")).Message);
+        p.InvokeMethod("Disconnect");
+    }
+
     /// <summary>
     /// A connected worker with a job of one document and one page loaded, as GetJob leaves it once its licence check
     /// has passed: the stand-in grants no licence, so the test does GetJob's steps before and after the check itself.

@@ -46,6 +46,9 @@ class IdeObject : RealProxy, System.Runtime.Remoting.IRemotingTypeInfo
         object result = m_Members.TryGetValue(name, out member) ? member(call.InArgs) : null;
         var returnType = ((System.Reflection.MethodInfo)call.MethodBase).ReturnType;
         if (result == null && returnType.IsValueType && returnType != typeof(void)) result = Activator.CreateInstance(returnType);
+        // any other object of the model answers with defaults (an object-typed one may be cast to whatever the caller needs)
+        if (result == null && (returnType.IsInterface || returnType == typeof(object)) && !name.StartsWith("Item"))
+            result = new IdeObject(returnType.IsInterface ? returnType : typeof(TextSelection), new Dictionary<string, Func<object[], object>>()).GetTransparentProxy();
         return new ReturnMessage(result, call.Args, call.ArgCount, call.LogicalCallContext, call);
     }
 
@@ -140,5 +143,41 @@ public class EventExplorerTests
 
         Assert.NotNull(location);
         Assert.Equal(new[] { "AddClass(NetAmountFieldHandler, 0)", "AddBase(Zendelor.AddIn.AddInManager.FieldHandler, -1)", "AddAttribute(X4DHandler, EDataHandlerType.Field, \"Net Amount\")" }, calls.ToArray());
+    }
+
+    [Fact]
+    public void TheConstraintForm_AddsAConstraintMethodWithItsAttributes()
+    {
+        var calls = new List<string>();
+        Func<string, Func<object[], object>> record = what => a => { calls.Add(what + "(" + string.Join(", ", a.Take(2).Select(x => Convert.ToString(x))) + ")"); return null; };
+        CodeFunction added = IdeObject.Make<CodeFunction>("AddAttribute", record("AddAttribute"), "AddParameter", record("AddParameter"));
+        CodeClass invoiceHandler = IdeObject.Make<CodeClass>("Kind", vsCMElement.vsCMElementClass, "Name", "InvoiceDocumentHandler",
+            "Attributes", IdeObject.Collection<CodeElements>(IdeObject.Make<CodeAttribute>("Name", "X4DHandler", "Value", "EDataHandlerType.Document, \"Invoice\"")),
+            "Children", IdeObject.Collection<CodeElements>(),
+            "AddFunction", (Func<object[], object>)(a => { record("AddFunction")(a); return added; }));
+        ProjectItem script = IdeObject.Make<ProjectItem>("Kind", EnvDTE.Constants.vsProjectItemKindPhysicalFile,
+            "FileCodeModel", IdeObject.Make<FileCodeModel>("CodeElements", IdeObject.Collection<CodeElements>(invoiceHandler)));
+        Project project = IdeObject.Make<Project>("FullName", Path.Combine(Path.GetTempPath(), "DataScript", "Invoice", "Invoice.vbproj"),
+            "CodeModel", IdeObject.Make<CodeModel>("Language", CodeModelLanguageConstants.vsCMLanguageVB),
+            "ProjectItems", IdeObject.Collection<ProjectItems>(script));
+        DTE2 dte = IdeObject.Make<DTE2>("Windows", IdeObject.Make<Windows2>("CreateToolWindow2", (Func<object[], object>)(a => IdeObject.Make<Window>())));
+        var host = new InProcessHost();
+        host.Initialize(new HostAdapter((DTE)dte, project));
+
+        var form = new ConstraintForm(host, new TreeNodeData(Zendelor.AddIn.EDataHandlerType.Document, "Invoice"));
+        Func<string, object> control = n => typeof(ConstraintForm).GetField(n, System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(form);
+        ((TextBox)control("textName")).Text = "Gross check";
+        ((ComboBox)control("comboType")).SelectedIndex = 0;
+        ((MaskedTextBox)control("textPriority")).Text = "20";
+        ((DataGridView)control("gridFields")).Rows.Add("Gross", false, true);
+        var click = new System.Threading.Thread(() => typeof(ConstraintForm).GetMethod("btAddConstraint_Click", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).Invoke(form, new object[] { control("btAddConstraint"), EventArgs.Empty }));
+        click.Start();
+        Assert.True(click.Join(10000), "the form asked something");
+
+        Assert.Equal(new[] {
+            "AddFunction(Grosscheck, vsCMFunctionFunction)",
+            "AddAttribute(X4DConstraintHandler, \"Gross check\", EConstraintType.ValidatingConstraint, 20)",
+            "AddAttribute(X4DUseField, \"Gross\", False, True)",
+            "AddParameter(Result, Zendelor.AddIn.DRID.RID)", "AddParameter(Fields, FieldDictionary)" }, calls.ToArray());
     }
 }

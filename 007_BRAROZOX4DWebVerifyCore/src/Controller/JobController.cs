@@ -552,8 +552,9 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
 
 						lic = Utils.GetLicense(this._verifyController.Platform.DCoreController);
 						// The license map must hold "WebVerify" with the exact value 1; missing or
-						// any other value stops the job from loading.
+						// any other value stops the job from loading; the job goes back to its queue.
 						if (!lic.ContainsKey("WebVerify") || lic["WebVerify"] != 1) {
+							this._verifyController.Platform.DCoreController.CancelJob();
 							throw new Exception("You need a license with enabled WebVerify feature!");
 						}
 

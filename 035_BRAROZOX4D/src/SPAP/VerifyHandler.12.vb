@@ -446,7 +446,7 @@ Namespace SPAP
 						visited = visited & region.Name & ";"
 					End If
 				Next
-				AccPayGlobals.gSPCore.SaveDocModelSPAPProperty(superDoc, "Globals.SPAP.VisitedRegions", visited, True)
+				AccPayGlobals.gSPCore.SaveDocModelSPAPProperty(superDoc, "VisitedRegions", visited, True)
 				CVerifyCorePointer.EditView.Update()
 				' This prevents a later ASK prompt for the same document after a reload.
 				AccPayGlobals.Globals.SPAP.CurrentDocState.TrainingExists_Asked = True

@@ -260,9 +260,8 @@ Partial Class VerifyHandler
                         lVList &= Reg.Name & ";"
                     End If
                 Next
-                ' The property name is the literal "Globals.SPAP.VisitedRegions", not the value of
-                ' that object.
-                gSPCore.SaveDocModelSPAPProperty(SuperDoc, "Globals.SPAP.VisitedRegions", lVList, True)
+                ' The property name is the literal "VisitedRegions", not the value of that object.
+                gSPCore.SaveDocModelSPAPProperty(SuperDoc, "VisitedRegions", lVList, True)
 
                 '------------------
 

@@ -156,7 +156,7 @@ Namespace SPAP
                 If AlleRegionBesucht Then
                     DocWasVisited = ""
                 Else
-                    DocWasVisited = gSPCore.LoadDocModelSPAPProperty(oDCoreSD, "Globals.SPAP.VisitedRegions", "")
+                    DocWasVisited = gSPCore.LoadDocModelSPAPProperty(oDCoreSD, "VisitedRegions", "")
                 End If
                 ' Nothing stored yet, or the marker was set: every region at least preprocessed
                 ' counts as visited. The list is saved as names each followed by ";", for example
@@ -177,7 +177,7 @@ Namespace SPAP
                         Next
 
                         ' The list is saved even when it is empty.
-                        gSPCore.SaveDocModelSPAPProperty(oDCoreSD, "Globals.SPAP.VisitedRegions", DocWasVisited, True)
+                        gSPCore.SaveDocModelSPAPProperty(oDCoreSD, "VisitedRegions", DocWasVisited, True)
 
                     End If
                 Else

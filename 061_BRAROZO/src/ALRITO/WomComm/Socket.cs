@@ -587,19 +587,18 @@ namespace BRAROZO.X4D.WomComm
                             {
                                 if (str.StartsWith("SYN|"))
                                 {
-                                    // When a single connection is allowed and one exists, the far
-                                    // queue is set only so the reset can be addressed to the
-                                    // rejected client.
+                                    // When a single connection is allowed and one exists, the
+                                    // rejected client gets a reset; the listener keeps listening.
                                     if (multipleConnectionsAllowed == false && connectionsOnThisServerSocket_farqueuelist.Count > 0)
                                     {
                                         int seppos = str.IndexOf("|", 4);
                                         string farQueueId = str.Substring(4, seppos - 4);
                                         string farqueuename = str.Substring(seppos + 1);
 
-                                        this.farQueue = new Queue(int.Parse(farQueueId), farqueuename);
+                                        Queue refusedQueue = new Queue(int.Parse(farQueueId), farqueuename);
 
 
-                                        Disconnect(endpointInterface, "multiple connections are not allowed!");
+                                        SendPacket(Encoding.UTF8.GetBytes("RST%" + myQueue.QueueId + "%" + myQueue.InternalId + "%multiple connections are not allowed!"), refusedQueue);
                                     }
                                     else
                                     {

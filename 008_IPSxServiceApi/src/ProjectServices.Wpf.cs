@@ -1,0 +1,8 @@
+// The missing part of IPSxServiceApi that the Project Manager's panels (043) call: the project services of a repository folder.
+namespace IPSxServiceApi
+{
+    public partial class ProjectManagerService
+    {
+        public ProjectManagerService(string repositoryPath) : this(ProjectManager.Load(repositoryPath, null, true)) { }
+    }
+}

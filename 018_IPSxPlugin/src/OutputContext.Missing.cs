@@ -1,0 +1,30 @@
+// The missing part of the partial class OutputContext: taking an image of the stream into the document's pages, and the
+// preparation of the pages on several threads before the document is formatted (written from its callers).
+using System.Linq;
+using System.Threading.Tasks;
+using IDRSNET;
+using IPSxCore;
+
+namespace IPSxPlugin
+{
+  public partial class OutputContext
+  {
+    /// <summary>Adds the image as the next page of the open document (begun on its first page).</summary>
+    private bool AddImage(IPSxCore.Image image)
+    {
+      if (image == null || !image.HasIdrsImage)
+        return false;
+      if (!this.created)
+        this.BeginDocument();
+      this.pages.Add(new CPage(Idrs.Instance, image.IdrsImage));
+      return true;
+    }
+
+    /// <summary>Binarises the pages that have no black-and-white image yet, on settings.Threads threads.</summary>
+    private void Execute()
+    {
+      Parallel.ForEach(this.pages.Where(p => p.BlackAndWhiteImage == null).ToList(), new ParallelOptions { MaxDegreeOfParallelism = (int) this.settings.Threads },
+        page => this.Binarize(page, page.Image));
+    }
+  }
+}

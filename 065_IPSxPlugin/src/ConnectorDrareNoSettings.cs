@@ -1,0 +1,65 @@
+// The missing part of the plug-in assembly IPSxPlugin: the connector plug-in's factory and the settings its export and import
+// read (target connector, its configuration, registration), written from the plug-in's calls.
+using System.Xml.Linq;
+using IPSxCore;
+
+namespace IPSxPlugin
+{
+    public partial class ConnectorDrareNoFactory : PluginFactory
+    {
+        internal static ConnectorDrareNoFactory Instance { get; private set; }
+
+        public ConnectorDrareNoFactory()
+        {
+            Instance = this;
+            Description = new PluginDescription("Connector", "ConnectorDrareNo", "", 1, 0);
+        }
+
+        public override Plugin CreateInstance(IService service) { return new ConnectorDrareNo(); }
+
+        public override Settings CreateSettings() { return new ConnectorDrareNoSettings(); }
+    }
+
+    public partial class ConnectorDrareNoSettings
+    {
+        /// <summary>The connector's file, e.g. "DrareNo.FTP.dll", loaded from BaseDirectory.</summary>
+        public string Target { get; set; }
+        public string BaseDirectory { get; set; }
+        /// <summary>A configuration file of the connector; without one, WriteConfig's text is used.</summary>
+        public string ConfigFile { get; set; }
+        public string ConfigData { get; set; }
+        /// <summary>Import from the repository instead of export.</summary>
+        public bool Input { get; set; }
+        public bool OAuthBased { get; set; }
+        public bool PromptForSettings { get; set; }
+        public bool Connected { get; private set; }
+        public string Token { get; set; }
+        public string Folder { get; set; }
+        public string FolderId { get; set; }
+
+        public string WriteConfig()
+        {
+            return new XElement("Configuration", new XAttribute("target", Target ?? ""), new XElement("Folder", Folder ?? "")).ToString();
+        }
+
+        public string GetConfigFile() { return ConfigFile; }
+
+        /// <summary>The connector the configuration names, else the settings' target.</summary>
+        public string GetTarget(string config)
+        {
+            try
+            {
+                var t = (string)XDocument.Load(config).Root.Attribute("target");
+                if (!string.IsNullOrEmpty(t)) return t;
+            }
+            catch (System.Exception) { }
+            return Target;
+        }
+
+        /// <summary>The connector's registration key; connectors are registered with a licence, and none is here, so there is no key.</summary>
+        public string GetMagicKey(string target) { return null; }
+
+        /// <summary>Registered only with a registration key for the target (licence check).</summary>
+        public bool IsRegistered() { return !string.IsNullOrEmpty(GetMagicKey(Target)); }
+    }
+}
