@@ -15,7 +15,7 @@ namespace IPSxControls
     }
 
     /// <summary>A page of a wizard: Load when shown, Validate and Next to go on, CanFinish/Cancel for the wizard's buttons.</summary>
-    public partial class WizardPageControl : UserControl
+    public partial class WizardPageControl : EditableControl
     {
         public virtual bool Load() { return true; }
         public virtual bool Validate() { return true; }
@@ -24,6 +24,5 @@ namespace IPSxControls
         public virtual bool CanFinish() { return false; }
         public virtual void Cancel() { }
         public virtual void SetFocus() { }
-        public virtual bool IsValid() { return true; }
     }
 }

@@ -20,7 +20,7 @@ public class AmountFieldHandler : FieldHandler
 {
     public override bool OnValidate(RID Result, Region Region)
     {
-        string text = ((Field)Result.Regions[Region.Name]).Value.Text;
+        string text = ((Field)Region).Value.Text;
         return decimal.TryParse(text, System.Globalization.NumberStyles.Number, System.Globalization.CultureInfo.InvariantCulture, out _);
     }
 }

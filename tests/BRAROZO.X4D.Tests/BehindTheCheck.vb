@@ -38,6 +38,7 @@ Friend Module BehindTheCheck
                 AccPayGlobals.gDBooster.Connect(Ctl, AccPayGlobals.gContextEngine)
                 AccPayGlobals.gBooster = AccPayGlobals.gDBooster.XBooster
                 AccPayGlobals.gRegionMessages = New CRegionMessages
+                AccPayGlobals.Globals.SPAP.VisitedRegions = New BRAROZO.ALRITO.SPAP.CVisitedRegions
                 AccPayGlobals.gBooster.LoadXConfig()
                 ' and what the first batch start (OnJobEnter_CheckConfigAndAllocate) reads: the project's configuration (XConfig_AP_6)
                 AccPayGlobals.Globals.SPAP.Config = SPAPConfigReader.readSPAPConfig(AccPayGlobals.gBooster, AccPayGlobals.gFieldMapping)

@@ -339,10 +339,12 @@ Namespace SPAP
             Return Found
         End Function
 
+        ''' <summary>The field of the last booster dialog, else the verifier's active field.</summary>
         Private Function CurrentFieldName(ByRef Table As String) As String
             Table = ""
-            If m_Field Is Nothing Then Return ""
-            Return m_Field.Name
+            If m_Field IsNot Nothing Then Return m_Field.Name
+            If CVerifyCorePointer.GetComponent AndAlso CVerifyCorePointer.GetActiveControl Then Return CVerifyCorePointer.ActiveControl.Region.Name
+            Return ""
         End Function
 
         Private Function StoreRule(ByVal Kind As String, ByVal Table As String, ByVal RegionName As String, ByVal Value As String, ByRef Msg As String) As Boolean
