@@ -1,6 +1,7 @@
 // Stand-in for the runtime's script manager reaching the add-in manager (COM class Zendelor.AddIn.AddInManager, 054):
-// a component event without a handler of its own goes to the import (script) add-ins of the controller's role and
-// client, which the add-in manager loads from the add-in directory <root>/AddIns on first use and again when the
+// a component event without a handler of its own goes to the component add-ins deployed for the controller's role
+// (import add-ins by the import channels, the role's verify or export add-in), which the add-in manager loads for the
+// controller's client from the add-in directory <root>/AddIns on first use; the import add-ins load again when the
 // component sets Comp::ReloadImportVstaAddins.
 using System;
 using System.IO;
@@ -13,8 +14,10 @@ namespace Zendelor.DCore.Interop
         internal _Controller owner;
         private object addInManager;
         private bool addInsTried;
-        private const int ScriptHandler = 1;      // EComponentHandlerType: the import (script) add-ins
         private const int ImportAddIn = 2;        // EAddInType.Import
+        /// <summary>EAddInType of a component add-in -> EComponentHandlerType its events go by (Import/script, Verify, Export).</summary>
+        private static readonly System.Collections.Generic.Dictionary<int, int> HandlerOf = new System.Collections.Generic.Dictionary<int, int> { { ImportAddIn, 1 }, { 4, 3 }, { 5, 4 } };
+        private readonly System.Collections.Generic.List<int> handlerTypes = new System.Collections.Generic.List<int>();   // of the add-ins loaded
 
         private object AddInManager
         {
@@ -30,9 +33,15 @@ namespace Zendelor.DCore.Interop
                         storage.GetType().GetProperty("AddInDirectory").SetValue(storage, Path.Combine(owner.profile.Root, "AddIns"), null);
                         Call(m, "Connect", owner);
                         addInManager = m;
-                        Call(m, "LoadAddInsForComponentRole", ImportAddIn, owner.ComponentRole, owner.Config.ClientId);
+                        foreach (object deployed in (Array)Call(storage, "GetDeployInfoByRole", owner.ComponentRole))
+                        {
+                            int type = Convert.ToInt32(deployed.GetType().GetProperty("AddInType").GetValue(deployed, null));
+                            if (!HandlerOf.ContainsKey(type) || handlerTypes.Contains(HandlerOf[type])) continue;
+                            try { Call(m, "LoadAddInsForComponentRole", type, owner.ComponentRole, owner.Config.ClientId); handlerTypes.Add(HandlerOf[type]); }
+                            catch (Exception) { }   // this add-in does not load: its events stay unhandled
+                        }
                     }
-                    catch (Exception) { }   // no add-in manager beside the program, or no import add-ins for the role: no script events
+                    catch (Exception) { }   // no add-in manager beside the program: no script events
                 }
                 return addInManager;
             }
@@ -43,20 +52,29 @@ namespace Zendelor.DCore.Interop
             if (addInManager == null) return;
             Call(addInManager, "UnloadAddInsForComponentRole", ImportAddIn, owner.ComponentRole, owner.Config.ClientId);
             Call(addInManager, "LoadAddInsForComponentRole", ImportAddIn, owner.ComponentRole, owner.Config.ClientId);
+            if (!handlerTypes.Contains(HandlerOf[ImportAddIn])) handlerTypes.Add(HandlerOf[ImportAddIn]);
         }
 
-        private bool AddInEventExists(string EventName)
+        /// <summary>The component handler type of the loaded add-in that handles the event, else 0.</summary>
+        private int AddInHandlerOf(string EventName)
         {
             object m = AddInManager;
-            if (m == null) return false;
-            try { return (bool)Call(m, "ExistsComponentEvent", ScriptHandler, EventName, owner.Config.ClientId); }
-            catch (Exception) { return false; }     // no add-in loaded under that name
+            if (m == null) return 0;
+            foreach (int handler in handlerTypes)
+            {
+                try { if ((bool)Call(m, "ExistsComponentEvent", handler, EventName, owner.Config.ClientId)) return handler; }
+                catch (Exception) { }     // no add-in of that type loaded under that name
+            }
+            return 0;
         }
+
+        private bool AddInEventExists(string EventName) { return AddInHandlerOf(EventName) != 0; }
 
         private bool FireAddInEvent(string EventName, ref object Result, ref object Parameters)
         {
-            if (!AddInEventExists(EventName)) return false;
-            object[] args = { ScriptHandler, EventName, owner.Config.ClientId, Parameters as object[] ?? new[] { Parameters }, false, null };
+            int handler = AddInHandlerOf(EventName);
+            if (handler == 0) return false;
+            object[] args = { handler, EventName, owner.Config.ClientId, Parameters as object[] ?? new[] { Parameters }, false, null };
             Result = Call(addInManager, "FireComponentEvent", args);
             Parameters = args[3];
             return true;

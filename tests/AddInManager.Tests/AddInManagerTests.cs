@@ -54,7 +54,7 @@ public sealed class AddInFixture : IDisposable
     }
 }
 
-public class AddInManagerTests : IClassFixture<AddInFixture>
+public partial class AddInManagerTests : IClassFixture<AddInFixture>
 {
     readonly AddInFixture f;
     public AddInManagerTests(AddInFixture fixture) { f = fixture; }

@@ -1,0 +1,15 @@
+// The missing part of the plug-in assembly IPSxPlugin: members the project designer (026) calls, written from its calls.
+using System;
+
+namespace IPSxPlugin
+{
+    public partial class OperationStackSettings
+    {
+        public dynamic Parent { get; set; }
+        public dynamic Stack { get; set; }
+    }
+    public partial class StackElement
+    {
+        public dynamic Settings { get; set; }
+    }
+}

@@ -1,0 +1,60 @@
+// WebVerify's script events (007 VerifyScripting) through the runtime's script manager to the verify add-in of the role.
+extern alias addin;
+using System.AddIn.Contract.Collections;
+using System.IO;
+using Microsoft.Win32;
+using Xunit;
+using Zendelor.AddIn.AddInManager;
+using Zendelor.DCore.Interop;
+using Zendelor.LibDGraph2.Interop;
+using addin::Zendelor.AddIn;
+
+/// <summary>The verify add-in the test loads: the entry class as the verify template makes it, with one event and one menu function.</summary>
+public class TestVerifyApp : VerifyApplication
+{
+    protected TestVerifyApp(IRemoteArgumentArrayContract initArgs) : base(initArgs) { }
+    public object FireComponentEventIntPtr(string EventName, object[] Parameters, string[] ParameterTypes)
+    {
+        return addin::Zendelor.AddIn.AddInManager.DataScriptDispatcher.FireComponentEventIntPtr(typeof(TestVerifyApp).Assembly, this, EventName, Parameters, ParameterTypes);
+    }
+    public void FreeWrapperRessources() { WrapperList.FreeWrapperList(); }
+    public override string OnGetDocumentDisplayName(string DocumentName) { return DocumentName + " (checked)"; }
+    public string CheckAll(int EntryId) { return "checked by menu entry " + EntryId; }   // a script menu's function
+}
+
+public partial class AddInManagerTests
+{
+    [Fact]
+    public void WebVerifysScriptEvents_ReachTheRolesVerifyAddIn_ThroughTheRuntimesScriptManager()
+    {
+        // a verify component of the role Verify, whose project deploys the verify add-in "Checks" for that role
+        using (RegistryKey cp = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Verify\AddInTests\ConnectorProfile"))
+            cp.SetValue("Root", f.Root);
+        var verify = new ControllerClass();
+        verify.Attach(@"Verify\AddInTests");
+        verify.Connect();
+        string deployed = Path.Combine(f.Root, "AddIns", "Verify", "Checks", "X4DChecksAddIn.dll");
+        Directory.CreateDirectory(Path.GetDirectoryName(deployed));
+        File.Copy(typeof(TestVerifyApp).Assembly.Location, deployed, true);
+        var repository = new DGraphClass();
+        var checks = new AddInEntry(EAddInType.Verify, "Checks");
+        checks.AddRole(verify.ComponentRole);
+        checks.SaveToCustomNode(repository.Root.CreateChild("AddIns"));
+        verify.Config.CID.BaseConfiguration.set_CustomNode("VSTA", repository);   // this controller's copy of the stored CID
+
+        // as VerifyScripting asks (IsEventExists) and fires (CallScript)
+        Assert.True(verify.ScriptManager.CompEventHandlerExists("OnGetDocumentDisplayName"));
+        Assert.False(verify.ScriptManager.CompEventHandlerExists("OnGetFieldDisplayName"));     // only in the base class
+        object result = null;
+        object[] parameters = { "Invoice" };
+        Assert.True(verify.ScriptManager.FireCompEvent("OnGetDocumentDisplayName", ref result, ref parameters));
+        Assert.Equal("Invoice (checked)", result);
+        Assert.False(verify.ScriptManager.FireCompEvent("OnGetFieldDisplayName", ref result, ref parameters));
+
+        // a script menu entry of the Extras menu (MenuController.CallMenuEntry: the function with the entry's id)
+        parameters = new object[] { 3 };
+        Assert.True(verify.ScriptManager.FireCompEvent("CheckAll", ref result, ref parameters));
+        Assert.Equal("checked by menu entry 3", result);
+        verify.Disconnect();
+    }
+}
