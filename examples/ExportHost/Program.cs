@@ -15,8 +15,10 @@ static class Program
     static int Main(string[] args)
     {
         string outDir = Path.GetFullPath(args.Length > 0 ? args[0] : "export-out");
-        int pages = args.Length > 1 ? int.Parse(args[1]) : 3;
+        int pages = 3;
+        if (args.Length > 1 && (!int.TryParse(args[1], out pages) || pages < 1)) { Console.Error.WriteLine("The page count must be a whole number of 1 or more: " + args[1]); return 2; }
         Directory.CreateDirectory(outDir);
+        foreach (string f in new[] { "inprocess.tif", "outofprocess.tif", "batch.pdf" }) File.Delete(Path.Combine(outDir, f));   // the writers append to a file that exists
         Controller ctr = Connect(Path.Combine(outDir, "store"));
         Export("Zendelor.XExportExtension.XImgWriter", ctr, false, Path.Combine(outDir, "inprocess.tif"), pages);
         Export("Zendelor.XExportExtension.XImgWriter", ctr, true, Path.Combine(outDir, "outofprocess.tif"), pages);

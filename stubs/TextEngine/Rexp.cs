@@ -27,6 +27,16 @@ namespace TextEngine
 		public int Percent;
 		public int TxtBeg, TxtEnd = -1;
 		public string SkipChars = "";
+		/// <summary>Replacements (TxtPar): a text character (the first) may stand for any of the others, error-free.</summary>
+		public List<string> Repl = new List<string>();
+		/// <summary>The character of a replacement for text character ch that the pattern state accepts, else null.</summary>
+		public char? Replace(char ch, Func<char, bool> pred)
+		{
+			foreach (string r in Repl)
+				if (r.Length > 1 && (NoCase ? char.ToLowerInvariant(r[0]) == char.ToLowerInvariant(ch) : r[0] == ch))
+					foreach (char c in r.Substring(1)) if (pred(c)) return c;
+			return null;
+		}
 
 		public int Limit(int len)
 		{
@@ -252,7 +262,7 @@ namespace TextEngine
 
 		// ---------------- matching ----------------
 		private const int Inf = int.MaxValue / 4;
-		private struct Back { public int Pos, St; public byte Op; } // Op: 0 start, 1 eps, 2 match, 3 subst, 4 delete (pattern char missing), 5 insert (text char extra), 6 skip
+		private struct Back { public int Pos, St; public byte Op; public char? Rc; } // Op: 0 start, 1 eps, 2 match, 3 subst, 4 delete (pattern char missing), 5 insert (text char extra), 6 skip; Rc: replacement read
 
 		private static bool IsWord(string t, int i) { return i >= 0 && i < t.Length && (char.IsLetterOrDigit(t[i]) || t[i] == '_'); }
 		private bool AssertOk(int kind, string t, int i, RxPar p)
@@ -294,9 +304,10 @@ namespace TextEngine
 						if (st.Kind == K.Char)
 						{
 							bool ok = st.Pred(ch);
-							int v = pc[s] + (ok ? 0 : 1);
+							char? rc = ok ? null : p.Replace(ch, st.Pred);
+							int v = pc[s] + (ok || rc != null ? 0 : 1);
 							if (barrier) v = Inf;
-							if (v < c[st.Out]) { c[st.Out] = v; o[st.Out] = po[s]; bk[st.Out] = new Back { Pos = i - 1, St = s, Op = (byte)(ok ? 2 : 3) }; }
+							if (v < c[st.Out]) { c[st.Out] = v; o[st.Out] = po[s]; bk[st.Out] = new Back { Pos = i - 1, St = s, Op = (byte)(ok ? 2 : 3), Rc = rc }; }
 						}
 						// characters added to the match: not before its first (start later instead), not after its end
 						if (s != _start && st.Kind != K.Final && po[s] < i - 1 && !barrier)
@@ -393,13 +404,13 @@ namespace TextEngine
 		{
 			var m = new RxMatch { Beg = beg, End = end, Err = err };
 			for (int g = 0; g < GroupNames.Count; g++) m.Groups.Add(new List<Tuple<int, int, string>>());
-			var ops = new List<Tuple<byte, int, int>>(); // op, text pos, state
+			var ops = new List<Tuple<byte, int, int, char?>>(); // op, text pos, state, replacement
 			int pos = end, s = FinalState;
 			while (true)
 			{
 				Back b = back[pos][s];
 				if (b.Op == 0) break;
-				ops.Add(Tuple.Create(b.Op, b.Pos, b.St));
+				ops.Add(Tuple.Create(b.Op, b.Pos, b.St, b.Rc));
 				pos = b.Pos;
 				s = b.St;
 			}
@@ -413,7 +424,7 @@ namespace TextEngine
 				switch (op.Item1)
 				{
 					case 2: corr.Append(t[op.Item2]); tp = op.Item2 + 1; break;
-					case 3: corr.Append(st.Lit ?? t[op.Item2]); tp = op.Item2 + 1; break;
+					case 3: corr.Append(op.Item4 ?? st.Lit ?? t[op.Item2]); tp = op.Item2 + 1; break;
 					case 4: if (st.Lit != null) corr.Append(st.Lit.Value); break;
 					case 5: case 6: tp = op.Item2 + 1; break;
 					case 1:

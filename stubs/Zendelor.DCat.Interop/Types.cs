@@ -137,10 +137,12 @@ namespace Zendelor.DCat.Interop
             catch (Exception e) { ErrorCode = 1; Result = e.Message; return 1; }
         }
         private string baseDirectory;
-        /// <summary>Functions: "load" {file}; "Select" {table, column, rowid}; "GetBaseDirectory": the compiled (Cat-DB-2) dump beside the source file, &lt;dir&gt;/x4d_db.</summary>
+        /// <summary>Functions: "load" {file}; "tables"; "fields" {table}; "Select" {table, column, rowid}; "GetBaseDirectory": the compiled (Cat-DB-2) dump beside the source file, &lt;dir&gt;/x4d_db.</summary>
         public int Apply(string fct, object parameters)
         {
             if (fct == "GetBaseDirectory") { if (baseDirectory == null) { ErrorCode = 1; Result = "no database loaded"; return 1; } Result = baseDirectory; return 0; }
+            if (fct == "tables") { Result = string.Join(" ", tables.Keys); return 0; }   // the table names, as the Tcl list the callers split
+            if (fct == "fields") { Result = string.Join(" ", Rows(Strings(parameters)[0]).SelectMany(r => r.Keys).Distinct(StringComparer.OrdinalIgnoreCase)); return 0; }   // a table's columns
             if (fct == "load") return Init(parameters as string ?? Strings(parameters)[0]);   // a database file, as Init reads it
             var p = ((System.Collections.IEnumerable)parameters).Cast<object>().Select(Convert.ToString).ToArray();
             if (fct == "Select" && p.Length == 3) { Result = Select(p[0], p[1], int.Parse(p[2])); return 0; }

@@ -1,5 +1,6 @@
 // Stand-in for the capture engine's recognised-text interop (Zendelor.DRecoResult.Interop): pages of recognition results
-// (words with boxes, grouped into lines), kept in memory and read from and written to a binary buffer.
+// (words with boxes, grouped into lines), kept in memory and read from and written to a binary buffer in the text
+// engine's page format (stubs/TextEngine), the one the CAT library's free text (.dft) uses.
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -96,7 +97,6 @@ namespace Zendelor.DRecoResult.Interop
         internal class Reco { public string Name = ""; public List<string> DispNames = new List<string>(); public List<KeyValuePair<string, string>> Tags = new List<KeyValuePair<string, string>>(); public List<Word> Words = new List<Word>(); }
         internal class Page { public int Width, Height, ResX, ResY; public float Rotation; public List<Reco> Recos = new List<Reco>(); }
 
-        private const int Magic = 0x52435231; // "RCR1"
         internal readonly List<Page> pages = new List<Page>();
         private char rejectChar = '~';
 
@@ -193,48 +193,63 @@ namespace Zendelor.DRecoResult.Interop
             return null;
         }
 
-        // ---- buffers
+        // ---- buffers: the engine's one page format (the text engine's, as the CAT library's free text reads and writes it)
+        /// <summary>The pages as the text engine's model: a word's characters share its box evenly, words of a line are parted by blanks.</summary>
         public byte[] WriteBinaryBuffer()
         {
-            var ms = new MemoryStream();
-            using (var w = new BinaryWriter(ms))
+            var m = new TextEngine.PagesModel();
+            foreach (var p in pages)
             {
-                w.Write(Magic); w.Write(pages.Count);
-                foreach (var p in pages)
+                var pm = new TextEngine.PageM { W = p.Width, H = p.Height, ResX = p.ResX, ResY = p.ResY, Rot = p.Rotation };
+                m.Pages.Add(pm);
+                foreach (var r in p.Recos)
                 {
-                    w.Write(p.Width); w.Write(p.Height); w.Write(p.ResX); w.Write(p.ResY); w.Write(p.Rotation); w.Write(p.Recos.Count);
-                    foreach (var r in p.Recos)
+                    TextEngine.RecoPage rp = pm.Reco(m.AddReco(r.Name), true);
+                    rp.DispNames.AddRange(r.DispNames);
+                    for (int l = 0, n = r.Words.Count == 0 ? 0 : r.Words.Max(x => x.Line) + 1; l < n; l++)
                     {
-                        w.Write(r.Name); w.Write(r.DispNames.Count); r.DispNames.ForEach(w.Write);
-                        w.Write(r.Tags.Count); foreach (var t in r.Tags) { w.Write(t.Key); w.Write(t.Value ?? ""); }
-                        w.Write(r.Words.Count); foreach (var x in r.Words) { w.Write(x.Text); w.Write(x.Line); w.Write(x.L); w.Write(x.T); w.Write(x.R); w.Write(x.B); }
+                        var line = new TextEngine.RawLine { Beg = rp.Chars.Count };
+                        foreach (var w in r.Words.Where(x => x.Line == l))
+                        {
+                            if (rp.Chars.Count > line.Beg) rp.Chars.Add(new TextEngine.Chr { V = " " });
+                            for (int k = 0; k < w.Text.Length; k++)
+                                rp.Chars.Add(new TextEngine.Chr { V = w.Text[k].ToString(), Box = new[] { w.L + (w.R - w.L) * k / w.Text.Length, w.T, w.L + (w.R - w.L) * (k + 1) / w.Text.Length, w.B } });
+                        }
+                        line.End = rp.Chars.Count;
+                        Box lb = GetLineBox(pages.IndexOf(p), p.Recos.IndexOf(r), l);
+                        line.Box = new[] { lb.GetLeft(), lb.GetTop(), lb.GetRight(), lb.GetBottom() };
+                        rp.Lines.Add(line);
                     }
                 }
             }
+            var ms = new MemoryStream();
+            m.Save(ms);
             return ms.ToArray();
         }
         public void ReadBinaryBuffer(ref byte[] buffer) { pages.Clear(); AppendBinaryBuffer(ref buffer); }
-        /// <summary>Adds the pages held in buffer after the present ones.</summary>
+        /// <summary>Adds the pages held in buffer after the present ones; the words of a recognition are its runs of non-blank characters.</summary>
         public void AppendBinaryBuffer(ref byte[] buffer)
         {
-            using (var rd = new BinaryReader(new MemoryStream(buffer)))
+            var m = new TextEngine.PagesModel();
+            try { m.Read(new MemoryStream(buffer)); }
+            catch (Exception x) { throw new InvalidDataException("Not a recognition result buffer", x); }
+            foreach (var pm in m.Pages)
             {
-                if (rd.ReadInt32() != Magic) throw new InvalidDataException("Not a recognition result buffer");
-                int n = rd.ReadInt32();
-                for (int i = 0; i < n; i++)
+                var p = new Page { Width = pm.W, Height = pm.H, ResX = pm.ResX, ResY = pm.ResY, Rotation = (float)pm.Rot };
+                for (int i = 0; i < pm.Recos.Count; i++)
                 {
-                    var p = new Page { Width = rd.ReadInt32(), Height = rd.ReadInt32(), ResX = rd.ReadInt32(), ResY = rd.ReadInt32(), Rotation = rd.ReadSingle() };
-                    int rc = rd.ReadInt32();
-                    for (int j = 0; j < rc; j++)
+                    TextEngine.RecoPage rp = pm.Recos[i];
+                    if (rp == null) continue;
+                    var r = new Reco { Name = m.Recos[i] };
+                    r.DispNames.AddRange(rp.DispNames);
+                    foreach (int[] sg in rp.Segs)
                     {
-                        var r = new Reco { Name = rd.ReadString() };
-                        int dn = rd.ReadInt32(); for (int k = 0; k < dn; k++) r.DispNames.Add(rd.ReadString());
-                        int tn = rd.ReadInt32(); for (int k = 0; k < tn; k++) r.Tags.Add(new KeyValuePair<string, string>(rd.ReadString(), rd.ReadString()));
-                        int wn = rd.ReadInt32(); for (int k = 0; k < wn; k++) r.Words.Add(new Word { Text = rd.ReadString(), Line = rd.ReadInt32(), L = rd.ReadInt32(), T = rd.ReadInt32(), R = rd.ReadInt32(), B = rd.ReadInt32() });
-                        p.Recos.Add(r);
+                        var cs = rp.Chars.Skip(sg[0]).Take(sg[1] - sg[0]).ToList();
+                        r.Words.Add(new Word { Text = string.Concat(cs.Select(c => c.V)), Line = sg[2], L = cs.Min(c => c.Box[0]), T = cs.Min(c => c.Box[1]), R = cs.Max(c => c.Box[2]), B = cs.Max(c => c.Box[3]) });
                     }
-                    pages.Add(p);
+                    p.Recos.Add(r);
                 }
+                pages.Add(p);
             }
         }
         public void ReadBinaryFile(string fileName) { byte[] b = File.ReadAllBytes(fileName); ReadBinaryBuffer(ref b); }

@@ -31,6 +31,31 @@ public class InvoiceHelperTests
     }
 
     [Fact]
+    public void IBANFinderReadsTheLetterOAsZero()
+    {
+        var found = new IBANFinder().DoSearch(Text("IBAN DE89 37O4 0044 0532 0130 00"));   // replacement class "D0O"
+        Assert.Equal(new[] { "DE89370400440532013000" }, found.Select(i => i.Value).ToArray());
+    }
+
+    [Fact]
+    public void FreeTextFilesAreOneFormatForTheCatLibraryAndTheRecognitionResults()
+    {
+        string dft = System.IO.Path.Combine(System.IO.Path.GetTempPath(), System.Guid.NewGuid().ToString("N") + ".dft");
+        Text("Bankverbindung Sparkasse", "IBAN DE89 3704").WriteToFile(dft);                  // the CAT library writes a .dft
+        var pages = new Zendelor.DRecoResult.Interop.PagesClass();
+        pages.ReadBinaryFile(dft);                                                             // the viewers read it
+        Assert.Equal(new[] { "Bankverbindung", "Sparkasse", "IBAN", "DE89", "3704" }, Enumerable.Range(0, 5).Select(w => pages.GetWordText(0, 0, w, 0)).ToArray());
+        Assert.Equal(new object[] { 2, 3, 4 }, pages.GetLine(0, 0, 1));
+        pages.AddWord(0, 0, "0044", 1, 300, 140, 380, 170);
+        pages.AddWord(0, 0, "0532 0130 00", 1, 400, 140, 600, 170);
+        System.IO.File.WriteAllBytes(dft, pages.WriteBinaryBuffer());                           // the shell writes a .dft
+        var ft = new CatFreeText();
+        ft.ReadFromFile(dft);                                                                   // the CAT library reads it
+        System.IO.File.Delete(dft);
+        Assert.Equal(new[] { "DE89370400440532013000" }, new IBANFinder().DoSearch(ft).Select(i => i.Value).ToArray());
+    }
+
+    [Fact]
     public void VATIdFinderChecksCountryFormatAndCheckDigit()
     {
         var f = new VATIdFinder();

@@ -730,6 +730,7 @@ namespace BRAROZO.X4D.CAT.Internal
       p.WordEnd = (o & (RexpCompileOpts.WithWordEnd | RexpCompileOpts.WithLinEnd | RexpCompileOpts.AtSepEnd)) != 0;
       p.InputStart = (o & RexpCompileOpts.WithTran) != 0;
       p.InputEnd = (o & RexpCompileOpts.WithTranEnd) != 0;
+      p.Repl.AddRange(oData.Node.DescendantsAndSelf("TxtPar").Elements("Replacement").Select(e => e.Value));
       MatchList m = Target<MatchList>();
       m.Items.Clear(); m.Pos = 0;
       Geom g = Geom.From(par);
