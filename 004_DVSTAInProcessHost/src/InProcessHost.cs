@@ -194,6 +194,10 @@ namespace DVSTAInProcessHost
 					m_PipeConnection.Disconnect();
 				}
 			}
+			catch (ThreadAbortException)
+			{
+				// closing the project stops the listener this way; that is no error
+			}
 			catch (System.Exception ex)
 			{
 				Trace.WriteLine("InProcessHost.PipeListener error: " + ex.Message);

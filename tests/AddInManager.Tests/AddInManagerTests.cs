@@ -163,4 +163,40 @@ public partial class AddInManagerTests : IClassFixture<AddInFixture>
         Assert.True(f.Controller.ScriptManager.FireCompEvent(prefix + "OnGetFirstBatch", ref result, ref parameters));
         Assert.Equal("B0815", ((object[])result)[0]);
     }
+    [Fact]
+    public void FiresFieldValidationsAndConstraints_IntoTheLoadedAddIn()
+    {
+        Manager manager = f.CreateManager();
+        manager.Connect(f.Controller);
+        manager.LoadAddInsForComponentRole(EAddInType.DataScript, "Validation", 1);
+        try
+        {
+            Zendelor.DRID.Interop.RID rid = new Zendelor.DRID.Interop.RIDClass { Name = "Invoice" };
+            Func<string, string, Zendelor.DRID.Interop.IField> field = (name, text) =>
+            {
+                var x = (Zendelor.DRID.Interop.IField)rid.Regions.Create(name, Zendelor.DRID.Interop.ERegionType.riField);
+                x.Value.Text = text;
+                return x;
+            };
+            Zendelor.DRID.Interop.IField amount = field("Amount", "12.50");
+            var fields = new Zendelor.Scripting.Interop.DictionaryClass();
+            foreach (var nv in new[] { new[] { "Net", "100.00" }, new[] { "Vat", "19.00" }, new[] { "Gross", "119.00" } })
+            {
+                object key = nv[0], item = field(nv[0], nv[1]);
+                fields.Add(ref key, ref item);
+            }
+
+            object[] parameters = { rid, amount };
+            Assert.Equal(true, manager.FireDataEvent(EDataHandlerType.Field, "OnValidate", "Amount", ref parameters, false, null));
+            amount.Value.Text = "twelve";
+            Assert.Equal(false, manager.FireDataEvent(EDataHandlerType.Field, "OnValidate", "Amount", ref parameters, false, null));
+
+            object[] constraint = { rid, fields };
+            Assert.Equal(EConstraintReturnValue.ValidationOK, manager.FireConstraint("Invoice", "GrossIsNetPlusVat", null, ref constraint));
+            ((Zendelor.DRID.Interop.IField)rid.Regions["Gross"]).Value.Text = "120.00";
+            Assert.Equal(EConstraintReturnValue.ValidationFailed, manager.FireConstraint("Invoice", "GrossIsNetPlusVat", null, ref constraint));
+            Assert.Throws<Exception>(() => manager.FireConstraint("Invoice", "NoSuchConstraint", null, ref constraint));
+        }
+        finally { manager.CleanUp(); }
+    }
 }

@@ -456,10 +456,9 @@ namespace Zendelor.AddIn.AddInManager
                     params2[cnt] = null;
                 else if (!string.IsNullOrEmpty(ParamTypes[cnt]))
                 {
-                    // The host passes pointers as boxed Int32 values. Unboxing needs exactly an
-                    // int, so a boxed long or IntPtr here throws InvalidCastException instead of
-                    // converting.
-                    int num = (int)o;
+                    // The host passes pointers as boxed Int64 values (they do not fit in 32 bits in a
+                    // 64-bit process).
+                    long num = Convert.ToInt64(o);
                     IntPtr ptr = (IntPtr)num;
 
                     // A zero pointer becomes a null argument and is not released.
@@ -745,7 +744,7 @@ namespace Zendelor.AddIn.AddInManager
             string ConstraintName, IntPtr Result,
             string[] FieldNames,
             bool[] FieldType,
-            int[][] FieldInPtr
+            long[][] FieldInPtr
             )
         {
             // This overload passes null for the assembly, DataApp and App, which the long overload
@@ -767,7 +766,7 @@ namespace Zendelor.AddIn.AddInManager
         /// Builds the RID and the field dictionary from host pointers, then runs the named document
         /// check as FireConstraintRemote does.
         /// </summary>
-        public static Zendelor.AddIn.AddInManager.EConstraintReturnValue FireConstraintIntPtr(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, IntPtr Result, string[] FieldNames, bool[] FieldType, int[][] FieldInPtr)
+        public static Zendelor.AddIn.AddInManager.EConstraintReturnValue FireConstraintIntPtr(Assembly assembly, Zendelor.AddIn.DataScriptApplication DataApp, Zendelor.AddIn.DCore.Controller App, Zendelor.AddIn.EDataHandlerType HandlerType, string DocumentName, string ConstraintName, IntPtr Result, string[] FieldNames, bool[] FieldType, long[][] FieldInPtr)
         {
             if (!m_Initialized)
                 throw new Exception("Data script addin is not initialized");
@@ -782,7 +781,7 @@ namespace Zendelor.AddIn.AddInManager
             Zendelor.DRID.Interop.IField ifield;
             Zendelor.AddIn.DRID.Field[] marr;
 
-            int[] arr;
+            long[] arr;
 
             Zendelor.AddIn.X4DConstraintHandlerAttribute xdcha;
             object[] Parameters;
@@ -807,7 +806,7 @@ namespace Zendelor.AddIn.AddInManager
                                 Parameters = new object[2];
 
                                 // Copy over pointer to IRID interface as an .NET object
-                                Zendelor.DRID.Interop.RID irid = (Zendelor.DRID.Interop.RID)Marshal.GetTypedObjectForIUnknown(Result, typeof(Zendelor.DRID.Interop.RID));
+                                Zendelor.DRID.Interop.RID irid = (Zendelor.DRID.Interop.RID)Marshal.GetObjectForIUnknown(Result);
                                 Parameters[0] = new Zendelor.AddIn.DRID.RID(irid);
 
                                 // create .NET field dictionary
@@ -830,7 +829,7 @@ namespace Zendelor.AddIn.AddInManager
                                             efd.Add(fname, null);
                                         else
                                         {
-                                            ifield = (Zendelor.DRID.Interop.IField)Marshal.GetTypedObjectForIUnknown(ptrType0, typeof(Zendelor.DRID.Interop.IField));
+                                            ifield = (Zendelor.DRID.Interop.IField)Marshal.GetObjectForIUnknown(ptrType0);
                                             efd.Add(fname, new Zendelor.AddIn.DRID.Field(ifield));
                                         }
                                     }
@@ -849,7 +848,7 @@ namespace Zendelor.AddIn.AddInManager
                                                 marr[j] = null;
                                             else
                                             {
-                                                ifield = (Zendelor.DRID.Interop.IField)Marshal.GetTypedObjectForIUnknown(ptrType0, typeof(Zendelor.DRID.Interop.IField));
+                                                ifield = (Zendelor.DRID.Interop.IField)Marshal.GetObjectForIUnknown(ptrType0);
                                                 marr[j] = new Zendelor.AddIn.DRID.Field(ifield);
                                             }
                                         }

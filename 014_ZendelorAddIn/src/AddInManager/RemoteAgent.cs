@@ -18,14 +18,14 @@ namespace Zendelor.AddIn.AddInManager
         /// Each argument is a plain int, string or array, so the call can cross the remoting
         /// boundary and no enum or interop pointer type has to be marshalled from the STA caller.
         /// </summary>
-        public int CallConstraint(int HandlerType, string DocumentName, string ConstraintName, int Result, string[] FieldNames, bool[] FieldType, int[][] FieldInPtr)
+        public int CallConstraint(int HandlerType, string DocumentName, string ConstraintName, long Result, string[] FieldNames, bool[] FieldType, long[][] FieldInPtr)
         {
             try
             {
                 // The MobNET system marshals enums as ints. Cast the parameter back to the correct enum-type.
                 EDataHandlerType eHandlerType = (EDataHandlerType)HandlerType;
 
-                // The Result handle comes in as an int and is turned into an IntPtr here. The
+                // The Result handle comes in as an Int64 and is turned into an IntPtr here. The
                 // dispatcher's return value is cast back to int, so the caller only ever gets a
                 // plain number.
                 int nConstraintOut = (int)DataScriptDispatcher.FireConstraintIntPtr(eHandlerType, DocumentName, ConstraintName, new IntPtr(Result), FieldNames, FieldType, FieldInPtr);

@@ -386,13 +386,13 @@ namespace Zendelor.AddIn.AddInManager
          }
          string[] fieldNames;
          bool[] fieldType;
-         int[][] fieldInPtr;
+         long[][] fieldInPtr;
          try
          {
             fieldNames = new string[sdfields.Count];
             fieldType = new bool[sdfields.Count];
-            fieldInPtr = new int[sdfields.Count][];
-            int sdptr;
+            fieldInPtr = new long[sdfields.Count][];
+            long sdptr;
             object[] Fe = (object[])sdfields.Keys();
             object[] Fa = (object[])sdfields.Items();
             for (int fieldix = 0; fieldix < Fe.Length; fieldix++)
@@ -402,7 +402,7 @@ namespace Zendelor.AddIn.AddInManager
                // A null field becomes an empty pointer list marked as not being a single value.
                if (field == null)
                {
-                  int[] fullptrs = new int[0];
+                  long[] fullptrs = new long[0];
                   fieldNames[fieldix] = fieldName;
                   fieldType[fieldix] = false;
                   fieldInPtr[fieldix] = fullptrs;
@@ -411,12 +411,11 @@ namespace Zendelor.AddIn.AddInManager
                {
                   // Only the numeric IUnknown address is passed on. The reference taken by
                   // GetIUnknownForObject is released straight away, so the address remains valid
-                  // only while the dictionary item itself holds the object. ToInt32 throws in a
-                  // 64-bit process when the address does not fit in 32 bits.
+                  // only while the dictionary item itself holds the object.
                   IntPtr ptr = Marshal.GetIUnknownForObject(field);
-                  sdptr = ptr.ToInt32();
+                  sdptr = ptr.ToInt64();
                   Marshal.Release(ptr);
-                  int[] String_ptrs = new int[] { sdptr };
+                  long[] String_ptrs = new long[] { sdptr };
                   fieldNames[fieldix] = fieldName;
                   // The value true marks a single object. Arrays and nulls use false, so the
                   // receiver tells them apart by this flag together with the pointer count.
@@ -426,18 +425,18 @@ namespace Zendelor.AddIn.AddInManager
                else
                {
                   object[] splist = (object[])field;
-                  int[] SplistPtr = new int[splist.Length];
+                  long[] SplistPtr = new long[splist.Length];
                   for (int ix = 0; ix < splist.Length; ix++)
                   {
                      object o = splist[ix];
                      if (o != null)
                      {
                         IntPtr ptr = Marshal.GetIUnknownForObject(o);
-                        sdptr = ptr.ToInt32();
+                        sdptr = ptr.ToInt64();
                         Marshal.Release(ptr);
                      }
                      else
-                        sdptr = IntPtr.Zero.ToInt32();
+                        sdptr = IntPtr.Zero.ToInt64();
                      SplistPtr[ix] = sdptr;
                   }
                   fieldNames[fieldix] = fieldName;
@@ -454,7 +453,7 @@ namespace Zendelor.AddIn.AddInManager
          return infores;
       }
 
-      public EConstraintReturnValue FireConstraint(string DocumentName, string ConstraintName, DRID.Interop.RID Result, string[] FieldNames, bool[] FieldType, int[][] FieldInPtr)
+      public EConstraintReturnValue FireConstraint(string DocumentName, string ConstraintName, DRID.Interop.RID Result, string[] FieldNames, bool[] FieldType, long[][] FieldInPtr)
       {
          string AddInKeyDataScript = AddInRuntimeEnvironment.GetAddInKey(EAddInType.EAddInTypeVALIDATION, -1);
          if (!m_dictAddInRuntimeEnvironment.ContainsKey(AddInKeyDataScript))

@@ -860,9 +860,9 @@ namespace Zendelor.AddIn.AddInManager
         /// <summary>
         /// Calls a constraint through the RemoteAgent. The document and the constraint must already
         /// be registered by UpdateHost, otherwise this throws. The RID is passed as a raw IUnknown
-        /// pointer cut down to 32 bits.
+        /// pointer as Int64.
         /// </summary>
-        public EConstraintReturnValue FireConstraint(string DocumentName, string ConstraintName, Zendelor.DRID.Interop.RID Result, string[] FieldNames, bool[] FieldType, int[][] FieldInPtr)
+        public EConstraintReturnValue FireConstraint(string DocumentName, string ConstraintName, Zendelor.DRID.Interop.RID Result, string[] FieldNames, bool[] FieldType, long[][] FieldInPtr)
         {
             // Execute code if a debugger is attached. Documents are always excuted directly, constraints at the end,
             // thus its wise to do the wait right here.
@@ -893,7 +893,7 @@ namespace Zendelor.AddIn.AddInManager
                 CreateRemoteAgent();
                  rReturn = (EConstraintReturnValue)m_RemoteAgent.CallConstraint(
                     (int)constraintInfo.DefinitionHandlerType, constraintInfo.DefinitionDocumentName, ConstraintName,
-                    Marshal.GetIUnknownForObject(Result).ToInt32(), FieldNames, FieldType, FieldInPtr);
+                    Marshal.GetIUnknownForObject(Result).ToInt64(), FieldNames, FieldType, FieldInPtr);
                 return rReturn;
             }
             catch (System.Runtime.Remoting.RemotingException e)
@@ -1379,16 +1379,17 @@ namespace Zendelor.AddIn.AddInManager
                          oParam.GetType().FullName == typeof(Zendelor.DRID.Interop.RID).FullName ||
                          oParam.GetType().FullName == typeof(Zendelor.DCore.Interop.SuperDocClass).FullName ||
                          oParam.GetType().FullName == typeof(Zendelor.DCore.Interop.SuperDoc).FullName ||
-                         oParam.GetType().FullName == typeof(Zendelor.LibDGraph2.Interop.DGraphClass).FullName)
+                         oParam.GetType().FullName == typeof(Zendelor.LibDGraph2.Interop.DGraphClass).FullName ||
+                         oParam is Zendelor.DRID.Interop.IRegion)   // a region or field of the result, whatever its class
                 {
-                    // The pointer is cut to Int32, so this holds only in a 32-bit process. The
-                    // reference taken by GetIUnknownForObject is not released here.
-                    OutParams[i] = (Int32)Marshal.GetIUnknownForObject(oParam);
+                    // The pointer travels as Int64. The reference taken by GetIUnknownForObject is
+                    // not released here.
+                    OutParams[i] = Marshal.GetIUnknownForObject(oParam).ToInt64();
                     OutParamsTypes[i] = TypeDescriptor.GetClassName(oParam);
                 }
                 else if (oParam.GetType().FullName.StartsWith("BRAROZO.X4D.WebVerify"))
                 {
-                    OutParams[i] = (Int32)Marshal.GetIUnknownForObject(oParam);
+                    OutParams[i] = Marshal.GetIUnknownForObject(oParam).ToInt64();
                     OutParamsTypes[i] = TypeDescriptor.GetClassName(oParam);
                 }
                 else
