@@ -289,6 +289,7 @@ namespace DrareNo.Base
             try
             {
                 if (!initialized) throw new ICException(ErrorCode.InvalidConfiguration, "Not initialized", "The connector is not initialized.");
+                if (parameters.ContainsKey("magickey") && !Registered) throw new ICException(ErrorCode.InvalidConfiguration, "Not registered", "The software key is not valid for this machine.");
                 foreach (ConnectionBase c in Config.Connections)
                     foreach (RuleSetBase r in c.RuleSets.Where(r => r.Type.Length == 0 || string.Equals(r.Type, type, StringComparison.OrdinalIgnoreCase)))
                     {

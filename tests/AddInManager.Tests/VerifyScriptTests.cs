@@ -20,6 +20,10 @@ public class TestVerifyApp : VerifyApplication
     public void FreeWrapperRessources() { WrapperList.FreeWrapperList(); }
     public override string OnGetDocumentDisplayName(string DocumentName) { return DocumentName + " (checked)"; }
     public string CheckAll(int EntryId) { return "checked by menu entry " + EntryId; }   // a script menu's function
+    public override addin::Zendelor.AddIn.Verify.EReturnValue OnFieldExit(addin::Zendelor.AddIn.DRID.Field Field)
+    {
+        return Field.Value.Text == "4711" ? addin::Zendelor.AddIn.Verify.EReturnValue.vfNormal : addin::Zendelor.AddIn.Verify.EReturnValue.vfCancel;
+    }
 }
 
 public partial class AddInManagerTests
@@ -55,6 +59,17 @@ public partial class AddInManagerTests
         parameters = new object[] { 3 };
         Assert.True(verify.ScriptManager.FireCompEvent("CheckAll", ref result, ref parameters));
         Assert.Equal("checked by menu entry 3", result);
+
+        // a field event: the field crosses as the engine's object and the add-in reads its value
+        var rid = new Zendelor.DRID.Interop.RIDClass { Name = "Invoice" };
+        var field = (Zendelor.DRID.Interop.IField)rid.Regions.Create("OrderNo", Zendelor.DRID.Interop.ERegionType.riField);
+        field.Value.Text = "4711";
+        parameters = new object[] { field };
+        Assert.True(verify.ScriptManager.FireCompEvent("OnFieldExit", ref result, ref parameters));
+        Assert.Equal(2, result);     // vfNormal
+        field.Value.Text = "0815";
+        Assert.True(verify.ScriptManager.FireCompEvent("OnFieldExit", ref result, ref parameters));
+        Assert.Equal(0, result);     // vfCancel
         verify.Disconnect();
     }
 }
