@@ -255,9 +255,12 @@ namespace Microsoft.VisualStudio.Tools.Applications
             return RemoteCall.Call(obj, m_Property.Name, new string[0], new object[0], true, m_Expected, m_Manager);
         }
 
+        /// <summary>Runs the property's setter on the object behind the contract.</summary>
         public override void SetValue(object obj, object value, BindingFlags invokeAttr, Binder binder, object[] index, CultureInfo culture)
         {
-            throw new NotSupportedException("Setting " + Name + " across the add-in boundary is not part of this stand-in.");
+            MethodInfo setter = m_Property.GetSetMethod(true);
+            if (setter == null) throw new NotSupportedException(Name + " cannot be set across the add-in boundary: it has no setter.");
+            RemoteCall.Call(obj, setter.Name, new[] { m_Property.PropertyType.FullName }, new[] { value }, false, null, m_Manager);
         }
     }
 }

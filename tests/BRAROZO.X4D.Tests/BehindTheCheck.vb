@@ -29,8 +29,11 @@ Friend Module BehindTheCheck
                 ' the engine's mapping as its Reset makes it once its own licence check has passed
                 AccPayGlobals.gFieldMapping.ContextFieldMapping = New Zendelor.AddIn.DContext.CFieldMapping(New DContextEngine.CFieldMapping())
                 AccPayGlobals.gFieldMapping.SetDefaultFieldMapping(1)
+                ' and the engine's database mapping as its Reset makes it (Context.DatabaseMapping reads ContextGlobals.gDatabaseMapping)
+                Dim Engine = GetType(DContextEngine.Context).Assembly
+                Engine.GetType("DContextEngine.ContextGlobals").GetField("gDatabaseMapping", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Public Or Reflection.BindingFlags.Static).SetValue(Nothing, Activator.CreateInstance(GetType(DContextEngine.CDatabaseMapping), True))
                 AccPayGlobals.gDatabaseMapping = New CDatabaseMapping_AccPay(AccPayGlobals.gContextEngine)
-                ' (its database mapping names the engine's tables, which exist only behind the engine's own licence check)
+                AccPayGlobals.gDatabaseMapping.SetDefaultDatabaseMapping(1)
                 AccPayGlobals.gSPCore = New SPCore.SPCore(Ctl, DXBooster.ObjectFactory, AccPayGlobals.gContextEngine, AccPayGlobals.gFieldMapping, AccPayGlobals.gDatabaseMapping)
                 AccPayGlobals.gSPCore.CID_ConfigNode = "XConfig_AP_6"
                 AccPayGlobals.gSPCore.CID_LanguageNode = "XLanguage_AP_6"
@@ -38,6 +41,7 @@ Friend Module BehindTheCheck
                 AccPayGlobals.gDBooster.Connect(Ctl, AccPayGlobals.gContextEngine)
                 AccPayGlobals.gBooster = AccPayGlobals.gDBooster.XBooster
                 AccPayGlobals.gRegionMessages = New CRegionMessages
+                AccPayGlobals.Globals.SPAP.FingerprintMapping = New CFingerprintMapping
                 AccPayGlobals.Globals.SPAP.VisitedRegions = New BRAROZO.ALRITO.SPAP.CVisitedRegions
                 AccPayGlobals.gBooster.LoadXConfig()
                 ' and what the first batch start (OnJobEnter_CheckConfigAndAllocate) reads: the project's configuration (XConfig_AP_6)
