@@ -8,7 +8,7 @@ using System.Text;
 
 namespace Zendelor.LibDGraph2.Interop
 {
-    [ProgId("LibDGraph2.DNode"), ClassInterface(ClassInterfaceType.None)]
+    [ProgId("LibDGraph2.DNode"), ClassInterface(ClassInterfaceType.None), System.ComponentModel.TypeDescriptionProvider(typeof(ComClassNameProvider))]
     public class DNodeClass : DNode, IDNode
     {
         internal string m_Type;

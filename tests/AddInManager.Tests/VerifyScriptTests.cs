@@ -24,6 +24,7 @@ public class TestVerifyApp : VerifyApplication
     {
         return Field.Value.Text == "4711" ? addin::Zendelor.AddIn.Verify.EReturnValue.vfNormal : addin::Zendelor.AddIn.Verify.EReturnValue.vfCancel;
     }
+    public override void OnJobListPrepare(addin::Zendelor.AddIn.LibDGraph2.DGraph Graph) { Graph.Root.Attribute["Jobs"] = Graph.Root.Children.Count.ToString(); }
 }
 
 public partial class AddInManagerTests
@@ -70,6 +71,14 @@ public partial class AddInManagerTests
         field.Value.Text = "0815";
         Assert.True(verify.ScriptManager.FireCompEvent("OnFieldExit", ref result, ref parameters));
         Assert.Equal(0, result);     // vfCancel
+
+        // the job list event (JobController's OnJobListPrepare): the graph crosses as the engine's object and the add-in reads it
+        var jobList = new DGraphClass();
+        jobList.Root.CreateChild("Job");
+        jobList.Root.CreateChild("Job");
+        parameters = new object[] { jobList };
+        Assert.True(verify.ScriptManager.FireCompEvent("OnJobListPrepare", ref result, ref parameters));
+        Assert.Equal("2", jobList.Root.get_Attribute("Jobs"));
         verify.Disconnect();
     }
 }

@@ -1380,6 +1380,7 @@ namespace Zendelor.AddIn.AddInManager
                          oParam.GetType().FullName == typeof(Zendelor.DCore.Interop.SuperDocClass).FullName ||
                          oParam.GetType().FullName == typeof(Zendelor.DCore.Interop.SuperDoc).FullName ||
                          oParam.GetType().FullName == typeof(Zendelor.LibDGraph2.Interop.DGraphClass).FullName ||
+                         oParam is Zendelor.DCore.Interop.Page || oParam is Zendelor.DCore.Interop.Sheet ||
                          oParam is Zendelor.DRID.Interop.IRegion)   // a region or field of the result, whatever its class
                 {
                     // The pointer travels as Int64. The reference taken by GetIUnknownForObject is
