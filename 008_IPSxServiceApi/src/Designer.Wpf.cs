@@ -12,8 +12,6 @@ namespace IPSxServiceApi
     public partial class DataSourceTypeCollection : HierarchicalDataCollection<DataSourceType> { }
     public partial class ScriptTypeCollection : HierarchicalDataCollection<ScriptType> { }
     public partial class FunctionType : HierarchicalData { }
-    public partial class ExpressionBase { }
-    public partial class BooleanExpression : ExpressionBase { }
     public partial class ProjectParameter : HierarchicalData { }
     public partial class ProjectParametersCollection : HierarchicalDataCollection<ProjectParameter> { }
     public partial class WizardDialog : System.Windows.Window { }

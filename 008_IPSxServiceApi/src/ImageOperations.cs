@@ -13,7 +13,8 @@ namespace IPSxServiceApi
             Rotate90,
             Rotate180,
             Rotate270,
-            Auto
+            Auto,
+            Rotation90 = Rotate90, Rotation180 = Rotate180, Rotation270 = Rotate270
         }
 
         public enum LineRemovalEnum

@@ -68,7 +68,7 @@ namespace IPSxDesigner
         {
         }
 
-        public TreeView Tree { get { return tree; } }
+        public System.Windows.Controls.TreeView Tree { get { return tree; } }
 
         public bool IsScanning { get; set; }
         public bool IsInDesignMode { get; set; }

@@ -15,7 +15,7 @@ namespace IDRSNET
 
     public enum FileFormat { TIFFG4, TIFFLZW, JPEGColor, JPEGGray, PNG, BMP, PDF }
 
-    public class CImage : IDisposable
+    public partial class CImage : IDisposable
     {
         public CImage(CIDRS idrs) { }
         public CImage(CIDRS idrs, string path) { Bitmap = new Bitmap(path); }

@@ -5,13 +5,13 @@ namespace IPSx.Api
 {
     public interface IEventListener { }
 
-    public interface IPSxField
+    public partial interface IPSxField
     {
         string Name { get; }
         object Value { get; set; }
     }
 
-    public sealed class IPSxGlobal
+    public sealed partial class IPSxGlobal
     {
         public static IPSxGlobal Instance { get; } = new IPSxGlobal();
         public CultureInfo ParsingCulture { get; set; } = CultureInfo.CurrentCulture;

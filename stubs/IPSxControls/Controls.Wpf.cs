@@ -55,14 +55,14 @@ namespace IPSxControls
     }
 
     /// <summary>What a drop carries: the dragged object and where it was let go.</summary>
-    public class SimpleDropInfo
+    public partial class SimpleDropInfo
     {
         public SimpleDropInfo(object currentObject, Point dropPosition) { CurrentObject = currentObject; DropPosition = dropPosition; }
         public object CurrentObject { get; private set; }
         public Point DropPosition { get; private set; }
     }
 
-    public static class SimpleDragHelper
+    public static partial class SimpleDragHelper
     {
         /// <summary>The element, or its nearest ancestor, that accepts drops; the element itself when none does.</summary>
         public static UIElement GetDropTargetContainer(UIElement element, object data)

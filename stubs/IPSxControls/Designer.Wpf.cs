@@ -29,28 +29,28 @@ namespace IPSxControls
     /// <summary>The routed commands of the designer's panels.</summary>
     public static partial class Commands
     {
-        public static readonly RoutedUICommand AddDestination = new RoutedUICommand("AddDestination", "AddDestination", typeof(Commands));
-        public static readonly RoutedUICommand AddDocumentType = new RoutedUICommand("AddDocumentType", "AddDocumentType", typeof(Commands));
-        public static readonly RoutedUICommand AddInputType = new RoutedUICommand("AddInputType", "AddInputType", typeof(Commands));
-        public static readonly RoutedUICommand AddPageType = new RoutedUICommand("AddPageType", "AddPageType", typeof(Commands));
-        public static readonly RoutedUICommand Browse = new RoutedUICommand("Browse", "Browse", typeof(Commands));
-        public static readonly RoutedUICommand CreateBatchType = new RoutedUICommand("CreateBatchType", "CreateBatchType", typeof(Commands));
-        public static readonly RoutedUICommand CreateDesignerField = new RoutedUICommand("CreateDesignerField", "CreateDesignerField", typeof(Commands));
-        public static readonly RoutedUICommand CreateOutput = new RoutedUICommand("CreateOutput", "CreateOutput", typeof(Commands));
-        public static readonly RoutedUICommand CreateScript = new RoutedUICommand("CreateScript", "CreateScript", typeof(Commands));
-        public static readonly RoutedUICommand DeleteInputType = new RoutedUICommand("DeleteInputType", "DeleteInputType", typeof(Commands));
-        public static readonly RoutedUICommand DeleteScript = new RoutedUICommand("DeleteScript", "DeleteScript", typeof(Commands));
-        public static readonly RoutedUICommand Edit = new RoutedUICommand("Edit", "Edit", typeof(Commands));
-        public static readonly RoutedUICommand EditScript = new RoutedUICommand("EditScript", "EditScript", typeof(Commands));
-        public static readonly RoutedUICommand Erase = new RoutedUICommand("Erase", "Erase", typeof(Commands));
-        public static readonly RoutedUICommand FormatSettings = new RoutedUICommand("FormatSettings", "FormatSettings", typeof(Commands));
-        public static readonly RoutedUICommand MoveDownDesignerField = new RoutedUICommand("MoveDownDesignerField", "MoveDownDesignerField", typeof(Commands));
-        public static readonly RoutedUICommand MoveUpDesignerField = new RoutedUICommand("MoveUpDesignerField", "MoveUpDesignerField", typeof(Commands));
-        public static readonly RoutedUICommand RefreshScript = new RoutedUICommand("RefreshScript", "RefreshScript", typeof(Commands));
-        public static readonly RoutedUICommand RemoveDestination = new RoutedUICommand("RemoveDestination", "RemoveDestination", typeof(Commands));
-        public static readonly RoutedUICommand RenameDestination = new RoutedUICommand("RenameDestination", "RenameDestination", typeof(Commands));
-        public static readonly RoutedUICommand RenameInputType = new RoutedUICommand("RenameInputType", "RenameInputType", typeof(Commands));
-        public static readonly RoutedUICommand RenameSample = new RoutedUICommand("RenameSample", "RenameSample", typeof(Commands));
+        public static readonly DesignerCommand AddDestination = new DesignerCommand("AddDestination", "AddDestination", typeof(Commands));
+        public static readonly DesignerCommand AddDocumentType = new DesignerCommand("AddDocumentType", "AddDocumentType", typeof(Commands));
+        public static readonly DesignerCommand AddInputType = new DesignerCommand("AddInputType", "AddInputType", typeof(Commands));
+        public static readonly DesignerCommand AddPageType = new DesignerCommand("AddPageType", "AddPageType", typeof(Commands));
+        public static readonly DesignerCommand Browse = new DesignerCommand("Browse", "Browse", typeof(Commands));
+        public static readonly DesignerCommand CreateBatchType = new DesignerCommand("CreateBatchType", "CreateBatchType", typeof(Commands));
+        public static readonly DesignerCommand CreateDesignerField = new DesignerCommand("CreateDesignerField", "CreateDesignerField", typeof(Commands));
+        public static readonly DesignerCommand CreateOutput = new DesignerCommand("CreateOutput", "CreateOutput", typeof(Commands));
+        public static readonly DesignerCommand CreateScript = new DesignerCommand("CreateScript", "CreateScript", typeof(Commands));
+        public static readonly DesignerCommand DeleteInputType = new DesignerCommand("DeleteInputType", "DeleteInputType", typeof(Commands));
+        public static readonly DesignerCommand DeleteScript = new DesignerCommand("DeleteScript", "DeleteScript", typeof(Commands));
+        public static readonly DesignerCommand Edit = new DesignerCommand("Edit", "Edit", typeof(Commands));
+        public static readonly DesignerCommand EditScript = new DesignerCommand("EditScript", "EditScript", typeof(Commands));
+        public static readonly DesignerCommand Erase = new DesignerCommand("Erase", "Erase", typeof(Commands));
+        public static readonly DesignerCommand FormatSettings = new DesignerCommand("FormatSettings", "FormatSettings", typeof(Commands));
+        public static readonly DesignerCommand MoveDownDesignerField = new DesignerCommand("MoveDownDesignerField", "MoveDownDesignerField", typeof(Commands));
+        public static readonly DesignerCommand MoveUpDesignerField = new DesignerCommand("MoveUpDesignerField", "MoveUpDesignerField", typeof(Commands));
+        public static readonly DesignerCommand RefreshScript = new DesignerCommand("RefreshScript", "RefreshScript", typeof(Commands));
+        public static readonly DesignerCommand RemoveDestination = new DesignerCommand("RemoveDestination", "RemoveDestination", typeof(Commands));
+        public static readonly DesignerCommand RenameDestination = new DesignerCommand("RenameDestination", "RenameDestination", typeof(Commands));
+        public static readonly DesignerCommand RenameInputType = new DesignerCommand("RenameInputType", "RenameInputType", typeof(Commands));
+        public static readonly DesignerCommand RenameSample = new DesignerCommand("RenameSample", "RenameSample", typeof(Commands));
     }
 
     /// <summary>The routed commands that move through fields and pages.</summary>

@@ -5,7 +5,7 @@ namespace IPSxCore
 {
     public partial class ItemType
     {
-        public static dynamic Image { get; set; }
+        public const int Image = 13;
     }
     public partial class Summary
     {

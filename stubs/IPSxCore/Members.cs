@@ -15,20 +15,6 @@ namespace IPSxCore
         public dynamic Sender { get; set; }
         public dynamic Name { get; set; }
     }
-    public partial class BatchDefinition : HierarchicalData
-    {
-        public virtual dynamic Upgrade(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Images { get; set; }
-        public dynamic IndexingType { get; set; }
-        public dynamic Fields { get; set; }
-        public dynamic IsDefault { get; set; }
-        public virtual dynamic OnProjectPathChanged(params object[] args) { throw new NotImplementedException(); }
-    }
-    public partial class BatchDefinitionCollection : HierarchicalDataCollection<BatchDefinition>
-    {
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Read(params object[] args) { throw new NotImplementedException(); }
-    }
     public partial class BatchFieldsDefinition
     {
         public BatchFieldsDefinition(params object[] args) { }
@@ -241,8 +227,8 @@ namespace IPSxCore
     }
     public partial class ItemType
     {
-        public static dynamic Document { get; set; }
-        public static dynamic Batch { get; set; }
+        public const int Document = 12;
+        public const int Batch = 11;
     }
     public partial class ItemWithFields : Item
     {
@@ -284,15 +270,6 @@ namespace IPSxCore
     {
         public static dynamic UserLanguage { get; set; }
         public static dynamic ProjectLanguage { get; set; }
-    }
-    public partial class OutputDestination
-    {
-        public OutputDestination(params object[] args) { }
-        public dynamic Id { get; set; }
-        public dynamic Name { get; set; }
-        public dynamic DisplayName { get; set; }
-        public static dynamic AllDestinations { get; set; }
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class OutputFormat
     {
@@ -547,10 +524,6 @@ namespace IPSxCore
         public dynamic SideName { get; set; }
         public dynamic SideIcon { get; set; }
         public dynamic RulerUnit { get; set; }
-    }
-    public partial class Variable
-    {
-        public dynamic ShortName { get; set; }
     }
     public partial class VariableCollection
     {

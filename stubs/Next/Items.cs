@@ -7,11 +7,11 @@ namespace Next
     public class ItemEventArgs : RoutedEventArgs
     {
         public ItemEventArgs(object item) { Item = item; }
-        public object Item { get; private set; }
+        public dynamic Item { get; private set; }
     }
 
     /// <summary>The items newly selected and unselected.</summary>
-    public class SelectionChangedEvent : RoutedEventArgs
+    public partial class SelectionChangedEvent : RoutedEventArgs
     {
         public SelectionChangedEvent(object[] added, object[] removed) { Added = added; Removed = removed; }
         public object[] Added { get; private set; }
