@@ -15,6 +15,7 @@ namespace IPSxService
         private System.Threading.Timer _timer;
         private SynchronizeToServer _sync;
         private int _running;
+        private bool _connected;
 
         public IPSxService() { ServiceName = "IPSxService"; }
 
@@ -22,24 +23,37 @@ namespace IPSxService
         {
             SystemVariables.IsService = true;
             _sync = new SynchronizeToServer();
-            if (SystemVariables.AppRootDir == "IPSxForJalnevo")
-                _sync.InitJalnevo();
-            else
-            {
-                ManagedProjectServiceFacade.SetRemoteService(true);
-                if (ManagedProjectServiceFacade.RemoteService == null)
-                    Log.TraceError("IPSxService: project server " + ManagedProjectServiceSettings.Settings.CurrentServer + " not available");
-                else
-                    _sync.Init(ManagedProjectServiceFacade.RemoteService, User.AutoSyncUser);
-            }
             int seconds = ManagedProjectServiceSettings.Settings.SyncInterval;
             _timer = new System.Threading.Timer(Tick, null, 0, seconds * 1000);
+        }
+
+        /// <summary>Connects the synchronisation to its source; a project server that is not available (or refuses the log-in) is tried again at the next tick.</summary>
+        private bool Connect()
+        {
+            if (SystemVariables.AppRootDir == "IPSxForJalnevo")
+            {
+                _sync.InitJalnevo();
+                return true;
+            }
+            ManagedProjectServiceFacade.SetRemoteService(true);
+            if (ManagedProjectServiceFacade.RemoteService == null)
+            {
+                ManagedProjectServer server = ManagedProjectServiceSettings.Settings.CurrentServer;
+                Log.TraceError("IPSxService: project server " + (server == null ? "" : server.Host + ":" + server.Port + " " + server.ConnectionError) + " not available");
+                return false;
+            }
+            _sync.Init(ManagedProjectServiceFacade.RemoteService, User.AutoSyncUser);
+            return true;
         }
 
         private void Tick(object state)
         {
             if (Interlocked.Exchange(ref _running, 1) == 1) return;
-            try { _sync.Run(); }
+            try
+            {
+                if (!_connected) _connected = Connect();
+                if (_connected) _sync.Run();
+            }
             catch (Exception ex) { Log.TraceException(ex, "IPSxService"); }
             finally { _running = 0; }
         }
