@@ -42,7 +42,7 @@ namespace IPSxServiceApi
         public virtual dynamic UpdateCounters(params object[] args) { throw new NotImplementedException(); }
     }
     public enum DataFlow {  }
-    public partial class DocumentDefinition : HierarchicalData
+    public partial class DocumentDefinition : IPSxCore.IndexingDefinition
     {
         public DocumentDefinition(params object[] args) { }
         public dynamic IsDefault { get; set; }
@@ -51,7 +51,7 @@ namespace IPSxServiceApi
         public dynamic IndexingType { get; set; }
         public virtual dynamic Upgrade(params object[] args) { throw new NotImplementedException(); }
         public dynamic Images { get; set; }
-        public dynamic Fields { get; set; }
+        public IPSxCore.FieldDescriptorCollection Fields { get; set; }
         public virtual dynamic OnProjectPathChanged(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Group : HierarchicalData
@@ -126,7 +126,7 @@ namespace IPSxServiceApi
     {
         public InputType(params object[] args) { }
         public string Name { get; set; }
-        public static List<InputType> AllInputTypes { get; set; } = new List<InputType>();
+        public static System.Collections.ObjectModel.ObservableCollection<InputType> AllInputTypes { get; set; } = new System.Collections.ObjectModel.ObservableCollection<InputType>();
         public static dynamic GetDefaultInputTypes(params object[] args) { throw new NotImplementedException(); }
         public dynamic IsDefault { get; set; }
         public dynamic Settings { get; set; }
@@ -179,7 +179,7 @@ namespace IPSxServiceApi
         public MangedProjectErrorArgs(params object[] args) { }
     }
     public enum MigrationType { None, ToDb, ToFs }
-    public partial class PageDefinition : HierarchicalData
+    public partial class PageDefinition : IPSxCore.IndexingDefinition
     {
         public dynamic Images { get; set; }
         public virtual dynamic GetImages(params object[] args) { throw new NotImplementedException(); }
@@ -227,7 +227,7 @@ namespace IPSxServiceApi
         public dynamic Parameters { get; set; }
         public InputType InputType { get { return _inputType; } set { _inputType = value; } }
         public dynamic DataSourceTypes { get; set; }
-        public dynamic Operations { get; set; }
+        public IPSxCore.SettingsCollection Operations { get; set; }
         public virtual dynamic GetVariablesCustom(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ProjectManagerRemoteService : ManagedProjectRemoteService

@@ -14,7 +14,7 @@ namespace IPSxDesigner
 					typeof(IPSxServiceApi.BatchDefinitionCollection),
 					typeof(BatchDefinitionsProperties));
 
-		public static ListView CurrentListView
+		public static System.Windows.Controls.ListView CurrentListView
 		{
 			get;
 			private set;

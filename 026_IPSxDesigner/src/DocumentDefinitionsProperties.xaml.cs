@@ -22,7 +22,7 @@ namespace IPSxDesigner
         /// <summary>
         /// Gets the document definition list view currently selected.
         /// </summary>
-        public static ListView CurrentListView { get; private set; }
+        public static System.Windows.Controls.ListView CurrentListView { get; private set; }
 
         /// <summary>
         /// Initializes a new instance of the DocumentDefinitionsProperties class.

@@ -50,7 +50,7 @@ namespace IPSxDesigner
         /// <summary>
         /// This is static and shared across instances: the last control to begin editing wins.
         /// </summary>
-        public static ListView CurrentListView { get; private set; }
+        public static System.Windows.Controls.ListView CurrentListView { get; private set; }
 
         private void Add_Click(object sender, RoutedEventArgs e)
         {

@@ -38,7 +38,7 @@ namespace IPSxDesigner
             this.CommandBindings.Add(new CommandBinding(IPSxControls.Commands.Erase.Command, Remove_Click, CanRemove));
         }
 
-        public static ListView CurrentListView { get; private set; }
+        public static System.Windows.Controls.ListView CurrentListView { get; private set; }
 
         private void CanEdit(object sender, CanExecuteRoutedEventArgs e)
         {

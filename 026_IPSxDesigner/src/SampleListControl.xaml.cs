@@ -38,7 +38,7 @@ namespace IPSxDesigner
         /// <summary>
         /// Static, so it refers to the list of the most recently constructed instance.
         /// </summary>
-        public static ListView CurrentListView { get; private set; }
+        public static System.Windows.Controls.ListView CurrentListView { get; private set; }
         #endregion // Properties
 
         #region Constructor

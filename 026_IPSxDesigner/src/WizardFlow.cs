@@ -197,5 +197,6 @@ namespace IPSxDesigner
         /// Wizard Type
         /// </summary>
         selectOnce,
+        none,
     }
 }

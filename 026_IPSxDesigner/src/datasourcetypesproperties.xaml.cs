@@ -22,7 +22,7 @@ namespace IPSxDesigner
         /// <summary>
         /// Static, so it always refers to the most recently constructed instance's list.
         /// </summary>
-        public static ListView CurrentListView { get; private set; }
+        public static System.Windows.Controls.ListView CurrentListView { get; private set; }
 
         GridViewColumnHeader lastHeaderClicked = null;
         ListSortDirection lastDirection = ListSortDirection.Ascending;

@@ -6,10 +6,10 @@ namespace IPSxPlugin
     public partial class OperationStackSettings
     {
         public dynamic Parent { get; set; }
-        public dynamic Stack { get; set; }
+        public OperationStack Stack { get; set; }
     }
     public partial class StackElement
     {
-        public dynamic Settings { get; set; }
+        public IPSxCore.Settings Settings { get; set; }
     }
 }

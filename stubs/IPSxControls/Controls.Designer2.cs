@@ -58,7 +58,7 @@ namespace IPSxControls
     public partial class ImageViewer
     {
         public event Action<object> ImageChanged;
-        public dynamic Instance { get; set; }
+        public static ImageViewer Instance { get; set; }
         public dynamic Zones { get; set; }
     }
     public partial class ListControl
@@ -114,12 +114,12 @@ namespace IPSxControls
     public partial class EditableControl : System.ComponentModel.INotifyPropertyChanged
     {
         public event System.ComponentModel.PropertyChangedEventHandler PropertyChanged;
-        protected void OnPropertyChanged(string name) { PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(name)); }
+        protected void OnPropertyChanged([System.Runtime.CompilerServices.CallerMemberName] string name = null) { PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(name)); }
     }
     public partial class CustomControl : System.ComponentModel.INotifyPropertyChanged
     {
         public event System.ComponentModel.PropertyChangedEventHandler PropertyChanged;
-        protected void OnPropertyChanged(string name) { PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(name)); }
+        protected void OnPropertyChanged([System.Runtime.CompilerServices.CallerMemberName] string name = null) { PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(name)); }
     }
     public static class RoutedCommandExtensions
     {

@@ -34,6 +34,6 @@ namespace IPSxControls
     public partial class FieldDescriptorControl : UserControl { }
     public partial class MaskControl : UserControl { }
     public partial class NameControl : UserControl { }
-    public partial class ZoneProperties : UserControl { }
+    public partial class ZoneProperties : WizardPageControl { }
     public partial class MultipleSelectionTreeView : TreeView { }
 }

@@ -83,7 +83,7 @@ namespace IPSxControls
         private readonly TextBox _box = new TextBox();
         private IPSxCore.IHierarchicalData _object;
 
-        public event RoutedEventHandler NameChangedEvent;
+        public event System.Action<object> NameChangedEvent;
 
         public NameControl()
         {
@@ -91,7 +91,7 @@ namespace IPSxControls
             _box.TextChanged += (s, e) =>
             {
                 if (NameChangedEvent != null)
-                    NameChangedEvent(this, new RoutedEventArgs());
+                    NameChangedEvent(this);
             };
         }
 

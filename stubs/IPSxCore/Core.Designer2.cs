@@ -270,7 +270,7 @@ namespace IPSxCore
         public dynamic GetUserInterface(params object[] args) { throw new NotImplementedException(); }
         public dynamic Guid { get; set; }
         public dynamic SetOption(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Zones { get; set; }
+        public ZoneCollection Zones { get; set; }
     }
     public partial class StreamContext
     {
@@ -330,7 +330,7 @@ namespace IPSxCore
         public dynamic ImageInfo { get; set; }
         public dynamic RemoveRange(params object[] args) { throw new NotImplementedException(); }
     }
-    public enum ZoneType { Barcode }
+    public enum ZoneType { Barcode, Text, Hand, PatchCode, CheckMark, Anchor, AnchorText, BarCode = Barcode }
 }
 namespace IPSxCore.Barcodes
 {

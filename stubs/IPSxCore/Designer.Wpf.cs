@@ -14,7 +14,7 @@ namespace IPSxCore
     public interface IFieldsetUI { }
 
     /// <summary>The settings of an operation stack, one per operation.</summary>
-    public partial class SettingsCollection : List<object> { }
+    public partial class SettingsCollection : HierarchicalDataCollection<Settings> { }
 
     public partial class FieldDescriptorCollection : HierarchicalDataCollection<FieldDescriptor> { }
 
@@ -25,7 +25,7 @@ namespace IPSxCore
 namespace IPSxCore.Barcodes
 {
     public enum eBarcodeType { eBarcodeType1D, eBarcodeType2D, IDRS_BC_PATCHCODE_2D }
-    public enum AdvancedBarcodeType { None }
+    public partial class AdvancedBarcodeType { }
 }
 
 namespace IPSxCore.Expression

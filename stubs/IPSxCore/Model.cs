@@ -6,7 +6,7 @@ using IDRSNET;
 
 namespace IPSxCore
 {
-    public enum BaseType { TypeString, TypeBoolean, TypeInt, TypeDecimal, TypeDate, TypeFloat, TypeDouble, DateTime = TypeDate, Number = TypeDouble, Currency = TypeDecimal, Percentage = TypeFloat, Boolean = TypeBoolean, Date = 7, Void = -1 }
+    public enum BaseType { TypeString, TypeBoolean, TypeInt, TypeDecimal, TypeDate, TypeFloat, TypeDouble, DateTime = TypeDate, Number = TypeDouble, Currency = TypeDecimal, Percentage = TypeFloat, Boolean = TypeBoolean, Date = 7, Void = -1, PushButton = 8 }
 
     public enum Priority { Low = 1, Normal = 5, High = 9 }
 

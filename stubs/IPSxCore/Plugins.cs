@@ -65,14 +65,14 @@ namespace IPSxCore
                 var found = new Dictionary<string, PluginFactory>(StringComparer.OrdinalIgnoreCase);
                 foreach (var a in AppDomain.CurrentDomain.GetAssemblies())
                 {
-                    Type[] types;
+                    System.Type[] types;
                     try { types = a.GetTypes(); } catch (ReflectionTypeLoadException ex) { types = ex.Types.Where(t => t != null).ToArray(); }
                     foreach (var t in types)
                     {
                         // a type that cannot load here (it names a WPF type Mono lacks) is no factory this host can use
                         try
                         {
-                            if (!typeof(PluginFactory).IsAssignableFrom(t) || t.IsAbstract || t.GetConstructor(Type.EmptyTypes) == null) continue;
+                            if (!typeof(PluginFactory).IsAssignableFrom(t) || t.IsAbstract || t.GetConstructor(System.Type.EmptyTypes) == null) continue;
                             var f = (PluginFactory)Activator.CreateInstance(t);
                             if (f.Name != null) found[f.Name] = f;
                         }

@@ -4,7 +4,7 @@ using IPSxCore;
 
 namespace IPSxServiceApi
 {
-    public partial class BatchDefinition : HierarchicalData
+    public partial class BatchDefinition : IndexingDefinition
     {
         public virtual dynamic Upgrade(params object[] args) { throw new NotImplementedException(); }
         public dynamic Images { get; set; }
@@ -24,7 +24,7 @@ namespace IPSxServiceApi
         public dynamic Id { get; set; }
         public dynamic Name { get; set; }
         public dynamic DisplayName { get; set; }
-        public static dynamic AllDestinations { get; set; }
+        public static System.Collections.ObjectModel.ObservableCollection<OutputDestination> AllDestinations { get; set; } = new System.Collections.ObjectModel.ObservableCollection<OutputDestination>();
         public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Variable

@@ -1,0 +1,118 @@
+// The designer-side members of the project model that the wizard of the project designer (026) calls, written from its calls (members hold values; methods no job here runs throw).
+using System;
+using System.Collections.Generic;
+using IPSxCore;
+
+namespace IPSxServiceApi
+{
+    public partial class ProjectParameter
+    {
+        public ProjectParameter() { }
+        public ProjectParameter(string name, string value, List<string> parameterList, bool isDefault, IHierarchicalData parent)
+        {
+            DisplayName = name; Value = value; ParameterList = parameterList; IsDefault = isDefault; Parent = parent;
+        }
+        public bool IsDefault { get; set; }
+        public List<string> ParameterList { get; set; }
+    }
+    public partial class ProjectParametersCollection
+    {
+        public ProjectParametersCollection() { }
+        public ProjectParametersCollection(IHierarchicalData parent) { Parent = parent; }
+    }
+}
+namespace IPSxServiceApi
+{
+    public partial class DataSourceType
+    {
+        public DataSourceType() { }
+        public DataSourceType(params object[] args) { }
+    }
+    public partial class DocumentDefinition
+    {
+        public dynamic CurrentImages { get; set; }
+        public dynamic Operations { get; set; }
+    }
+    public partial class InputType
+    {
+        public dynamic Clone(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class OutputType
+    {
+        public OutputType() { }
+        public OutputType(params object[] args) { }
+        public dynamic AddDestination(params object[] args) { throw new NotImplementedException(); }
+        public dynamic ClearDestinations(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Condition { get; set; }
+        public dynamic Destinations { get; set; }
+        public dynamic Filename { get; set; }
+        public dynamic ForceRefresh(params object[] args) { throw new NotImplementedException(); }
+        public dynamic Format { get; set; }
+        public dynamic GenerateName(params object[] args) { throw new NotImplementedException(); }
+        public dynamic RemoveDestination(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class PageDefinition
+    {
+        public PageDefinition() { }
+        public PageDefinition(params object[] args) { }
+        public dynamic CurrentImage { get; set; }
+        public dynamic CurrentImages { get; set; }
+        public dynamic EnableFingerPrint { get; set; }
+        public dynamic GenerateName(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class Project
+    {
+        public dynamic AddOperation(params object[] args) { throw new NotImplementedException(); }
+        public void GetPages(ref List<PageDefinition> pages)
+        {
+            if (pages == null) pages = new List<PageDefinition>();
+            if (Pages != null) foreach (PageDefinition page in Pages) pages.Add(page);
+        }
+        public dynamic GetUniqueDataSourceName(params object[] args) { throw new NotImplementedException(); }
+        public dynamic GetUniqueOutputTypeName(params object[] args) { throw new NotImplementedException(); }
+        public dynamic GetUniquePageDefinitionName(params object[] args) { throw new NotImplementedException(); }
+        public dynamic GetVariablesFromOperations(params object[] args) { throw new NotImplementedException(); }
+        public dynamic SetParameter(params object[] args) { throw new NotImplementedException(); }
+        public dynamic UpdateDataContext(params object[] args) { throw new NotImplementedException(); }
+        public dynamic UpdateDataSources(params object[] args) { throw new NotImplementedException(); }
+        public dynamic WriteCounters(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class ProjectParameter
+    {
+        public dynamic GenerateName(params object[] args) { throw new NotImplementedException(); }
+    }
+    public partial class WizardDialog
+    {
+        public WizardDialog() { }
+        public WizardDialog(params object[] args) { }
+        public dynamic BeginLoading(params object[] args) { throw new NotImplementedException(); }
+        public dynamic EndLoading(params object[] args) { throw new NotImplementedException(); }
+    }
+}
+namespace IPSxServiceApi
+{
+    /// <summary>The fields of a batch type, shown as their own node: icon, name and indexing type follow the batch type (as DocumentFieldsDefinition does for a document type).</summary>
+    public class BatchFieldsDefinition : IndexingDefinition
+    {
+        public BatchDefinition Definition { get; private set; }
+        public override System.Windows.Media.ImageSource Icon { get { return Definition == null ? null : Definition.Icon; } }
+        public override string DisplayName { get { return Definition == null ? null : Definition.DisplayName; } }
+        public BatchFieldsDefinition(BatchDefinition definition)
+        {
+            Definition = definition;
+            IndexingType = Definition.IndexingType;
+        }
+    }
+    /// <summary>The fields of a page type, shown as their own node (as DocumentFieldsDefinition does for a document type).</summary>
+    public class PageFieldsDefinition : IndexingDefinition
+    {
+        public PageDefinition Definition { get; private set; }
+        public override System.Windows.Media.ImageSource Icon { get { return Definition == null ? null : Definition.Icon; } }
+        public override string DisplayName { get { return Definition == null ? null : Definition.DisplayName; } }
+        public PageFieldsDefinition(PageDefinition definition)
+        {
+            Definition = definition;
+            IndexingType = Definition.IndexingType;
+        }
+    }
+}
