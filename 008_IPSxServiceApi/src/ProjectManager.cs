@@ -792,7 +792,7 @@ namespace IPSxServiceApi
                         //workflow
                         foreach (HistoryLogEntry log in batch.HistoryLog)
                         {
-                            cmd.CommandText = "insert into logs(activity_guid, user_guid, start_date, status, comment_text, batch_guid) values(?, ?, ?, ?, ?, ?)";
+                            cmd.CommandText = "insert into logs(activity_guid, user_guid, user_name, start_date, status, comment_text, batch_guid) values(?, ?, ?, ?, ?, ?, ?)";
 
                             cmd.Parameters.Add(new OdbcParameter("activity_guid", OdbcType.Char, 36)).Value = log.ActivityRef.ToString();
                             cmd.Parameters.Add(new OdbcParameter("user_guid", OdbcType.Char, 36)).Value = log.UserRef.ToString();
@@ -866,7 +866,7 @@ namespace IPSxServiceApi
                     restrictions[1] = null;
                     restrictions[2] = s;
 
-                    using (DataTable dt = connection.GetSchema("tables", restrictions))
+                    using (DataTable dt = GetTables(connection, restrictions))
                     {
                         foundRequiredTables &= dt.Rows.Count == 1;
                     }
@@ -886,6 +886,30 @@ namespace IPSxServiceApi
             {
                 if (null != connection)
                     connection.Dispose();
+            }
+        }
+
+        // Mono's System.Data lacks the ODBC metadata resource, so GetSchema throws there; the
+        // tables of the current database are then read from information_schema.
+        static DataTable GetTables(OdbcConnection connection, string[] restrictions)
+        {
+            try
+            {
+                return connection.GetSchema("tables", restrictions);
+            }
+            catch (ArgumentNullException)
+            {
+                var cmd = connection.CreateCommand();
+                cmd.CommandText = "select table_name as TABLE_NAME from information_schema.tables where table_schema = database()";
+                if (null != restrictions && null != restrictions[2])
+                {
+                    cmd.CommandText += " and table_name = ?";
+                    cmd.Parameters.Add("@table_name", OdbcType.VarChar, 64).Value = restrictions[2];
+                }
+                var dt = new DataTable("Tables");
+                using (var reader = cmd.ExecuteReader())
+                    dt.Load(reader);
+                return dt;
             }
         }
 
@@ -912,7 +936,7 @@ namespace IPSxServiceApi
                 bool locksTable = false;
                 bool statsTable = false;
 
-                using (DataTable dt = connection.GetSchema("tables"))
+                using (DataTable dt = GetTables(connection, null))
                 {
                     if (0 == dt.Rows.Count)
                         hasAllTables = false;
