@@ -139,6 +139,20 @@ namespace IPSxServiceApi
     public partial class ManagedBatch : HierarchicalData
     {
         public ManagedBatch(params object[] args) { }
+        /// <summary>A batch from the current row of (guid, name, description, substitute_guid, version_guid, autocheckout); it takes the place of a batch of the same id in parent.</summary>
+        public ManagedBatch(string connectionString, System.Data.Odbc.OdbcDataReader reader, BatchCollection parent, ManagedProject project)
+        {
+            Id = Guid.Parse(reader.GetString(0));
+            Name = reader.IsDBNull(1) ? null : reader.GetString(1);
+            Description = reader.IsDBNull(2) ? null : reader.GetString(2);
+            SubstituteId = reader.IsDBNull(3) ? Guid.Empty : Guid.Parse(reader.GetString(3));
+            VersionRef = reader.IsDBNull(4) ? Guid.Empty : Guid.Parse(reader.GetString(4));
+            AutoCheckout = !reader.IsDBNull(5) && reader.GetString(5) == "T";
+            if (parent == null) return;
+            foreach (var old in parent.LockedToArray())
+                if (old.Id.Equals(Id)) parent.Remove(old);
+            Parent = parent;
+        }
         public dynamic CurrentActivityStatusDisplayName { get; set; }
         public dynamic CurrentActivityLocalizedName { get; set; }
         public Activity CurrentActivity { get; set; }
@@ -148,7 +162,19 @@ namespace IPSxServiceApi
         public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
         public dynamic CurrentActivityStatus { get; set; }
         public dynamic Owner { get; set; }
-        public virtual dynamic SetCompletion(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Takes the completion line "size;image count" (.stat file or stats table); an empty or unreadable line changes nothing.</summary>
+        public virtual void SetCompletion(string line)
+        {
+            var parts = (line ?? string.Empty).Split(';');
+            long size;
+            int images;
+            if (parts.Length == 2 && long.TryParse(parts[0], System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, out size) &&
+                int.TryParse(parts[1], System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, out images))
+            {
+                Size = size;
+                ImageCount = images;
+            }
+        }
         public virtual dynamic WriteSignal(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic ReadContentState(params object[] args) { throw new NotImplementedException(); }
         public dynamic HistoryLog { get; set; }
@@ -163,6 +189,36 @@ namespace IPSxServiceApi
     }
     public partial class ManagedProjectLocalService : IManagedProjectService
     {
+        /// <summary>TryLockBatch([projectId,] batch): takes the batch's lock file &lt;repository&gt;/Batches/&lt;project&gt;/&lt;batch&gt;.lock for this service's user; false when another user holds it.</summary>
+        public override dynamic TryLockBatch(params object[] args)
+        {
+            var batch = (ManagedBatch)args[args.Length - 1];
+            Guid projectId = args.Length > 1 ? (Guid)args[0] : ManagedProjectServiceFacade.ManagedProject.Id;
+            var dir = System.IO.Path.Combine(ProjectManagerService.CurrentConfiguration.RepositoryPath, "Batches", projectId.ToString());
+            var lockFile = System.IO.Path.Combine(dir, batch.Id + ".lock");
+            System.IO.Directory.CreateDirectory(dir);
+            var lockData = new LockData();
+            if (!lockData.Read(lockFile, ProjectManagerService.CurrentConfiguration))
+            {
+                try
+                {
+                    using (var fs = new System.IO.FileStream(lockFile, System.IO.FileMode.CreateNew, System.IO.FileAccess.Write))
+                    using (var sw = new System.IO.StreamWriter(fs))
+                        sw.Write(User.Id.ToString());
+                }
+                catch (System.IO.IOException)
+                {
+                    // another user took it first
+                    if (!lockData.Read(lockFile, ProjectManagerService.CurrentConfiguration)) return false;
+                    return ((Guid)lockData.Owner).Equals(User.Id);
+                }
+                batch.Owner = User;
+                return true;
+            }
+            if (!((Guid)lockData.Owner).Equals(User.Id)) return false;
+            batch.Owner = User;
+            return true;
+        }
         public virtual dynamic TryLockProject(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic TryUnlockProject(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic CanLockBatch(params object[] args) { throw new NotImplementedException(); }

@@ -237,7 +237,22 @@ namespace IPSxCore
     }
     public partial class LockData
     {
-        public virtual dynamic Read(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Reads a batch lock file, which holds the id of the user who owns the lock; false if there is none or it can't be read.</summary>
+        public virtual bool Read(string lockFile, object context)
+        {
+            IsOwned = false;
+            Owner = Guid.Empty;
+            Guid owner;
+            try
+            {
+                if (!System.IO.File.Exists(lockFile) || !Guid.TryParse(System.IO.File.ReadAllText(lockFile).Trim(), out owner))
+                    return false;
+            }
+            catch (System.IO.IOException) { return false; }
+            Owner = owner;
+            IsOwned = owner != Guid.Empty;
+            return true;
+        }
         public dynamic IsOwned { get; set; }
         public dynamic Owner { get; set; }
     }

@@ -160,6 +160,45 @@ public class OdbcBatchStateTests : IDisposable
         }
     }
 
+    // A migrated batch is read back through LoadBatch with its state and the owner of its lock,
+    // which the local service of another user can't take.
+    [Fact]
+    public void MigratedBatchIsReadBackAndItsLockIsRefusedToAnotherUser()
+    {
+        string cs = _server0 + "Database=ipsx;";
+        string oldRoot = SystemVariables.DefaultRepositoryPath;
+        SystemVariables.DefaultRepositoryPath = Path.Combine(_dir, "root");
+        try
+        {
+            string repo = ProjectManager.LocalRepositoryPath;
+            Directory.CreateDirectory(repo);
+            ProjectManager.Load(repo, null, false).InitOdbc(cs);
+            var pm = LoadOnDb(repo, cs);
+            var project = new ManagedProject { Id = Guid.NewGuid(), Batches = new BatchCollection() };
+            var batch = new ManagedBatch { Id = Guid.NewGuid(), SubstituteId = Guid.NewGuid(), VersionRef = Guid.NewGuid(),
+                Name = "Invoices 2", Description = "one page", AutoCheckout = true, HistoryLog = new List<HistoryLogEntry>() };
+            project.Batches.Add(batch);
+            pm.ManagedProjects.Add(project);
+            typeof(ProjectManager).GetMethod("MigrateToDb", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(pm, new object[] { cs });
+            Exec(cs, "insert into stats(batch_guid, data) values('" + batch.Id + "', '2048;3')");
+
+            Assert.True((bool)new ManagedProjectLocalService(User.AutoSyncUser).TryLockBatch(project.Id, batch));
+            Assert.False((bool)new ManagedProjectLocalService(User.ServerUser).TryLockBatch(project.Id, batch));
+
+            ManagedBatch read = pm.LoadBatch(project.Id, batch.Id);
+            Assert.NotSame(batch, read);
+            Assert.Equal("Invoices 2", read.Name);
+            Assert.Equal("one page", (string)read.Description);
+            Assert.True((bool)read.AutoCheckout);
+            Assert.Equal((Guid)batch.SubstituteId, (Guid)read.SubstituteId);
+            Assert.Equal(2048L, (long)read.Size);
+            Assert.Equal(3, (int)read.ImageCount);
+            Assert.Same(User.AutoSyncUser, read.Owner);
+            Assert.Single(project.Batches);
+        }
+        finally { SystemVariables.DefaultRepositoryPath = oldRoot; }
+    }
+
     [Fact]
     public void InitOdbcReportsAnUnknownDatabase()
     {
