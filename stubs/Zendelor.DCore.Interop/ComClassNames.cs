@@ -1,6 +1,5 @@
-// Stand-in for the class names the engine's document objects report (TypeDescriptor.GetClassName of a COM object gives
-// the name of its coclass interface): "SuperDoc", "Page", "Sheet", as the data-script dispatcher tells parameters apart.
-using System;
+// Stand-in for the class names the engine's document objects report (the name of the coclass interface): "SuperDoc",
+// "Page", "Sheet" (see LibDGraph2's ComClassNameProvider).
 using System.ComponentModel;
 
 namespace Zendelor.DCore.Interop
@@ -9,23 +8,11 @@ namespace Zendelor.DCore.Interop
     [TypeDescriptionProvider(typeof(ComClassNameProvider))] public partial class _Page { }
     [TypeDescriptionProvider(typeof(ComClassNameProvider))] public partial class _Sheet { }
 
-    internal sealed class ComClassNameProvider : TypeDescriptionProvider
+    internal sealed class ComClassNameProvider : Zendelor.LibDGraph2.Interop.ComClassNameProvider
     {
-        public ComClassNameProvider() : base(TypeDescriptor.GetProvider(typeof(object))) { }
-
-        public override ICustomTypeDescriptor GetTypeDescriptor(Type objectType, object instance)
+        protected override string ClassNameOf(object instance)
         {
-            return new Descriptor(base.GetTypeDescriptor(objectType, instance), instance);
-        }
-
-        sealed class Descriptor : CustomTypeDescriptor
-        {
-            readonly object m_Instance;
-            public Descriptor(ICustomTypeDescriptor parent, object instance) : base(parent) { m_Instance = instance; }
-            public override string GetClassName()
-            {
-                return m_Instance is SuperDoc ? "SuperDoc" : m_Instance is Page ? "Page" : m_Instance is Sheet ? "Sheet" : base.GetClassName();
-            }
+            return instance is SuperDoc ? "SuperDoc" : instance is Page ? "Page" : instance is Sheet ? "Sheet" : null;
         }
     }
 }

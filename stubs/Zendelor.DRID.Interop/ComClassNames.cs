@@ -1,27 +1,11 @@
-// Stand-in for the class names the engine's result objects report (TypeDescriptor.GetClassName of a COM object gives
-// the name of its interface): "IRID", "IField", "IRegion", as the data-script dispatcher tells parameters apart.
-using System;
-using System.ComponentModel;
-
+// Stand-in for the class names the engine's result objects report: "IRID", "IField", "IRegion" (see LibDGraph2's ComClassNameProvider).
 namespace Zendelor.DRID.Interop
 {
-    internal sealed class ComClassNameProvider : TypeDescriptionProvider
+    internal sealed class ComClassNameProvider : Zendelor.LibDGraph2.Interop.ComClassNameProvider
     {
-        public ComClassNameProvider() : base(TypeDescriptor.GetProvider(typeof(object))) { }
-
-        public override ICustomTypeDescriptor GetTypeDescriptor(Type objectType, object instance)
+        protected override string ClassNameOf(object instance)
         {
-            return new Descriptor(base.GetTypeDescriptor(objectType, instance), instance);
-        }
-
-        sealed class Descriptor : CustomTypeDescriptor
-        {
-            readonly object m_Instance;
-            public Descriptor(ICustomTypeDescriptor parent, object instance) : base(parent) { m_Instance = instance; }
-            public override string GetClassName()
-            {
-                return m_Instance is IRID ? "IRID" : m_Instance is IField ? "IField" : m_Instance is IRegion ? "IRegion" : base.GetClassName();
-            }
+            return instance is IRID ? "IRID" : instance is IField ? "IField" : instance is IRegion ? "IRegion" : null;
         }
     }
 }

@@ -5,7 +5,7 @@ using System.Runtime.InteropServices;
 
 namespace Zendelor.LibDGraph2.Interop
 {
-    [ProgId("LibDGraph2.DGraph"), ClassInterface(ClassInterfaceType.None), System.ComponentModel.TypeDescriptionProvider(typeof(ComClassNameProvider))]
+    [ProgId("LibDGraph2.DGraph"), ClassInterface(ClassInterfaceType.None), System.ComponentModel.TypeDescriptionProvider(typeof(GraphClassNames))]
     public class DGraphClass : DGraph, IDGraph
     {
         private DNodeClass m_Root;

@@ -8,7 +8,7 @@ using System.Text;
 
 namespace Zendelor.LibDGraph2.Interop
 {
-    [ProgId("LibDGraph2.DNode"), ClassInterface(ClassInterfaceType.None), System.ComponentModel.TypeDescriptionProvider(typeof(ComClassNameProvider))]
+    [ProgId("LibDGraph2.DNode"), ClassInterface(ClassInterfaceType.None), System.ComponentModel.TypeDescriptionProvider(typeof(GraphClassNames))]
     public class DNodeClass : DNode, IDNode
     {
         internal string m_Type;
