@@ -57,7 +57,7 @@ namespace BRAROZO.X4D.CAT.Tests
 		[Fact]
 		public void LookupFindsTheVendorRowWhoseNameIsInTheText()
 		{
-			string share, db = Inputs.MasterData(out share);
+			string share, db = global::CAT.Tests.MasterData.Make(out share);
 			try
 			{
 				using (var ds = new DataSet())
@@ -103,7 +103,7 @@ namespace BRAROZO.X4D.CAT.Tests
 		[Fact]
 		public void MasterDataFacadeLooksUpRowsThroughTheDCatDatabase()
 		{
-			string share, db = Inputs.MasterData(out share);
+			string share, db = global::CAT.Tests.MasterData.Make(out share);
 			var dcat = new Zendelor.DCat2.Database();
 			try
 			{
@@ -182,7 +182,7 @@ namespace BRAROZO.X4D.CAT.Tests
 		[Fact]
 		public void LookupLeavesOutRowsOfAnExcludingColumn()
 		{
-			string share, db = Inputs.MasterData(out share);
+			string share, db = global::CAT.Tests.MasterData.Make(out share);
 			try
 			{
 				using (var ds = new DataSet())
@@ -209,7 +209,7 @@ namespace BRAROZO.X4D.CAT.Tests
 		[Fact]
 		public void ColumnAndTableStrategiesFindMasterDataInTheText()
 		{
-			string share, db = Inputs.MasterData(out share);
+			string share, db = global::CAT.Tests.MasterData.Make(out share);
 			try
 			{
 				using (var ds = new DataSet())

@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using Xunit;
+using MasterData = CAT.Tests.MasterData;
 using Zendelor.CAT;
 using Zendelor.CAT.Database;
 
