@@ -287,23 +287,7 @@ namespace BRAROZO.X4D.FSController.Tests
         [Fact]
         public void WebModeWithoutTheIpsKeyFile_WritesTheErrorFileAndSetsLicenceMode7()
         {
-            string ips = Path.Combine(root, "IPS");
-            Directory.CreateDirectory(Path.Combine(ips, "cfg"));
-            using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\I.R.I.S.\BRAROZOPowerscan 10"))
-            {
-                k.SetValue("X4D", ips);
-            }
-            string error = Path.Combine(ips, "cfg", "ipsfs.error");
-            FSController service = Start();
-            try
-            {
-                Assert.True(WaitFor(() => File.Exists(error)));
-            }
-            finally
-            {
-                service.StopService();
-            }
-            Assert.Equal(Properties.Resources.LicNotExisting, File.ReadAllText(error));
+            Assert.Equal(Properties.Resources.LicNotExisting, RunInWebMode(null));
             using (RegistryKey k = Registry.LocalMachine.OpenSubKey(@"Software\Zendelor\Jalnevo\DCore"))
             {
                 Assert.Equal(7, k.GetValue("LicenseMode"));
@@ -313,9 +297,15 @@ namespace BRAROZO.X4D.FSController.Tests
         [Fact] // web mode with a key file: the licence file the runtime is given (LicenseMode 7) is refused at Connect, as every licence
         public void WebModeWithAnEmptyIpsKeyFile_IsRefusedAtConnect()
         {
+            Assert.Contains("grants no licence", RunInWebMode(""));
+        }
+
+        /// <summary>Starts the controller in web mode (the IPS folder in the registry, with the key file's text unless null) and answers the error file it writes.</summary>
+        private string RunInWebMode(string keyFile)
+        {
             string ips = Path.Combine(root, "IPS");
             Directory.CreateDirectory(Path.Combine(ips, "cfg"));
-            File.WriteAllText(Path.Combine(ips, "cfg", "ipsfs.key"), "");
+            if (keyFile != null) File.WriteAllText(Path.Combine(ips, "cfg", "ipsfs.key"), keyFile);
             using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\I.R.I.S.\BRAROZOPowerscan 10"))
             {
                 k.SetValue("X4D", ips);
@@ -330,7 +320,7 @@ namespace BRAROZO.X4D.FSController.Tests
             {
                 service.StopService();
             }
-            Assert.Contains("grants no licence", File.ReadAllText(error));
+            return File.ReadAllText(error);
         }
     }
 }
