@@ -49,7 +49,12 @@ namespace IPSxServiceApi
     public partial class Activity
     {
         public Activity() { }
-        public Activity(string name, ExecutionMode mode, params Guid[] groups) { Name = name; ExecutionMode = mode; AuthorizedGroupRefs.AddRange(groups); }
+        public Activity(string name, ExecutionMode mode, params Guid[] groups) { Id = Guid.NewGuid(); Name = name; ExecutionMode = mode; AuthorizedGroupRefs.AddRange(groups); _footprint = FootPrint(); }
+
+        private string _footprint;
+        private string FootPrint() { return ExecutionMode + ":" + string.Join(",", AuthorizedGroupRefs); }
+        /// <summary>True when the mode or the authorised groups differ from those last read or written.</summary>
+        public bool HasChanges() { return !string.Equals(_footprint, FootPrint()); }
 
         public ExecutionMode ExecutionMode { get; set; }
         public bool IsAutomatic { get { return ExecutionMode == ExecutionMode.Automatic; } }
@@ -61,10 +66,11 @@ namespace IPSxServiceApi
         public Guid AuthorizedGroup
         {
             get { return AuthorizedGroupRefs.FirstOrDefault(); }
-            set { AuthorizedGroupRefs.Clear(); AuthorizedGroupRefs.Add(value); }
+            set { AuthorizedGroupRefs.Clear(); AuthorizedGroupRefs.Add(value); OnPropertyChanged("AuthorizedGroup"); }
         }
 
-        public bool IsAuthorized { get { return AuthorizedGroupRefs.Contains(Group.AllUserId); } }
+        /// <summary>All users, or the signed-in user (ProjectManager.CurrentUser) through one of its groups, may perform it.</summary>
+        public bool IsAuthorized { get { return AuthorizedGroupRefs.Contains(Group.AllUserId) || IsAuthorizedFor(ProjectManager.CurrentUser); } }
         public bool IsServiceAuthorized { get { return AuthorizedGroupRefs.Contains(Group.ServiceGroupId); } }
         public bool IsServerAuthorized { get { return AuthorizedGroupRefs.Contains(Group.ServerGroupId); } }
         public bool IsAuthorizedFor(User user) { return user != null && user.Memberships != null && user.Memberships.Any(AuthorizedGroupRefs.Contains); }
@@ -72,21 +78,28 @@ namespace IPSxServiceApi
         public void Write(XmlWriter xml)
         {
             xml.WriteStartElement("Activity");
+            if (Id != Guid.Empty) xml.WriteAttributeString("guid", Id.ToString());
             xml.WriteAttributeString("name", Name);
             xml.WriteAttributeString("executionMode", ExecutionMode.ToString());
             foreach (var g in AuthorizedGroupRefs) { xml.WriteStartElement("Group"); xml.WriteAttributeString("id", g.ToString()); xml.WriteEndElement(); }
             xml.WriteEndElement();
+            _footprint = FootPrint();
         }
 
         public static Activity Read(XmlReader xml)
         {
             var a = new Activity { Name = xml.GetAttribute("name") };
+            Guid id;
+            if (Guid.TryParse(xml.GetAttribute("guid"), out id)) a.Id = id;
             ExecutionMode mode;
             if (Enum.TryParse(xml.GetAttribute("executionMode"), true, out mode)) a.ExecutionMode = mode;
-            if (xml.IsEmptyElement) return a;
-            int depth = xml.Depth;
-            while (xml.Read() && xml.Depth > depth)
-                if (xml.NodeType == XmlNodeType.Element && xml.Name == "Group") a.AuthorizedGroupRefs.Add(Guid.Parse(xml.GetAttribute("id")));
+            if (!xml.IsEmptyElement)
+            {
+                int depth = xml.Depth;
+                while (xml.Read() && xml.Depth > depth)
+                    if (xml.NodeType == XmlNodeType.Element && xml.Name == "Group") a.AuthorizedGroupRefs.Add(Guid.Parse(xml.GetAttribute("id")));
+            }
+            a._footprint = a.FootPrint();
             return a;
         }
     }
@@ -106,6 +119,21 @@ namespace IPSxServiceApi
             Add(new Activity("Validation", ExecutionMode.Manual, Group.AllUserId));
             Add(new Activity("Exportation", ExecutionMode.Automatic, Group.ServiceGroupId));
         }
+
+        /// <summary>Given to a project, the collection becomes that project's activities (as LoadActivities hands it over).</summary>
+        public override IHierarchicalData Parent
+        {
+            get { return base.Parent; }
+            set
+            {
+                base.Parent = value;
+                var project = value as ManagedProject;
+                if (project != null && !ReferenceEquals(project.Activities, this)) project.Activities = this;
+            }
+        }
+
+        /// <summary>The activity at that position of the flow; null when there is none.</summary>
+        public new Activity this[int index] { get { return index >= 0 && index < Count ? base[index] : null; } }
 
         public Activity GetActivity(string name) { return this.FirstOrDefault(a => string.Equals(a.Name, name, StringComparison.OrdinalIgnoreCase)); }
 
@@ -127,7 +155,7 @@ namespace IPSxServiceApi
         public void Read(XmlReader xml)
         {
             Clear();
-            if (xml.IsEmptyElement) return;
+            if (xml.IsEmptyElement) { xml.Read(); return; }
             int depth = xml.Depth;
             while (xml.Read() && xml.Depth > depth)
                 if (xml.NodeType == XmlNodeType.Element && xml.Name == "Activity") Add(Activity.Read(xml));

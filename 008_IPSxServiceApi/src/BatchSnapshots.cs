@@ -7,16 +7,16 @@ using IPSxCore;
 
 namespace IPSxServiceApi
 {
-    /// <summary>State of a batch's content on one side (the .cs signal file). The Server*/Service* spellings name the
-    /// same states as seen from the side whose state is saved.</summary>
+    /// <summary>State of a batch's content on one side (the .cs signal file). ServerComplete (the default): this side holds
+    /// no content, the server has it; ServiceComplete: this side holds the content. Requested and Canceled are the station's.</summary>
     public enum ContentState
     {
         Empty = 0, Complete = 1, Requested = 2, Deleted = 3, Canceled = 4, Failed = 5,
-        Default = Empty, ServerComplete = Complete, ServiceComplete = Complete,
+        Default = Empty, ServerComplete = Empty, ServiceComplete = Complete,
         ServiceFailed = Failed, ServiceDeleted = Deleted, ServiceDelete = Deleted
     }
 
-    public enum ActivityStatus { None, Ready, InProgress, Completed, Discarded, Error, Captured, Processed, Valid, Rejected, Canceled }
+    public enum ActivityStatus { None, Ready, InProgress, Completed, Discarded, Error, Captured, Processed, Rejected, Canceled, Valid = Completed }
 
     /// <summary>One batch as its signal files describe it.</summary>
     [System.Runtime.Serialization.DataContract]
@@ -65,7 +65,7 @@ namespace IPSxServiceApi
         private static bool Is(BatchSnapshot s, ContentState state) { return s != null && s.ContentState == state; }
         private bool Discarded { get { return Status == ActivityStatus.Discarded; } }
 
-        public bool ServerComplete { get { return Is(Server, ContentState.Complete) && (Service == null || Is(Service, ContentState.Empty)); } }
+        public bool ServerComplete { get { return Is(Server, ContentState.Complete) && Service == null; } }
         public bool ServiceComplete { get { return Is(Service, ContentState.Complete) && Server == null; } }
         public bool ServiceNotComplete { get { return Service != null && Server == null && !Is(Service, ContentState.Complete) && !Is(Service, ContentState.Deleted); } }
         public bool ServerAnyServiceCanceled { get { return Server != null && Is(Service, ContentState.Canceled); } }

@@ -2244,8 +2244,6 @@ namespace IPSxServiceApi
                 message = errorMessage[0];
 
             var length = errorMessage.Length;
-            // With exactly two fields, parsedMessage stays empty and only the " (extra)" suffix is
-            // returned.
             if (length == 1)
                 return message;
 
@@ -2267,7 +2265,7 @@ namespace IPSxServiceApi
                 }
             }
 
-            return parsedMessage + extra;
+            return (length > 2 ? parsedMessage : message) + extra;
         }
 
         /// <summary>
@@ -2553,9 +2551,9 @@ namespace IPSxServiceApi
         {
             var result = new List<BatchSnapshot>();
 
-            // This scans LocalRepositoryPath, not RepositoryPath. File names carry the state as
-            // dot-separated parts, for example "<id>.ac.capture.ready.3" or "<id>.cs.complete".
-            var parentDirectoryInfo = new DirectoryInfo(Path.Combine(LocalRepositoryPath, "Batches", projectId.ToString()));
+            // File names carry the state as dot-separated parts, for example "<id>.ac.capture.ready.3"
+            // or "<id>.cs.complete".
+            var parentDirectoryInfo = new DirectoryInfo(Path.Combine(RepositoryPath, "Batches", projectId.ToString()));
             if (!parentDirectoryInfo.Exists)
                 return new BatchSnapshot[0];
 

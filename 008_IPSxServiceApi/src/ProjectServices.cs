@@ -112,9 +112,54 @@ namespace IPSxServiceApi
             FileIO.TryDelete(Path.Combine(CurrentConfiguration.ProjectsPath, projectId.ToString()));
         }
 
-        public ManagedBatch CreateManagedBatch(string token, string batchName, Guid projectId, Guid batchId) { throw new NotSupportedException("CreateManagedBatch"); }
-        public void CreateManagedProject(string token, ManagedProject template) { throw new NotSupportedException("CreateManagedProject"); }
-        public void DeleteManagedBatch(string token, Guid batchId) { throw new NotSupportedException("DeleteManagedBatch"); }
+        /// <summary>The batch of the project with that id; a new batch, at the project's first activity and ready, when it has none.</summary>
+        public ManagedBatch CreateManagedBatch(string token, string batchName, Guid projectId, Guid batchId)
+        {
+            CheckToken(token);
+            var project = CurrentConfiguration.FindProject(projectId);
+            if (project == null)
+                throw new Exception(string.Format(WPFLocalizeExtension.Engine.Babl.GetString("ManagedProjectFoundError"), projectId));
+            var batch = ProjectManager.FindBatch(project, batchId);
+            if (batch != null) return batch;
+            batch = new ManagedBatch
+            {
+                Id = batchId, Name = batchName, Description = string.Empty, SubstituteId = batchId,
+                VersionRef = project.LastVersion == null ? Guid.Empty : project.LastVersion.Id, AutoCheckout = project.AutoCheckout,
+                CurrentActivity = project.Activities.FirstOrDefault(), CurrentActivityStatus = ActivityStatus.Ready,
+                ContentState = ContentState.Empty, HistoryLog = new List<HistoryLogEntry>()
+            };
+            batch.Parent = project.Batches;
+            batch.Write(CurrentConfiguration);
+            CurrentConfiguration.SaveManagedBatchState(batch);
+            return batch;
+        }
+
+        /// <summary>Adds the project to the repository, or replaces the one of the same id, and saves it (&lt;id&gt;.ipmx, its last version).</summary>
+        public void CreateManagedProject(string token, ManagedProject template)
+        {
+            CheckToken(token);
+            CurrentConfiguration.AddProject(template);
+            CurrentConfiguration.SaveProject(template);
+            Directory.CreateDirectory(Path.Combine(CurrentConfiguration.ProjectsPath, template.Id.ToString()));
+        }
+
+        /// <summary>Deletes the batch's files (&lt;repository&gt;/Batches/&lt;project&gt;/&lt;batch&gt;* and its folder) and takes it out of its project.</summary>
+        public void DeleteManagedBatch(string token, Guid batchId)
+        {
+            CheckToken(token);
+            string batches = Path.Combine(CurrentConfiguration.RepositoryPath, "Batches");
+            if (Directory.Exists(batches))
+                foreach (var dir in Directory.GetDirectories(batches))
+                {
+                    foreach (var file in Directory.GetFiles(dir, batchId + ".*")) FileIO.TryDelete(file);
+                    FileIO.TryDelete(Path.Combine(dir, batchId.ToString()));
+                }
+            foreach (var project in CurrentConfiguration.ManagedProjects)
+            {
+                var batch = ProjectManager.FindBatch(project, batchId);
+                if (batch != null) project.Batches.Remove(batch);
+            }
+        }
 
         public void Upload(UploadData data)
         {
@@ -149,7 +194,8 @@ namespace IPSxServiceApi
         {
             User = user;
             Token = "local";
-            ProjectManagerService = new ProjectManagerService(ProjectManager.Load(ProjectManager.LocalRepositoryPath, null, true));
+            ProjectManagerService = new ProjectManagerService(ProjectManager.Load(ProjectManager.LocalRepositoryPath, new AccessControl(), true));
+            Available = true;
         }
 
         public User User { get; private set; }

@@ -16,9 +16,8 @@ namespace IPSxServiceApi
     {
         public dynamic Type { get; set; }
     }
-    public partial class InputType
+    public partial class InputType : HierarchicalData
     {
-        public dynamic DisplayName { get; set; }
         public dynamic Plugin { get; set; }
     }
     public partial class PageDefinition
@@ -29,12 +28,7 @@ namespace IPSxServiceApi
     {
         public System.Collections.Generic.List<Settings> AllOperations { get; set; } = new System.Collections.Generic.List<Settings>();
         public dynamic AutoCapture { get; set; }
-        public dynamic BatchCounterValue { get; set; }
-        public dynamic DocumentCounterValue { get; set; }
         public dynamic FindVariable(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetCounter(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetUniqueBatchDefinitionName(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetUniqueDocumentDefinitionName(params object[] args) { throw new NotImplementedException(); }
         public dynamic GetVariables(params object[] args) { throw new NotImplementedException(); }
         public dynamic SetVariable(params object[] args) { throw new NotImplementedException(); }
     }

@@ -35,21 +35,13 @@ namespace IPSxServiceApi
     }
     public partial class InputType
     {
-        public dynamic Clone(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class OutputType
     {
         public OutputType() { }
-        public OutputType(params object[] args) { }
-        public dynamic AddDestination(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ClearDestinations(params object[] args) { throw new NotImplementedException(); }
         public dynamic Condition { get; set; }
-        public dynamic Destinations { get; set; }
         public dynamic Filename { get; set; }
-        public dynamic ForceRefresh(params object[] args) { throw new NotImplementedException(); }
         public dynamic Format { get; set; }
-        public dynamic GenerateName(params object[] args) { throw new NotImplementedException(); }
-        public dynamic RemoveDestination(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class PageDefinition
     {
@@ -58,35 +50,25 @@ namespace IPSxServiceApi
         public dynamic CurrentImage { get; set; }
         public dynamic CurrentImages { get; set; }
         public dynamic EnableFingerPrint { get; set; }
-        public dynamic GenerateName(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Project
     {
-        public dynamic AddOperation(params object[] args) { throw new NotImplementedException(); }
         public void GetPages(ref List<PageDefinition> pages)
         {
             if (pages == null) pages = new List<PageDefinition>();
             if (Pages != null) foreach (PageDefinition page in Pages) pages.Add(page);
         }
-        public dynamic GetUniqueDataSourceName(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetUniqueOutputTypeName(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetUniquePageDefinitionName(params object[] args) { throw new NotImplementedException(); }
         public dynamic GetVariablesFromOperations(params object[] args) { throw new NotImplementedException(); }
-        public dynamic SetParameter(params object[] args) { throw new NotImplementedException(); }
         public dynamic UpdateDataContext(params object[] args) { throw new NotImplementedException(); }
         public dynamic UpdateDataSources(params object[] args) { throw new NotImplementedException(); }
-        public dynamic WriteCounters(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ProjectParameter
     {
-        public dynamic GenerateName(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class WizardDialog
     {
         public WizardDialog() { }
         public WizardDialog(params object[] args) { }
-        public dynamic BeginLoading(params object[] args) { throw new NotImplementedException(); }
-        public dynamic EndLoading(params object[] args) { throw new NotImplementedException(); }
     }
 }
 namespace IPSxServiceApi

@@ -38,7 +38,7 @@ namespace IPSxDesigner
                 return;
 
             string reason = null;
-            bool ok = Project.IsValidName(value, ref reason);
+            bool ok = Project.IsValidName(value, out reason);
             if (!ok)
             {
                 // An invalid name is reported but the property keeps the rejected text; the

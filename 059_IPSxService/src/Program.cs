@@ -22,6 +22,7 @@ namespace IPSxService
         protected override void OnStart(string[] args)
         {
             SystemVariables.IsService = true;
+            if (ProjectManager.CurrentUser == null) ProjectManager.CurrentUser = User.AutoSyncUser;   // the service's own user signs its batch changes
             _sync = new SynchronizeToServer();
             int seconds = ManagedProjectServiceSettings.Settings.SyncInterval;
             _timer = new System.Threading.Timer(Tick, null, 0, seconds * 1000);

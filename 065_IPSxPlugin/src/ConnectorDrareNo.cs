@@ -16,6 +16,8 @@ using IPSxPlugin.Input;
 using IPSxServiceApi;
 using DrareNo.Api;
 using DrareNo;
+using Core = DrareNo.Api.Core;
+using ErrorCode = DrareNo.Base.ErrorCode;
 
 #endregion
 

@@ -1,5 +1,6 @@
 // The missing part of the plug-in assembly IPSxPlugin: the connector plug-in's factory and the settings its export and import
 // read (target connector, its configuration, registration), written from the plug-in's calls.
+using System.IO;
 using System.Xml.Linq;
 using IPSxCore;
 
@@ -36,6 +37,32 @@ namespace IPSxPlugin
         public string Token { get; set; }
         public string Folder { get; set; }
         public string FolderId { get; set; }
+
+        /// <summary>Export through the connector framework's own program (DrareNo.exe) instead of in process.</summary>
+        public bool External { get; set; }
+        /// <summary>The connector's configuration face that Connect loaded (the import lists and downloads through it).</summary>
+        public DrareNo.Api.Core Config { get; private set; }
+
+        /// <summary>
+        /// Loads the target connector with the configuration (ConfigFile, else WriteConfig's text) and connects it; false with
+        /// the connector's error in Config.GetLastError(). Not interactive: the connector shows no dialog.
+        /// </summary>
+        public bool Connect(bool interactive)
+        {
+            Disconnect();
+            string config = string.IsNullOrEmpty(ConfigFile) ? (ConfigData = WriteConfig()) : ConfigFile;
+            Config = new DrareNo.Api.Core();
+            if (!string.IsNullOrEmpty(BaseDirectory) && Directory.Exists(BaseDirectory)) Config.SetParameter("baseDirectory", BaseDirectory);
+            if (!interactive) Config.SetParameter("interactive", "false");
+            Connected = Config.Load(GetTarget(config)) && Config.Initialize(config) && Config.Connect();
+            return Connected;
+        }
+
+        public void Disconnect()
+        {
+            if (Config != null) Config.Disconnect();
+            Connected = false;
+        }
 
         public string WriteConfig()
         {

@@ -5,8 +5,10 @@ namespace IPSxPlugin
 {
     public partial class InputFileSettings
     {
-        public dynamic IsInteractive { get; set; }
-        public dynamic PDFConverter { get; set; }
+        /// <summary>Whether the input asks the user for its files (a browse), which a capture run as a service cannot.</summary>
+        public bool IsInteractive { get; set; }
+        /// <summary>How the input splits a PDF into page images (its resolution).</summary>
+        public PDFConverter PDFConverter { get; set; } = new PDFConverter();
     }
     public partial class OperationStackSettings
     {

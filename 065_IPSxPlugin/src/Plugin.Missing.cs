@@ -12,7 +12,6 @@ namespace IPSxPlugin
     public partial class ConnectorDrareNoSettings : Settings
     {
         public dynamic UpdateUI { get; set; }
-        public dynamic External { get; set; }
         public virtual dynamic WriteInput(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic GetErrorMessage(params object[] args) { throw new NotImplementedException(); }
         public dynamic FormatId { get; set; }
@@ -21,9 +20,6 @@ namespace IPSxPlugin
         public dynamic Filename { get; set; }
         public dynamic ImageMode { get; set; }
         public dynamic Delimiter { get; set; }
-        public virtual dynamic Disconnect(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Connect(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Config { get; set; }
         public dynamic Output { get; set; }
         public dynamic OutputType { get; set; }
     }
@@ -35,18 +31,5 @@ namespace IPSxPlugin
     }
     public partial class DataSourceValuesProvider
     {
-    }
-    public partial class OutputSettings : Settings
-    {
-        public dynamic Condition { get; set; }
-        public dynamic External { get; set; }
-        public dynamic PrimaryLanguage { get; set; }
-        public dynamic SecondaryLanguage { get; set; }
-        public dynamic ThirdLanguage { get; set; }
-        public dynamic FourthLanguage { get; set; }
-        public virtual dynamic CreateBookmarkConfig(params object[] args) { throw new NotImplementedException(); }
-        public int Threads { get; set; } = 1;
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ImageOnly { get; set; }
     }
 }

@@ -200,6 +200,12 @@ namespace DrareNo.Base
 
         public abstract List<DataContract.Node> GetNodes(string id);
         public abstract List<DataContract.ObjectType> GetObjectTypes(string id);
+
+        /// <summary>Writes the object <paramref name="id"/> of the target into the file <paramref name="path"/>; a connector that imports overrides it.</summary>
+        public virtual void Download(string id, string path)
+        {
+            throw new ICException(ErrorCode.NotSupported, "Not supported", "The connector " + Config.Name + " downloads no objects.");
+        }
         public abstract bool AddObject<T>(T ruleSet, Evaluator evaluator, Dictionary<string, string> fields, IEnumerable<string> files) where T : RuleSetBase;
     }
 
@@ -216,6 +222,7 @@ namespace DrareNo.Base
         public void Disconnect() { Wrapper.Disconnect(); }
         public List<DataContract.Node> GetNodes(string id) { return Wrapper.GetNodes(id); }
         public List<DataContract.ObjectType> GetObjectTypes(string id) { return Wrapper.GetObjectTypes(id); }
+        public void Download(string id, string path) { Wrapper.Download(id, path); }
     }
 
     /// <summary>

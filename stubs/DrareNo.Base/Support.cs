@@ -76,7 +76,7 @@ namespace DrareNo
 
 namespace DrareNo.Base
 {
-    public enum ErrorCode { Unknown, Internal, NotSupported, InvalidConfiguration, ServerInvalid, Unavailable, ApplicationFailure, FileNotFound, ObjectExists }
+    public enum ErrorCode { Ok = -1, Unknown, Internal, NotSupported, InvalidConfiguration, ServerInvalid, Unavailable, ApplicationFailure, FileNotFound, ObjectExists }
 
     /// <summary>
     /// Evaluates a rule's name or path: terms joined by '+', each a quoted text, a field of the object, a variable

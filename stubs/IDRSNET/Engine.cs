@@ -1,4 +1,4 @@
-// Stands in for the OCR/imaging SDK's .NET wrapper IDRSNET: the engine classes the IPSx parts name (recognition and output are the engine's and throw NotImplementedException here).
+// Stands in for the OCR/imaging SDK's .NET wrapper IDRSNET: the engine classes the IPSx parts name (the recogniser's languages and the document output are in DocumentOutput.cs; text recognition is the engine's and not here).
 using System;
 using System.Collections.Generic;
 
@@ -19,17 +19,8 @@ namespace IDRSNET
     public partial class CPage
     {
     }
-    public partial class CPageRecognition
-    {
-        public CPageRecognition(params object[] args) { }
-        public virtual dynamic CreateOCRParameters(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic ResetOCRParameters(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
-    }
     public partial class CPdfOutputParameters : CDocumentOutputParameters
     {
-        public dynamic BookHeadFootFilePath { get; set; }
-        public dynamic BookmarksMode { get; set; }
     }
     public partial class CResize
     {

@@ -17,7 +17,6 @@ namespace IPSxControls
         public dynamic Node { get; set; }
         public dynamic SelectedDate { get; set; }
         public dynamic SelectedText { get; set; }
-        public dynamic SetFocus(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class DragDropAdorner
     {
@@ -65,7 +64,6 @@ namespace IPSxControls
     {
         public ListControl(params object[] args) { }
         public event EventHandler SelectionChanged;
-        public dynamic SetFocus(params object[] args) { throw new NotImplementedException(); }
         public dynamic Update(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class MultipleSelectionTreeView
@@ -80,8 +78,6 @@ namespace IPSxControls
     public partial class SimpleDragHelper
     {
         public static dynamic IsDragging { get; set; }
-        public static dynamic SetCancelCallback(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic SetIsDraggable(params object[] args) { throw new NotImplementedException(); }
     }
     public static partial class SimpleDropHelper
     {

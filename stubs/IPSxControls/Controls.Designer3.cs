@@ -18,11 +18,6 @@ namespace IPSxControls
     }
     public partial class MultipleSelectionTreeView
     {
-        public dynamic ExpandItem(params object[] args) { throw new NotImplementedException(); }
-        public dynamic RemoveItem(params object[] args) { throw new NotImplementedException(); }
-        public dynamic RemoveSelectedItems(params object[] args) { throw new NotImplementedException(); }
-        public dynamic SelectItem(params object[] args) { throw new NotImplementedException(); }
-        public dynamic SetIsDraggable(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class WizardChoice
     {

@@ -53,9 +53,6 @@ namespace IPSxCore
     public partial class FieldCollection
     {
         public dynamic CopyToGlobalVariables(params object[] args) { throw new NotImplementedException(); }
-        public dynamic HasVisible(params object[] args) { throw new NotImplementedException(); }
-        public dynamic IsInvalid(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Move(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class FieldDescriptor
     {
@@ -73,15 +70,11 @@ namespace IPSxCore
         public dynamic IsReadOnlyValues { get; set; }
         public dynamic IsRightAligned { get; set; }
         public dynamic Label { get; set; }
-        public dynamic Parent { get; set; }
         public dynamic Variable { get; set; }
         public dynamic VisibleLines { get; set; }
     }
     public partial class FieldDescriptorCollection
     {
-        public dynamic AddAfter(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Move(params object[] args) { throw new NotImplementedException(); }
-        public dynamic SetUniqueName(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class FileIO
     {
@@ -93,12 +86,9 @@ namespace IPSxCore
     public partial class GlobalContext
     {
         public static dynamic NewTemporaryStreamContext(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Register(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Unregister(params object[] args) { throw new NotImplementedException(); }
     }
     public static partial class Helper
     {
-        public static dynamic SetVisibility(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Image
     {
@@ -116,7 +106,6 @@ namespace IPSxCore
     }
     public partial class ImageDefinition
     {
-        public ImageDefinition(params object[] args) { }
     }
     public partial class ImageInfo
     {
@@ -129,7 +118,6 @@ namespace IPSxCore
     public partial class IndexingType
     {
         public dynamic DisplayName { get; set; }
-        public dynamic HasName(params object[] args) { throw new NotImplementedException(); }
         public dynamic Name { get; set; }
     }
     public partial class IndexingTypeCollection
@@ -178,8 +166,6 @@ namespace IPSxCore
     }
     public partial class Log
     {
-        public static dynamic Start(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Stop(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class MoveHierarchicalChange
     {
@@ -199,13 +185,11 @@ namespace IPSxCore
         public dynamic GetNextVisible(params object[] args) { throw new NotImplementedException(); }
         public dynamic GetPrevVisible(params object[] args) { throw new NotImplementedException(); }
         public dynamic HasDeletedSide { get; set; }
-        public dynamic HasName(params object[] args) { throw new NotImplementedException(); }
         public dynamic IsDirtyExternal { get; set; }
         public dynamic IsExpanded { get; set; }
         public dynamic IsExported { get; set; }
         public dynamic IsFront { get; set; }
         public dynamic IsInvalid { get; set; }
-        public dynamic IsLast(params object[] args) { throw new NotImplementedException(); }
         public dynamic IsRenaming { get; set; }
         public dynamic LongName { get; set; }
         public dynamic OrientationInDegrees { get; set; }
@@ -215,7 +199,6 @@ namespace IPSxCore
         public static dynamic Renaming { get; set; }
         public dynamic RootNode { get; set; }
         public dynamic StopRenaming(params object[] args) { throw new NotImplementedException(); }
-        public dynamic TryGetChild(params object[] args) { throw new NotImplementedException(); }
         public dynamic TypeName { get; set; }
         public dynamic Validate(params object[] args) { throw new NotImplementedException(); }
     }
@@ -229,18 +212,10 @@ namespace IPSxCore
     }
     public partial class NodePropertyChange
     {
-        public dynamic Node { get; set; }
     }
     public static partial class NodeSelection
     {
-        public static dynamic Add(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Clear(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic GetItems(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic GetNodes(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic IsFirst(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Nodes { get; set; }
         public static dynamic Preview { get; set; }
-        public static dynamic Remove(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Page
     {
@@ -296,9 +271,6 @@ namespace IPSxCore
     }
     public static partial class UndoManager
     {
-        public static dynamic Add(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic AddChange(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic CancelLast(params object[] args) { throw new NotImplementedException(); }
         public static dynamic CurrentChange { get; set; }
     }
     public partial class UserSettings
@@ -316,7 +288,6 @@ namespace IPSxCore
         public dynamic BcrSettings { get; set; }
         public dynamic BoundingRect { get; set; }
         public dynamic DetectedRect { get; set; }
-        public dynamic GenerateName(params object[] args) { throw new NotImplementedException(); }
         public dynamic GetValue(params object[] args) { throw new NotImplementedException(); }
         public dynamic HasValue { get; set; }
         public dynamic ImageInfo { get; set; }
@@ -326,9 +297,7 @@ namespace IPSxCore
     }
     public partial class ZoneCollection
     {
-        public dynamic AddRange(params object[] args) { throw new NotImplementedException(); }
         public dynamic ImageInfo { get; set; }
-        public dynamic RemoveRange(params object[] args) { throw new NotImplementedException(); }
     }
     public enum ZoneType { Barcode, Text, Hand, PatchCode, CheckMark, Anchor, AnchorText, BarCode = Barcode }
 }
@@ -373,7 +342,6 @@ namespace IPSxServiceApi
 {
     public partial class BatchDefinition
     {
-        public BatchDefinition(params object[] args) { }
         public dynamic Condition { get; set; }
         public dynamic DeleteFirstPage { get; set; }
     }
@@ -384,7 +352,7 @@ namespace IdrsPatch
 }
 namespace IPSxCore
 {
-    public partial interface IHierarchicalData
+    public partial interface IHierarchicalData : System.ComponentModel.INotifyPropertyChanged
     {
         dynamic Children { get; }
         bool IsSelected { get; set; }
@@ -498,7 +466,6 @@ namespace IPSxCore
     public partial class ChangeCollection : System.Collections.ObjectModel.Collection<object> { }
     public static partial class NodeSelection
     {
-        public static dynamic Reverse(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Core
     {

@@ -16,7 +16,6 @@ namespace IPSxCore
     public partial class Culture
     {
         public Culture() { }
-        public Culture(params object[] args) { }
         public dynamic CurrencyNegativePattern { get; set; }
         public dynamic CurrencyPositivePattern { get; set; }
         public dynamic CurrencySymbol { get; set; }
@@ -41,8 +40,6 @@ namespace IPSxCore
     }
     public partial class FieldDescriptorCollection
     {
-        public dynamic Find(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetDefaultName(params object[] args) { throw new NotImplementedException(); }
     }
     public static partial class Helper
     {
@@ -52,7 +49,6 @@ namespace IPSxCore
             while (d != null && !(d is T)) d = System.Windows.Media.VisualTreeHelper.GetParent(d);
             return d as T;
         }
-        public static dynamic GetOwner(params object[] args) { throw new NotImplementedException(); }
         public static System.Windows.Visibility GetVisibility(bool visible) { return visible ? System.Windows.Visibility.Visible : System.Windows.Visibility.Collapsed; }
         public static System.Windows.Visibility GetVisibility(this bool visible, System.Windows.Visibility hidden) { return visible ? System.Windows.Visibility.Visible : hidden; }
     }
@@ -67,7 +63,6 @@ namespace IPSxCore
     }
     public partial class ImageDefinitionCollection
     {
-        public dynamic AddImage(params object[] args) { throw new NotImplementedException(); }
         public dynamic CurrentImage { get; set; }
     }
     public partial class IndexingDefinition
@@ -94,13 +89,11 @@ namespace IPSxCore
     }
     public static partial class SystemVariables
     {
-        public static dynamic CanRead(params object[] args) { throw new NotImplementedException(); }
         public static dynamic ColorMatching { get; set; }
         public static dynamic CustomIdentification { get; set; }
         public static dynamic CustomNaming { get; set; }
         public static dynamic CustomSeparation { get; set; }
         public static dynamic Icon { get; set; }
-        public static dynamic IconsDirectory { get; set; }
         public static dynamic ShowAnchors { get; set; }
         public static dynamic ShowCheckMarks { get; set; }
         public static dynamic ShowDestinationsInNavigation { get; set; }
@@ -108,7 +101,6 @@ namespace IPSxCore
     }
     public partial class UserSettings
     {
-        public dynamic Achieve(params object[] args) { throw new NotImplementedException(); }
         public dynamic PreferredInputSource { get; set; }
     }
     public partial class Zone
@@ -164,7 +156,6 @@ namespace IPSxServiceApi
     }
     public partial class OutputDestination
     {
-        public dynamic Clone(params object[] args) { throw new NotImplementedException(); }
         public dynamic Settings { get; set; }
     }
     public partial class Variable
@@ -190,9 +181,6 @@ namespace IPSxCore
 {
     public partial class SettingsCollection
     {
-        public dynamic OnProjectPathChanged(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Read(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Write(params object[] args) { throw new NotImplementedException(); }
     }
 }
 namespace IPSxCore
@@ -203,7 +191,6 @@ namespace IPSxCore
     }
     public partial class SettingsCollection
     {
-        public dynamic Move(params object[] args) { throw new NotImplementedException(); }
     }
 }
 namespace IPSxCore

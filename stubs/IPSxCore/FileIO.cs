@@ -24,12 +24,12 @@ namespace IPSxCore
             return path;
         }
 
-        /// <summary>Makes the folder of a file that is about to be written; an existing file is removed first unless DontReplace is given.</summary>
+        /// <summary>Makes the folder of a file that is about to be written; an existing file is removed first (with DontReplace too: its callers then copy onto the path).</summary>
         public static bool PrepareWrite(string path, CopyFlags flags = CopyFlags.Overwrite, int retries = 0)
         {
             string dir = Path.GetDirectoryName(Path.GetFullPath(path));
             Directory.CreateDirectory(dir);
-            if (File.Exists(path) && (flags & CopyFlags.DontReplace) == 0) return TryDelete(path);
+            if (File.Exists(path)) return TryDelete(path);
             return true;
         }
 

@@ -87,6 +87,12 @@ namespace IPSxCore
         }
         public void Clear() { _items.Clear(); OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Reset)); }
         public bool Contains(T item) { return _items.Contains(item); }
+        /// <summary>Moves the item at oldIndex to newIndex.</summary>
+        public void Move(int oldIndex, int newIndex)
+        {
+            T item = _items[oldIndex]; _items.RemoveAt(oldIndex); _items.Insert(newIndex, item);
+            OnCollectionChanged(new NotifyCollectionChangedEventArgs(NotifyCollectionChangedAction.Move, item, newIndex, oldIndex));
+        }
         public int IndexOf(T item) { return _items.IndexOf(item); }
         public void CopyTo(T[] array, int arrayIndex) { _items.CopyTo(array, arrayIndex); }
         public IEnumerator<T> GetEnumerator() { return _items.GetEnumerator(); }

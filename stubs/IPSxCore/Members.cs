@@ -23,16 +23,6 @@ namespace IPSxCore
         public dynamic Definition { get; set; }
         public dynamic Parent { get; set; }
     }
-    public partial class CDocumentOutput
-    {
-        public CDocumentOutput(params object[] args) { }
-        public dynamic WorkerThreadCount { get; set; }
-        public dynamic DocumentMaxMemoryConsumption { get; set; }
-        public dynamic WorkerThreadMemoryUsage { get; set; }
-        public dynamic WorkerThreadMemoryUsageImageLoading { get; set; }
-        public virtual dynamic Save(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Dispose(params object[] args) { throw new NotImplementedException(); }
-    }
     public static partial class Converter
     {
         public static dynamic ConvertWords(params object[] args) { throw new NotImplementedException(); }
@@ -42,11 +32,9 @@ namespace IPSxCore
     public partial class Core
     {
         public static dynamic Context { get; set; }
-        public virtual dynamic GetLastError(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Crypto
     {
-        public static dynamic Hash(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class CsEventHandler
     {
@@ -61,14 +49,9 @@ namespace IPSxCore
     }
     public partial class DataSourceContext
     {
-        public static dynamic Instance { get; set; }
     }
     public partial class DocFile
     {
-    }
-    public partial class ErrorCode
-    {
-        public static dynamic Ok { get; set; }
     }
     public partial class ExternalFile
     {
@@ -77,11 +60,8 @@ namespace IPSxCore
     }
     public partial class Feature
     {
-        public static dynamic HasAnyInvoice(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic HasInvoiceAdv(params object[] args) { throw new NotImplementedException(); }
         public static dynamic HasBackgroundProcessing(params object[] args) { throw new NotImplementedException(); }
         public static dynamic IsActivated(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic UpdateVolume(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class FeatureType
     {
@@ -107,8 +87,6 @@ namespace IPSxCore
     public static partial class FileIO
     {
         public static dynamic CopyFile(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Wait(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic TryWrite(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Folder : ItemWithFields
     {
@@ -121,13 +99,6 @@ namespace IPSxCore
     public partial class GlobalContext
     {
         public static dynamic IsWatchedFolder { get; set; }
-        public static dynamic SendEvent(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Instance { get; set; }
-    }
-    public partial class GroupPermission
-    {
-        public dynamic Active { get; set; }
-        public dynamic PermissionId { get; set; }
     }
     public partial class HierarchicalData
     {
@@ -154,9 +125,6 @@ namespace IPSxCore
     }
     public partial class IInterprocessCounter
     {
-        public virtual dynamic Init(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic SetOn(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic SetOff(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class IPSxCore
     {
@@ -171,7 +139,6 @@ namespace IPSxCore
     }
     public partial class IdrsLanguage
     {
-        public static dynamic Language { get; set; }
     }
     public partial class IdrsProgressWindow
     {
@@ -194,10 +161,6 @@ namespace IPSxCore
     }
     public partial class ImageDefinitionCollection : HierarchicalDataCollection<ImageDefinition>
     {
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Read(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Upgrade(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Cleanup(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class IndexingDefinition : HierarchicalData
     {
@@ -209,7 +172,6 @@ namespace IPSxCore
     public partial class IndexingTypeCollection
     {
         public static dynamic DocumentTypes { get; set; }
-        public static dynamic ClearDefault(params object[] args) { throw new NotImplementedException(); }
         public static dynamic DefaultBatchType { get; set; }
         public static dynamic DefaultDocumentType { get; set; }
     }
@@ -218,7 +180,6 @@ namespace IPSxCore
     }
     public partial class InvalidProjectVersionException : Exception
     {
-        public InvalidProjectVersionException(params object[] args) { }
     }
     public partial class Item : HierarchicalData
     {
@@ -270,7 +231,6 @@ namespace IPSxCore
         public dynamic Item { get; set; }
         public virtual dynamic HasPages(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Pending { get; set; }
-        public static dynamic Master { get; set; }
         public virtual dynamic HasChildren(params object[] args) { throw new NotImplementedException(); }
         public List<Node> Children { get; set; } = new List<Node>();
         public bool IsDeleted { get; set; }
@@ -288,17 +248,7 @@ namespace IPSxCore
     }
     public partial class OutputFormat
     {
-        public OutputFormat(params object[] args) { }
         public dynamic Id { get; set; }
-        public static dynamic AllFormats { get; set; }
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Update(params object[] args) { throw new NotImplementedException(); }
-    }
-    public partial class PDFConverter
-    {
-        public dynamic Filename { get; set; }
-        public virtual dynamic GetPageCount(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic ConvertPDF(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Page
     {
@@ -349,14 +299,8 @@ namespace IPSxCore
     public partial class Progress
     {
         public static dynamic SetCompletion(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Abort(params object[] args) { throw new NotImplementedException(); }
         public static dynamic SetPageIndex(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Notify(params object[] args) { throw new NotImplementedException(); }
-    }
-    public partial class ProgressPhase
-    {
-        public static dynamic eOutput { get; set; }
-        public static dynamic Created { get; set; }
     }
     public partial class ProjectClient
     {
@@ -396,23 +340,12 @@ namespace IPSxCore
     }
     public partial class StreamContext
     {
-        public static dynamic StatusStop { get; set; }
         public StreamGlobal Global { get; set; } = new StreamGlobal();
-        public virtual dynamic IsNewDocument(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic AddImage(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Status { get; set; }
-        public virtual dynamic SetImage(params object[] args) { throw new NotImplementedException(); }
         public dynamic DocumentCount { get; set; }
     }
     public partial class StreamGlobal
     {
         public Page Page { get; set; }
-        public dynamic PageIndex { get; set; }
-        public dynamic ImageTotalCount { get; set; }
-        public dynamic PageCount { get; set; }
-        public dynamic Caption { get; set; }
-        public virtual dynamic AddOutputDocument(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Image { get; set; }
         public dynamic PendingDocument { get; set; }
     }
     public partial class StringExpression
@@ -422,27 +355,17 @@ namespace IPSxCore
     }
     public partial class Summary
     {
-        public dynamic TemporaryFiles { get; set; }
         public dynamic CreatedFiles { get; set; }
         public virtual dynamic AddCreatedUrl(params object[] args) { throw new NotImplementedException(); }
     }
     public static partial class SystemVariables
     {
-        public static dynamic ShowDocuments { get; set; }
         public static dynamic UseJalnevoServer { get; set; }
         public static dynamic ProjectId { get; set; }
         public static dynamic GetDefaultSampleImage(params object[] args) { throw new NotImplementedException(); }
         public static dynamic CacheRootDirectory { get; set; }
         public static dynamic CacheDirectory { get; set; }
-        public static dynamic GetProjectDirectory(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Reset(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic BinarizationSmoothing { get; set; }
-        public static dynamic BinarizationThreshold { get; set; }
-        public static dynamic BinarizationAdvanced { get; set; }
         public static dynamic ScanAfterValidation { get; set; }
-        public static dynamic StrictIndexEvaluation { get; set; }
-        public static dynamic StrictIndexValidation { get; set; }
-        public static dynamic AllowSplitMergeInViewer { get; set; }
         public static dynamic ShowOperationsInNavigation { get; set; }
         public static dynamic FastMode { get; set; }
         public static dynamic FieldsPanelRefresh { get; set; }
@@ -465,22 +388,14 @@ namespace IPSxCore
         public static dynamic DeleteBatchOnExport { get; set; }
         public static dynamic AutoSelect { get; set; }
         public static dynamic RemoveTabs { get; set; }
-        public static dynamic AlwaysBinarize { get; set; }
         public static dynamic AutoRotateAllImages { get; set; }
         public static dynamic ImageSplitMultipageSeparation { get; set; }
         public static dynamic CollisionHandlingAppend { get; set; }
         public static dynamic PdfConverterExe { get; set; }
         public static dynamic InputFileTimeout { get; set; }
-        public static dynamic OutputDocumentPdfThreadCount { get; set; }
-        public static dynamic OutputDocumentMaximumMemoryConsumption { get; set; }
-        public static dynamic OutputDocumentThreadMemoryUsage { get; set; }
-        public static dynamic OutputDocumentThreadMemoryUsageImageLoading { get; set; }
         public static dynamic OutputImageResolution { get; set; }
         public static dynamic FindFlow(params object[] args) { throw new NotImplementedException(); }
         public static dynamic FindConfig(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic UserCulture { get; set; }
-        public static dynamic GetProjectName(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic ExportAll { get; set; }
         public static dynamic ExportValueNotKey { get; set; }
         public static dynamic DateVariablesAsString { get; set; }
         public static dynamic DisableEnhancedNaming { get; set; }
@@ -488,19 +403,8 @@ namespace IPSxCore
         public static dynamic SkipInvalidImages { get; set; }
         public static dynamic DottedLineHighlights { get; set; }
         public static dynamic PhantomJsDir { get; set; }
-        public static dynamic ShowPages { get; set; }
-        public static dynamic ShowBatches { get; set; }
         public static dynamic UserName { get; set; }
-        public static dynamic ActivitySemaphore { get; set; }
         public static dynamic UserDocuments { get; set; }
-        public static dynamic ImportOffice { get; set; }
-    }
-    public partial class TIFFConverter
-    {
-        public dynamic Filename { get; set; }
-        public virtual dynamic GetPageCount(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic IsPageAllowed(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic ConvertTIFF(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class TaskManager
     {
@@ -510,7 +414,6 @@ namespace IPSxCore
     {
         public static dynamic DefaultBatchType { get; set; }
         public static dynamic DefaultDocumentType { get; set; }
-        public static dynamic SetIndexingTypes(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class UserException : Exception
     {

@@ -25,7 +25,7 @@ namespace IPSxCore
 
     public partial class FieldDescriptor
     {
-        public FieldDescriptor(string name, object parent) { Name = name; Type = new FieldType(BaseType.TypeString); }
+        public FieldDescriptor(string name, object parent) { Name = name; Type = new FieldType(BaseType.TypeString); Parent = parent as IHierarchicalData; }
         public FieldDescriptor(string name) : this(name, (object)null) { }
         public FieldDescriptor(string name, FieldType type, object parent) { Name = name; Type = type ?? new FieldType(BaseType.TypeString); }
         public string Name { get; set; }

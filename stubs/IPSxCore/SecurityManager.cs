@@ -12,4 +12,11 @@ namespace IPSxCore
 
         public static bool HasPermissions(params string[] names) { return names.All(Permissions.Contains); }
     }
+
+    /// <summary>One permission as a group holds it: granted (Active) or not.</summary>
+    public partial class GroupPermission
+    {
+        public bool Active { get; set; }
+        public Guid PermissionId { get; set; }
+    }
 }

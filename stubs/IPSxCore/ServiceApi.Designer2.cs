@@ -6,26 +6,33 @@ namespace IPSxServiceApi
 {
     public partial class BatchDefinition : IndexingDefinition
     {
-        public virtual dynamic Upgrade(params object[] args) { throw new NotImplementedException(); }
         public dynamic Images { get; set; }
         public dynamic IndexingType { get; set; }
-        public dynamic Fields { get; set; }
         public dynamic IsDefault { get; set; }
-        public virtual dynamic OnProjectPathChanged(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class BatchDefinitionCollection : HierarchicalDataCollection<BatchDefinition>
     {
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Read(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class OutputDestination
     {
-        public OutputDestination(params object[] args) { }
+        /// <summary>A copy of a destination of the catalogue, with fresh settings of its plug-in, so that editing it leaves the catalogue's entry as it was.</summary>
+        public OutputDestination(OutputDestination source)
+        {
+            Id = source.Id; Name = source.Name; DisplayName = source.DisplayName;
+            var factory = PluginManager.GetFactory(source.Name as string);
+            Settings = factory == null ? null : factory.CreateSettings();
+            if (Settings != null) Settings.Factory = factory;
+        }
+
+        /// <summary>A copy with the same plug-in and target, its settings copied by their plug-in.</summary>
+        public OutputDestination Clone()
+        {
+            return new OutputDestination(Name as string, DisplayName as string) { Id = Id, Settings = Settings == null ? null : Settings.Clone() };
+        }
         public dynamic Id { get; set; }
         public dynamic Name { get; set; }
         public dynamic DisplayName { get; set; }
         public static System.Collections.ObjectModel.ObservableCollection<OutputDestination> AllDestinations { get; set; } = new System.Collections.ObjectModel.ObservableCollection<OutputDestination>();
-        public virtual dynamic Write(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Variable
     {

@@ -113,25 +113,34 @@ namespace Zendelor.DCore.Interop
             Type t = Type.GetType("Zendelor.MSVBVM60.Interop.VbVarType, Zendelor.MSVBVM60.Interop", false);
             return t == null ? (object)vt : Enum.ToObject(t, vt);
         }
-        /// <summary>The level definitions as a node: Level children with Index, Name and Property children.</summary>
+        /// <summary>The level definitions as the root of a graph: LEVEL children in the order of their Index (LEVEL[n] is level n), with their
+        /// attributes, and PROPERTY children with their attributes and the NAME and TYPE (VB variant type, 8 = string) nodes.</summary>
         public DNode DocLevelInfo
         {
             get
             {
                 var g = new DGraphClass();
-                DNode root = g.Root.CreateChild("DocLevels");
+                DNode root = g.Root;
                 var dl = Load().Element("DocLevels");
                 if (dl != null)
-                    foreach (var l in dl.Elements("Level"))
+                {
+                    var levels = dl.Elements("Level").ToList();
+                    int count = levels.Count == 0 ? 0 : levels.Max(l => (int?)l.Attribute("Index") ?? 0) + 1;
+                    for (int i = 0; i < count; i++)
                     {
-                        DNode ln = root.CreateChild("Level");
+                        DNode ln = root.CreateChild("LEVEL");
+                        var l = levels.FirstOrDefault(e => ((int?)e.Attribute("Index") ?? 0) == i);
+                        if (l == null) continue;
                         foreach (var a in l.Attributes()) ln.set_Attribute(a.Name.LocalName, a.Value);
                         foreach (var p in l.Elements("Property"))
                         {
-                            DNode pn = ln.CreateChild("Property");
+                            DNode pn = ln.CreateChild("PROPERTY");
                             foreach (var a in p.Attributes()) pn.set_Attribute(a.Name.LocalName, a.Value);
+                            pn.CreateChild("NAME").Value = (string)p.Attribute("Name");
+                            pn.CreateChild("TYPE").Value = p.Attribute("VarType") == null ? 8 : (int)p.Attribute("VarType");
                         }
                     }
+                }
                 return root;
             }
         }

@@ -9,6 +9,7 @@ using IPSxServiceApi;
 using Xunit;
 
 /// <summary>The service's synchronisation against the project server stand-in on 127.0.0.1; client and server repositories below Tmp.</summary>
+[Collection("IPSx service")]
 public class SynchronizeToServerTests : IDisposable
 {
     static readonly string Tmp = Path.Combine(Path.GetTempPath(), "ipsx-service-tests-" + Guid.NewGuid().ToString("N"));
@@ -37,7 +38,7 @@ public class SynchronizeToServerTests : IDisposable
     }
 
     /// <summary>A project in a repository: its .ipmx entry and its folder with project.ipsx.</summary>
-    static Guid AddProject(string repository, string name, bool shared)
+    internal static Guid AddProject(string repository, string name, bool shared)
     {
         Guid id = Guid.NewGuid();
         string projects = Path.Combine(repository, "Projects");
