@@ -1,6 +1,6 @@
 // The missing part of IPSxServiceApi: a managed project's batches and versions as the repository keeps them
 // (<repository>/Batches/<project>/<batch>.ipmx with its signal files <batch>.ac.<activity>.<status>.<version> and
-// <batch>.cs.<content state>; <repository>/Projects/<project>/Versions/<version>.ipmx), written from their callers.
+// <batch>.cs.<content state> and its completion <batch>.stat; <repository>/Projects/<project>/Versions/<version>.ipmx), written from their callers.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
@@ -80,6 +80,9 @@ namespace IPSxServiceApi
                 xml.WriteEndElement();
                 xml.WriteEndElement();
             }
+            // The completion line "size;image count" (.stat), which SetCompletion reads back.
+            if (Size != null)
+                File.WriteAllText(Path.ChangeExtension(file, "stat"), string.Format(CultureInfo.InvariantCulture, "{0};{1}", Size, ImageCount ?? 0));
         }
 
         /// <summary>Reads a batch file written by Write; the current activity is looked up by name in the project.</summary>

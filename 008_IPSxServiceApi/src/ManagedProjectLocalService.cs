@@ -33,6 +33,7 @@ namespace IPSxServiceApi
         public virtual void EndCreateManagedProject() { InitCancel(); UpdateManagedProjects(); }
         public virtual Task DeleteManagedBatch(Guid batchId) { throw new NotSupportedException(); }
         public virtual Task BatchCheckIn(ManagedProject project, Node batchNode) { throw new NotSupportedException(); }
+        public virtual Task BatchCheckOut(Guid projectId, ManagedBatch batch, Node rootNode) { throw new NotSupportedException(); }
         public virtual void UpdateManagedBatch(ManagedBatch batch) { throw new NotSupportedException(); }
         public virtual void UpdateManagedBatch(ManagedBatch batch, ActivityStatus status, Guid userId, string comment, bool nextActivity = false) { throw new NotSupportedException(); }
         public virtual void UpdateManagedBatch(ManagedBatch batch, ActivityStatus status, Guid userId, string comment, string activity, bool sequenced) { throw new NotSupportedException(); }
@@ -223,6 +224,20 @@ namespace IPSxServiceApi
                 batch.CheckedIn = true;
                 batch.ContentState = ContentState.Complete;
                 UpdateManagedBatch(batch);
+            }, _cancel.Token);
+        }
+
+        /// <summary>Checks the batch out for this service's user: its lock is taken (refused with "BatchLockOtherApp" when another
+        /// user holds it), then its content is read from the repository and put below rootNode (task not started).</summary>
+        public override Task BatchCheckOut(Guid projectId, ManagedBatch batch, Node rootNode)
+        {
+            var download = AsyncService.BatchCheckOutAsync(projectId, batch.Id, rootNode, _cancel.Token);
+            return new Task(() =>
+            {
+                if (!TryLockBatch(projectId, batch))
+                    throw new UserException(WPFLocalizeExtension.Engine.Babl.GetString("BatchLockOtherApp"));
+                download.RunSynchronously();
+                download.GetAwaiter().GetResult();
             }, _cancel.Token);
         }
 

@@ -656,7 +656,22 @@ namespace IPSxServiceApi
             // path es data/Batches/id del project/id del batch
             string batchPath = Path.Combine("Batches", projectId.ToString(), batchId.ToString());
             
-            return new Task(() => {}, cancellationToken, TaskCreationOptions.AttachedToParent);
+            return new Task(() =>
+            {
+                // The reverse of the check-in: the batch's .idx and .dat come into the cache (<cache>\<batch>.idx), its tree
+                // is read from them, its images come into its folder (<cache>\<batch>\), and only then is it put below the root.
+                string localPath = Path.Combine(SystemVariables.CacheDirectory, batchId.ToString());
+                Download(Path.ChangeExtension(batchPath, ".idx"), Path.ChangeExtension(localPath, ".idx"), cancellationToken);
+                Download(Path.ChangeExtension(batchPath, ".dat"), Path.ChangeExtension(localPath, ".dat"), cancellationToken);
+                cancellationToken.ThrowIfCancellationRequested();
+
+                Node batchNode = Storage.Load(localPath);
+                RemoteImport(batchNode, batchPath, cancellationToken);
+                batchNode.IsLocked = true;
+                batchNode.IsCheckedIn = true;
+                batchNode.Parent = rootNode;
+                rootNode.Children.Add(batchNode);
+            }, cancellationToken, TaskCreationOptions.AttachedToParent);
         }
 
         public Task BatchCheckInAsync(ManagedProject managedProject, Node batchNode, CancellationToken cancellationToken)

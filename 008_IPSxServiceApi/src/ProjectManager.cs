@@ -1014,7 +1014,7 @@ namespace IPSxServiceApi
 
         public PermissionCollection Permissions { get { return AccessControl.Permissions; } }
         public GroupCollection Groups { get { return AccessControl.Groups; } }
-        public UserCollection Users { get { return AccessControl.Users; } }
+        public UserCollection Users { get { return null == AccessControl ? null : AccessControl.Users; } }   // loaded without an access control: no users
 
         GroupCollection _groupsAllExport;
         GroupCollection _groupsAll;
@@ -1807,7 +1807,7 @@ namespace IPSxServiceApi
             if (User.IsAutoSyncUser(userId))
                 return User.AutoSyncUser;
 
-            return Users.FirstOrDefault(user => user.Id.Equals(userId));
+            return null == Users ? null : Users.FirstOrDefault(user => user.Id.Equals(userId));
         }
 
         public User FindUser(Guid userId, User user)

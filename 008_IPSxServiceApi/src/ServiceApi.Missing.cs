@@ -104,7 +104,6 @@ namespace IPSxServiceApi
         public dynamic VersionRef { get; set; }
         public dynamic Description { get; set; }
         public dynamic AutoCheckout { get; set; }
-        public virtual dynamic Update(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ManagedProjectLocalService : IManagedProjectService
     {

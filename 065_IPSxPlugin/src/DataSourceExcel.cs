@@ -52,7 +52,9 @@ namespace IPSxPlugin
             if (sheet == null) throw new ArgumentException("No sheet " + Sheet + " in " + File);
             int c1 = ColumnIndex(Column1.Key), c2 = ColumnIndex(Column2.Key), cs = ColumnIndex(ColumnSelection.Key);
             if (c1 < 0) throw new ArgumentException("No value column");
-            string criteria = Criteria == null ? null : (string)Criteria.Expression;
+            // the criteria is an expression (the panel edits it with the expression control), evaluated over the program's variables
+            string criteria = Criteria == null || string.IsNullOrEmpty((string)Criteria.Expression) ? null
+                : System.Convert.ToString(Criteria.Evaluate(GlobalContext.Instance == null ? new VariableCollection() : (IDictionary<string, object>)GlobalContext.Instance.Variables, false));
             var provider = new DataSourceValuesProvider();
             int rows = sheet.Cells.MaxDisplayRange.RowCount;
             for (int r = 0; r < rows; r++)

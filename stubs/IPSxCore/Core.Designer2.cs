@@ -253,11 +253,6 @@ namespace IPSxCore
         public dynamic IdrsImage { get; set; }
         public dynamic IsImporting { get; set; }
     }
-    public partial class StringExpression
-    {
-        public dynamic Evaluate(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Parse(params object[] args) { throw new NotImplementedException(); }
-    }
     public partial class SystemVariables
     {
         public static dynamic EventHandling { get; set; }
@@ -276,11 +271,6 @@ namespace IPSxCore
     public partial class UserSettings
     {
         public dynamic EnablePreviewInNavigator { get; set; }
-    }
-    public partial class VariableCollection
-    {
-        public dynamic Add(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ContainsKey(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Zone
     {
@@ -310,26 +300,8 @@ namespace IPSxCore.Barcodes
 }
 namespace IPSxCore.Expression
 {
-    public partial class BooleanExpression
-    {
-        public dynamic Evaluate(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Expression { get; set; }
-        public dynamic Parse(params object[] args) { throw new NotImplementedException(); }
-    }
-    public partial class DateTimeExpression
-    {
-        public dynamic Evaluate(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Expression { get; set; }
-        public dynamic Parse(params object[] args) { throw new NotImplementedException(); }
-    }
     public partial class ExpressionBase
     {
-    }
-    public partial class IntegerExpression
-    {
-        public dynamic Evaluate(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Expression { get; set; }
-        public dynamic Parse(params object[] args) { throw new NotImplementedException(); }
     }
 }
 namespace IPSxCore.Extensions

@@ -127,7 +127,6 @@ namespace IPSxCore.Expression
     public partial class BooleanExpression
     {
         public BooleanExpression() { }
-        public BooleanExpression(params object[] args) { }
     }
     public partial class ExpressionBase
     {
@@ -216,8 +215,6 @@ namespace IPSxCore.Expression
     {
         public StringExpression() { }
         public StringExpression(string expression) { Expression = expression; }
-        public dynamic Evaluate(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Parse(params object[] args) { throw new NotImplementedException(); }
     }
 }
 namespace IPSxCore

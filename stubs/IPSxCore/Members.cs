@@ -8,7 +8,6 @@ namespace IPSxCore
 {
     public partial class AppEvent
     {
-        public AppEvent(params object[] args) { }
         public dynamic Exception { get; set; }
         public dynamic Result { get; set; }
         public dynamic IsHandled { get; set; }
@@ -55,8 +54,6 @@ namespace IPSxCore
     }
     public partial class ExternalFile
     {
-        public dynamic PathOnDisk { get; set; }
-        public virtual dynamic RemoveCustomLink(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Feature
     {
@@ -154,7 +151,6 @@ namespace IPSxCore
     {
         public dynamic IsOriginal { get; set; }
         public dynamic Node { get; set; }
-        public dynamic PathOnDisk { get; set; }
     }
     public partial class ImageDefinition : HierarchicalData
     {
@@ -226,17 +222,12 @@ namespace IPSxCore
     {
         public dynamic Type { get; set; }
         public dynamic Parent { get; set; }
-        public dynamic IsLocked { get; set; }
-        public dynamic IsCheckedIn { get; set; }
         public dynamic Item { get; set; }
-        public virtual dynamic HasPages(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Pending { get; set; }
-        public virtual dynamic HasChildren(params object[] args) { throw new NotImplementedException(); }
         public List<Node> Children { get; set; } = new List<Node>();
         public bool IsDeleted { get; set; }
         public dynamic Side { get; set; }
         public virtual dynamic HasFixedName(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic GetAncestor(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ObservableCollectionEx<T> : System.Collections.ObjectModel.ObservableCollection<T>
     {
@@ -252,8 +243,6 @@ namespace IPSxCore
     }
     public partial class Page
     {
-        public Node Node { get; set; }
-        public dynamic Guid { get; set; }
         public dynamic IsAttached { get; set; }
     }
     public partial class PageCollection : IDRSNET.IPageSet
@@ -280,7 +269,6 @@ namespace IPSxCore
     }
     public partial class Plugin
     {
-        public virtual dynamic SendEvent(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic ShowCancel(params object[] args) { throw new NotImplementedException(); }
         public virtual dynamic SendException(params object[] args) { throw new NotImplementedException(); }
         public static PluginApplication Application { get; set; }
@@ -298,7 +286,6 @@ namespace IPSxCore
     }
     public partial class Progress
     {
-        public static dynamic SetCompletion(params object[] args) { throw new NotImplementedException(); }
         public static dynamic SetPageIndex(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Notify(params object[] args) { throw new NotImplementedException(); }
     }
@@ -331,12 +318,10 @@ namespace IPSxCore
     }
     public partial class Statistics
     {
-        public Statistics(params object[] args) { }
     }
     public partial class Storage
     {
         public static dynamic UpdatePaths(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Save(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class StreamContext
     {
@@ -348,11 +333,6 @@ namespace IPSxCore
         public Page Page { get; set; }
         public dynamic PendingDocument { get; set; }
     }
-    public partial class StringExpression
-    {
-        public StringExpression(params object[] args) { }
-        public dynamic Expression { get; set; }
-    }
     public partial class Summary
     {
         public dynamic CreatedFiles { get; set; }
@@ -362,7 +342,6 @@ namespace IPSxCore
     {
         public static dynamic UseJalnevoServer { get; set; }
         public static dynamic ProjectId { get; set; }
-        public static dynamic GetDefaultSampleImage(params object[] args) { throw new NotImplementedException(); }
         public static dynamic CacheRootDirectory { get; set; }
         public static dynamic CacheDirectory { get; set; }
         public static dynamic ScanAfterValidation { get; set; }
@@ -442,10 +421,6 @@ namespace IPSxCore
         public dynamic SideName { get; set; }
         public dynamic SideIcon { get; set; }
         public dynamic RulerUnit { get; set; }
-    }
-    public partial class VariableCollection
-    {
-        public dynamic this[object key] { get { throw new NotImplementedException(); } set { throw new NotImplementedException(); } }
     }
     public partial class Zone
     {

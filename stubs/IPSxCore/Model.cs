@@ -67,7 +67,7 @@ namespace IPSxCore
     {
         public Image() { }
         public Image(CImage idrsImage) { IdrsImage = idrsImage; }
-        public CImage IdrsImage { get; set; }
+        public CImage IdrsImage { get { return _idrsImage ?? (_idrsImage = LoadFromFile()); } set { _idrsImage = value; } }
         public bool HasIdrsImage { get { return IdrsImage != null; } }
         public int BitsPerPixel { get { return IdrsImage == null ? 0 : IdrsImage.BitsPerPixel; } }
 

@@ -12,11 +12,11 @@ namespace IPSxCore
         public bool NewDocument { get; set; }
         public bool IsNewDocument() { return NewDocument; }
 
-        /// <summary>Hands the current image to add when the condition holds for it (no condition, or an empty one, always
-        /// holds); true when add took it.</summary>
+        /// <summary>Hands the current image to add when the condition holds for it with the stream's variables (no condition, or
+        /// an empty one, always holds); true when add took it. A condition that does not parse is a UserException.</summary>
         public bool AddImage(Func<Image, bool> add, BooleanExpression condition)
         {
-            if (condition != null && !string.IsNullOrEmpty((string)condition.Expression) && !(bool)condition.Evaluate(this))
+            if (condition != null && !string.IsNullOrEmpty((string)condition.Expression) && !(bool)condition.Evaluate(GetVariables(), false))
                 return false;
             return add(Global.Image);
         }

@@ -1,6 +1,7 @@
 // Stands in for the IPSx project server (not to be had): hosts the project services (IPSxServiceApi's ProjectManagerService
 // over a server repository folder: Projects/<id>.ipmx and Projects/<id>/…) on 127.0.0.1 over BasicHttpBinding, at
-// http://127.0.0.1:<port>/IPSxService/http and …/mtom. Log-in against the users given to it; every other call needs a session.
+// http://127.0.0.1:<port>/IPSxService/http and …/mtom. Log-in against the users given to it and those of the repository
+// (users.xml); every other call needs a session.
 using System;
 using System.Collections.Concurrent;
 using System.Collections.Generic;
@@ -17,7 +18,7 @@ namespace IPSxProjectServer
         public ProjectServerHost(string repositoryPath, int port, IDictionary<string, string> users)
         {
             Port = port;
-            var service = new ServerService(ProjectManager.Load(repositoryPath, null, true), users);
+            var service = new ServerService(ProjectManager.Load(repositoryPath, new AccessControl(), true), users);
             string address = ProjectManagerRemoteService.BaseAddress("127.0.0.1", port);
             _host = new ServiceHost(service, new Uri(address));
             _host.AddServiceEndpoint(typeof(IProjectServiceHttp), ProjectManagerRemoteService.Binding(), "http");
@@ -52,7 +53,9 @@ namespace IPSxProjectServer
             public override string Login(string userName, string password)
             {
                 string known;
-                if (userName == null || !_users.TryGetValue(userName, out known) || known != password) return null;
+                if (userName == null) return null;
+                if (!_users.TryGetValue(userName, out known)) { var user = CurrentConfiguration.FindUser(userName); known = user == null ? null : user.Password ?? string.Empty; }
+                if (known == null || known != password) return null;
                 string token = Guid.NewGuid().ToString("N");
                 _sessions[token] = userName;
                 return token;

@@ -61,7 +61,7 @@ public class DataSourceExcelTests : IDisposable
         s.FirstLineIsHeader = true;
         s.Column1 = new KeyValuePair<string, string>("A", "Code");
         s.ColumnSelection = new KeyValuePair<string, string>("C", "Region");
-        s.Criteria = new StringExpression { Expression = "north" };
+        s.Criteria = new StringExpression { Expression = "\"north\"" };
 
         Assert.Equal(new[] { "Code", "S1", "S3" }, s.GetValuesProvider("").Values);
     }
