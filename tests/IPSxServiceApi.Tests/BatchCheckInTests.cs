@@ -25,11 +25,7 @@ public class BatchCheckInTests : IDisposable
         SystemVariables.DefaultRepositoryPath = Path.Combine(_root, "Repository");
         SystemVariables.CacheDirectory = Path.Combine(_root, "Cache");
         Directory.CreateDirectory(ProjectManager.LocalRepositoryPath);
-        ProjectManager.CurrentUser = _anna;
-        ManagedProjectServiceFacade.CloseProject();
-        ManagedProjectServiceFacade.SetLocalService(false);
-        typeof(ManagedProjectServiceFacade).GetProperty("LocalService").SetValue(null, new ManagedProjectLocalService(_anna));
-        ManagedProjectServiceFacade.SetLocalService(true);
+        ManagedProjectFacadeTests.StartStation(_anna);
 
         string dir = Path.Combine(SystemVariables.GetDataDir(), "Projects", "Invoices");
         Directory.CreateDirectory(dir);

@@ -30,10 +30,17 @@ public class ManagedProjectFacadeTests : IDisposable
         // What the program's start does before the facade is used: repository and user first.
         SystemVariables.DefaultRepositoryPath = Path.Combine(_root, "Repository");
         Directory.CreateDirectory(ProjectManager.LocalRepositoryPath);
-        ProjectManager.CurrentUser = _anna;
+        ManagedProjectFacadeTests.StartStation(_anna);
+    }
+
+    /// <summary>The station's start for the user: its local service is made for that user (the facade makes it once, so the
+    /// test puts its own in place), with the repository set before.</summary>
+    internal static void StartStation(User user)
+    {
+        ProjectManager.CurrentUser = user;
         ManagedProjectServiceFacade.CloseProject();
         ManagedProjectServiceFacade.SetLocalService(false);
-        typeof(ManagedProjectServiceFacade).GetProperty("LocalService").SetValue(null, new ManagedProjectLocalService(_anna));
+        typeof(ManagedProjectServiceFacade).GetProperty("LocalService").SetValue(null, new ManagedProjectLocalService(user));
         ManagedProjectServiceFacade.SetLocalService(true);
     }
 

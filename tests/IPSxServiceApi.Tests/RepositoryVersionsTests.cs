@@ -24,11 +24,7 @@ public class RepositoryVersionsTests : IDisposable
         var admin = Load(new AccessControl(), false);
         _anna = admin.AddUser("anna", "secret", default(UserStatus), new ObservableCollection<Guid> { Group.AllUserId });
         admin.SaveUsers();
-        ProjectManager.CurrentUser = _anna;
-        ManagedProjectServiceFacade.CloseProject();
-        ManagedProjectServiceFacade.SetLocalService(false);
-        typeof(ManagedProjectServiceFacade).GetProperty("LocalService").SetValue(null, new ManagedProjectLocalService(_anna));
-        ManagedProjectServiceFacade.SetLocalService(true);
+        ManagedProjectFacadeTests.StartStation(_anna);
     }
 
     public void Dispose()
