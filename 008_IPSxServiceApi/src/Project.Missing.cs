@@ -134,6 +134,7 @@ namespace IPSxServiceApi
         {
             if (path == null && projectId != null) path = System.IO.Path.Combine(ProjectManager.LocalRepositoryPath, "Projects", projectId, "project.ipsx");
             if (path == null) path = FilePath;
+            ModificationDateTime = DateTime.UtcNow;   // "modifiedon": the date ExportToService gives the managed project, by which LoadProject knows the cached copy
             FileIO.PrepareWrite(path);
             using (var xml = XmlWriter.Create(path, IPSxCore.Extensions.Xml.Settings)) Write(xml);
             if (!string.Equals(path, FilePath)) FilePath = path;

@@ -133,7 +133,6 @@ namespace IPSxServiceApi
     {
         public dynamic CurrentImage { get; set; }
         public virtual dynamic Refactor(params object[] args) { throw new NotImplementedException(); }   // Refactor(newName, oldName): the designer's renaming
-        public virtual dynamic GetVariablesCustom(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class ProjectManagerRemoteService : ManagedProjectRemoteService
     {

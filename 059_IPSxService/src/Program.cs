@@ -39,8 +39,11 @@ namespace IPSxService
             ManagedProjectServiceFacade.SetRemoteService(true);
             if (ManagedProjectServiceFacade.RemoteService == null)
             {
-                ManagedProjectServer server = ManagedProjectServiceSettings.Settings.CurrentServer;
-                Log.TraceError("IPSxService: project server " + (server == null ? "" : server.Host + ":" + server.Port + " " + server.ConnectionError) + " not available");
+                ManagedProjectServiceSettings settings = ManagedProjectServiceSettings.Settings;
+                ManagedProjectServer server = settings.CurrentServer;
+                if (server == null) Log.TraceError("IPSxService: no project server in " + ManagedProjectServiceSettings.FilePath);
+                else if (server.Available) Log.TraceError("IPSxService: project server " + server.Host + ":" + server.Port + " refused the log-in of " + settings.CurrentServerUsername);
+                else Log.TraceError("IPSxService: project server " + server.Host + ":" + server.Port + " not available" + (string.IsNullOrEmpty(server.ConnectionError) ? "" : ": " + server.ConnectionError));
                 return false;
             }
             _sync.Init(ManagedProjectServiceFacade.RemoteService, User.AutoSyncUser);

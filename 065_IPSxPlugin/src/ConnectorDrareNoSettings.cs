@@ -86,6 +86,13 @@ namespace IPSxPlugin
         /// <summary>The connector's registration key; connectors are registered with a licence, and none is here, so there is no key.</summary>
         public string GetMagicKey(string target) { return null; }
 
+        /// <summary>The text of a connector framework's error: its message (else its title) and its code; null for none.</summary>
+        public string GetErrorMessage(DrareNo.Api.ErrorMessage error)
+        {
+            if (error == null || error.Code == DrareNo.Base.ErrorCode.Ok) return null;
+            return (string.IsNullOrEmpty(error.Message) ? error.Title : error.Message) + " (" + (int)error.Code + ")";
+        }
+
         /// <summary>Registered only with a registration key for the target (licence check).</summary>
         public bool IsRegistered() { return !string.IsNullOrEmpty(GetMagicKey(Target)); }
     }

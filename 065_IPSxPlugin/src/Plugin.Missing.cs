@@ -13,7 +13,6 @@ namespace IPSxPlugin
     {
         public dynamic UpdateUI { get; set; }
         public virtual dynamic WriteInput(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic GetErrorMessage(params object[] args) { throw new NotImplementedException(); }
         public dynamic FormatId { get; set; }
         public dynamic EliminateCounter { get; set; }
         public dynamic EliminateCounterForSingleDocument { get; set; }

@@ -11,6 +11,14 @@ namespace IPSxControls
     {
         public static eMessageBoxResult Show(string text, string caption = "", eMessageBoxButton button = eMessageBoxButton.OK, eMessageBoxImage icon = eMessageBoxImage.None)
         {
+            // no WPF application runs (a service, or any program under Mono): there is no one to ask, the text goes to the log
+            if (Application.Current == null) { IPSxCore.Log.TraceError(text.Replace('\n', ' ')); return eMessageBoxResult.None; }
+            return ShowBox(text, caption, button, icon);
+        }
+
+        [System.Runtime.CompilerServices.MethodImpl(System.Runtime.CompilerServices.MethodImplOptions.NoInlining)]
+        private static eMessageBoxResult ShowBox(string text, string caption, eMessageBoxButton button, eMessageBoxImage icon)
+        {
             var r = MessageBox.Show(text, caption, (MessageBoxButton)button, (MessageBoxImage)(icon == eMessageBoxImage.Error ? 16 : icon == eMessageBoxImage.Warning ? 48 : icon == eMessageBoxImage.Question ? 32 : icon == eMessageBoxImage.Information ? 64 : 0));
             switch (r) { case MessageBoxResult.OK: return eMessageBoxResult.OK; case MessageBoxResult.Cancel: return eMessageBoxResult.Cancel; case MessageBoxResult.Yes: return eMessageBoxResult.Yes; case MessageBoxResult.No: return eMessageBoxResult.No; }
             return eMessageBoxResult.None;

@@ -122,4 +122,26 @@ public class ConnectorDrareNoTests
         Assert.Equal("Not registered", ex.Message);
         plugin.Free(context);
     }
+
+    [Fact]
+    public void AnExportWhoseConnectorIsNotInTheBaseDirectoryEndsWithTheFrameworksError()
+    {
+        typeof(ConnectorDrareNoFactory).ToString();
+        IPSxServiceApi.Project.Current = new IPSxServiceApi.Project();
+        string dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "ipsx-connector-" + Guid.NewGuid().ToString("N"))).FullName;
+        try
+        {
+            var settings = (ConnectorDrareNoSettings)PluginManager.GetFactory("ConnectorDrareNo").CreateSettings();
+            settings.Target = "DrareNo.FTP.dll"; settings.BaseDirectory = dir;   // no connector there
+            Plugin plugin = PluginManager.GetFactory("ConnectorDrareNo").CreateInstance(null);
+            var context = plugin.Begin(settings);
+            context.Stream = new StreamContext();
+            context.Stream.Global.Batch = new Folder { Name = "Batch 1", IndexingType = new IndexingType("Batch"), Fields = new FieldCollection() };
+            context.Stream.Global.Summary.DestinationsCount = 1;
+
+            var ex = Assert.Throws<UserException>(() => plugin.Run(context));   // the batch's start signal fails with the load's error
+            Assert.Equal("The connector " + Path.Combine(dir, "DrareNo.FTP.dll") + " does not exist. (" + (int)DrareNo.Base.ErrorCode.FileNotFound + ")", ex.Message);
+        }
+        finally { Directory.Delete(dir, true); }
+    }
 }

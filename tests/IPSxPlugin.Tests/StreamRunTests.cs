@@ -117,7 +117,7 @@ public class StreamRunTests : IDisposable
         Assert.True(condition.HasError);
 
         var ex = Assert.Throws<UserException>(() => Run(condition));
-        Assert.Equal("InvalidBooleanExpression: Missing '\"' at position 26 of 'Document.Type == \"Invoice'", ex.Message);
+        Assert.Equal("Invalid condition: Missing '\"' at position 26 of 'Document.Type == \"Invoice'", ex.Message);
         Assert.Empty(Directory.GetFiles(_out));
     }
 

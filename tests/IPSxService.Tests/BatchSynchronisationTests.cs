@@ -150,6 +150,27 @@ public class BatchSynchronisationTests : IDisposable
     }
 
     [Fact]
+    public void DownloadedBatchIsNotUpdatedOnTheServerAgainAtTheNextTick()
+    {
+        Guid p;
+        var sync = StartService(out p);
+        var waiting = AddBatch(new ManagedProjectLocalService(User.AutoSyncUser, new ProjectManagerService(_server)), p, "Scan 2", ActivityStatus.Ready, ContentState.ServiceComplete);
+        File.WriteAllText(Path.Combine(_server, "Batches", p.ToString(), waiting.Id + ".stat"), "42;1");   // its completion: size;image count
+        sync.Run();   // the station gets an entry, with the server's completion
+        var client = new ManagedProjectLocalService(User.AutoSyncUser);
+        var requested = client.GetManagedBatch(p, waiting.Id);
+        requested.ContentState = ContentState.Requested;
+        client.SaveManagedBatchState(requested);
+        sync.Run();   // downloaded: station complete, server empty
+        Assert.Equal("complete", State(Local, p, waiting.Id));
+        var signals = Directory.GetFiles(Path.Combine(_server, "Batches", p.ToString()), waiting.Id + ".ac.*");
+
+        sync.Run();   // the station holds the content and the server's completion: nothing to send back
+        Assert.Equal(signals, Directory.GetFiles(Path.Combine(_server, "Batches", p.ToString()), waiting.Id + ".ac.*"));
+        Assert.Equal("empty", State(_server, p, waiting.Id));
+    }
+
+    [Fact]
     public void BatchWithoutImagesFailsToUploadAndIsTakenBackFromTheServer()
     {
         Guid p;

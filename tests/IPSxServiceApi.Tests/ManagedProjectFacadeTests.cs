@@ -135,6 +135,25 @@ public class ManagedProjectFacadeTests : IDisposable
     }
 
     [Fact]
+    public void SavedDesignIsLoadedFromItsCacheAfterTheExport()
+    {
+        // Save marks the definition modified now; the export gives the managed project that date, so the copy is taken.
+        string cached = Path.Combine(ProjectFolder("Orders"), "project.ipsx");
+        var project = new Project { DisplayName = "Orders" };
+        project.SaveAs(cached);
+        ManagedProject created = ManagedProjectServiceFacade.ExportToService(project, null);
+        Assert.True(ManagedProjectServiceFacade.OpenProject(created.Id, "Orders"));
+        File.AppendAllText(cached, "<!-- kept -->");   // a copy from the repository would replace it
+
+        var task = ManagedProjectServiceFacade.LoadProject();
+        task.RunSynchronously();
+
+        Assert.Equal(cached, task.Result.FilePath);
+        Assert.EndsWith("<!-- kept -->", File.ReadAllText(cached));
+        ManagedProjectServiceFacade.EndLoadProject();
+    }
+
+    [Fact]
     public void ProjectLockOfAnotherUserIsRespected()
     {
         ManagedProject created = ManagedProjectServiceFacade.ExportToService(Design("Invoices"), null);
