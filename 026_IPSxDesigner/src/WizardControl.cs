@@ -45,6 +45,7 @@ namespace IPSxDesigner
 
             // Register IWizard singleton
             Core.Wizard = instance;
+            DesignerResources.Merge();
         }
 
         /// <summary>

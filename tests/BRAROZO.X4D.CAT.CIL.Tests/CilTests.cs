@@ -10,6 +10,7 @@ public class CilTests
 	public void Diagnostics_CountHandlesAndReportDisposal()
 	{
 		Assert.True(OutputHub.TotalRam > 0);
+		GC.Collect(); GC.WaitForPendingFinalizers();   // objects other tests left are finalized now, not while counting
 		int before = OutputHub.UnmanagedObjects;
 		Data d = new Data("<Cfg><A>1</A></Cfg>");
 		Assert.Equal(before + 1, OutputHub.UnmanagedObjects);
