@@ -43,19 +43,8 @@ namespace IPSxServiceApi
         {
             get
             {
-                string path;
-                if (null != _manager && Changed(UsersFileName, ref _manager.lastUsersWriteTime, out path))
-                {
-                    var users = new UserCollection(null);
-                    if (Read(path, "User", xml => User.Read(xml, users)))
-                    {
-                        _users.Parent = null;
-                        users.Parent = this;
-                        _users = users;
-                        _users.TakeFootPrintDeep();
-                        foreach (var group in _groups) group.RefreshMembers();
-                    }
-                }
+                if (Reload<UserCollection, User>(ref _users, UsersFileName, "User", () => new UserCollection(null), User.Read))
+                    foreach (var group in _groups) group.RefreshMembers();
                 return _users;
             }
         }
@@ -64,19 +53,8 @@ namespace IPSxServiceApi
         {
             get
             {
-                string path;
-                if (null != _manager && Changed(GroupsFileName, ref _manager.lastGroupsWriteTime, out path))
-                {
-                    var groups = new GroupCollection(null);
-                    if (Read(path, "Group", xml => Group.Read(xml, groups)))
-                    {
-                        _groups.Parent = null;
-                        groups.Parent = this;
-                        _groups = groups;
-                        _groups.TakeFootPrintDeep();
-                        foreach (var group in _groups) group.RefreshMembers();
-                    }
-                }
+                if (Reload<GroupCollection, Group>(ref _groups, GroupsFileName, "Group", () => new GroupCollection(null), Group.Read))
+                    foreach (var group in _groups) group.RefreshMembers();
                 return _groups;
             }
         }
@@ -85,20 +63,29 @@ namespace IPSxServiceApi
         {
             get
             {
-                string path;
-                if (null != _manager && Changed(PermissionsFileName, ref _manager.lastPermissionsWriteTime, out path))
-                {
-                    var permissions = new PermissionCollection(null);
-                    if (Read(path, "Permission", xml => Permission.Read(xml, permissions)))
-                    {
-                        _permissions.Parent = null;
-                        permissions.Parent = this;
-                        _permissions = permissions;
-                        _permissions.TakeFootPrintDeep();
-                    }
-                }
+                Reload<PermissionCollection, Permission>(ref _permissions, PermissionsFileName, "Permission", () => new PermissionCollection(null), Permission.Read);
                 return _permissions;
             }
+        }
+
+        /// <summary>
+        /// Once attached, the list is read again when its file has another write time than the one last seen; the list
+        /// read takes the place of the one held (and its footprint is taken). False when nothing was read.
+        /// </summary>
+        private bool Reload<TList, TItem>(ref TList list, string fileName, string elementName, Func<TList> create, Action<XmlReader, TList> readItem)
+            where TList : AccessControlCollection<TItem> where TItem : HierarchicalData
+        {
+            string path;
+            if (null == _manager || !Changed(fileName, ref LastWriteTime(fileName), out path))
+                return false;
+            var read = create();
+            if (!Read(path, elementName, xml => readItem(xml, read)))
+                return false;
+            list.Parent = null;
+            read.Parent = this;
+            list = read;
+            list.TakeFootPrintDeep();
+            return true;
         }
 
         public void SaveUsers(string repositoryPath)
