@@ -16,28 +16,28 @@ namespace BRAROZO.X4D.PEXParameters.Relations
         public enum Destination { }
     }
 
-    public class OffsetToRegion : IRegionRelation
+    /// <summary>What every relation holds: its source region with its boxes, and its destination.</summary>
+    public abstract class RegionRelation : IRegionRelation
     {
-        public enum Anchor { }
-        public enum Positioning { }
-
         public string SourceName { get; set; }
         public Int32Rect SourceBBox { get; set; }
         public Int32Rect SourceBBoxDesigner { get; set; }
         public string DestinationName { get; set; }
         public IRegionRelation.Destination DestinationType { get; set; }
+    }
+
+    public class OffsetToRegion : RegionRelation
+    {
+        public enum Anchor { }
+        public enum Positioning { }
+
         public Anchor SourceAnchor { get; set; }
         public Anchor DestinationAnchor { get; set; }
         public Positioning RegionPositioning { get; set; }
     }
 
-    public class TextLineSearch : IRegionRelation
+    public class TextLineSearch : RegionRelation
     {
-        public string SourceName { get; set; }
-        public Int32Rect SourceBBox { get; set; }
-        public Int32Rect SourceBBoxDesigner { get; set; }
-        public string DestinationName { get; set; }
-        public IRegionRelation.Destination DestinationType { get; set; }
         public Int32Rect MinimumSize { get; set; }
         public Int32Rect MaximumSize { get; set; }
         public bool Resegmentation { get; set; }
