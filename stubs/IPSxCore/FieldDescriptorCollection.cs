@@ -10,7 +10,7 @@ namespace IPSxCore
         /// <summary>The field of that name (case-insensitive), null if there is none.</summary>
         public FieldDescriptor Find(string name)
         {
-            return this.FirstOrDefault(f => string.Equals(f.Name, name, StringComparison.InvariantCultureIgnoreCase));
+            return Find(name, StringComparison.InvariantCultureIgnoreCase);
         }
 
         /// <summary>"Field" (localized) followed by the first number no field of the collection has.</summary>
