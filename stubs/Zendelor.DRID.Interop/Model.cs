@@ -210,8 +210,10 @@ namespace Zendelor.DRID.Interop
         internal Field(ERegionType type) : base(type) { Alternatives = new Values(); }
         public IValue Value { get; } = new Value();
         public IValues Alternatives { get; private set; }
-        public int Index { get { var row = parent as Row; if (row != null) return row.IndexOfRegion(this); var f = parent as Block; return f == null ? 0 : ((Fields)f.Fields).IndexOf(this); } }
-        public int RowIndex { get { return parent is Row ? ((Row)parent).Index : 0; } }
+        /// <summary>The table row that holds this cell.</summary>
+        private Row OwnRow { get { var t = parent as Table; return t == null ? null : ((Rows)t.Rows).Items.Cast<Row>().FirstOrDefault(r => r.IndexOfRegion(this) >= 0); } }
+        public int Index { get { var row = OwnRow; if (row != null) return row.IndexOfRegion(this); var f = parent as Block; return f == null ? 0 : ((Fields)f.Fields).IndexOf(this); } }
+        public int RowIndex { get { var row = OwnRow; return row != null ? row.Index : 0; } }
         internal override string ValueText { get { return Value.Text; } }
         public int Assign(IField source)
         {
@@ -277,7 +279,8 @@ namespace Zendelor.DRID.Interop
         public ItemExistsFlags ItemExists { get { return new ItemExistsFlags(get_ItemExists); } }
         public IRegion Create(string name, object regionType)
         {
-            if (Find(name) >= 0) throw new ArgumentException("Region exists: " + name);
+            int existing = Find(name);
+            if (existing >= 0) return items[existing]; // an existing name gives that region
             var r = Region.Make((ERegionType)Convert.ToInt32(regionType));
             r.Name = name; r.parent = owner;
             items.Add(r);
@@ -294,7 +297,7 @@ namespace Zendelor.DRID.Interop
 
     internal class Row : Region, IRow
     {
-        internal Row(Table table) : base(ERegionType.riBlock) { parent = table; Regions = new Regions(this); }
+        internal Row(Table table) : base(ERegionType.riBlock) { parent = table; Regions = new Regions(table); } // a cell's parent is the table
         public IRegions Regions { get; private set; }
         public int Index { get { return ((Rows)((Table)parent).Rows).IndexOf(this); } }
         internal int IndexOfRegion(IRegion r) { return ((Regions)Regions).Items.ToList().IndexOf(r); }

@@ -43,7 +43,6 @@ Friend Module BehindTheCheck
                 AccPayGlobals.gRegionMessages = New CRegionMessages
                 AccPayGlobals.Globals.SPAP.FingerprintMapping = New CFingerprintMapping
                 AccPayGlobals.Globals.SPAP.VisitedRegions = New BRAROZO.ALRITO.SPAP.CVisitedRegions
-                AccPayGlobals.gBooster.LoadXConfig()
                 ' and what the first batch start (OnJobEnter_CheckConfigAndAllocate) reads: the project's configuration (XConfig_AP_6)
                 AccPayGlobals.Globals.SPAP.Config = SPAPConfigReader.readSPAPConfig(AccPayGlobals.gBooster, AccPayGlobals.gFieldMapping)
                 AccPayGlobals.gFieldMapping.ConsiderEnabledFields(AccPayGlobals.Globals.SPAP.Config)

@@ -44,4 +44,56 @@ Public Class ConstraintTests
         Assert.Contains("Unknown region", ex.Message)
     End Sub
 
+    <Fact>
+    Public Sub AnEmptyServiceDateIsMarkedByItsConstraint()
+        BehindTheCheck.App()
+        Dim Rid = NewRid(AccPayGlobals.gFieldMapping.ServiceDate, "")
+        Call New ConstraintHandler().FieldConstrain_CheckServiceDate(Rid, New RegionsDictionary(Fields(Rid)))
+        Dim ServiceDate = Rid.Regions(AccPayGlobals.gFieldMapping.ServiceDate).ToField()
+        Assert.Equal(Zendelor.AddIn.DRID.EState.riApprovedByUser, ServiceDate.State)
+        Assert.Equal(Zendelor.AddIn.DRID.EError.riConstraintFailed, ServiceDate.ErrorState)
+    End Sub
+
+    <Fact>
+    Public Sub ACodeThatIsNoSiretCodeMarksBothFieldsWithTheMessage()
+        BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CountrySpecificCode, "12345", M.CreditorCountry, "FR")
+        Assert.Equal(Zendelor.AddIn.EValidatingConstraintReturnValue.vcrvSetInvalid, New ConstraintHandler().FieldConstrain_CheckCountrySpecificCode(Rid, New RegionsDictionary(Fields(Rid))))
+        Assert.Contains("SIRET", Rid.Regions(M.CountrySpecificCode).ToField().ConstraintMessage)
+        Assert.Contains("SIRET", Rid.Regions(M.CreditorCountry).ToField().ConstraintMessage)
+    End Sub
+
+    <Fact>
+    Public Sub AGrossAmountOfNetPlusVatIsRight()
+        BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        ' net 100 + 5 extra charge, 19 % VAT
+        Dim Rid = NewRid(M.ValueOfGoods, "100.00", M.Discount, "", M.ExtraCharges1, "5.00", M.ExtraCharges2, "", M.ExtraCharges3, "",
+                         M.TaxAmount1, "19.95", M.TaxAmount2, "", M.TaxAmount3, "", M.TaxAmount4, "", M.GrossAmount, "124.95")
+        Dim Gross = Rid.Regions(M.GrossAmount).ToField()
+        Assert.Equal(Zendelor.AddIn.EValidatingConstraintReturnValue.ValidationOK, New ConstraintHandler().FieldConstrain_GrossAmountValueOfGoodsExtraCharges(Rid, New RegionsDictionary(Fields(Rid))))
+        Assert.Equal(Zendelor.AddIn.DRID.EState.riValidated, Gross.State)
+    End Sub
+
+    <Fact>
+    Public Sub PositionNumbersCountTheRowsAndTakeTheirSheet()
+        BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid()
+        Dim Positions = Rid.Regions.Create(M.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.riTable).ToTable()
+        Positions.Columns.Create(M.PosNumber, Zendelor.AddIn.DRID.ERegionType.riField)
+        Positions.Rows.Create(-1)
+        Dim Second = Positions.Rows.Create(-1)
+        Second.BoundingBox.SetCoordinates(10, 200, 500, 220)
+        Second.SetSheetRef(1, Zendelor.AddIn.DRID.ESheetSide.riFrontSide)
+        ' the engine hands a column over as the array of its cells
+        Dim Dict As New Zendelor.AddIn.FieldDictionary
+        Dict.Add(M.PosNumber, New Zendelor.AddIn.DRID.Field() {Positions.Rows(0).Regions(M.PosNumber).ToField(), Second.Regions(M.PosNumber).ToField()})
+        Call New ConstraintHandler().FieldConstrain_SetPosNumber(Rid, New RegionsDictionary(Dict))
+        Assert.Equal("1", Positions.Rows(0).Regions(M.PosNumber).ToField().Value.Text)
+        Assert.Equal("2", Second.Regions(M.PosNumber).ToField().Value.Text)
+        Assert.Equal(1, Second.Regions(M.PosNumber).ToField().SheetIndex)
+    End Sub
+
 End Class

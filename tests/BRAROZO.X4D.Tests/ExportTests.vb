@@ -16,4 +16,16 @@ Public Class ExportTests
         Assert.Equal("4711", ResultOut.Regions(M.CreditorId).ToField().Value.Text)
     End Sub
 
+    <Fact>
+    Public Sub AnOutputResultThatHoldsTheFieldAlreadyGetsItsValue()
+        BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim ResultIn = NewRid(M.InvoiceNumber, "2024-18", M.CreditorId, "4712")
+        ' the export definition's result already holds the creditor field
+        Dim ResultOut = NewRid(M.CreditorId, "")
+        AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
+        Assert.True(New DocumentHandler().OnExport_Invoices(Nothing, ResultIn, ResultOut))
+        Assert.Equal("4712", ResultOut.Regions(M.CreditorId).ToField().Value.Text)
+    End Sub
+
 End Class

@@ -48,11 +48,11 @@ Public Class ScreenTests
         Dim Rid = NewRid("InvoiceNumber", "RE-2024-0815")
         Dim Seen As String = Nothing
         WhenShown(Of FrmRegExp)(Sub(F)
-                                    Seen = F.Text
+                                    Seen = F.Content
                                     F.Close()
                                 End Sub)
         Assert.NotNull(AccPayGlobals.gBooster.ShowREDialog(Rid, Rid.Regions("InvoiceNumber").ToField(), Nothing))
-        Assert.NotNull(Seen)
+        Assert.Equal("RE-2024-0815", Seen)
     End Sub
 
     <Fact>

@@ -33,10 +33,10 @@ namespace Zendelor.AddIn.DRID
 		// 035's spellings
 		eeNone = riNoError,
         EErrorNone = riNoError, EError_None = riNoError, ERROR_NONE = riNoError, NO_ERROR = riNoError, NoError = riNoError, None = riNoError, _None = riNoError, core_ok = riNoError, eE_None = riNoError, eNoError = riNoError, rErrNone = riNoError, ER_READ = riNoError,
-        EmptyValue = riIsEmpty, MissingValue = riIsEmpty, MandatoryFieldNotChecked = riUserMustApprove, TDoc = riUserMustApprove,
+        EmptyValue = riConstraintFailed, MissingValue = riConstraintFailed, MandatoryFieldNotChecked = riUserMustApprove, TDoc = riUserMustApprove,
         EError_MultipleResults = riDBLookupFailed, UnknownID = riDBLookupFailed,
         WrongValue = riScriptFailed, EErrorSpecial = riScriptFailed, eePostProcessingError = riScriptFailed,
         constraint_failed = riConstraintFailed, eeConstraintError = riConstraintFailed,
-        eeOCRError = riExtractionError, eePreProcessingError = riExtractionError, erfValueIsWrongSyntax = riFormatFailed,
+        eeOCRError = riExtractionError, eePreProcessingError = riExtractionError, erfValueIsWrongSyntax = riConstraintFailed,
 	}
 }

@@ -60,6 +60,7 @@ Namespace SPAP
 #Region "Configuration values"
 
         Private Function Rows() As CXConfigDGraph
+            If m_XConfig.XConfig Is Nothing Then LoadXConfig()
             Return m_XConfig.XConfig
         End Function
 
@@ -525,6 +526,7 @@ Namespace SPAP
                 Dialog.Result = Result
                 Dialog.CurrentRegion = Fld
                 If Values IsNot Nothing Then Dialog.Values = Values
+                If Fld IsNot Nothing Then Dialog.Content = Fld.Value.Text
                 Dialog.ShowDialog()
                 Return Dialog.Values
             End Using

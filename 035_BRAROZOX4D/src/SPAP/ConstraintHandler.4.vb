@@ -329,8 +329,7 @@ Partial Friend Class ConstraintHandler
     End Function
 
     ''' <summary>
-    ''' Compares GrossAmount with goods value − discount + extra charges. No tax is added to the
-    ''' check sum.
+    ''' Compares GrossAmount with goods value − discount + extra charges + the four tax amounts.
     ''' </summary>
     Friend Function FieldConstrain_GrossAmountValueOfGoodsExtraCharges(ByVal Result As Zendelor.AddIn.DRID.RID, ByVal Regions As RegionsDictionary) As Zendelor.AddIn.EValidatingConstraintReturnValue
         If Not AccPayGlobals.Globals.SPAP.Config.EnabledFields.ValueOfGoods.isEnabled Or Not AccPayGlobals.Globals.SPAP.Config.EnabledFields.GrossAmount.isEnabled Then Return Zendelor.AddIn.EValidatingConstraintReturnValue.EValidatingConstraintReturnValueOK
@@ -341,7 +340,7 @@ Partial Friend Class ConstraintHandler
 
         Dim lFunctionMessage As String = ""
 
-        Const ECARGE_FIELDS = 6
+        Const ECARGE_FIELDS = 10
         Dim lRegions(ECARGE_FIELDS - 1) As Zendelor.AddIn.DRID.Field
         Dim lValues() As BRAROZO.X4D.SPAP.Utils.DataWrapper(Of Decimal)
 
@@ -351,9 +350,10 @@ Partial Friend Class ConstraintHandler
         Dim ValueOfGoods As New Utils.DataWrapper(Of Decimal)
         Dim Discount As New Utils.DataWrapper(Of Decimal)
         Dim GrossAmount As New Utils.DataWrapper(Of Decimal)
+        Dim TaxAmount1 As New Utils.DataWrapper(Of Decimal), TaxAmount2 As New Utils.DataWrapper(Of Decimal), TaxAmount3 As New Utils.DataWrapper(Of Decimal), TaxAmount4 As New Utils.DataWrapper(Of Decimal)
 
-        Dim lFields As String() = New String() {AccPayGlobals.gFieldMapping.ExtraCharges1, AccPayGlobals.gFieldMapping.ExtraCharges2, AccPayGlobals.gFieldMapping.ExtraCharges3, AccPayGlobals.gFieldMapping.ValueOfGoods, AccPayGlobals.gFieldMapping.Discount, AccPayGlobals.gFieldMapping.GrossAmount}
-        lValues = {ExtraCharges1, ExtraCharges2, ExtraCharges3, ValueOfGoods, Discount, GrossAmount}
+        Dim lFields As String() = New String() {AccPayGlobals.gFieldMapping.ExtraCharges1, AccPayGlobals.gFieldMapping.ExtraCharges2, AccPayGlobals.gFieldMapping.ExtraCharges3, AccPayGlobals.gFieldMapping.ValueOfGoods, AccPayGlobals.gFieldMapping.Discount, AccPayGlobals.gFieldMapping.GrossAmount, AccPayGlobals.gFieldMapping.TaxAmount1, AccPayGlobals.gFieldMapping.TaxAmount2, AccPayGlobals.gFieldMapping.TaxAmount3, AccPayGlobals.gFieldMapping.TaxAmount4}
+        lValues = {ExtraCharges1, ExtraCharges2, ExtraCharges3, ValueOfGoods, Discount, GrossAmount, TaxAmount1, TaxAmount2, TaxAmount3, TaxAmount4}
 
         Dim lCancelConstraint As Boolean = False
 
@@ -377,15 +377,15 @@ Partial Friend Class ConstraintHandler
         Dim lValueOfGoods As Decimal
         lValueOfGoods = Math.Round(ValueOfGoods.Value - Discount.Value + ExtraCharges1.Value + ExtraCharges2.Value + ExtraCharges3.Value, 2)
 
-        'Prüfsumme = Warenwert - Abzug + NK
+        'Prüfsumme = Warenwert - Abzug + NK + MwSt
         Dim lCheckSum As Decimal
         Dim lDifference As Decimal
 
-        lCheckSum = lValueOfGoods
+        lCheckSum = lValueOfGoods + TaxAmount1.Value + TaxAmount2.Value + TaxAmount3.Value + TaxAmount4.Value
 
         lDifference = Math.Abs(Math.Round(GrossAmount.Value - lCheckSum, 2))
         If lDifference > AccPayGlobals.Globals.SPAP.Config.gl_AllowedTolerance Then
-            Dim lMessage As CLanguageTransformer = AccPayGlobals.gBooster.GetErrorPattern(33, "Netto weicht von Warenwert + NK ab: |1~A", AccPayGlobals.CoreApplication.Utilities.AmountFromVariant(lDifference))
+            Dim lMessage As CLanguageTransformer = AccPayGlobals.gBooster.GetErrorPattern(37, "Brutto weicht von Netto + Mwst ab: |1~A", AccPayGlobals.CoreApplication.Utilities.AmountFromVariant(lDifference))
             AccPayGlobals.gRegionMessages.Regions_State_Set(lRegions, Zendelor.AddIn.DRID.EState.EStateWrong, Zendelor.AddIn.DRID.EError.EErrorSpecial, lMessage)
             ' Unlike the net check, a mismatch here also returns Wrong.
             Return Zendelor.AddIn.EValidatingConstraintReturnValue.EValidatingConstraintReturnValueWrong
