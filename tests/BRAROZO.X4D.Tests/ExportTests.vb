@@ -28,4 +28,30 @@ Public Class ExportTests
         Assert.Equal("4712", ResultOut.Regions(M.CreditorId).ToField().Value.Text)
     End Sub
 
+    <Fact>
+    Public Sub TheSapFormLocksADocumentWithoutLockIndicator()
+        Dim App = BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        ' the invoice's result with every field the mapping names, but no lock indicator
+        Dim Names As New List(Of String)
+        For Each P In GetType(CFieldMapping_AccPay).GetProperties().Where(Function(x) x.PropertyType Is GetType(String) AndAlso x.CanRead AndAlso x.GetIndexParameters().Length = 0)
+            Dim Name = CStr(P.GetValue(M))
+            If Name <> M.LockIndicator AndAlso Name <> M.TableOfPositionData Then Names.AddRange({Name, ""})
+        Next
+        Dim ResultIn = NewRid(Names.ToArray())
+        ResultIn.Regions.Create(M.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.riTable)
+        Dim ResultOut = NewRid()
+        Dim Top = App.CreateSuperDoc()
+        Top.CreateChild().CreateChild()
+        Dim Job = Host.LoadJob("Server", Top)
+        AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = True
+        Try
+            Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
+            Assert.Equal("W", ResultOut.Regions("DOCLOCK").ToField().Value.Text)
+        Finally
+            AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
 End Class

@@ -25,8 +25,8 @@ Partial Friend Class DocumentHandler
         ' Generic Fields first
         ResultOut.Name = ResultIn.Name
 
-        Dim locFld As Field = ResultIn.Regions(gFieldMapping.LockIndicator).ToField
-        ' A blank lock flag becomes "J" before DOCLOCK is copied, because the SAPBool format
+        Dim locFld As Field = ResultIn.Regions.Create(gFieldMapping.LockIndicator, Zendelor.AddIn.DRID.ERegionType.rtField).ToField
+        ' A blank or missing lock flag becomes "J" before DOCLOCK is copied, because the SAPBool format
         ' raises an error on anything but J or N. This writes into ResultIn itself, not only into
         ' the export.
         If Len(Trim(locFld.Value.Text)) = 0 Then locFld.Value.Text = "J"
