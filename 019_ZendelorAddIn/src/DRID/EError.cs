@@ -33,8 +33,8 @@ namespace Zendelor.AddIn.DRID
 		// 035's spellings
 		eeNone = riNoError,
         EErrorNone = riNoError, EError_None = riNoError, ERROR_NONE = riNoError, NO_ERROR = riNoError, NoError = riNoError, None = riNoError, _None = riNoError, core_ok = riNoError, eE_None = riNoError, eNoError = riNoError, rErrNone = riNoError, ER_READ = riNoError,
-        EmptyValue = riConstraintFailed, MissingValue = riConstraintFailed, MandatoryFieldNotChecked = riUserMustApprove, TDoc = riUserMustApprove,
-        EError_MultipleResults = riDBLookupFailed, UnknownID = riDBLookupFailed,
+        EmptyValue = riConstraintFailed, MissingValue = riConstraintFailed, MandatoryFieldNotChecked = riConstraintFailed, TDoc = riConstraintFailed,
+        EError_MultipleResults = riConstraintFailed, UnknownID = riConstraintFailed,
         WrongValue = riScriptFailed, EErrorSpecial = riScriptFailed, eePostProcessingError = riScriptFailed,
         constraint_failed = riConstraintFailed, eeConstraintError = riConstraintFailed,
         eeOCRError = riExtractionError, eePreProcessingError = riExtractionError, erfValueIsWrongSyntax = riConstraintFailed,
