@@ -2,7 +2,9 @@ using System;
 using System.Drawing;
 using System.Drawing.Drawing2D;
 using System.Drawing.Imaging;
+using System.IO;
 using System.Runtime.InteropServices;
+using BitMiracle.LibTiff.Classic;
 
 namespace XExportExtension
 {
@@ -40,6 +42,33 @@ namespace XExportExtension
         internal static Bitmap BinaryToGray(Bitmap img)
         {
             return Gray(img, (r, g, b) => (r + g + b) / 3);
+        }
+
+        /// <summary>
+        /// Page <paramref name="page"/> of a TIFF whose page is 1-bit, as a 1-bit bitmap with the resolution of
+        /// <paramref name="frame"/> (that page as System.Drawing loaded it, with 24 bits under Mono), read by the
+        /// TIFF library; null for any other image or page.
+        /// </summary>
+        internal static Bitmap Bilevel(byte[] buf, int page, Bitmap frame)
+        {
+            using (Tiff t = Tiff.ClientOpen("page", "r", new MemoryStream(buf), new TiffStream()))
+            {
+                if (t == null || !t.SetDirectory((short)page) || t.GetFieldDefaulted(TiffTag.BITSPERSAMPLE)[0].ToInt() != 1 || t.GetFieldDefaulted(TiffTag.SAMPLESPERPIXEL)[0].ToInt() != 1) return null;
+                bool minIsWhite = (Photometric)t.GetFieldDefaulted(TiffTag.PHOTOMETRIC)[0].ToInt() == Photometric.MINISWHITE;
+                int w = t.GetField(TiffTag.IMAGEWIDTH)[0].ToInt(), h = t.GetField(TiffTag.IMAGELENGTH)[0].ToInt();
+                Bitmap dst = new Bitmap(w, h, PixelFormat.Format1bppIndexed);
+                dst.SetResolution(Dpi(frame.HorizontalResolution), Dpi(frame.VerticalResolution));
+                BitmapData d = dst.LockBits(new Rectangle(0, 0, w, h), ImageLockMode.WriteOnly, PixelFormat.Format1bppIndexed);
+                byte[] line = new byte[Math.Max(t.ScanlineSize(), d.Stride)];
+                for (int y = 0; y < h; y++)
+                {
+                    t.ReadScanline(line, y);
+                    if (minIsWhite) for (int i = 0; i < line.Length; i++) line[i] = (byte)~line[i];   // index 0 of the bitmap is black
+                    Marshal.Copy(line, 0, d.Scan0 + y * d.Stride, d.Stride);
+                }
+                dst.UnlockBits(d);
+                return dst;
+            }
         }
 
         internal static float Dpi(float dpi)

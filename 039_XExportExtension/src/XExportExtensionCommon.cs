@@ -194,14 +194,14 @@ namespace XExportExtension
                 {
                     return;
                 }
-                if (Controller.CurrentJob != null)
-                {
-                    lastbatchid = Controller.CurrentJob.SuperDoc.Id;
-                }
                 if ((!(Licensing.GetLicenseParameterValue(LicString, Controller) == "1"))
                     && (!((LicString.EndsWith("PDF")) && (Licensing.GetLicenseParameterValue("PDFExport", Controller) == "1"))))
                 {
                     throw new ApplicationException(String.Format("{0} not licensed", LicString));
+                }
+                if (Controller.CurrentJob != null)
+                {
+                    lastbatchid = Controller.CurrentJob.SuperDoc.Id;
                 }
             }
             catch
@@ -438,6 +438,8 @@ namespace XExportExtension
             try
             {
                 bm = new Bitmap(ms);
+                Bitmap bilevel = bm.RawFormat.Equals(ImageFormat.Tiff) && bm.GetFrameCount(FrameDimension.Page) == 1 ? Image.Bilevel(buf, 0, bm) : null;
+                if (bilevel != null) { bm.Dispose(); bm = bilevel; }
                 return true;
             }
             catch

@@ -1063,12 +1063,11 @@ namespace XExportExtension
                 if ((frames = srcImg.GetFrameCount(FrameDimension.Page)) > 1)
                 {
                     Bitmap frameBmp = null;
-                    string tempfile = XCommon.GetTempFile();
                     int frameIndex = -1;
                     while (++frameIndex < frames)
                     {
                         srcImg.SelectActiveFrame(FrameDimension.Page,frameIndex);
-                        frameBmp = (Bitmap)srcImg.Clone();
+                        frameBmp = XExportExtension.Image.Bilevel(TiffBuffer, frameIndex, srcImg) ?? srcImg.Clone(new Rectangle(0, 0, srcImg.Width, srcImg.Height), srcImg.PixelFormat);
 
                         // The need for conversion is judged from the active frame of srcImg, not
                         // from the clone.
@@ -1098,11 +1097,8 @@ namespace XExportExtension
                                 break;
                         }
 
-                        // write temp
-                        frameBmp.Save(tempfile,ImageFormat.Tiff);
-
                         // add
-                        Bitmap image = new Bitmap(tempfile);
+                        Bitmap image = frameBmp;
                         try 
                         {
                             DoAdd(image);

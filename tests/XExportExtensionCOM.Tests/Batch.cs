@@ -17,7 +17,7 @@ internal static class Batch
         using (RegistryKey k = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Export\" + name))
         {
             k.SetValue("Connector", "ConnectorFS.Connector");
-            using (RegistryKey cp = k.CreateSubKey("ConnectorProfile")) cp.SetValue("Root", root);
+            using (RegistryKey cp = k.CreateSubKey("ConnectorProfile")) { cp.SetValue("Root", root); cp.SetValue("Queue", "QExport"); }
         }
         Controller c = new ControllerClass();
         c.Attach(@"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Export\" + name);
@@ -42,6 +42,37 @@ internal static class Batch
             }
         }
         return doc;
+    }
+
+    /// <summary>A TIFF file of pages of the given widths (200 high), each at its resolution and bits per sample (1 or 8 for RGB).</summary>
+    public static string TiffFile(string file, params (int width, float dpi, int bits)[] pages)
+    {
+        Directory.CreateDirectory(Path.GetDirectoryName(file));
+        using (Tiff t = Tiff.Open(file, "w"))
+            foreach (var p in pages)
+            {
+                t.SetField(TiffTag.IMAGEWIDTH, p.width); t.SetField(TiffTag.IMAGELENGTH, 200);
+                t.SetField(TiffTag.BITSPERSAMPLE, p.bits); t.SetField(TiffTag.SAMPLESPERPIXEL, p.bits == 1 ? 1 : 3);
+                t.SetField(TiffTag.PHOTOMETRIC, p.bits == 1 ? Photometric.MINISWHITE : Photometric.RGB);
+                t.SetField(TiffTag.COMPRESSION, p.bits == 1 ? Compression.CCITTFAX4 : Compression.LZW);
+                t.SetField(TiffTag.XRESOLUTION, p.dpi); t.SetField(TiffTag.YRESOLUTION, p.dpi); t.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH);
+                t.SetField(TiffTag.ROWSPERSTRIP, 200); t.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG); t.SetField(TiffTag.SUBFILETYPE, FileType.PAGE);
+                byte[] buf = new byte[(p.bits == 1 ? (p.width + 7) / 8 : p.width * 3) * 200];
+                t.WriteEncodedStrip(0, buf, buf.Length);
+                t.WriteDirectory();
+            }
+        return file;
+    }
+
+    /// <summary>A tag's value on each page of a TIFF file.</summary>
+    public static int[] Tag(string file, TiffTag tag)
+    {
+        using (Tiff t = Tiff.Open(file, "r"))
+        {
+            var v = new int[t.NumberOfDirectories()];
+            for (short i = 0; i < v.Length; i++) { t.SetDirectory(i); v[i] = t.GetField(tag)[0].ToInt(); }
+            return v;
+        }
     }
 
     /// <summary>The page widths of a TIFF file.</summary>

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using BitMiracle.LibTiff.Classic;
 using Microsoft.VisualBasic;
 using Xunit;
 using Zendelor.DCore.Interop;
@@ -49,6 +50,48 @@ public class WriterTests : IDisposable
         dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
         Exception e = Assert.ThrowsAny<Exception>(() => { w.AddPage(Path.Combine(dir, "out.tif"), Batch.Document(300)); });
         Assert.Contains("Not a Page superdoc", e.Message);
+    }
+
+    [Fact]
+    public void ImgWriter_writes_a_1_bit_page_as_g4()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.Compression = XExportExtension.ECompressionType.G4;
+        w.AddTiffPage(file, File.ReadAllBytes(Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 200f, 1))));
+        w.Close();
+        Assert.Equal(new[] { (int)Compression.CCITTFAX4 }, Batch.Tag(file, TiffTag.COMPRESSION));
+    }
+
+    [Fact]
+    public void ImgWriter_adds_every_page_of_a_multipage_image()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8), (400, 200f, 8)));
+        w.Close();
+        Assert.Equal(new[] { 300, 400 }, Batch.Widths(file));
+    }
+
+    [Fact]
+    public void ImgWriter_adds_the_pages_of_a_multipage_image_as_binary()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.AddImageEx(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8), (400, 200f, 8)), XExportExtension.EImageType.Binary);
+        w.Close();
+        Assert.Equal(new[] { 1, 1 }, Batch.Tag(file, TiffTag.BITSPERSAMPLE));
+    }
+
+    [Fact]
+    public void Pdf_writer_is_refused_with_a_job_of_the_batch_loaded()
+    {
+        Controller ctr = Batch.Connect(Path.Combine(dir, "store"));
+        Assert.True(ctr.SendJob("QExport", Batch.Document(300), 0) && ctr.GetJob());
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XPdfWriter");
+        w.Initialize(ctr);
+        Exception e = Assert.ThrowsAny<Exception>(() => { w.AddPages(Path.Combine(dir, "out.pdf"), ctr.CurrentJob.SuperDoc); });
+        Assert.Equal("XExportPDF not licensed", e.Message);
     }
 
     [Theory]
