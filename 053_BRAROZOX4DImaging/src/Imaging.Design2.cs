@@ -44,6 +44,8 @@ namespace BRAROZO.X4D.Imaging
             if (!IsNullOrEmpty(bin)) Set(ImagingHelpers.RasterOf(bin.GetNative()).Clone());
         }
 
+        internal Image(Raster r) : this() { Set(r); }
+
         /// <summary>A copy scaled by the factors (nearest neighbour); the resolution scales with it.</summary>
         public Image GetScaledImage(double factorX, double factorY, ScaleType scaleType)
         {
@@ -73,17 +75,8 @@ namespace BRAROZO.X4D.Imaging
             {
                 int pages = bmp.GetFrameCount(FrameDimension.Page);
                 if (pages <= 1) { var one = new Image(); one.ReadFromFile(filePath, FileFormat.Any); Items.Add(one); return; }
-                for (int i = 0; i < pages; i++)
-                {
-                    bmp.SelectActiveFrame(FrameDimension.Page, i);
-                    using (var ms = new MemoryStream())
-                    {
-                        bmp.Save(ms, ImageFormat.Tiff);
-                        var page = new Image();
-                        page.ReadFromBuffer(new CharBuffer(ms.ToArray()));
-                        Items.Add(page);
-                    }
-                }
+                byte[] data = File.ReadAllBytes(filePath);
+                for (int i = 0; i < pages; i++) Items.Add(new Image(Store.ReadTiff(data, (short)i)));
             }
         }
     }

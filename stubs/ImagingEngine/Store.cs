@@ -127,10 +127,11 @@ namespace ImagingEngine
             }
         }
 
-        public static Raster ReadTiff(byte[] data)
+        public static Raster ReadTiff(byte[] data, short page = 0)
         {
             using (Tiff t = Open(data))
             {
+                if (!t.SetDirectory(page)) throw new ArgumentOutOfRangeException(nameof(page));
                 int w = t.GetField(TiffTag.IMAGEWIDTH)[0].ToInt();
                 int h = t.GetField(TiffTag.IMAGELENGTH)[0].ToInt();
                 int bps = t.GetFieldDefaulted(TiffTag.BITSPERSAMPLE)[0].ToInt();

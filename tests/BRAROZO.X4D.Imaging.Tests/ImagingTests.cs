@@ -1,5 +1,6 @@
 using System.IO;
 using System.Windows;
+using BitMiracle.LibTiff.Classic;
 using BRAROZO.X4D.Imaging;
 using Xunit;
 
@@ -52,6 +53,30 @@ public class ImagingTests
                 Assert.Equal(0, bits[31]);
                 Assert.Equal(255, bits[35]);
             }
+        }
+        finally { File.Delete(path); }
+    }
+
+    [Fact]
+    public void Images_reads_page_2_of_a_tiff_of_two_resolutions()
+    {
+        string path = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName() + ".tif");
+        try
+        {
+            using (Tiff t = Tiff.Open(path, "w"))
+                foreach (int dpi in new[] { 200, 300 })
+                {
+                    t.SetField(TiffTag.IMAGEWIDTH, dpi / 5); t.SetField(TiffTag.IMAGELENGTH, 20); t.SetField(TiffTag.BITSPERSAMPLE, 1);
+                    t.SetField(TiffTag.PHOTOMETRIC, Photometric.MINISWHITE); t.SetField(TiffTag.XRESOLUTION, dpi); t.SetField(TiffTag.YRESOLUTION, dpi);
+                    t.SetField(TiffTag.ROWSPERSTRIP, 20); t.SetField(TiffTag.SUBFILETYPE, FileType.PAGE);
+                    t.WriteEncodedStrip(0, new byte[(dpi / 5 + 7) / 8 * 20], (dpi / 5 + 7) / 8 * 20);
+                    t.WriteDirectory();
+                }
+            var images = new Images();
+            images.ReadFromFile(path);
+            Assert.Equal(2, images.Items.Count);
+            Assert.Equal(300, images.Items[1].XResolution);
+            Assert.Equal(60, images.Items[1].Width);
         }
         finally { File.Delete(path); }
     }
