@@ -115,6 +115,16 @@ public class UiTests
         }
     }
 
+    [Fact]
+    public void TargetClassMenuLeavesItsItemsToTheFinalizer()
+    {
+        var menuItem = new ToolStripMenuItem("Move to");
+        var mgr = new TargetClassCtxMenuMgr(menuItem, "doc-17", 3);
+        mgr.SetStaticList(new[] { "1", "2" }, new[] { "Invoice", "Letter" });
+        typeof(TargetClassCtxMenuMgr).GetMethod("Dispose", BindingFlags.NonPublic | BindingFlags.Instance).Invoke(mgr, new object[] { false });
+        Assert.Contains(menuItem.DropDownItems.Cast<ToolStripItem>(), i => i.Text == "Invoice");
+    }
+
     // job 11: a click in the list of an inactive group activates the group and then reports the item
     [Fact]
     public void ListContainerActivatesItsGroupAndReportsTheItem()

@@ -57,12 +57,12 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.MruStrip
         }
 
         /// <summary>
-        /// Groups are released before the base service is disposed. _disposed keeps repeated calls
-        /// from disposing them twice.
+        /// Groups are released before the base service is disposed, by Dispose() only (the finalizer
+        /// touches no tool-strip item). _disposed keeps repeated calls from disposing them twice.
         /// </summary>
         protected override void Dispose(bool disposing)
         {
-            if (!_disposed)
+            if (!_disposed && disposing)
             {
                 if (_flatGroup != null)
                 {
