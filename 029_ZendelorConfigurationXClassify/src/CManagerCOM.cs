@@ -369,9 +369,9 @@ namespace Zendelor.Configuration.XClassify
         ReadOnlyCollection<string> list = _manager.GetProjectList();
         foreach (string p in list)
         {
-          // project is a part of group if it's name starts with group's name
+          // project is a part of group if it's the group's name or starts with it and "#"
           // (short version, because projects in groups contain all root's attributes in name)
-          if (!p.StartsWith(objectPath))
+          if (p != objectPath && !p.StartsWith(objectPath + "#"))
           {
             continue;
           }
@@ -413,9 +413,9 @@ namespace Zendelor.Configuration.XClassify
         ReadOnlyCollection<string> list = _manager.GetProjectList();
         foreach (string p in list)
         {
-          // project is a part of group if it's name starts with group's name
+          // project is a part of group if it's the group's name or starts with it and "#"
           // (short version, because projects in groups contain all root's attributes in name)
-          if (!p.StartsWith(objectPath))
+          if (p != objectPath && !p.StartsWith(objectPath + "#"))
           {
             continue;
           }

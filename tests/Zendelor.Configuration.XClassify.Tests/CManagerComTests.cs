@@ -44,6 +44,18 @@ public class CManagerComTests : IDisposable
     }
 
     [Fact]
+    public void StoringAGroupLeavesAGroupWhoseNameItBegins()
+    {
+        string a = Path.Combine(_root, "a.txt");
+        File.WriteAllText(a, "a");
+        IStorageManagerCOM com = OpenWom();
+        com.UploadFileGroup("forms_old", new object[] { "a.txt" }, new object[] { a });
+        com.UploadFileGroup("forms", new object[] { "a.txt" }, new object[] { a });
+        Assert.Equal(new object[] { "a.txt" }, (object[])com.GetFileGroupList("forms_old"));
+        ((IDisposable)com).Dispose();
+    }
+
+    [Fact]
     public void UploadWithAMissingFileFailsAndDropsTheOldGroup()
     {
         string a = Path.Combine(_root, "a.txt");
