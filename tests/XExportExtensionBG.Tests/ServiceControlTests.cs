@@ -4,6 +4,7 @@ using System.Diagnostics;
 using System.IO;
 using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Ipc;
+using BitMiracle.LibTiff.Classic;
 using Microsoft.VisualBasic;
 using XExportExtension;
 using Xunit;
@@ -27,6 +28,23 @@ public class ServiceControlTests : IDisposable
         w.Close();
         ((IDisposable)w).Dispose();
         Assert.Equal(new[] { 300, 400 }, Batch.Widths(file));
+    }
+
+    [Fact]
+    public void A_second_writer_of_the_host_starts_with_its_own_settings()
+    {
+        var ctr = Batch.Connect(Path.Combine(dir, "store"));
+        foreach (string name in new[] { "zip", "default" })
+        {
+            dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XImgWriter");
+            w.InitializeOutOfProcess(ctr);
+            if (name == "zip") w.Compression = ECompressionType.ZIP;
+            w.AddPages(Path.Combine(dir, name + ".tif"), Batch.Document(300));
+            w.Close();
+            ((IDisposable)w).Dispose();
+        }
+        Assert.Equal(new[] { (int)Compression.DEFLATE }, Batch.Tag(Path.Combine(dir, "zip.tif"), TiffTag.COMPRESSION));
+        Assert.Equal(new[] { (int)Compression.LZW }, Batch.Tag(Path.Combine(dir, "default.tif"), TiffTag.COMPRESSION));
     }
 
     [Fact]

@@ -9,7 +9,7 @@ namespace XExportExtensionBG
 {
     /// <summary>
     /// The out-of-process server: <c>XExportExtensionBG.exe &lt;IID&gt; &lt;name&gt;</c> serves one ServiceControl as
-    /// <c>ipc://&lt;name&gt;Channel&lt;IID&gt;/&lt;name&gt;Control&lt;IID&gt;</c> until the host asks it to exit or goes away.
+    /// <c>ipc://&lt;name&gt;Channel&lt;IID&gt;/&lt;name&gt;Control&lt;IID&gt;</c> (one a writer) until the host asks it to exit or goes away.
     /// </summary>
     static class Mainservice
     {
@@ -23,8 +23,26 @@ namespace XExportExtensionBG
             props["name"] = name + "Channel" + iid;
             var provider = new BinaryServerFormatterSinkProvider { TypeFilterLevel = TypeFilterLevel.Full };
             ChannelServices.RegisterChannel(new IpcChannel(props, new BinaryClientFormatterSinkProvider(), provider), false);
-            RemotingServices.Marshal(new ServiceControl(), name + "Control" + iid);
+            RemotingServices.Marshal(new WriterControl { Uri = name + "Control" + iid }, name + "Control" + iid);
             Processend.WaitOne();
+        }
+    }
+
+    /// <summary>
+    /// Each writer starts a server (039's NewRemoteClass), but the first server of a host's instance keeps the channel
+    /// and serves the later writers: a writer's start (SetServerPID) gets a control of its own, with the writer's
+    /// defaults, in place of the earlier writer's.
+    /// </summary>
+    class WriterControl : ServiceControl, XExportExtension.IXExportInterface
+    {
+        internal string Uri;
+
+        void XExportExtension.IXExportInterface.SetServerPID(int pid)
+        {
+            RemotingServices.Disconnect(this);
+            var next = new WriterControl { Uri = Uri };
+            RemotingServices.Marshal(next, Uri);
+            next.SetServerPID(pid);
         }
     }
 }
