@@ -31,6 +31,18 @@ public class ServiceControlTests : IDisposable
     }
 
     [Fact]
+    public void ImgWriter_out_of_process_adds_every_page_of_a_multipage_image()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XImgWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8), (400, 200f, 1)));
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { 300, 400 }, Batch.Widths(file));
+    }
+
+    [Fact]
     public void A_second_writer_of_the_host_starts_with_its_own_settings()
     {
         var ctr = Batch.Connect(Path.Combine(dir, "store"));

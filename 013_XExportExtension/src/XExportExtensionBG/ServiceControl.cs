@@ -1314,14 +1314,13 @@ namespace XExportExtensionBG {
                 }
 
                 if ((frmcount = imgsrc.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)) > 1) {
-                    //multipage detected do copy one page to a new temp file for 
+                    //multipage detected do copy one page at a time for 
                     //further processing
                     System.Drawing.Bitmap tmpimg = null;
-                    string tmpfile = XCommon.GetTempFile();
                     int i = -1;
                     while (++i < frmcount) {
                         imgsrc.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, i);
-                        tmpimg = (System.Drawing.Bitmap)imgsrc.Clone();
+                        tmpimg = XExportExtension.Image.Bilevel(OriImage, i, imgsrc) ?? imgsrc.Clone(new System.Drawing.Rectangle(0, 0, imgsrc.Width, imgsrc.Height), imgsrc.PixelFormat);
                         switch (imgtype) {
                             case EImageType.Binary:
                                 if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format1bppIndexed) {
@@ -1341,8 +1340,7 @@ namespace XExportExtensionBG {
                                 }
                                 break;
                         }
-                        tmpimg.Save(tmpfile, System.Drawing.Imaging.ImageFormat.Tiff);
-                        using (System.Drawing.Bitmap newimage = new System.Drawing.Bitmap(tmpfile)) {
+                        using (System.Drawing.Bitmap newimage = tmpimg) {
                             DoIAdd(newimage);
                         }
                     }
