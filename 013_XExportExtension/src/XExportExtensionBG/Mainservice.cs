@@ -8,8 +8,8 @@ using System.Threading;
 namespace XExportExtensionBG
 {
     /// <summary>
-    /// The out-of-process server: <c>XExportExtensionBG.exe &lt;IID&gt; &lt;name&gt;</c> serves one ServiceControl as
-    /// <c>ipc://&lt;name&gt;Channel&lt;IID&gt;/&lt;name&gt;Control&lt;IID&gt;</c> (one a writer) until the host asks it to exit or goes away.
+    /// The out-of-process server: <c>XExportExtensionBG.exe &lt;IID&gt; &lt;name&gt;</c> serves a ServiceControl (one a writer) as
+    /// <c>ipc://&lt;name&gt;Channel&lt;IID&gt;/&lt;name&gt;Control&lt;IID&gt;</c> until the host asks it to exit or goes away.
     /// </summary>
     static class Mainservice
     {
