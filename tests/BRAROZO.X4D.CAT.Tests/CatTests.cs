@@ -252,6 +252,70 @@ namespace BRAROZO.X4D.CAT.Tests
 		}
 	}
 
+	public class CatSearchTests
+	{
+		[Fact]
+		public void CascadedSearchFindsTheValueEastOfItsAnchorOnThePagesLastLine()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Netto 80,00", "12,00 Total 99,50"));
+				var cfg = new Search.Configuration();
+				cfg.SimpleSearchList.Add(new Search.RexpSearch("Total"));
+				cfg.SimpleSearchList.Add(new Search.RexpSearch(@"\d+,\d\d") { SearchDirection = Search.SearchDirection.East });
+				Search.CaptureStack chain = Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.Single();
+				Assert.Equal(new[] { "Total", "99,50" }, chain.Captures.Select(c => c.Result).ToArray());
+			}
+		}
+
+		[Fact]
+		public void DateSearchOfTheFirstPageLeavesOutTheOtherPagesDates()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				var doc = Inputs.Recognised("Datum 01.02.2024");
+				doc.Add(Inputs.Recognised("Lieferung 05.03.2024")[0]);
+				ft.ReadFromAbstract(doc);
+				var cfg = new Search.Configuration();   // first page only
+				cfg.SimpleSearchList.Add(new Search.DateSearch());
+				var res = Search.Engine.DoSimpleSearches(cfg, ft, null);
+				Assert.Equal(new[] { "2024-02-01" }, res.CaptureStacks.SelectMany(x => x.Captures).Select(c => c.Result).ToArray());
+				var mdy = new Extended.DateSearch { DateOrdering = Extended.DateOrdering.MDY, YearShift = -1 }.Match(ft);
+				Assert.Equal(new[] { "2023-01-02", "2023-05-03" }, mdy.Select(c => c.Result).ToArray());
+			}
+		}
+
+		[Fact]
+		public void ColumnCompletesTheBeginningOfAKey()
+		{
+			string share, db = global::CAT.Tests.MasterData.Make(out share);
+			try
+			{
+				using (var ds = new DataSet())
+				{
+					ds.LoadFromDirectory(db);
+					Assert.Equal(new[] { "Meier AG" }, ds["Vendors"]["NAME"].Completions("Me").Cast<Database.Match>().Select(m => m.ToString()).ToArray());
+				}
+			}
+			finally { Directory.Delete(share, true); }
+		}
+
+		[Fact]
+		public void BarcodeSearchKeepsOnlyCodesOfItsType()
+		{
+			var doc = Inputs.Recognised("Lieferschein");
+			doc[0].BarcodeResults = new System.Collections.Generic.List<FreeTextBuilder.BarcodeResult> { new FreeTextBuilder.BarcodeResult { EngineId = "BC1", Barcodes = new[] {
+				new FreeTextBuilder.Barcode { TypeName = "EAN13", Value = "4006381333931", BoundingBox = new System.Drawing.Rectangle(100, 300, 200, 80) },
+				new FreeTextBuilder.Barcode { TypeName = "QRCode", Value = "https://example.org/x", BoundingBox = new System.Drawing.Rectangle(400, 300, 80, 80) } } } };
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(doc);
+				var found = new Extended.BarcodeSearch { TypeRegex = "ean13" }.Match(ft, null);
+				Assert.Equal(new[] { "4006381333931" }, found.Select(b => b.Value).ToArray());
+			}
+		}
+	}
+
 	internal static class DataSetLoad
 	{
 		internal static DataSet LoadAndGet(this DataSet ds, string dir) { ds.LoadFromDirectory(dir); return ds; }

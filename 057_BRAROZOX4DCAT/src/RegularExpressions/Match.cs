@@ -102,6 +102,8 @@ namespace BRAROZO.X4D.CAT.RegularExpressions
 		}
 
 		internal FreeText.FreeText _Text { get { return _oText; } }
+		/// <summary>Position of the match in the free text.</summary>
+		public new int Index { get { return CharIndex; } }
 		public GroupCollection Groups { get { return new GroupCollection(_oGroups ?? new List<Group>()); } }
 
 		/// <summary>Drops the groups (the match itself stays readable).</summary>

@@ -564,13 +564,13 @@ namespace BRAROZO.X4D.CAT.Internal
       p.All = V("All") == "True";
       return p;
     }
-    /// <summary>Where the text sInput occurs (fuzzily, as configured in oCfg: MatchPar MaxDist/MaxPercent, bounds) in this text.</summary>
+    /// <summary>Where the text sInput occurs (fuzzily, as configured in oCfg: MatchPar MaxDist/MaxPercent, bounds, region) in this text.</summary>
     public MatchInfo[] SearchText(string sInput, Data oCfg)
     {
       RxPar p = ParFrom(oCfg.Node, sInput.Length);
       p.NoCase = true;
       var rx = new FuzzyRegex(global::System.Text.RegularExpressions.Regex.Escape(sInput).Replace("\\ ", " "), true);
-      Geom g = Geom.From(oCfg.Node);
+      Geom g = Geom.From(oCfg.Node.Element("MatchPar") ?? oCfg.Node);
       return rx.Matches(Model.Text, p).Where(x => g == null || g.Keeps(Model, x.Beg, x.End)).Select(MatchInfo.From).ToArray();
     }
     private static readonly string[] DefMonths = {
@@ -578,9 +578,17 @@ namespace BRAROZO.X4D.CAT.Internal
       "jun|juni|june|juin", "jul|juli|july|juillet", "aug|august|août|aout", "sep|sept|september|septembre", "okt|oct|oktober|october|octobre",
       "nov|november|novembre", "dez|dec|dezember|december|décembre|decembre" };
     private static string Val(XElement n, string s) { return (string)n.Descendants(s).FirstOrDefault(); }
+    /// <summary>Whether [b, e) lies in the text range (TxtBeg, TxtEnd) and the region of the search's RexpItPar node n.</summary>
+    private bool InSearchRange(XElement n, int b, int e)
+    {
+      RxPar p = ParFrom(n, 0); Geom g = Geom.From(n);
+      return n == null || (b >= p.TxtBeg && (p.TxtEnd < 0 || e <= p.TxtEnd) && (g == null || g.Keeps(Model, b, e)));
+    }
     /// <summary>
     /// Dates in the text (day.month.year, year-month-day, day month-name year; month names from the configuration or the
-    /// default ones), between MinDate and MaxDate when given, as yyyy-MM-dd with their places.
+    /// default ones; numeric ones in the orders DateOrdering allows, day or year first when none is given), shifted by
+    /// YearShift years, between MinDate and MaxDate when given, in the text range and region of RexpItPar, as yyyy-MM-dd
+    /// with their places.
     /// </summary>
     public string[] SearchDates(Data oCfg, MatchInfoArr oRes)
     {
@@ -593,16 +601,28 @@ namespace BRAROZO.X4D.CAT.Internal
       }
       string names = string.Join("|", months.SelectMany(m => m).Where(m => m.Length > 0).Distinct().OrderByDescending(m => m.Length).Select(m => global::System.Text.RegularExpressions.Regex.Escape(m)));
       string sMin = Val(n, "MinDate"), sMax = Val(n, "MaxDate");
+      List<string> ord = n.Descendants("DateOrdering").Select(e => e.Value).ToList();
+      int iShift = int.Parse(Val(n, "YearShift") ?? "0", CultureInfo.InvariantCulture);
       var l = new List<string>();
       var re = new global::System.Text.RegularExpressions.Regex(@"\b(?:(\d{1,2})[./-](\d{1,2})[./-](\d{4}|\d{2})|(\d{4})-(\d{1,2})-(\d{1,2})" + (names.Length > 0 ? @"|(\d{1,2})\.?\s*(" + names + @")\.?\s*(\d{4}|\d{2})" : "") + @")\b",
         global::System.Text.RegularExpressions.RegexOptions.IgnoreCase);
       foreach (global::System.Text.RegularExpressions.Match m in re.Matches(Model.Text))
       {
         int y, mo, d;
-        if (m.Groups[4].Success) { y = int.Parse(m.Groups[4].Value); mo = int.Parse(m.Groups[5].Value); d = int.Parse(m.Groups[6].Value); }
-        else if (m.Groups[1].Success) { d = int.Parse(m.Groups[1].Value); mo = int.Parse(m.Groups[2].Value); y = int.Parse(m.Groups[3].Value); }
+        if (!InSearchRange(n.Descendants("RexpItPar").FirstOrDefault(), m.Index, m.Index + m.Length)) continue;
+        if (!m.Groups[7].Success)
+        {
+          // month first (YMD, MDY) or day first (YDM, DMY), preferring the order named first where both are allowed
+          bool yFirst = m.Groups[4].Success;
+          int a = int.Parse(m.Groups[yFirst ? 5 : 1].Value), c = int.Parse(m.Groups[yFirst ? 6 : 2].Value);
+          bool mf = ord.Count == 0 ? yFirst : ord.Contains(yFirst ? "YMD" : "MDY"), df = ord.Count == 0 ? !yFirst : ord.Contains(yFirst ? "YDM" : "DMY");
+          if (!mf && !df) continue;
+          bool useM = mf && (!df || (yFirst ? a <= 12 : c > 12 && a <= 12));
+          y = int.Parse(m.Groups[yFirst ? 4 : 3].Value); mo = useM ? a : c; d = useM ? c : a;
+        }
         else { d = int.Parse(m.Groups[7].Value); string mn = m.Groups[8].Value.ToLowerInvariant(); mo = Array.FindIndex(months, x => x.Contains(mn)) + 1; y = int.Parse(m.Groups[9].Value); }
         if (y < 100) y += y < 50 ? 2000 : 1900;
+        y += iShift;
         if (mo < 1 || mo > 12 || y > 9999 || d < 1 || d > DateTime.DaysInMonth(y, mo)) continue;
         string sDate = string.Format(CultureInfo.InvariantCulture, "{0:0000}-{1:00}-{2:00}", y, mo, d);
         if ((sMin != null && string.CompareOrdinal(sDate, sMin) < 0) || (sMax != null && string.CompareOrdinal(sDate, sMax) > 0)) continue;
@@ -613,7 +633,7 @@ namespace BRAROZO.X4D.CAT.Internal
     }
     /// <summary>
     /// Numbers in the text (with optional thousands separators and a decimal part after DecimalSep), within MinVal..MaxVal
-    /// and MinDecimal..MaxDecimal decimals, in invariant form with their places.
+    /// and MinDecimal..MaxDecimal decimals, in the text range and region of RexpItPar, in invariant form with their places.
     /// </summary>
     public string[] SearchNumbers(Data oCfg, MatchInfoArr oRes)
     {
@@ -628,6 +648,7 @@ namespace BRAROZO.X4D.CAT.Internal
       foreach (global::System.Text.RegularExpressions.Match m in re.Matches(Model.Text))
       {
         int iDec = m.Groups[1].Success ? m.Groups[1].Length : 0;
+        if (!InSearchRange(n.Descendants("RexpItPar").FirstOrDefault(), m.Index, m.Index + m.Length)) continue;
         if (iDec < iMinDec || (iMaxDec >= 0 && iDec > iMaxDec)) continue;
         string v = m.Value.Replace(cTh.ToString(), "").Replace(cDec, '.');
         double r = double.Parse(v, CultureInfo.InvariantCulture);
@@ -637,44 +658,70 @@ namespace BRAROZO.X4D.CAT.Internal
       }
       return l.ToArray();
     }
-    /// <summary>The barcodes of the pages (of the barcode types named in oCfg, if any), each with the master-data row its value is a key of.</summary>
+    /// <summary>
+    /// The barcodes of the pages whose type fits TypeRexp and value ValRexp (whole, the type ignoring case), each with the
+    /// master-data row its value is a key of (only of column Col of table Tab, and only a row holding FilterVal in FilterCol,
+    /// when oCfg names them: then a barcode without such a row is left out).
+    /// </summary>
     public static BarcodeMatch[] SearchBarcodes(Pages pPages, Data oCfg, DbBase oDb)
     {
-      var types = oCfg.Node.Descendants().Where(e => e.Name.LocalName == "Type" || e.Name.LocalName == "FullType").Select(e => e.Value).ToList();
+      Func<string, string> V = s => oCfg.Node == null ? null : (string)oCfg.Node.Element(s);
+      string sType = V("TypeRexp"), sVal = V("ValRexp");
       var l = new List<BarcodeMatch>();
       for (int p = 0; p < pPages.Model.Pages.Count; p++)
         foreach (BarReco b in pPages.Model.Pages[p].BarRecos)
           foreach (BarItem i in b.Items)
           {
-            if (types.Count > 0 && !types.Contains(i.Type)) continue;
+            if (sType != null && !global::System.Text.RegularExpressions.Regex.IsMatch(i.Type, "^(?:" + sType + ")$", global::System.Text.RegularExpressions.RegexOptions.IgnoreCase)) continue;
+            if (sVal != null && !global::System.Text.RegularExpressions.Regex.IsMatch(i.Value, "^(?:" + sVal + ")$")) continue;
             var m = new BarcodeMatch { RecoName = b.Name, Page = p, FullType = i.Type, Value = i.Value, Text = i.Value, Box = new Box(i.Box) };
-            if (oDb != null) oDb.FindValue(i.Value, m);
+            if (oDb != null) oDb.FindValue(i.Value, m, V);
+            if (oDb != null && V("Tab") != null && m.Row < 0) continue;
             l.Add(m);
           }
       return l.ToArray();
     }
-    /// <summary>The range to search on page iPage: the text below (or right of) the given boxes; all of the page when there are none.</summary>
+    /// <summary>
+    /// Whether box b lies in one of the directions iDirs of box a (SearchDirection flags: 1 N, 2 NE, 4 E, 8 SE, 16 S, 32 SW,
+    /// 64 W, 128 NW; E and W on a's line) within the distances iN, iE, iS, iW: across in character heights iH, up and down
+    /// in half character heights (VerticalLines n gives 1 + 2n); true where the text has no boxes.
+    /// </summary>
+    private static bool InReach(Box a, Box b, int iDirs, int iN, int iE, int iS, int iW, int iH)
+    {
+      if (a.IsEmpty || b.IsEmpty) return true;
+      int h = b.X0 >= a.X1 ? 1 : b.X1 <= a.X0 ? -1 : 0, v = b.Y0 >= a.Y1 ? 1 : b.Y1 <= a.Y0 ? -1 : 0;
+      int dir = v < 0 ? (h > 0 ? 2 : h < 0 ? 128 : 1) : v > 0 ? (h > 0 ? 8 : h < 0 ? 32 : 16) : (h > 0 ? 4 : h < 0 ? 64 : 0);
+      long dx = Math.Max(0, Math.Max(b.X0 - a.X1, a.X0 - b.X1)), dy = Math.Max(0, Math.Max(b.Y0 - a.Y1, a.Y0 - b.Y1));
+      return (iDirs & dir) != 0 && dx <= (long)(h > 0 ? iE : iW) * iH && 2 * dy <= (long)(v > 0 ? iS : iN) * iH;
+    }
+    /// <summary>
+    /// The range to search on page iPage: the lines that hold a word in reach of the given boxes (directions iDirs, distances
+    /// N iMaxD, E iMinD, S iMaxDd, W iMinDd, see InReach); all of the page when there are no boxes.
+    /// </summary>
     public int SelectSearchRange(ref int iEnd, int iPage, Box[] oBoxes, int iDirs, int iMaxD, int iMinD, int iMaxDd, int iMinDd, int iAlign, int iSkip, int iOpt)
     {
       iEnd = PageEnd(iPage);
-      int b = PageBeg(iPage);
+      int b = PageBeg(iPage), h = CharHeight(), first = -1;
       if (oBoxes == null || oBoxes.Length == 0) return b;
-      int bottom = oBoxes.Max(x => x.Y1);
       for (int l = PageLineBeg(iPage); l < PageLineBeg(iPage) + PageLineCnt(iPage); l++)
-        if (GetBox(LineCharBeg(l), LineCharEnd(l)).Y0 >= bottom) return LineCharBeg(l);
-      return iEnd;
+        if (SplitIntoSegments(LineCharBeg(l), LineCharEnd(l)).Any(s => oBoxes.Any(a => InReach(a, GetBox(s.Beg, s.End), iDirs, iMaxD, iMinD, iMaxDd, iMinDd, h))))
+        { if (first < 0) first = LineCharBeg(l); b = LineCharEnd(l); }
+      if (first < 0) return iEnd;
+      iEnd = b;
+      return first;
     }
-    /// <summary>For each box of oFrom, the nearest box of oTo below or right of it: Beg = index in oFrom, End = index in oTo.</summary>
+    /// <summary>For each box of oFrom, the nearest box of oTo in reach of it (see InReach): Beg = index in oFrom, End = index in oTo.</summary>
     public MatchInfo[] SelectNextSearchStep(int iPage, Box[] oFrom, Box[] oTo, int iDirs, int iMaxD, int iMinD, int iMaxDd, int iMinDd, int iAlign, int iSkip, int iSel)
     {
       var l = new List<MatchInfo>();
+      int h = CharHeight();
       for (int i = 0; i < oFrom.Length; i++)
       {
         int best = -1; long d = long.MaxValue;
         for (int j = 0; j < oTo.Length; j++)
         {
-          long dx = Math.Max(0, oTo[j].X0 - oFrom[i].X1), dy = Math.Max(0, oTo[j].Y0 - oFrom[i].Y1);
-          if (oTo[j].Y0 < oFrom[i].Y0 && oTo[j].X0 < oFrom[i].X1) continue;
+          long dx = Math.Max(0, Math.Max(oTo[j].X0 - oFrom[i].X1, oFrom[i].X0 - oTo[j].X1)), dy = Math.Max(0, Math.Max(oTo[j].Y0 - oFrom[i].Y1, oFrom[i].Y0 - oTo[j].Y1));
+          if (!InReach(oFrom[i], oTo[j], iDirs, iMaxD, iMinD, iMaxDd, iMinDd, h)) continue;
           if (dx * dx + dy * dy < d) { d = dx * dx + dy * dy; best = j; }
         }
         if (best >= 0) l.Add(new MatchInfo { Beg = i, End = best, Dist = (int)Math.Sqrt(d) });
@@ -827,14 +874,22 @@ namespace BRAROZO.X4D.CAT.Internal
     }
     public static void Mirror(string sSrc, string sDst, int iMinVerCnt, double rMinTimeDiff) { cat.Dump.Mirror(sSrc, sDst, iMinVerCnt, rMinTimeDiff); }
 
-    /// <summary>The first table row one of whose columns holds the value s (for barcodes).</summary>
-    internal void FindValue(string s, BarcodeMatch m)
+    /// <summary>
+    /// The first table row one of whose columns holds the value s (for barcodes); only table Tab, column Col and rows holding
+    /// FilterVal in FilterCol where V (the search's settings) names them, MatchNoCase/FilterNoCase ignoring case.
+    /// </summary>
+    internal void FindValue(string s, BarcodeMatch m, Func<string, string> V)
     {
       if (H.Value == null) return;
-      foreach (cat.Table t in Db.Tables)
+      Func<string, string, bool> Is = (a, b) => b == null || string.Equals(a, b, StringComparison.OrdinalIgnoreCase);
+      StringComparison mc = V("MatchNoCase") == "True" ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal, fc = V("FilterNoCase") == "True" ? StringComparison.OrdinalIgnoreCase : StringComparison.Ordinal;
+      foreach (cat.Table t in Db.Tables.Where(x => Is(x.Name, V("Tab"))))
+      {
+        int f = V("FilterCol") == null ? -1 : Array.FindIndex(t.Columns, x => Is(x, V("FilterCol")));
         for (int c = 0; c < t.Columns.Length; c++)
-          for (int r = 0; r < t.Rows.Count; r++)
-            if (t.Rows[r][c] == s) { m.Key = c; m.Row = r; m.Entry = s; return; }
+          for (int r = 0; Is(t.Columns[c], V("Col")) && r < t.Rows.Count; r++)
+            if (string.Equals(t.Rows[r][c], s, mc) && (V("FilterCol") == null || (f >= 0 && string.Equals(t.Rows[r][f], V("FilterVal") ?? "", fc)))) { m.Key = c; m.Row = r; m.Entry = s; return; }
+      }
     }
   }
 
@@ -856,6 +911,8 @@ namespace BRAROZO.X4D.CAT.Internal
     public RxPar Par;
     public bool NoCase;
     public int Mode; // 0 strings in the text, 1 the text as a regular expression over keys, 2 the text as a wildcard pattern
+    /// <summary>StopBound "Outside" (a completion): the key runs on past the end of the text, which it begins with.</summary>
+    public bool Complete;
     public List<XElement> Filters = new List<XElement>();
     public Geom Region;
 
@@ -885,6 +942,7 @@ namespace BRAROZO.X4D.CAT.Internal
         string sb = V("StartBound"), se = V("StopBound");
         q.Par.InputStart = sb == "AtStringBound"; q.Par.WordStart = sb != null && !q.Par.InputStart;
         q.Par.InputEnd = se == "AtStringBound"; q.Par.WordEnd = se != null && !q.Par.InputEnd;
+        q.Complete = se == "Outside";
       }
       q.Filters.AddRange(n.Elements("KeyFilter"));
       q.Region = Geom.From(mp);
@@ -907,6 +965,9 @@ namespace BRAROZO.X4D.CAT.Internal
         bool ok = global::System.Text.RegularExpressions.Regex.IsMatch(sKey, "^(?:" + re + ")$", NoCase ? global::System.Text.RegularExpressions.RegexOptions.IgnoreCase : 0);
         return ok ? new List<MatchInfo> { new MatchInfo { Beg = 0, End = sText.Length, Qual = 100 } } : new List<MatchInfo>();
       }
+      if (Complete)
+        return FuzzyRegex.FindLiteral(sText, sKey, new RxPar { NoCase = NoCase, MaxGlb = Par.MaxGlb, Percent = Par.Percent, InputStart = true }).Take(1)
+          .Select(x => new MatchInfo { Beg = 0, End = sText.Length, Dist = x.Err * 100, Correction = sKey, Qual = 100 - Math.Min(100, x.Err * 100 / Math.Max(1, sText.Length)) }).ToList();
       if (!MayOccur(sKey, sText)) return new List<MatchInfo>();
       if (!Par.SkipSpace && Par.SkipChars.Length == 0) return FuzzyRegex.FindLiteral(sKey, sText, Par).Select(MatchInfo.From).ToList();
       var rx = new FuzzyRegex(Rexp0.StrToRexp(sKey), NoCase);
