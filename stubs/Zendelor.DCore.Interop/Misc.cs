@@ -156,7 +156,8 @@ namespace Zendelor.DCore.Interop
             {
                 if (catDb == null)
                 {
-                    catDb = new Zendelor.DCat.Interop.DatabaseClass();
+                    // hosts with the feature x4dv5 hand out the newer database object (BRAROZO.X4D.CAT.DCat2.Database)
+                    catDb = owner.Config.IsFeatureSupported("x4dv5") ? (Zendelor.DCat.Interop.Database)Microsoft.VisualBasic.Interaction.CreateObject("BRAROZO.X4D.CAT.DCat2.Database") : new Zendelor.DCat.Interop.DatabaseClass();
                     string f = System.IO.Path.Combine(Store.Dir(System.IO.Path.Combine(owner.profile.Root, "Db")), "Database.xml");
                     if (System.IO.File.Exists(f)) catDb.Init(f);
                     catDb.Bind(CATInterpreter);

@@ -181,6 +181,25 @@ public class ExtenderTests
     }
 
     [Fact]
+    public void ColumnMatchOnCompleteOfAHostWithFeatureX4dv5ReadsTheNewerDatabaseObject()
+    {
+        using (var h = new Host())
+        {
+            h.MasterData("CREDITOR", new[] { "ID", "NAME" }, new[] { "100", "ACME" }, new[] { "200", "Widget" });
+            string cfg = System.IO.Path.Combine(System.IO.Directory.CreateDirectory(System.IO.Path.Combine(h.Root, "Config")).FullName, "Config.xml");
+            var x = System.IO.File.Exists(cfg) ? System.Xml.Linq.XElement.Load(cfg) : new System.Xml.Linq.XElement("Config");
+            x.Add(System.Xml.Linq.XElement.Parse("<Features><Feature Name='x4dv5'/></Features>"));
+            x.Save(cfg);
+            h.Field("Vendor", Host.Lookup(2, "CREDITOR", "NAME", null, "VendorId", "ID"));
+            h.Field("VendorId");
+            IExtender e = h.Start();
+            RID rid = h.Result();
+            Assert.True(Complete(e, Host.Document("Invoice from Widget"), rid));
+            Assert.Equal("200", Host.Text(rid, "VendorId"));
+        }
+    }
+
+    [Fact]
     public void ClientWithMasterDataSearchesIsRefusedOutsideCatDb2Mode()
     {
         using (var h = new Host())
