@@ -72,11 +72,15 @@ namespace IPSxCore
     }
     public partial class FieldDescriptor
     {
-        public dynamic Count { get; set; }
-        public dynamic HasKeyValuePairs { get; set; }
-        public virtual dynamic GetValues(params object[] args) { throw new NotImplementedException(); }
-        public dynamic IsMultiValues { get; set; }
-        public dynamic IsMultiLines { get; set; }
+        /// <summary>The number of columns of a table field.</summary>
+        public int Count { get { return Children == null ? 0 : Children.Count; } }
+        /// <summary>True when the field's list offers key/value pairs (a stored key shown by its label).</summary>
+        public bool HasKeyValuePairs { get { return _values != null && _values.Count > 0 && _values[0] is KeyValuePair<string, string>; } }
+        private ObservableCollectionEx<object> _values;
+        /// <summary>The values the field's list offers, filled when the field's values are updated.</summary>
+        public virtual ObservableCollectionEx<object> GetValues() { return _values ?? (_values = new ObservableCollectionEx<object>()); }
+        public bool IsMultiValues { get; set; }
+        public bool IsMultiLines { get; set; }
     }
     public partial class FieldType
     {
