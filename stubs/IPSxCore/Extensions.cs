@@ -42,6 +42,15 @@ namespace IPSxCore.Extensions
             return found;
         }
     }
+
+    public static class SubstringExtensions
+    {
+        /// <summary>The last length characters of the text (all of it when it is shorter).</summary>
+        public static string Right(this string text, int length)
+        {
+            return text.Length <= length ? text : text.Substring(text.Length - length);
+        }
+    }
 }
 
 namespace IPSxCore

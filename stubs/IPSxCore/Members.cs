@@ -43,7 +43,8 @@ namespace IPSxCore
     }
     public partial class Culture
     {
-        public static dynamic GetUserDefaultCulture(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The culture of the user's settings (the one new projects start with).</summary>
+        public static System.Globalization.CultureInfo GetUserDefaultCulture() { return System.Globalization.CultureInfo.CurrentCulture; }
         public dynamic Code { get; set; }
     }
     public partial class DataSourceContext
@@ -57,8 +58,9 @@ namespace IPSxCore
     }
     public partial class Feature
     {
-        public static dynamic HasBackgroundProcessing(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic IsActivated(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Licence checks (background processing, a licensed feature): no licence is to be had here, so they grant nothing.</summary>
+        public static bool HasBackgroundProcessing() { return false; }
+        public static bool IsActivated(object feature) { return false; }
     }
     public partial class FeatureType
     {
@@ -104,7 +106,8 @@ namespace IPSxCore
     public partial class HierarchicalData
     {
         public dynamic HasError { get; set; }
-        public virtual dynamic Update(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Tells the views bound to the item that it changed after an edit, so that they show all its values again.</summary>
+        public virtual void Update() { OnPropertyChanged(string.Empty); }
     }
     public partial class HierarchicalDataCollection<T>
     {
@@ -141,11 +144,28 @@ namespace IPSxCore
     public partial class IdrsLanguage
     {
     }
-    public partial class IdrsProgressWindow
+    /// <summary>The progress window shown while a long task (e.g. exporting projects) runs: its text, a bar and a Cancel button.</summary>
+    public partial class IdrsProgressWindow : System.Windows.Window
     {
-        public static dynamic Show(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Close(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Instance { get; set; }
+        public static void Show(string title, string text, Action cancel, object owner, int maximum, bool canCancel, bool isIndeterminate)
+        {
+            var panel = new System.Windows.Controls.StackPanel { Margin = new System.Windows.Thickness(10) };
+            panel.Children.Add(new System.Windows.Controls.TextBlock { Text = text });
+            panel.Children.Add(new System.Windows.Controls.ProgressBar { Maximum = maximum, IsIndeterminate = isIndeterminate, Height = 16 });
+            var button = new System.Windows.Controls.Button { Content = WPFLocalizeExtension.Engine.Babl.GetString("Cancel"), IsEnabled = canCancel && cancel != null };
+            button.Click += (s, e) => cancel();
+            panel.Children.Add(button);
+            Instance = new IdrsProgressWindow { Title = title, Content = panel, Owner = owner as System.Windows.Window, SizeToContent = System.Windows.SizeToContent.WidthAndHeight };
+            ((System.Windows.Window)Instance).Show();
+        }
+        /// <summary>Closes the window shown last; callable from any thread.</summary>
+        public static new void Close()
+        {
+            IdrsProgressWindow window = Instance;
+            Instance = null;
+            if (window != null) window.Dispatcher.Invoke(() => ((System.Windows.Window)window).Close());
+        }
     }
     public partial class IgnoreException : Exception
     {
@@ -387,7 +407,7 @@ namespace IPSxCore
         public static dynamic DottedLineHighlights { get; set; }
         public static dynamic PhantomJsDir { get; set; }
         public static dynamic UserName { get; set; }
-        public static dynamic UserDocuments { get; set; }
+        public static string UserDocuments { get; set; } = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments);
     }
     public partial class TaskManager
     {
