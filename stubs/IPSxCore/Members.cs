@@ -450,7 +450,7 @@ namespace IPSxCore
     {
         public Zone(params object[] args) { }
         public static dynamic Temporary { get; set; }
-        public dynamic IsTemporary { get; set; }
+        public bool IsTemporary { get; set; }
     }
     public partial class ZoneCollection
     {

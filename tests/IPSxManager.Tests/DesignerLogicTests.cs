@@ -99,4 +99,22 @@ public class DesignerLogicTests
         added.RemoveDestination(destination);
         Assert.Empty(added.Destinations);
     }
+    // Job 45: the parameters panel adds a parameter under a free name; the project then finds it by name and value.
+    [Fact]
+    public void ParameterAddedInThePanelIsFoundInTheProject()
+    {
+        var project = new Project();
+        project.Parameters.AddParameter(Babl.GetString("Parameter") + " 1", "No", null, false);
+        var copy = new ProjectParametersCollection(null);
+        foreach (ProjectParameter p in project.Parameters) new ProjectParameter(p.DisplayName, p.Value, p.ParameterList, p.IsDefault, copy);
+        var added = new ProjectParameter(Babl.GetString("Parameter"), null, null, false, copy);
+        added.GenerateName(added.DisplayName, copy);
+
+        added.Value = "Yes";
+        added.Parent = project.Parameters;
+
+        Assert.Same(added, project.Parameters.GetParameter(Babl.GetString("Parameter") + " 2"));
+        Assert.True(project.Parameters.FindParameter(added.DisplayName, "yes"));
+        Assert.False(project.Parameters.FindParameter(Babl.GetString("Parameter") + " 1", "Yes"));
+    }
 }
