@@ -145,9 +145,11 @@ namespace IPSxCore
     {
     }
     /// <summary>The progress window shown while a long task (e.g. exporting projects) runs: its text, a bar and a Cancel button.</summary>
-    public partial class IdrsProgressWindow : System.Windows.Window
+    public partial class IdrsProgressWindow
     {
         public static dynamic Instance { get; set; }
+        private object _window;   // a WPF Window, held untyped so that the class loads where WPF can't run
+        public bool IsVisible { get { return ((System.Windows.Window)_window).IsVisible; } }
         public static void Show(string title, string text, Action cancel, object owner, int maximum, bool canCancel, bool isIndeterminate)
         {
             var panel = new System.Windows.Controls.StackPanel { Margin = new System.Windows.Thickness(10) };
@@ -156,15 +158,16 @@ namespace IPSxCore
             var button = new System.Windows.Controls.Button { Content = WPFLocalizeExtension.Engine.Babl.GetString("Cancel"), IsEnabled = canCancel && cancel != null };
             button.Click += (s, e) => cancel();
             panel.Children.Add(button);
-            Instance = new IdrsProgressWindow { Title = title, Content = panel, Owner = owner as System.Windows.Window, SizeToContent = System.Windows.SizeToContent.WidthAndHeight };
-            ((System.Windows.Window)Instance).Show();
+            var window = new System.Windows.Window { Title = title, Content = panel, Owner = owner as System.Windows.Window, SizeToContent = System.Windows.SizeToContent.WidthAndHeight };
+            Instance = new IdrsProgressWindow { _window = window };
+            window.Show();
         }
         /// <summary>Closes the window shown last; callable from any thread.</summary>
-        public static new void Close()
+        public static void Close()
         {
-            IdrsProgressWindow window = Instance;
+            IdrsProgressWindow shown = Instance;
             Instance = null;
-            if (window != null) window.Dispatcher.Invoke(() => ((System.Windows.Window)window).Close());
+            if (shown != null) ((System.Windows.Window)shown._window).Dispatcher.Invoke(() => ((System.Windows.Window)shown._window).Close());
         }
     }
     public partial class IgnoreException : Exception
