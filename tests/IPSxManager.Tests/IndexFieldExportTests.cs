@@ -25,7 +25,7 @@ public class IndexFieldExportTests
         finally { plugin.Free(context); }
     }
 
-    // Issue 34 (job of 065): a batch with index fields is exported as far as the registration check, which refuses.
+    // Job 20 (065): a batch with index fields is exported as far as the registration check, which refuses.
     [Fact]
     public void BatchWithIndexFieldsIsExportedUpToTheRegistrationCheck()
     {
