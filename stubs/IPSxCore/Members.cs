@@ -43,7 +43,8 @@ namespace IPSxCore
     }
     public partial class Culture
     {
-        public static dynamic GetUserDefaultCulture(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The culture of the user's settings (the one new projects start with).</summary>
+        public static System.Globalization.CultureInfo GetUserDefaultCulture() { return System.Globalization.CultureInfo.CurrentCulture; }
         public dynamic Code { get; set; }
     }
     public partial class DataSourceContext
@@ -57,8 +58,9 @@ namespace IPSxCore
     }
     public partial class Feature
     {
-        public static dynamic HasBackgroundProcessing(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic IsActivated(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Licence checks (background processing, a licensed feature): no licence is to be had here, so they grant nothing.</summary>
+        public static bool HasBackgroundProcessing() { return false; }
+        public static bool IsActivated(object feature) { return false; }
     }
     public partial class FeatureType
     {
@@ -72,11 +74,15 @@ namespace IPSxCore
     }
     public partial class FieldDescriptor
     {
-        public dynamic Count { get; set; }
-        public dynamic HasKeyValuePairs { get; set; }
-        public virtual dynamic GetValues(params object[] args) { throw new NotImplementedException(); }
-        public dynamic IsMultiValues { get; set; }
-        public dynamic IsMultiLines { get; set; }
+        /// <summary>The number of columns of a table field.</summary>
+        public int Count { get { return Children == null ? 0 : Children.Count; } }
+        /// <summary>True when the field's list offers key/value pairs (a stored key shown by its label).</summary>
+        public bool HasKeyValuePairs { get { return _values != null && _values.Count > 0 && _values[0] is KeyValuePair<string, string>; } }
+        private ObservableCollectionEx<object> _values;
+        /// <summary>The values the field's list offers, filled when the field's values are updated.</summary>
+        public virtual ObservableCollectionEx<object> GetValues() { return _values ?? (_values = new ObservableCollectionEx<object>()); }
+        public bool IsMultiValues { get; set; }
+        public bool IsMultiLines { get; set; }
     }
     public partial class FieldType
     {
@@ -100,7 +106,8 @@ namespace IPSxCore
     public partial class HierarchicalData
     {
         public dynamic HasError { get; set; }
-        public virtual dynamic Update(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Tells the views bound to the item that it changed after an edit, so that they show all its values again.</summary>
+        public virtual void Update() { OnPropertyChanged(string.Empty); }
     }
     public partial class HierarchicalDataCollection<T>
     {
@@ -137,11 +144,31 @@ namespace IPSxCore
     public partial class IdrsLanguage
     {
     }
+    /// <summary>The progress window shown while a long task (e.g. exporting projects) runs: its text, a bar and a Cancel button.</summary>
     public partial class IdrsProgressWindow
     {
-        public static dynamic Show(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Close(params object[] args) { throw new NotImplementedException(); }
         public static dynamic Instance { get; set; }
+        private object _window;   // a WPF Window, held untyped so that the class loads where WPF can't run
+        public bool IsVisible { get { return ((System.Windows.Window)_window).IsVisible; } }
+        public static void Show(string title, string text, Action cancel, object owner, int maximum, bool canCancel, bool isIndeterminate)
+        {
+            var panel = new System.Windows.Controls.StackPanel { Margin = new System.Windows.Thickness(10) };
+            panel.Children.Add(new System.Windows.Controls.TextBlock { Text = text });
+            panel.Children.Add(new System.Windows.Controls.ProgressBar { Maximum = maximum, IsIndeterminate = isIndeterminate, Height = 16 });
+            var button = new System.Windows.Controls.Button { Content = WPFLocalizeExtension.Engine.Babl.GetString("Cancel"), IsEnabled = canCancel && cancel != null };
+            button.Click += (s, e) => cancel();
+            panel.Children.Add(button);
+            var window = new System.Windows.Window { Title = title, Content = panel, Owner = owner as System.Windows.Window, SizeToContent = System.Windows.SizeToContent.WidthAndHeight };
+            Instance = new IdrsProgressWindow { _window = window };
+            window.Show();
+        }
+        /// <summary>Closes the window shown last; callable from any thread.</summary>
+        public static void Close()
+        {
+            IdrsProgressWindow shown = Instance;
+            Instance = null;
+            if (shown != null) ((System.Windows.Window)shown._window).Dispatcher.Invoke(() => ((System.Windows.Window)shown._window).Close());
+        }
     }
     public partial class IgnoreException : Exception
     {
@@ -383,7 +410,7 @@ namespace IPSxCore
         public static dynamic DottedLineHighlights { get; set; }
         public static dynamic PhantomJsDir { get; set; }
         public static dynamic UserName { get; set; }
-        public static dynamic UserDocuments { get; set; }
+        public static string UserDocuments { get; set; } = Environment.GetFolderPath(Environment.SpecialFolder.MyDocuments);
     }
     public partial class TaskManager
     {
@@ -426,7 +453,7 @@ namespace IPSxCore
     {
         public Zone(params object[] args) { }
         public static dynamic Temporary { get; set; }
-        public dynamic IsTemporary { get; set; }
+        public bool IsTemporary { get; set; }
     }
     public partial class ZoneCollection
     {
