@@ -35,8 +35,8 @@ namespace DVSTAInProcessHost
 
         /// <summary>
         /// Gives the qualified enum text written into the X4DHandler attribute. It must stay in
-        /// step with the enum names, because lookup compares the part after the last dot with
-        /// ToString().
+        /// step with the enum names, because lookup parses the part after the last dot as an
+        /// enum name.
         /// </summary>
         public static string GetHandlerTypeString(EDataHandlerType HandlerType)
         {
@@ -378,9 +378,9 @@ namespace DVSTAInProcessHost
                     {
                         splitAttribStringArray = attribInfo.Value.Split(',');
                         splitHandlerTypeArray = splitAttribStringArray[0].Split('.');
-                        // Only the last dotted segment is compared. "EDataHandlerType.Field" and a
-                        // bare "Field" both match HandlerType.ToString().
-                        if (splitHandlerTypeArray[splitHandlerTypeArray.Length - 1] == HandlerType.ToString())
+                        // Only the last dotted segment is compared, by its value. "EDataHandlerType.Field" and a
+                        // bare "Field" both match HandlerType.Field.
+                        if (Enum.TryParse(splitHandlerTypeArray[splitHandlerTypeArray.Length - 1], out EDataHandlerType attribType) && attribType == HandlerType)
                         {
                             // Surrounding spaces and quotes are trimmed before an exact,
                             // case-sensitive compare. An empty ElemName matches a class whose

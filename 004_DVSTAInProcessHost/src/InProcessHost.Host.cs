@@ -9,7 +9,7 @@ namespace DVSTAInProcessHost
 {
 	/// <summary>
 	/// The IDE's calls into the plug-in: on loading the add-in project it takes the host adapter, learns the add-in
-	/// type from the project's folder (&lt;AddInDir&gt;\&lt;Type&gt;\&lt;Name&gt;), listens for CIDs pushed by the add-in
+	/// type from the project's folder (&lt;AddInDir&gt;\&lt;Type&gt;\&lt;Name&gt;\&lt;Name&gt;), listens for CIDs pushed by the add-in
 	/// manager whose process started the IDE (data-script add-ins) and opens the Event Explorer.
 	/// </summary>
 	public partial class InProcessHost
@@ -20,7 +20,7 @@ namespace DVSTAInProcessHost
 			DataSingleton.m_Host = this;
 			string projectDir = Path.GetDirectoryName(m_HostAdapter.Project.FullName);
 			m_AddInName = Path.GetFileName(projectDir);
-			m_AddInType = (Zendelor.AddIn.AddInManager.EAddInType)Enum.Parse(typeof(Zendelor.AddIn.AddInManager.EAddInType), Path.GetFileName(Path.GetDirectoryName(projectDir)), true);
+			m_AddInType = (Zendelor.AddIn.AddInManager.EAddInType)Enum.Parse(typeof(Zendelor.AddIn.AddInManager.EAddInType), Path.GetFileName(Path.GetDirectoryName(Path.GetDirectoryName(projectDir))), true);
 			m_AddInManagerProcessId = Environment.GetEnvironmentVariable("DVSTA_AddInManager_ProcessID");
 			m_HostAdapter.ProjectClosing += (s, e) => m_HostAdapter_ProjectClosing();
 

@@ -82,37 +82,56 @@ public partial class AddInManagerTests : IClassFixture<AddInFixture>
         Manager manager = f.CreateManager();
         manager.Connect(f.Controller);
         manager.LoadAddInsForComponentRole(EAddInType.DataScript, "Validation", 1);
-        object[] filter = { new object[] { "PROCESS_ID", "=", System.Diagnostics.Process.GetCurrentProcess().Id }, new object[] { "ADDIN_TYPE", "=", EAddInType.DataScript.ToString() } };
+        object[] filter = { new object[] { "PROCESS_ID", "=", System.Diagnostics.Process.GetCurrentProcess().Id }, new object[] { "ADDIN_TYPE", "=", "DataScript" } };
         int[] rows = (int[])f.Controller.Config.GetUserParameterRowList("VSTADebugging", filter, null, 10);
         Assert.Single(rows);
         Assert.Equal("", f.Controller.Config.GetUserParameter("VSTADebugging", rows[0], "PIPE_ID"));
         manager.CleanUp();
     }
 
-    [Fact]
-    public void CreateAddIn_UnpacksTheLanguageTemplate_UnderTheNewName()
+    /// <summary>A storage manager below the root's folder of that name, with the data-script add-in "Orders" made from a VB template.</summary>
+    StorageManager CreateOrdersAddIn(string folder)
     {
         string templates = Path.Combine(f.Root, "Templates");
         Directory.CreateDirectory(Path.Combine(templates, "VB"));
-        using (var zip = System.IO.Compression.ZipFile.Open(Path.Combine(templates, "VB", "DataScript.zip"), System.IO.Compression.ZipArchiveMode.Create))
-        {
-            Action<string, string> add = (name, text) => { using (var w = new StreamWriter(zip.CreateEntry(name).Open())) w.Write(text); };
-            zip.CreateEntry("DataScript/");             // a template holds its folders as entries of their own
-            zip.CreateEntry("DataScript/DataScript/");
-            add("DataScript/DataScript.sln", "Project(\"{F184B08F-C81C-45F6-A57F-5ABD9991F28F}\") = \"DataScript\", \"DataScript\\DataScript.vbproj\", \"{1}\"\r\nEndProject\r\n");
-            add("DataScript/DataScript/DataScript.vbproj", "<Project><PropertyGroup><AssemblyName>DataScript</AssemblyName></PropertyGroup></Project>");
-            add("DataScript/DataScript/DataScriptApp.designer.vb", "Imports Zendelor.AddIn\r\nPartial Public Class DataScriptApp\r\n    Inherits Zendelor.AddIn.DataScriptApplication\r\nEnd Class\r\n");
-        }
-        var storage = new StorageManager { AddInDirectory = Path.Combine(f.Root, "Created"), AddInTemplateDirectory = templates };
+        if (!File.Exists(Path.Combine(templates, "VB", "DataScript.zip")))
+            using (var zip = System.IO.Compression.ZipFile.Open(Path.Combine(templates, "VB", "DataScript.zip"), System.IO.Compression.ZipArchiveMode.Create))
+            {
+                Action<string, string> add = (name, text) => { using (var w = new StreamWriter(zip.CreateEntry(name).Open())) w.Write(text); };
+                zip.CreateEntry("DataScript/");             // a template holds its folders as entries of their own
+                zip.CreateEntry("DataScript/DataScript/");
+                add("DataScript/DataScript.sln", "Project(\"{F184B08F-C81C-45F6-A57F-5ABD9991F28F}\") = \"DataScript\", \"DataScript\\DataScript.vbproj\", \"{1}\"\r\nEndProject\r\n");
+                add("DataScript/DataScript/DataScript.vbproj", "<Project><PropertyGroup><AssemblyName>DataScript</AssemblyName></PropertyGroup></Project>");
+                add("DataScript/DataScript/DataScriptApp.designer.vb", "Imports Zendelor.AddIn\r\nPartial Public Class DataScriptApp\r\n    Inherits Zendelor.AddIn.DataScriptApplication\r\nEnd Class\r\n");
+            }
+        var storage = new StorageManager { AddInDirectory = Path.Combine(f.Root, folder), AddInTemplateDirectory = templates };
         storage.SetCID(new CIDClass());
+        storage.CreateAddIn(EAddInType.DataScript, EAddInLanguage.VB, "Orders");
+        return storage;
+    }
 
-        AddInEntry entry = storage.CreateAddIn(EAddInType.DataScript, EAddInLanguage.VB, "Orders");
+    [Fact]
+    public void CreateAddIn_UnpacksTheLanguageTemplate_UnderTheNewName()
+    {
+        StorageManager storage = CreateOrdersAddIn("Created");
 
         string project = Path.Combine(f.Root, "Created", "DataScript", "Orders", "Orders", "Orders.vbproj");
         Assert.Contains("<AssemblyName>X4DOrdersAddIn</AssemblyName>", File.ReadAllText(project));
         Assert.Contains("\"Orders\", \"Orders\\Orders.vbproj\"", File.ReadAllText(Path.Combine(f.Root, "Created", "DataScript", "Orders", "Orders.sln")));
         Assert.True(storage.ExistsAddIn(EAddInType.DataScript, "Orders"));
         Assert.Equal("Roles can't be added to the DataScript addin", Assert.Throws<Exception>(() => storage.AddRoleToAddIn(EAddInType.DataScript, "Orders", "Validation")).Message);
+    }
+
+    [Fact]
+    public void RenameAddIn_KeepsTheAddInUnderItsNewName()
+    {
+        StorageManager storage = CreateOrdersAddIn("Renamed");
+
+        storage.RenameAddIn(EAddInType.DataScript, "Orders", "Invoices");
+
+        Assert.True(storage.ExistsAddIn(EAddInType.DataScript, "Invoices"));
+        Assert.False(storage.ExistsAddIn(EAddInType.DataScript, "Orders"));
+        Assert.Contains("<AssemblyName>X4DInvoicesAddIn</AssemblyName>", File.ReadAllText(Path.Combine(f.Root, "Renamed", "DataScript", "Invoices", "Invoices", "Invoices.vbproj")));
     }
 
     [Fact]
@@ -163,6 +182,30 @@ public partial class AddInManagerTests : IClassFixture<AddInFixture>
         Assert.True(f.Controller.ScriptManager.FireCompEvent(prefix + "OnGetFirstBatch", ref result, ref parameters));
         Assert.Equal("B0815", ((object[])result)[0]);
     }
+
+    [Fact]
+    public void FiresTheDocumentAndPageHandlers_IntoTheLoadedAddIn()
+    {
+        Manager manager = f.CreateManager();
+        manager.Connect(f.Controller);
+        manager.LoadAddInsForComponentRole(EAddInType.DataScript, "Validation", 1);
+        try
+        {
+            Zendelor.DRID.Interop.RID rid = new Zendelor.DRID.Interop.RIDClass { Name = "Invoice" };
+            foreach (var nv in new[] { new[] { "Net", "100.00" }, new[] { "Vat", "19.00" }, new[] { "Gross", "" } })
+                ((Zendelor.DRID.Interop.IField)rid.Regions.Create(nv[0], Zendelor.DRID.Interop.ERegionType.riField)).Value.Text = nv[1];
+            Assert.True(manager.ExistsDataEvent(EDataHandlerType.Document, "OnComplete", "Invoice"));
+            object[] parameters = { new SuperDocClass { Id = "D1", Level = 1 }, rid };
+            Assert.Equal(true, manager.FireDataEvent(EDataHandlerType.Document, "OnComplete", "Invoice", ref parameters, false, null));
+            Assert.Equal("119.00", ((Zendelor.DRID.Interop.IField)rid.Regions["Gross"]).Value.Text);
+
+            Assert.True(manager.ExistsDataEvent(EDataHandlerType.Page, "OnPageExtracted", ""));
+            object[] page = { ((Sheet)new SuperDocClass { Id = "P1", Level = 0 }.ClassData).FrontPage, 1, 2 };
+            Assert.Equal(true, manager.FireDataEvent(EDataHandlerType.Page, "OnPageExtracted", "", ref page, false, null));
+        }
+        finally { manager.CleanUp(); }
+    }
+
     [Fact]
     public void FiresFieldValidationsAndConstraints_IntoTheLoadedAddIn()
     {

@@ -1,5 +1,5 @@
 // The data-script add-in the tests load: an entry class as the data-script template makes it, one field handler and
-// one document handler with a constraint.
+// one document handler with a constraint and a global page handler.
 extern alias addin;
 using System.AddIn.Contract.Collections;
 using addin::Zendelor.AddIn;
@@ -42,6 +42,20 @@ public class InvoiceDocumentHandler : DocumentHandler
     {
         return decimal.Parse(((Field)fields[name]).Value.Text, System.Globalization.CultureInfo.InvariantCulture);
     }
+
+    /// <summary>Completes the gross amount from the net and VAT amounts of the result.</summary>
+    public override bool OnComplete(SuperDoc SuperDoc, RID Result)
+    {
+        System.Func<string, decimal> amount = name => decimal.Parse(Result.Regions[name].ToField().Value.Text, System.Globalization.CultureInfo.InvariantCulture);
+        Result.Regions["Gross"].ToField().Value.Text = (amount("Net") + amount("Vat")).ToString(System.Globalization.CultureInfo.InvariantCulture);
+        return SuperDoc.Id != null;
+    }
+}
+
+[X4DHandler(EDataHandlerType.Page, "")]
+public class GlobalPageHandler : PageHandler
+{
+    public override bool OnPageExtracted(Page oPage, int lCommand, int lStep) { return oPage.Id == "P1_F" && lStep == 2; }
 }
 
 /// <summary>The import add-in the tests load: the entry class as the import template makes it, with one event.</summary>

@@ -69,18 +69,20 @@ public class EventExplorerTests
     public void EventExplorer_ListsTheDocumentsAndEventsOfTheCidPushedByTheAddInManager()
     {
         string dir = Path.Combine(Path.GetTempPath(), "eventexplorer-" + Guid.NewGuid().ToString("N"));
-        string projectDir = Path.Combine(dir, "DataScript", "Invoice");
+        string projectDir = Path.Combine(dir, "DataScript", "Invoice", "Invoice");   // as 054's CreateAddIn lays it out
         Directory.CreateDirectory(projectDir);
         Environment.SetEnvironmentVariable("DVSTA_AddInManager_ProcessID", "t" + Guid.NewGuid().ToString("N"));
         try
         {
-            // the add-in's code as the IDE's code model shows it: a field handler and a document handler with a constraint
+            // the add-in's code as the IDE's code model shows it: a field handler, a document handler with a constraint and the global page handler
             CodeFunction onValidate = IdeObject.Make<CodeFunction>("Name", "OnValidate", "Kind", vsCMElement.vsCMElementFunction, "Attributes", IdeObject.Collection<CodeElements>());
+            CodeFunction onPageExtracted = IdeObject.Make<CodeFunction>("Name", "OnPageExtracted", "Kind", vsCMElement.vsCMElementFunction, "Attributes", IdeObject.Collection<CodeElements>());
             CodeFunction checkGross = IdeObject.Make<CodeFunction>("Name", "CheckGross", "Kind", vsCMElement.vsCMElementFunction,
                 "Attributes", IdeObject.Collection<CodeElements>(IdeObject.Make<CodeAttribute>("FullName", "Zendelor.AddIn.X4DConstraintHandlerAttribute", "Value", "\"GrossIsNetPlusVat\", EConstraintType.ValidatingConstraint, 10")));
             FileCodeModel code = IdeObject.Make<FileCodeModel>("CodeElements", IdeObject.Collection<CodeElements>(
                 HandlerClass("EDataHandlerType.Field, \"Amount\"", (CodeElement)onValidate),
-                HandlerClass("EDataHandlerType.Document, \"Invoice\"", (CodeElement)checkGross)));
+                HandlerClass("EDataHandlerType.Document, \"Invoice\"", (CodeElement)checkGross),
+                HandlerClass("EDataHandlerType.Page, \"\"", (CodeElement)onPageExtracted)));
             Project project = IdeObject.Make<Project>("FullName", Path.Combine(projectDir, "Invoice.vbproj"),
                 "ProjectItems", IdeObject.Collection<ProjectItems>(IdeObject.Make<ProjectItem>("Kind", EnvDTE.Constants.vsProjectItemKindPhysicalFile, "FileCodeModel", code)));
             ScriptExplorer explorer = null;
@@ -112,6 +114,7 @@ public class EventExplorerTests
             Assert.Equal(new[] { "Document templates", "Region templates", "Page - global", "Pages - individual", "Document definitions", "SuperDocs" },
                 tree.Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
             Assert.Equal(new[] { "OnValidate" }, tree.Nodes["Region templates"].Nodes["Amount"].Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
+            Assert.Equal(new[] { "OnPageExtracted" }, tree.Nodes["Page - global"].Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
             TreeNode invoice = tree.Nodes["Document definitions"].Nodes["Invoice"];
             Assert.Equal(new[] { "GrossIsNetPlusVat" }, invoice.Nodes["Constraints"].Nodes.Cast<TreeNode>().Select(n => n.Text).ToArray());
             Assert.Equal("ValidatingConstraint", invoice.Nodes["Constraints"].Nodes[0].ImageKey);
@@ -130,7 +133,7 @@ public class EventExplorerTests
         Func<string, Func<object[], object>> record = what => a => { calls.Add(what + "(" + string.Join(", ", a.Take(2).Select(x => Convert.ToString(x))) + ")"); return null; };
         CodeClass created = IdeObject.Make<CodeClass>("AddBase", record("AddBase"), "AddAttribute", record("AddAttribute"));
         ProjectItem script = IdeObject.Make<ProjectItem>("FileCodeModel", IdeObject.Make<FileCodeModel>("AddClass", (Func<object[], object>)(a => { record("AddClass")(a); return created; })));
-        Project project = IdeObject.Make<Project>("FullName", Path.Combine(Path.GetTempPath(), "DataScript", "Invoice", "Invoice.vbproj"),
+        Project project = IdeObject.Make<Project>("FullName", Path.Combine(Path.GetTempPath(), "DataScript", "Invoice", "Invoice", "Invoice.vbproj"),
             "CodeModel", IdeObject.Make<CodeModel>("Language", CodeModelLanguageConstants.vsCMLanguageVB),
             "ProjectItems", IdeObject.Make<ProjectItems>("GetEnumerator", (Func<object[], object>)(a => new object[0].GetEnumerator()),
                 "Item", (Func<object[], object>)(a => (string)a[0] == "DataScriptApp.vb" ? script : null)));
@@ -157,7 +160,7 @@ public class EventExplorerTests
             "AddFunction", (Func<object[], object>)(a => { record("AddFunction")(a); return added; }));
         ProjectItem script = IdeObject.Make<ProjectItem>("Kind", EnvDTE.Constants.vsProjectItemKindPhysicalFile,
             "FileCodeModel", IdeObject.Make<FileCodeModel>("CodeElements", IdeObject.Collection<CodeElements>(invoiceHandler)));
-        Project project = IdeObject.Make<Project>("FullName", Path.Combine(Path.GetTempPath(), "DataScript", "Invoice", "Invoice.vbproj"),
+        Project project = IdeObject.Make<Project>("FullName", Path.Combine(Path.GetTempPath(), "DataScript", "Invoice", "Invoice", "Invoice.vbproj"),
             "CodeModel", IdeObject.Make<CodeModel>("Language", CodeModelLanguageConstants.vsCMLanguageVB),
             "ProjectItems", IdeObject.Collection<ProjectItems>(script));
         DTE2 dte = IdeObject.Make<DTE2>("Windows", IdeObject.Make<Windows2>("CreateToolWindow2", (Func<object[], object>)(a => IdeObject.Make<Window>())));

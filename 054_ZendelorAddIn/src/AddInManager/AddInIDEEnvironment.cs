@@ -1040,7 +1040,7 @@ namespace Zendelor.AddIn.AddInManager
                     }
 
                     //get user parameter "VSTADebugging"
-                    object obj = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", new object[] { new object[] { "ADDIN_TYPE", "=", m_AddIn.AddInType.ToString() } }, null, 1000));
+                    object obj = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", new object[] { new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddIn.AddInType) } }, null, 1000));
                     object[] listRows = (System.Object[])obj;
 
                     SelectDebugHostForm form = new SelectDebugHostForm();
@@ -1281,7 +1281,7 @@ namespace Zendelor.AddIn.AddInManager
                                             int connId = (int)m_Controller.Config.GetUserParameter("VSTADebugging", selectedItem.RowId, "CONNECTION_ID");
                                             object[] rows = new Object[] { new object[] { "CLIENT_ID", clientID },
                                                                        new object[] { "CONNECTION_ID", connId },
-                                                                       new object[] { "ADDIN_TYPE", m_AddIn.AddInType.ToString() },
+                                                                       new object[] { "ADDIN_TYPE", Utils.GetNameForAddInType(m_AddIn.AddInType) },
                                                                        new object[] { "ROLE", selectedItem.Role },
                                                                        new object[] { "COMMENT", "" },
                                                                        new object[] { "DEBUG_URI", DebugHost.GetWaitString(selectedItem.DebugMode) },
@@ -1294,7 +1294,7 @@ namespace Zendelor.AddIn.AddInManager
                                         {
                                             object[] rows = new Object[] { new object[] { "CLIENT_ID", clientID },
                                                                        new object[] { "CONNECTION_ID", DBNull.Value },
-                                                                       new object[] { "ADDIN_TYPE", m_AddIn.AddInType.ToString() },
+                                                                       new object[] { "ADDIN_TYPE", Utils.GetNameForAddInType(m_AddIn.AddInType) },
                                                                        new object[] { "ROLE", selectedItem.Role },
                                                                        new object[] { "COMMENT", "" },
                                                                        new object[] { "DEBUG_URI", DebugHost.GetWaitString(selectedItem.DebugMode) },

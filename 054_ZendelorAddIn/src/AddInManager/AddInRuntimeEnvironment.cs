@@ -1289,7 +1289,7 @@ namespace Zendelor.AddIn.AddInManager
                     availableDataEvents.AddRange(events);
                 }
 
-                string methodName = HandlerType.ToString() + Identifier + EventName;
+                string methodName = ((AddInHandlerType)HandlerType).ToString() + Identifier + EventName;   // named as the add-in side names the value
                 if (availableDataEvents.Contains(methodName))
                 {
                     cExistsDataEvent.Add(sKey, true);

@@ -169,7 +169,7 @@ namespace Zendelor.AddIn.AddInManager
             object[] searchValues = {
                 new object[] { "CLIENT_ID", "=", m_ClientID },
                 new object[] { "CONNECTION_ID", "=", m_ConnectionId },
-                new object[] { "ADDIN_TYPE", "=", m_AddInType.ToString() }
+                new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddInType) }
                 ,new object[] { "DEBUG_URI", "<>", csWaitForNextInstanceAttach }
                 ,new object[] { "DEBUG_URI", "<>", csWaitForNextInstanceSpecial }};
 
@@ -181,7 +181,7 @@ namespace Zendelor.AddIn.AddInManager
                 {
                     new object[]{"CLIENT_ID", m_ClientID},
                     new object[]{"CONNECTION_ID", m_ConnectionId},
-                    new object[]{"ADDIN_TYPE",m_AddInType.ToString()},
+                    new object[]{"ADDIN_TYPE",Utils.GetNameForAddInType(m_AddInType)},
                     new object[]{"ROLE", roles},
                     new object[]{"COMMENT", ""},
                     new object[]{ "DEBUG_URI", m_HostDebugUri},
@@ -207,7 +207,7 @@ namespace Zendelor.AddIn.AddInManager
             // Attach waiters are looked for first; special waiters are looked for only when no
             // attach waiter exists.
             searchValues = new object[]{ new object[] { "CLIENT_ID", "=", m_ClientID },
-                new object[] { "ADDIN_TYPE", "=", m_AddInType.ToString() },
+                new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddInType) },
                 new object[] { "DEBUG_URI", "=", csWaitForNextInstanceAttach }
                 };
 
@@ -216,7 +216,7 @@ namespace Zendelor.AddIn.AddInManager
             if (result == null)
             {
                 searchValues = new object[]{ new object[] { "CLIENT_ID", "=", m_ClientID },
-                new object[] { "ADDIN_TYPE", "=", m_AddInType.ToString() },
+                new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddInType) },
                 new object[] { "DEBUG_URI", "=", csWaitForNextInstanceSpecial }
                 };
 
@@ -476,7 +476,7 @@ namespace Zendelor.AddIn.AddInManager
                     {
                         new object[] { "CLIENT_ID", "=", m_ClientID },
                         new object[] { "CONNECTION_ID", "=", m_ConnectionId },
-                        new object[] { "ADDIN_TYPE", "=", m_AddInType.ToString() }
+                        new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddInType) }
                     };
 
                     object result = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));
@@ -591,7 +591,7 @@ namespace Zendelor.AddIn.AddInManager
                     {
                         new object[] { "CLIENT_ID", "=", m_ClientID },
                         new object[] { "CONNECTION_ID", "=", m_ConnectionId },
-                        new object[] { "ADDIN_TYPE", "=", m_AddInType.ToString() }
+                        new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddInType) }
                     };
 
             object result = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", searchValues, null, 100));

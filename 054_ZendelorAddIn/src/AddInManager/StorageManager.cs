@@ -48,13 +48,17 @@ namespace Zendelor.AddIn.AddInManager
             
             // The disk rename runs first, so if it throws, the entry keeps its old name.
             Disk_RenameAddIn(myAddIn.AddInType, myAddIn.Name, NewName);
+            m_AddInList.Remove(AddInType.ToString() + OldName);
             myAddIn.Name = NewName;
+            m_AddInList.Add(AddInType.ToString() + NewName, myAddIn);
         }
         public void RenameAddIn(global::Zendelor.AddIn.AddInManager.AddInEntry AddIn, string NewName)
         {
             // The disk rename runs first, so if it throws, the entry keeps its old name.
             Disk_RenameAddIn(AddIn.AddInType, AddIn.Name, NewName);
+            m_AddInList.Remove(AddIn.AddInType.ToString() + AddIn.Name);
             AddIn.Name = NewName;
+            m_AddInList.Add(AddIn.AddInType.ToString() + NewName, AddIn);
         }
 
 
