@@ -58,10 +58,23 @@ namespace Zendelor.DCore.Interop
                 case "CurrentDbPath": return profile == null ? null : Store.Dir(Path.Combine(profile.Root, "Db"));
                 case "ConnectorType": return profile == null ? null : profile.ConnectorType;
                 case "ConnectorVersion": return profile == null ? null : profile.ConnectorVersion;
+                case "AE::Context": if (!extended.ContainsKey(Name)) extended[Name] = ContextEngine(); break;
             }
             object v; return extended.TryGetValue(Name, out v) ? v : null;
         }
         public void set_ExtendedProperty(string Name, object Value) { if (!Licence.IsLicenceQuery(Name)) extended[Name] = Value; }
+
+        /// <summary>The context engine (050, DContextEngine.Context) the engine hands to the add-ins, connected to this controller up
+        /// to its licence check; null where 050 is not beside the program.</summary>
+        private object ContextEngine()
+        {
+            object ctx;
+            try { ctx = Microsoft.VisualBasic.Interaction.CreateObject("DContextEngine.Context"); }
+            catch (Exception) { return null; }
+            try { ctx.GetType().GetMethod("Connect").Invoke(ctx, new object[] { this }); }
+            catch (System.Reflection.TargetInvocationException) { }   // refused at its licence check: its licensed members refuse
+            return ctx;
+        }
 
         /// <summary>Reads the registry profile; Component is the attaching program's component object, Listener its event sink.</summary>
         public void Attach(string Profile, object Component = null, object Listener = null)
