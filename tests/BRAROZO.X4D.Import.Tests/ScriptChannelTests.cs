@@ -30,6 +30,9 @@ namespace BRAROZO.X4D.Import.Tests
                 using (RegistryKey cp = k.CreateSubKey("ConnectorProfile")) cp.SetValue("Root", root);
             }
             Assert.True(Connection.Connect());
+            // the add-in manager (054), which the script manager hands the project add-ins' events to, takes the worker's controller
+            object addIns = Microsoft.VisualBasic.Interaction.CreateObject("Zendelor.AddIn.AddInManager");
+            addIns.GetType().GetMethod("Connect", new[] { typeof(object) }).Invoke(addIns, new object[] { Globals.mController });
 
             VSTAAddInConfig conf = new VSTAAddInConfig("vsta", "ImportScript");
             conf.SetPropertyValue(conf.Enabled, true);

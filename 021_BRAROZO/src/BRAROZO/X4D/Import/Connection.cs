@@ -200,7 +200,7 @@ namespace BRAROZO.X4D.Import
                     RoleFu = "Import";
                 }
 
-                Globals.mController = new Zendelor.DCore.Interop.Controller();
+                Globals.mController = new Zendelor.DCore.Interop.ControllerClass();
 
                 ProfileString = GetProfileString(RoleFu);
                 string con = ProfileString + "\\ConnectorProfile";
