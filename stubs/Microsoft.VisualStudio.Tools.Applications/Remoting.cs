@@ -93,6 +93,7 @@ namespace Microsoft.VisualStudio.Tools.Applications
         /// <summary>Caller side: proxies cross as their contracts.</summary>
         static object Outgoing(object arg)
         {
+            if (arg is string) return string.Copy((string)arg);   // one read from a host object is the host domain's (Mono hands over the object itself)
             if (arg is RemoteObject) return ((RemoteObject)arg).Contract;
             if (arg is IProxy) return ((IProxy)arg).Contract;
             return arg;
@@ -107,6 +108,7 @@ namespace Microsoft.VisualStudio.Tools.Applications
                 Type local = expected != null && expected != typeof(object) ? expected : FindLocal(adapter.TypeName, tim);
                 ConstructorInfo ctor = local == null ? null : local.GetConstructor(new Type[] { typeof(IContract), typeof(TypeInfrastructureManager) });
                 if (ctor != null) return ctor.Invoke(new object[] { adapter, tim });
+                if (!RemotingServices.IsTransparentProxy(adapter)) return adapter.Target;   // an object of this domain, back from the other side
                 return new RemoteObject(adapter, tim);
             }
             if (result is Enum)
@@ -171,6 +173,7 @@ namespace Microsoft.VisualStudio.Tools.Applications
             object result;
             try { result = method.Invoke(target, args); }
             catch (TargetInvocationException e) { throw e.InnerException; }
+            if (result is IProxy || result is RemoteObject) return Outgoing(result);   // a proxy goes back as its contract
             return ByValue(result) ? result : new RemoteObjectAdapter(result.GetType(), result, tim);
         }
     }

@@ -25,6 +25,13 @@ public class TestVerifyApp : VerifyApplication
         return Field.Value.Text == "4711" ? addin::Zendelor.AddIn.Verify.EReturnValue.vfNormal : addin::Zendelor.AddIn.Verify.EReturnValue.vfCancel;
     }
     public override void OnJobListPrepare(addin::Zendelor.AddIn.LibDGraph2.DGraph Graph) { Graph.Root.Attribute["Jobs"] = Graph.Root.Children.Count.ToString(); }
+    public override addin::Zendelor.AddIn.Verify.DBDialogConfig OnPrepareDBSearch(addin::Zendelor.AddIn.DRID.Field Field)
+    {
+        addin::Zendelor.AddIn.Verify.DBDialogConfig config = CreateVerifyDBDialogConfig();   // made by the host, set through its proxy
+        config.TableName = "Vendors";
+        config.AddNewColumn("Name", "Vendor", Field.Value.Text, addin::Zendelor.AddIn.DCAT.EDBSearchMode.Fuzzy, false, true, 120, true);
+        return config;
+    }
 }
 
 public partial class AddInManagerTests
@@ -79,6 +86,12 @@ public partial class AddInManagerTests
         parameters = new object[] { jobList };
         Assert.True(verify.ScriptManager.FireCompEvent("OnJobListPrepare", ref result, ref parameters));
         Assert.Equal("2", jobList.Root.get_Attribute("Jobs"));
+
+        // the database lookup: the host's dialog configuration, filled by the add-in through its proxy
+        parameters = new object[] { field };
+        Assert.True(verify.ScriptManager.FireCompEvent("OnPrepareDBSearch", ref result, ref parameters));
+        Assert.Equal("Vendors", ((object[])result)[0]);
+        Assert.Equal(new object[] { "Name" }, ((object[])result)[1]);
         verify.Disconnect();
     }
 }
