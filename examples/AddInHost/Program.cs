@@ -13,8 +13,9 @@ using Zendelor.Scripting.Interop;
 /// <summary>
 /// The engine controller's part: a runtime root with a client CID whose add-in repository names the data-script
 /// add-in "Invoice" (deployed as AddIns/DataScript/Invoice/X4DInvoiceAddIn.dll), the add-in manager created by its
-/// ProgId, connected and loaded for the validation role; then a field validation per field of the command line and
-/// one constraint of the document on a SuperDoc and the RID built from those fields.
+/// ProgId, connected and loaded for the validation role; then a field validation per field of the command line, the
+/// document's OnComplete and the global page handler's OnPageExtracted where the add-in has them, and one constraint of
+/// the document, on a SuperDoc and the RID built from those fields.
 /// </summary>
 class Program
 {
@@ -77,6 +78,16 @@ class Program
                 if (!manager.ExistsDataEvent(EDataHandlerType.Field, "OnValidate", name)) continue;
                 object[] parameters = { rid, rid.Regions[name] };
                 Console.WriteLine("OnValidate " + name + ": " + Fire(() => manager.FireDataEvent(EDataHandlerType.Field, "OnValidate", name, ref parameters, false, null)));
+            }
+            if (manager.ExistsDataEvent(EDataHandlerType.Document, "OnComplete", args[0]))   // the document's handler, else its template's
+            {
+                object[] parameters = { superDoc, rid };
+                Console.WriteLine("OnComplete " + args[0] + ": " + Fire(() => manager.FireDataEvent(EDataHandlerType.Document, "OnComplete", args[0], ref parameters, false, null)));
+            }
+            if (manager.ExistsDataEvent(EDataHandlerType.Page, "OnPageExtracted", ""))   // the global page handler, on a page of its own
+            {
+                object[] parameters = { ((Sheet)new SuperDocClass { Id = superDoc.Id + "_1", Level = 0 }.ClassData).FrontPage, 1, 1 };
+                Console.WriteLine("OnPageExtracted: " + Fire(() => manager.FireDataEvent(EDataHandlerType.Page, "OnPageExtracted", "", ref parameters, false, null)));
             }
             object[] constraintParameters = { rid, fields };
             Console.WriteLine("constraint " + args[1] + ": " + Fire(() => manager.FireConstraint(args[0], args[1], null, ref constraintParameters)));
