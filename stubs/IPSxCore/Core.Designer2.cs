@@ -1,5 +1,6 @@
 // Stands in for the product core IPSxCore: the designer-side members that the project designer (026) calls, written from its calls (the designer runs only on Windows; members hold values, methods no job here runs throw).
 using System;
+using System.Linq;
 using IPSxCore;
 
 namespace IPSxCore
@@ -9,11 +10,22 @@ namespace IPSxCore
     }
     public partial class Core
     {
-        public static dynamic Validate(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>
+        /// The project's validation event on a node (SystemVariables.EventHandling): the node's fields are validated; true when the
+        /// handler changed field values and the panel must be built again. No script handler is loaded here, so none changes them.
+        /// </summary>
+        public static bool Validate(Node node)
+        {
+            if (node == null) return false;
+            var before = node.FieldsShown().ConvertAll(f => f.Value);
+            node.Validate(false);
+            var after = node.FieldsShown().ConvertAll(f => f.Value);
+            return !before.SequenceEqual(after);
+        }
     }
     public partial class Culture
     {
-        public dynamic Info { get; set; }
+        public System.Globalization.CultureInfo Info { get; set; }
     }
     public partial class Document
     {
@@ -24,54 +36,223 @@ namespace IPSxCore
     }
     public partial class Field
     {
-        public dynamic AddFields(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Clear(params object[] args) { throw new NotImplementedException(); }
-        public dynamic CurrentFields { get; set; }
-        public dynamic DeleteFields(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ErrorMessage { get; set; }
-        public dynamic FieldCount { get; set; }
-        public dynamic FieldIndex { get; set; }
-        public dynamic Fields { get; set; }
-        public dynamic HasValue { get; set; }
-        public dynamic Image { get; set; }
-        public dynamic IsDeleted { get; set; }
-        public bool IsEditable { get; set; }
-        public dynamic IsIgnoringValidation { get; set; }
-        public dynamic IsNegative { get; set; }
-        public dynamic IsSelected { get; set; }
-        public dynamic IsValid { get; set; }
-        public dynamic Location { get; set; }
-        public dynamic OverruleValidation(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ParentField { get; set; }
         public event System.ComponentModel.PropertyChangedEventHandler PropertyChanged;
-        public dynamic SetDependencies(params object[] args) { throw new NotImplementedException(); }
-        public dynamic SetLocation(params object[] args) { throw new NotImplementedException(); }
-        public dynamic SetUserValue(params object[] args) { throw new NotImplementedException(); }
-        public dynamic UpdateValues(params object[] args) { throw new NotImplementedException(); }
-        public dynamic ValueAsBool { get; set; }
+        private void Changed(params string[] names) { foreach (var n in names) PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(n)); }
+
+        /// <summary>Off while the field-entry panel reads all its controls back, so that no field is validated half way.</summary>
+        public static bool IsIgnoringValidation { get; set; }
+        public bool IsEditable { get; set; } = true;
+        private bool _isValid = true, _isSelected, _isOverruled;
+        /// <summary>Whether the value passed its validation (or the validation was overruled).</summary>
+        public bool IsValid { get { return _isValid; } private set { if (_isValid != value) { _isValid = value; Changed("IsValid"); } } }
+        public bool IsSelected { get { return _isSelected; } set { if (_isSelected != value) { _isSelected = value; Changed("IsSelected"); } } }
+        public bool IsDeleted { get; set; }
+        /// <summary>The message an event handler left for the user; empty when it left none.</summary>
+        public string ErrorMessage { get; set; }
+        public bool HasValue { get { return !string.IsNullOrEmpty(ValueAsString); } }
+        public bool ValueAsBool { get { bool b; return Value is bool ? (bool)Value : bool.TryParse(ValueAsString, out b) ? b : ValueAsString == "1"; } }
+        public bool IsNegative { get { double d; return HasValue && double.TryParse(ValueAsString, System.Globalization.NumberStyles.Any, CultureInfo, out d) && d < 0; } }
+        /// <summary>Where on its image the value was read (hundredths of an inch); Empty when it was typed.</summary>
+        public System.Windows.Int32Rect Location { get; private set; } = System.Windows.Int32Rect.Empty;
+        /// <summary>The image node the value was read on, if not the node's first image.</summary>
+        public Node Image { get; set; }
+        /// <summary>The table field whose row holds this field.</summary>
+        public Field ParentField { get; private set; }
+        private System.Globalization.CultureInfo CultureInfo { get { return (Descriptor?.Culture as Culture)?.Info ?? Culture.Current?.Info ?? System.Globalization.CultureInfo.CurrentCulture; } }
+
+        // A table field (type Void): its value is the list of rows, each a list of the fields of the descriptor's columns.
+        private int _fieldIndex;
+        private System.Collections.Generic.List<System.Collections.Generic.List<Field>> Rows { get { return Value as System.Collections.Generic.List<System.Collections.Generic.List<Field>>; } }
+        /// <summary>The number of rows of a table field.</summary>
+        public int FieldCount { get { return Rows?.Count ?? 0; } }
+        /// <summary>The current row of a table field.</summary>
+        public int FieldIndex { get { return _fieldIndex; } set { if (_fieldIndex != value) { _fieldIndex = value; Changed("FieldIndex"); } } }
+        /// <summary>The fields of the current row of a table field; null for any other field.</summary>
+        public FieldCollection CurrentFields { get { var rows = Rows; if (rows == null || _fieldIndex < 0 || _fieldIndex >= rows.Count) return null; var row = new FieldCollection(); row.AddRange(rows[_fieldIndex]); return row; } }
+        public FieldCollection Fields { get { return CurrentFields ?? new FieldCollection(); } }
+
+        /// <summary>Adds a row of empty fields (one a column of the table) at the end and makes it the current row.</summary>
+        public void AddFields()
+        {
+            var rows = Rows ?? new System.Collections.Generic.List<System.Collections.Generic.List<Field>>();
+            var row = new System.Collections.Generic.List<Field>();
+            if (Descriptor?.Children != null)
+                foreach (FieldDescriptor column in Descriptor.Children) row.Add(new Field(column, null) { ParentField = this });
+            rows.Add(row);
+            Value = rows;
+            _fieldIndex = rows.Count - 1;
+            Changed("Value", "FieldCount", "FieldIndex");
+        }
+
+        /// <summary>Deletes the current row; the row before it (or the first) becomes current.</summary>
+        public void DeleteFields()
+        {
+            var rows = Rows;
+            if (rows == null || _fieldIndex < 0 || _fieldIndex >= rows.Count) return;
+            rows.RemoveAt(_fieldIndex);
+            _fieldIndex = Math.Max(0, Math.Min(_fieldIndex, rows.Count - 1));
+            Validate();
+            Changed("Value", "FieldCount", "FieldIndex");
+        }
+
+        public void Clear()
+        {
+            Value = null;
+            _isOverruled = false;
+            Changed("Value", "ValueAsString");
+        }
+
+        /// <summary>
+        /// The value the user gave (text, a key of the list, a date): kept as the descriptor's type where it reads as one in the field's
+        /// culture, else as the text (which then fails validation); validated unless asked not to.
+        /// </summary>
+        public void SetUserValue(Node node, object value, bool withoutValidation = false, string oldValue = null)
+        {
+            Value = Parse(value);
+            _isOverruled = false;
+            if (!withoutValidation) Validate();
+            Changed("Value", "ValueAsString");
+        }
+
+        private object Parse(object value)
+        {
+            string text = value as string;
+            if (text == null || Descriptor?.Type == null) return value;
+            if (text.Length == 0) return null;
+            var culture = CultureInfo;
+            switch (Descriptor.Type.BaseType)
+            {
+                case BaseType.TypeInt: { int i; return int.TryParse(text, System.Globalization.NumberStyles.Integer, culture, out i) ? (object)i : text; }
+                case BaseType.TypeDecimal: { decimal d; return decimal.TryParse(text, System.Globalization.NumberStyles.Number | System.Globalization.NumberStyles.AllowCurrencySymbol, culture, out d) ? (object)d : text; }
+                case BaseType.TypeFloat:
+                case BaseType.TypeDouble: { double d; return double.TryParse(text.Replace(culture.NumberFormat.PercentSymbol, ""), System.Globalization.NumberStyles.Float | System.Globalization.NumberStyles.AllowThousands, culture, out d) ? (object)d : text; }
+                case BaseType.TypeDate:
+                case BaseType.Date: { DateTime t; return DateTime.TryParse(text, culture, System.Globalization.DateTimeStyles.None, out t) ? (object)t : text; }
+                case BaseType.TypeBoolean: { bool b; return bool.TryParse(text, out b) ? (object)b : text; }
+                default: return text;
+            }
+        }
+
+        /// <summary>
+        /// Checks the value: it must read as the descriptor's type, and the descriptor's condition (with the variable Field holding
+        /// the value) must hold; a table holds when every field of its rows does. A read-only, deleted or overruled field holds.
+        /// </summary>
+        public bool Validate()
+        {
+            if (IsIgnoringValidation) return IsValid;
+            bool valid = true;
+            if (Descriptor != null && !IsDeleted && !_isOverruled && !Equals(Descriptor.IsReadOnly, true))
+            {
+                if (Rows != null)
+                    valid = Rows.TrueForAll(row => row.TrueForAll(f => f.Validate()));
+                else
+                {
+                    // a text that does not read as the type (kept as text by SetUserValue) fails
+                    valid = !(Value is string) || !(Parse(Value) is string) || Descriptor.Type.BaseType == BaseType.TypeString || Descriptor.Type.BaseType == BaseType.Void || Descriptor.Type.BaseType == BaseType.PushButton;
+                    var condition = Descriptor.Condition as Expression.ExpressionBase;
+                    if (valid && condition != null && !string.IsNullOrEmpty(condition.Expression as string))
+                    {
+                        var variables = new VariableCollection();
+                        if (GlobalContext.Instance != null) foreach (var pair in GlobalContext.Instance.Variables) variables[pair.Key] = pair.Value;
+                        variables["Field"] = Value;
+                        valid = Expression.ExpressionBase.Truth(condition.Evaluate(variables, false));
+                    }
+                }
+            }
+            IsValid = valid;
+            return valid;
+        }
+
+        /// <summary>Accepts the value as it is, though it failed its validation, until the value changes.</summary>
+        public void OverruleValidation()
+        {
+            _isOverruled = true;
+            IsValid = true;
+        }
+
+        /// <summary>Keeps where the value was read (the zone's rectangle).</summary>
+        public void SetLocation(IDRSNET.CIDRSRect rectangle)
+        {
+            Location = rectangle == null ? System.Windows.Int32Rect.Empty : new System.Windows.Int32Rect(rectangle.Left, rectangle.Top, Math.Max(0, rectangle.Right - rectangle.Left), Math.Max(0, rectangle.Bottom - rectangle.Top));
+            Changed("Location");
+        }
+
+        /// <summary>Computes again the fields whose formula reads this field's variable; true when any value changed.</summary>
+        public bool SetDependencies(System.Collections.Generic.IDictionary<string, object> variables, FieldCollection fields, bool validate)
+        {
+            bool changed = false;
+            string variable = Descriptor?.Variable;
+            if (fields == null || string.IsNullOrEmpty(variable)) return false;
+            foreach (Field field in fields)
+            {
+                var formula = field.Descriptor?.Formula as Expression.ExpressionBase;
+                string text = formula?.Expression as string;
+                if (field == this || text == null || text.IndexOf(variable, StringComparison.OrdinalIgnoreCase) < 0) continue;
+                object value = formula.Evaluate(variables, false);
+                if (Equals(value, field.Value)) continue;
+                field.Value = value;
+                variables[field.Descriptor.Variable] = value;
+                if (validate) field.Validate();
+                field.Changed("Value", "ValueAsString");
+                changed = true;
+            }
+            return changed;
+        }
+
+        /// <summary>Offers the value in the field's list next time (a field with history remembers the values given).</summary>
+        public void UpdateValues()
+        {
+            if (Descriptor == null || !Descriptor.HasHistory || !HasValue) return;
+            var values = Descriptor.GetValues();
+            if (!values.Contains(ValueAsString)) values.Add(ValueAsString);
+        }
     }
     public partial class FieldCollection
     {
-        public dynamic CopyToGlobalVariables(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Publishes each field's value as a global variable (its descriptor's variable), as the expressions read them.</summary>
+        public void CopyToGlobalVariables()
+        {
+            if (GlobalContext.Instance == null) return;
+            foreach (Field field in this)
+                if (field.Descriptor != null) GlobalContext.Instance.Variables[field.Descriptor.Variable] = field.Value;
+        }
     }
     public partial class FieldDescriptor
     {
-        public dynamic Description { get; set; }
-        public dynamic DisplayName { get; set; }
-        public dynamic Formula { get; set; }
-        public dynamic HasDataSource { get; set; }
-        public dynamic HasDescription { get; set; }
-        public dynamic HasHistory { get; set; }
-        public dynamic IsEditExternalData { get; set; }
-        public dynamic IsFormatted { get; set; }
-        public dynamic IsHidden { get; set; }
-        public dynamic IsNegativeInRed { get; set; }
-        public dynamic IsReadOnly { get; set; }
-        public dynamic IsReadOnlyValues { get; set; }
-        public dynamic IsRightAligned { get; set; }
-        public dynamic Label { get; set; }
-        public dynamic Variable { get; set; }
-        public dynamic VisibleLines { get; set; }
+        public string Description { get; set; }
+        public override string DisplayName { get { return string.IsNullOrEmpty(Label) ? Name : Label; } set { Label = value; } }
+        /// <summary>The expression that computes the field's value.</summary>
+        public Expression.ExpressionBase Formula { get; set; }
+        public bool HasDataSource { get { return DataSource != null; } }
+        public bool HasDescription { get { return !string.IsNullOrEmpty(Description); } }
+        /// <summary>Whether the field's list offers the values given before.</summary>
+        public bool HasHistory { get; set; }
+        public bool IsEditExternalData { get; set; }
+        /// <summary>Whether the value is shown in the descriptor's culture format (numbers, currency, dates).</summary>
+        public bool IsFormatted { get { return Culture != null && Type != null && Type.BaseType != BaseType.TypeString; } }
+        public bool IsHidden { get; set; }
+        public bool IsNegativeInRed { get; set; }
+        public bool IsReadOnly { get; set; }
+        public bool IsReadOnlyValues { get; set; }
+        public bool IsRightAligned { get { return Type != null && (Type.BaseType == BaseType.TypeInt || Type.BaseType == BaseType.TypeDecimal || Type.BaseType == BaseType.TypeDouble || Type.BaseType == BaseType.TypeFloat); } }
+        public string Label { get; set; }
+        /// <summary>The variable the field's value is published as: "&lt;Batch|Document|Page&gt;.&lt;name&gt;" by the type that holds the field.</summary>
+        public string Variable
+        {
+            get
+            {
+                string kind = "Document";
+                for (var p = Parent; p != null; p = p.Parent)
+                {
+                    string type = p.GetType().Name;
+                    if (type.StartsWith("Batch")) { kind = "Batch"; break; }
+                    if (type.StartsWith("Page")) { kind = "Page"; break; }
+                    if (type.StartsWith("Document")) break;
+                }
+                return kind + "." + Name;
+            }
+        }
+        public int VisibleLines { get; set; } = 1;
     }
     public partial class FieldDescriptorCollection
     {
@@ -93,52 +274,139 @@ namespace IPSxCore
     public partial class Image
     {
         public Image(params object[] args) { }
-        public dynamic AddOperation(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Adopt(params object[] args) { throw new NotImplementedException(); }
-        public dynamic DisplayFormat { get; set; }
-        public dynamic DisplaySize { get; set; }
-        public dynamic GetBitmapSource(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetThumbnail(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Info { get; set; }
-        public dynamic Operations { get; set; }
-        public dynamic PixelSize { get; set; }
-        public dynamic Resolution { get; set; }
+        /// <summary>The operations (their settings' ids) applied to the image.</summary>
+        public System.Collections.Generic.List<Guid> Operations { get; } = new System.Collections.Generic.List<Guid>();
+        public void AddOperation(Guid operation) { if (!Operations.Contains(operation)) Operations.Add(operation); }
+        /// <summary>Takes the engine image (owned or not) as the image's own.</summary>
+        public void Adopt(IDRSNET.CImage image, bool owner) { IdrsImage = image; }
+        private System.Drawing.Bitmap Bitmap { get { return HasIdrsImage ? IdrsImage.Bitmap : null; } }
+        /// <summary>The image's colour kind, as the tool tip shows it.</summary>
+        public string DisplayFormat { get { return Bitmap == null ? string.Empty : GetFromBpp(BitsPerPixel).ToString(); } }
+        /// <summary>The size of its file (or, held in memory only, of its pixels) in KB.</summary>
+        public string DisplaySize
+        {
+            get
+            {
+                string path = PathOnDisk as string;
+                long bytes = !string.IsNullOrEmpty(path) && System.IO.File.Exists(path) ? new System.IO.FileInfo(path).Length : Bitmap == null ? 0 : (long)Bitmap.Width * Bitmap.Height * BitsPerPixel / 8;
+                return Math.Ceiling(bytes / 1024.0).ToString(System.Globalization.CultureInfo.CurrentCulture) + " KB";
+            }
+        }
+        public System.Drawing.Size PixelSize { get { return Bitmap == null ? System.Drawing.Size.Empty : Bitmap.Size; } }
+        public int Resolution { get { return Bitmap == null ? 0 : (int)Math.Round(Bitmap.HorizontalResolution); } }
+        public ImageInfo Info { get { return Bitmap == null ? null : new ImageInfo(PixelSize.Width, PixelSize.Height, BitsPerPixel, Resolution); } }
+        /// <summary>The whole image as WPF shows it (frozen, so any thread may hand it on); null without pixels.</summary>
+        public System.Windows.Media.Imaging.BitmapSource GetBitmapSource() { return ToBitmapSource(Bitmap); }
+        /// <summary>The image scaled to the width (and, when not -1, fitted into the height), keeping its proportions.</summary>
+        public System.Windows.Media.Imaging.BitmapSource GetThumbnail(int width, int height = -1)
+        {
+            var bitmap = Bitmap;
+            if (bitmap == null || width <= 0) return null;
+            double scale = Math.Min(1.0, (double)width / bitmap.Width);
+            if (height > 0) scale = Math.Min(scale, (double)height / bitmap.Height);
+            using (var small = new System.Drawing.Bitmap(bitmap, Math.Max(1, (int)(bitmap.Width * scale)), Math.Max(1, (int)(bitmap.Height * scale))))
+                return ToBitmapSource(small);
+        }
+        internal static System.Windows.Media.Imaging.BitmapSource ToBitmapSource(System.Drawing.Bitmap bitmap)
+        {
+            if (bitmap == null) return null;
+            var stream = new System.IO.MemoryStream();
+            bitmap.Save(stream, System.Drawing.Imaging.ImageFormat.Png);
+            stream.Position = 0;
+            var source = new System.Windows.Media.Imaging.BitmapImage();
+            source.BeginInit();
+            source.CacheOption = System.Windows.Media.Imaging.BitmapCacheOption.OnLoad;
+            source.StreamSource = stream;
+            source.EndInit();
+            source.Freeze();
+            return source;
+        }
     }
     public partial class ImageDefinition
     {
     }
+    /// <summary>The pixel size, depth and resolution of the image zones were drawn on.</summary>
     public partial class ImageInfo
     {
-        public ImageInfo(params object[] args) { }
+        public ImageInfo(int width, int height, int bitsPerPixel, int resolution) { Width = width; Height = height; BitsPerPixel = bitsPerPixel; Resolution = resolution; }
+        public int Width { get; private set; }
+        public int Height { get; private set; }
+        public int BitsPerPixel { get; private set; }
+        public int Resolution { get; private set; }
     }
+    /// <summary>What an image node must be: on the side given and, where given, of the image type.</summary>
     public partial class ImageSearch
     {
-        public ImageSearch(params object[] args) { }
+        public ImageSearch(ImageType type, ImageSide side) { Type = type; Side = side; }
+        public ImageSearch(ImageSide side) { Side = side; }
+        public ImageType? Type { get; private set; }
+        public ImageSide Side { get; private set; }
+        internal bool Takes(Node node)
+        {
+            var image = node.Item as Image;
+            return image != null && (Side == ImageSide.None || Equals(node.Side, Side) || (!(node.Side is ImageSide) && Side == ImageSide.Front))
+                && (Type == null || Image.GetFromBpp(image.BitsPerPixel) == Type);
+        }
     }
     public partial class IndexingType
     {
-        public dynamic DisplayName { get; set; }
-        public dynamic Name { get; set; }
+        public string DisplayName { get; set; }
+        public string Name { get; set; }
+        /// <summary>The expression that names an item of the type (none unless the project gives one).</summary>
+        public dynamic Naming { get; set; }
     }
     public partial class IndexingTypeCollection
     {
+        /// <summary>The types of a loaded project as one collection (in their order).</summary>
+        public static implicit operator IndexingTypeCollection(System.Collections.Generic.List<IndexingType> types)
+        {
+            if (types == null) return null;
+            var collection = new IndexingTypeCollection();
+            foreach (var type in types) collection.Add(type);
+            return collection;
+        }
     }
     public partial class Item
     {
-        public dynamic Bottom { get; set; }
-        public dynamic CanDrop(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Compare(params object[] args) { throw new NotImplementedException(); }
-        public dynamic CreateAdorner(params object[] args) { throw new NotImplementedException(); }
-        public dynamic FreeThumbnail(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetBestImage(params object[] args) { throw new NotImplementedException(); }
-        public dynamic IsExpanded { get; set; }
-        public dynamic IsRenaming { get; set; }
-        public dynamic Left { get; set; }
-        public dynamic NextIndex { get; set; }
-        public dynamic Right { get; set; }
-        public dynamic Thumbnail { get; set; }
-        public dynamic Top { get; set; }
-        public dynamic Type { get; set; }
+        private void Changed(string name) { OnPropertyChanged(name); }
+        // The item's place in the list view (content coordinates) and in the tree (its row).
+        public double Left { get; set; }
+        public double Top { get; set; }
+        public double Right { get; set; }
+        public double Bottom { get; set; }
+        public long NextIndex { get; set; }
+        /// <summary>Where the item lies against the band from top to bottom: -1 above it, 1 below it, 0 in it.</summary>
+        public int Compare(double top, double bottom) { return Bottom < top ? -1 : Top > bottom ? 1 : 0; }
+        private bool _isExpanded;
+        public bool IsExpanded { get { return _isExpanded; } set { if (_isExpanded != value) { _isExpanded = value; Changed("IsExpanded"); } } }
+        public bool IsRenaming { get { return Node != null && Node.IsRenaming; } }
+        private System.Windows.Media.ImageSource _thumbnail;
+        /// <summary>The thumbnail the list shows (made by the thumbnail generator); null until made or once freed.</summary>
+        public System.Windows.Media.ImageSource Thumbnail { get { return _thumbnail; } set { _thumbnail = value; Changed("Thumbnail"); } }
+        public void FreeThumbnail() { _thumbnail = null; }
+        private int? _type;
+        /// <summary>The item type of the item's node.</summary>
+        public int Type { get { return _type ?? (Node != null && Node.Type is int ? (int)Node.Type : ItemType.None); } set { _type = value; } }
+        /// <summary>The image that shows the item: an image itself, else the front image of its node (or of its first page).</summary>
+        public Image GetBestImage()
+        {
+            if (this is Image) return (Image)this;
+            if (Node == null) return null;
+            var front = Node.FrontNode ?? Node.Find(new ImageSearch(ImageSide.None));
+            return front?.Item as Image;
+        }
+        /// <summary>The picture dragged with the item: its thumbnail, else a small one of its image.</summary>
+        public System.Windows.Media.Imaging.BitmapSource CreateAdorner() { return Thumbnail as System.Windows.Media.Imaging.BitmapSource ?? GetBestImage()?.GetThumbnail(64); }
+        /// <summary>
+        /// Whether the item may be dropped on the target: not on itself or below itself, and either beside an item of its own
+        /// type or into one of the type that holds it now.
+        /// </summary>
+        public bool CanDrop(Item target)
+        {
+            if (target == null || target.Node == null || Node == null) return false;
+            for (var n = target.Node; n != null; n = n.RealParent) if (ReferenceEquals(n, Node)) return false;
+            return target.Type == Type || (Node.RealParent != null && Equals(Node.RealParent.Type, target.Type));
+        }
     }
     public partial class ItemType
     {
@@ -157,12 +425,39 @@ namespace IPSxCore
     }
     public partial class ItemWithFields
     {
-        public dynamic CreateFields(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Makes the item's fields again from its type's field definitions (values empty) and tells the panels.</summary>
+        public void CreateFields()
+        {
+            var fields = new FieldCollection();
+            var descriptors = IndexingType?.Fields as System.Collections.IEnumerable;
+            if (descriptors != null)
+                foreach (FieldDescriptor descriptor in descriptors) fields.Add(new Field(descriptor, null));
+            Fields = fields;
+            if (GetType() != typeof(ItemWithFields)) ((dynamic)this).Fields = fields;   // a Folder declares its own Fields
+            FieldsChangedEvent?.Invoke(this);
+        }
         public event Action<object> FieldsChangedEvent;
         public event Action<object> FieldsDefinitionChangedEvent;
-        public dynamic IndexingType { get; set; }
-        public dynamic SetKind(params object[] args) { throw new NotImplementedException(); }
-        public dynamic TypeName { get; set; }
+        public IndexingType IndexingType { get; set; }
+        /// <summary>Gives the item the type (its name as kind) and the type's fields.</summary>
+        public void SetKind(IndexingType type)
+        {
+            IndexingType = type;
+            Kind = type?.Name;
+            if (GetType() != typeof(ItemWithFields)) { ((dynamic)this).IndexingType = type; ((dynamic)this).Kind = type?.Name; }   // a Folder declares its own
+            CreateFields();
+            FieldsDefinitionChangedEvent?.Invoke(this);
+        }
+        /// <summary>Gives the item the batch or document type of that name (the loaded project's), or that kind alone where it has none.</summary>
+        public void SetKind(string name)
+        {
+            var types = Type == ItemType.Batch ? TypesContext.BatchTypes : TypesContext.DocumentTypes;
+            var type = types?.FirstOrDefault(t => t.HasName(name, StringComparison.InvariantCultureIgnoreCase));
+            if (type != null) SetKind(type);
+            else Kind = name;
+        }
+        /// <summary>The name of the item's type as shown.</summary>
+        public string TypeName { get { return IndexingType?.DisplayName ?? IndexingType?.Name ?? Kind as string; } }
     }
     public partial class Log
     {
@@ -173,53 +468,139 @@ namespace IPSxCore
     }
     public partial class Node
     {
-        public dynamic BeginEdit(params object[] args) { throw new NotImplementedException(); }
+        private System.Collections.Generic.List<object> _editValues;
+        /// <summary>Starts an edit of the node's fields: their values are kept, so EndEdit can tell whether they changed.</summary>
+        public void BeginEdit() { _editValues = FieldsShown().ConvertAll(f => f.Value); }
+        /// <summary>The fields the field-entry panel shows for the node: its item's (a Folder's own where it is one), else the node's.</summary>
+        internal FieldCollection FieldsShown() { return (Item is ItemWithFields ? ((dynamic)Item).Fields as FieldCollection : null) ?? GetFields(); }
+        /// <summary>Ends the edit; true when a field's value changed since BeginEdit.</summary>
+        public bool EndEdit()
+        {
+            var before = _editValues;
+            _editValues = null;
+            return before != null && !before.SequenceEqual(FieldsShown().ConvertAll(f => f.Value));
+        }
+        /// <summary>The scanning context of the scan under way, if any.</summary>
         public static dynamic CurrentScanningContext { get; set; }
-        public dynamic EndEdit(params object[] args) { throw new NotImplementedException(); }
         public ExternalFieldset External { get; set; }
-        public dynamic Find(params object[] args) { throw new NotImplementedException(); }
-        public dynamic FrontNode { get; set; }
-        public dynamic GetIdentifier(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetImageCount(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetItemWithFields(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetNextVisible(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetPrevVisible(params object[] args) { throw new NotImplementedException(); }
-        public dynamic HasDeletedSide { get; set; }
-        public dynamic IsDirtyExternal { get; set; }
-        public dynamic IsExpanded { get; set; }
-        public dynamic IsExported { get; set; }
-        public dynamic IsFront { get; set; }
-        public dynamic IsInvalid { get; set; }
-        public dynamic IsRenaming { get; set; }
-        public dynamic LongName { get; set; }
-        public dynamic OrientationInDegrees { get; set; }
-        public dynamic RaiseNodeEvent(params object[] args) { throw new NotImplementedException(); }
-        public dynamic RealParent { get; set; }
-        public dynamic Rename(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Renaming { get; set; }
-        public dynamic RootNode { get; set; }
-        public dynamic StopRenaming(params object[] args) { throw new NotImplementedException(); }
-        public dynamic TypeName { get; set; }
-        public dynamic Validate(params object[] args) { throw new NotImplementedException(); }
+
+        /// <summary>The first node below this one (depth first) of that item type, or, given an ImageSearch, the first image node it takes.</summary>
+        public Node Find(object what)
+        {
+            foreach (Node child in Children)
+            {
+                var search = what as ImageSearch;
+                if (search != null ? search.Takes(child) : Equals(child.Type, what)) return child;
+                var found = child.Find(what);
+                if (found != null) return found;
+            }
+            return null;
+        }
+        /// <summary>The front image of a page (the first image node on the front side).</summary>
+        public Node FrontNode { get { return Children.FirstOrDefault(c => c.Item is Image && !Equals(c.Side, ImageSide.Rear)); } }
+        /// <summary>A name no other child of the parent bears: the name itself, else "name N".</summary>
+        public string GetIdentifier(string name)
+        {
+            var parent = RealParent;
+            if (parent == null || parent.TryGetChild(name) == null || ReferenceEquals(parent.TryGetChild(name), this)) return name;
+            int i = 2;
+            while (parent.TryGetChild(name + " " + i) != null) i++;
+            return name + " " + i;
+        }
+        /// <summary>The number of images of a page (its image nodes).</summary>
+        public int GetImageCount() { return Children.Count(c => c.Item is Image); }
+        /// <summary>The item whose fields the node shows: its own, else the nearest ancestor's.</summary>
+        public ItemWithFields GetItemWithFields() { return Item as ItemWithFields ?? RealParent?.GetItemWithFields(); }
+        /// <summary>The node shown after this one in a tree where expanded nodes show their children.</summary>
+        public Node GetNextVisible()
+        {
+            if (IsExpanded && Children.Count > 0) return Children[0];
+            for (Node n = this; n.RealParent != null; n = n.RealParent)
+            {
+                var siblings = n.RealParent.Children;
+                int i = siblings.IndexOf(n);
+                if (i + 1 < siblings.Count) return siblings[i + 1];
+            }
+            return null;
+        }
+        /// <summary>The node shown before this one: the last shown node below the previous sibling, else the parent (none above the root's children).</summary>
+        public Node GetPrevVisible()
+        {
+            var parent = RealParent;
+            if (parent == null) return null;
+            int i = parent.Children.IndexOf(this);
+            if (i <= 0) return parent.RealParent == null ? null : parent;
+            Node n = parent.Children[i - 1];
+            while (n.IsExpanded && n.Children.Count > 0) n = n.Children[n.Children.Count - 1];
+            return n;
+        }
+        /// <summary>Whether a side of the page was deleted.</summary>
+        public bool HasDeletedSide { get { return Children.Any(c => c.Item is Image && c.IsDeleted); } }
+        /// <summary>Whether an outside program changed the node and it is read again.</summary>
+        public bool IsDirtyExternal { get; set; }
+        public bool IsExpanded { get { var item = Item as Item; return item != null && item.IsExpanded; } }
+        public bool IsExported { get; set; }
+        public bool IsFront { get { return !Equals(Side, ImageSide.Rear); } }
+        /// <summary>Whether a field of the node failed its validation (set by Validate).</summary>
+        public bool IsInvalid { get; private set; }
+        public bool IsRenaming { get; private set; }
+        /// <summary>The node's path from the root (names joined by \).</summary>
+        public string LongName { get { return RealParent == null || RealParent.RealParent == null ? Name : RealParent.LongName + "\\" + Name; } }
+        public int OrientationInDegrees { get; set; }
+        /// <summary>Raised for a node event (e.g. the details panel's edit); the host's views listen.</summary>
+        public static event EventHandler<NodeEventArgs> NodeEventRaised;
+        public static void RaiseNodeEvent(object sender, NodeEventArgs e) { NodeEventRaised?.Invoke(sender, e); }
+        public Node RealParent { get { return Parent as Node; } }
+        /// <summary>Gives the node a new name and tells the views.</summary>
+        public void Rename(string name, bool isGenerated, bool notify)
+        {
+            Name = name;
+            if (notify) PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs("Name"));
+        }
+        /// <summary>The node whose name is being edited in the tree.</summary>
+        public static Node Renaming { get; set; }
+        public Node RootNode { get { Node n = this; while (n.RealParent != null) n = n.RealParent; return n; } }
+        /// <summary>Ends the edit of the name (started by the tree).</summary>
+        public void StopRenaming(bool unchanged)
+        {
+            IsRenaming = false;
+            if (ReferenceEquals(Renaming, this)) Renaming = null;
+            PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(unchanged ? "IsRenaming" : "Name"));
+        }
+        /// <summary>The name of the node's type (its item's type, else Batch, Document or Page).</summary>
+        public string TypeName { get { return (Item as ItemWithFields)?.TypeName ?? (Equals(Type, ItemType.Batch) ? "Batch" : Equals(Type, ItemType.Page) ? "Page" : "Document"); } }
+        /// <summary>Validates the fields of the node and of the nodes below it; IsInvalid tells whether any failed.</summary>
+        public bool Validate(bool withEvents)
+        {
+            bool invalid = false;
+            foreach (Field field in FieldsShown()) invalid |= !field.Validate();
+            foreach (Node child in Children) invalid |= !child.Validate(withEvents);
+            if (IsInvalid != invalid) { IsInvalid = invalid; PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs("IsInvalid")); }
+            return !invalid;
+        }
     }
     public partial class NodeEvent
     {
-        public static dynamic Edit { get; set; }
+        public static readonly NodeEvent Edit = new NodeEvent();
     }
-    public partial class NodeEventArgs
+    public partial class NodeEventArgs : EventArgs
     {
-        public NodeEventArgs(params object[] args) { }
+        public NodeEventArgs(Node node, NodeEvent nodeEvent) { Node = node; Event = nodeEvent; }
+        public Node Node { get; private set; }
+        public NodeEvent Event { get; private set; }
     }
     public partial class NodePropertyChange
     {
     }
     public static partial class NodeSelection
     {
-        public static dynamic Preview { get; set; }
+        /// <summary>The node a click on a selected item may select alone once the mouse is released.</summary>
+        public static Node Preview { get; set; }
     }
     public partial class Page
     {
-        public static dynamic DefaultDisplayImageType { get; set; }
+        /// <summary>The image type a page shows first (its colour image).</summary>
+        public static ImageType DefaultDisplayImageType { get; set; } = ImageType.Color;
     }
     public partial class PageReader
     {
@@ -255,22 +636,27 @@ namespace IPSxCore
     }
     public partial class SystemVariables
     {
-        public static dynamic EventHandling { get; set; }
-        public static dynamic Safenet { get; set; }
-        public static dynamic ScaleFactorY { get; set; }
+        /// <summary>Whether the project's event handlers run (field-entry validation and selection events); off until a project turns them on.</summary>
+        public static bool EventHandling { get; set; }
+        /// <summary>The name of the licence product the program runs under; none here.</summary>
+        public static string Safenet { get; set; } = string.Empty;
+        /// <summary>The vertical scale of the screen (dpi / 96).</summary>
+        public static double ScaleFactorY { get; set; } = 1.0;
     }
     public partial class TypesContext
     {
-        public static dynamic BatchTypes { get; set; }
-        public static dynamic DocumentTypes { get; set; }
+        public static IndexingTypeCollection BatchTypes { get; set; } = new IndexingTypeCollection();
+        public static IndexingTypeCollection DocumentTypes { get; set; } = new IndexingTypeCollection();
     }
     public static partial class UndoManager
     {
-        public static dynamic CurrentChange { get; set; }
+        /// <summary>The last change recorded (the one an undo takes back).</summary>
+        public static object CurrentChange { get; set; }
     }
     public partial class UserSettings
     {
-        public dynamic EnablePreviewInNavigator { get; set; }
+        /// <summary>Whether the operations tree shows the sample image with the operations applied.</summary>
+        public bool EnablePreviewInNavigator { get; set; }
     }
     public partial class Zone
     {

@@ -16,12 +16,15 @@ namespace IPSxCore
     public partial class Culture
     {
         public Culture() { }
-        public dynamic CurrencyNegativePattern { get; set; }
-        public dynamic CurrencyPositivePattern { get; set; }
-        public dynamic CurrencySymbol { get; set; }
-        public dynamic DateTimePattern { get; set; }
-        public dynamic DecimalDigits { get; set; }
-        public dynamic NumberNegativePattern { get; set; }
+        // The formats of the culture's values; each is the culture's own until set.
+        private int? _currencyNegativePattern, _currencyPositivePattern, _decimalDigits, _numberNegativePattern;
+        private string _currencySymbol, _dateTimePattern;
+        public int CurrencyNegativePattern { get { return _currencyNegativePattern ?? Info?.NumberFormat.CurrencyNegativePattern ?? 0; } set { _currencyNegativePattern = value; } }
+        public int CurrencyPositivePattern { get { return _currencyPositivePattern ?? Info?.NumberFormat.CurrencyPositivePattern ?? 0; } set { _currencyPositivePattern = value; } }
+        public string CurrencySymbol { get { return _currencySymbol ?? Info?.NumberFormat.CurrencySymbol; } set { _currencySymbol = value; } }
+        public string DateTimePattern { get { return _dateTimePattern ?? Info?.DateTimeFormat.ShortDatePattern; } set { _dateTimePattern = value; } }
+        public int DecimalDigits { get { return _decimalDigits ?? Info?.NumberFormat.NumberDecimalDigits ?? 2; } set { _decimalDigits = value; } }
+        public int NumberNegativePattern { get { return _numberNegativePattern ?? Info?.NumberFormat.NumberNegativePattern ?? 1; } set { _numberNegativePattern = value; } }
     }
     public partial class Feature
     {
@@ -30,13 +33,17 @@ namespace IPSxCore
     }
     public partial class FieldDescriptor
     {
-        public dynamic Children { get; set; }
-        public dynamic Condition { get; set; }
-        public dynamic Culture { get; set; }
+        private FieldDescriptorCollection _children;
+        /// <summary>The columns of a table field, the fields of a group.</summary>
+        public new FieldDescriptorCollection Children { get { return _children ?? (_children = new FieldDescriptorCollection { Parent = this }); } set { _children = value; } }
+        /// <summary>The condition a value must meet (the variable Field holds the value).</summary>
+        public Expression.BooleanExpression Condition { get; set; }
+        public Culture Culture { get; set; }
         public dynamic DataSource { get; set; }
-        public FieldDescriptor(string name, Culture culture, object parent) : this(name, parent) { }
-        public dynamic Overwrite { get; set; }
-        public dynamic ValuesProviderParameter { get; set; }
+        public FieldDescriptor(string name, Culture culture, object parent) : this(name, parent) { Culture = culture; }
+        /// <summary>Whether the formula's value replaces a value already there.</summary>
+        public bool Overwrite { get; set; }
+        public string ValuesProviderParameter { get; set; }
     }
     public partial class FieldDescriptorCollection
     {
@@ -74,7 +81,7 @@ namespace IPSxCore
     }
     public partial class ItemType
     {
-        public static dynamic None { get; set; }
+        public const int None = -1;
     }
     public partial class Settings
     {
@@ -239,7 +246,8 @@ namespace IPSxCore
 {
     public partial class FieldDescriptor
     {
-        public dynamic Add(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Adds a field below this one (a column of the table, a field of the group).</summary>
+        public void Add(FieldDescriptor field) { Children.Add(field); }
     }
 }
 namespace IdrsZone
