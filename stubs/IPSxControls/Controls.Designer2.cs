@@ -1,5 +1,7 @@
 // Stands in for the product WPF control library IPSxControls: the members that the project designer (026) calls, written from its calls (runs only on Windows; members hold values, methods no job here runs throw).
 using System;
+using System.Linq;
+using System.Windows;
 using IPSxCore;
 
 namespace IPSxControls
@@ -7,37 +9,111 @@ namespace IPSxControls
     public partial class ContentDialog
     {
         public ContentDialog(params object[] args) { }
-        public dynamic Description { get; set; }
-        public dynamic UserIcon { get; set; }
+        /// <summary>The line above the content (a hint, or what is wrong with the input).</summary>
+        public string Description { get { return _description.Text; } set { _description.Text = value; _description.Visibility = string.IsNullOrEmpty(value) ? Visibility.Collapsed : Visibility.Visible; } }
+        private readonly System.Windows.Controls.TextBlock _description = new System.Windows.Controls.TextBlock { Visibility = Visibility.Collapsed, TextWrapping = TextWrapping.Wrap };
+        /// <summary>The dialog's icon.</summary>
+        public System.Windows.Media.ImageSource UserIcon { get { return Icon; } set { Icon = value; } }
     }
     public partial class DateControl
     {
-        public dynamic Field { get; set; }
-        public dynamic IsOpen { get; set; }
-        public dynamic Node { get; set; }
-        public dynamic SelectedDate { get; set; }
-        public dynamic SelectedText { get; set; }
+        // A date box: the text typed, or a date picked in its drop-down calendar.
+        private readonly System.Windows.Controls.DatePicker _picker = new System.Windows.Controls.DatePicker();
+        public Field Field { get; set; }
+        public Node Node { get; set; }
+        public bool IsOpen { get { return _picker.IsDropDownOpen; } set { _picker.IsDropDownOpen = value; } }
+        public DateTime? SelectedDate { get { return _picker.SelectedDate; } set { _picker.SelectedDate = value; } }
+        public string SelectedText { get { return _picker.Text; } set { _picker.Text = value; } }
     }
-    public partial class DragDropAdorner
+    /// <summary>The picture that follows the mouse while items of a view are dragged: the view's AdornerBitmap, half transparent.</summary>
+    public partial class DragDropAdorner : System.Windows.Documents.Adorner
     {
-        public DragDropAdorner(params object[] args) { }
+        private readonly System.Windows.Media.Imaging.BitmapSource _bitmap;
+        public DragDropAdorner(UIElement view) : base(view)
+        {
+            _bitmap = view.GetType().GetProperty("AdornerBitmap")?.GetValue(view) as System.Windows.Media.Imaging.BitmapSource;
+            IsHitTestVisible = false;
+        }
+        /// <summary>Where the picture's top left corner is, in the view's coordinates.</summary>
+        public Point Offset { get; set; }
+        protected override void OnRender(System.Windows.Media.DrawingContext drawingContext)
+        {
+            if (_bitmap == null) return;
+            drawingContext.PushOpacity(0.6);
+            drawingContext.DrawImage(_bitmap, new Rect(Offset, new Size(_bitmap.Width, _bitmap.Height)));
+            drawingContext.Pop();
+        }
     }
+    /// <summary>The drag of items between the list and tree views: its state and the picture under the mouse.</summary>
     public static partial class DragDropHelper
     {
-        public static dynamic CancelDrag { get; set; }
-        public static dynamic HideAdorner(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic IsDragging { get; set; }
-        public static dynamic MoveAdorner(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Position { get; set; }
-        public static dynamic ShowAdorner(params object[] args) { throw new NotImplementedException(); }
+        private static DragDropAdorner _adorner;
+        /// <summary>Set when the user cancelled the drag (Escape); the next mouse move starts none.</summary>
+        public static bool CancelDrag { get; set; }
+        public static bool IsDragging { get; set; }
+        /// <summary>Where the mouse was pressed (the drag's start).</summary>
+        public static Point Position { get; set; }
+        /// <summary>Shows the adorner on its view's adorner layer (one at a time).</summary>
+        public static void ShowAdorner(DragDropAdorner adorner)
+        {
+            HideAdorner();
+            var layer = System.Windows.Documents.AdornerLayer.GetAdornerLayer(adorner.AdornedElement);
+            if (layer == null) return;
+            layer.Add(adorner);
+            _adorner = adorner;
+            IsDragging = true;
+        }
+        /// <summary>Moves the adorner to the mouse position of the drag event.</summary>
+        public static void MoveAdorner(DragEventArgs e)
+        {
+            if (_adorner == null) return;
+            _adorner.Offset = e.GetPosition(_adorner.AdornedElement);
+            _adorner.InvalidateVisual();
+        }
+        public static void HideAdorner()
+        {
+            var adorner = _adorner;
+            _adorner = null;
+            IsDragging = false;
+            if (adorner == null) return;
+            System.Windows.Documents.AdornerLayer.GetAdornerLayer(adorner.AdornedElement)?.Remove(adorner);
+        }
     }
     public partial class ExpressionControl
     {
-        public dynamic DefaultValue { get; set; }
+        /// <summary>The expression the control offers to go back to.</summary>
+        public string DefaultValue { get; set; }
     }
     public partial class FieldDialog
     {
-        public static dynamic Edit(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>
+        /// Edits the field's name and label in a dialog (a new field with the title for a new one); true when the user accepted, in
+        /// which case the descriptor takes the name (made unique among its siblings) and the label.
+        /// </summary>
+        public static bool? Edit(FieldDescriptor descriptor, bool isNew = false)
+        {
+            var name = new System.Windows.Controls.TextBox { Text = descriptor.Name };
+            var label = new System.Windows.Controls.TextBox { Text = descriptor.Label };
+            var ok = new System.Windows.Controls.Button { Content = WPFLocalizeExtension.Engine.Babl.GetString("OK"), IsDefault = true, MinWidth = 75 };
+            var cancel = new System.Windows.Controls.Button { Content = WPFLocalizeExtension.Engine.Babl.GetString("Cancel"), IsCancel = true, MinWidth = 75 };
+            var panel = new System.Windows.Controls.StackPanel { Margin = new Thickness(10), MinWidth = 260 };
+            panel.Children.Add(new System.Windows.Controls.Label { Content = WPFLocalizeExtension.Engine.Babl.GetString("Name") });
+            panel.Children.Add(name);
+            panel.Children.Add(new System.Windows.Controls.Label { Content = WPFLocalizeExtension.Engine.Babl.GetString("Label") });
+            panel.Children.Add(label);
+            var buttons = new System.Windows.Controls.StackPanel { Orientation = System.Windows.Controls.Orientation.Horizontal, HorizontalAlignment = HorizontalAlignment.Right, Margin = new Thickness(0, 10, 0, 0) };
+            buttons.Children.Add(ok);
+            buttons.Children.Add(cancel);
+            panel.Children.Add(buttons);
+            var dialog = new ContentDialog(panel, WPFLocalizeExtension.Engine.Babl.GetString(isNew ? "NewField" : "EditField")) { SizeToContent = SizeToContent.WidthAndHeight, Owner = Application.Current?.MainWindow };
+            ok.Click += (s, e) => { if (!string.IsNullOrWhiteSpace(name.Text)) dialog.DialogResult = true; };
+            bool? result = dialog.ShowDialog();
+            if (result != true) return result;
+            descriptor.Name = name.Text.Trim();
+            (descriptor.Parent as FieldDescriptorCollection)?.SetUniqueName(descriptor);
+            descriptor.Label = label.Text;
+            return true;
+        }
     }
     public static partial class FieldsetCommands
     {
@@ -58,38 +134,79 @@ namespace IPSxControls
     {
         public event Action<object> ImageChanged;
         public static ImageViewer Instance { get; set; }
-        public dynamic Zones { get; set; }
+        /// <summary>The zones drawn over the image (an operation's), null when none are shown.</summary>
+        public ZoneCollection Zones { get { return _zones; } set { _zones = value; ImageChanged?.Invoke(this); } }
+        private ZoneCollection _zones;
     }
     public partial class ListControl
     {
-        public ListControl(params object[] args) { }
-        public event EventHandler SelectionChanged;
-        public dynamic Update(params object[] args) { throw new NotImplementedException(); }
+        // A list of the field's values (its descriptor's list), one of them chosen as the field's value.
+        private readonly System.Windows.Controls.ListBox _list = new System.Windows.Controls.ListBox();
+        private readonly Field _field;
+        public ListControl(Field field)
+        {
+            _field = field;
+            Content = _list;
+            _list.SelectionChanged += (s, e) => SelectionChanged?.Invoke(this, e);
+            Update();
+        }
+        public event System.Windows.Controls.SelectionChangedEventHandler SelectionChanged;
+        /// <summary>Shows the descriptor's values again with the field's value chosen.</summary>
+        public void Update()
+        {
+            if (_field?.Descriptor == null) return;
+            _list.ItemsSource = _field.Descriptor.GetValues() as System.Collections.IEnumerable;
+            _list.SelectedItem = _field.ValueAsString;
+        }
     }
     public partial class MultipleSelectionTreeView
     {
-        public dynamic SelectedItems { get; set; }
+        /// <summary>The data items selected in the tree (the selected item when none is marked).</summary>
+        public System.Collections.Generic.IEnumerable<IHierarchicalData> SelectedItems
+        {
+            get
+            {
+                var selected = new System.Collections.Generic.List<IHierarchicalData>();
+                Collect(Items, selected);
+                if (selected.Count == 0 && SelectedItem is IHierarchicalData item) selected.Add(item);
+                return selected;
+            }
+        }
+        private static void Collect(System.Collections.IEnumerable items, System.Collections.Generic.List<IHierarchicalData> selected)
+        {
+            if (items == null) return;
+            foreach (var data in items.OfType<IHierarchicalData>())
+            {
+                if (data.IsSelected) selected.Add(data);
+                Collect(data.Children as System.Collections.IEnumerable, selected);
+            }
+        }
     }
     public partial class OperationStackControl
     {
         public event EventHandler ImageChanged;
-        public dynamic Settings { get; set; }
+        /// <summary>The operation stack's settings the control edits.</summary>
+        public object Settings { get; set; }
     }
     public partial class SimpleDragHelper
     {
-        public static dynamic IsDragging { get; set; }
+        /// <summary>Set while a field is dragged in the field-entry panel.</summary>
+        public static bool IsDragging { get; set; }
     }
     public static partial class SimpleDropHelper
     {
     }
     public partial class SimpleDropInfo
     {
-        public dynamic DropContainer { get; set; }
-        public dynamic IsCanceled { get; set; }
+        /// <summary>The element that took the drop.</summary>
+        public UIElement DropContainer { get; set; }
+        /// <summary>The drag ended without a drop.</summary>
+        public bool IsCanceled { get; set; }
     }
     public static partial class UIElementPropertiesExtension
     {
-        public static dynamic Host { get; set; }
+        /// <summary>The panel that shows an operation's own settings control.</summary>
+        public static System.Windows.Controls.ContentControl Host { get; set; }
     }
     public static partial class ViewerCommands
     {
@@ -102,7 +219,8 @@ namespace IPSxControls
     }
     public partial class ZoneProperties
     {
-        public dynamic Zone { get; set; }
+        /// <summary>The zone the page edits.</summary>
+        public Zone Zone { get; set; }
     }
 }
 namespace IPSxControls
@@ -132,7 +250,33 @@ namespace IPSxControls
         public static readonly System.Windows.DependencyProperty IsDroppableProperty = System.Windows.DependencyProperty.RegisterAttached("IsDroppable", typeof(bool), typeof(SimpleDropHelper));
         public static readonly System.Windows.DependencyProperty DropCallbackProperty = System.Windows.DependencyProperty.RegisterAttached("DropCallback", typeof(Func<SimpleDropInfo, bool>), typeof(SimpleDropHelper));
         public static readonly System.Windows.DependencyProperty CanDropCallbackProperty = System.Windows.DependencyProperty.RegisterAttached("CanDropCallback", typeof(Func<SimpleDropInfo, bool>), typeof(SimpleDropHelper));
-        public static void SetIsDroppable(System.Windows.UIElement element, bool value) { element.SetValue(IsDroppableProperty, value); element.AllowDrop = value; }
+        public static void SetIsDroppable(System.Windows.UIElement element, bool value)
+        {
+            element.SetValue(IsDroppableProperty, value);
+            element.AllowDrop = value;
+            // the callbacks are asked when something is dragged over and let go on the element (hooked once)
+            element.DragOver -= OnDragOver;
+            element.Drop -= OnDrop;
+            if (!value) return;
+            element.DragOver += OnDragOver;
+            element.Drop += OnDrop;
+        }
+        private static SimpleDropInfo Info(object sender, System.Windows.DragEventArgs e)
+        {
+            var element = (System.Windows.UIElement)sender;
+            var formats = e.Data.GetFormats();
+            return new SimpleDropInfo(formats.Length == 0 ? null : e.Data.GetData(formats[0]), e.GetPosition(element)) { DropContainer = element };
+        }
+        private static void OnDragOver(object sender, System.Windows.DragEventArgs e)
+        {
+            var canDrop = ((System.Windows.UIElement)sender).GetValue(CanDropCallbackProperty) as Func<SimpleDropInfo, bool>;
+            if (canDrop != null && !canDrop(Info(sender, e))) { e.Effects = System.Windows.DragDropEffects.None; e.Handled = true; }
+        }
+        private static void OnDrop(object sender, System.Windows.DragEventArgs e)
+        {
+            var drop = ((System.Windows.UIElement)sender).GetValue(DropCallbackProperty) as Func<SimpleDropInfo, bool>;
+            if (drop != null) e.Handled = drop(Info(sender, e));
+        }
         public static void SetDropCallback(System.Windows.UIElement element, Func<SimpleDropInfo, bool> callback) { element.SetValue(DropCallbackProperty, callback); }
         public static void SetCanDropCallback(System.Windows.UIElement element, Func<SimpleDropInfo, bool> callback) { element.SetValue(CanDropCallbackProperty, callback); }
     }

@@ -5,16 +5,22 @@ namespace IPSxControls
 {
     public partial class ErrorBoxControl
     {
-        public dynamic Message { get; set; }
+        /// <summary>The error shown.</summary>
+        public string Message { get { return _text.Text; } set { _text.Text = value; } }
+        private readonly System.Windows.Controls.TextBlock _text = new System.Windows.Controls.TextBlock { TextWrapping = System.Windows.TextWrapping.Wrap };
+        public ErrorBoxControl() { Content = _text; }
     }
     public partial class FieldDescriptorControl
     {
-        public dynamic Descriptor { get; set; }
+        /// <summary>The field definition the control shows.</summary>
+        public IPSxCore.FieldDescriptor Descriptor { get; set; }
     }
     public partial class MaskControl
     {
-        public dynamic HasError { get; set; }
-        public dynamic Mask { get; set; }
+        /// <summary>Whether the mask typed is not one the filter can use.</summary>
+        public bool HasError { get; set; }
+        /// <summary>The mask a blob's text must match.</summary>
+        public string Mask { get; set; }
     }
     public partial class MultipleSelectionTreeView
     {
@@ -22,14 +28,20 @@ namespace IPSxControls
     public partial class WizardChoice
     {
         public WizardChoice() { }
-        public WizardChoice(params object[] args) { }
-        public dynamic Name { get; set; }
+        /// <summary>A choice of the wizard's choice page: its name (what the page dispatches on), text and image key.</summary>
+        public WizardChoice(string name, string text, string image) { Name = name; Text = text; Image = image; }
+        public string Name { get; set; }
+        public string Text { get; set; }
+        public string Image { get; set; }
     }
     public partial class ZoneProperties
     {
         public ZoneProperties() { }
-        public ZoneProperties(params object[] args) { }
-        public dynamic Set(params object[] args) { throw new NotImplementedException(); }
+        public ZoneProperties(IPSxCore.Zone zone, bool create) { Set(zone, create); }
+        /// <summary>Whether the page edits a zone it creates (else one that exists).</summary>
+        public bool IsCreating { get; private set; }
+        /// <summary>Takes the zone the page edits.</summary>
+        public void Set(IPSxCore.Zone zone, bool create) { Zone = zone; IsCreating = create; }
     }
 }
 namespace IPSxControls
@@ -44,14 +56,25 @@ namespace IPSxControls
     public partial class Selection
     {
         public static Selection Instance { get; } = new Selection();
-        public dynamic CurrentTemporaryZone { get; set; }
+        /// <summary>The zone being drawn, not yet named and kept.</summary>
+        public IPSxCore.Zone CurrentTemporaryZone { get; set; }
     }
 }
 namespace IPSxControls
 {
     public partial class ImageViewer
     {
-        public dynamic CurrentZone { get; set; }
-        public dynamic Set(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The zone selected on the image.</summary>
+        public IPSxCore.Zone CurrentZone { get; set; }
+        /// <summary>The node whose image is shown.</summary>
+        public IPSxCore.Node Node { get; private set; }
+        /// <summary>Shows the node's image (or the image given) and, unless keepZones, no zones.</summary>
+        public void Set(IPSxCore.Node node, System.Windows.Media.ImageSource image, bool keepZones, bool fit)
+        {
+            Node = node;
+            if (!keepZones) Zones = null;
+            Content = new System.Windows.Controls.Image { Source = image ?? (node?.Item as IPSxCore.Image)?.GetBitmapSource(), Stretch = fit ? System.Windows.Media.Stretch.Uniform : System.Windows.Media.Stretch.None };
+            ImageChanged?.Invoke(this);
+        }
     }
 }
