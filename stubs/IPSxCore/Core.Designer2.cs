@@ -32,7 +32,8 @@ namespace IPSxCore
     }
     public partial class FeatureType
     {
-        public static dynamic EditLogical { get; set; }
+        /// <summary>The licensed feature of editing batch and document names and types.</summary>
+        public static readonly FeatureType EditLogical = new FeatureType();
     }
     public partial class Field
     {
@@ -266,7 +267,8 @@ namespace IPSxCore
     }
     public partial class GlobalContext
     {
-        public static dynamic NewTemporaryStreamContext(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>A stream of its own for a preview (the designer's operations tree), apart from any running one.</summary>
+        public static StreamContext NewTemporaryStreamContext() { return new StreamContext(); }
     }
     public static partial class Helper
     {
@@ -333,6 +335,13 @@ namespace IPSxCore
         public int Height { get; private set; }
         public int BitsPerPixel { get; private set; }
         public int Resolution { get; private set; }
+        /// <summary>Converts the rectangle from pixels of the image to hundredths of an inch (in place).</summary>
+        public void ConvertPixelToCentiInch(IDRSNET.CIDRSRect rectangle)
+        {
+            if (rectangle == null || Resolution <= 0) return;
+            rectangle.Left = rectangle.Left * 100 / Resolution; rectangle.Top = rectangle.Top * 100 / Resolution;
+            rectangle.Right = rectangle.Right * 100 / Resolution; rectangle.Bottom = rectangle.Bottom * 100 / Resolution;
+        }
     }
     /// <summary>What an image node must be: on the side given and, where given, of the image type.</summary>
     public partial class ImageSearch
@@ -602,37 +611,98 @@ namespace IPSxCore
         /// <summary>The image type a page shows first (its colour image).</summary>
         public static ImageType DefaultDisplayImageType { get; set; } = ImageType.Color;
     }
+    /// <summary>Reads the values of an image's zones; reading a zone is recognition, which the engine does (not here), so it refuses.</summary>
     public partial class PageReader
     {
-        public static dynamic Instance { get; set; }
+        public static PageReader Instance { get; set; } = new PageReader();
+        public void UpdateAsync(ZoneCollection zones, System.Windows.Threading.Dispatcher dispatcher)
+        {
+            if (zones != null && zones.Count > 0) throw new UserException("The recognition engine is not installed: the zones' values can't be read");
+        }
     }
+    /// <summary>A name as the file system takes it: the characters a file name can't hold become '_'.</summary>
     public partial class PhysicalPath
     {
-        public PhysicalPath(params object[] args) { }
-        public dynamic Name { get; set; }
+        public PhysicalPath(string name)
+        {
+            var chars = (name ?? string.Empty).ToCharArray();
+            var invalid = System.IO.Path.GetInvalidFileNameChars().Concat(new[] { '\\', '/', ':', '*', '?', '"', '<', '>', '|' }).ToArray();
+            for (int i = 0; i < chars.Length; i++) if (invalid.Contains(chars[i])) chars[i] = '_';
+            Name = new string(chars).TrimEnd('.', ' ');
+        }
+        public string Name { get; private set; }
     }
     public partial class ScriptType
     {
         public ScriptType(params object[] args) { }
-        public dynamic Errors { get; set; }
-        public dynamic FullPath { get; set; }
-        public dynamic Functions { get; set; }
-        public dynamic SetRelativePath(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Warnings { get; set; }
+        /// <summary>What the last compilation of the script reported, and the functions it offers.</summary>
+        public System.Collections.Generic.List<string> Errors { get; } = new System.Collections.Generic.List<string>();
+        public System.Collections.Generic.List<string> Warnings { get; } = new System.Collections.Generic.List<string>();
+        public System.Collections.Generic.List<string> Functions { get; } = new System.Collections.Generic.List<string>();
+        /// <summary>The script's file: its path, taken from the project folder where it is relative.</summary>
+        public string FullPath
+        {
+            get
+            {
+                string path = Path as string;
+                if (string.IsNullOrEmpty(path)) return path;
+                string dir = SystemVariables.GetProjectDirectory() as string;
+                return System.IO.Path.IsPathRooted(path) || string.IsNullOrEmpty(dir) ? path : System.IO.Path.GetFullPath(System.IO.Path.Combine(dir, path));
+            }
+        }
+        /// <summary>Keeps the path relative to the project folder where the file lies below it.</summary>
+        public void SetRelativePath(string path)
+        {
+            string dir = SystemVariables.GetProjectDirectory() as string;
+            if (!string.IsNullOrEmpty(dir) && !string.IsNullOrEmpty(path))
+            {
+                dir = System.IO.Path.GetFullPath(dir).TrimEnd(System.IO.Path.DirectorySeparatorChar) + System.IO.Path.DirectorySeparatorChar;
+                string full = System.IO.Path.GetFullPath(path);
+                if (full.StartsWith(dir, StringComparison.OrdinalIgnoreCase)) path = full.Substring(dir.Length);
+            }
+            Path = path;
+            OnPropertyChanged("Path");
+        }
     }
     public partial class Settings
     {
-        public dynamic GetAllOperations(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetUserInterface(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Guid { get; set; }
-        public dynamic SetOption(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The operations a preview applies for these settings: the enabled ones of its list up to it (itself alone outside a list).</summary>
+        public System.Collections.Generic.IEnumerable<Settings> GetAllOperations()
+        {
+            var list = Parent as SettingsCollection;
+            if (list == null) return new[] { this };
+            int i = list.IndexOf(this);
+            return list.Take(i + 1).Where(o => ReferenceEquals(o, this) || !Equals(o.IsEnabled, false)).ToList();
+        }
+        /// <summary>The plug-in's control that edits the settings (parameter: where it is shown).</summary>
+        public System.Windows.FrameworkElement GetUserInterface(object parameter) { return Factory?.CreateUserInterface(this, parameter); }
+        /// <summary>The settings' id, by which images name the operations applied to them.</summary>
+        public System.Guid Guid { get; set; } = System.Guid.NewGuid();
+        /// <summary>
+        /// Sets the option of that name (a property of the settings, case ignored) from its text; an option the settings have no
+        /// property for is kept in Options.
+        /// </summary>
+        public void SetOption(string name, object value)
+        {
+            var property = GetType().GetProperty(name, System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.IgnoreCase);
+            if (property == null || !property.CanWrite) { Options[name] = value; return; }
+            var type = Nullable.GetUnderlyingType(property.PropertyType) ?? property.PropertyType;
+            object converted = value == null || type.IsInstanceOfType(value) || type == typeof(object) ? value
+                : type.IsEnum ? Enum.Parse(type, value.ToString(), true)
+                : typeof(Expression.ExpressionBase).IsAssignableFrom(type) ? Activator.CreateInstance(type, value.ToString())
+                : Convert.ChangeType(value, type, System.Globalization.CultureInfo.InvariantCulture);
+            property.SetValue(this, converted);
+        }
+        /// <summary>The options set that the settings have no property for.</summary>
+        public System.Collections.Generic.Dictionary<string, object> Options { get; } = new System.Collections.Generic.Dictionary<string, object>(StringComparer.OrdinalIgnoreCase);
         public ZoneCollection Zones { get; set; }
     }
     public partial class StreamContext
     {
-        public dynamic HasIdrsImage { get; set; }
-        public dynamic IdrsImage { get; set; }
-        public dynamic IsImporting { get; set; }
+        /// <summary>The engine image the stream works on (a preview's).</summary>
+        public IDRSNET.CImage IdrsImage { get; set; }
+        public bool HasIdrsImage { get { return IdrsImage != null; } }
+        public bool IsImporting { get; set; }
     }
     public partial class SystemVariables
     {
@@ -660,20 +730,27 @@ namespace IPSxCore
     }
     public partial class Zone
     {
+        /// <summary>The kinds of recognition area (the auto-learning pages name them); the engine's, not here.</summary>
         public static dynamic AreaType { get; set; }
         public dynamic BcrSettings { get; set; }
-        public dynamic BoundingRect { get; set; }
-        public dynamic DetectedRect { get; set; }
-        public dynamic GetValue(params object[] args) { throw new NotImplementedException(); }
-        public dynamic HasValue { get; set; }
-        public dynamic ImageInfo { get; set; }
-        public dynamic IsAnywhere { get; set; }
-        public dynamic IsDefined { get; set; }
-        public dynamic Value { get; set; }
+        /// <summary>The rectangle drawn, and the one where the value was found (pixels of the image).</summary>
+        public IDRSNET.CIDRSRect BoundingRect { get; set; } = new IDRSNET.CIDRSRect();
+        public IDRSNET.CIDRSRect DetectedRect { get; set; }
+        /// <summary>The zone's value: the text read in it, else (none read) empty; the variables are those of the stream it is read in.</summary>
+        public string GetValue(VariableCollection variables) { return Value ?? string.Empty; }
+        public bool HasValue { get { return !string.IsNullOrEmpty(Value); } }
+        public ImageInfo ImageInfo { get; set; }
+        /// <summary>The value is searched on the whole page, not at the rectangle.</summary>
+        public bool IsAnywhere { get; set; }
+        /// <summary>Whether the zone stands at a place of its own on the page (set by the page that draws or learns it).</summary>
+        public bool IsDefined { get; set; }
+        /// <summary>The text read in the zone (the recognition engine's; none here).</summary>
+        public string Value { get; set; }
     }
     public partial class ZoneCollection
     {
-        public dynamic ImageInfo { get; set; }
+        /// <summary>The image the zones were drawn on.</summary>
+        public ImageInfo ImageInfo { get; set; }
     }
     public enum ZoneType { Barcode, Text, Hand, PatchCode, CheckMark, Anchor, AnchorText, BarCode = Barcode }
 }
@@ -700,8 +777,8 @@ namespace IPSxServiceApi
 {
     public partial class BatchDefinition
     {
-        public dynamic Condition { get; set; }
-        public dynamic DeleteFirstPage { get; set; }
+        /// <summary>The separating page that starts a batch is deleted.</summary>
+        public bool DeleteFirstPage { get; set; }
     }
 }
 namespace IdrsPatch
@@ -739,7 +816,12 @@ namespace IdrsRect
 {
     public static class Extensions
     {
-        public static dynamic GetScaled(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The rectangle scaled by numerator/denominator (e.g. hundredths of an inch to pixels at the image's dpi).</summary>
+        public static System.Windows.Int32Rect GetScaled(this System.Windows.Int32Rect rect, int numerator, int denominator)
+        {
+            if (rect.IsEmpty || denominator == 0) return rect;
+            return new System.Windows.Int32Rect(rect.X * numerator / denominator, rect.Y * numerator / denominator, rect.Width * numerator / denominator, rect.Height * numerator / denominator);
+        }
     }
 }
 namespace IPSxCore
@@ -827,7 +909,8 @@ namespace IPSxCore
     }
     public partial class Core
     {
-        public static dynamic Select(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The project's selection event on a node (SystemVariables.EventHandling): the node's fields become the global variables the handlers read.</summary>
+        public static void Select(Node node) { node?.FieldsShown().CopyToGlobalVariables(); }
     }
 }
 namespace IPSxCore.Extensions

@@ -61,23 +61,54 @@ namespace IPSxCore
     }
     public partial class Image
     {
-        public static bool CheckImage(string path, ref string error) { throw new NotImplementedException(); }
+        /// <summary>Whether the file is an image that can be read; error tells why not.</summary>
+        public static bool CheckImage(string path, ref string error)
+        {
+            try
+            {
+                using (var image = System.Drawing.Image.FromFile(path)) return true;
+            }
+            catch (Exception e) when (e is OutOfMemoryException || e is System.IO.IOException || e is ArgumentException || e is UnauthorizedAccessException)
+            {
+                error = string.Format(WPFLocalizeExtension.Engine.Babl.GetString("InvalidImage"), path) + ": " + e.Message;
+                return false;
+            }
+        }
     }
     public partial class ImageDefinition
     {
-        public dynamic Image { get; set; }
-        public dynamic ImageName { get; set; }
+        private Image _image;
+        /// <summary>The sample as an image of the stream (its file in the project's Samples folder), on a node of its own.</summary>
+        public Image Image
+        {
+            get
+            {
+                if (_image != null || string.IsNullOrEmpty(ImageName)) return _image;
+                _image = new Image { PathOnDisk = System.IO.Path.Combine((string)SystemVariables.GetProjectDirectory() ?? string.Empty, "Samples", ImageName) };
+                new Node(ItemType.Child, ImageName, _image);
+                return _image;
+            }
+            set { _image = value; }
+        }
+        /// <summary>The sample's file name.</summary>
+        public string ImageName { get; set; }
     }
     public partial class ImageDefinitionCollection
     {
-        public dynamic CurrentImage { get; set; }
+        /// <summary>The sample shown (and written as current).</summary>
+        public ImageDefinition CurrentImage { get; set; }
     }
     public partial class IndexingDefinition
     {
-        public dynamic Condition { get; set; }
-        public dynamic CurrentImage { get; set; }
-        public dynamic Fields { get; set; }
-        public dynamic Operations { get; set; }
+        /// <summary>The condition an item must meet to be of the type.</summary>
+        public Expression.BooleanExpression Condition { get; set; }
+        /// <summary>The type's sample shown.</summary>
+        public ImageDefinition CurrentImage { get; set; }
+        /// <summary>The type's fields: those of its indexing type.</summary>
+        public FieldDescriptorCollection Fields { get { return IndexingType?.Fields as FieldDescriptorCollection; } set { if (IndexingType != null) IndexingType.Fields = value; } }
+        private SettingsCollection _operations;
+        /// <summary>The operations run on the type's images.</summary>
+        public SettingsCollection Operations { get { return _operations ?? (_operations = new SettingsCollection { Parent = this }); } set { _operations = value; } }
     }
     public partial class ItemType
     {
@@ -85,41 +116,55 @@ namespace IPSxCore
     }
     public partial class Settings
     {
-        public dynamic Clone(params object[] args) { throw new NotImplementedException(); }
-        public dynamic Condition { get; set; }
-        public dynamic LocalizedName { get; set; }
-        public dynamic LocalizedTip { get; set; }
+        /// <summary>A copy of the settings with an id of its own.</summary>
+        public virtual object Clone()
+        {
+            var copy = (Settings)MemberwiseClone();
+            copy.Guid = System.Guid.NewGuid();
+            return copy;
+        }
+        /// <summary>The condition the operation runs under (none: always).</summary>
+        public Expression.BooleanExpression Condition { get; set; }
+        /// <summary>The plug-in's name and tip in the user's language.</summary>
+        public string LocalizedName { get { return Factory == null ? null : WPFLocalizeExtension.Engine.Babl.GetString(Factory.Name); } }
+        public string LocalizedTip { get { return Factory == null ? null : WPFLocalizeExtension.Engine.Babl.GetString(Factory.Name + "Tip"); } }
     }
     public partial class SettingsCollection
     {
-        public dynamic IsEnabled { get; set; }
+        public bool IsEnabled { get; set; } = true;
     }
     public static partial class SystemVariables
     {
-        public static dynamic ColorMatching { get; set; }
-        public static dynamic CustomIdentification { get; set; }
-        public static dynamic CustomNaming { get; set; }
-        public static dynamic CustomSeparation { get; set; }
-        public static dynamic Icon { get; set; }
-        public static dynamic ShowAnchors { get; set; }
-        public static dynamic ShowCheckMarks { get; set; }
-        public static dynamic ShowDestinationsInNavigation { get; set; }
-        public static dynamic ShowFingerPrint { get; set; }
+        // What the edition offers in the wizards (off unless an edition turns it on) and its window icon's resource key.
+        public static bool ColorMatching { get; set; }
+        public static bool CustomIdentification { get; set; }
+        public static bool CustomNaming { get; set; }
+        public static bool CustomSeparation { get; set; }
+        public static string Icon { get; set; } = "WizardImage";
+        public static bool ShowAnchors { get; set; }
+        public static bool ShowCheckMarks { get; set; }
+        public static bool ShowDestinationsInNavigation { get; set; }
+        public static bool ShowFingerPrint { get; set; }
     }
     public partial class UserSettings
     {
-        public dynamic PreferredInputSource { get; set; }
+        /// <summary>The input type the user chose last for a new project.</summary>
+        public string PreferredInputSource { get; set; }
     }
     public partial class Zone
     {
-        public dynamic Condition { get; set; }
-        public dynamic CopyAnchorSettings(params object[] args) { throw new NotImplementedException(); }
-        public dynamic CopyCheckmarkSettings(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The condition the zone's value must meet.</summary>
+        public Expression.BooleanExpression Condition { get; set; }
+        /// <summary>A new check-mark or anchor zone takes what the last one of its kind tests (its condition) and where it searches.</summary>
+        public void CopyAnchorSettings(Zone other) { Condition = other.Condition; IsAnywhere = other.IsAnywhere; }
+        public void CopyCheckmarkSettings(Zone other) { Condition = other.Condition; }
+        /// <summary>The engine's zone on the document (its blobs); none here.</summary>
         public dynamic DocZone { get; set; }
-        public dynamic IsBarcodeOrPatch { get; set; }
-        public dynamic IsCheckMark { get; set; }
-        public dynamic IsText { get; set; }
-        public dynamic Type { get; set; }
+        public bool IsBarcodeOrPatch { get { return Type == (byte)ZoneType.Barcode || Type == (byte)ZoneType.PatchCode; } }
+        public bool IsCheckMark { get { return Type == (byte)ZoneType.CheckMark; } }
+        public bool IsText { get { return Type == (byte)ZoneType.Text || Type == (byte)ZoneType.Hand; } }
+        /// <summary>The zone's kind (a ZoneType).</summary>
+        public byte Type { get; set; } = (byte)ZoneType.Text;
     }
 }
 namespace IPSxCore.Barcodes
@@ -138,10 +183,34 @@ namespace IPSxCore.Expression
     public partial class ExpressionBase
     {
         public dynamic Expression { get; set; }
-        public dynamic Operator { get; set; }
-        public dynamic Terms { get; set; }
-        public dynamic Value { get; set; }
-        public dynamic Variable { get; set; }
+        // The expression as the expression wizard builds it: a literal, a variable, or an operator over one or two terms.
+        public Operators? Operator { get; set; }
+        public ExpressionBase[] Terms { get; } = new ExpressionBase[2];
+        public object Value { get; set; }
+        public IPSxServiceApi.Variable Variable { get; set; }
+        /// <summary>The expression's text: built from what the wizard chose (operator, terms, literal, variable), else the text given.</summary>
+        public override string ToString()
+        {
+            if (Operator == null) return Expression as string ?? string.Empty;
+            string a = Terms[0]?.ToString() ?? string.Empty, b = Terms[1]?.ToString() ?? string.Empty;
+            switch (Operator.Value)
+            {
+                case Operators.Compare: return Value is string ? "\"" + Value + "\"" : System.Convert.ToString(Value, System.Globalization.CultureInfo.InvariantCulture);
+                case Operators.Variable: return Variable?.FullName as string ?? string.Empty;
+                case Operators.IsTrue: return a;
+                case Operators.IsFalse: return "!(" + a + ")";
+                case Operators.IsEmpty: return "IsNullOrEmpty(" + a + ")";
+                case Operators.And: return "(" + a + " && " + b + ")";
+                case Operators.Or: return "(" + a + " || " + b + ")";
+                case Operators.EqualsTo: return a + " == " + b;
+                case Operators.LessThan: return a + " < " + b;
+                case Operators.GreaterThan: return a + " > " + b;
+                case Operators.Add: case Operators.Concat: return a + " + " + b;
+                case Operators.Substract: return a + " - " + b;
+                case Operators.Multiply: return a + " * " + b;
+                default: return a + " / " + b;
+            }
+        }
     }
     public partial class ExpressionItem
     {
@@ -157,8 +226,8 @@ namespace IPSxServiceApi
 {
     public partial class BatchDefinition
     {
-        public dynamic CurrentImages { get; set; }
-        public dynamic Operations { get; set; }
+        /// <summary>The batch type's samples.</summary>
+        public IPSxCore.ImageDefinitionCollection CurrentImages { get { return Images as IPSxCore.ImageDefinitionCollection; } }
     }
     public partial class OutputDestination
     {
@@ -166,11 +235,16 @@ namespace IPSxServiceApi
     }
     public partial class Variable
     {
-        public dynamic Category { get; set; }
-        public dynamic Expressions { get; set; }
-        public dynamic FullName { get; set; }
+        /// <summary>The group the variable is listed in (e.g. "Fields").</summary>
+        public string Category { get; set; }
+        /// <summary>The expressions given for the parameters of a function variable.</summary>
+        public System.Collections.Generic.List<IPSxCore.Expression.ExpressionBase> Expressions { get; } = new System.Collections.Generic.List<IPSxCore.Expression.ExpressionBase>();
+        /// <summary>The name expressions use (e.g. "Document.Type").</summary>
+        public string FullName { get; set; }
+        /// <summary>The function the variable calls, with its parameters; null for a plain variable.</summary>
         public dynamic Function { get; set; }
-        public dynamic Icon { get; set; }
+        /// <summary>The resource key of its icon.</summary>
+        public string Icon { get; set; }
     }
 }
 
@@ -254,6 +328,7 @@ namespace IdrsZone
 {
     public partial class Blob
     {
-        public dynamic Value { get; set; }
+        /// <summary>The text read in the blob.</summary>
+        public string Value { get; set; }
     }
 }
