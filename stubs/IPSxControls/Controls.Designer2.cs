@@ -1,4 +1,4 @@
-// Stands in for the product WPF control library IPSxControls: the members that the project designer (026) calls, written from its calls (runs only on Windows; members hold values, methods no job here runs throw).
+// Stands in for the product WPF control library IPSxControls: the members that the project designer (026) calls, written from its calls (runs only on Windows): the drag adorner, drop targets, the field dialog, the list and date controls of the field-entry panel, the image viewer.
 using System;
 using System.Linq;
 using System.Windows;

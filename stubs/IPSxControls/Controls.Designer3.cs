@@ -1,4 +1,4 @@
-// Stands in for the product controls IPSxControls: the members that the wizard of the project designer (026) calls, written from its calls (the designer runs only on Windows; members hold values, methods no job here runs throw).
+// Stands in for the product controls IPSxControls: the members that the wizard of the project designer (026) calls, written from its calls (the designer runs only on Windows).
 using System;
 
 namespace IPSxControls

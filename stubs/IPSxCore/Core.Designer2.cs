@@ -1,4 +1,4 @@
-// Stands in for the product core IPSxCore: the designer-side members that the project designer (026) calls, written from its calls (the designer runs only on Windows; members hold values, methods no job here runs throw).
+// Stands in for the product core IPSxCore: the designer-side members that the project designer (026) calls, written from its calls (the designer runs only on Windows): the field-entry model (user values kept as the field's type, validation against type and condition, overruling, table rows), node validation, look-ups, navigation and renaming, the list's items (layout, thumbnails, drops), images' thumbnails and sizes, plug-in settings' options.
 using System;
 using System.Linq;
 using IPSxCore;
@@ -260,7 +260,26 @@ namespace IPSxCore
     }
     public partial class FileIO
     {
-        public static dynamic PrepareCopy(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>
+        /// Makes ready to copy source to target: the source must exist and the target's folder is created (with Create); an
+        /// existing target stops it under NoOverWrite/DontReplace. Tried up to retries times; false when the copy can't go.
+        /// </summary>
+        public static bool PrepareCopy(string source, string target, CopyFlags flags, object log, int retries)
+        {
+            for (int i = 0; ; i++)
+            {
+                try
+                {
+                    if (!System.IO.File.Exists(source)) return false;
+                    if (System.IO.File.Exists(target) && (flags & (CopyFlags.NoOverWrite | CopyFlags.DontReplace)) != 0) return false;
+                    string dir = System.IO.Path.GetDirectoryName(System.IO.Path.GetFullPath(target));
+                    if ((flags & (CopyFlags.Create | CopyFlags.CreateDirectory)) != 0) System.IO.Directory.CreateDirectory(dir);
+                    return System.IO.Directory.Exists(dir);
+                }
+                catch (Exception e) when (e is System.IO.IOException || e is UnauthorizedAccessException) { if (i >= retries) return false; }
+                System.Threading.Thread.Sleep(100);
+            }
+        }
     }
     public partial class Folder
     {
@@ -730,9 +749,10 @@ namespace IPSxCore
     }
     public partial class Zone
     {
-        /// <summary>The kinds of recognition area (the auto-learning pages name them); the engine's, not here.</summary>
-        public static dynamic AreaType { get; set; }
-        public dynamic BcrSettings { get; set; }
+        /// <summary>The kinds of recognition area, as zone types (the auto-learning pages make barcode zones).</summary>
+        public static readonly ZoneAreaTypes AreaType = new ZoneAreaTypes();
+        /// <summary>What a barcode zone searches: its barcode kind and, for patch codes, the patch.</summary>
+        public BarcodeSettings BcrSettings { get; } = new BarcodeSettings();
         /// <summary>The rectangle drawn, and the one where the value was found (pixels of the image).</summary>
         public IDRSNET.CIDRSRect BoundingRect { get; set; } = new IDRSNET.CIDRSRect();
         public IDRSNET.CIDRSRect DetectedRect { get; set; }
@@ -752,13 +772,28 @@ namespace IPSxCore
         /// <summary>The image the zones were drawn on.</summary>
         public ImageInfo ImageInfo { get; set; }
     }
+    public partial class ZoneAreaTypes { public byte Bcr { get { return (byte)ZoneType.Barcode; } } }
+    public partial class BarcodeSettings
+    {
+        public Barcodes.AdvancedBarcodeType Primary { get; set; }
+        public IdrsPatch.Patch Patch { get; set; } = IdrsPatch.Patch.PatchCode_Any;
+    }
     public enum ZoneType { Barcode, Text, Hand, PatchCode, CheckMark, Anchor, AnchorText, BarCode = Barcode }
 }
 namespace IPSxCore.Barcodes
 {
+    /// <summary>A kind of barcode the separation and extraction pages offer: its name and the engine's type.</summary>
+    public partial class AdvancedBarcodeType
+    {
+        public AdvancedBarcodeType(string name, eBarcodeType type) { Name = name; Type = type; }
+        public string Name { get; private set; }
+        public eBarcodeType Type { get; private set; }
+        public override string ToString() { return Name; }
+    }
     public static partial class AdvancedBarcodeTypes
     {
-        public static dynamic Find(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The barcode type of that kind (the engine's type), null if none is offered.</summary>
+        public static AdvancedBarcodeType Find(eBarcodeType type) { return Types.FirstOrDefault(t => t.Type == type); }
     }
 }
 namespace IPSxCore.Expression

@@ -1,4 +1,4 @@
-// Stands in for the product core IPSxCore: the designer-side members that the wizard of the project designer (026) calls, written from its calls (the designer runs only on Windows; members hold values, methods no job here runs throw).
+// Stands in for the product core IPSxCore: the designer-side members that the wizard of the project designer (026) calls, written from its calls (the designer runs only on Windows): culture formats, field and type definitions, zones, samples, the expression wizard's structure, the barcode kinds.
 using System;
 
 [assembly: System.Runtime.CompilerServices.InternalsVisibleTo("IPSxDesigner")]
@@ -11,7 +11,8 @@ namespace IPSxCore
     }
     public partial class CsEventHandler
     {
-        public dynamic Configure(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Opens the handler plug-in's own configuration: the plug-in (a folder Plugins\\mcxxe*) brings it, and none is installed here, so it refuses.</summary>
+        public void Configure() { throw new UserException("The event handler " + Target + " can't be configured: its plug-in is not installed"); }
     }
     public partial class Culture
     {
@@ -171,7 +172,13 @@ namespace IPSxCore.Barcodes
 {
     public static partial class AdvancedBarcodeTypes
     {
-        public static dynamic Types { get; set; }
+        /// <summary>The barcode kinds offered, the default (2D) first.</summary>
+        public static System.Collections.Generic.List<AdvancedBarcodeType> Types { get; } = new System.Collections.Generic.List<AdvancedBarcodeType>
+        {
+            new AdvancedBarcodeType(WPFLocalizeExtension.Engine.Babl.GetString("Barcode2D"), eBarcodeType.eBarcodeType2D),
+            new AdvancedBarcodeType(WPFLocalizeExtension.Engine.Babl.GetString("Barcode1D"), eBarcodeType.eBarcodeType1D),
+            new AdvancedBarcodeType(WPFLocalizeExtension.Engine.Babl.GetString("PatchCode"), eBarcodeType.IDRS_BC_PATCHCODE_2D),
+        };
     }
 }
 namespace IPSxCore.Expression
@@ -267,7 +274,8 @@ namespace IPSxCore
 {
     public partial class Settings
     {
-        public dynamic IsEnabled { get; set; }
+        /// <summary>Whether the operation runs.</summary>
+        public bool IsEnabled { get; set; } = true;
     }
     public partial class SettingsCollection
     {

@@ -1,4 +1,4 @@
-// Stands in for the product UI helper Next: the item helpers that the project designer (026) calls (runs only on Windows).
+// Stands in for the product UI helper Next: the item helpers that the project designer (026) calls (runs only on Windows): the thumbnail generator and the item events (selection, popups, layout).
 using System;
 
 namespace Next

@@ -100,6 +100,40 @@ public class FieldEntryModelTests
         Assert.False(page.Item.CanDrop(root.Item));
     }
 
+    // Job 29: the expression wizard builds a condition from an operator and its terms, and the text it gives evaluates.
+    [Fact]
+    public void ExpressionWizardGivesTheTextOfWhatWasChosen()
+    {
+        var condition = new BooleanExpression { Operator = Operators.EqualsTo };
+        condition.Terms[0] = new IPSxCore.Expression.StringExpression { Operator = Operators.Variable, Variable = new IPSxServiceApi.Variable { FullName = "Document.Type" } };
+        condition.Terms[1] = new IPSxCore.Expression.StringExpression { Operator = Operators.Compare, Value = "Invoice" };
+
+        condition.Expression = condition.ToString();
+        Assert.Equal("Document.Type == \"Invoice\"", condition.Expression);
+        Assert.True((bool)condition.Evaluate(new VariableCollection { ["Document.Type"] = "Invoice" }, false));
+    }
+
+    class DeleteSettings : Settings
+    {
+        public bool Page { get; set; }
+        public BooleanExpression Expression { get; set; }
+    }
+
+    // Jobs 30/31: the wizards set an operation's options by name from text; one the settings lack is kept aside.
+    [Fact]
+    public void OptionsAreSetByNameFromText()
+    {
+        var settings = new DeleteSettings();
+        settings.SetOption("page", "true");
+        settings.SetOption("expression", "Page.IsBlank");
+        settings.SetOption("allPages", "true");
+
+        Assert.True(settings.Page);
+        Assert.Equal("Page.IsBlank", settings.Expression.Expression);
+        Assert.Equal("true", settings.Options["AllPages"]);
+        Assert.NotEqual(settings.Guid, ((Settings)settings.Clone()).Guid);
+    }
+
     static Node Child(Node parent, int type, string name)
     {
         var node = new Node(type, name, type == ItemType.Page ? (Item)new Page() : new Folder()) { Parent = parent };
