@@ -275,7 +275,9 @@ namespace IPSxControls
         private static void OnDrop(object sender, System.Windows.DragEventArgs e)
         {
             var drop = ((System.Windows.UIElement)sender).GetValue(DropCallbackProperty) as Func<SimpleDropInfo, bool>;
-            if (drop != null) e.Handled = drop(Info(sender, e));
+            if (drop == null) return;
+            e.Handled = drop(Info(sender, e));
+            e.Effects = e.Handled ? System.Windows.DragDropEffects.Move : System.Windows.DragDropEffects.None;
         }
         public static void SetDropCallback(System.Windows.UIElement element, Func<SimpleDropInfo, bool> callback) { element.SetValue(DropCallbackProperty, callback); }
         public static void SetCanDropCallback(System.Windows.UIElement element, Func<SimpleDropInfo, bool> callback) { element.SetValue(CanDropCallbackProperty, callback); }

@@ -55,7 +55,34 @@ namespace IPSxControls
 
     public static partial class SimpleDragHelper
     {
-        public static readonly DependencyProperty IsDraggableProperty = DependencyProperty.RegisterAttached("IsDraggable", typeof(bool), typeof(SimpleDragHelper));
+        public static readonly DependencyProperty IsDraggableProperty = DependencyProperty.RegisterAttached("IsDraggable", typeof(bool), typeof(SimpleDragHelper), new PropertyMetadata(false, OnIsDraggableChanged));
+        private static Point _start;
+        /// <summary>A draggable element starts a drag of its data (DataContext) once the mouse moves far enough with the left button down.</summary>
+        private static void OnIsDraggableChanged(DependencyObject d, DependencyPropertyChangedEventArgs e)
+        {
+            var element = d as UIElement;
+            if (element == null) return;
+            element.PreviewMouseLeftButtonDown -= OnMouseDown;
+            element.PreviewMouseMove -= OnMouseMove;
+            if (!(bool)e.NewValue) return;
+            element.PreviewMouseLeftButtonDown += OnMouseDown;
+            element.PreviewMouseMove += OnMouseMove;
+        }
+        private static void OnMouseDown(object sender, System.Windows.Input.MouseButtonEventArgs e) { _start = e.GetPosition(null); }
+        private static void OnMouseMove(object sender, System.Windows.Input.MouseEventArgs e)
+        {
+            var element = (UIElement)sender;
+            Vector moved = e.GetPosition(null) - _start;
+            if (IsDragging || e.LeftButton != System.Windows.Input.MouseButtonState.Pressed
+                || (Math.Abs(moved.X) < SystemParameters.MinimumHorizontalDragDistance && Math.Abs(moved.Y) < SystemParameters.MinimumVerticalDragDistance)) return;
+            object data = (element as FrameworkElement)?.DataContext ?? element;
+            IsDragging = true;
+            DragDropEffects result;
+            try { result = DragDrop.DoDragDrop(element, new DataObject(data.GetType().FullName, data), DragDropEffects.Move | DragDropEffects.Copy); }
+            finally { IsDragging = false; }
+            var cancel = element.GetValue(CancelCallbackProperty) as Action<SimpleDropInfo>;
+            if (result == DragDropEffects.None && cancel != null) cancel(new SimpleDropInfo(data, e.GetPosition(element)) { IsCanceled = true });
+        }
         public static readonly DependencyProperty CancelCallbackProperty = DependencyProperty.RegisterAttached("CancelCallback", typeof(Action<SimpleDropInfo>), typeof(SimpleDragHelper));
         public static void SetIsDraggable(UIElement element, bool value) { element.SetValue(IsDraggableProperty, value); }
         public static bool GetIsDraggable(UIElement element) { return (bool)element.GetValue(IsDraggableProperty); }
