@@ -8,7 +8,37 @@ namespace IPSxControls
 {
     public partial class ContentDialog
     {
-        public ContentDialog(params object[] args) { }
+        /// <summary>
+        /// A dialog around an editing control: the description line above, the content in a scroll viewer, and OK/Cancel buttons
+        /// (options: whether each is shown, OK first; the product's further window options are not used here). OK ends the edit of
+        /// an EditableControl that accepts; Cancel cancels it.
+        /// </summary>
+        public ContentDialog(object content, string title, System.Windows.Controls.ScrollBarVisibility horizontal, System.Windows.Controls.ScrollBarVisibility vertical, params object[] options)
+        {
+            Title = title;
+            var editable = content as EditableControl;
+            var buttons = new System.Windows.Controls.StackPanel { Orientation = System.Windows.Controls.Orientation.Horizontal, HorizontalAlignment = HorizontalAlignment.Right, Margin = new Thickness(0, 8, 0, 0) };
+            if (options.Length < 1 || !Equals(options[0], false))
+            {
+                var ok = new System.Windows.Controls.Button { Content = WPFLocalizeExtension.Engine.Babl.GetString("OK"), IsDefault = true, MinWidth = 75, Margin = new Thickness(4, 0, 0, 0) };
+                ok.Click += (s, e) => { if (editable != null && !editable.CanAccept()) return; editable?.EndEdit(); DialogResult = true; };
+                buttons.Children.Add(ok);
+            }
+            if (options.Length < 2 || !Equals(options[1], false))
+            {
+                var cancel = new System.Windows.Controls.Button { Content = WPFLocalizeExtension.Engine.Babl.GetString("Cancel"), IsCancel = true, MinWidth = 75, Margin = new Thickness(4, 0, 0, 0) };
+                cancel.Click += (s, e) => { if (editable != null && !editable.CanCancel()) return; editable?.CancelEdit(); DialogResult = false; };
+                buttons.Children.Add(cancel);
+            }
+            var panel = new System.Windows.Controls.DockPanel { Margin = new Thickness(10) };
+            System.Windows.Controls.DockPanel.SetDock(_description, System.Windows.Controls.Dock.Top);
+            System.Windows.Controls.DockPanel.SetDock(buttons, System.Windows.Controls.Dock.Bottom);
+            panel.Children.Add(_description);
+            panel.Children.Add(buttons);
+            panel.Children.Add(new System.Windows.Controls.ScrollViewer { Content = content, HorizontalScrollBarVisibility = horizontal, VerticalScrollBarVisibility = vertical });
+            Content = panel;
+            editable?.BeginEdit();
+        }
         /// <summary>The line above the content (a hint, or what is wrong with the input).</summary>
         public string Description { get { return _description.Text; } set { _description.Text = value; _description.Visibility = string.IsNullOrEmpty(value) ? Visibility.Collapsed : Visibility.Visible; } }
         private readonly System.Windows.Controls.TextBlock _description = new System.Windows.Controls.TextBlock { Visibility = Visibility.Collapsed, TextWrapping = TextWrapping.Wrap };
