@@ -5,10 +5,25 @@ namespace IPSxControls
 {
     public partial class ExpressionControl
     {
+        // The expression's text in a box (bound to the expression given, else to the DataContext's), and its samples to pick from.
+        private readonly System.Windows.Controls.TextBox _text = new System.Windows.Controls.TextBox();
+        private readonly System.Windows.Controls.ComboBox _samples = new System.Windows.Controls.ComboBox { DisplayMemberPath = "Name", Width = 24 };
+        public ExpressionControl()
+        {
+            _text.SetBinding(System.Windows.Controls.TextBox.TextProperty, new System.Windows.Data.Binding("Expression") { Mode = System.Windows.Data.BindingMode.TwoWay, UpdateSourceTrigger = System.Windows.Data.UpdateSourceTrigger.PropertyChanged });
+            _samples.SelectionChanged += (s, e) => { if (_samples.SelectedItem is ExpressionSample sample) _text.Text = sample.Expression; };
+            var panel = new System.Windows.Controls.DockPanel();
+            System.Windows.Controls.DockPanel.SetDock(_samples, System.Windows.Controls.Dock.Right);
+            panel.Children.Add(_samples);
+            panel.Children.Add(_text);
+            Content = panel;
+        }
+        private IPSxCore.Expression.ExpressionBase _expression;
         /// <summary>The expression edited.</summary>
-        public IPSxCore.Expression.ExpressionBase Expression { get; set; }
+        public IPSxCore.Expression.ExpressionBase Expression { get { return _expression; } set { _expression = value; if (value == null) _text.ClearValue(DataContextProperty); else _text.DataContext = value; } }
+        private System.Collections.ObjectModel.ObservableCollection<ExpressionSample> _sampleList;
         /// <summary>The sample expressions offered.</summary>
-        public System.Collections.ObjectModel.ObservableCollection<ExpressionSample> Samples { get; set; }
+        public System.Collections.ObjectModel.ObservableCollection<ExpressionSample> Samples { get { return _sampleList; } set { _sampleList = value; _samples.ItemsSource = value; } }
         /// <summary>The item the expression belongs to (the wizard's object).</summary>
         public object WizardObject { get; set; }
     }
