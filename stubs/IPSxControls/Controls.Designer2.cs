@@ -49,6 +49,7 @@ namespace IPSxControls
     {
         // A date box: the text typed, or a date picked in its drop-down calendar.
         private readonly System.Windows.Controls.DatePicker _picker = new System.Windows.Controls.DatePicker();
+        public DateControl() { Content = _picker; }
         public Field Field { get; set; }
         public Node Node { get; set; }
         public bool IsOpen { get { return _picker.IsDropDownOpen; } set { _picker.IsDropDownOpen = value; } }

@@ -19,8 +19,10 @@ namespace IPSxControls
     {
         /// <summary>Whether the mask typed is not one the filter can use.</summary>
         public bool HasError { get; set; }
-        /// <summary>The mask a blob's text must match.</summary>
-        public string Mask { get; set; }
+        /// <summary>The mask a blob's text must match (typed in the control's box).</summary>
+        public string Mask { get { return _box.Text; } set { _box.Text = value; } }
+        private readonly System.Windows.Controls.TextBox _box = new System.Windows.Controls.TextBox();
+        public MaskControl() { Content = _box; }
     }
     public partial class MultipleSelectionTreeView
     {
