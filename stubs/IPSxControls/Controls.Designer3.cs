@@ -35,6 +35,7 @@ namespace IPSxControls
         public string Name { get; set; }
         public string Text { get; set; }
         public string Image { get; set; }
+        public override string ToString() { return Text; }
     }
     public partial class ZoneProperties
     {
