@@ -48,7 +48,7 @@ namespace IPSxCore
         public bool IsValid { get { return _isValid; } private set { if (_isValid != value) { _isValid = value; Changed("IsValid"); } } }
         public bool IsSelected { get { return _isSelected; } set { if (_isSelected != value) { _isSelected = value; Changed("IsSelected"); } } }
         public bool IsDeleted { get; set; }
-        /// <summary>The message an event handler left for the user; empty when it left none.</summary>
+        /// <summary>The message an event handler left for the user; null when it left none.</summary>
         public string ErrorMessage { get; set; }
         public bool HasValue { get { return !string.IsNullOrEmpty(ValueAsString); } }
         public bool ValueAsBool { get { bool b; return Value is bool ? (bool)Value : bool.TryParse(ValueAsString, out b) ? b : ValueAsString == "1"; } }
@@ -145,18 +145,19 @@ namespace IPSxCore
             if (Descriptor != null && !IsDeleted && !_isOverruled && !Equals(Descriptor.IsReadOnly, true))
             {
                 if (Rows != null)
-                    valid = Rows.TrueForAll(row => row.TrueForAll(f => f.Validate()));
+                    valid = Rows.SelectMany(row => row).Select(f => f.Validate()).ToList().All(v => v);   // every field validated
                 else
                 {
                     // a text that does not read as the type (kept as text by SetUserValue) fails
-                    valid = !(Value is string) || !(Parse(Value) is string) || Descriptor.Type.BaseType == BaseType.TypeString || Descriptor.Type.BaseType == BaseType.Void || Descriptor.Type.BaseType == BaseType.PushButton;
+                    valid = !(Value is string) || !(Parse(Value) is string) || Descriptor.Type == null || Descriptor.Type.BaseType == BaseType.TypeString || Descriptor.Type.BaseType == BaseType.Void || Descriptor.Type.BaseType == BaseType.PushButton;
                     var condition = Descriptor.Condition as Expression.ExpressionBase;
                     if (valid && condition != null && !string.IsNullOrEmpty(condition.Expression as string))
                     {
                         var variables = new VariableCollection();
                         if (GlobalContext.Instance != null) foreach (var pair in GlobalContext.Instance.Variables) variables[pair.Key] = pair.Value;
                         variables["Field"] = Value;
-                        valid = Expression.ExpressionBase.Truth(condition.Evaluate(variables, false));
+                        try { valid = Expression.ExpressionBase.Truth(condition.Evaluate(variables, false)); }
+                        catch (UserException) { valid = false; }   // a condition that does not parse holds for no value
                     }
                 }
             }
@@ -325,14 +326,15 @@ namespace IPSxCore
             if (bitmap == null || width <= 0) return null;
             double scale = Math.Min(1.0, (double)width / bitmap.Width);
             if (height > 0) scale = Math.Min(scale, (double)height / bitmap.Height);
-            using (var small = new System.Drawing.Bitmap(bitmap, Math.Max(1, (int)(bitmap.Width * scale)), Math.Max(1, (int)(bitmap.Height * scale))))
-                return ToBitmapSource(small);
+            lock (bitmap)   // the thumbnail thread and the views share the image's bitmap
+                using (var small = new System.Drawing.Bitmap(bitmap, Math.Max(1, (int)(bitmap.Width * scale)), Math.Max(1, (int)(bitmap.Height * scale))))
+                    return ToBitmapSource(small);
         }
         internal static System.Windows.Media.Imaging.BitmapSource ToBitmapSource(System.Drawing.Bitmap bitmap)
         {
             if (bitmap == null) return null;
             var stream = new System.IO.MemoryStream();
-            bitmap.Save(stream, System.Drawing.Imaging.ImageFormat.Png);
+            lock (bitmap) bitmap.Save(stream, System.Drawing.Imaging.ImageFormat.Png);
             stream.Position = 0;
             var source = new System.Windows.Media.Imaging.BitmapImage();
             source.BeginInit();
@@ -571,7 +573,19 @@ namespace IPSxCore
         public bool IsFront { get { return !Equals(Side, ImageSide.Rear); } }
         /// <summary>Whether a field of the node failed its validation (set by Validate).</summary>
         public bool IsInvalid { get; private set; }
-        public bool IsRenaming { get; private set; }
+        private bool _isRenaming;
+        /// <summary>Whether the tree edits the node's name (the host starts it; the tree ends it with StopRenaming).</summary>
+        public bool IsRenaming
+        {
+            get { return _isRenaming; }
+            set
+            {
+                _isRenaming = value;
+                if (value) Renaming = this;
+                else if (ReferenceEquals(Renaming, this)) Renaming = null;
+                PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs("IsRenaming"));
+            }
+        }
         /// <summary>The node's path from the root (names joined by \).</summary>
         public string LongName { get { return RealParent == null || RealParent.RealParent == null ? Name : RealParent.LongName + "\\" + Name; } }
         public int OrientationInDegrees { get; set; }
@@ -592,8 +606,7 @@ namespace IPSxCore
         public void StopRenaming(bool unchanged)
         {
             IsRenaming = false;
-            if (ReferenceEquals(Renaming, this)) Renaming = null;
-            PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs(unchanged ? "IsRenaming" : "Name"));
+            if (!unchanged) PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs("Name"));
         }
         /// <summary>The name of the node's type (its item's type, else Batch, Document or Page).</summary>
         public string TypeName { get { return (Item as ItemWithFields)?.TypeName ?? (Equals(Type, ItemType.Batch) ? "Batch" : Equals(Type, ItemType.Page) ? "Page" : "Document"); } }
@@ -630,13 +643,13 @@ namespace IPSxCore
         /// <summary>The image type a page shows first (its colour image).</summary>
         public static ImageType DefaultDisplayImageType { get; set; } = ImageType.Color;
     }
-    /// <summary>Reads the values of an image's zones; reading a zone is recognition, which the engine does (not here), so it refuses.</summary>
+    /// <summary>Reads the values of an image's zones; reading a zone is recognition, which the engine does (not here): it refuses in the log and leaves the values unread.</summary>
     public partial class PageReader
     {
         public static PageReader Instance { get; set; } = new PageReader();
         public void UpdateAsync(ZoneCollection zones, System.Windows.Threading.Dispatcher dispatcher)
         {
-            if (zones != null && zones.Count > 0) throw new UserException("The recognition engine is not installed: the zones' values can't be read");
+            if (zones != null && zones.Count > 0) Log.TraceError("The recognition engine is not installed: the zones' values can't be read");
         }
     }
     /// <summary>A name as the file system takes it: the characters a file name can't hold become '_'.</summary>
