@@ -164,7 +164,9 @@ namespace IPSxControls
     public partial class ImageViewer
     {
         public event Action<object> ImageChanged;
-        public static ImageViewer Instance { get; set; }
+        private static ImageViewer _instance;
+        /// <summary>The viewer the host's window shows (one is made on first use where the host placed none).</summary>
+        public static ImageViewer Instance { get { return _instance ?? (_instance = new ImageViewer()); } set { _instance = value; } }
         /// <summary>The zones drawn over the image (an operation's), null when none are shown.</summary>
         public ZoneCollection Zones { get { return _zones; } set { _zones = value; ImageChanged?.Invoke(this); } }
         private ZoneCollection _zones;
