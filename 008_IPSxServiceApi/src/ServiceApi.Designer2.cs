@@ -1,5 +1,7 @@
-// The designer-side model members of IPSxServiceApi that the project designer (026) calls, written from its calls (the designer runs only on Windows; members hold values, methods no job here runs throw).
+// The designer-side model members of IPSxServiceApi that the project designer (026) calls, written from its calls (the designer runs only on Windows; members hold values).
 using System;
+using System.Collections.Generic;
+using System.Linq;
 using IPSxCore;
 
 namespace IPSxServiceApi
@@ -28,9 +30,76 @@ namespace IPSxServiceApi
     {
         public System.Collections.Generic.List<Settings> AllOperations { get; set; } = new System.Collections.Generic.List<Settings>();
         public dynamic AutoCapture { get; set; }
-        public dynamic FindVariable(params object[] args) { throw new NotImplementedException(); }
-        public dynamic GetVariables(params object[] args) { throw new NotImplementedException(); }
-        public dynamic SetVariable(params object[] args) { throw new NotImplementedException(); }
+
+        /// <summary>
+        /// The variables the project's expressions and names can use, of the given type (Boolean, Integer, Double; none or
+        /// String: all): the program's own by category, the counters of each batch and document type, the fields of the types
+        /// (category Fields), those the project's operations set and the project's custom variables.
+        /// </summary>
+        public List<Variable> GetVariables(string type = null)
+        {
+            var all = new List<KeyValuePair<Variable, string>>();
+            Action<string, string> add = (name, baseType) => all.Add(new KeyValuePair<Variable, string>(NewVariable(name, null), baseType));
+            foreach (var name in new[] { "Batch.Name", "Batch.Type", "Document.Name", "Document.Type", "Page.Type", "Image.Zone", "Input.Folder", "Input.FileName" })
+                add(name, "String");
+            foreach (var name in new[] { "Batch.Counter", "Document.Counter", "Page.Index", "Page.Count", "Input.PageIndex" })
+                add(name, "Integer");
+            foreach (var name in new[] { "Image.Front", "Image.Rear", "Image.IsBest", "Image.IsBitonal", "Image.IsGrayscale", "Image.IsColor" })
+                add(name, "Boolean");
+            foreach (BatchDefinition batch in Batches) add("Batch.Counters[" + batch.DisplayName + "]", "Integer");
+            foreach (DocumentDefinition document in Documents) add("Document.Counters[" + document.DisplayName + "]", "Integer");
+            foreach (var name in new[] { "Field", "Fields.Values", "Fields.Headers" })
+                all.Add(new KeyValuePair<Variable, string>(NewVariable(name, "Fields"), "String"));
+            foreach (var kind in new[] { new { Name = "Batch", Types = Batches.Cast<object>() }, new { Name = "Document", Types = Documents.Cast<object>() } })
+                foreach (dynamic definition in kind.Types)
+                    if (definition.Fields != null)
+                        foreach (FieldDescriptor field in definition.Fields)
+                            all.Add(new KeyValuePair<Variable, string>(NewVariable(kind.Name + "." + field.Name, "Fields"), "String"));
+            foreach (var variable in GetVariablesFromOperations())
+                all.Add(new KeyValuePair<Variable, string>(variable, variable.FullName == "Page.IsBlank" ? "Boolean" : "String"));
+            foreach (var name in CustomVariables.Keys) all.Add(new KeyValuePair<Variable, string>(NewVariable(name, "Custom"), "String"));
+            return all.Where(v => string.IsNullOrEmpty(type) || type.Equals("String", StringComparison.InvariantCultureIgnoreCase)
+                || type.Equals(v.Value, StringComparison.InvariantCultureIgnoreCase)).Select(v => v.Key).ToList();
+        }
+
+        /// <summary>The project's variable of that name (ignoring case), or null when nothing in the project sets it.</summary>
+        public Variable FindVariable(string name)
+        {
+            return GetVariables().FirstOrDefault(v => string.Equals((string)v.FullName, name, StringComparison.InvariantCultureIgnoreCase));
+        }
+
+        /// <summary>Gives a variable the value the program's expressions read (the designer shows naming samples with it).</summary>
+        public void SetVariable(string name, object value)
+        {
+            ((IDictionary<string, object>)GlobalContext.Instance.Variables)[name] = value;
+        }
+
+        /// <summary>A variable named as expressions name it; its category is the part before the dot unless given, and its icon
+        /// the application's image of that category.</summary>
+        private static Variable NewVariable(string name, string category)
+        {
+            category = category ?? name.Split('.')[0];
+            string icon = category == "Batch" ? "FolderImage" : category == "Document" ? "DocumentImage" : category == "Page" || category == "Image" ? "PageImage" : "TypesImage";
+            return new Variable { ShortName = name, FullName = name, Category = category, Icon = icon };
+        }
+
+        /// <summary>
+        /// The name a new batch (ItemType.Batch) or document gets: the naming expression of the type named typeName (without
+        /// one, the default type, else the first) evaluated with variables, which gain the type's name (Batch.Type or
+        /// Document.Type); without a naming or an empty result, the type's name (else Batch or Document).
+        /// </summary>
+        public string GetName(int itemType, IDictionary<string, object> variables, string typeName = null)
+        {
+            string kind = itemType == ItemType.Batch ? "Batch" : "Document";
+            var types = itemType == ItemType.Batch ? Batches.Cast<dynamic>().ToList() : Documents.Cast<dynamic>().ToList();
+            dynamic type = typeName != null ? types.FirstOrDefault(t => t.DisplayName == typeName)
+                : types.FirstOrDefault(t => Equals(t.IsDefault, true)) ?? types.FirstOrDefault();
+            if (type == null) return kind;
+            variables[kind + ".Type"] = (string)type.DisplayName;
+            var naming = type.IndexingType == null ? null : type.IndexingType.Naming as IPSxCore.Expression.ExpressionBase;
+            string name = naming == null ? null : Convert.ToString(naming.Evaluate(variables, false));
+            return string.IsNullOrEmpty(name) ? (string)type.DisplayName : name;
+        }
     }
     public partial class ProjectParameter
     {
@@ -38,6 +107,54 @@ namespace IPSxServiceApi
     }
     public partial class ScriptTypeCollection
     {
-        public dynamic CompileScripts(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>
+        /// Compiles each script of the project (C# and VB sources with the framework's compilers, a .dll loaded as it is): its
+        /// Errors and Warnings are the compiler's messages, its Functions the public static methods of its public classes,
+        /// each typed by its result (Boolean, Integer, Double, DateTime, String).
+        /// </summary>
+        public void CompileScripts()
+        {
+            foreach (ScriptType script in this)
+            {
+                var errors = new List<string>();
+                var warnings = new List<string>();
+                var functions = new List<FunctionType>();
+                string path = script.FullPath ?? System.IO.Path.Combine((Parent as Project)?.Path ?? "", (string)script.Path ?? "");
+                System.Reflection.Assembly assembly = null;
+                string extension = System.IO.Path.GetExtension(path).ToLowerInvariant();
+                if (!System.IO.File.Exists(path))
+                    errors.Add(path + ": " + new System.IO.FileNotFoundException().Message);
+                else if (extension == ".dll")
+                    assembly = System.Reflection.Assembly.LoadFrom(path);
+                else
+                {
+                    using (var compiler = System.CodeDom.Compiler.CodeDomProvider.CreateProvider(extension == ".vb" ? "VisualBasic" : "CSharp"))
+                    {
+                        var options = new System.CodeDom.Compiler.CompilerParameters(new[] { "System.dll", "System.Core.dll", typeof(ScriptType).Assembly.Location, typeof(Project).Assembly.Location }) { GenerateInMemory = true };
+                        var result = compiler.CompileAssemblyFromFile(options, path);
+                        foreach (System.CodeDom.Compiler.CompilerError e in result.Errors)
+                            (e.IsWarning ? warnings : errors).Add(string.Format("{0} ({1},{2}): {3} {4}", System.IO.Path.GetFileName(e.FileName), e.Line, e.Column, e.ErrorNumber, e.ErrorText));
+                        if (errors.Count == 0) assembly = result.CompiledAssembly;
+                    }
+                }
+                if (assembly != null)
+                    foreach (var type in assembly.GetExportedTypes())
+                        foreach (var method in type.GetMethods(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.DeclaredOnly))
+                            if (!method.IsSpecialName)
+                                functions.Add(new FunctionType { Name = method.Name, DisplayName = method.Name, Type = BaseTypeName(method.ReturnType) });
+                script.Errors = errors;
+                script.Warnings = warnings;
+                script.Functions = functions;
+            }
+        }
+
+        private static string BaseTypeName(System.Type type)
+        {
+            if (type == typeof(bool)) return "Boolean";
+            if (type == typeof(int) || type == typeof(long) || type == typeof(short)) return "Integer";
+            if (type == typeof(double) || type == typeof(float) || type == typeof(decimal)) return "Double";
+            if (type == typeof(DateTime)) return "DateTime";
+            return type == typeof(string) ? "String" : type.Name;
+        }
     }
 }

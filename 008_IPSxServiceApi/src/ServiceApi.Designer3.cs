@@ -1,6 +1,7 @@
-// The designer-side members of the project model that the wizard of the project designer (026) calls, written from its calls (members hold values; methods no job here runs throw).
+// The designer-side members of the project model that the wizard of the project designer (026) calls, written from its calls (members hold values).
 using System;
 using System.Collections.Generic;
+using System.Linq;
 using IPSxCore;
 
 namespace IPSxServiceApi
@@ -58,9 +59,47 @@ namespace IPSxServiceApi
             if (pages == null) pages = new List<PageDefinition>();
             if (Pages != null) foreach (PageDefinition page in Pages) pages.Add(page);
         }
-        public dynamic GetVariablesFromOperations(params object[] args) { throw new NotImplementedException(); }
-        public dynamic UpdateDataContext(params object[] args) { throw new NotImplementedException(); }
-        public dynamic UpdateDataSources(params object[] args) { throw new NotImplementedException(); }
+
+        /// <summary>The variables the project's enabled operations set: Page.IsBlank (ExtractBlank), Image.Fingerprint
+        /// (ExtractFingerprint) and Image.&lt;zone&gt; for each zone an operation reads.</summary>
+        public List<Variable> GetVariablesFromOperations()
+        {
+            var variables = new List<Variable>();
+            foreach (Settings operation in Operations)
+            {
+                if (Equals(operation.IsEnabled, false)) continue;
+                if (operation.Name == "ExtractBlank") variables.Add(NewVariable("Page.IsBlank", null));
+                if (operation.Name == "ExtractFingerprint") variables.Add(NewVariable("Image.Fingerprint", null));
+            }
+            foreach (var zone in GetZones()) variables.Add(NewVariable("Image." + zone.DisplayName, null));
+            return variables;
+        }
+
+        /// <summary>After the types, their fields or the data sources changed: the batch and document types the field-entry
+        /// panel and the naming dialogs list are made anew, and the views are told the data sources changed.</summary>
+        public void UpdateDataContext()
+        {
+            SetIndexingTypes();
+            OnPropertyChanged("DataSourceTypes");
+        }
+
+        /// <summary>
+        /// The connector destinations (ConnectorDrareNo) of the output types are also the project's data sources: each gets a
+        /// data-source type with the destination's settings, and one whose destination is gone is removed; with
+        /// updateContext, the data context is made anew.
+        /// </summary>
+        public void UpdateDataSources(bool updateContext)
+        {
+            var connectors = OutputTypes.SelectMany(o => o.Destinations).Where(d => d.Name == "ConnectorDrareNo").ToList();
+            foreach (DataSourceType type in ((IEnumerable<DataSourceType>)DataSourceTypes).ToList())
+                if (type.Settings != null && type.Settings.Factory != null && type.Settings.Factory.Name == "ConnectorDrareNo"
+                    && !connectors.Any(d => ReferenceEquals(d.Settings, type.Settings)))
+                    DataSourceTypes.Remove(type);
+            foreach (var destination in connectors)
+                if (!((IEnumerable<DataSourceType>)DataSourceTypes).Any(t => ReferenceEquals(t.Settings, destination.Settings)))
+                    ((IHierarchicalData)new DataSourceType { DisplayName = destination.DisplayName, Settings = destination.Settings }).Parent = DataSourceTypes;
+            if (updateContext) UpdateDataContext();
+        }
     }
     public partial class ProjectParameter
     {

@@ -1,0 +1,159 @@
+using System.Collections.Generic;
+using System.IO;
+using System.Linq;
+using IPSxCore;
+using IPSxCore.Expression;
+using IPSxServiceApi;
+using Xunit;
+
+// The project model members that the designer's wizards and panels (026), 052's panel and the naming dialog reach: the
+// variables catalogue, the operations' zones, fingerprints, data sources and script compilation.
+public class ProjectVariablesTests
+{
+    private static Project ProjectWithInvoiceBatch()
+    {
+        var project = new Project();
+        var batch = new BatchDefinition { DisplayName = "Invoices" };
+        batch.IndexingType.Name = "Invoices";
+        batch.IndexingType.DisplayName = "Invoices";
+        new FieldDescriptor("Amount", batch.Fields);
+        ((IHierarchicalData)batch).Parent = project.Batches;
+        return project;
+    }
+
+    // Job 46 (naming variables of the wizards): the catalogue holds the counters and fields of the project's types; an
+    // expression of type Boolean lists no text variable.
+    [Fact]
+    public void VariablesHoldTheTypesCountersAndFields()
+    {
+        var project = ProjectWithInvoiceBatch();
+
+        Assert.NotNull(project.FindVariable("Batch.Counters[Invoices]"));
+        Assert.Equal("Fields", (string)project.FindVariable("Batch.Amount").Category);
+        Assert.NotNull(project.FindVariable("Image.Zone"));
+        Assert.DoesNotContain(project.GetVariables("Boolean"), v => v.FullName == "Batch.Name");
+    }
+
+    // Job 31/37 (page type and separation pages): Page.IsBlank and a zone's variable exist only once an enabled operation sets them.
+    [Fact]
+    public void OperationsVariablesComeFromEnabledOperationsOnly()
+    {
+        var project = new Project();
+        Assert.Null(project.FindVariable("Page.IsBlank"));
+
+        ((IHierarchicalData)new Settings { Name = "ExtractBlank" }).Parent = project.Operations;
+        var extract = new Settings { Name = "ExtractData", Zones = new ZoneCollection() };
+        ((IHierarchicalData)new Zone { DisplayName = "Barcode" }).Parent = extract.Zones;
+        ((IHierarchicalData)extract).Parent = project.Operations;
+
+        Assert.NotNull(project.FindVariable("Page.IsBlank"));
+        Assert.Equal(new[] { "Page.IsBlank", "Image.Barcode" }, project.GetVariablesFromOperations().Select(v => (string)v.FullName));
+        extract.IsEnabled = false;
+        Assert.Empty(project.GetZones());
+    }
+
+    // Job 37 (batch type panel): a variable the panel sets is what the program's expressions read.
+    [Fact]
+    public void VariableSetIsReadByExpressions()
+    {
+        ProjectWithInvoiceBatch().SetVariable("Batch.Type", "Invoices");
+
+        var condition = new BooleanExpression { Expression = "Batch.Type == \"Invoices\"" };
+        Assert.True((bool)condition.Evaluate(GlobalContext.Instance.Variables, false));
+    }
+
+    // Job 44 (new batch dialog): a type without naming names its batches after itself; no type gives the kind.
+    [Fact]
+    public void NewBatchIsNamedAfterItsType()
+    {
+        var variables = new VariableCollection();
+        Core.Context = ProjectWithInvoiceBatch();
+        try
+        {
+            Assert.Equal("Invoices", (string)Core.Context.GetName(ItemType.Batch, variables, "Invoices"));
+            Assert.Equal("Invoices", variables["Batch.Type"]);
+            Assert.Equal("Document", (string)Core.Context.GetName(ItemType.Document, variables));
+        }
+        finally { Core.Context = null; }
+    }
+
+    // Job 37/41 (page panel, samples): a page type identified by fingerprint keeps the fingerprint operation running.
+    [Fact]
+    public void FingerprintOperationRunsWhilePageTypeUsesFingerprints()
+    {
+        var project = new Project();
+        var operation = new Settings { Name = "ExtractFingerprint", IsEnabled = false };
+        ((IHierarchicalData)operation).Parent = project.Operations;
+        var page = new PageDefinition { DisplayName = "Form" };
+        ((IHierarchicalData)page).Parent = project.Pages;
+
+        page.HasFingerprint = true;
+        project.ResetFingerPrint();
+        Assert.True((bool)operation.IsEnabled);
+
+        page.HasFingerprint = false;
+        project.ResetFingerPrint();
+        Assert.False((bool)operation.IsEnabled);
+    }
+
+    // Job 35/39 (output destinations, data-source types): a connector destination is also a data source of the project.
+    [Fact]
+    public void ConnectorDestinationIsADataSourceWhileItIsThere()
+    {
+        Core.Context = null;
+        var project = new Project();
+        var output = new OutputType { DisplayName = "Export" };
+        ((IHierarchicalData)output).Parent = project.OutputTypes;
+        PluginFactory factory = new IPSxPlugin.ConnectorDrareNoFactory();
+        var destination = new OutputDestination("ConnectorDrareNo", "DMS") { Settings = factory.CreateSettings() };
+        destination.Settings.Factory = factory;
+
+        output.AddDestination(destination);
+        project.UpdateDataSources(true);
+        Assert.Same(destination.Settings, Assert.Single((IEnumerable<DataSourceType>)project.DataSourceTypes).Settings);
+
+        output.RemoveDestination(destination);
+        project.UpdateDataSources(true);
+        Assert.Empty((IEnumerable<DataSourceType>)project.DataSourceTypes);
+    }
+
+    // Job 52's panel and the designer helper (19, 37): the data context lists the types the project has now.
+    [Fact]
+    public void DataContextListsTheProjectsBatchTypes()
+    {
+        Core.Context = ProjectWithInvoiceBatch();
+        try
+        {
+            Core.Context.UpdateDataContext();
+            Assert.Equal("Invoices", (string)Assert.Single((IEnumerable<IndexingType>)TypesContext.BatchTypes).DisplayName);
+        }
+        finally { Core.Context = null; }
+    }
+
+    // Job 38 (script types): a script compiles to its functions, typed by their results; a faulty one gives errors.
+    [Fact]
+    public void ScriptsCompileToFunctionsOrErrors()
+    {
+        string dir = Path.Combine(Path.GetTempPath(), "ProjectVariablesTests", System.Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(dir);
+        try
+        {
+            File.WriteAllText(Path.Combine(dir, "good.cs"), "public static class Tools { public static int Twice(int x) { return 2 * x; } }");
+            File.WriteAllText(Path.Combine(dir, "bad.cs"), "public static class Broken { public static int F() { return \"x\"; } }");
+            var project = new Project();
+            var good = new ScriptType { Path = Path.Combine(dir, "good.cs") };
+            var bad = new ScriptType { Path = Path.Combine(dir, "bad.cs") };
+            ((IHierarchicalData)good).Parent = project.ScriptTypes;
+            ((IHierarchicalData)bad).Parent = project.ScriptTypes;
+
+            ((ScriptTypeCollection)project.ScriptTypes).CompileScripts();
+
+            FunctionType function = Assert.Single((IEnumerable<FunctionType>)good.Functions);
+            Assert.Equal("Twice", function.Name);
+            Assert.Equal("Integer", (string)function.Type);
+            Assert.NotEmpty((IEnumerable<string>)bad.Errors);
+            Assert.Empty((IEnumerable<FunctionType>)bad.Functions);
+        }
+        finally { Directory.Delete(dir, true); }
+    }
+}
