@@ -29,6 +29,7 @@ namespace IPSxServiceApi
             foreach (var operation in Operations.Where(o => o.Name == "ExtractFingerprint")) operation.IsEnabled = enabled;
             OnPropertyChanged("Pages");
         }
-        public dynamic ScanFromFiles { get; set; }
+        /// <summary>The project's images come from files (its input is no scanner), so names can use the file's and folder's names.</summary>
+        public bool ScanFromFiles { get { return InputType != null && !((string)InputType.Name ?? "").StartsWith("InputScan", StringComparison.InvariantCultureIgnoreCase); } }
     }
 }

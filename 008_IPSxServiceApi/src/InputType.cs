@@ -34,7 +34,7 @@ namespace IPSxServiceApi
             xml.WriteAttributeString("name", Name);
             if (DisplayName != null && DisplayName != Name) xml.WriteAttributeString("displayName", DisplayName);
             if (IsDefault == true) xml.WriteAttributeString("default", bool.TrueString);
-            if (Plugin is string) xml.WriteAttributeString("plugin", (string)Plugin);
+            if (NamesPlugin) xml.WriteAttributeString("plugin", (string)Plugin);
             xml.WriteEndElement();
         }
     }

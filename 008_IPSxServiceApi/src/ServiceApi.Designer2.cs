@@ -20,7 +20,10 @@ namespace IPSxServiceApi
     }
     public partial class InputType : HierarchicalData
     {
-        public dynamic Plugin { get; set; }
+        private string _plugin;
+        /// <summary>The plug-in the input type runs: the one its definition names, else the one of its name (InputFile, InputScan).</summary>
+        public dynamic Plugin { get { return _plugin ?? Name; } set { _plugin = value; } }
+        internal bool NamesPlugin { get { return _plugin != null; } }
     }
     public partial class PageDefinition
     {
@@ -28,7 +31,8 @@ namespace IPSxServiceApi
     }
     public partial class Project
     {
-        public System.Collections.Generic.List<Settings> AllOperations { get; set; } = new System.Collections.Generic.List<Settings>();
+        /// <summary>The project's operations.</summary>
+        public List<Settings> AllOperations { get { return Operations.ToList(); } }
         public dynamic AutoCapture { get; set; }
 
         /// <summary>
@@ -42,7 +46,7 @@ namespace IPSxServiceApi
             Action<string, string> add = (name, baseType) => all.Add(new KeyValuePair<Variable, string>(NewVariable(name, null), baseType));
             foreach (var name in new[] { "Batch.Name", "Batch.Type", "Document.Name", "Document.Type", "Page.Type", "Image.Zone", "Input.Folder", "Input.FileName" })
                 add(name, "String");
-            foreach (var name in new[] { "Batch.Counter", "Document.Counter", "Page.Index", "Page.Count", "Input.PageIndex" })
+            foreach (var name in new[] { "Batch.Counter", "Document.Counter", "Document.Count", "Page.Index", "Page.Count", "Input.PageIndex" })
                 add(name, "Integer");
             foreach (var name in new[] { "Image.Front", "Image.Rear", "Image.IsBest", "Image.IsBitonal", "Image.IsGrayscale", "Image.IsColor" })
                 add(name, "Boolean");

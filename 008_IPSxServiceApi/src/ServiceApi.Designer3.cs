@@ -31,7 +31,8 @@ namespace IPSxServiceApi
     }
     public partial class DocumentDefinition
     {
-        public dynamic CurrentImages { get; set; }
+        /// <summary>The document type's samples.</summary>
+        public ImageDefinitionCollection CurrentImages { get { return Images as ImageDefinitionCollection; } }
         public dynamic Operations { get; set; }
     }
     public partial class InputType
@@ -49,7 +50,8 @@ namespace IPSxServiceApi
         public PageDefinition() { }
         public PageDefinition(params object[] args) { }
         public dynamic CurrentImage { get; set; }
-        public dynamic CurrentImages { get; set; }
+        /// <summary>The page type's samples.</summary>
+        public ImageDefinitionCollection CurrentImages { get { return Images as ImageDefinitionCollection; } }
         public dynamic EnableFingerPrint { get; set; }
     }
     public partial class Project

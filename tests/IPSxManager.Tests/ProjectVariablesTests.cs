@@ -52,6 +52,29 @@ public class ProjectVariablesTests
         Assert.Empty(project.GetZones());
     }
 
+    // Job 31 (add page type): the sample the wizard adds to a new page type is one of the type's images.
+    [Fact]
+    public void SampleAddedToNewPageTypeIsItsImage()
+    {
+        var page = new PageDefinition(null, null);
+
+        page.CurrentImages.AddImage(Path.Combine("samples", "Form.tif"));
+
+        Assert.Equal("Form.tif", Assert.Single((IEnumerable<ImageDefinition>)page.Images).DisplayName);
+    }
+
+    // Job 34/46 (input types, naming): an input type names its plug-in by its name, and file input offers file and folder names.
+    [Fact]
+    public void FileInputOffersFileNamesToNaming()
+    {
+        var project = new Project { InputType = new InputType("InputFile") };
+        Assert.Equal("InputFile", (string)project.InputType.Plugin);
+        Assert.True(project.ScanFromFiles);
+
+        project.InputType = new InputType("InputScan");
+        Assert.False(project.ScanFromFiles);
+    }
+
     // Job 37 (batch type panel): a variable the panel sets is what the program's expressions read.
     [Fact]
     public void VariableSetIsReadByExpressions()
