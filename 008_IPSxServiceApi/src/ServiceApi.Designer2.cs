@@ -33,7 +33,8 @@ namespace IPSxServiceApi
     {
         /// <summary>The project's operations.</summary>
         public List<Settings> AllOperations { get { return Operations.ToList(); } }
-        public dynamic AutoCapture { get; set; }
+        /// <summary>The project's AutoCapture parameter: a zone drawn on a sample becomes a field's source.</summary>
+        public bool AutoCapture { get { return Parameters.FindParameter("AutoCapture", "Yes"); } }
 
         /// <summary>
         /// The variables the project's expressions and names can use, of the given type (Boolean, Integer, Double; none or

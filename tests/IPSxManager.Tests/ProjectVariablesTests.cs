@@ -75,6 +75,17 @@ public class ProjectVariablesTests
         Assert.False(project.ScanFromFiles);
     }
 
+    // Job 42 (field-entry panel): a zone dropped on the panel becomes a field's source while the project's AutoCapture is Yes.
+    [Fact]
+    public void AutoCaptureFollowsTheProjectParameter()
+    {
+        var project = new Project();
+        Assert.False(project.AutoCapture);
+
+        project.Parameters.AddParameter("AutoCapture", "Yes", new[] { "Yes", "No" }, true);
+        Assert.True(project.AutoCapture);
+    }
+
     // Job 37 (batch type panel): a variable the panel sets is what the program's expressions read.
     [Fact]
     public void VariableSetIsReadByExpressions()
