@@ -8,7 +8,6 @@ namespace IPSxServiceApi
 {
     public partial class PageDefinition
     {
-        public dynamic Condition { get; set; }
         public dynamic Description { get; set; }
         /// <summary>The page type is identified by its fingerprint (the page panel's check box).</summary>
         public bool HasFingerprint { get { return Equals(EnableFingerPrint, true); } set { EnableFingerPrint = value; } }

@@ -25,10 +25,6 @@ namespace IPSxServiceApi
         public dynamic Plugin { get { return _plugin ?? Name; } set { _plugin = value; } }
         internal bool NamesPlugin { get { return _plugin != null; } }
     }
-    public partial class PageDefinition
-    {
-        public dynamic Operations { get; set; }
-    }
     public partial class Project
     {
         /// <summary>The project's operations.</summary>

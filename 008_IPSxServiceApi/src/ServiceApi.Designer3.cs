@@ -33,7 +33,6 @@ namespace IPSxServiceApi
     {
         /// <summary>The document type's samples.</summary>
         public ImageDefinitionCollection CurrentImages { get { return Images as ImageDefinitionCollection; } }
-        public dynamic Operations { get; set; }
     }
     public partial class InputType
     {
@@ -47,9 +46,8 @@ namespace IPSxServiceApi
     }
     public partial class PageDefinition
     {
-        public PageDefinition() { }
+        public PageDefinition() : this(null, null) { }
         public PageDefinition(params object[] args) { }
-        public dynamic CurrentImage { get; set; }
         /// <summary>The page type's samples.</summary>
         public ImageDefinitionCollection CurrentImages { get { return Images as ImageDefinitionCollection; } }
         public dynamic EnableFingerPrint { get; set; }
