@@ -143,10 +143,19 @@ namespace IPSxServiceApi
                         foreach (var method in type.GetMethods(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.DeclaredOnly))
                             if (!method.IsSpecialName)
                                 functions.Add(new FunctionType { Name = method.Name, DisplayName = method.Name, Type = BaseTypeName(method.ReturnType) });
-                script.Errors = errors;
-                script.Warnings = warnings;
-                script.Functions = functions;
+                dynamic lists = script;
+                if (lists.Errors == null) { lists.Errors = new List<string>(); lists.Warnings = new List<string>(); lists.Functions = new List<FunctionType>(); }
+                Fill(lists.Errors, errors);
+                Fill(lists.Warnings, warnings);
+                Fill(lists.Functions, functions);
             }
+        }
+
+        /// <summary>The script's list holds the items of the last compilation.</summary>
+        private static void Fill(dynamic list, System.Collections.IEnumerable items)
+        {
+            list.Clear();
+            foreach (dynamic item in items) list.Add(item);
         }
 
         private static string BaseTypeName(System.Type type)

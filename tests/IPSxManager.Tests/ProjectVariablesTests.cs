@@ -139,12 +139,13 @@ public class ProjectVariablesTests
         var output = new OutputType { DisplayName = "Export" };
         ((IHierarchicalData)output).Parent = project.OutputTypes;
         PluginFactory factory = new IPSxPlugin.ConnectorDrareNoFactory();
-        var destination = new OutputDestination("ConnectorDrareNo", "DMS") { Settings = factory.CreateSettings() };
-        destination.Settings.Factory = factory;
+        Settings settings = factory.CreateSettings();
+        settings.Factory = factory;
+        var destination = new OutputDestination("ConnectorDrareNo", "DMS") { Settings = settings };
 
         output.AddDestination(destination);
         project.UpdateDataSources(true);
-        Assert.Same(destination.Settings, Assert.Single((IEnumerable<DataSourceType>)project.DataSourceTypes).Settings);
+        Assert.Same(settings, Assert.Single((IEnumerable<DataSourceType>)project.DataSourceTypes).Settings);
 
         output.RemoveDestination(destination);
         project.UpdateDataSources(true);
@@ -182,11 +183,11 @@ public class ProjectVariablesTests
 
             ((ScriptTypeCollection)project.ScriptTypes).CompileScripts();
 
-            FunctionType function = Assert.Single((IEnumerable<FunctionType>)good.Functions);
+            FunctionType function = Assert.Single(((System.Collections.IEnumerable)good.Functions).Cast<FunctionType>());
             Assert.Equal("Twice", function.Name);
             Assert.Equal("Integer", (string)function.Type);
             Assert.NotEmpty((IEnumerable<string>)bad.Errors);
-            Assert.Empty((IEnumerable<FunctionType>)bad.Functions);
+            Assert.Empty((System.Collections.IEnumerable)bad.Functions);
         }
         finally { Directory.Delete(dir, true); }
     }
