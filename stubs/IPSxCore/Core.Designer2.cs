@@ -670,7 +670,7 @@ namespace IPSxCore
         /// <summary>What the last compilation of the script reported, and the functions it offers.</summary>
         public System.Collections.Generic.List<string> Errors { get; } = new System.Collections.Generic.List<string>();
         public System.Collections.Generic.List<string> Warnings { get; } = new System.Collections.Generic.List<string>();
-        public System.Collections.Generic.List<string> Functions { get; } = new System.Collections.Generic.List<string>();
+        public System.Collections.Generic.List<HierarchicalData> Functions { get; } = new System.Collections.Generic.List<HierarchicalData>();
         /// <summary>The script's file: its path, taken from the project folder where it is relative.</summary>
         public string FullPath
         {
