@@ -17,7 +17,7 @@ namespace IPSxServiceApi
         public OutputType(XmlReader xml, IHierarchicalData parent)
         {
             DisplayName = xml.GetAttribute("name");
-            Filename = xml.GetAttribute("filename");
+            Filename = new IPSxCore.Expression.StringExpression(xml.GetAttribute("filename"));
             string condition = xml.GetAttribute("condition");
             if (!string.IsNullOrEmpty(condition)) Condition = new BooleanExpression { Expression = condition };
             string format = xml.GetAttribute("format");
@@ -37,7 +37,7 @@ namespace IPSxServiceApi
             xml.WriteStartElement("OutputType");
             xml.WriteAttributeString("name", DisplayName);
             if (Format != null) xml.WriteAttributeString("format", (string)Format.Id);
-            if (Filename != null) xml.WriteAttributeString("filename", (string)Filename);
+            if (Filename?.Expression != null) xml.WriteAttributeString("filename", (string)Filename.Expression);
             string condition = Condition == null ? null : (string)Condition.Expression;
             if (!string.IsNullOrEmpty(condition)) xml.WriteAttributeString("condition", condition);
             foreach (var destination in Destinations) destination.Write(xml);

@@ -41,7 +41,8 @@ namespace IPSxServiceApi
     {
         public OutputType() { }
         public dynamic Condition { get; set; }
-        public dynamic Filename { get; set; }
+        /// <summary>The expression that names the files written (a new output type's is empty).</summary>
+        public IPSxCore.Expression.StringExpression Filename { get; set; } = new IPSxCore.Expression.StringExpression();
         public dynamic Format { get; set; }
     }
     public partial class PageDefinition

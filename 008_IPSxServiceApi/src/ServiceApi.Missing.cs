@@ -26,9 +26,9 @@ namespace IPSxServiceApi
     public enum DataFlow {  }
     public partial class DocumentDefinition : IPSxCore.IndexingDefinition
     {
-        public dynamic IsDefault { get; set; }
-        public dynamic Condition { get; set; }
-        public dynamic IndexingType { get; set; }
+        private bool _isDefault;
+        /// <summary>Whether documents are of this type unless another's condition holds; the default one is the project's default document type.</summary>
+        public bool IsDefault { get { return _isDefault; } set { _isDefault = value; if (value) IndexingTypeCollection.DefaultDocumentType = IndexingType; } }
         public dynamic Images { get; set; }
     }
     public partial class Group : HierarchicalData

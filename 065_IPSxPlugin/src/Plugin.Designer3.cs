@@ -1,5 +1,6 @@
-// The plug-in settings members that the wizard of the project designer (026) calls, written from its calls (members hold values; methods no job here runs throw).
+// The plug-in settings members that the wizard of the project designer (026) calls, written from its calls (members hold values).
 using System;
+using IPSxCore;
 
 namespace IPSxPlugin
 {
@@ -12,8 +13,21 @@ namespace IPSxPlugin
     }
     public partial class OperationStackSettings
     {
-        public dynamic AddLineRemoval(params object[] args) { throw new NotImplementedException(); }
-        public dynamic AddRotation(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Adds a line removal of the vertical lines, the horizontal ones or both.</summary>
+        public StackElement AddLineRemoval(bool vertical, bool horizontal)
+        {
+            var element = Stack.Add("LineRemoval", true);
+            element.Settings.SetOption("Vertical", vertical.ToString());
+            element.Settings.SetOption("Horizontal", horizontal.ToString());
+            return element;
+        }
+        /// <summary>Adds a rotation by angle degrees (clockwise: 90, 180, 270).</summary>
+        public StackElement AddRotation(int angle)
+        {
+            var element = Stack.Add("Rotate");
+            element.Settings.SetOption("Angle", angle.ToString());
+            return element;
+        }
     }
 }
 namespace IPSxPlugin
@@ -22,13 +36,28 @@ namespace IPSxPlugin
     public partial class OperationStack
     {
         public System.Collections.Generic.List<StackElement> Elements { get; } = new System.Collections.Generic.List<StackElement>();
-        public dynamic Add(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Appends the operation of that name: the settings of its plug-in where one is loaded, else settings that name it.</summary>
+        public StackElement Add(string name, bool isEnabled = true)
+        {
+            var factory = PluginManager.GetFactory(name);
+            var settings = factory?.CreateSettings() ?? new Settings();
+            settings.Factory = factory ?? settings.Factory;
+            settings.Name = name;
+            settings.IsEnabled = isEnabled;
+            var element = new StackElement { Settings = settings };
+            Elements.Add(element);
+            return element;
+        }
     }
 }
 namespace IPSxPlugin
 {
     public partial class ExtractDataFactory
     {
-        public static dynamic MyCreateSettings(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>New settings of the extraction (ExtractData) with no zones yet.</summary>
+        public static ExtractSettings MyCreateSettings()
+        {
+            return new ExtractSettings { Name = "ExtractData", Zones = new ZoneCollection(), Factory = PluginManager.GetFactory("ExtractData") };
+        }
     }
 }

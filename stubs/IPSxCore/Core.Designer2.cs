@@ -463,7 +463,6 @@ namespace IPSxCore
             if (descriptors != null)
                 foreach (FieldDescriptor descriptor in descriptors) fields.Add(new Field(descriptor, null));
             Fields = fields;
-            if (GetType() != typeof(ItemWithFields)) ((dynamic)this).Fields = fields;   // a Folder declares its own Fields
             FieldsChangedEvent?.Invoke(this);
         }
         public event Action<object> FieldsChangedEvent;
@@ -474,7 +473,6 @@ namespace IPSxCore
         {
             IndexingType = type;
             Kind = type?.Name;
-            if (GetType() != typeof(ItemWithFields)) { ((dynamic)this).IndexingType = type; ((dynamic)this).Kind = type?.Name; }   // a Folder declares its own
             CreateFields();
             FieldsDefinitionChangedEvent?.Invoke(this);
         }

@@ -58,6 +58,9 @@ namespace IPSxCore.Expression
 
         protected virtual object Convert(object value) { return value; }
 
+        /// <summary>A copy of the expression (same type and text) that is edited apart from it.</summary>
+        public object Clone() { return MemberwiseClone(); }
+
         internal static bool IsNumber(object v, out double d)
         {
             d = 0;

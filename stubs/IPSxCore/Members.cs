@@ -93,9 +93,6 @@ namespace IPSxCore
     }
     public partial class Folder : ItemWithFields
     {
-        public dynamic Fields { get; set; }
-        public dynamic IndexingType { get; set; }
-        public dynamic Kind { get; set; }
         public new Item Parent { get { return base.Parent as Item; } set { base.Parent = value; } }
         public dynamic OutputPath { get; set; }
     }
@@ -452,6 +449,14 @@ namespace IPSxCore
     public partial class Zone
     {
         public Zone(params object[] args) { }
+        /// <summary>A zone named name, of the kind type (a ZoneType), drawn at rect; parent, when given, takes it (page: the image's page, the first).</summary>
+        public Zone(string name, byte type, IDRSNET.CIDRSRect rect, int page = 0, IHierarchicalData parent = null)
+        {
+            DisplayName = name;
+            Type = type;
+            BoundingRect = rect;
+            if (parent != null) Parent = parent;
+        }
         public static dynamic Temporary { get; set; }
         public bool IsTemporary { get; set; }
     }

@@ -58,7 +58,7 @@ public class ProjectDefinitionTests : IDisposable
         p.ImageOperations.Deskew = true;
         p.InputTypes.Add(new InputType("InputScan"));
         p.InputType = p.InputTypes[0];
-        var output = new OutputType(p.OutputTypes) { DisplayName = "Archive", Format = new OutputFormat("pdf"), Filename = "Invoice.Number" };
+        var output = new OutputType(p.OutputTypes) { DisplayName = "Archive", Format = new OutputFormat("pdf"), Filename = new IPSxCore.Expression.StringExpression("Invoice.Number") };
         output.AddDestination(new OutputDestination("ConnectorDrareNo", "FTP"));
         p.Parameters.AddParameter("ShowLogs", "Yes", YesNo, true);
         return p;
