@@ -14,6 +14,7 @@ namespace IPSxServiceApi
         /// <summary>A page type read from the element the reader is on (the reader ends on its end tag; none: an empty type), added to parent.</summary>
         public PageDefinition(XmlReader xml, IHierarchicalData parent)
         {
+            IndexingType = new IndexingType();
             EnableFingerPrint = false;
             if (xml != null)
             {

@@ -48,7 +48,7 @@ namespace IPSxServiceApi
     public partial class PageDefinition
     {
         public PageDefinition() : this(null, null) { }
-        public PageDefinition(params object[] args) { }
+        public PageDefinition(IHierarchicalData parent) : this(null, parent) { }
         /// <summary>The page type's samples.</summary>
         public ImageDefinitionCollection CurrentImages { get { return Images as ImageDefinitionCollection; } }
         public dynamic EnableFingerPrint { get; set; }

@@ -119,7 +119,6 @@ namespace IPSxServiceApi
     public partial class PageDefinition : IPSxCore.IndexingDefinition
     {
         public dynamic Images { get; set; } = new ImageDefinitionCollection();
-        public dynamic IndexingType { get; set; } = new IndexingType();
         public dynamic Pages { get; set; }
         public dynamic Fields { get { return IndexingType == null ? null : IndexingType.Fields; } set { IndexingType.Fields = value; } }
     }

@@ -7,8 +7,9 @@ namespace IPSxServiceApi
     public partial class BatchDefinition : IndexingDefinition
     {
         public dynamic Images { get; set; }
-        public dynamic IndexingType { get; set; }
-        public dynamic IsDefault { get; set; }
+        private bool _isDefault;
+        /// <summary>Whether batches are of this type unless another's condition holds; the default one is the project's default batch type.</summary>
+        public bool IsDefault { get { return _isDefault; } set { _isDefault = value; if (value) IndexingTypeCollection.DefaultBatchType = IndexingType; } }
     }
     public partial class BatchDefinitionCollection : HierarchicalDataCollection<BatchDefinition>
     {

@@ -52,14 +52,33 @@ public class DesignerJobPathTests
         Assert.NotNull(project.FindVariable("Image.Barcode"));
     }
 
-    // Job 37 (document types): the type set as default is the one new documents and custom separations take.
+    // Job 37 (batch and document types): the types set as default are those new items and custom separations take.
     [Fact]
-    public void DocumentTypeSetAsDefaultIsTheDefaultType()
+    public void TypesSetAsDefaultAreTheDefaultTypes()
     {
         var letter = new DocumentDefinition { DisplayName = "Letter" };
+        var mail = new BatchDefinition { DisplayName = "Mail" };
         letter.IsDefault = true;
+        mail.IsDefault = true;
         Assert.Same(letter.IndexingType, IndexingTypeCollection.DefaultDocumentType);
+        Assert.Same(mail.IndexingType, IndexingTypeCollection.DefaultBatchType);
         IndexingTypeCollection.ClearDefault();
+    }
+
+    // Job 30 (create-project wizard) and 41 (a zone's page condition): a type's fields are reached as a definition's, and
+    // the page type made for a zone's condition is the project's.
+    [Fact]
+    public void TypesFieldsAreTheDefinitionsAndNewPageTypeIsTheProjects()
+    {
+        var project = new Project();
+        foreach (IndexingDefinition definition in new IndexingDefinition[] { new BatchDefinition(), new DocumentDefinition(), new PageDefinition() })
+        {
+            definition.Fields.Add(new FieldDescriptor("Field1"));
+            Assert.Single((System.Collections.IEnumerable)((dynamic)definition).Fields);
+        }
+
+        var page = new PageDefinition(project.Pages);
+        Assert.Same(page, project.Pages.Single());
     }
 
     // Job 42/43 (field-entry panel, browser): a folder given a type has one set of fields, read alike as folder and as item.
