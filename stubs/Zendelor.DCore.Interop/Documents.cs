@@ -1,6 +1,6 @@
 // Stand-in for the capture engine's DCore runtime interop (Zendelor.DCore.Interop): SuperDoc trees (batch, documents, pages)
 // with kinds, states, user properties, sheets, pages and images, kept as one batch file per tree below the profile's root:
-// Documents/<id>.xml, a graph whose nodes carry their values as attributes (the children of the batch below WOMDOCUMENTS,
+// Documents/<id>.xml, a graph whose nodes carry their values as attributes (the batch below WOMDOCUMENTS, its documents below it,
 // as the FS connector's batch files hold them), binary values as files in Documents/<id>.blobs/ named by the attribute.
 using System;
 using System.Collections;
@@ -146,14 +146,13 @@ namespace Zendelor.DCore.Interop
             a["Id"] = Id ?? ""; a["Name"] = Name ?? ""; a["Level"] = Level.ToString(); a["Type"] = ((int)Kind).ToString(); a["State"] = ((int)State).ToString();
             a["Error"] = ((int)ErrorState).ToString(); a["ErrorMsg"] = ErrorDescription ?? ""; a["Priority"] = Priority.ToString();
             var e = new XElement("SuperDoc", a.Select(kv => new XAttribute(System.Xml.XmlConvert.EncodeLocalName(kv.Key), kv.Value)));
-            XElement holder = e;
-            if (Parent == null) { holder = new XElement("WOMDOCUMENTS"); e.Add(holder); }
-            foreach (var c in children) holder.Add(c.ToXml(f));
-            return e;
+            foreach (var c in children) e.Add(c.ToXml(f));
+            return Parent == null ? new XElement("ROOT", new XElement("WOMDOCUMENTS", e)) : e;
         }
 
         internal static SuperDoc FromXml(XElement e, _Controller owner, SuperDoc parent, DocFile f)
         {
+            if (parent == null) e = e.Element("WOMDOCUMENTS").Element("SuperDoc");
             var d = new SuperDocClass { owner = owner, Parent = parent };
             foreach (var x in e.Attributes())
             {
@@ -176,8 +175,7 @@ namespace Zendelor.DCore.Interop
             object r;
             if (d.Level == 0) { _Sheet.FromProps(d); }
             else if (d.props.TryGetValue("Result", out r)) { d.props.Remove("Result"); d.classData = new DocumentClass { SuperDoc = d, Result = Value.Rid(r as byte[]) }; }
-            var holder = parent == null ? e.Element("WOMDOCUMENTS") : e;
-            if (holder != null) foreach (var c in holder.Elements("SuperDoc")) d.children.Add(FromXml(c, owner, d, f));
+            foreach (var c in e.Elements("SuperDoc")) d.children.Add(FromXml(c, owner, d, f));
             return d;
         }
 
