@@ -21,7 +21,7 @@ namespace BRAROZO.X4D.Import.Control
 			PermanentError = 1,
 			TemporaryError = 2,
 			// The worker's spellings.
-			Succeeded = Success, Failed = PermanentError, Unknown = TemporaryError
+			Succeeded = Success, Failed = PermanentError, Unknown = Success
 		}
 		/// <summary>
 		/// Written into the Version attribute of every outgoing ImportControl root element.

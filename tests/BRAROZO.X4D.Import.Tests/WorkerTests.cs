@@ -293,6 +293,7 @@ namespace BRAROZO.X4D.Import.Tests
             File.AppendAllText(Path.Combine(input, "Data", "B1", "para.dat"), "<ClientId>1</ClientId>\r\n");   // outside FS mode a batch names its client
             string root = Store(() => { var s = StdChannel(input); s.SetPropertyValue(s.AutoRun, false); return s; }, "Profile_WOM");
             Environment.SetEnvironmentVariable("ZENDELOR_DCORE_ROOT", root);
+            var finished = new List<Control.Controller.BatchImportSuccessState>();
             string[] jobs = RunWorker(root, 1, "Profile_WOM", () =>
             {
                 TCONNECTIONINFO info = new TCONNECTIONINFO();
@@ -308,6 +309,7 @@ namespace BRAROZO.X4D.Import.Tests
                 Control.ClientInstanceController client = new Control.Controller(info.lId).Register(listening.Substring("WomComm|Import|".Length));
                 ManualResetEvent attached = new ManualResetEvent(false);
                 client.Attached += (s, e) => attached.Set();
+                client.Progress += (s, e) => { if (e.IsFinished) lock (finished) finished.Add(e.SuccessState); };
                 client.Attach();
                 Assert.True(attached.WaitOne(60000));
                 Task<BatchList> list = Task.Run(() => client.GetListOfBatches());
@@ -317,10 +319,12 @@ namespace BRAROZO.X4D.Import.Tests
                 client.ImportBatch(list.Result[0].Id);
                 string qwfc = Path.Combine(root, "Queues", "QWFC");
                 for (int i = 0; i < 120 && (!Directory.Exists(qwfc) || Directory.GetFiles(qwfc, "*.xml").Length == 0); i++) Thread.Sleep(500);
+                for (int i = 0; i < 40 && finished.Count < 2; i++) Thread.Sleep(500);   // the worker reports IMPORTED, then NONE
             });
 
             Assert.Single(jobs);
             Assert.True(File.Exists(Path.Combine(input, "Signal", "B1.imported")));
+            Assert.Equal(Control.Controller.BatchImportSuccessState.Success, finished.Last());   // a console keeping the last state sees the success
         }
     }
 }
