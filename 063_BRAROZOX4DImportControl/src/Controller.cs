@@ -17,11 +17,12 @@ namespace BRAROZO.X4D.Import.Control
 	{
 		public enum BatchImportSuccessState
 		{
+			// The worker's spellings, by meaning (its Unknown is the state a batch is cleared to after its import), listed
+			// before the own names so that a state prints under its own name (Success, PermanentError, TemporaryError).
+			Succeeded = Success, Failed = PermanentError, Unknown = Success,
 			Success = 0,
 			PermanentError = 1,
-			TemporaryError = 2,
-			// The worker's spellings.
-			Succeeded = Success, Failed = PermanentError, Unknown = Success
+			TemporaryError = 2
 		}
 		/// <summary>
 		/// Written into the Version attribute of every outgoing ImportControl root element.
