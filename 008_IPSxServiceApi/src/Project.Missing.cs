@@ -175,6 +175,16 @@ namespace IPSxServiceApi
             SetIndexingTypes();
         }
 
+        /// <summary>A type renamed from previousName to name: the conditions and naming expressions of the types and output types that name it (Counters[previousName]) name it anew.</summary>
+        public void Refactor(string previousName, string name)
+        {
+            var expressions = Pages.Cast<IndexingDefinition>().Concat(Documents).Concat(Batches).SelectMany(d => new object[] { d.Condition, d.IndexingType?.Naming })
+                .Concat(OutputTypes.Cast<OutputType>().SelectMany(o => new object[] { o.Condition, o.Filename }));
+            foreach (var e in expressions.OfType<IPSxCore.Expression.ExpressionBase>())
+                if (e.Expression is string text) e.Expression = text.Replace("[" + previousName + "]", "[" + name + "]");
+            Refactor();
+        }
+
         /// <summary>True when a page type is identified by its fingerprint.</summary>
         private bool FingerprintIsEnabled(PageDefinitionCollection pages)
         {

@@ -8,7 +8,7 @@ namespace IPSxServiceApi
 {
     public partial class Activity
     {
-        public dynamic IsManual { get; set; }
+        public bool IsManual { get { return ExecutionMode == ExecutionMode.Manual; } }
     }
     public partial class DocumentDefinition
     {

@@ -108,7 +108,6 @@ namespace IPSxServiceApi
     public partial class WizardDialog
     {
         public WizardDialog() { }
-        public WizardDialog(params object[] args) { }
     }
 }
 namespace IPSxServiceApi

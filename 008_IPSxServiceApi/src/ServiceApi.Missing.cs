@@ -131,7 +131,6 @@ namespace IPSxServiceApi
     public partial class Project
     {
         public dynamic CurrentImage { get; set; }
-        public virtual dynamic Refactor(params object[] args) { throw new NotImplementedException(); }   // Refactor(newName, oldName): the designer's renaming
     }
     public partial class ProjectManagerRemoteService : ManagedProjectRemoteService
     {

@@ -8,7 +8,7 @@ namespace IPSxCore
     public interface IWizard { }
 
     /// <summary>What a wizard page asks of the wizard that hosts it.</summary>
-    public interface IWizardController { }
+    public interface IWizardController { bool CanBack(); bool CanNext(); bool CanFinish(); bool CanCancel(); void OnBack(); bool OnNext(); void OnFinish(); void OnCancel(); }
 
     /// <summary>The field-entry panel as the core sees it.</summary>
     public interface IFieldsetUI { }
