@@ -295,7 +295,8 @@ namespace IPSxCore
     }
     public partial class Image
     {
-        public Image(params object[] args) { }
+        /// <summary>An image of its own node (a preview): the node tells its side; its type is that of the pixels the image takes (Adopt).</summary>
+        public Image(ImageType type, object side) { new Node(ItemType.Child, type.ToString(), this) { Side = side }; }
         /// <summary>The operations (their settings' ids) applied to the image.</summary>
         public System.Collections.Generic.List<Guid> Operations { get; } = new System.Collections.Generic.List<Guid>();
         public void AddOperation(Guid operation) { if (!Operations.Contains(operation)) Operations.Add(operation); }
@@ -524,6 +525,11 @@ namespace IPSxCore
             }
             return null;
         }
+        /// <summary>The type of the node's image (by its pixel depth).</summary>
+        public ImageType ImageType { get { return Image.GetFromBpp((Item as Image)?.BitsPerPixel ?? 0); } }
+        public bool IsTrueColor { get { return Item is Image && ImageType == ImageType.Color; } }
+        public bool IsBitonal { get { return Item is Image && ImageType == ImageType.Bitonal; } }
+        public bool IsGrayscale { get { return Item is Image && ImageType == ImageType.Gray; } }
         /// <summary>The front image of a page (the first image node on the front side).</summary>
         public Node FrontNode { get { return Children.FirstOrDefault(c => c.Item is Image && !Equals(c.Side, ImageSide.Rear)); } }
         /// <summary>A name no other child of the parent bears: the name itself, else "name N".</summary>

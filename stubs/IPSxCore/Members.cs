@@ -174,7 +174,6 @@ namespace IPSxCore
     public partial class Image
     {
         public dynamic IsOriginal { get; set; }
-        public dynamic Node { get; set; }
     }
     public partial class ImageDefinition : HierarchicalData
     {
