@@ -5,7 +5,6 @@ namespace IPSxPlugin
 {
     public partial class OperationStackSettings
     {
-        public dynamic Parent { get; set; }
         public OperationStack Stack { get; set; } = new OperationStack();
     }
     public partial class StackElement

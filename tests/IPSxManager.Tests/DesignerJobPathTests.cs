@@ -101,7 +101,9 @@ public class DesignerJobPathTests
     [Fact]
     public void ChosenImageOperationsAreStackedAndSampleLoads()
     {
-        var stack = new OperationStackSettings();
+        var project = new Project();
+        var stack = new OperationStackSettings { Parent = project.Operations };   // the wizard's new stack lands in the project
+        Assert.Same(stack, project.Operations.Single());
         stack.Stack.Add("Deskew", true);
         stack.AddRotation(90);
         stack.AddLineRemoval(true, false);
