@@ -108,6 +108,13 @@ namespace IPSxServiceApi
     }
     public partial class ScriptTypeCollection
     {
+        /// <summary>Adds the script file (a .dll, .cs or .vb the designer's file dialog chose) as a script type of the project and gives it.</summary>
+        public ScriptType AddScript(string file)
+        {
+            var script = new ScriptType { Path = file, DisplayName = System.IO.Path.GetFileName(file) };
+            Add(script);
+            return script;
+        }
         /// <summary>
         /// Compiles each script of the project (C# and VB sources with the framework's compilers, a .dll loaded as it is): its
         /// Errors and Warnings are the compiler's messages, its Functions the public static methods of its public classes,

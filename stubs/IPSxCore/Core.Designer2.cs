@@ -415,6 +415,13 @@ namespace IPSxCore
         /// <summary>The thumbnail the list shows (made by the thumbnail generator); null until made or once freed.</summary>
         public System.Windows.Media.ImageSource Thumbnail { get { return _thumbnail; } set { _thumbnail = value; Changed("Thumbnail"); } }
         public void FreeThumbnail() { _thumbnail = null; }
+        // What the details pane and the tooltip show of a batch, document or page.
+        public string Description { get { return Node?.Name; } }
+        public string DetailChildren { get { return Node == null || Node.Children.Count == 0 ? null : Node.Children.Count + " " + WPFLocalizeExtension.Engine.Babl.GetString(Type == ItemType.Batch ? "Documents" : "Pages"); } }
+        public string Status { get; set; }
+        public string ActivityStatusLine { get; set; }
+        public int Confidence { get; set; }
+        public DateTime Creation { get; set; } = DateTime.Now;
         private int? _type;
         /// <summary>The item type of the item's node.</summary>
         public int Type { get { return _type ?? (Node != null && Node.Type is int ? (int)Node.Type : ItemType.None); } set { _type = value; } }

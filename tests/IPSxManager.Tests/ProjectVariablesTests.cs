@@ -176,10 +176,8 @@ public class ProjectVariablesTests
             File.WriteAllText(Path.Combine(dir, "good.cs"), "public static class Tools { public static int Twice(int x) { return 2 * x; } }");
             File.WriteAllText(Path.Combine(dir, "bad.cs"), "public static class Broken { public static int F() { return \"x\"; } }");
             var project = new Project();
-            var good = new ScriptType { Path = Path.Combine(dir, "good.cs") };
-            var bad = new ScriptType { Path = Path.Combine(dir, "bad.cs") };
-            ((IHierarchicalData)good).Parent = project.ScriptTypes;
-            ((IHierarchicalData)bad).Parent = project.ScriptTypes;
+            ScriptType good = project.ScriptTypes.AddScript(Path.Combine(dir, "good.cs"));   // as the panel adds the file chosen
+            ScriptType bad = project.ScriptTypes.AddScript(Path.Combine(dir, "bad.cs"));
 
             ((ScriptTypeCollection)project.ScriptTypes).CompileScripts();
 
