@@ -119,7 +119,9 @@ namespace IPSxServiceApi
     public partial class PageDefinition : IPSxCore.IndexingDefinition
     {
         public dynamic Images { get; set; } = new ImageDefinitionCollection();
-        public dynamic Pages { get; set; }
+        private PageDefinitionCollection _pages;
+        /// <summary>The page types below this one: an empty list where there are none (the designer lists them and shows a leaf's confidence).</summary>
+        public dynamic Pages { get { return _pages ?? (_pages = new PageDefinitionCollection()); } set { _pages = value; } }
         public dynamic Fields { get { return IndexingType == null ? null : IndexingType.Fields; } set { IndexingType.Fields = value; } }
     }
     public partial class PageDefinitionCollection : HierarchicalDataCollection<PageDefinition>

@@ -58,6 +58,14 @@ namespace IPSxCore.Expression
 
         protected virtual object Convert(object value) { return value; }
 
+        /// <summary>Whether the expression reads the variable (a text that does not parse reads none).</summary>
+        public bool DependsOn(string variable)
+        {
+            var parser = new Parser((string)Expression ?? string.Empty);
+            try { parser.ParseAll(); } catch (FormatException) { return false; }
+            return variable != null && parser.Names.Contains(variable);
+        }
+
         /// <summary>A copy of the expression (same type and text) that is edited apart from it.</summary>
         public object Clone() { return MemberwiseClone(); }
 
@@ -245,8 +253,11 @@ namespace IPSxCore.Expression
                 if (name.Equals("True", StringComparison.OrdinalIgnoreCase)) return Literal(true);
                 if (name.Equals("False", StringComparison.OrdinalIgnoreCase)) return Literal(false);
                 if (name.Equals("Now", StringComparison.OrdinalIgnoreCase)) return (v, s) => DateTime.Now;
+                Names.Add(name);
                 return (v, s) => Lookup(v, name, s);
             }
+            /// <summary>The variables the text reads.</summary>
+            public readonly HashSet<string> Names = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
 
             private static Func<IDictionary<string, object>, bool, object> Literal(object value) { return (v, s) => value; }
 

@@ -90,6 +90,14 @@ namespace IPSxCore
         public static dynamic Instance { get; set; } = new DataSourceContext();
         /// <summary>The expression helper the data sources of the loaded project evaluate with.</summary>
         public dynamic ExpressionHelper { get; set; }
+        /// <summary>The data-source type of that name of the loaded project, null where it has none.</summary>
+        public object GetDataSource(string name)
+        {
+            if (Core.Context == null) return null;
+            foreach (dynamic type in (System.Collections.IEnumerable)Core.Context.DataSourceTypes)
+                if (string.Equals((string)type.DisplayName, name, StringComparison.OrdinalIgnoreCase)) return type;
+            return null;
+        }
     }
 
     /// <summary>The OCR engine's language settings.</summary>
