@@ -117,6 +117,8 @@ namespace IPSxCore
     }
     public partial class Settings
     {
+        /// <summary>The name of the icon shown for the settings' item (e.g. a connector's).</summary>
+        public string IconString { get; set; }
         /// <summary>A copy of the settings with an id of its own.</summary>
         public virtual object Clone()
         {

@@ -32,7 +32,14 @@ namespace IPSxServiceApi
     public partial class OutputDestination
     {
         /// <summary>A destination: the plug-in that delivers (name) and its target (display name), e.g. a connector and "FTP".</summary>
-        public OutputDestination(string name, string displayName) { Name = name; DisplayName = displayName; }
+        public OutputDestination(string name, string displayName)
+        {
+            Name = name; DisplayName = displayName;
+            var factory = IPSxCore.PluginManager.GetFactory(name);   // the settings of its plug-in, which the connector choice marks with its icon
+            IPSxCore.Settings settings = factory == null ? null : factory.CreateSettings();
+            if (settings != null) settings.Factory = factory;
+            Settings = settings;
+        }
         /// <summary>Reads the Destination element the reader is on and moves past it.</summary>
         public OutputDestination(XmlReader xml)
         {
