@@ -169,7 +169,7 @@ namespace IPSxCore
     }
     public partial class IgnoreException : Exception
     {
-        public IgnoreException(params object[] args) { }
+        public IgnoreException(string message) : base(message) { }
     }
     public partial class Image
     {
