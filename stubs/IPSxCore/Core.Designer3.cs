@@ -119,6 +119,17 @@ namespace IPSxCore
     {
         /// <summary>The name of the icon shown for the settings' item (e.g. a connector's).</summary>
         public string IconString { get; set; }
+        /// <summary>Writes the settings into the element the writer is in: each public property of a plain type (text, number, flag, choice) as an attribute named in camel case (Target as target).</summary>
+        public virtual void Write(System.Xml.XmlWriter xml)
+        {
+            foreach (var property in GetType().GetProperties(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance))
+            {
+                var type = Nullable.GetUnderlyingType(property.PropertyType) ?? property.PropertyType;
+                if (!property.CanRead || property.GetIndexParameters().Length > 0 || !(type.IsPrimitive || type.IsEnum || type == typeof(string))) continue;
+                var value = property.GetValue(this);
+                if (value != null) xml.WriteAttributeString(char.ToLowerInvariant(property.Name[0]) + property.Name.Substring(1), Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture));
+            }
+        }
         /// <summary>A copy of the settings with an id of its own.</summary>
         public virtual object Clone()
         {
