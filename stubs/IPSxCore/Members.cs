@@ -24,9 +24,10 @@ namespace IPSxCore
     }
     public static partial class Converter
     {
-        public static dynamic ConvertWords(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic ConvertCells(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic ConvertSlides(params object[] args) { throw new NotImplementedException(); }
+        // The office conversion needs the office engine, which is not installed here: the import refuses the file.
+        public static string ConvertWords(string path) { throw new UserException("The document '" + path + "' can't be converted: no office converter is installed"); }
+        public static string ConvertCells(string path) { throw new UserException("The workbook '" + path + "' can't be converted: no office converter is installed"); }
+        public static string ConvertSlides(string path) { throw new UserException("The presentation '" + path + "' can't be converted: no office converter is installed"); }
     }
     public partial class Core
     {
@@ -159,6 +160,13 @@ namespace IPSxCore
             Instance = new IdrsProgressWindow { _window = window };
             window.Show();
         }
+        /// <summary>The output plug-ins' progress (018): the bar's value and maximum, the text, the caption; callable from any thread.</summary>
+        public void Set(double value) { Ui(() => Bar().Value = value); }
+        public void Reset(double maximum) { Ui(() => { Bar().Maximum = maximum; Bar().Value = 0; Bar().IsIndeterminate = false; }); }
+        public void SetMessage(string text) { Ui(() => ((System.Windows.Controls.TextBlock)((System.Windows.Controls.Panel)((System.Windows.Window)_window).Content).Children[0]).Text = text); }
+        public void SetCaption(string caption) { Ui(() => ((System.Windows.Window)_window).Title = caption); }
+        private void Ui(Action a) { ((System.Windows.Window)_window).Dispatcher.Invoke(a); }
+        private dynamic Bar() { return ((System.Windows.Controls.Panel)((System.Windows.Window)_window).Content).Children[1]; }
         /// <summary>Closes the window shown last; callable from any thread.</summary>
         public static void Close()
         {

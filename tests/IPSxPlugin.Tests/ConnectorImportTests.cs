@@ -174,6 +174,24 @@ public class ConnectorImportTests : IDisposable
     }
 
     [Fact]
+    public void AnOfficeFileIsRefusedWhereNoOfficeConverterIsInstalled()
+    {
+        File.WriteAllText(Path.Combine(_inbox, "letter.docx"), "letter");
+        bool office = SystemVariables.ImportOffice;
+        SystemVariables.ImportOffice = true;
+        try
+        {
+            Plugin plugin = PluginManager.GetFactory("ConnectorDrareNo").CreateInstance(null);
+            IPluginContext context = plugin.Begin(Repository());
+            context.Stream = new StreamContext();
+            Assert.Contains("can't be converted", Assert.Throws<UserException>(() => plugin.Run(context)).Message);
+            plugin.End(context);
+            plugin.Free(context);
+        }
+        finally { SystemVariables.ImportOffice = office; }
+    }
+
+    [Fact]
     public void AConnectorThatCannotConnectEndsTheImportWithItsError()
     {
         var listener = new TcpListener(IPAddress.Loopback, 0);
