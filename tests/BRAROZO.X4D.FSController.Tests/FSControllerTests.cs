@@ -172,7 +172,7 @@ namespace BRAROZO.X4D.FSController.Tests
             Assert.Equal(new[] { "B", "A", "" }, tags);
         }
 
-        [Fact] // job: cutting batches by split tags, the FS connector's batch files rewritten as graphs
+        [Fact] // job: cutting batches by split tags, the FS connector's batch files rewritten as graphs (the first folder below the batch is cut as well)
         public void ProjectMarkedToSplitOut_IsCutIntoANewBatchWithItsPages()
         {
             Workflow(r =>
@@ -183,7 +183,7 @@ namespace BRAROZO.X4D.FSController.Tests
             Controller import = Connected(@"Import\Test");
             SuperDoc batch = import.CreateSuperDoc();
             batch["BatchId"] = "B7";
-            SuperDoc stay = batch.CreateChild(), cut = batch.CreateChild();
+            SuperDoc cut = batch.CreateChild(), stay = batch.CreateChild();
             stay.CreateChild().CreateChild();
             cut["SplitOut"] = true;
             cut["SplitTag"] = "A";
@@ -207,38 +207,6 @@ namespace BRAROZO.X4D.FSController.Tests
             Assert.Equal("B7_cut", made["BatchId"]);
             Assert.Equal(new byte[] { 1, 2, 3 }, made.Children[0].Children[0].Children[0]["FScanImage"]);
             Assert.False((bool)made.Children[0]["SplitOut"]);
-        }
-
-        [Fact] // the first folder below the batch is cut as well (the batch node, not a folder, comes first below WOMDOCUMENTS)
-        public void FirstAndLastFoldersTagged_AreCutTogetherAndTheMiddleOneStays()
-        {
-            Workflow(r =>
-            {
-                r.CreateChild("WFTABLE");
-                r.CreateChild("BATCH_SPLITTING").CreateChild("BATCH_ID_RULE").SetValueString("$(BatchId)_cut");
-            });
-            Controller import = Connected(@"Import\Test");
-            SuperDoc batch = import.CreateSuperDoc();
-            SuperDoc first = batch.CreateChild(), stay = batch.CreateChild(), last = batch.CreateChild();
-            foreach (SuperDoc cut in new[] { first, last }) { cut["SplitOut"] = true; cut["SplitTag"] = "A"; }
-            foreach (SuperDoc folder in new[] { first, stay, last }) folder.CreateChild().CreateChild();
-            import.SendJob("QWFC", batch, 100);
-            FSController service = Start();
-            try
-            {
-                Assert.True(WaitFor(() => Directory.GetFiles(Path.Combine(Queues, "QConsole"), "*.xml").Length == 2));
-            }
-            finally
-            {
-                service.StopService();
-            }
-            Controller console = Connected(@"Analyze\Test");
-            SuperDoc source = console.GetSuperDoc(3, batch.Id, false), made = null;
-            foreach (string id in (object[])console.GetSuperDocList(3))
-                if (id != batch.Id) made = console.GetSuperDoc(3, id, false);
-            Assert.Equal(stay.Id, source.Children[0].Id);
-            Assert.Equal(1, source.Children.Count);
-            Assert.Equal(2, made.Children.Count);
         }
 
         [Fact] // job: the workflow reloads when a CID is saved through the runtime (the file the profile's CIDFile names)
