@@ -285,13 +285,7 @@ namespace IPSxServiceApi
                 RulerUnit = xml.GetAttribute("rulerUnit"),
                 Language = xml.GetAttribute("language")
             };
-            if (!xml.IsEmptyElement)
-            {
-                int depth = xml.Depth;
-                while (xml.Read() && xml.Depth > depth)
-                    if (xml.NodeType == XmlNodeType.Element && xml.Name == "Membership")
-                        user.Memberships.Add(Guid.Parse(xml.GetAttribute("guid")));
-            }
+            IPSxCore.Extensions.XmlReading.ForEachChild(xml, m => { if (m.Name == "Membership") user.Memberships.Add(Guid.Parse(m.GetAttribute("guid"))); });
             user.Parent = parent;
         }
     }
@@ -379,13 +373,7 @@ namespace IPSxServiceApi
         internal static void Read(XmlReader xml, GroupCollection parent)
         {
             var group = new Group(Guid.Parse(xml.GetAttribute("guid")), xml.GetAttribute("name")) { Description = xml.GetAttribute("description") };
-            if (!xml.IsEmptyElement)
-            {
-                int depth = xml.Depth;
-                while (xml.Read() && xml.Depth > depth)
-                    if (xml.NodeType == XmlNodeType.Element && xml.Name == "Permission")
-                        group.Permissions.Add(Guid.Parse(xml.GetAttribute("guid")));
-            }
+            IPSxCore.Extensions.XmlReading.ForEachChild(xml, p => { if (p.Name == "Permission") group.Permissions.Add(Guid.Parse(p.GetAttribute("guid"))); });
             group.Parent = parent;
         }
     }
