@@ -314,6 +314,39 @@ namespace BRAROZO.X4D.CAT.Tests
 				Assert.Equal(new[] { "4006381333931" }, found.Select(b => b.Value).ToArray());
 			}
 		}
+
+		[Fact]
+		public void BarcodeSearchOfTheFirstPageKeepsOnlyItsCodesInTheSearchArea()
+		{
+			var doc = Inputs.Recognised("Lieferschein");
+			doc.Add(Inputs.Recognised("Seite 2")[0]);
+			for (int p = 0; p < 2; p++)
+				doc[p].BarcodeResults = new System.Collections.Generic.List<FreeTextBuilder.BarcodeResult> { new FreeTextBuilder.BarcodeResult { EngineId = "BC1", Barcodes = new[] {
+					new FreeTextBuilder.Barcode { TypeName = "EAN13", Value = "400638133393" + p, BoundingBox = new System.Drawing.Rectangle(100, 300, 200, 80) } } } };
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(doc);
+				var cfg = new Search.Configuration { SimpleBarcodeSearch = new Search.BarcodeSearch() };   // first page only
+				Assert.Equal(new[] { "4006381333930" }, Search.Engine.DoBarcodeSearch(cfg, ft, null).Select(b => b.Value).ToArray());
+				cfg.SearchArea = new FT.Region();
+				cfg.SearchArea.AddIncludingRectangle(new System.Drawing.Rectangle(0, 0, 2480, 200));   // above the codes
+				Assert.Empty(Search.Engine.DoBarcodeSearch(cfg, ft, null));
+			}
+		}
+
+		[Fact]
+		public void PageCompletionOfInputWithACapitalMatchesCase()
+		{
+			using (var ft = new FT.FreeText())
+			using (var page = new Iface.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("hammer Hamburg"));
+				page.ReadFromBuffer(ft.WriteToBuffer());
+				Func<string, string> Completed = s => string.Join(",", page.Pages[0].Completions(s, 0, false).Sippets.Select(x => x.Value));
+				Assert.Equal("Hamburg", Completed("Ham"));
+				Assert.Equal("hammer,Hamburg", Completed("ham"));
+			}
+		}
 	}
 
 	internal static class DataSetLoad

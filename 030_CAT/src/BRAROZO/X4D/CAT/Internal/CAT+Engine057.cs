@@ -568,8 +568,7 @@ namespace BRAROZO.X4D.CAT.Internal
     public MatchInfo[] SearchText(string sInput, Data oCfg)
     {
       RxPar p = ParFrom(oCfg.Node, sInput.Length);
-      p.NoCase = true;
-      var rx = new FuzzyRegex(global::System.Text.RegularExpressions.Regex.Escape(sInput).Replace("\\ ", " "), true);
+      var rx = new FuzzyRegex(global::System.Text.RegularExpressions.Regex.Escape(sInput).Replace("\\ ", " "), p.NoCase);
       Geom g = Geom.From(oCfg.Node.Element("MatchPar") ?? oCfg.Node);
       return rx.Matches(Model.Text, p).Where(x => g == null || g.Keeps(Model, x.Beg, x.End)).Select(MatchInfo.From).ToArray();
     }
@@ -661,17 +660,22 @@ namespace BRAROZO.X4D.CAT.Internal
     /// <summary>
     /// The barcodes of the pages whose type fits TypeRexp and value ValRexp (whole, the type ignoring case), each with the
     /// master-data row its value is a key of (only of column Col of table Tab, and only a row holding FilterVal in FilterCol,
-    /// when oCfg names them: then a barcode without such a row is left out).
+    /// when oCfg names them: then a barcode without such a row is left out), on the pages and in the region oCfg gives.
     /// </summary>
     public static BarcodeMatch[] SearchBarcodes(Pages pPages, Data oCfg, DbBase oDb)
     {
       Func<string, string> V = s => oCfg.Node == null ? null : (string)oCfg.Node.Element(s);
       string sType = V("TypeRexp"), sVal = V("ValRexp");
       var l = new List<BarcodeMatch>();
+      // the region is checked as for a text: on a one-character text standing where the barcode stands
+      Geom g = Geom.From(oCfg.Node);
+      var gm = new FtxtModel { PageSize = pPages.Model.Pages.Select(x => new[] { x.W, x.H }).ToList() };
       for (int p = 0; p < pPages.Model.Pages.Count; p++)
         foreach (BarReco b in pPages.Model.Pages[p].BarRecos)
           foreach (BarItem i in b.Items)
           {
+            gm.Chars.Clear(); gm.Chars.Add(new FChr { Page = p, Seg = 0, Src = new Chr { Box = i.Box } });
+            if (g != null && !g.Keeps(gm, 0, 1)) continue;
             if (sType != null && !global::System.Text.RegularExpressions.Regex.IsMatch(i.Type, "^(?:" + sType + ")$", global::System.Text.RegularExpressions.RegexOptions.IgnoreCase)) continue;
             if (sVal != null && !global::System.Text.RegularExpressions.Regex.IsMatch(i.Value, "^(?:" + sVal + ")$")) continue;
             var m = new BarcodeMatch { RecoName = b.Name, Page = p, FullType = i.Type, Value = i.Value, Text = i.Value, Box = new Box(i.Box) };
