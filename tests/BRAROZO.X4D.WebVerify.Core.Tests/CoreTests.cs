@@ -271,6 +271,20 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
+    [Fact] // job 12 (behind the licence check): a Fuzzy column with the asterisk option finds the names that begin with the input, and all with none
+    public void DatabaseLookupWithAsterisk()
+    {
+        BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
+        var p = OpenRecognisedDocument(out vc);
+        vc.Platform.DCoreController.ScriptManager.SetCompEventHandler("OnPrepareDBSearch", a => new object[] { "Vendors", new[] { "Name" }, new[] { "" }, new[] { "0" },
+            new[] { "False" }, new[] { "True" }, new[] { "False" }, new[] { "Vendor" }, false, 0, new[] { "100" }, 10, new[] { "True" } });
+        p.InvokeMethod("PrepareDbSearch");
+        Func<string, int> Rows = q => Xml(p.InvokeMethod("GetDBData" + q)).SelectNodes("/Root/DBDialogRows/Rows/row").Count;
+        Assert.Equal(1, Rows("?FI_Name=acm"));
+        Assert.Equal(2, Rows(""));
+        p.InvokeMethod("Disconnect");
+    }
+
     [Fact] // job 14 (behind the licence check): merge the following documents into the first, up to a page that splits its document
     public void UnitModeMergeDocumentsUntilPage()
     {
