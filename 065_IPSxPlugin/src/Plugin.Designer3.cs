@@ -28,6 +28,13 @@ namespace IPSxPlugin
             element.Settings.SetOption("Angle", angle.ToString());
             return element;
         }
+        /// <summary>The stack's operations are kept in the project as Operation children of its own.</summary>
+        public override void WriteContent(System.Xml.XmlWriter xml) { foreach (var element in Stack.Elements) SettingsCollection.WriteOperation(xml, element.Settings); }
+        public override void ReadContent(System.Xml.XmlReader xml)
+        {
+            var settings = xml.Name == "Operation" ? SettingsCollection.ReadOperation(xml) : null;
+            if (settings != null) Stack.Elements.Add(new StackElement { Settings = settings });
+        }
     }
 }
 namespace IPSxPlugin

@@ -1,5 +1,5 @@
 // Stands in for the product's missing core IPSxCore: the batch types of a project definition (project.ipsx) and the part of
-// a type's definition that batch, document and page types share: name, condition, fields (its indexing type) and samples.
+// a type's definition that batch, document and page types share: name, condition, naming and fields (its indexing type) and samples.
 using System.Linq;
 using System.Xml;
 using IPSxCore;
@@ -11,7 +11,7 @@ namespace IPSxCore
     /// <summary>&lt;X name=".." condition=".."&gt;&lt;Fields/&gt;&lt;Images/&gt;...&lt;/X&gt;, the common part of a batch, document or page type.</summary>
     public static class DefinitionXml
     {
-        /// <summary>Reads the type the reader is on into definition (IndexingType, Images, Condition, DisplayName); children other
+        /// <summary>Reads the type the reader is on into definition (IndexingType with its naming, Images, Condition, DisplayName); children other
         /// than Fields and Images go to other. The reader ends on the type's end tag.</summary>
         public static void Read(dynamic definition, XmlReader xml, System.Action<XmlReader> other = null)
         {
@@ -21,6 +21,8 @@ namespace IPSxCore
             definition.IndexingType.DisplayName = name;
             string condition = xml.GetAttribute("condition");
             if (!string.IsNullOrEmpty(condition)) definition.Condition = new BooleanExpression { Expression = condition };
+            string naming = xml.GetAttribute("naming");
+            if (!string.IsNullOrEmpty(naming)) definition.IndexingType.Naming = new StringExpression(naming);
             XmlReading.ForEachChild(xml, c =>
             {
                 if (c.Is("Fields")) ((FieldDescriptorCollection)definition.IndexingType.Fields).Read(c);
@@ -29,13 +31,15 @@ namespace IPSxCore
             });
         }
 
-        /// <summary>Writes the start tag with name and condition; the caller adds its attributes, then WriteContent.</summary>
+        /// <summary>Writes the start tag with name, condition and the naming of its items; the caller adds its attributes, then WriteContent.</summary>
         public static void WriteStart(dynamic definition, XmlWriter xml, string element)
         {
             xml.WriteStartElement(element);
             xml.WriteAttributeString("name", (string)definition.DisplayName);
             string condition = definition.Condition == null ? null : (string)definition.Condition.Expression;
             if (!string.IsNullOrEmpty(condition)) xml.WriteAttributeString("condition", condition);
+            string naming = definition.IndexingType == null || definition.IndexingType.Naming == null ? null : definition.IndexingType.Naming.ToString();
+            if (!string.IsNullOrEmpty(naming)) xml.WriteAttributeString("naming", naming);
         }
 
         /// <summary>The fields and, unless isLimited (the form whose footprint leaves samples out), the sample images.</summary>

@@ -1,5 +1,5 @@
 // Stands in for the product's missing core IPSxCore: the field definitions of a batch, document or page type as the project
-// definition (project.ipsx) stores them: <Fields><Field name=".." type=".." label=".." .../></Fields>.
+// definition (project.ipsx) stores them: <Fields><Field name=".." type=".." label=".." .../></Fields> (a table's columns as its Field children).
 using System;
 using System.Xml;
 using IPSxCore.Extensions;
@@ -29,7 +29,8 @@ namespace IPSxCore
 
     public partial class FieldDescriptor
     {
-        /// <summary>A field from the Field element the reader is on: name, value type and the switches the field-entry panel uses.</summary>
+        /// <summary>A field from the Field element the reader is on: name, value type, the switches the field-entry panel uses and
+        /// the columns of a table (Field children).</summary>
         public static FieldDescriptor Read(XmlReader xml, object parent)
         {
             BaseType type;
@@ -41,6 +42,7 @@ namespace IPSxCore
             field.IsReadOnly = xml.GetBool("readOnly");
             field.IsMultiValues = xml.GetBool("multiValues");
             field.IsMultiLines = xml.GetBool("multiLines");
+            XmlReading.ForEachChild(xml, c => { if (c.Is("Field")) field.Add(Read(c, field)); });
             return field;
         }
 
@@ -55,6 +57,7 @@ namespace IPSxCore
             if (Equals(IsReadOnly, true)) xml.WriteAttributeString("readOnly", "True");
             if (Equals(IsMultiValues, true)) xml.WriteAttributeString("multiValues", "True");
             if (Equals(IsMultiLines, true)) xml.WriteAttributeString("multiLines", "True");
+            foreach (var column in Children) column.Write(xml);
             xml.WriteEndElement();
         }
     }

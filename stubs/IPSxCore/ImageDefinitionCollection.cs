@@ -1,5 +1,6 @@
 // Stands in for the product's missing core IPSxCore: the sample images of a project or a type, kept as file names below
-// the project's Samples folder and stored in the definition as <Images current=".."><Image name=".."/></Images>.
+// the project's Samples folder and stored in the definition as <Images current=".."><Image name=".."/></Images>; the image
+// operations, stored as <Operations><Operation plugin=".." type=".." enabled=".."><Option/><Zones/>...</Operation></Operations>.
 using System;
 using System.IO;
 using System.Linq;
@@ -69,23 +70,27 @@ namespace IPSxCore
         }
     }
 
+    public partial class Settings
+    {
+        /// <summary>Writes what the plug-in's settings hold beyond options and zones (e.g. a stack's operations) as children of
+        /// their Operation element; ReadContent gets each such child back.</summary>
+        public virtual void WriteContent(XmlWriter xml) { }
+        public virtual void ReadContent(XmlReader xml) { }
+    }
+
     public partial class SettingsCollection
     {
         /// <summary>Reads the Operations element the reader is on: each Operation names its plug-in (settings as the plug-in's
-        /// factory makes them) and whether it is on. An operation whose plug-in is not installed is left out.</summary>
+        /// factory makes them, else of the settings' own type, which a plug-in without a factory here still has) and whether
+        /// it is on. An operation of neither is left out.</summary>
         public void Read(XmlReader xml)
         {
             Clear();
             IsEnabled = !bool.FalseString.Equals(xml.GetAttribute("enabled"), StringComparison.OrdinalIgnoreCase);
             XmlReading.ForEachChild(xml, o =>
             {
-                if (!o.Is("Operation")) return;
-                var factory = PluginManager.GetFactory(o.GetAttribute("plugin"));
-                var settings = factory == null ? null : factory.CreateSettings();
-                if (settings == null) return;
-                settings.Factory = factory;
-                settings.IsEnabled = !bool.FalseString.Equals(o.GetAttribute("enabled"), StringComparison.OrdinalIgnoreCase);
-                Add(settings);
+                var settings = o.Is("Operation") ? ReadOperation(o) : null;
+                if (settings != null) Add(settings);
             });
             xml.Read();
         }
@@ -95,14 +100,84 @@ namespace IPSxCore
         {
             xml.WriteStartElement("Operations");
             if (Equals(IsEnabled, false)) xml.WriteAttributeString("enabled", bool.FalseString);
-            foreach (var settings in this)
+            foreach (var settings in this) WriteOperation(xml, settings);
+            xml.WriteEndElement();
+        }
+
+        /// <summary>An operation from the Operation element the reader is on: its settings with their name, switch, condition,
+        /// options (Option children), zones (a Zones child) and what the settings read themselves; null for an unknown one.</summary>
+        public static Settings ReadOperation(XmlReader o)
+        {
+            string plugin = o.GetAttribute("plugin");
+            var factory = PluginManager.GetFactory(plugin);
+            var settings = factory == null ? null : factory.CreateSettings();
+            var type = settings != null || o.GetAttribute("type") == null ? null : System.Type.GetType(o.GetAttribute("type"), false);
+            if (type != null && typeof(Settings).IsAssignableFrom(type)) settings = (Settings)Activator.CreateInstance(type);
+            if (settings == null && plugin != null) settings = new Settings();
+            if (settings == null) return null;
+            settings.Factory = factory;
+            if (factory == null) settings.Name = plugin;
+            settings.DisplayName = o.GetAttribute("displayName") ?? settings.DisplayName;
+            settings.IsEnabled = !bool.FalseString.Equals(o.GetAttribute("enabled"), StringComparison.OrdinalIgnoreCase);
+            if (o.GetAttribute("condition") != null) settings.Condition = new Expression.BooleanExpression { Expression = o.GetAttribute("condition") };
+            XmlReading.ForEachChild(o, c =>
             {
-                if (settings.Factory == null) continue;
-                xml.WriteStartElement("Operation");
-                xml.WriteAttributeString("plugin", settings.Factory.Name);
-                xml.WriteAttributeString("enabled", (!Equals(settings.IsEnabled, false)).ToString());
+                if (c.Is("Option")) settings.SetOption(c.GetAttribute("name"), c.GetAttribute("value"));
+                else if (c.Is("Zones"))
+                {
+                    settings.Zones = new ZoneCollection();
+                    XmlReading.ForEachChild(c, z =>
+                    {
+                        if (!z.Is("Zone")) return;
+                        var rect = new IDRSNET.CIDRSRect(int.Parse(z.GetAttribute("left")), int.Parse(z.GetAttribute("top")), int.Parse(z.GetAttribute("right")), int.Parse(z.GetAttribute("bottom")));
+                        var zone = new Zone(z.GetAttribute("name"), byte.Parse(z.GetAttribute("type")), rect, 0, settings.Zones) { IsAnywhere = z.GetBool("anywhere") };
+                        if (z.GetAttribute("condition") != null) zone.Condition = new Expression.BooleanExpression { Expression = z.GetAttribute("condition") };
+                    });
+                }
+                else settings.ReadContent(c);
+            });
+            return settings;
+        }
+
+        /// <summary>Writes the settings as an Operation element (see ReadOperation); settings that name no plug-in and are of
+        /// no type of their own are left out.</summary>
+        public static void WriteOperation(XmlWriter xml, Settings settings)
+        {
+            string plugin = settings.Factory != null ? settings.Factory.Name : settings.Name;
+            if (plugin == null && settings.GetType() == typeof(Settings)) return;
+            xml.WriteStartElement("Operation");
+            if (plugin != null) xml.WriteAttributeString("plugin", plugin);
+            if (settings.GetType() != typeof(Settings)) xml.WriteAttributeString("type", settings.GetType().FullName + ", " + settings.GetType().Assembly.GetName().Name);
+            xml.WriteAttributeString("enabled", (!Equals(settings.IsEnabled, false)).ToString());
+            if (settings.DisplayName != null) xml.WriteAttributeString("displayName", settings.DisplayName);
+            if (settings.Condition != null && !string.IsNullOrEmpty(settings.Condition.ToString())) xml.WriteAttributeString("condition", settings.Condition.ToString());
+            foreach (var option in settings.Options)
+            {
+                xml.WriteStartElement("Option");
+                xml.WriteAttributeString("name", option.Key);
+                xml.WriteAttributeString("value", Convert.ToString(option.Value, System.Globalization.CultureInfo.InvariantCulture));
                 xml.WriteEndElement();
             }
+            if (settings.Zones != null)
+            {
+                xml.WriteStartElement("Zones");
+                foreach (var zone in settings.Zones)
+                {
+                    xml.WriteStartElement("Zone");
+                    xml.WriteAttributeString("name", zone.DisplayName);
+                    xml.WriteAttributeString("type", zone.Type.ToString());
+                    var rect = zone.BoundingRect ?? new IDRSNET.CIDRSRect();
+                    xml.WriteAttributeString("left", rect.Left.ToString());
+                    xml.WriteAttributeString("top", rect.Top.ToString());
+                    xml.WriteAttributeString("right", rect.Right.ToString());
+                    xml.WriteAttributeString("bottom", rect.Bottom.ToString());
+                    if (zone.IsAnywhere) xml.WriteAttributeString("anywhere", bool.TrueString);
+                    if (zone.Condition != null && !string.IsNullOrEmpty(zone.Condition.ToString())) xml.WriteAttributeString("condition", zone.Condition.ToString());
+                    xml.WriteEndElement();
+                }
+                xml.WriteEndElement();
+            }
+            settings.WriteContent(xml);
             xml.WriteEndElement();
         }
 
