@@ -17,7 +17,7 @@ namespace IPSxCore
     /// <summary>The type of a field's values.</summary>
     public partial class FieldType
     {
-        public FieldType(BaseType baseType) { BaseType = baseType; Name = baseType.ToString(); }
+        public FieldType(BaseType baseType) { BaseType = baseType; Name = baseType == BaseType.Void ? "TableField" : baseType.ToString(); }
         public BaseType BaseType { get; private set; }
         /// <summary>The type's name, e.g. "TableField" for a table.</summary>
         public string Name { get; set; }
