@@ -13,6 +13,9 @@ namespace IPSxCore
     {
         /// <summary>Opens the handler plug-in's own configuration: the plug-in (a folder Plugins\\mcxxe*) brings it, and none is installed here, so it refuses.</summary>
         public void Configure() { throw new UserException("The event handler " + Target + " can't be configured: its plug-in is not installed"); }
+        /// <summary>Loading and starting the plug-in refuse alike (logged): the project opens without the handler.</summary>
+        public bool Load() { Log.TraceError("The event handler " + Target + " can't be loaded: its plug-in is not installed"); return false; }
+        public bool Initialize(string language) { Log.TraceError("The event handler " + Target + " can't be initialized: its plug-in is not installed"); return false; }
     }
     public partial class Culture
     {

@@ -9,10 +9,11 @@ namespace IPSxCore
     public partial class AppEvent
     {
         public dynamic Exception { get; set; }
-        public dynamic Result { get; set; }
-        public dynamic IsHandled { get; set; }
-        public dynamic Sender { get; set; }
-        public dynamic Name { get; set; }
+        /// <summary>The application's answer; false until a handler answers (no login given, the other destinations go on).</summary>
+        public object Result { get; set; } = false;
+        public bool IsHandled { get; set; }
+        public object Sender { get; set; }
+        public string Name { get; set; }
     }
     public partial class BatchFieldsDefinition
     {
@@ -39,8 +40,6 @@ namespace IPSxCore
     public partial class CsEventHandler
     {
         public dynamic Target { get; set; }
-        public virtual dynamic Load(params object[] args) { throw new NotImplementedException(); }
-        public virtual dynamic Initialize(params object[] args) { throw new NotImplementedException(); }
     }
     public partial class Culture
     {
