@@ -1,12 +1,14 @@
 // Stand-in for the capture engine's DCat interop (Zendelor.DCat.Interop): the interpreter's commands of the master-data
 // compiler package "dbm" (Cat-DB-1), which the DB manager drives: source tables are CSV files <table>.csv (first line the
 // column names, separated by ';', ',' or tab) in the source path; they compile into <destpath>/Database.xml, the file format
-// Database.Init loads.
+// Database.Init loads. Besides, the interpreter's version test and its regular-expression objects (cat_create rexp).
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
 using System.Text;
+using System.Text.RegularExpressions;
 using System.Xml.Linq;
 
 namespace Zendelor.DCat.Interop
@@ -19,6 +21,9 @@ namespace Zendelor.DCat.Interop
         private readonly Dictionary<string, string> paths = new Dictionary<string, string>();
         private List<string[]> layout = new List<string[]>();
         private string srcDb;
+        // the engine release whose rexp objects take -nocase, as this interpreter's do
+        private const string CatVersion = "1.1.3-17";
+        private RexpObjects rexps;
 
         /// <summary>Runs one command line; 0 on success with the answer in Result, 1 with the error text in Result.</summary>
         private int EvalCommand(string script)
@@ -38,7 +43,20 @@ namespace Zendelor.DCat.Interop
                 if (!vars.TryGetValue(w[1], out v)) throw new ArgumentException("can't read \"" + w[1] + "\": no such variable");
                 return v;
             }
-            if (cmd == "cat_version") return typeof(Interp).Assembly.GetName().Version.ToString();
+            if (cmd == "cat_version")
+            {
+                if (w.Count == 1) return CatVersion;
+                if (w.Count != 3 || w[1] != ">=") throw new ArgumentException("wrong # args: should be \"cat_version ?>= version?\"");
+                return CompareVersions(CatVersion, w[2]) >= 0 ? "1" : "0";
+            }
+            if (cmd == "cat_create" && w.Count == 3 && w[1] == "rexp")
+            {
+                // bound ahead of the databases, so that Apply(<name>, ...) reaches the object before a database calls it unknown
+                if (rexps == null) bound.Insert(0, rexps = new RexpObjects());
+                rexps.Create(w[2]);
+                return w[2];
+            }
+            if (rexps != null && rexps.Has(cmd)) return rexps.Call(cmd, w.Skip(1).ToList());
             if (cmd == "cat_package")
             {
                 if (w[1] != "dbm") throw new ArgumentException("can't find package " + w[1]);
@@ -70,6 +88,18 @@ namespace Zendelor.DCat.Interop
                     return RunUpdate(w.Count > 2 && w[2] == "1");
             }
             throw new ArgumentException("invalid command name \"" + cmd + "\"");
+        }
+
+        /// <summary>Compares versions such as 1.1.3-17 number by number.</summary>
+        private static int CompareVersions(string a, string b)
+        {
+            int[] x = a.Split('.', '-').Select(int.Parse).ToArray(), y = b.Split('.', '-').Select(int.Parse).ToArray();
+            for (int i = 0; i < Math.Max(x.Length, y.Length); i++)
+            {
+                int c = (i < x.Length ? x[i] : 0).CompareTo(i < y.Length ? y[i] : 0);
+                if (c != 0) return c;
+            }
+            return 0;
         }
 
         private string Path_(string which)
@@ -117,7 +147,8 @@ namespace Zendelor.DCat.Interop
                 if (s[i] == '{')
                 {
                     int depth = 1; i++;
-                    for (; i < s.Length && (depth > 1 || s[i] != '}'); i++) { if (s[i] == '{') depth++; else if (s[i] == '}') depth--; b.Append(s[i]); }
+                    // a backslash keeps the next character (an escaped brace counts for no depth); both stay in the word
+                    for (; i < s.Length && (depth > 1 || s[i] != '}'); i++) { if (s[i] == '\\' && i + 1 < s.Length) b.Append(s[i++]); else if (s[i] == '{') depth++; else if (s[i] == '}') depth--; b.Append(s[i]); }
                     i++;
                 }
                 else if (s[i] == '[')
@@ -139,6 +170,47 @@ namespace Zendelor.DCat.Interop
                 l.Add(b.ToString());
             }
             return l;
+        }
+    }
+
+    /// <summary>The interpreter's regular-expression objects, matching through .NET's Regex: "&lt;name&gt; define &lt;expression&gt;", then
+    /// "&lt;name&gt; match &lt;value&gt; ?-nocase 0|1? ?-subexpr N? ?-correction N? ?-firsterror 0|1?", which matches the whole value (its
+    /// backslash escapes read: \\ a backslash, \{ a brace) and answers "0 {&lt;nocase&gt; {{&lt;start&gt; &lt;end&gt;} &lt;corrections&gt;}}" for the
+    /// subexpression (zero-based start, exclusive end; a number beyond the expression's groups takes the whole match), or
+    /// "0 {&lt;nocase&gt;}" when nothing matches. The match is exact: it needs no corrections, so -correction and -firsterror change nothing.
+    /// Bound to the interpreter as a database is, so that Apply(&lt;name&gt;, {define|match, ...}) reaches it.</summary>
+    internal sealed class RexpObjects : Database, IDatabase
+    {
+        private readonly Dictionary<string, string> objects = new Dictionary<string, string>();
+        public new string Result { get; private set; }
+        public void Create(string name) { objects[name] = null; }
+        public bool Has(string name) { return objects.ContainsKey(name); }
+
+        public new int Apply(string fct, object parameters)
+        {
+            if (!Has(fct)) return 1;
+            try { Result = Call(fct, ((IEnumerable)parameters).Cast<object>().Select(Convert.ToString).ToList()); return 0; }
+            catch (Exception e) { Result = e.Message; return 1; }
+        }
+
+        public string Call(string name, List<string> a)
+        {
+            if (a.Count == 2 && a[0] == "define") { new Regex(a[1]); objects[name] = a[1]; return ""; }
+            if (a.Count < 2 || a.Count % 2 != 0 || a[0] != "match") throw new ArgumentException("wrong # args: should be \"" + name + " define expression\" or \"" + name + " match value ?-option value ...?\"");
+            if (objects[name] == null) throw new ArgumentException(name + ": no expression defined");
+            int nocase = 0, subexpr = 0;
+            for (int i = 2; i < a.Count; i += 2)
+            {
+                int v = int.Parse(a[i + 1]);
+                if (a[i] == "-nocase") nocase = v;
+                else if (a[i] == "-subexpr") subexpr = v;
+                else if (a[i] != "-correction" && a[i] != "-firsterror") throw new ArgumentException("bad option \"" + a[i] + "\"");
+            }
+            string value = Regex.Replace(a[1], @"\\(.)", "$1", RegexOptions.Singleline);
+            // as in the engine's (Tcl) expressions, "." takes a line break too
+            Match m = Regex.Match(value, @"\A(?:" + objects[name] + @")\z", RegexOptions.Singleline | RegexOptions.CultureInvariant | (nocase != 0 ? RegexOptions.IgnoreCase : RegexOptions.None));
+            Group g = !m.Success ? null : subexpr < m.Groups.Count ? m.Groups[subexpr] : m.Groups[0];
+            return "0 {" + nocase + (g != null && g.Success ? " {{" + g.Index + " " + (g.Index + g.Length) + "} 0}" : "") + "}";
         }
     }
 

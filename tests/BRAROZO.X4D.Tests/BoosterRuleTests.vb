@@ -30,6 +30,27 @@ Public Class BoosterRuleTests
     End Sub
 
     <Fact>
+    Public Sub ASearchRuleKeepsWhatItsRegularExpressionFindsInAField()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CreditorId, "4713", M.CreditorIBAN, "iban: de89370400440532013000")
+        Dim Msg As String = ""
+        B.GetClearingFieldInformation(Rid, Rid.Regions(M.CreditorIBAN))
+        ' the creditor's IBAN field keeps the German IBAN its text holds (case ignored)
+        Assert.True(B.SetPipedXBoostField("3", "1", "DE[0-9]{20}", "", "", "", M.CreditorIBAN, "", M.CreditorIBAN, Msg))
+        Try
+            B.int_ExecuteBooster(Nothing, Rid, M.CreditorId, False)
+            Assert.Equal("de89370400440532013000", Rid.Regions(M.CreditorIBAN).ToField().Value.Text)
+            Dim Other = NewRid(M.CreditorId, "4713", M.CreditorIBAN, "AT611904300234573201")
+            B.int_ExecuteBooster(Nothing, Other, M.CreditorId, False)
+            Assert.Equal("AT611904300234573201", Other.Regions(M.CreditorIBAN).ToField().Value.Text)
+        Finally
+            B.DeleteXBoostFields(Msg)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub RulesNeedAKnownCreditor()
         BehindTheCheck.App()
         Dim B = AccPayGlobals.gBooster

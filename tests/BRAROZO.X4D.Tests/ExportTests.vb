@@ -29,14 +29,14 @@ Public Class ExportTests
     End Sub
 
     <Fact>
-    Public Sub TheSapFormLocksADocumentWithoutLockIndicator()
+    Public Sub TheSapFormLocksADocumentWithoutLockIndicatorAndWritesItsDateAsYyyymmdd()
         Dim App = BehindTheCheck.App()
         Dim M = AccPayGlobals.gFieldMapping
-        ' the invoice's result with every field the mapping names, but no lock indicator
+        ' the invoice's result with every field the mapping names, but no lock indicator, and its date
         Dim Names As New List(Of String)
         For Each P In GetType(CFieldMapping_AccPay).GetProperties().Where(Function(x) x.PropertyType Is GetType(String) AndAlso x.CanRead AndAlso x.GetIndexParameters().Length = 0)
             Dim Name = CStr(P.GetValue(M))
-            If Name <> M.LockIndicator AndAlso Name <> M.TableOfPositionData Then Names.AddRange({Name, ""})
+            If Name <> M.LockIndicator AndAlso Name <> M.TableOfPositionData Then Names.AddRange({Name, If(Name = M.DocumentDate, "2024-03-17", "")})
         Next
         Dim ResultIn = NewRid(Names.ToArray())
         ResultIn.Regions.Create(M.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.riTable)
@@ -48,6 +48,7 @@ Public Class ExportTests
         Try
             Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
             Assert.Equal("W", ResultOut.Regions("DOCLOCK").ToField().Value.Text)
+            Assert.Equal("20240317", ResultOut.Regions("INVOICEDATE").ToField().Value.Text)
         Finally
             AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
             Host.CommitJob(Job)

@@ -56,6 +56,28 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
+    Public Sub RegExpWindowMatchesTheFieldTextAndTakesASubexpression()
+        BehindTheCheck.App()
+        Dim Rid = NewRid("InvoiceNumber", "DE89370400440532013000")
+        Dim Seen As New List(Of String)
+        WhenShown(Of FrmRegExp)(Sub(F)
+                                    F.TxtRE.Text = "DE[0-9]{20}"
+                                    F.BtnMatch.PerformClick()
+                                    Seen.Add(F.TxtResult.Text)
+                                    F.TxtRE.Text = "AT[0-9]{18}"
+                                    F.BtnMatch.PerformClick()
+                                    Seen.Add(F.TxtResult.Text)
+                                    ' the account number: the last ten digits, subexpression 2
+                                    F.TxtRE.Text = "DE[0-9]{2}([0-9]{8})([0-9]{10})~2"
+                                    F.BtnSubRE3.PerformClick()
+                                    Seen.Add(F.TxtResult.Text)
+                                    F.Close()
+                                End Sub)
+        AccPayGlobals.gBooster.ShowREDialog(Rid, Rid.Regions("InvoiceNumber").ToField(), Nothing)
+        Assert.Equal({"Matched: DE89370400440532013000", "No Match: ", "SubRE: 0532013000"}, Seen)
+    End Sub
+
+    <Fact>
     Public Sub NoteWindowTellsWhichButtonWasPressed()
         Using Note As New SPCore.FrmNote
             Note.FormTitel = "Hinweis"
