@@ -149,6 +149,7 @@ namespace Zendelor.DCat.Interop
                     int depth = 1; i++;
                     // a backslash keeps the next character (an escaped brace counts for no depth); both stay in the word
                     for (; i < s.Length && (depth > 1 || s[i] != '}'); i++) { if (s[i] == '\\' && i + 1 < s.Length) b.Append(s[i++]); else if (s[i] == '{') depth++; else if (s[i] == '}') depth--; b.Append(s[i]); }
+                    if (i >= s.Length) throw new ArgumentException("missing close-brace");
                     i++;
                 }
                 else if (s[i] == '[')
