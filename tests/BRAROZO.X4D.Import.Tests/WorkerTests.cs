@@ -27,7 +27,7 @@ namespace BRAROZO.X4D.Import.Tests
         static readonly string Bin = Path.GetDirectoryName(new Uri(typeof(WorkerTests).Assembly.CodeBase).LocalPath);
 
         /// <summary>A store holding one channel for the given profile; signal, if given, is the import signal a stopped run left ({0} = the channel's id).</summary>
-        static string Store(Func<BasicConfiguration> channel, string profile = "Profile_FS", string signal = null)
+        static string Store(Func<BasicConfiguration> channel, string profile = "Profile_FS", string signal = null, Action<Controller, string> setup = null)
         {
             string root = Path.Combine(Path.GetTempPath(), "impworker" + Guid.NewGuid().ToString("N"));
             Directory.CreateDirectory(Path.Combine(root, "Config"));
@@ -50,6 +50,7 @@ namespace BRAROZO.X4D.Import.Tests
             conf.Commit();
             new ConfigurationHandling(c.Connector.ConnectionHandle, c).AddImportConfiguration(conf);
             if (signal != null) c.Config.SetGlobalParameter("ImportSignal" + c.Config.InstanceId, string.Format(signal, conf.Id));
+            if (setup != null) setup(c, root);
             c.Disconnect();
             return root;
         }
@@ -226,6 +227,44 @@ namespace BRAROZO.X4D.Import.Tests
         static string Documents(string root)
         {
             return string.Concat(Directory.GetFiles(Path.Combine(root, "Documents"), "*", SearchOption.AllDirectories).Select(File.ReadAllText));
+        }
+
+        [Fact]
+        public void Worker_ImportAddInBuildsABatchOfPagesThroughItsComponent()
+        {
+            string root = Store(() => { var v = new VSTAAddInConfig("orders"); v.SetPropertyValue(v.addin, "Orders"); return v; }, setup: (c, r) =>
+            {
+                // this test assembly deployed as the import add-in "Orders" (OrdersAddIn.cs) for the worker's role
+                string deployed = Path.Combine(r, "AddIns", "Import", "Orders", "X4DOrdersAddIn.dll");
+                Directory.CreateDirectory(Path.GetDirectoryName(deployed));
+                File.Copy(typeof(OrdersImportApp).Assembly.Location, deployed);
+                Directory.CreateDirectory(Path.Combine(r, "Config", "UserTables"));
+                File.WriteAllText(Path.Combine(r, "Config", "UserTables", "VSTADebugging.xml"), "<Table />");   // the debug hosts' table
+                var repository = new Zendelor.LibDGraph2.Interop.DGraphClass();
+                var orders = new Zendelor.AddIn.AddInManager.AddInEntry(Zendelor.AddIn.AddInManager.EAddInType.Import, "Orders");
+                orders.AddRole(c.ComponentRole);
+                orders.SaveToCustomNode(repository.Root.CreateChild("AddIns"));
+                var cid = c.Config.CID;
+                cid.BaseConfiguration.set_CustomNode("VSTA", repository);
+                c.Config.CID = cid;
+            });
+            string order = Path.Combine(root, "Orders", "O1");
+            Directory.CreateDirectory(order);
+            Page(Path.Combine(order, "1.tif"), 60, 40);
+            Page(Path.Combine(order, "2.tif"), 80, 40);
+            byte[][] images = { File.ReadAllBytes(Path.Combine(order, "1.tif")), File.ReadAllBytes(Path.Combine(order, "2.tif")) };
+
+            Assert.Single(RunWorker(root, 1));
+            Controller store = new ControllerClass();
+            store.Attach(@"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Import\Profile_FS");
+            store.Connect(-1);
+            SuperDoc batch = store.GetSuperDoc(3, Directory.GetFiles(Path.Combine(root, "Documents"), "*.xml").Single());
+            Assert.Equal("O1", batch.get_UserProperty("BatchId"));
+            SuperDoc[] pages = batch.Children[0].Children[0].Children.Cast<SuperDoc>().ToArray();
+            Assert.Equal(images, pages.Select(p => (byte[])p.get_UserProperty("FScanImage")));
+            Assert.EndsWith(Path.Combine("O1", "2.tif"), (string)pages[1].get_UserProperty("FScanPath"));
+            store.Disconnect();
+            Assert.Contains("Order O1: 2 pages", File.ReadAllText(Directory.GetFiles(Path.Combine(root, "Log"), "*.log").Single()));
         }
 
         [Fact]

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.IO;
 using System.Runtime.InteropServices;
 using BRAROZO.X4D.Import.Common;
 using Zendelor.DCore.Interop;
@@ -18,10 +19,17 @@ namespace Zendelor.Import.Interop
     {
         private ITalk talk;
         private SuperDoc currentBatch;
+        // The worker's controller and domain. An import add-in in its own application domain is handed this very object
+        // (the runtime passes the component as an interface pointer), but its calls run with that domain's statics,
+        // where Globals knows no controller: the component hands the worker's on to them.
+        private readonly Controller controller;
+        private readonly int domain;
 
         public Import(ITalk Talk)
         {
             talk = Talk;
+            controller = Globals.mController;
+            domain = AppDomain.CurrentDomain.Id;
             Signal = new Signal();
             Extensions = new Extensions();
         }
@@ -32,6 +40,7 @@ namespace Zendelor.Import.Interop
         /// <summary>A new batch of the connected controller; it becomes the current batch.</summary>
         public SuperDoc CreateBatch()
         {
+            OnWorkersController();
             Extensions.InitializeGlobalInstance();
             currentBatch = Globals.mController.CreateSuperDoc();
             return currentBatch;
@@ -41,6 +50,7 @@ namespace Zendelor.Import.Interop
         public bool CommitBatch()
         {
             if (currentBatch == null) return false;
+            OnWorkersController();
             Globals.mController.SendJob("QWFC", currentBatch, 100);
             talk.SendLogMessage("Batch " + currentBatch.Name + " sent to QWFC");
             currentBatch = null;
@@ -51,9 +61,57 @@ namespace Zendelor.Import.Interop
         public void SendCurrentBatchToTrash(string Reason)
         {
             if (currentBatch == null) return;
+            OnWorkersController();
             currentBatch.ErrorDescription = Reason;
             Globals.mController.SendJob("QTrash", currentBatch, 100);
             currentBatch = null;
+        }
+
+        /// <summary>Deletes the current batch with its documents (from the store where it was stored).</summary>
+        public bool DeleteBatch()
+        {
+            if (currentBatch == null) return false;
+            OnWorkersController();
+            Globals.mController.RemoveSuperDoc(currentBatch.Level, currentBatch.Id);
+            currentBatch = null;
+            return true;
+        }
+
+        /// <summary>Writes the message to the worker's log; a category left out is the first one (crMsgAlways).</summary>
+        public void SendLogMessage(object sMessageText, object MsgCategory, object sFunctionName)
+        {
+            OnWorkersController();
+            int category = MsgCategory == null ? 0 : Convert.ToInt32(MsgCategory);
+            Logging.SendLogMessage(Convert.ToString(sMessageText), category == 0 ? ELogMsgCategory.crMsgAlways : (ELogMsgCategory)category, Convert.ToString(sFunctionName));
+        }
+
+        /// <summary>
+        /// Adds a file to a page's content, as the worker's own channels do: the file's bytes as the property, its path as the
+        /// property's path (FScanImage: FScanPath) where the document model's path size takes it. The 3.x form (with a data
+        /// type) has no runtime here.
+        /// </summary>
+        public dynamic AssignBLOB(object doc, object PropName, object path, object DataType = null, object Index = null)
+        {
+            if (DataType != null) throw Script3x.NoRuntime("Import.AssignBLOB");
+            OnWorkersController();
+            SuperDoc page = (SuperDoc)doc;
+            string property = (string)PropName, file = (string)path;
+            if (property.EndsWith("Image"))
+            {
+                string pathProperty = property.Substring(0, property.IndexOf("Image")) + "Path";
+                int maxSize = Globals.mController.Config.DocPropertyMaxSize(0, "FScanPath");
+                if (maxSize < file.Length)
+                    Logging.LogWarning("The path \"" + file + "\" exceeds the size " + maxSize + ". Please increase the size of " + pathProperty + " in the document model!");
+                else
+                    page.set_UserProperty(pathProperty, file);
+            }
+            page.set_UserProperty(property, File.ReadAllBytes(file));
+            return true;
+        }
+
+        private void OnWorkersController()
+        {
+            if (AppDomain.CurrentDomain.Id != domain) Globals.mController = controller;
         }
 
         public void Dispose()

@@ -83,8 +83,6 @@ namespace Zendelor.Import.Interop
         public dynamic RetryDelay { get; set; }
         public dynamic TimerState { get; set; }
         public bool HasGUI() { return Environment.UserInteractive; }
-        public void SendLogMessage(object sMessageText, object MsgCategory, object sFunctionName) { throw Script3x.NoRuntime("Import.SendLogMessage"); }
-        public dynamic AssignBLOB(object doc, object PropName, object path, object DataType = null, object Index = null) { throw Script3x.NoRuntime("Import.AssignBLOB"); }
         public List GetCustomList(object Name, object bGlobal) { throw Script3x.NoRuntime("Import.GetCustomList"); }
         public Image CreateImageControl() { return new Image(); }
     }
