@@ -55,12 +55,25 @@ namespace IPSxServiceApi
                 foreach (dynamic definition in kind.Types)
                     if (definition.Fields != null)
                         foreach (FieldDescriptor field in definition.Fields)
-                            all.Add(new KeyValuePair<Variable, string>(NewVariable(kind.Name + "." + field.Name, "Fields"), "String"));
+                            all.Add(new KeyValuePair<Variable, string>(NewVariable(kind.Name + "." + field.Name, "Fields"), VariableType(field)));
             foreach (var variable in GetVariablesFromOperations())
                 all.Add(new KeyValuePair<Variable, string>(variable, variable.FullName == "Page.IsBlank" ? "Boolean" : "String"));
             foreach (var name in CustomVariables.Keys) all.Add(new KeyValuePair<Variable, string>(NewVariable(name, "Custom"), "String"));
             return all.Where(v => string.IsNullOrEmpty(type) || type.Equals("String", StringComparison.InvariantCultureIgnoreCase)
                 || type.Equals(v.Value, StringComparison.InvariantCultureIgnoreCase)).Select(v => v.Key).ToList();
+        }
+
+        /// <summary>The variable type of a field's values: Boolean, Integer, Double, DateTime or String.</summary>
+        private static string VariableType(FieldDescriptor field)
+        {
+            switch (field.Type == null ? BaseType.TypeString : field.Type.BaseType)
+            {
+                case BaseType.TypeBoolean: return "Boolean";
+                case BaseType.TypeInt: return "Integer";
+                case BaseType.TypeDecimal: case BaseType.TypeFloat: case BaseType.TypeDouble: return "Double";
+                case BaseType.TypeDate: case BaseType.Date: return "DateTime";
+                default: return "String";
+            }
         }
 
         /// <summary>The project's variable of that name (ignoring case), or null when nothing in the project sets it.</summary>
@@ -122,6 +135,7 @@ namespace IPSxServiceApi
         /// </summary>
         public void CompileScripts()
         {
+            IPSxCore.Expression.ExpressionBase.ScriptFunctions.Clear();
             foreach (ScriptType script in this)
             {
                 var errors = new List<string>();
@@ -130,31 +144,66 @@ namespace IPSxServiceApi
                 string path = script.FullPath ?? System.IO.Path.Combine((Parent as Project)?.Path ?? "", (string)script.Path ?? "");
                 System.Reflection.Assembly assembly = null;
                 string extension = System.IO.Path.GetExtension(path).ToLowerInvariant();
-                if (!System.IO.File.Exists(path))
-                    errors.Add(path + ": " + new System.IO.FileNotFoundException().Message);
-                else if (extension == ".dll")
-                    assembly = System.Reflection.Assembly.LoadFrom(path);
-                else
+                try
                 {
-                    using (var compiler = System.CodeDom.Compiler.CodeDomProvider.CreateProvider(extension == ".vb" ? "VisualBasic" : "CSharp"))
+                    if (!System.IO.File.Exists(path))
+                        errors.Add(path + ": " + new System.IO.FileNotFoundException().Message);
+                    else if (extension == ".dll")
+                        assembly = System.Reflection.Assembly.LoadFrom(path);
+                    else if (extension == ".vb")
+                        assembly = CompileVisualBasic(path, errors, warnings);
+                    else
                     {
-                        var options = new System.CodeDom.Compiler.CompilerParameters(new[] { "System.dll", "System.Core.dll", typeof(ScriptType).Assembly.Location, typeof(Project).Assembly.Location }) { GenerateInMemory = true };
-                        var result = compiler.CompileAssemblyFromFile(options, path);
-                        foreach (System.CodeDom.Compiler.CompilerError e in result.Errors)
-                            (e.IsWarning ? warnings : errors).Add(string.Format("{0} ({1},{2}): {3} {4}", System.IO.Path.GetFileName(e.FileName), e.Line, e.Column, e.ErrorNumber, e.ErrorText));
-                        if (errors.Count == 0) assembly = result.CompiledAssembly;
+                        using (var compiler = System.CodeDom.Compiler.CodeDomProvider.CreateProvider("CSharp"))
+                        {
+                            var options = new System.CodeDom.Compiler.CompilerParameters(References) { GenerateInMemory = true };
+                            var result = compiler.CompileAssemblyFromFile(options, path);
+                            foreach (System.CodeDom.Compiler.CompilerError e in result.Errors)
+                                (e.IsWarning ? warnings : errors).Add(string.Format("{0} ({1},{2}): {3} {4}", System.IO.Path.GetFileName(e.FileName), e.Line, e.Column, e.ErrorNumber, e.ErrorText));
+                            if (errors.Count == 0) assembly = result.CompiledAssembly;
+                        }
                     }
+                    if (assembly != null)
+                        foreach (var type in assembly.GetExportedTypes())
+                            foreach (var method in type.GetMethods(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.DeclaredOnly))
+                                if (!method.IsSpecialName)
+                                {
+                                    functions.Add(new FunctionType { Name = method.Name, DisplayName = method.Name, Type = BaseTypeName(method.ReturnType) });
+                                    IPSxCore.Expression.ExpressionBase.ScriptFunctions[method.Name] = method;
+                                }
                 }
-                if (assembly != null)
-                    foreach (var type in assembly.GetExportedTypes())
-                        foreach (var method in type.GetMethods(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Static | System.Reflection.BindingFlags.DeclaredOnly))
-                            if (!method.IsSpecialName)
-                                functions.Add(new FunctionType { Name = method.Name, DisplayName = method.Name, Type = BaseTypeName(method.ReturnType) });
+                catch (Exception e)   // a compiler or script that cannot be run here is that script's error
+                {
+                    errors.Add(System.IO.Path.GetFileName(path) + ": " + e.Message);
+                    functions.Clear();
+                }
                 dynamic lists = script;
                 if (lists.Errors == null) { lists.Errors = new List<string>(); lists.Warnings = new List<string>(); lists.Functions = new List<FunctionType>(); }
                 Fill(lists.Errors, errors);
                 Fill(lists.Warnings, warnings);
                 Fill(lists.Functions, functions);
+            }
+        }
+
+        /// <summary>What a script is compiled against: the framework's System and System.Core, Visual Basic's run-time, the core and this assembly.</summary>
+        private static readonly string[] References = { typeof(object).Assembly.Location, typeof(Uri).Assembly.Location, typeof(Enumerable).Assembly.Location,
+            typeof(Microsoft.VisualBasic.Strings).Assembly.Location, typeof(ScriptType).Assembly.Location, typeof(Project).Assembly.Location };
+
+        /// <summary>Compiles a Visual Basic script with Roslyn's compiler (the framework's VB CodeDom compiler does not run under Mono).</summary>
+        private static System.Reflection.Assembly CompileVisualBasic(string path, List<string> errors, List<string> warnings)
+        {
+            var tree = Microsoft.CodeAnalysis.VisualBasic.VisualBasicSyntaxTree.ParseText(System.IO.File.ReadAllText(path), path: path);
+            var compilation = Microsoft.CodeAnalysis.VisualBasic.VisualBasicCompilation.Create(System.IO.Path.GetFileNameWithoutExtension(path) + "_" + Guid.NewGuid().ToString("N"), new[] { tree },
+                References.Select(r => Microsoft.CodeAnalysis.MetadataReference.CreateFromFile(r)), new Microsoft.CodeAnalysis.VisualBasic.VisualBasicCompilationOptions(Microsoft.CodeAnalysis.OutputKind.DynamicallyLinkedLibrary));
+            using (var image = new System.IO.MemoryStream())
+            {
+                var result = compilation.Emit(image);
+                foreach (var d in result.Diagnostics.Where(d => d.Severity >= Microsoft.CodeAnalysis.DiagnosticSeverity.Warning))
+                {
+                    var at = d.Location.GetLineSpan().StartLinePosition;
+                    (d.Severity == Microsoft.CodeAnalysis.DiagnosticSeverity.Warning ? warnings : errors).Add(string.Format("{0} ({1},{2}): {3} {4}", System.IO.Path.GetFileName(path), at.Line + 1, at.Character + 1, d.Id, d.GetMessage()));
+                }
+                return result.Success ? System.Reflection.Assembly.Load(image.ToArray()) : null;
             }
         }
 

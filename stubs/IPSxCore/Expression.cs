@@ -2,7 +2,7 @@
 // designer's wizards write it: literals ("text", 12, 1.5, True, False), variables by their dotted names (Document.Type,
 // Invoice.Number, Page.Index, System.ProjectName; Now), operators ! - * / + == != < <= > >= && || and parentheses, and the
 // functions String(value[, format]), Equals(a, b[, ignoreCase]), Contains(text, part[, substitutions], ignoreCase),
-// IsNullOrEmpty(value), Match(text, pattern). "+" joins text when either side is text; a text literal holds any character but
+// IsNullOrEmpty(value), Match(text, pattern), and the project's script functions as Function.<name>(…). "+" joins text when either side is text; a text literal holds any character but
 // the quote (no escapes: the wizards put paths and typed values between quotes as they are).
 using System;
 using System.Collections.Generic;
@@ -16,6 +16,10 @@ namespace IPSxCore.Expression
     {
         private Func<IDictionary<string, object>, bool, object> _compiled;
         private string _parsed;
+
+        /// <summary>The project's script functions (public static methods) that expressions call as Function.&lt;name&gt;(…), by
+        /// name ignoring case; the project's script compilation fills it.</summary>
+        public static readonly IDictionary<string, System.Reflection.MethodInfo> ScriptFunctions = new Dictionary<string, System.Reflection.MethodInfo>(StringComparer.OrdinalIgnoreCase);
 
         /// <summary>The text did not parse; Error tells where and why.</summary>
         public bool HasError { get; private set; }
@@ -311,9 +315,25 @@ namespace IPSxCore.Expression
                         if (n == 2) return (v, s) => Regex.IsMatch(Text(args[0](v, s)), Text(args[1](v, s)));
                         break;
                     default:
+                        string script = name.StartsWith("Function.", StringComparison.OrdinalIgnoreCase) ? name.Substring(9) : null;
+                        if (script != null && ScriptFunctions.ContainsKey(script)) return (v, s) => CallScript(script, all(v, s));
                         throw Fail("Unknown function '" + name + "'");
                 }
                 throw Fail("Wrong number of arguments of " + name);
+            }
+
+            /// <summary>The script function's result for the arguments, each converted to its parameter's type.</summary>
+            private static object CallScript(string name, object[] args)
+            {
+                System.Reflection.MethodInfo method;
+                if (!ScriptFunctions.TryGetValue(name, out method)) throw new UserException("Unknown function 'Function." + name + "'");
+                var parameters = method.GetParameters();
+                if (parameters.Length != args.Length) throw new UserException("Wrong number of arguments of Function." + name);
+                for (int i = 0; i < args.Length; i++)
+                    if (args[i] != null && !parameters[i].ParameterType.IsInstanceOfType(args[i]))
+                        args[i] = System.Convert.ChangeType(args[i], parameters[i].ParameterType, CultureInfo.InvariantCulture);
+                try { return method.Invoke(null, args); }
+                catch (System.Reflection.TargetInvocationException e) { throw new UserException(e.InnerException.Message, e.InnerException); }
             }
 
             private static string Format(object value, string format)

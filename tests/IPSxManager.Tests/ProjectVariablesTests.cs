@@ -22,7 +22,7 @@ public class ProjectVariablesTests
     }
 
     // Job 46 (naming variables of the wizards): the catalogue holds the counters and fields of the project's types; an
-    // expression of type Boolean lists no text variable.
+    // expression of type Boolean lists no text variable, but a Boolean field.
     [Fact]
     public void VariablesHoldTheTypesCountersAndFields()
     {
@@ -32,6 +32,8 @@ public class ProjectVariablesTests
         Assert.Equal("Fields", (string)project.FindVariable("Batch.Amount").Category);
         Assert.NotNull(project.FindVariable("Image.Zone"));
         Assert.DoesNotContain(project.GetVariables("Boolean"), v => v.FullName == "Batch.Name");
+        new FieldDescriptor("Paid", project.Batches.Cast<BatchDefinition>().Single().Fields) { Type = new FieldType(BaseType.TypeBoolean) };
+        Assert.Contains(project.GetVariables("Boolean"), v => v.FullName == "Batch.Paid");
     }
 
     // Job 31/37 (page type and separation pages): Page.IsBlank and a zone's variable exist only once an enabled operation sets them.
