@@ -280,7 +280,14 @@ namespace IPSxServiceApi
         public override bool Init()
         {
             UpdateManagedProjects();
-            ProjectManagerService = new ProjectManagerService(System.IO.Path.Combine(SystemVariables.DefaultRepositoryPath, "Server"));
+            // The server's configuration (its users, groups and permissions) is fetched through its file service into
+            // <repository>/Server; a file the server lacks goes from there too.
+            string folder = System.IO.Path.Combine(SystemVariables.DefaultRepositoryPath, "Server");
+            var transfer = new ProjectAsyncService(this, null, _http, _mtom);
+            foreach (var name in new[] { AccessControl.UsersFileName, AccessControl.GroupsFileName, AccessControl.PermissionsFileName })
+                if (transfer.GetFingerPrint(name) != null) transfer.Download(name, Path.Combine(folder, name), CancellationToken.None);
+                else FileIO.TryDelete(Path.Combine(folder, name));
+            ProjectManagerService = new ProjectManagerService(folder);
             return true;
         }
 
