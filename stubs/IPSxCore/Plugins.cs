@@ -55,15 +55,18 @@ namespace IPSxCore
     public static partial class PluginManager
     {
         private static Dictionary<string, PluginFactory> _factories;
+        private static int _assemblies;
 
         /// <summary>All factories of the loaded assemblies (classes derived from PluginFactory with a parameterless constructor), by name.</summary>
         public static IDictionary<string, PluginFactory> Factories
         {
             get
             {
-                if (_factories != null) return _factories;
+                // found again once more assemblies are loaded (a plug-in the host references, loaded after a first look)
+                var loaded = AppDomain.CurrentDomain.GetAssemblies();
+                if (_factories != null && loaded.Length == _assemblies) return _factories;
                 var found = new Dictionary<string, PluginFactory>(StringComparer.OrdinalIgnoreCase);
-                foreach (var a in AppDomain.CurrentDomain.GetAssemblies())
+                foreach (var a in loaded)
                 {
                     System.Type[] types;
                     try { types = a.GetTypes(); } catch (ReflectionTypeLoadException ex) { types = ex.Types.Where(t => t != null).ToArray(); }
@@ -79,6 +82,7 @@ namespace IPSxCore
                         catch (TypeLoadException) { }
                     }
                 }
+                _assemblies = AppDomain.CurrentDomain.GetAssemblies().Length;   // with those the search itself loaded
                 return _factories = found;
             }
         }
