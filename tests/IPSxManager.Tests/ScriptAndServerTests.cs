@@ -1,0 +1,73 @@
+using System;
+using System.Collections.Generic;
+using System.Collections.ObjectModel;
+using System.IO;
+using System.Linq;
+using System.Net;
+using System.Net.Sockets;
+using IPSxCore;
+using IPSxCore.Expression;
+using IPSxProjectServer;
+using IPSxServiceApi;
+using Xunit;
+
+// The script panel's test of a function (FunctionTypeDialog) and the Project Manager's connection to a project server
+// (ProjectManagerSettingsControl), each through 008 as those panels call it; repositories below the temp folder.
+public class ScriptAndServerTests : IDisposable
+{
+    readonly string _dir = Path.Combine(Path.GetTempPath(), "ScriptAndServerTests", Guid.NewGuid().ToString("N"));
+    readonly string _oldRepository = SystemVariables.DefaultRepositoryPath;
+
+    public ScriptAndServerTests() { Directory.CreateDirectory(_dir); }
+
+    public void Dispose()
+    {
+        SystemVariables.DefaultRepositoryPath = _oldRepository;
+        ManagedProjectServiceSettings.Settings = null;
+        try { Directory.Delete(_dir, true); } catch (IOException) { }
+    }
+
+    // Job 38 (script types, test of a function): a Visual Basic script's function is what Function.<name>(…) calls.
+    [Fact]
+    public void ScriptFunctionIsCalledFromAnExpression()
+    {
+        string file = Path.Combine(_dir, "Boxes.vb");
+        File.WriteAllText(file, "Public Class Packing\n  Public Shared Function Boxes(items As Integer) As Integer\n    Return (items + 4) \\ 5\n  End Function\nEnd Class\n");
+        var project = new Project();
+        ScriptType script = project.ScriptTypes.AddScript(file);
+
+        ((ScriptTypeCollection)project.ScriptTypes).CompileScripts();
+
+        Assert.Empty((IEnumerable<string>)script.Errors);
+        var call = new IntegerExpression { Expression = "Function.Boxes(12)" };   // as the dialog builds it
+        Assert.True(call.Parse());
+        Assert.Equal(3, Convert.ToInt32(call.Evaluate(new VariableCollection(), false)));
+    }
+
+    // Job 8 of 043 (connect to a project server): the server's users come over into <repository>/LocalProjects/Server.
+    [Fact]
+    public void ConnectionCopiesTheServersUsers()
+    {
+        string server = Path.Combine(_dir, "server");
+        Directory.CreateDirectory(Path.Combine(server, "Projects"));
+        var serverConfiguration = ProjectManager.Load(server, new AccessControl(), true);
+        serverConfiguration.AddUser("bert", "pw", default(UserStatus), new ObservableCollection<Guid> { Group.AllUserId });
+        serverConfiguration.SaveUsers();
+        SystemVariables.DefaultRepositoryPath = Path.Combine(_dir, "client");
+        var l = new TcpListener(IPAddress.Loopback, 0); l.Start(); int port = ((IPEndPoint)l.LocalEndpoint).Port; l.Stop();
+        Directory.CreateDirectory(ProjectManager.ProjectManagerPath);
+        File.WriteAllText(ManagedProjectServiceSettings.FilePath, "<ServiceSettings useRemoteServer=\"True\" server=\"127.0.0.1:" + port + "\" username=\"anna\" password=\"secret\" />");
+        ManagedProjectServiceSettings.Settings = null;
+        using (new ProjectServerHost(server, port, new Dictionary<string, string> { { "anna", "secret" } }))
+        {
+            ManagedProjectServiceFacade.SetRemoteService(true);
+            Assert.NotNull(ManagedProjectServiceFacade.RemoteService);
+            string saveFolder = Path.Combine(ProjectManager.LocalRepositoryPath, "Server");   // what 043 does once connected
+            Directory.CreateDirectory(saveFolder);
+            ManagedProjectServiceFacade.RemoteService.ProjectManagerService.CurrentConfiguration.SaveUsers(saveFolder);
+            ManagedProjectServiceFacade.SetRemoteService(false);
+
+            Assert.NotNull(ProjectManager.Load(saveFolder, new AccessControl(), true).FindUser("bert"));
+        }
+    }
+}
