@@ -100,7 +100,7 @@ namespace IPSxServiceApi
         /// <summary>
         /// The name a new batch (ItemType.Batch) or document gets: the naming expression of the type named typeName (without
         /// one, the default type, else the first) evaluated with variables, which gain the type's name (Batch.Type or
-        /// Document.Type); without a naming or an empty result, the type's name (else Batch or Document).
+        /// Document.Type) and the counters, each counted up: the project's (Batch.Counter) and the type's (Batch.Counters[type]); without a naming or an empty result, the type's name (else Batch or Document).
         /// </summary>
         public string GetName(int itemType, IDictionary<string, object> variables, string typeName = null)
         {
@@ -109,7 +109,13 @@ namespace IPSxServiceApi
             dynamic type = typeName != null ? types.FirstOrDefault(t => t.DisplayName == typeName)
                 : types.FirstOrDefault(t => Equals(t.IsDefault, true)) ?? types.FirstOrDefault();
             if (type == null) return kind;
-            variables[kind + ".Type"] = (string)type.DisplayName;
+            variables[kind + ".Type"] = typeName = (string)type.DisplayName;
+            // the new item counts in its type's counter and the project's (kept in the counters file)
+            SetCounter(itemType, typeName, GetCounter(itemType, typeName) + 1);
+            if (itemType == ItemType.Batch) BatchCounterValue = (int)(BatchCounterValue ?? 0) + 1; else DocumentCounterValue = (int)(DocumentCounterValue ?? 0) + 1;
+            if (Path != null) WriteCounters();
+            variables[kind + ".Counter"] = itemType == ItemType.Batch ? BatchCounterValue : DocumentCounterValue;
+            variables[kind + ".Counters[" + typeName + "]"] = GetCounter(itemType, typeName);
             var naming = type.IndexingType == null ? null : type.IndexingType.Naming as IPSxCore.Expression.ExpressionBase;
             string name = naming == null ? null : Convert.ToString(naming.Evaluate(variables, false));
             return string.IsNullOrEmpty(name) ? (string)type.DisplayName : name;

@@ -1,6 +1,6 @@
 // Stands in for the product's missing core IPSxCore: its expression language (conditions, naming), as the
 // designer's wizards write it: literals ("text", 12, 1.5, True, False), variables by their dotted names (Document.Type,
-// Invoice.Number, Page.Index, System.ProjectName; Now), operators ! - * / + == != < <= > >= && || and parentheses, and the
+// Invoice.Number, Page.Index, System.ProjectName, a type's counter Batch.Counters[Mail]; Now), operators ! - * / + == != < <= > >= && || and parentheses, and the
 // functions String(value[, format]), Equals(a, b[, ignoreCase]), Contains(text, part[, substitutions], ignoreCase),
 // IsNullOrEmpty(value), Match(text, pattern), and the project's script functions as Function.<name>(…). "+" joins text when either side is text; a text literal holds any character but
 // the quote (no escapes: the wizards put paths and typed values between quotes as they are).
@@ -252,6 +252,8 @@ namespace IPSxCore.Expression
                 if (!char.IsLetter(c) && c != '_') throw Fail("Unexpected '" + c + "'");
                 int from = _p;
                 while (_p < _s.Length && (char.IsLetterOrDigit(_s[_p]) || _s[_p] == '_' || (_s[_p] == '.' && _p + 1 < _s.Length && (char.IsLetter(_s[_p + 1]) || _s[_p + 1] == '_')))) _p++;
+                if (_p < _s.Length && _s[_p] == '[') _p = _s.IndexOf(']', _p) + 1;   // a type's counter: Batch.Counters[Mail]
+                if (_p == 0) { _p = _s.Length; throw Fail("Missing ']'"); }
                 string name = _s.Substring(from, _p - from);
                 if (Take("(")) return Function(name);
                 if (name.Equals("True", StringComparison.OrdinalIgnoreCase)) return Literal(true);

@@ -113,6 +113,19 @@ public class ProjectVariablesTests
         finally { Core.Context = null; }
     }
 
+    // Job 44 (new batch dialog): a naming with its type's counter gives each new batch of the type a name of its own.
+    [Fact]
+    public void NewBatchesAreNumberedByTheirTypesCounter()
+    {
+        var project = new Project();
+        var batch = new BatchDefinition { DisplayName = "Mail" };
+        batch.IndexingType.Naming = new IPSxCore.Expression.StringExpression("\"Mail \" + Batch.Counters[Mail]");
+        ((IHierarchicalData)batch).Parent = project.Batches;
+
+        Assert.Equal("Mail 1", project.GetName(ItemType.Batch, new VariableCollection(), "Mail"));
+        Assert.Equal("Mail 2", project.GetName(ItemType.Batch, new VariableCollection(), "Mail"));
+    }
+
     // Job 37/41 (page panel, samples): a page type identified by fingerprint keeps the fingerprint operation running.
     [Fact]
     public void FingerprintOperationRunsWhilePageTypeUsesFingerprints()
