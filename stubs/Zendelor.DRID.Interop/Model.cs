@@ -224,7 +224,7 @@ namespace Zendelor.DRID.Interop
             foreach (IValue v in source.Alternatives) Alternatives.Create().Assign(v);
             return 0;
         }
-        public int AssignEx(IField source) { int r = Assign(source); if (source != null) Name = source.Name; return r; }
+        public int AssignEx(IField source) { return Assign(source); } // the content: the field keeps its own name, as its callers copy into a field they go on using
         public override void Clear() { base.Clear(); Value.Clear(); Alternatives.Clear(); }
     }
 
@@ -251,7 +251,7 @@ namespace Zendelor.DRID.Interop
             if (source == null) { Clear(); return 0; }
             AssignBase(source, false);
             Fields.Clear();
-            foreach (IField f in source.Fields) Fields.Create().AssignEx(f);
+            foreach (IField f in source.Fields) { IField n = Fields.Create(); n.Assign(f); n.Name = f.Name; }
             return 0;
         }
         public int AssignEx(IBlock source) { int r = Assign(source); if (source != null) Name = source.Name; return r; }

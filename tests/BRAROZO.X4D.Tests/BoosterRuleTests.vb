@@ -51,6 +51,41 @@ Public Class BoosterRuleTests
     End Sub
 
     <Fact>
+    Public Sub APipedRuleTakesASubexpressionOfAField()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CreditorId, "4714", M.CreditorIBAN, "DE89370400440532013000")
+        Dim Msg As String = ""
+        B.GetClearingFieldInformation(Rid, Rid.Regions(M.CreditorIBAN))
+        ' the account number of a German IBAN, its subexpression 2, in the format "KTO ^"; other values stay
+        Assert.True(B.SetPipedXBoostField("5", "1", "DE[0-9]{2}([0-9]{8})([0-9]{10})", "~2~KTO ^", "", "", M.CreditorIBAN, "", M.CreditorIBAN, Msg))
+        Try
+            Assert.Equal(1, B.int_ExecuteBooster(Nothing, Rid, M.CreditorId, False))
+            Assert.Equal("KTO 0532013000", Rid.Regions(M.CreditorIBAN).ToField().Value.Text)
+            Assert.False(Rid.Regions.ItemExists("ZZZZZZZTmpPipedSubRegRegion"))
+            Dim Other = NewRid(M.CreditorId, "4714", M.CreditorIBAN, "AT611904300234573201")
+            B.int_ExecuteBooster(Nothing, Other, M.CreditorId, False)
+            Assert.Equal("AT611904300234573201", Other.Regions(M.CreditorIBAN).ToField().Value.Text)
+        Finally
+            B.DeleteXBoostFields(Msg)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SPCoresSearchHandsBackTheTextItsExpressionFinds()
+        BehindTheCheck.App()
+        Dim Core = AccPayGlobals.gSPCore
+        Dim Found As String = ""
+        ' braces and a backslash before the IBAN: SPCore escapes them for the CAT library, the positions stay those of the text
+        Dim Text As String = "Konto {alt} C:ank IBAN: DE89370400440532013000 fällig"
+        Assert.True(Core.SearchRegExp2("DE[0-9]{2}([0-9]{8})[0-9]{10}", Text, Found, True, "-", False))
+        Assert.Equal("DE89370400440532013000", Found)
+        Assert.False(Core.SearchRegExp2("de[0-9]{20}", Text, Found, True, "-", True))
+        Assert.Equal("-", Found)
+    End Sub
+
+    <Fact>
     Public Sub RulesNeedAKnownCreditor()
         BehindTheCheck.App()
         Dim B = AccPayGlobals.gBooster

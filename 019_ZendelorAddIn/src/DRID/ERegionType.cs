@@ -14,8 +14,8 @@ namespace Zendelor.AddIn.DRID
 		riBlock = 3,
 		riTable = 4,
 		// 035's spellings
-		EField = riField, ERegionFreeField = riField, ERegionType_Field = riField, FIELD = riField, Field = riField, REG_ALPHA = riField, RTYPE_STRING = riField, RT_FIELD = riField, RegionTypeField = riField, RegionType_Field = riField, Text = riField, eField = riField, eRT_Field = riField, ertField = riField, rtField = riField,
+		EField = riField, ERegionFreeField = riField, ERegionType_Field = riField, FIELD = riField, Field = riField, REG_ALPHA = riField, RTYPE_STRING = riField, RT_FIELD = riField, RegionTypeField = riField, RegionType_Field = riField, Text = riField, eField = riField, eRT_Field = riField, ertField = riField, rtField = riField, DR_FORMLNES = riField,
 		ERegionTable = riTable, RT_TABLE = riTable, TABLE = riTable, Table = riTable, eTable = riTable, eTableRegion = riTable, erTable = riTable, rtTable = riTable,
-		DR_FORMLNES = riBlock, REGION_TYPE_RECT = riBlock, RT_RECTANGLE = riBlock, RT_TEXTREGION = riBlock, eRegionTypeWordsSimpleMulti = riBlock, erRecursive = riBlock, ertRID = riDocument, regTypeFloat = riField,
+		REGION_TYPE_RECT = riBlock, RT_RECTANGLE = riBlock, RT_TEXTREGION = riBlock, eRegionTypeWordsSimpleMulti = riBlock, erRecursive = riBlock, ertRID = riDocument, regTypeFloat = riField,
 	}
 }

@@ -47,8 +47,6 @@ namespace BRAROZO.X4D.CAT.RegularExpressions
 
 		/// <summary>The number of the group in the pattern (0 = the whole match).</summary>
 		public int Number { get; private set; }
-		/// <summary>The group's number: search results are indexed by it.</summary>
-		public new int Index { get { return Number; } }
 		/// <summary>The group's name; empty for a group without one.</summary>
 		public string Name { get; private set; }
 		public bool Success { get { return _oCaptures.Count > 0; } }

@@ -294,7 +294,8 @@ public class Regex : Hndl
 		if(_sText == null || sText == null || _sText != sText)
 		{
 			bReload = true;
-			_oStrFtxt.InitWithString(sText); // init new FreeText cache (1 segment, 1 line, 1 page)
+			// the string's backslash escapes read back (\\ a backslash, \{ a brace), as the DCat interpreter's rexp reads its value
+			_oStrFtxt.InitWithString(sText == null ? null : global::System.Text.RegularExpressions.Regex.Replace(sText, @"\\(.)", "$1", global::System.Text.RegularExpressions.RegexOptions.Singleline)); // init new FreeText cache (1 segment, 1 line, 1 page)
 		}
 		// ".*" with no region skips compiling and the iterator and returns the whole text window.
 		if(sRexp == ".*" && (oOptions.Region == null || oOptions.Region.IsTrivial())) // major optimization if a lot of text is matched

@@ -938,7 +938,7 @@ namespace BRAROZO.X4D.CAT.Search
                                 Capture oE = new Capture(oMatch._Text, oR.Beg, oR.End);
                                 oE._sResult = oR.Correction;
                                 oE._iDist = oR._oMatchInfo.Dist;
-                                oE._iIdx = oGroup.Index;
+                                oE._iIdx = oGroup.Number;
                                 oEntry.Add(oE);
                             }
                         }
