@@ -73,6 +73,24 @@ Public Class BoosterRuleTests
     End Sub
 
     <Fact>
+    Public Sub APipedRuleOfSeveralPartsKeepsTheBarsOfItsInstructions()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CreditorId, "4715", M.CreditorIBAN, "AT611904300234573201")
+        Dim Msg As String = ""
+        B.GetClearingFieldInformation(Rid, Rid.Regions(M.CreditorIBAN))
+        ' country and check digits of a German or Austrian IBAN, joined by "/": "|" in the expression and between the parts
+        Assert.True(B.SetPipedXBoostField("5", "1", "(DE|AT)([0-9]{2})[0-9]+", "~1|@/|~2", "", "", M.CreditorIBAN, "", M.CreditorIBAN, Msg))
+        Try
+            Assert.Equal(1, B.int_ExecuteBooster(Nothing, Rid, M.CreditorId, False))
+            Assert.Equal("AT/61", Rid.Regions(M.CreditorIBAN).ToField().Value.Text)
+        Finally
+            B.DeleteXBoostFields(Msg)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SPCoresSearchHandsBackTheTextItsExpressionFinds()
         BehindTheCheck.App()
         Dim Core = AccPayGlobals.gSPCore

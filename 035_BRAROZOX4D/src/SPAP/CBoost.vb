@@ -8,12 +8,14 @@ Namespace SPAP
     ''' master-data matches, the post-processing rules (XBoost fields) and confirmation rules (clearing
     ''' fields) kept per creditor, and the XBooster dialogs (support, RegExp test, booster command).
     ''' Rules are XConfig rows of type XBOOST/XCLEAR, keyed by creditor (training id), table and field;
-    ''' their value holds mode|prio|instruction|second instruction|comment|source table|source field|user.
+    ''' their value holds mode, prio, instruction, second instruction, comment, source table, source field and user,
+    ''' each whole (instructions hold "|"), separated by U+E000 as the package's stored strings are.
     ''' </summary>
     Public Class CBoost
 
         Private Const csRuleType As String = "XBOOST"
         Private Const csClearingType As String = "XCLEAR"
+        Private Const csSep As String = ChrW(&HE000)
 
         Private m_XConfig As New CXConfigProject
         Private m_SupportDialog As FrmSupport
@@ -358,19 +360,19 @@ Namespace SPAP
                 Msg = GetErrorPattern(0, "No field selected").Text
                 Return False
             End If
-            Dim Done As Boolean = SetXConfigValue(RuleKey(Kind, Creditor, Table, RegionName), Kind, Value & "|" & CurrentUserName, "")
-            Msg = Creditor & ": " & IIf(Table = "", "", Table & ".") & RegionName & " = " & Value
+            Dim Done As Boolean = SetXConfigValue(RuleKey(Kind, Creditor, Table, RegionName), Kind, Value & csSep & CurrentUserName, "")
+            Msg = Creditor & ": " & IIf(Table = "", "", Table & ".") & RegionName & " = " & Replace(Value, csSep, " ")
             Return Done
         End Function
 
         Friend Function SetXBoostField(ByVal Mode As String, ByVal Prio As String, ByVal Instruction As String, ByVal SecondInstruction As String, ByVal ProjectExecution As Boolean, ByVal OnCompleteExecution As Boolean, ByRef Msg As String) As Boolean
             Dim Table As String = ""
             Dim RegionName As String = CurrentFieldName(Table)
-            Return StoreRule(csRuleType, Table, RegionName, Join({Mode, Prio, Instruction, SecondInstruction, "", Table, RegionName}, "|"), Msg)
+            Return StoreRule(csRuleType, Table, RegionName, Join({Mode, Prio, Instruction, SecondInstruction, "", Table, RegionName}, csSep), Msg)
         End Function
 
         Friend Function SetPipedXBoostField(ByVal Mode As String, ByVal Prio As String, ByVal Instruction As String, ByVal SecondInstruction As String, ByVal Comment As String, ByVal SourceTable As String, ByVal SourceRegion As String, ByVal TargetTable As String, ByVal TargetRegion As String, ByRef Msg As String) As Boolean
-            Return StoreRule(csRuleType, TargetTable, TargetRegion, Join({Mode, Prio, Instruction, SecondInstruction, Comment, SourceTable, SourceRegion}, "|"), Msg)
+            Return StoreRule(csRuleType, TargetTable, TargetRegion, Join({Mode, Prio, Instruction, SecondInstruction, Comment, SourceTable, SourceRegion}, csSep), Msg)
         End Function
 
         Friend Function SetXBoosterFieldCurrentTrainingId(ByVal Mode As String, ByVal Prio As String, ByVal Instruction As String, ByVal SecondInstruction As String, ByVal Comment As String, ByVal SourceTable As String, ByVal SourceRegion As String, ByVal TargetTable As String, ByVal TargetRegion As String, ByRef Msg As String) As Boolean
@@ -380,7 +382,7 @@ Namespace SPAP
         ''' <summary>Stores whether the current field must be confirmed for this creditor ("1") or not ("0"), with the response text.</summary>
         Friend Function SetClearingField(ByVal Mode As String, ByVal Response As String, ByRef Msg As String) As Boolean
             Dim Table As String = ""
-            Return StoreRule(csClearingType, Table, CurrentFieldName(Table), Mode & "|" & Response, Msg)
+            Return StoreRule(csClearingType, Table, CurrentFieldName(Table), Mode & csSep & Response, Msg)
         End Function
 
         Private Function DeleteRules(ByVal Kind As String, ByVal RegionName As String, ByRef Msg As String) As Boolean
@@ -434,7 +436,7 @@ Namespace SPAP
             Dim Creditor As String = GetTrainingIdIfValid()
             If Creditor = "" Then Return -1
             For Each Row As String() In RuleRows(csClearingType, RuleKey(csClearingType, Creditor, "", Region.Name))
-                Return IIf(Split(Row(1), "|")(0) = "1", 1, 0)
+                Return IIf(Split(Row(1), csSep)(0) = "1", 1, 0)
             Next
             Return -1
         End Function
@@ -451,7 +453,7 @@ Namespace SPAP
             Dim Lines As New List(Of String)
             For Each Row As String() In RuleRows(Kind, Kind & "|" & Creditor & "|")
                 Dim Key As String() = Split(Row(0), "|")
-                Lines.Add(Transform(0, Found.CurrentPattern, Creditor & "|" & Key(3) & ": " & Row(1), False).Text)
+                Lines.Add(Transform(0, Found.CurrentPattern, Creditor & "|" & Key(3) & ": " & Replace(Row(1), csSep, " "), False).Text)
             Next
             If Lines.Count = 0 Then Return Transform(0, NoneFound.CurrentPattern, Creditor, False).Text
             Return Join(Lines.ToArray(), vbCrLf)
@@ -472,10 +474,10 @@ Namespace SPAP
             Dim Creditor As String = GetTrainingIdIfValid()
             If Creditor = "" Then Return 0
             Dim Rules As List(Of String()) = RuleRows(csRuleType, csRuleType & "|" & Creditor & "|")
-            Rules.Sort(Function(a, b) Val(Split(a(1), "|")(1)).CompareTo(Val(Split(b(1), "|")(1))))
+            Rules.Sort(Function(a, b) Val(Split(a(1), csSep)(1)).CompareTo(Val(Split(b(1), csSep)(1))))
             Dim Done As Integer = 0
             For Each Rule As String() In Rules
-                Dim Key As String() = Split(Rule(0), "|"), P As String() = Split(Rule(1) & "||||||||", "|")
+                Dim Key As String() = Split(Rule(0), "|"), P As String() = Split(Rule(1) & StrDup(8, csSep), csSep)
                 Dim TargetName As String = Key(3), SourceName As String = IIf(P(6) = "", TargetName, P(6))
                 If Not Result.Regions.ItemExists(TargetName) OrElse Not Result.Regions.ItemExists(SourceName) Then Continue For
                 Dim Target As Field = Result.Regions(TargetName).ToField(), Source As Field = Result.Regions(SourceName).ToField()
