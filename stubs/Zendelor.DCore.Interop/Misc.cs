@@ -187,8 +187,10 @@ namespace Zendelor.DCore.Interop
         public int WeekInYear(object Value) { return CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(Convert.ToDateTime(Value), CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday); }
         public bool SplitDate(object Value, ref object Year, ref object Month, ref object Day)
         {
+            // a value that is no date gives no parts (false), which the callers take as an empty date
+            DateTime d; try { d = Convert.ToDateTime(Value); } catch (FormatException) { return false; }
             // the parts as the runtime's date strings give them: four-digit year, two-digit month and day
-            DateTime d = Convert.ToDateTime(Value); Year = d.ToString("yyyy", CultureInfo.InvariantCulture); Month = d.ToString("MM", CultureInfo.InvariantCulture); Day = d.ToString("dd", CultureInfo.InvariantCulture); return true;
+            Year = d.ToString("yyyy", CultureInfo.InvariantCulture); Month = d.ToString("MM", CultureInfo.InvariantCulture); Day = d.ToString("dd", CultureInfo.InvariantCulture); return true;
         }
         public string AmountFromComponents(string IntPart, string FractPart) { return decimal.Parse((IntPart ?? "0") + "." + (string.IsNullOrEmpty(FractPart) ? "0" : FractPart), CultureInfo.InvariantCulture).ToString("0.00", CultureInfo.InvariantCulture); }
         public string AmountFromVariant(decimal Value) { return Math.Round(Value, 2).ToString("0.00", CultureInfo.InvariantCulture); }

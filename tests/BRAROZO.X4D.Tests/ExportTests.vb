@@ -49,6 +49,11 @@ Public Class ExportTests
             Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
             Assert.Equal("W", ResultOut.Regions("DOCLOCK").ToField().Value.Text)
             Assert.Equal("20240317", ResultOut.Regions("INVOICEDATE").ToField().Value.Text)
+            ' a date that is no date is exported empty, and the export goes on
+            ResultIn.Regions(M.DocumentDate).ToField().Value.Text = "2024-02-30"
+            ResultOut = NewRid()
+            Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
+            Assert.Equal("", ResultOut.Regions("INVOICEDATE").ToField().Value.Text)
         Finally
             AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
             Host.CommitJob(Job)
