@@ -56,7 +56,7 @@ Public Class ScreenTests
     End Sub
 
     <Fact>
-    Public Sub RegExpWindowMatchesTheFieldTextAndTakesASubexpression()
+    Public Sub RegExpWindowMatchesTheFieldTextTakesASubexpressionAndCalculates()
         BehindTheCheck.App()
         Dim Rid = NewRid("InvoiceNumber", "DE89370400440532013000")
         Dim Seen As New List(Of String)
@@ -71,10 +71,13 @@ Public Class ScreenTests
                                     F.TxtRE.Text = "DE[0-9]{2}([0-9]{8})([0-9]{10})~2"
                                     F.BtnSubRE3.PerformClick()
                                     Seen.Add(F.TxtResult.Text)
+                                    F.TxtRE.Text = "3*4"
+                                    F.BtnCalculate.PerformClick()
+                                    Seen.Add(F.TxtResult.Text)
                                     F.Close()
                                 End Sub)
         AccPayGlobals.gBooster.ShowREDialog(Rid, Rid.Regions("InvoiceNumber").ToField(), Nothing)
-        Assert.Equal({"Matched: DE89370400440532013000", "No Match: ", "SubRE: 0532013000"}, Seen)
+        Assert.Equal({"Matched: DE89370400440532013000", "No Match: ", "SubRE: 0532013000", "Calculated: 12"}, Seen)
     End Sub
 
     <Fact>

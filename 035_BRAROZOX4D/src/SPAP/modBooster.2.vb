@@ -624,7 +624,7 @@ Module modBooster
     End Function
 
     Friend Function CalculateAndTransfer(ByVal Result As ZendeLor.AddIn.DRID.RID, ByVal oSRegion As String, _
-                                        ByVal oTRegion As String, ByVal MathStr As String, _
+                                        ByRef oTRegion As String, ByVal MathStr As String, _
                                         ByVal ReplaceIfFailed As Boolean, ByVal Replacement As String, _
                                         ByVal Precision As String, ByRef Msg As String) As Boolean
         Try
