@@ -335,6 +335,25 @@ namespace BRAROZO.X4D.CAT.Tests
 		}
 
 		[Fact]
+		public void BarcodeSearchOfTheLastPageOfALazilyLoadedTextFindsItsCode()
+		{
+			var blobs = new byte[2][];
+			for (int p = 0; p < 2; p++)
+			{
+				var page = Inputs.Recognised("Seite " + (p + 1));
+				page[0].BarcodeResults = new System.Collections.Generic.List<FreeTextBuilder.BarcodeResult> { new FreeTextBuilder.BarcodeResult { EngineId = "BC1", Barcodes = new[] {
+					new FreeTextBuilder.Barcode { TypeName = "EAN13", Value = "400638133393" + p, BoundingBox = new System.Drawing.Rectangle(100, 300, 200, 80) } } } };
+				using (var one = new FT.FreeText()) { one.ReadFromAbstract(page); blobs[p] = one.WriteToBuffer(); }
+			}
+			using (var ft = new FT.FreeText())
+			{
+				ft.InitWithDelegate(p => blobs[p], 2);   // as 033's SuperFreeText: page 2 gets a text of its own
+				var cfg = new Search.Configuration { SimpleBarcodeSearch = new Search.BarcodeSearch(), DocSearchMode = Search.ScanMode.LastPageOnly };
+				Assert.Equal(new[] { "4006381333931@1" }, Search.Engine.DoBarcodeSearch(cfg, ft, null).Select(b => b.Value + "@" + b.PageIndex).ToArray());
+			}
+		}
+
+		[Fact]
 		public void PageCompletionOfInputWithACapitalMatchesCase()
 		{
 			using (var ft = new FT.FreeText())

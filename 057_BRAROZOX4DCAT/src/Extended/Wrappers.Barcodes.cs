@@ -181,6 +181,7 @@ namespace BRAROZO.X4D.CAT.Extended
 				DbBase dbBase = (oDataSet == null) ? (DbBase)null : oDataSet._oDbBase;
 				foreach (BarcodeMatch match in Ftxt.SearchBarcodes(pages, dat, dbBase))
 				{
+					match.Page += oFreeText._iPageOffset;	// the document's page, as for text matches
 					l.Add(new BarcodeCapture(match));
 				}
 			}

@@ -465,8 +465,9 @@ namespace BRAROZO.X4D.CAT.Search
         {
             FreeText.FreeText oPageFreeText = oTmpFreeText.FillPageRange(iPage, iPageCnt);
             if (SimpleBarcodeSearch.Options.Region == null) { SimpleBarcodeSearch.Options.Region = new Region(); }
-            // iPageCnt 0 is passed through for the whole-document mode.
-            SimpleBarcodeSearch.Options.Region.FirstPage = iPage; SimpleBarcodeSearch.Options.Region.PageCount = iPageCnt;
+            // iPageCnt 0 is passed through for the whole-document mode; the page is counted in the
+            // filled text, which starts at its page offset (a lazily loaded page has its own text).
+            SimpleBarcodeSearch.Options.Region.FirstPage = iPage - oPageFreeText._iPageOffset; SimpleBarcodeSearch.Options.Region.PageCount = iPageCnt;
             return SimpleBarcodeSearch.Options.Match(oPageFreeText, oDataSet);
         }
 
