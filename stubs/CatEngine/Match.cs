@@ -128,9 +128,10 @@ namespace cat
 		{
 			spans = new Span[0];
 			int beg, end;
-			if (StringMode == ModeRegexp || StringMode == ModeGlob)
+			// a search string holds * and ? as wildcards where it need not be equal (DCat's Fuzzy mode with the asterisk option)
+			if (StringMode == ModeRegexp || StringMode == ModeGlob || (StringMode == ModeString && Quality != 0 && Pattern.IndexOfAny(new[] { '*', '?' }) >= 0))
 			{
-				string re = StringMode == ModeGlob ? Regex.Escape(Pattern).Replace(@"\*", ".*").Replace(@"\?", ".") : Pattern;
+				string re = StringMode != ModeRegexp ? Regex.Escape(Pattern).Replace(@"\*", ".*").Replace(@"\?", ".") : Pattern;
 				var opt = (CharMode & (IgnoreCase | StdClasses)) != 0 ? RegexOptions.IgnoreCase : RegexOptions.None;
 				return Regex.IsMatch(Norm(key), "^(?:" + re + ")$", opt | RegexOptions.CultureInvariant) ? 0 : -1;
 			}

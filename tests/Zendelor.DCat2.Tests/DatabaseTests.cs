@@ -52,6 +52,15 @@ namespace Zendelor.DCat2.Tests
         }
 
         [Fact]
+        public void FuzzyLookupWithTheAsteriskOptionTakesItAsWildcard()
+        {
+            Assert.Equal(0, _db.Init(Path.Combine(_share, "Default")));
+            Assert.Equal(new[] { 1, 2 }, Ids(_db.FullMatch("Vendors", new object[] { "NAME" }, new object[] { "m*" }, new object[] { 0 }, 300)));
+            Assert.Equal(new[] { 1, 2, 3 }, Ids(_db.FullMatch("Vendors", new object[] { "NAME" }, new object[] { "*" }, new object[] { 0 }, 300)));
+            Assert.Empty(Ids(_db.FullMatch("Vendors", new object[] { "NAME" }, new object[] { "m*" }, new object[] { 0x1 }, 300)));
+        }
+
+        [Fact]
         public void LookupsBeforeInitReportAnError()
         {
             Assert.Empty((object[])_db.MatchEntry("Vendors", "NAME", "x"));
