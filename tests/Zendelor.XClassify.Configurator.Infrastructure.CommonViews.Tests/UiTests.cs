@@ -125,6 +125,22 @@ public class UiTests
         Assert.Contains(menuItem.DropDownItems.Cast<ToolStripItem>(), i => i.Text == "Invoice");
     }
 
+    [Fact]
+    public void TargetClassMenuComboIsDisposedWithItsMenuItemOnAClosedForm()
+    {
+        var form = new Form();
+        var strip = new MenuStrip();
+        var menuItem = new ToolStripMenuItem("Move to");
+        strip.Items.Add(menuItem); form.Controls.Add(strip);
+        var mgr = new TargetClassCtxMenuMgr(menuItem, "doc-17", 3);
+        mgr.SetStaticList(new[] { "1", "2", "3", "4" }, new[] { "Invoice", "Letter", "Order", "Memo" });
+        var combo = menuItem.DropDownItems.OfType<ToolStripComboBox>().Single();
+        form.Show(); menuItem.ShowDropDown(); Shell.Pump();
+        form.Close();
+        Assert.True(combo.IsDisposed && combo.ComboBox.IsDisposed);
+        mgr.Dispose();   // the work item ends after the form
+    }
+
     // job 11: a click in the list of an inactive group activates the group and then reports the item
     [Fact]
     public void ListContainerActivatesItsGroupAndReportsTheItem()

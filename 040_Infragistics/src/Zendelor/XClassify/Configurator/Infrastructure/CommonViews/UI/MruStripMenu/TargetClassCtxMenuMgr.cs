@@ -336,6 +336,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.MruStrip
                     _tscb.KeyDown += _tscb_KeyDown;
                     _tscb.Click += _tscb_Click;
                     _groupMenuItem.DropDownItems.Add(_tscb);
+                    // Disposed with its menu item, not left to the finalizer thread.
+                    _groupMenuItem.Disposed += delegate { _tscb.Dispose(); };
                     // Only a group with its own submenu item gets a caption; the manager's menu
                     // item keeps its text.
                     if (_groupMenuItem != _mgr._menuItem)
