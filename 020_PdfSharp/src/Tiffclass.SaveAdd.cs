@@ -16,7 +16,7 @@ namespace PdfSharp
 				imglib.TiffError("SAVEADD", "No TIFF file open");
 				return (false);
 			}
-			bool bilevel = bitmap.PixelFormat == PixelFormat.Format1bppIndexed;
+			bool bilevel = bitmap.PixelFormat == PixelFormat.Format1bppIndexed && compression != (ushort)TiffCompression.JPEG;
 			ushort comp = compression;
 			if (comp == 0xFFFF)
 				comp = (ushort)(bilevel ? TiffCompression.CCITTFAX4 : TiffCompression.LZW);

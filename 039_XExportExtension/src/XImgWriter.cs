@@ -1069,26 +1069,25 @@ namespace XExportExtension
                         srcImg.SelectActiveFrame(FrameDimension.Page,frameIndex);
                         frameBmp = XExportExtension.Image.Bilevel(TiffBuffer, frameIndex, srcImg) ?? srcImg.Clone(new Rectangle(0, 0, srcImg.Width, srcImg.Height), srcImg.PixelFormat);
 
-                        // The need for conversion is judged from the active frame of srcImg, not
-                        // from the clone.
+                        // The need for conversion is judged from the page's own bitmap.
                         switch (imtype)
                         {
                             case EImageType.Binary:
-                                if (srcImg.PixelFormat != PixelFormat.Format1bppIndexed)
+                                if (frameBmp.PixelFormat != PixelFormat.Format1bppIndexed)
                                 {
                                     Zendelor.AddIn.DGraphics.IFilter threshold = new Zendelor.AddIn.DGraphics.SISThresholdB();
                                     frameBmp = threshold.Apply((Bitmap)frameBmp.Clone());
                                 }
                                 break;
                             case EImageType.Gray:
-                                if (srcImg.PixelFormat != PixelFormat.Format8bppIndexed)
+                                if (frameBmp.PixelFormat != PixelFormat.Format8bppIndexed)
                                 {
                                     Zendelor.AddIn.DGraphics.IFilter gray = new Zendelor.AddIn.DGraphics.GrayscaleRMY();
                                     frameBmp = gray.Apply((Bitmap)frameBmp.Clone());
                                 }
                                 break;
                             case EImageType.Color:
-                                if (srcImg.PixelFormat != PixelFormat.Format24bppRgb)
+                                if (frameBmp.PixelFormat != PixelFormat.Format24bppRgb)
                                 {
                                     frameBmp = Zendelor.AddIn.DGraphics.Image.Clone(frameBmp,PixelFormat.Format24bppRgb);
                                 }

@@ -1197,38 +1197,36 @@ namespace XExportExtension
                     {
                         throw new ApplicationException("Unknown ImageFormat");
                     }
-                    // Multi-page input: each frame is cloned, converted to the requested type,
-                    // saved to one reused temp file and reloaded for DoAdd. The finally block
-                    // deletes the temp files.
+                    // Multi-page input: each frame is taken as its own bitmap, converted to the
+                    // requested type and handed to DoAdd.
                     if ((pagecnt = extbitmap.GetFrameCount(FrameDimension.Page)) > 1)
                     {
                         Bitmap mypage = null;
-                        string tempfile = XCommon.GetTempFile();
                         int cnt = -1;
                         while (++cnt < pagecnt)
                         {
                             extbitmap.SelectActiveFrame(FrameDimension.Page, cnt);
-                            mypage = (Bitmap)extbitmap.Clone();
+                            mypage = Image.Bilevel(extimage, cnt, extbitmap) ?? extbitmap.Clone(new Rectangle(0, 0, extbitmap.Width, extbitmap.Height), extbitmap.PixelFormat);
                             switch (imtype)
                             {
                                 case EImageType.Binary:
                                     // Conversion happens only when the page is not already in the
                                     // target pixel format.
-                                    if (extbitmap.PixelFormat != PixelFormat.Format1bppIndexed)
+                                    if (mypage.PixelFormat != PixelFormat.Format1bppIndexed)
                                     {
                                         SISThresholdB astrafilter = new SISThresholdB();
                                         mypage = astrafilter.Apply((Bitmap)mypage.Clone());
                                     }
                                     break;
                                 case EImageType.Gray:
-                                    if (extbitmap.PixelFormat != PixelFormat.Format8bppIndexed)
+                                    if (mypage.PixelFormat != PixelFormat.Format8bppIndexed)
                                     {
                                         GrayscaleRMY grayfilter = new GrayscaleRMY();
                                         mypage = grayfilter.Apply((Bitmap)mypage.Clone());
                                     }
                                     break;
                                 case EImageType.Color:
-                                    if (extbitmap.PixelFormat != PixelFormat.Format24bppRgb)
+                                    if (mypage.PixelFormat != PixelFormat.Format24bppRgb)
                                     {
                                         mypage = Image.Clone(mypage, PixelFormat.Format24bppRgb);
                                     }
@@ -1236,8 +1234,7 @@ namespace XExportExtension
                                 default:
                                     break;
                             }
-                            mypage.Save(tempfile, System.Drawing.Imaging.ImageFormat.Tiff);
-                            using (Bitmap f = new Bitmap(tempfile))
+                            using (Bitmap f = mypage)
                             {
                                 DoAdd(f);
                             }

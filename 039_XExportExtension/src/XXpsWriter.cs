@@ -813,37 +813,34 @@ namespace XExportExtension
                 {
                     throw (new ApplicationException("Unknown ImageFormat"));
                 }
-                // Each frame is written to a temporary TIFF and reloaded. This gives DoAdd a
-                // standalone single-frame bitmap, which it may dispose, instead of the shared
-                // multi-frame image.
+                // Each frame is taken as its own bitmap, which DoAdd may dispose, instead of the
+                // shared multi-frame image.
                 if ((framecount = tiffImage.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)) > 1)
                 {
                     tempImg = null;
-                    TempName = XCommon.GetTempFile();
                     for (int framenumber = -1; ++framenumber < framecount; )
                     {
                         tiffImage.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, framenumber);
-                        tempImg = (Bitmap)tiffImage.Clone();
+                        tempImg = Image.Bilevel(filebytes, framenumber, tiffImage) ?? tiffImage.Clone(new Rectangle(0, 0, tiffImage.Width, tiffImage.Height), tiffImage.PixelFormat);
                         switch (imtype)
                         {
                             case EImageType.Binary:
-                                // The conversion check uses the source image's format. The filters
-                                // themselves work on a clone of the current frame.
-                                if (tiffImage.PixelFormat != PixelFormat.Format1bppIndexed)
+                                // The conversion check uses the current frame's own format.
+                                if (tempImg.PixelFormat != PixelFormat.Format1bppIndexed)
                                 {
                                     SISThresholdB bwfilter = new SISThresholdB();
                                     tempImg = bwfilter.Apply((Bitmap)tempImg.Clone());
                                 }
                                 break;
                             case EImageType.Gray:
-                                if (tiffImage.PixelFormat != PixelFormat.Format8bppIndexed)
+                                if (tempImg.PixelFormat != PixelFormat.Format8bppIndexed)
                                 {
                                     GrayscaleRMY grayfilter = new GrayscaleRMY();
                                     tempImg = grayfilter.Apply((Bitmap)tempImg.Clone());
                                 }
                                 break;
                             case EImageType.Color:
-                                if (tiffImage.PixelFormat != PixelFormat.Format24bppRgb)
+                                if (tempImg.PixelFormat != PixelFormat.Format24bppRgb)
                                 {
                                     tempImg = (Bitmap)Image.Clone(tempImg, PixelFormat.Format24bppRgb);
                                 }
@@ -851,10 +848,7 @@ namespace XExportExtension
                             default:
                                 break;
                         }
-                        // Every frame reuses the same temporary name, so each save replaces the
-                        // previous frame once it has been added.
-                        tempImg.Save(TempName, ImageFormat.Tiff);
-                        using (Bitmap NewBitmap = new Bitmap(TempName))
+                        using (Bitmap NewBitmap = tempImg)
                         {
                             DoAdd(NewBitmap);
                         }

@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using BitMiracle.LibTiff.Classic;
 using Microsoft.VisualBasic;
 using Xunit;
@@ -81,6 +82,38 @@ public class WriterTests : IDisposable
         w.AddImageEx(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8), (400, 200f, 8)), XExportExtension.EImageType.Binary);
         w.Close();
         Assert.Equal(new[] { 1, 1 }, Batch.Tag(file, TiffTag.BITSPERSAMPLE));
+    }
+
+    [Fact]
+    public void ImgWriter_writes_a_1_bit_page_of_a_batch_as_jpeg()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.Compression = XExportExtension.ECompressionType.JPEG;
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8), (400, 200f, 1)));
+        w.Close();
+        Assert.Equal(new[] { (int)Compression.JPEG, (int)Compression.JPEG }, Batch.Tag(file, TiffTag.COMPRESSION));
+    }
+
+    [Fact]
+    public void ImgWriter_adds_the_1_bit_page_of_a_multipage_image_as_color()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.AddImageEx(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8), (400, 200f, 1)), XExportExtension.EImageType.Color);
+        w.Close();
+        Assert.Equal(new[] { 3, 3 }, Batch.Tag(file, TiffTag.SAMPLESPERPIXEL));
+    }
+
+    [Fact]
+    public void Pdf_writer_adds_every_page_of_a_multipage_image()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Writer("Zendelor.XExportExtension.XPdfWriter");
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8), (400, 200f, 1)));
+        w.Close();
+        using (var pdf = PdfSharp.Pdf.IO.PdfReader.Open(file, PdfSharp.Pdf.IO.PdfDocumentOpenMode.Import))
+            Assert.Equal(new[] { 216, 144 }, pdf.Pages.Cast<PdfSharp.Pdf.PdfPage>().Select(p => (int)Math.Round(p.Width.Point)));
     }
 
     [Fact]

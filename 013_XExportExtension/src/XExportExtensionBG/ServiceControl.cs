@@ -1212,42 +1212,36 @@ namespace XExportExtensionBG {
                     throw new System.ApplicationException("Unknown ImageFormat");
                 }
 
-                // Each frame is saved to one reused temporary TIFF and reloaded, which gives DoAdd
-                // a single-frame bitmap detached from the multipage source.
+                // Each frame is taken as its own bitmap, which gives DoAdd a single-frame bitmap
+                // detached from the multipage source.
                 if ((frmcount = imgsrc.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)) > 1) {
-                    //multipage detected do copy one page to a new temp file for 
+                    //multipage detected do copy one page at a time for 
                     //further processing
                     System.Drawing.Bitmap tmpimg = null;
-                    string tmpfile = XCommon.GetTempFile();
                     int i = -1;
                     while (++i < frmcount) {
                         imgsrc.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, i);
-                        // Conversions test the source bitmap's pixel format, not the current
-                        // frame's; this assumes every frame shares the source format.
-                        tmpimg = (System.Drawing.Bitmap)imgsrc.Clone();
+                        tmpimg = XExportExtension.Image.Bilevel(OriImage, i, imgsrc) ?? imgsrc.Clone(new System.Drawing.Rectangle(0, 0, imgsrc.Width, imgsrc.Height), imgsrc.PixelFormat);
                         switch (imgtype) {
                             case EImageType.Binary:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format1bppIndexed) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format1bppIndexed) {
                                     XExportExtension.IFilter bin = new XExportExtension.SISThresholdB();
                                     tmpimg = bin.Apply((System.Drawing.Bitmap)tmpimg.Clone());
                                 }
                                 break;
                             case EImageType.Gray:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format8bppIndexed) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format8bppIndexed) {
                                     XExportExtension.IFilter filter1 = new XExportExtension.GrayscaleRMY();
                                     tmpimg = filter1.Apply((System.Drawing.Bitmap)tmpimg.Clone());
                                 }
                                 break;
                             case EImageType.Color:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format24bppRgb) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format24bppRgb) {
                                     tmpimg = XExportExtension.Image.Clone(tmpimg, System.Drawing.Imaging.PixelFormat.Format24bppRgb);
                                 }
                                 break;
                         }
-                        // Each save overwrites the same temporary file. The using block closes the
-                        // reloaded bitmap before the next frame overwrites it.
-                        tmpimg.Save(tmpfile, System.Drawing.Imaging.ImageFormat.Tiff);
-                        using (System.Drawing.Bitmap newimage = new System.Drawing.Bitmap(tmpfile)) {
+                        using (System.Drawing.Bitmap newimage = tmpimg) {
                             DoAdd(newimage);
                         }
                     }
@@ -1323,19 +1317,19 @@ namespace XExportExtensionBG {
                         tmpimg = XExportExtension.Image.Bilevel(OriImage, i, imgsrc) ?? imgsrc.Clone(new System.Drawing.Rectangle(0, 0, imgsrc.Width, imgsrc.Height), imgsrc.PixelFormat);
                         switch (imgtype) {
                             case EImageType.Binary:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format1bppIndexed) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format1bppIndexed) {
                                     XExportExtension.IFilter bin = new XExportExtension.SISThresholdB();
                                     tmpimg = bin.Apply((System.Drawing.Bitmap)tmpimg.Clone());
                                 }
                                 break;
                             case EImageType.Gray:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format8bppIndexed) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format8bppIndexed) {
                                     XExportExtension.IFilter filter1 = new XExportExtension.GrayscaleRMY();
                                     tmpimg = filter1.Apply((System.Drawing.Bitmap)tmpimg.Clone());
                                 }
                                 break;
                             case EImageType.Color:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format24bppRgb) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format24bppRgb) {
                                     tmpimg = XExportExtension.Image.Clone(tmpimg, System.Drawing.Imaging.PixelFormat.Format24bppRgb);
                                 }
                                 break;
@@ -1405,35 +1399,33 @@ namespace XExportExtensionBG {
                 }
 
                 if ((frmcount = imgsrc.GetFrameCount(System.Drawing.Imaging.FrameDimension.Page)) > 1) {
-                    //multipage detected do copy one page to a new temp file for 
+                    //multipage detected do copy one page at a time for 
                     //further processing
                     System.Drawing.Bitmap tmpimg = null;
-                    string tmpfile = XCommon.GetTempFile();
                     int i = -1;
                     while (++i < frmcount) {
                         imgsrc.SelectActiveFrame(System.Drawing.Imaging.FrameDimension.Page, i);
-                        tmpimg = (System.Drawing.Bitmap)imgsrc.Clone();
+                        tmpimg = XExportExtension.Image.Bilevel(OriImage, i, imgsrc) ?? imgsrc.Clone(new System.Drawing.Rectangle(0, 0, imgsrc.Width, imgsrc.Height), imgsrc.PixelFormat);
                         switch (imgtype) {
                             case EImageType.Binary:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format1bppIndexed) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format1bppIndexed) {
                                     XExportExtension.IFilter bin = new XExportExtension.SISThresholdB();
                                     tmpimg = bin.Apply((System.Drawing.Bitmap)tmpimg.Clone());
                                 }
                                 break;
                             case EImageType.Gray:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format8bppIndexed) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format8bppIndexed) {
                                     XExportExtension.IFilter filter1 = new XExportExtension.GrayscaleRMY();
                                     tmpimg = filter1.Apply((System.Drawing.Bitmap)tmpimg.Clone());
                                 }
                                 break;
                             case EImageType.Color:
-                                if (imgsrc.PixelFormat != System.Drawing.Imaging.PixelFormat.Format24bppRgb) {
+                                if (tmpimg.PixelFormat != System.Drawing.Imaging.PixelFormat.Format24bppRgb) {
                                     tmpimg = XExportExtension.Image.Clone(tmpimg, System.Drawing.Imaging.PixelFormat.Format24bppRgb);
                                 }
                                 break;
                         }
-                        tmpimg.Save(tmpfile, System.Drawing.Imaging.ImageFormat.Tiff);
-                        using (System.Drawing.Bitmap newimage = new System.Drawing.Bitmap(tmpfile)) {
+                        using (System.Drawing.Bitmap newimage = tmpimg) {
                             DoXAdd(newimage);
                         }
                     }
