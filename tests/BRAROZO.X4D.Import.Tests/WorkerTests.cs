@@ -25,6 +25,8 @@ namespace BRAROZO.X4D.Import.Tests
     public class WorkerTests
     {
         static readonly string Bin = Path.GetDirectoryName(new Uri(typeof(WorkerTests).Assembly.CodeBase).LocalPath);
+        // The workers' instance (map id): its page work folder (XFileImporter) is the machine's, so a test run beside this one must not share it.
+        static readonly int Instance = Process.GetCurrentProcess().Id;
 
         /// <summary>A store holding one channel for the given profile; signal, if given, is the import signal a stopped run left ({0} = the channel's id).</summary>
         static string Store(Func<BasicConfiguration> channel, string profile = "Profile_FS", string signal = null, Action<Controller, string> setup = null)
@@ -43,7 +45,7 @@ namespace BRAROZO.X4D.Import.Tests
             }
             Controller c = new ControllerClass();
             c.Attach(@"\HKEY_LOCAL_MACHINE\Software\Zendelor\Jalnevo\DCore\Profiles\Import\" + profile);
-            c.Connect(-1);
+            c.Connect(Instance);
             BasicConfiguration conf = channel();
             conf.SetPropertyValue(conf.Enabled, true);
             conf.SetPropertyValue(conf.MapId, new MapIdClass(c.Config.InstanceId));
@@ -63,7 +65,7 @@ namespace BRAROZO.X4D.Import.Tests
             File.Copy(Path.Combine(Bin, "gsdll64.dll"), Path.Combine(converter, "gsdll64.dll"));
             string registry = Bin;
             while (!Directory.Exists(Path.Combine(registry, "stubs", "registry"))) registry = Path.GetDirectoryName(registry);
-            ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, "BRAROZO.X4D.Import.exe") + "\" /profile=" + profile + " /NOGUI") { UseShellExecute = false };
+            ProcessStartInfo psi = new ProcessStartInfo("mono", "\"" + Path.Combine(Bin, "BRAROZO.X4D.Import.exe") + "\" /profile=" + profile + " /NOGUI /mapid=" + Instance) { UseShellExecute = false };
             psi.EnvironmentVariables["MONO_REGISTRY_PATH"] = Path.Combine(registry, "stubs", "registry");
             psi.EnvironmentVariables["ZENDELOR_DCORE_ROOT"] = root;
             psi.EnvironmentVariables["MONO_IOMAP"] = "all";
