@@ -32,7 +32,7 @@ namespace BRAROZO.X4D.Import.Common.Tests
         {
             Controller c = new ControllerClass();
             c.Attach(Create(out root));
-            c.Connect(7);
+            c.Connect(System.Diagnostics.Process.GetCurrentProcess().Id);   // the instance names the page work folder (XFileImporter), which is the machine's: not shared with a test run beside this one
             return c;
         }
 
