@@ -218,7 +218,7 @@ namespace BRAROZO.X4D.Import.Channels
                     // A channel that fails to initialize is disabled, so later scans skip it; the
                     // other channels still initialize.
                     impCfg.IsEnabled = false;
-                    Logging.ImportError(e.Message);
+                    Logging.ImportError(e.Message + "\r\nError stack: " + e.StackTrace);
                     error = true;
                 }
             }
