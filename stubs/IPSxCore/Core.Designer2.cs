@@ -58,7 +58,7 @@ namespace IPSxCore
         /// <summary>The image node the value was read on, if not the node's first image.</summary>
         public Node Image { get; set; }
         /// <summary>The table field whose row holds this field.</summary>
-        public Field ParentField { get; private set; }
+        public Field ParentField { get; internal set; }
         private System.Globalization.CultureInfo CultureInfo { get { return (Descriptor?.Culture as Culture)?.Info ?? Culture.Current?.Info ?? System.Globalization.CultureInfo.CurrentCulture; } }
 
         // A table field (type Void): its value is the list of rows, each a list of the fields of the descriptor's columns.

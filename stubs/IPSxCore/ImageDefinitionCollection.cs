@@ -76,6 +76,8 @@ namespace IPSxCore
         /// their Operation element; ReadContent gets each such child back.</summary>
         public virtual void WriteContent(XmlWriter xml) { }
         public virtual void ReadContent(XmlReader xml) { }
+        /// <summary>The Operation element of settings whose type is not to be had here, written back as it was read.</summary>
+        internal System.Xml.Linq.XElement Unresolved { get; set; }
     }
 
     public partial class SettingsCollection
@@ -105,7 +107,8 @@ namespace IPSxCore
         }
 
         /// <summary>An operation from the Operation element the reader is on: its settings with their name, switch, condition,
-        /// options (Option children), zones (a Zones child) and what the settings read themselves; null for an unknown one.</summary>
+        /// options (Option children), zones (a Zones child) and what the settings read themselves; one of a type not to be had here
+        /// (its plug-in's assembly not loaded) as plain settings that keep its element; null for an unknown one.</summary>
         public static Settings ReadOperation(XmlReader o)
         {
             string plugin = o.GetAttribute("plugin");
@@ -113,7 +116,9 @@ namespace IPSxCore
             var settings = factory == null ? null : factory.CreateSettings();
             var type = settings != null || o.GetAttribute("type") == null ? null : System.Type.GetType(o.GetAttribute("type"), false);
             if (type != null && typeof(Settings).IsAssignableFrom(type)) settings = (Settings)Activator.CreateInstance(type);
-            if (settings == null && plugin != null) settings = new Settings();
+            var unresolved = settings == null && o.GetAttribute("type") != null ? System.Xml.Linq.XElement.Load(o) : null;
+            if (unresolved != null) { o = unresolved.CreateReader(); o.MoveToContent(); }
+            if (settings == null && (plugin != null || unresolved != null)) settings = new Settings { Unresolved = unresolved };
             if (settings == null) return null;
             settings.Factory = factory;
             if (factory == null) settings.Name = plugin;
@@ -139,10 +144,11 @@ namespace IPSxCore
             return settings;
         }
 
-        /// <summary>Writes the settings as an Operation element (see ReadOperation); settings that name no plug-in and are of
-        /// no type of their own are left out.</summary>
+        /// <summary>Writes the settings as an Operation element (see ReadOperation), kept ones unchanged; settings that name no
+        /// plug-in and are of no type of their own are left out.</summary>
         public static void WriteOperation(XmlWriter xml, Settings settings)
         {
+            if (settings.Unresolved != null) { settings.Unresolved.WriteTo(xml); return; }
             string plugin = settings.Factory != null ? settings.Factory.Name : settings.Name;
             if (plugin == null && settings.GetType() == typeof(Settings)) return;
             xml.WriteStartElement("Operation");

@@ -51,16 +51,23 @@ namespace IPSxCore
             var x = new XElement("Node", new XAttribute("name", node.Name ?? string.Empty), new XAttribute("deleted", node.IsDeleted));
             if (node.Side is ImageSide) x.Add(new XAttribute("side", (ImageSide)node.Side));
             if (item != null) x.Add(new XAttribute("item", item.GetType().Name), new XAttribute("guid", item.Guid));
-            foreach (Field field in node.Fields)
-            {
-                BaseType type = field.Descriptor.Type == null ? BaseType.TypeString : field.Descriptor.Type.BaseType;
-                x.Add(new XElement("Field", new XAttribute("name", field.Name), new XAttribute("type", type), new XAttribute("null", field.Value == null),
-                    field.Value is DateTime ? ((DateTime)field.Value).ToString("o") : Convert.ToString(field.Value, CultureInfo.InvariantCulture)));
-            }
+            foreach (Field field in node.Fields) x.Add(FieldRecord(field));
             var file = item as ExternalFile;
             if (file != null && (file.FileName != null || file.CustomLink != null))
                 x.Add(new XElement("File", new XAttribute("name", file.FileName ?? string.Empty), file.CustomLink == null ? null : new XAttribute("link", file.CustomLink)));
             return x;
+        }
+
+        /// <summary>A field as a Field element: name, type and value; a table's columns (Columns) and its value, a list of rows
+        /// each a list of cells (fields of its columns), as Row elements of cells.</summary>
+        private static XElement FieldRecord(Field field)
+        {
+            BaseType type = field.Descriptor.Type == null ? BaseType.TypeString : field.Descriptor.Type.BaseType;
+            var rows = field.Value as List<List<Field>>;
+            return new XElement("Field", new XAttribute("name", field.Name), new XAttribute("type", type), new XAttribute("null", field.Value == null),
+                field.Descriptor.Count == 0 ? null : new XElement("Columns", field.Descriptor.Children.Select(c => FieldRecord(new Field(c, null)))),
+                rows != null ? (object)rows.Select(r => new XElement("Row", r.Select(FieldRecord))) :
+                field.Value is DateTime ? ((DateTime)field.Value).ToString("o") : Convert.ToString(field.Value, CultureInfo.InvariantCulture));
         }
 
         /// <summary>Reads the tree Save wrote at path (&lt;path&gt;.idx and &lt;path&gt;.dat); its root node is returned.</summary>
@@ -104,12 +111,7 @@ namespace IPSxCore
             var node = new Node(type, (string)x.Attribute("name"), item) { IsDeleted = (bool)x.Attribute("deleted") };
             if (x.Attribute("side") != null) node.Side = (ImageSide)Enum.Parse(typeof(ImageSide), (string)x.Attribute("side"));
             if (item != null) item.Guid = Guid.Parse((string)x.Attribute("guid"));
-            foreach (XElement f in x.Elements("Field"))
-            {
-                var type0 = (BaseType)Enum.Parse(typeof(BaseType), (string)f.Attribute("type"));
-                node.Fields.Add(new Field(new FieldDescriptor((string)f.Attribute("name"), new FieldType(type0), null),
-                    (bool)f.Attribute("null") ? null : Value(type0, f.Value)));
-            }
+            foreach (XElement f in x.Elements("Field")) node.Fields.Add(ReadField(f, null));
             XElement file = x.Element("File");
             var external = item as ExternalFile;
             if (file != null && external != null)
@@ -118,6 +120,18 @@ namespace IPSxCore
                 external.CustomLink = (string)file.Attribute("link");
             }
             return node;
+        }
+
+        /// <summary>A field from its Field element (see FieldRecord); a table's cells get the table's columns as descriptors.</summary>
+        private static Field ReadField(XElement f, FieldDescriptor column)
+        {
+            var type = (BaseType)Enum.Parse(typeof(BaseType), (string)f.Attribute("type"));
+            var descriptor = column ?? new FieldDescriptor((string)f.Attribute("name"), new FieldType(type), null);
+            if (column == null) foreach (XElement c in f.Elements("Columns").Elements("Field")) descriptor.Add(ReadField(c, null).Descriptor);
+            if ((bool)f.Attribute("null") || type != BaseType.Void) return new Field(descriptor, (bool)f.Attribute("null") ? null : Value(type, f.Value));
+            var table = new Field(descriptor, f.Elements("Row").Select(r => r.Elements("Field").Select(c => ReadField(c, descriptor.Children.Find((string)c.Attribute("name")))).ToList()).ToList());
+            ((List<List<Field>>)table.Value).ForEach(r => r.ForEach(c => c.ParentField = table));
+            return table;
         }
 
         private static object Value(BaseType type, string text)

@@ -60,6 +60,56 @@ public class ProjectSaveLoadTests
         finally { Project.UnloadCurrent(); Directory.Delete(Path.GetDirectoryName(dir), true); }
     }
 
+    // Where the plug-ins' assembly is not loaded (059's bin, where 008 re-saves a downloaded configuration), operations of
+    // its types are written back as they were read: ExtractData with its zones, the stack with its operations.
+    [Fact]
+    public void OperationsOfATypeNotLoadedAreWrittenBackUnchanged()
+    {
+        var project = new Project();
+        var extract = ExtractDataFactory.MyCreateSettings();
+        extract.Parent = project.Operations;
+        new Zone("Barcode", Zone.AreaType.Bcr, new CIDRSRect(10, 20, 200, 60), 0, extract.Zones);
+        new OperationStackSettings { Parent = project.Operations }.AddRotation(90);
+        string dir = Path.Combine(Path.GetTempPath(), "ipsx-unresolved-" + Guid.NewGuid().ToString("N"), "Invoices"), file = Path.Combine(dir, "project.ipsx");
+        project.SaveAs(file);
+        File.WriteAllText(file, File.ReadAllText(file).Replace(", IPSxPlugin\"", ", IPSxPluginNotHere\""));
+        Func<string> operations = () => System.Xml.Linq.XDocument.Load(file).Descendants("Operations").First().ToString();
+        string before = operations();
+        try
+        {
+            new Project(file, true).Save();
+            Assert.Contains("IPSxPluginNotHere", before);
+            Assert.Equal(before, operations());
+        }
+        finally { Project.UnloadCurrent(); Directory.Delete(Path.GetDirectoryName(dir), true); }
+    }
+
+    // 008/059's stored batch (Storage.Save and Load, as the check-in and check-out write and read it): a table field comes
+    // back with its columns and rows of cells, as 065's export sends it cell by cell.
+    [Fact]
+    public void StoredBatchKeepsATableFieldsCells()
+    {
+        var lines = new FieldDescriptor("Lines", new FieldType(BaseType.Void), null);
+        lines.Add(new FieldDescriptor("Ref"));
+        lines.Add(new FieldDescriptor("Amount", new FieldType(BaseType.TypeDecimal), null));
+        var table = new Field(lines, null);
+        table.AddFields(); table.CurrentFields[0].Value = "A"; table.CurrentFields[1].Value = 12.5m;
+        table.AddFields(); table.CurrentFields[0].Value = "B";
+        var batch = new Node(ItemType.Batch, "Batch 1", new Folder());
+        batch.Fields.Add(table);
+        string path = Path.Combine(Path.GetTempPath(), "ipsx-table-" + Guid.NewGuid().ToString("N"));
+        Storage.Save(batch, path);
+        try
+        {
+            Field loaded = Storage.Load(path).Fields.Single();
+            Assert.Equal("TableField", loaded.Descriptor.Type.Name);
+            var rows = Assert.IsType<List<List<Field>>>(loaded.Value);
+            Assert.Equal(new object[] { "Ref", "A", "Amount", 12.5m, "Ref", "B", "Amount", null }, rows.SelectMany(r => r.SelectMany(c => new[] { c.Name, c.Value })));
+            Assert.Same(loaded.Descriptor.Children[1], rows[1][1].Descriptor);
+        }
+        finally { File.Delete(path + ".idx"); File.Delete(path + ".dat"); }
+    }
+
     // Job 20 (065 in the program): with the host application set before the plug-in is made, an export refused for one of
     // two destinations asks the host whether the others go on.
     [Fact]
