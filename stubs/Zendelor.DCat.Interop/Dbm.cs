@@ -3,7 +3,6 @@
 // column names, separated by ';', ',' or tab) in the source path; they compile into <destpath>/Database.xml, the file format
 // Database.Init loads. Besides, the interpreter's version test and its regular-expression objects (cat_create rexp).
 using System;
-using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
@@ -51,8 +50,7 @@ namespace Zendelor.DCat.Interop
             }
             if (cmd == "cat_create" && w.Count == 3 && w[1] == "rexp")
             {
-                // bound ahead of the databases, so that Apply(<name>, ...) reaches the object before a database calls it unknown
-                if (rexps == null) bound.Insert(0, rexps = new RexpObjects());
+                if (rexps == null) rexps = new RexpObjects();
                 rexps.Create(w[2]);
                 return w[2];
             }
@@ -179,20 +177,12 @@ namespace Zendelor.DCat.Interop
     /// backslash escapes read: \\ a backslash, \{ a brace) and answers "0 {&lt;nocase&gt; {{&lt;start&gt; &lt;end&gt;} &lt;corrections&gt;}}" for the
     /// subexpression (zero-based start, exclusive end; a number beyond the expression's groups takes the whole match), or
     /// "0 {&lt;nocase&gt;}" when nothing matches. The match is exact: it needs no corrections, so -correction and -firsterror change nothing.
-    /// Bound to the interpreter as a database is, so that Apply(&lt;name&gt;, {define|match, ...}) reaches it.</summary>
-    internal sealed class RexpObjects : Database, IDatabase
+    /// The interpreter's Apply(&lt;name&gt;, {define|match, ...}) reaches them ahead of its bound databases.</summary>
+    internal sealed class RexpObjects
     {
         private readonly Dictionary<string, string> objects = new Dictionary<string, string>();
-        public new string Result { get; private set; }
         public void Create(string name) { objects[name] = null; }
         public bool Has(string name) { return objects.ContainsKey(name); }
-
-        public new int Apply(string fct, object parameters)
-        {
-            if (!Has(fct)) return 1;
-            try { Result = Call(fct, ((IEnumerable)parameters).Cast<object>().Select(Convert.ToString).ToList()); return 0; }
-            catch (Exception e) { Result = e.Message; return 1; }
-        }
 
         public string Call(string name, List<string> a)
         {

@@ -54,9 +54,12 @@ namespace Zendelor.DCat.Interop
         public string Append(string oldlist, string element) { return string.IsNullOrEmpty(oldlist) ? Quote(element) : oldlist + " " + Quote(element); }
         public string Index(string strlist, int n) { var l = Split(strlist); return n >= 0 && n < l.Count ? l[n] : ""; }
         public int Length(string strlist) { return Split(strlist).Count; }
-        /// <summary>Calls a function of the bound databases; 0 on success with the answer in Result.</summary>
+        /// <summary>Calls a function of the interpreter's rexp objects (Dbm.cs) or of the bound databases; 0 on success with the answer in Result.</summary>
         public int Apply(string fct, object parameters)
         {
+            if (rexps != null && rexps.Has(fct))
+                try { Result = rexps.Call(fct, ((System.Collections.IEnumerable)parameters).Cast<object>().Select(Convert.ToString).ToList()); return 0; }
+                catch (Exception e) { Result = e.Message; return 1; }
             foreach (var db in bound) if (db.Apply(fct, parameters) == 0) { Result = db.Result; return 0; }
             Result = "unknown function " + fct;
             return 1;
