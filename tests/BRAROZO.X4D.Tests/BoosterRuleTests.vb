@@ -96,7 +96,7 @@ Public Class BoosterRuleTests
         Dim Core = AccPayGlobals.gSPCore
         Dim Found As String = ""
         ' braces and a backslash before the IBAN: SPCore escapes them for the CAT library, the positions stay those of the text
-        Dim Text As String = "Konto {alt} C:ank IBAN: DE89370400440532013000 fällig"
+        Dim Text As String = "Konto {alt} C:\bank IBAN: DE89370400440532013000 fällig"
         Assert.True(Core.SearchRegExp2("DE[0-9]{2}([0-9]{8})[0-9]{10}", Text, Found, True, "-", False))
         Assert.Equal("DE89370400440532013000", Found)
         Assert.False(Core.SearchRegExp2("de[0-9]{20}", Text, Found, True, "-", True))
