@@ -131,9 +131,10 @@ namespace cat
 			// a search string holds * and ? as wildcards where it need not be equal (DCat's Fuzzy mode with the asterisk option)
 			if (StringMode == ModeRegexp || StringMode == ModeGlob || (StringMode == ModeString && Quality != 0 && Pattern.IndexOfAny(new[] { '*', '?' }) >= 0))
 			{
-				string re = StringMode != ModeRegexp ? Regex.Escape(Pattern).Replace(@"\*", ".*").Replace(@"\?", ".") : Pattern;
+				string re = StringMode != ModeRegexp ? Regex.Escape(Norm(Pattern)).Replace(@"\*", ".*").Replace(@"\?", ".") : Pattern;
 				var opt = (CharMode & (IgnoreCase | StdClasses)) != 0 ? RegexOptions.IgnoreCase : RegexOptions.None;
-				return Regex.IsMatch(Norm(key), "^(?:" + re + ")$", opt | RegexOptions.CultureInvariant) ? 0 : -1;
+				// a completion (Inside, Outside) leaves that end open
+				return Regex.IsMatch(Norm(key), (BoundStart >= Inside ? "" : "^") + "(?:" + re + ")" + (BoundStop >= Inside ? "" : "$"), opt | RegexOptions.CultureInvariant) ? 0 : -1;
 			}
 			if (StringMode == ModeText)
 			{
