@@ -656,6 +656,7 @@ namespace IPSxServiceApi
 				}
 
 				ReadSettingsCounter();
+				ScriptTypes.CompileScripts();   // the expressions call this project's functions, no longer the previous one's
 				SetCultureAsGlobal();
 				Refresh();
 			}

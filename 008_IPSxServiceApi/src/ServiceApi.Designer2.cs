@@ -127,10 +127,12 @@ namespace IPSxServiceApi
     }
     public partial class ScriptTypeCollection
     {
-        /// <summary>Adds the script file (a .dll, .cs or .vb the designer's file dialog chose) as a script type of the project and gives it.</summary>
+        /// <summary>Adds the script file (a .dll, .cs or .vb the designer's file dialog chose) as a script type of the project and gives it;
+        /// a file in the project's folder is kept by its path relative to that folder.</summary>
         public ScriptType AddScript(string file)
         {
-            var script = new ScriptType { Path = file, DisplayName = System.IO.Path.GetFileName(file) };
+            var script = new ScriptType { DisplayName = System.IO.Path.GetFileName(file) };
+            script.SetRelativePath(file, (Parent as Project)?.Path);
             Add(script);
             return script;
         }
@@ -147,7 +149,7 @@ namespace IPSxServiceApi
                 var errors = new List<string>();
                 var warnings = new List<string>();
                 var functions = new List<FunctionType>();
-                string path = script.FullPath ?? System.IO.Path.Combine((Parent as Project)?.Path ?? "", (string)script.Path ?? "");
+                string path = System.IO.Path.Combine((Parent as Project)?.Path ?? SystemVariables.GetProjectDirectory() ?? "", (string)script.Path ?? "");
                 System.Reflection.Assembly assembly = null;
                 string extension = System.IO.Path.GetExtension(path).ToLowerInvariant();
                 try

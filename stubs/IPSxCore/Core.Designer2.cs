@@ -693,10 +693,10 @@ namespace IPSxCore
                 return System.IO.Path.IsPathRooted(path) || string.IsNullOrEmpty(dir) ? path : System.IO.Path.GetFullPath(System.IO.Path.Combine(dir, path));
             }
         }
-        /// <summary>Keeps the path relative to the project folder where the file lies below it.</summary>
-        public void SetRelativePath(string path)
+        /// <summary>Keeps the path relative to the project folder (dir, else the current project's) where the file lies below it.</summary>
+        public void SetRelativePath(string path, string dir = null)
         {
-            string dir = SystemVariables.GetProjectDirectory() as string;
+            dir = dir ?? SystemVariables.GetProjectDirectory() as string;
             if (!string.IsNullOrEmpty(dir) && !string.IsNullOrEmpty(path))
             {
                 dir = System.IO.Path.GetFullPath(dir).TrimEnd(System.IO.Path.DirectorySeparatorChar) + System.IO.Path.DirectorySeparatorChar;
