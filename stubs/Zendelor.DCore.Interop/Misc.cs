@@ -187,8 +187,9 @@ namespace Zendelor.DCore.Interop
         public int WeekInYear(object Value) { return CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(Convert.ToDateTime(Value), CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday); }
         public bool SplitDate(object Value, ref object Year, ref object Month, ref object Day)
         {
-            // a value that is no date gives no parts (false), which the callers take as an empty date
-            DateTime d; try { d = Convert.ToDateTime(Value); } catch (FormatException) { return false; }
+            // the date forms the fields hold, whatever the process culture; a value that is no date gives no parts (false), which the callers take as an empty date
+            DateTime d = Value is DateTime ? (DateTime)Value : default(DateTime);
+            if (!(Value is DateTime) && !DateTime.TryParseExact(Convert.ToString(Value, CultureInfo.InvariantCulture), new[] { "yyyy-MM-dd", "dd.MM.yyyy" }, CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces, out d)) return false;
             // the parts as the runtime's date strings give them: four-digit year, two-digit month and day
             Year = d.ToString("yyyy", CultureInfo.InvariantCulture); Month = d.ToString("MM", CultureInfo.InvariantCulture); Day = d.ToString("dd", CultureInfo.InvariantCulture); return true;
         }

@@ -91,6 +91,25 @@ Public Class BoosterRuleTests
     End Sub
 
     <Fact>
+    Public Sub APipedRuleWithABadExpressionLogsWhyItFailed()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CreditorId, "4716", M.CreditorIBAN, "DE89370400440532013000")
+        Dim Msg As String = ""
+        B.GetClearingFieldInformation(Rid, Rid.Regions(M.CreditorIBAN))
+        ' a group left open: the CAT library refuses the expression, and the log says so
+        Assert.True(B.SetPipedXBoostField("5", "1", "DE[0-9]{2}([0-9]{8}", "~1", "", "", M.CreditorIBAN, "", M.CreditorIBAN, Msg))
+        Try
+            B.int_ExecuteBooster(Nothing, Rid, M.CreditorId, False)
+            Dim Log = String.Concat(IO.Directory.GetFiles(IO.Path.Combine(Host.Root, "Log"), "*.log").Select(Function(f) IO.File.ReadAllText(f)))
+            Assert.Matches("could not be transformed with DE\[0-9\]\{2\}\(\[0-9\]\{8\}\. Error was :gCatInterp Error: \S", Log)
+        Finally
+            B.DeleteXBoostFields(Msg)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub SPCoresSearchHandsBackTheTextItsExpressionFinds()
         BehindTheCheck.App()
         Dim Core = AccPayGlobals.gSPCore

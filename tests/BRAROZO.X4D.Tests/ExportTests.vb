@@ -60,4 +60,33 @@ Public Class ExportTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheSapFormWritesADayFirstDateAsYyyymmdd()
+        Dim App = BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Top = App.CreateSuperDoc()
+        Top.CreateChild().CreateChild()
+        Dim Job = Host.LoadJob("Server", Top)
+        AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = True
+        Try
+            ' day first as the package's fields hold it: a day above 12 and one of at most 12
+            For Each D In {"30.11.2026", "01.02.2026"}
+                ' the invoice's result with every field the mapping names, and its date
+                Dim Names As New List(Of String)
+                For Each P In GetType(CFieldMapping_AccPay).GetProperties().Where(Function(x) x.PropertyType Is GetType(String) AndAlso x.CanRead AndAlso x.GetIndexParameters().Length = 0)
+                    Dim Name = CStr(P.GetValue(M))
+                    If Name <> M.TableOfPositionData Then Names.AddRange({Name, If(Name = M.DocumentDate, D, "")})
+                Next
+                Dim ResultIn = NewRid(Names.ToArray())
+                ResultIn.Regions.Create(M.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.riTable)
+                Dim ResultOut = NewRid()
+                Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
+                Assert.Equal(D.Substring(6) & D.Substring(3, 2) & D.Substring(0, 2), ResultOut.Regions("INVOICEDATE").ToField().Value.Text)
+            Next
+        Finally
+            AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
 End Class

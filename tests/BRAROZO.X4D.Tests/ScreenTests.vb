@@ -67,6 +67,10 @@ Public Class ScreenTests
                                     F.TxtRE.Text = "AT[0-9]{18}"
                                     F.BtnMatch.PerformClick()
                                     Seen.Add(F.TxtResult.Text)
+                                    ' a group left open: the window tells why the CAT library refused it
+                                    F.TxtRE.Text = "DE([0-9]{20}"
+                                    F.BtnMatch.PerformClick()
+                                    Seen.Add(F.TxtResult.Text)
                                     ' the account number: the last ten digits, subexpression 2
                                     F.TxtRE.Text = "DE[0-9]{2}([0-9]{8})([0-9]{10})~2"
                                     F.BtnSubRE3.PerformClick()
@@ -77,6 +81,8 @@ Public Class ScreenTests
                                     F.Close()
                                 End Sub)
         AccPayGlobals.gBooster.ShowREDialog(Rid, Rid.Regions("InvoiceNumber").ToField(), Nothing)
+        Assert.Matches("^No Match: gCatInterp Error: \S.* re=XBooster RegExp=DE\(\[0-9\]\{20\}$", Seen(2))
+        Seen.RemoveAt(2)
         Assert.Equal({"Matched: DE89370400440532013000", "No Match: ", "SubRE: 0532013000", "Calculated: 12"}, Seen)
     End Sub
 

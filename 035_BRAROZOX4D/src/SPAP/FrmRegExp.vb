@@ -250,7 +250,7 @@ Friend Class FrmRegExp
       If e_ProcessValueByFormatExp(TxtRE.Text, TxtContent.Text, TxtResult.Text, True, TxtComment.Text, False, sFinalValue) Then
         TxtResult.Text = "Matched: " + TxtResult.Text
       Else
-        TxtResult.Text = "No Match: " + TxtResult.Text
+        TxtResult.Text = "No Match: " + If(sFinalValue = "", TxtResult.Text, sFinalValue)
       End If
 
     Catch ex As Exception

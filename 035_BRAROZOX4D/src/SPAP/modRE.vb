@@ -164,7 +164,7 @@ Module modRE
     ''' ReplaceText when bReplaceIfFailed is set, otherwise InputValue, and the result is False.
     ''' </summary>
     Friend Function e_ProcessValueByFormatExp(ByVal Instruction As String, ByVal InputValue As String, ByRef OutputValue As String, ByVal bReplaceIfFailed As Boolean, _
-        ByVal ReplaceText As String, ByVal bCountOuterBrackets As Boolean, ByVal sError As String) As Boolean
+        ByVal ReplaceText As String, ByVal bCountOuterBrackets As Boolean, ByRef sError As String) As Boolean
         Try
             If tProcessValueByFormatExp(Instruction, True, InputValue, OutputValue, bCountOuterBrackets, sError) Then
                 Return True

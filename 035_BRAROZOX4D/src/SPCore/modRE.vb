@@ -92,7 +92,7 @@ Module modRE
                                              ByVal bReplaceIfFailed As Boolean, _
                                              ByVal ReplaceText As String, _
                                              ByVal bCountOuterBrackets As Boolean, _
-                                             ByVal sError As String) As Boolean
+                                             ByRef sError As String) As Boolean
         Dim bRetval As Boolean
         Try
             '@ ^(Text|Wortart): *([^;]*)(;*.*)$~ ~2~3
