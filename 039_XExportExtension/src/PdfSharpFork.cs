@@ -31,13 +31,32 @@ internal static class PdfSharpFork
 
     extension(XImage)
     {
-        /// <summary>The image as PNG (lossless for bilevel, gray and colour pages), read by the library.</summary>
+        /// <summary>The image as PNG (lossless for bilevel, gray and colour pages), read by the library. The
+        /// encoder writes no resolution, so a pHYs chunk (pixels per metre) goes after the header: the
+        /// library then draws the image at its size in points.</summary>
         public static XImage FromGdiPlusImage(System.Drawing.Image image)
         {
             var ms = new MemoryStream();
             image.Save(ms, ImageFormat.Png);
+            byte[] png = ms.ToArray(), chunk = new byte[21];
+            chunk[3] = 9;
+            System.Text.Encoding.ASCII.GetBytes("pHYs").CopyTo(chunk, 4);
+            Put(chunk, 8, (uint)System.Math.Round(image.HorizontalResolution / 0.0254));
+            Put(chunk, 12, (uint)System.Math.Round(image.VerticalResolution / 0.0254));
+            chunk[16] = 1;
+            uint crc = 0xFFFFFFFF;
+            for (int i = 4; i < 17; i++)
+            {
+                crc ^= chunk[i];
+                for (int k = 0; k < 8; k++) crc = (crc >> 1) ^ (0xEDB88320 & (uint)-(int)(crc & 1));
+            }
+            Put(chunk, 17, ~crc);
+            ms = new MemoryStream();
+            ms.Write(png, 0, 33); ms.Write(chunk, 0, 21); ms.Write(png, 33, png.Length - 33);
             ms.Position = 0;
             return XImage.FromStream(ms);
         }
     }
+
+    private static void Put(byte[] b, int at, uint v) { for (int i = 0; i < 4; i++) b[at + i] = (byte)(v >> (24 - 8 * i)); }
 }

@@ -1711,8 +1711,8 @@ namespace XExportExtension
                 PdfSharp.Pdf.PdfPage page = ((PdfSharp.Pdf.PdfDocument)m_odocument).AddPage();
                 // Points are pixels divided by dpi, times 72, rounded up. E.g. 2480 px at 300 dpi
                 // gives 595.2, so 596 pt.
-                page.Width = (PdfSharp.Drawing.XUnit)Math.Ceiling(myimage.Width / myimage.VerticalResolution * 72f);
-                page.Height = (PdfSharp.Drawing.XUnit)Math.Ceiling(myimage.Height / myimage.HorizontalResolution * 72f);
+                page.Width = (PdfSharp.Drawing.XUnit)Math.Ceiling(myimage.Width / myimage.HorizontalResolution * 72f);
+                page.Height = (PdfSharp.Drawing.XUnit)Math.Ceiling(myimage.Height / myimage.VerticalResolution * 72f);
                 PdfSharp.Drawing.XGraphics gfx = XGraphics.FromPdfPage(page);
                 if (m_PDFA && m_PDFALevel == "A")
                 {

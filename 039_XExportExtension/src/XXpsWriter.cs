@@ -1345,11 +1345,9 @@ namespace XExportExtension
             }
             XpsPage xpspage = m_document.AddPage();
             // XPS page units are 1/96 inch, so the size is pixels divided by DPI times 96, rounded
-            // up. For example, 2480 px at 300 dpi gives 793.6, which becomes 794. Width is divided
-            // by the vertical resolution and height by the horizontal one, so the two results only
-            // match the expected page size when both resolutions are equal.
-            xpspage.Width = Math.Ceiling(((PageTiff.Width / PageTiff.VerticalResolution) * 96));
-            xpspage.Height = Math.Ceiling(((PageTiff.Height / PageTiff.HorizontalResolution) * 96));
+            // up. For example, 2480 px at 300 dpi gives 793.6, which becomes 794.
+            xpspage.Width = Math.Ceiling(((PageTiff.Width / PageTiff.HorizontalResolution) * 96));
+            xpspage.Height = Math.Ceiling(((PageTiff.Height / PageTiff.VerticalResolution) * 96));
             // Alpha 0 makes the text layer invisible. The words can still be searched and
             // selected, but the scanned image is all that shows.
             Color m_brush_color = Color.FromArgb(0, Color.White);

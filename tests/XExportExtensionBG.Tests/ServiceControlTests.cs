@@ -43,6 +43,30 @@ public class ServiceControlTests : IDisposable
     }
 
     [Fact]
+    public void Pdf_writer_out_of_process_draws_each_image_over_its_whole_page()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XPdfWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (1200, 150f, 8), (2400, 300f, 1)));
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { "576x96 576x96@0,0", "576x48 576x48@0,0" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
+    public void Pdf_writer_out_of_process_sizes_a_fax_page_by_each_of_its_resolutions()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XPdfWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (1728, 1100, 204f, 98f, 1)));
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { "610x809 610x808@0,1" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
     public void A_second_writer_of_the_host_starts_with_its_own_settings()
     {
         var ctr = Batch.Connect(Path.Combine(dir, "store"));

@@ -2,6 +2,7 @@ using System;
 using System.Drawing;
 using System.Drawing.Imaging;
 using System.IO;
+using System.Linq;
 using BitMiracle.LibTiff.Classic;
 using Microsoft.Win32;
 using Zendelor.DCore.Interop;
@@ -45,24 +46,38 @@ internal static class Batch
     }
 
     /// <summary>A TIFF file of pages of the given widths (200 high), each at its resolution and bits per sample (1 or 8 for RGB).</summary>
-    public static string TiffFile(string file, params (int width, float dpi, int bits)[] pages)
+    public static string TiffFile(string file, params (int width, float dpi, int bits)[] pages) =>
+        TiffFile(file, pages.Select(p => (p.width, 200, p.dpi, p.dpi, p.bits)).ToArray());
+
+    /// <summary>A TIFF file of pages of the given sizes, each at its horizontal and vertical resolution.</summary>
+    public static string TiffFile(string file, params (int width, int height, float xdpi, float ydpi, int bits)[] pages)
     {
         Directory.CreateDirectory(Path.GetDirectoryName(file));
         using (Tiff t = Tiff.Open(file, "w"))
             foreach (var p in pages)
             {
-                t.SetField(TiffTag.IMAGEWIDTH, p.width); t.SetField(TiffTag.IMAGELENGTH, 200);
+                t.SetField(TiffTag.IMAGEWIDTH, p.width); t.SetField(TiffTag.IMAGELENGTH, p.height);
                 t.SetField(TiffTag.BITSPERSAMPLE, p.bits); t.SetField(TiffTag.SAMPLESPERPIXEL, p.bits == 1 ? 1 : 3);
                 t.SetField(TiffTag.PHOTOMETRIC, p.bits == 1 ? Photometric.MINISWHITE : Photometric.RGB);
                 t.SetField(TiffTag.COMPRESSION, p.bits == 1 ? Compression.CCITTFAX4 : Compression.LZW);
-                t.SetField(TiffTag.XRESOLUTION, p.dpi); t.SetField(TiffTag.YRESOLUTION, p.dpi); t.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH);
-                t.SetField(TiffTag.ROWSPERSTRIP, 200); t.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG); t.SetField(TiffTag.SUBFILETYPE, FileType.PAGE);
-                byte[] buf = new byte[(p.bits == 1 ? (p.width + 7) / 8 : p.width * 3) * 200];
+                t.SetField(TiffTag.XRESOLUTION, p.xdpi); t.SetField(TiffTag.YRESOLUTION, p.ydpi); t.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH);
+                t.SetField(TiffTag.ROWSPERSTRIP, p.height); t.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG); t.SetField(TiffTag.SUBFILETYPE, FileType.PAGE);
+                byte[] buf = new byte[(p.bits == 1 ? (p.width + 7) / 8 : p.width * 3) * p.height];
                 t.WriteEncodedStrip(0, buf, buf.Length);
                 t.WriteDirectory();
             }
         return file;
     }
+
+    /// <summary>Each PDF page's box and the box and place of each image on it, in whole points: "WxH WxH@x,y".</summary>
+    public static string[] PdfPages(string file)
+    {
+        using (var pdf = UglyToad.PdfPig.PdfDocument.Open(file))
+            return pdf.GetPages().Select(p => $"{R(p.Width)}x{R(p.Height)}" + string.Concat(p.GetImages().Select(i =>
+                $" {R(i.Bounds.Width)}x{R(i.Bounds.Height)}@{R(i.Bounds.Left)},{R(i.Bounds.Bottom)}"))).ToArray();
+    }
+
+    private static int R(double v) => (int)Math.Round(v);
 
     /// <summary>A tag's value on each page of a TIFF file.</summary>
     public static int[] Tag(string file, TiffTag tag)

@@ -117,6 +117,26 @@ public class WriterTests : IDisposable
     }
 
     [Fact]
+    public void Pdf_writer_draws_each_image_over_its_whole_page()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Writer("Zendelor.XExportExtension.XPdfWriter");
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (1200, 150f, 8), (2400, 300f, 1)));
+        w.Close();
+        Assert.Equal(new[] { "576x96 576x96@0,0", "576x48 576x48@0,0" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
+    public void Pdf_writer_sizes_a_fax_page_by_each_of_its_resolutions()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Writer("Zendelor.XExportExtension.XPdfWriter");
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (1728, 1100, 204f, 98f, 1)));
+        w.Close();
+        Assert.Equal(new[] { "610x809 610x808@0,1" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
     public void Pdf_writer_is_refused_with_a_job_of_the_batch_loaded()
     {
         Controller ctr = Batch.Connect(Path.Combine(dir, "store"));

@@ -1742,10 +1742,9 @@ namespace XExportExtensionBG {
                 PdfSharp.Drawing.XImage ximg = null;
                 PdfSharp.Pdf.PdfPage page1 = ((PdfSharp.Pdf.PdfDocument)m_odocument).AddPage();
                 // Page size in points is pixels / DPI × 72. For example, 2480 px at 300 DPI gives
-                // ceil(595.2) = 596 pt. Width is divided by the vertical resolution and height by
-                // the horizontal one.
-                page1.Width = (PdfSharp.Drawing.XUnit)(double)System.Math.Ceiling((double)((img1.Width / img1.VerticalResolution) * 72f));
-                page1.Height = (PdfSharp.Drawing.XUnit)(double)System.Math.Ceiling((double)((img1.Height / img1.HorizontalResolution) * 72f));
+                // ceil(595.2) = 596 pt.
+                page1.Width = (PdfSharp.Drawing.XUnit)(double)System.Math.Ceiling((double)((img1.Width / img1.HorizontalResolution) * 72f));
+                page1.Height = (PdfSharp.Drawing.XUnit)(double)System.Math.Ceiling((double)((img1.Height / img1.VerticalResolution) * 72f));
                 PdfSharp.Drawing.XGraphics xgfx = PdfSharp.Drawing.XGraphics.FromPdfPage(page1);
                 //* PDFA tag the new page */
                 if (m_PDFA && m_PDFALevel == "A") {
@@ -2015,8 +2014,8 @@ namespace XExportExtensionBG {
                 XExportExtension.XpsPage page1 = ((XExportExtension.XpsDoc)m_odocument).AddPage();
                 // XPS units are 1/96 inch. For example, 2480 px at 300 DPI gives ceil(793.6) =
                 // 794.
-                page1.Width = System.Math.Ceiling((double)((img1.Width / img1.VerticalResolution) * 96f));
-                page1.Height = System.Math.Ceiling((double)((img1.Height / img1.HorizontalResolution) * 96f));
+                page1.Width = System.Math.Ceiling((double)((img1.Width / img1.HorizontalResolution) * 96f));
+                page1.Height = System.Math.Ceiling((double)((img1.Height / img1.VerticalResolution) * 96f));
                 // Alpha 0 makes the XPS text layer fully transparent, while it still carries
                 // searchable glyphs.
                 System.Drawing.Color textbrush = System.Drawing.Color.FromArgb(0, System.Drawing.Color.White);
