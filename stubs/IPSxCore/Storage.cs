@@ -17,8 +17,8 @@ namespace IPSxCore
         private const string IndexHeader = "IPSx batch index 1";
 
         /// <summary>Saves the tree below node: images held only in memory are written into their batch's folder first (JPEG,
-        /// bitonal ones TIFF), then each node's record (name, type, item, fields, file) into &lt;path&gt;.dat and its place in
-        /// the tree (depth;type;offset;length of its record) into &lt;path&gt;.idx.</summary>
+        /// bitonal ones TIFF), then each node's record (name, type, item, the fields it shows - a Folder's own with its kind -,
+        /// file) into &lt;path&gt;.dat and its place in the tree (depth;type;offset;length of its record) into &lt;path&gt;.idx.</summary>
         public static void Save(Node node, string path)
         {
             string idx = Path.ChangeExtension(path, ".idx"), dat = Path.ChangeExtension(path, ".dat");
@@ -51,7 +51,9 @@ namespace IPSxCore
             var x = new XElement("Node", new XAttribute("name", node.Name ?? string.Empty), new XAttribute("deleted", node.IsDeleted));
             if (node.Side is ImageSide) x.Add(new XAttribute("side", (ImageSide)node.Side));
             if (item != null) x.Add(new XAttribute("item", item.GetType().Name), new XAttribute("guid", item.Guid));
-            foreach (Field field in node.Fields) x.Add(FieldRecord(field));
+            var folder = item as ItemWithFields;
+            if (folder != null && folder.Fields is FieldCollection) x.Add(new XAttribute("kind", (string)folder.Kind ?? string.Empty));
+            foreach (Field field in node.FieldsShown()) x.Add(FieldRecord(field));
             var file = item as ExternalFile;
             if (file != null && (file.FileName != null || file.CustomLink != null))
                 x.Add(new XElement("File", new XAttribute("name", file.FileName ?? string.Empty), file.CustomLink == null ? null : new XAttribute("link", file.CustomLink)));
@@ -111,7 +113,9 @@ namespace IPSxCore
             var node = new Node(type, (string)x.Attribute("name"), item) { IsDeleted = (bool)x.Attribute("deleted") };
             if (x.Attribute("side") != null) node.Side = (ImageSide)Enum.Parse(typeof(ImageSide), (string)x.Attribute("side"));
             if (item != null) item.Guid = Guid.Parse((string)x.Attribute("guid"));
-            foreach (XElement f in x.Elements("Field")) node.Fields.Add(ReadField(f, null));
+            var folder = item as ItemWithFields;
+            if (folder != null && x.Attribute("kind") != null) { folder.SetKind((string)x.Attribute("kind")); folder.Fields = new FieldCollection(); }
+            foreach (XElement f in x.Elements("Field")) node.FieldsShown().Add(ReadField(f, null));
             XElement file = x.Element("File");
             var external = item as ExternalFile;
             if (file != null && external != null)
@@ -134,7 +138,14 @@ namespace IPSxCore
             return table;
         }
 
+        /// <summary>The value as its type reads it; a text that does not read so (kept by the field-entry panel) stays text.</summary>
         private static object Value(BaseType type, string text)
+        {
+            try { return TypedValue(type, text); }
+            catch (Exception e) when (e is FormatException || e is OverflowException) { return text; }
+        }
+
+        private static object TypedValue(BaseType type, string text)
         {
             switch (type)
             {
