@@ -1680,7 +1680,7 @@ namespace XExportExtension
                     // boxes below.
                     resizeHdpi = 1 / ((float)myimage.HorizontalResolution / (float)m_resultDPI);
                     resizeVdpi = 1 / ((float)myimage.VerticalResolution / (float)m_resultDPI);
-                    Resize r = new Resize((int)(myimage.Width * resizeVdpi), (int)(myimage.Height * resizeHdpi));
+                    Resize r = new Resize((int)(myimage.Width * resizeHdpi), (int)(myimage.Height * resizeVdpi));
                     // apply the filter getting a new image as output
                     Bitmap tmp = r.Apply(myimage);
                     tmp.SetResolution(m_resultDPI, m_resultDPI);
@@ -1811,9 +1811,9 @@ namespace XExportExtension
                             {
                                 Box wordbox = oPages.GetWordBox(0, i, p);
                                 obottom = wordbox.GetBottom();
-                                oright = (int)((float)wordbox.GetRight() * resizeVdpi);
-                                Int32 oleft = (int)((float)wordbox.GetLeft() * resizeVdpi);
-                                otop = (int)((float)wordbox.GetTop() * resizeHdpi);
+                                oright = (int)((float)wordbox.GetRight() * resizeHdpi);
+                                Int32 oleft = (int)((float)wordbox.GetLeft() * resizeHdpi);
+                                otop = (int)((float)wordbox.GetTop() * resizeVdpi);
                                 if (csRecoOptimizeMode == 1)
                                 {
                                     word = oPages.ProcessWord(0, i, p, EWordProcessMethod.ctProcessDefault);
@@ -1825,7 +1825,7 @@ namespace XExportExtension
                                 // The word box is converted to points. It has zero height and is
                                 // shifted 5 pt down, and DrawString positions the text from that
                                 // rectangle.
-                                XRect r = new XRect(oleft * scaleY, otop * scaleX + 5, (oright - oleft) * scaleY, 0);
+                                XRect r = new XRect(oleft * scaleX, otop * scaleY + 5, (oright - oleft) * scaleX, 0);
                                 XPdfFontOptions lfo;
                                 if (m_PDFA)
                                 {
@@ -1842,7 +1842,7 @@ namespace XExportExtension
                                 {
                                     fnt = new XFont("Arial Unicode MS", isize, XFontStyleEx.Regular, lfo);
                                     txtsize = gfx.MeasureString(word, fnt);
-                                    if (txtsize.Width >= (oright - oleft) * scaleY)
+                                    if (txtsize.Width >= (oright - oleft) * scaleX)
                                     {
                                         fnt = new XFont("Arial Unicode MS", isize - 1, XFontStyleEx.Regular, lfo);
                                         break;

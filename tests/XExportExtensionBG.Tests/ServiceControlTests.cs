@@ -67,6 +67,19 @@ public class ServiceControlTests : IDisposable
     }
 
     [Fact]
+    public void Pdf_writer_out_of_process_resamples_a_fax_page_to_the_result_resolution_by_each_of_its_resolutions()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XPdfWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.ResultDPI = 200;
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (1728, 1100, 204f, 98f, 1)));
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { "610x808 610x808@0,0" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
     public void A_second_writer_of_the_host_starts_with_its_own_settings()
     {
         var ctr = Batch.Connect(Path.Combine(dir, "store"));

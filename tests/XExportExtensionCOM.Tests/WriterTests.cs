@@ -137,6 +137,17 @@ public class WriterTests : IDisposable
     }
 
     [Fact]
+    public void Pdf_writer_resamples_a_fax_page_to_the_result_resolution_by_each_of_its_resolutions()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Writer("Zendelor.XExportExtension.XPdfWriter");
+        w.ResultDPI = 200;
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (1728, 1100, 204f, 98f, 1)));
+        w.Close();
+        Assert.Equal(new[] { "610x808 610x808@0,0" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
     public void Pdf_writer_is_refused_with_a_job_of_the_batch_loaded()
     {
         Controller ctr = Batch.Connect(Path.Combine(dir, "store"));

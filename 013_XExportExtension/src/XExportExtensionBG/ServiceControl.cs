@@ -1713,12 +1713,10 @@ namespace XExportExtensionBG {
                         img1 = img2;
                     }
                     // The scales are target/source. For example, 300 DPI to 200 DPI gives 0.667,
-                    // so a 2550×3300 image becomes 1700×2200. The width uses the
-                    // vertical-resolution scale and the height uses the horizontal one, which
-                    // matters only for non-square pixels.
+                    // so a 2550×3300 image becomes 1700×2200.
                     lResDPIScale = 1f / (img1.HorizontalResolution / m_resultDPI);
                     sResDPIScale = 1f / (img1.VerticalResolution / m_resultDPI);
-                    XExportExtension.Resize resizefilter = new XExportExtension.Resize((int)((img1.Width) * sResDPIScale), (int)((img1.Height) * lResDPIScale));
+                    XExportExtension.Resize resizefilter = new XExportExtension.Resize((int)((img1.Width) * lResDPIScale), (int)((img1.Height) * sResDPIScale));
                     System.Drawing.Bitmap img3 = resizefilter.Apply(img1);
                     img3.SetResolution(m_resultDPI, m_resultDPI);
                     img1.Dispose();
@@ -1768,13 +1766,13 @@ namespace XExportExtensionBG {
                     if (gdebug != -1) {
                         // Converts box coordinates from image pixels to points (72 / DPI). Box
                         // coordinates are first scaled by the same resample factors as the image.
-                        double xd = 72 / ximg.VerticalResolution;
-                        double yd = 72 / ximg.HorizontalResolution;
+                        double xd = 72 / ximg.HorizontalResolution;
+                        double yd = 72 / ximg.VerticalResolution;
                         RecoResultClone recret = callback.GetRecoResult(prefix, mClassifierPrefix);
                         foreach (RecoResultClone.Box b in recret.GetContent()) {
-                            left = (int)(b.Left * sResDPIScale);
-                            right = (int)(b.Right * sResDPIScale);
-                            top = (int)(b.Top * lResDPIScale);
+                            left = (int)(b.Left * lResDPIScale);
+                            right = (int)(b.Right * lResDPIScale);
+                            top = (int)(b.Top * sResDPIScale);
                             value = b.value;
 
                             // The text is drawn in white with a small downward offset and zero
