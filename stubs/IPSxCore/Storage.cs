@@ -115,7 +115,8 @@ namespace IPSxCore
             if (item != null) item.Guid = Guid.Parse((string)x.Attribute("guid"));
             var folder = item as ItemWithFields;
             if (folder != null && x.Attribute("kind") != null) { folder.SetKind((string)x.Attribute("kind")); folder.Fields = new FieldCollection(); }
-            foreach (XElement f in x.Elements("Field")) node.FieldsShown().Add(ReadField(f, null));
+            var descriptors = folder?.IndexingType?.Fields as FieldDescriptorCollection;   // a typed folder's fields get their type's definitions
+            foreach (XElement f in x.Elements("Field")) node.FieldsShown().Add(ReadField(f, descriptors?.Find((string)f.Attribute("name"))));
             XElement file = x.Element("File");
             var external = item as ExternalFile;
             if (file != null && external != null)
@@ -126,7 +127,7 @@ namespace IPSxCore
             return node;
         }
 
-        /// <summary>A field from its Field element (see FieldRecord); a table's cells get the table's columns as descriptors.</summary>
+        /// <summary>A field from its Field element (see FieldRecord), with the descriptor given (its type's), else its own; a table's cells get the table's columns as descriptors.</summary>
         private static Field ReadField(XElement f, FieldDescriptor column)
         {
             var type = (BaseType)Enum.Parse(typeof(BaseType), (string)f.Attribute("type"));

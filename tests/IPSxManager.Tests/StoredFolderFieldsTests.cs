@@ -7,7 +7,7 @@ using Xunit;
 
 // 008/059's stored batch (Storage.Save and Load, as the check-in and check-out write and read it) of a batch whose values are
 // entered as the field-entry panel does it: on the Folder's fields, made from its type, which
-// comes back from the loaded project by its name (065 sends the fields under it).
+// comes back from the loaded project by its name (065 sends the fields under it), its fields with the type's definitions.
 public class StoredFolderFieldsTests
 {
     [Fact]
@@ -30,6 +30,7 @@ public class StoredFolderFieldsTests
             var folder = (Folder)Storage.Load(path).Item;
             Assert.Same(type, folder.IndexingType);
             Assert.Equal(new object[] { "Amount", 12, "Pieces", "twelve" }, ((FieldCollection)folder.Fields).SelectMany(f => new[] { f.Name, f.Value }));
+            Assert.All((FieldCollection)folder.Fields, f => Assert.Same(((FieldDescriptorCollection)type.Fields).Find(f.Name), f.Descriptor));   // the type's definitions (label, read-only, multi-line)
         }
         finally { TypesContext.BatchTypes = types; File.Delete(path + ".idx"); File.Delete(path + ".dat"); }
     }
