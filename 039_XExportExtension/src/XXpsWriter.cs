@@ -1297,7 +1297,7 @@ namespace XExportExtension
                     // measured on the unscaled image.
                     width_ratio = 1.0f / (PageTiff.HorizontalResolution / m_resultDPI);
                     height_ratio = 1.0f / (PageTiff.VerticalResolution / m_resultDPI);
-                    resizeFilter = new Resize((int)(PageTiff.Width * height_ratio), (int)(PageTiff.Height * width_ratio));
+                    resizeFilter = new Resize((int)(PageTiff.Width * width_ratio), (int)(PageTiff.Height * height_ratio));
                     Bitmap tempbitmap = resizeFilter.Apply(PageTiff);
                     // The resized bitmap is stamped with the target DPI. Without this, the page
                     // size computed below would still use the source resolution and the page would
@@ -1392,11 +1392,9 @@ namespace XExportExtension
                 if (gdebug != -1)
                 {
                     // These factors convert image pixels to 1/96-inch page units. At 300 dpi each
-                    // factor is 0.32, so a word starting at x = 1000 px is placed at 320. DotsH is
-                    // taken from the vertical resolution and DotsV from the horizontal one,
-                    // matching how the page size was computed above.
-                    float DotsH = 96.0f / NewPageTiff.VerticalResolution;
-                    float DotsV = 96.0f / NewPageTiff.HorizontalResolution;
+                    // factor is 0.32, so a word starting at x = 1000 px is placed at 320.
+                    float DotsH = 96.0f / NewPageTiff.HorizontalResolution;
+                    float DotsV = 96.0f / NewPageTiff.VerticalResolution;
                     Zendelor.DRecoResult.Interop.Pages pages = XCommon.LoadPageRecoResult(gCtr, superdoc, prefix, mClassifierPrefix);
                     int recoindex;
                     // In mode 2, an existing result under the optimised classifier name is used as
@@ -1463,9 +1461,9 @@ namespace XExportExtension
                         {
                             IBox boxptr = pages.GetWordBox(0, recoindex, wordnumber);
                             int ytop_raw = boxptr.GetBottom();
-                            int x = (int)(boxptr.GetLeft() * height_ratio);
-                            int xw = (int)(boxptr.GetRight() * height_ratio);
-                            int y = (int)(boxptr.GetTop() * width_ratio);
+                            int x = (int)(boxptr.GetLeft() * width_ratio);
+                            int xw = (int)(boxptr.GetRight() * width_ratio);
+                            int y = (int)(boxptr.GetTop() * height_ratio);
                             string StringValue;
                             if (csRecoOptimizeMode == 1)
                             {

@@ -43,6 +43,20 @@ public class ServiceControlTests : IDisposable
     }
 
     [Fact]
+    public void ImgWriter_out_of_process_resamples_a_fax_page_to_the_result_resolution_by_each_of_its_resolutions()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XImgWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.ResultDPI = 200;
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (1728, 1100, 204f, 98f, 1)));
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { 1694 }, Batch.Widths(file));
+        Assert.Equal(new[] { 2244 }, Batch.Tag(file, TiffTag.IMAGELENGTH));
+    }
+
+    [Fact]
     public void Pdf_writer_out_of_process_draws_each_image_over_its_whole_page()
     {
         string file = Path.Combine(dir, "out.pdf");

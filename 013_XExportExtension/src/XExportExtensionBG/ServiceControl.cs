@@ -1881,7 +1881,7 @@ namespace XExportExtensionBG {
                     }
                     lResDPIScale = 1f / (img1.HorizontalResolution / m_resultDPI);
                     sResDPIScale = 1f / (img1.VerticalResolution / m_resultDPI);
-                    XExportExtension.Resize resizefilter = new XExportExtension.Resize((int)((img1.Width) * sResDPIScale), (int)((img1.Height) * lResDPIScale));
+                    XExportExtension.Resize resizefilter = new XExportExtension.Resize((int)((img1.Width) * lResDPIScale), (int)((img1.Height) * sResDPIScale));
                     System.Drawing.Bitmap img3 = (System.Drawing.Bitmap)resizefilter.Apply(img1).Clone();
                     img3.SetResolution(m_resultDPI, m_resultDPI);
                     img1.Dispose();
@@ -1977,7 +1977,7 @@ namespace XExportExtensionBG {
                     }
                     lResDPIScale = 1f / (img1.HorizontalResolution / m_resultDPI);
                     sResDPIScale = 1f / (img1.VerticalResolution / m_resultDPI);
-                    XExportExtension.Resize resizefilter = new XExportExtension.Resize((int)((img1.Width) * sResDPIScale), (int)((img1.Height) * lResDPIScale));
+                    XExportExtension.Resize resizefilter = new XExportExtension.Resize((int)((img1.Width) * lResDPIScale), (int)((img1.Height) * sResDPIScale));
                     System.Drawing.Bitmap img3 = resizefilter.Apply(img1);
                     img3.SetResolution(m_resultDPI, m_resultDPI);
                     img1.Dispose();
@@ -2034,13 +2034,13 @@ namespace XExportExtensionBG {
                     xgfx.PageUnit = System.Drawing.GraphicsUnit.Pixel;
                     if (gdebug != -1) {
                         // Converts image pixels to XPS units (96 / DPI).
-                        double xd = 96 / xbmp.VerticalResolution;
-                        double yd = 96 / xbmp.HorizontalResolution;
+                        double xd = 96 / xbmp.HorizontalResolution;
+                        double yd = 96 / xbmp.VerticalResolution;
                         RecoResultClone recret = callback.GetRecoResult(prefix, mClassifierPrefix);
                         foreach (RecoResultClone.Box b in recret.GetContent()) {
-                            left = (int)(b.Left * sResDPIScale);
-                            right = (int)(b.Right * sResDPIScale);
-                            top = (int)(b.Top * lResDPIScale);
+                            left = (int)(b.Left * lResDPIScale);
+                            right = (int)(b.Right * lResDPIScale);
+                            top = (int)(b.Top * sResDPIScale);
                             value = b.value;
 
                             System.Drawing.RectangleF rct1 = new System.Drawing.RectangleF((float)(left * xd), (float)(top * yd + 10), (float)((right - left) * xd), 0);
