@@ -358,6 +358,7 @@ namespace IPSxServiceApi
 				Node.Master.Clear();
 			IndexingTypeCollection.ClearDefault();
 			DataSourceContext.Instance.ExpressionHelper = null;
+			IPSxCore.Expression.ExpressionBase.ScriptFunctions.Clear();
 			Context = null;
 			_current = null;
 		}

@@ -197,12 +197,13 @@ namespace IPSxServiceApi
         private static readonly string[] References = { typeof(object).Assembly.Location, typeof(Uri).Assembly.Location, typeof(Enumerable).Assembly.Location,
             typeof(Microsoft.VisualBasic.Strings).Assembly.Location, typeof(ScriptType).Assembly.Location, typeof(Project).Assembly.Location };
 
-        /// <summary>Compiles a Visual Basic script with Roslyn's compiler (the framework's VB CodeDom compiler does not run under Mono).</summary>
+        /// <summary>Compiles a Visual Basic script with Roslyn's compiler (the framework's VB CodeDom compiler does not run under Mono), with a VB project's usual imports.</summary>
         private static System.Reflection.Assembly CompileVisualBasic(string path, List<string> errors, List<string> warnings)
         {
             var tree = Microsoft.CodeAnalysis.VisualBasic.VisualBasicSyntaxTree.ParseText(System.IO.File.ReadAllText(path), path: path);
             var compilation = Microsoft.CodeAnalysis.VisualBasic.VisualBasicCompilation.Create(System.IO.Path.GetFileNameWithoutExtension(path) + "_" + Guid.NewGuid().ToString("N"), new[] { tree },
-                References.Select(r => Microsoft.CodeAnalysis.MetadataReference.CreateFromFile(r)), new Microsoft.CodeAnalysis.VisualBasic.VisualBasicCompilationOptions(Microsoft.CodeAnalysis.OutputKind.DynamicallyLinkedLibrary));
+                References.Select(r => Microsoft.CodeAnalysis.MetadataReference.CreateFromFile(r)), new Microsoft.CodeAnalysis.VisualBasic.VisualBasicCompilationOptions(Microsoft.CodeAnalysis.OutputKind.DynamicallyLinkedLibrary,
+                    globalImports: Microsoft.CodeAnalysis.VisualBasic.GlobalImport.Parse("Microsoft.VisualBasic", "System", "System.Collections", "System.Collections.Generic", "System.Diagnostics", "System.Linq")));
             using (var image = new System.IO.MemoryStream())
             {
                 var result = compilation.Emit(image);

@@ -198,6 +198,7 @@ namespace IPSxPlugin
                 // Verify registration
                 if (!settings.IsRegistered())
                 {
+                    _output = null;   // not kept, so that every later call meets this check again
                     throw new UserException("Not registered", Babl.GetString("CannotSendFile"));
                 }
 

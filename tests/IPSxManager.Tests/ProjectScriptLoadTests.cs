@@ -45,4 +45,22 @@ public class ProjectScriptLoadTests : IDisposable
         new Project(Path.Combine(_dir, "other", "project.ipsx"), true);
         Assert.False(new StringExpression("Function.Code(1)").Parse());
     }
+
+    // Issue 47: an unloaded project leaves no script function callable.
+    [Fact]
+    public void UnloadedProjectLeavesNoScriptFunction()
+    {
+        Directory.CreateDirectory(_dir);
+        var project = new Project();
+        project.SaveAs(Path.Combine(_dir, "project.ipsx"));
+        File.WriteAllText(Path.Combine(_dir, "Codes.cs"), "public static class Codes { public static string Code(int n) { return \"C\" + n; } }");
+        project.ScriptTypes.AddScript(Path.Combine(_dir, "Codes.cs"));
+        project.SaveAs(Path.Combine(_dir, "project.ipsx"));
+        new Project(Path.Combine(_dir, "project.ipsx"), true);
+        Assert.True(new StringExpression("Function.Code(1)").Parse());
+
+        Project.UnloadCurrent();
+
+        Assert.False(new StringExpression("Function.Code(1)").Parse());
+    }
 }

@@ -9,6 +9,7 @@ using IPSxCore;
 using IPSxCore.Expression;
 using IPSxProjectServer;
 using IPSxServiceApi;
+using StringExpression = IPSxCore.Expression.StringExpression;
 using Xunit;
 
 // The script panel's test of a function (FunctionTypeDialog) and the Project Manager's connection to a project server
@@ -42,6 +43,41 @@ public class ScriptAndServerTests : IDisposable
         var call = new IntegerExpression { Expression = "Function.Boxes(12)" };   // as the dialog builds it
         Assert.True(call.Parse());
         Assert.Equal(3, Convert.ToInt32(call.Evaluate(new VariableCollection(), false)));
+    }
+
+    // Issue 47: a Visual Basic script compiles as a VB project does, with Microsoft.VisualBasic imported and referenced.
+    [Fact]
+    public void VisualBasicScriptCallsTheVisualBasicRuntime()
+    {
+        string file = Path.Combine(_dir, "Codes.vb");
+        File.WriteAllText(file, "Public Class Codes\n  Public Shared Function Shout(s As String) As String\n    Return UCase(s)\n  End Function\nEnd Class\n");
+        var project = new Project();
+        ScriptType script = project.ScriptTypes.AddScript(file);
+
+        ((ScriptTypeCollection)project.ScriptTypes).CompileScripts();
+
+        Assert.Empty((IEnumerable<string>)script.Errors);
+        Assert.Equal("MAIL", new StringExpression("Function.Shout(\"mail\")").Evaluate(new VariableCollection(), false));
+    }
+
+    // Issue 47 (licence check): an export refused registration at its send is refused again at the next Run of its context.
+    [Fact]
+    public void ExportRefusedRegistrationIsRefusedAgainAtTheNextRun()
+    {
+        typeof(IPSxPlugin.ConnectorDrareNoFactory).ToString();
+        Project.Current = new Project();
+        var settings = (IPSxPlugin.ConnectorDrareNoSettings)PluginManager.GetFactory("ConnectorDrareNo").CreateSettings();
+        settings.Target = "DrareNo.FTP.dll";                                  // a connector that loads
+        settings.BaseDirectory = AppDomain.CurrentDomain.BaseDirectory;
+        settings.External = true; settings.ImageMode = false; settings.EliminateCounterForSingleDocument = false;
+        Plugin plugin = PluginManager.GetFactory("ConnectorDrareNo").CreateInstance(null);
+        IPluginContext context = plugin.Begin(settings);
+        context.Stream = new StreamContext { LastImage = true, DocumentCount = 1 };
+        context.Stream.Global.Variables["OutImagePath"] = Path.Combine(_dir, "page1.jpg");   // the image to send
+        context.Stream.Global.Summary.DestinationsCount = 1;
+
+        Assert.Throws<UserException>(() => plugin.Run(context));
+        Assert.Throws<UserException>(() => plugin.Run(context));
     }
 
     // Job 8 of 043 (connect to a project server): the server's users come over into <repository>/LocalProjects/Server.
