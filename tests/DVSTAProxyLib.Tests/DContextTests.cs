@@ -3,6 +3,9 @@ using System.IO;
 using Microsoft.Win32;
 using Xunit;
 
+// setting MONO_REGISTRY_PATH while another test's thread reads the environment can crash the test host
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 // 019's DContext wrappers: the script's document splitting connects a context engine, which the runtime stand-in
 // grants no licence.
 public class DContextTests
