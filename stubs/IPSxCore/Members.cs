@@ -356,12 +356,10 @@ namespace IPSxCore
     public partial class StreamContext
     {
         public StreamGlobal Global { get; set; } = new StreamGlobal();
-        public dynamic DocumentCount { get; set; }
     }
     public partial class StreamGlobal
     {
         public Page Page { get; set; }
-        public dynamic PendingDocument { get; set; }
     }
     public partial class Summary
     {
@@ -426,7 +424,6 @@ namespace IPSxCore
     }
     public partial class UserException : Exception
     {
-        public UserException(params object[] args) { }
     }
     public partial class UserSettings
     {

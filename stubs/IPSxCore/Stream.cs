@@ -12,6 +12,8 @@ namespace IPSxCore
         /// <summary>The current image is the stream's last.</summary>
         public bool LastImage { get; set; }
         public bool IsLastImage() { return LastImage; }
+        /// <summary>The documents of the batch being exported (the current batch, else the current document's): its document nodes not deleted.</summary>
+        public int DocumentCount { get { var batch = Global.Batch?.Node ?? Global.Document?.Node?.GetAncestor(ItemType.Batch); return batch == null ? 0 : batch.Children.FindAll(n => Equals((object)n.Type, ItemType.Document) && !n.IsDeleted).Count; } }
     }
 
     public partial class StreamGlobal
@@ -19,6 +21,8 @@ namespace IPSxCore
         public Dictionary<string, object> Variables { get; } = new Dictionary<string, object>();
         public Folder Batch { get; set; }
         public Folder Document { get; set; }
+        /// <summary>The document whose images the stream hands on: the current one (this stream hands a document's images while it is current).</summary>
+        public Folder PendingDocument { get { return Document; } }
         public Summary Summary { get; } = new Summary();
         /// <summary>Clears the export flags of the current batch and document, so they are exported again on a later run.</summary>
         public void ResetExport()
@@ -52,5 +56,8 @@ namespace IPSxCore
         /// <summary>A message for the user with the caption of its box.</summary>
         public UserException(string message, string caption) : base(message) { Caption = caption; }
         public string Caption { get; private set; }
+        /// <summary>A message for the user with the caption of its box and a further text (where to look for the cause).</summary>
+        public UserException(string message, string caption, string more) : this(message, caption) { More = more; }
+        public string More { get; private set; }
     }
 }

@@ -60,7 +60,9 @@ public class ScriptAndServerTests : IDisposable
         Assert.Equal("MAIL", new StringExpression("Function.Shout(\"mail\")").Evaluate(new VariableCollection(), false));
     }
 
-    // Issue 47 (licence check): an export refused registration at its send is refused again at the next Run of its context.
+    // Issue 47 (licence check): an export refused registration at its send is refused again at the next Run of its context; the
+    // stream names no batch or document (as 065's import hands images on), so the run reaches the connector's naming settings
+    // first, at their defaults, and the refusal reaches the caller with its message.
     [Fact]
     public void ExportRefusedRegistrationIsRefusedAgainAtTheNextRun()
     {
@@ -69,14 +71,14 @@ public class ScriptAndServerTests : IDisposable
         var settings = (IPSxPlugin.ConnectorDrareNoSettings)PluginManager.GetFactory("ConnectorDrareNo").CreateSettings();
         settings.Target = "DrareNo.FTP.dll";                                  // a connector that loads
         settings.BaseDirectory = AppDomain.CurrentDomain.BaseDirectory;
-        settings.External = true; settings.ImageMode = false; settings.EliminateCounterForSingleDocument = false;
+        settings.External = true;
         Plugin plugin = PluginManager.GetFactory("ConnectorDrareNo").CreateInstance(null);
         IPluginContext context = plugin.Begin(settings);
-        context.Stream = new StreamContext { LastImage = true, DocumentCount = 1 };
+        context.Stream = new StreamContext { LastImage = true };
         context.Stream.Global.Variables["OutImagePath"] = Path.Combine(_dir, "page1.jpg");   // the image to send
         context.Stream.Global.Summary.DestinationsCount = 1;
 
-        Assert.Throws<UserException>(() => plugin.Run(context));
+        Assert.Contains("Not registered", Assert.Throws<UserException>(() => plugin.Run(context)).Message);
         Assert.Throws<UserException>(() => plugin.Run(context));
     }
 
