@@ -664,7 +664,7 @@ namespace BRAROZO.X4D.CAT.Internal
     /// </summary>
     public static BarcodeMatch[] SearchBarcodes(Pages pPages, Data oCfg, DbBase oDb)
     {
-      Func<string, string> V = s => oCfg.Node == null || (string)oCfg.Node.Element(s) == "" ? null : (string)oCfg.Node.Element(s);   // an empty setting is none
+      Func<string, string> V = s => { string v = oCfg.Node == null ? null : (string)oCfg.Node.Element(s); return v == "" ? null : v; };   // an empty setting is none
       string sType = V("TypeRexp"), sVal = V("ValRexp");
       var l = new List<BarcodeMatch>();
       // the region is checked as for a text: on a one-character text standing where the barcode stands
