@@ -45,7 +45,9 @@ namespace IPSxCore
         public bool IsEditable { get; set; } = true;
         private bool _isValid = true, _isSelected, _isOverruled;
         /// <summary>Whether the value passed its validation (or the validation was overruled).</summary>
-        public bool IsValid { get { return _isValid; } private set { if (_isValid != value) { _isValid = value; Changed("IsValid"); } } }
+        public bool IsValid { get { return _isValid; } internal set { if (_isValid != value) { _isValid = value; Changed("IsValid"); } } }
+        /// <summary>The user accepted the value though it failed its validation.</summary>
+        internal bool IsOverruled { get { return _isOverruled; } }
         public bool IsSelected { get { return _isSelected; } set { if (_isSelected != value) { _isSelected = value; Changed("IsSelected"); } } }
         public bool IsDeleted { get; set; }
         /// <summary>The message an event handler left for the user; null when it left none.</summary>

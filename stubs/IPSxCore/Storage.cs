@@ -60,13 +60,16 @@ namespace IPSxCore
             return x;
         }
 
-        /// <summary>A field as a Field element: name, type and value; a table's columns (Columns) and its value, a list of rows
-        /// each a list of cells (fields of its columns), as Row elements of cells.</summary>
+        /// <summary>A field as a Field element: name, type and value (text kept in a field of another type marked text), its
+        /// validation's state (overruled, or not valid); a table's columns (Columns) and its value, a list of rows each a list of
+        /// cells (fields of its columns), as Row elements of cells.</summary>
         private static XElement FieldRecord(Field field)
         {
             BaseType type = field.Descriptor.Type == null ? BaseType.TypeString : field.Descriptor.Type.BaseType;
             var rows = field.Value as List<List<Field>>;
             return new XElement("Field", new XAttribute("name", field.Name), new XAttribute("type", type), new XAttribute("null", field.Value == null),
+                field.Value is string && type != BaseType.TypeString ? new XAttribute("text", true) : null,
+                field.IsOverruled ? new XAttribute("overruled", true) : field.IsValid ? null : new XAttribute("valid", false),
                 field.Descriptor.Count == 0 ? null : new XElement("Columns", field.Descriptor.Children.Select(c => FieldRecord(new Field(c, null)))),
                 rows != null ? (object)rows.Select(r => new XElement("Row", r.Select(FieldRecord))) :
                 field.Value is DateTime ? ((DateTime)field.Value).ToString("o") : Convert.ToString(field.Value, CultureInfo.InvariantCulture));
@@ -127,16 +130,23 @@ namespace IPSxCore
             return node;
         }
 
-        /// <summary>A field from its Field element (see FieldRecord), with the descriptor given (its type's), else its own; a table's cells get the table's columns as descriptors.</summary>
+        /// <summary>A field from its Field element (see FieldRecord), with the descriptor given (its type's), else its own, and its
+        /// validation's state; a table's cells get the table's columns as descriptors.</summary>
         private static Field ReadField(XElement f, FieldDescriptor column)
         {
             var type = (BaseType)Enum.Parse(typeof(BaseType), (string)f.Attribute("type"));
             var descriptor = column ?? new FieldDescriptor((string)f.Attribute("name"), new FieldType(type), null);
             if (column == null) foreach (XElement c in f.Elements("Columns").Elements("Field")) descriptor.Add(ReadField(c, null).Descriptor);
-            if ((bool)f.Attribute("null") || type != BaseType.Void) return new Field(descriptor, (bool)f.Attribute("null") ? null : Value(type, f.Value));
-            var table = new Field(descriptor, f.Elements("Row").Select(r => r.Elements("Field").Select(c => ReadField(c, descriptor.Children.Find((string)c.Attribute("name")))).ToList()).ToList());
-            ((List<List<Field>>)table.Value).ForEach(r => r.ForEach(c => c.ParentField = table));
-            return table;
+            Field field;
+            if ((bool)f.Attribute("null") || type != BaseType.Void) field = new Field(descriptor, (bool)f.Attribute("null") ? null : f.Attribute("text") != null ? f.Value : Value(type, f.Value));
+            else
+            {
+                field = new Field(descriptor, f.Elements("Row").Select(r => r.Elements("Field").Select(c => ReadField(c, descriptor.Children.Find((string)c.Attribute("name")))).ToList()).ToList());
+                ((List<List<Field>>)field.Value).ForEach(r => r.ForEach(c => c.ParentField = field));
+            }
+            if (f.Attribute("overruled") != null) field.OverruleValidation();
+            else if (f.Attribute("valid") != null) field.IsValid = false;
+            return field;
         }
 
         /// <summary>The value as its type reads it; a text that does not read so (kept by the field-entry panel) stays text.</summary>
