@@ -604,10 +604,11 @@ namespace IPSxCore
         public static event EventHandler<NodeEventArgs> NodeEventRaised;
         public static void RaiseNodeEvent(object sender, NodeEventArgs e) { NodeEventRaised?.Invoke(sender, e); }
         public Node RealParent { get { return Parent as Node; } }
-        /// <summary>Gives the node a new name and tells the views.</summary>
+        /// <summary>Gives the node a new name (fixed where not generated, i.e. the user's) and tells the views.</summary>
         public void Rename(string name, bool isGenerated, bool notify)
         {
             Name = name;
+            _hasFixedName = !isGenerated;
             if (notify) PropertyChanged?.Invoke(this, new System.ComponentModel.PropertyChangedEventArgs("Name"));
         }
         /// <summary>The node whose name is being edited in the tree.</summary>

@@ -211,6 +211,8 @@ namespace IPSxCore
     {
         public static dynamic Serialization { get; set; }
         public Node Node { get; set; }
+        /// <summary>The item's name is its node's (its own only while it has no node).</summary>
+        public override string Name { get { return Node != null ? Node.Name : base.Name; } set { if (Node != null) Node.Name = value; else base.Name = value; } }
     }
     public partial class ItemType
     {
@@ -257,7 +259,9 @@ namespace IPSxCore
         public List<Node> Children { get; set; } = new List<Node>();
         public bool IsDeleted { get; set; }
         public dynamic Side { get; set; }
-        public virtual dynamic HasFixedName(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>Whether the node's name was given by the user (Rename, not generated), so that an export keeps it whole.</summary>
+        public bool HasFixedName() { return _hasFixedName; }
+        private bool _hasFixedName;
     }
     public partial class ObservableCollectionEx<T> : System.Collections.ObjectModel.ObservableCollection<T>
     {
@@ -316,8 +320,13 @@ namespace IPSxCore
     }
     public partial class Progress
     {
-        public static dynamic SetPageIndex(params object[] args) { throw new NotImplementedException(); }
-        public static dynamic Notify(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>The file being made or sent (its name) and its page, as the progress display shows them.</summary>
+        public static string PageName { get; private set; }
+        public static int PageIndex { get; private set; }
+        public static void SetPageIndex(string name, int index) { PageName = name; PageIndex = index; }
+        /// <summary>The phase the work reported last (Created: a file of the output is made).</summary>
+        public static ProgressPhase? Phase { get; private set; }
+        public static void Notify(ProgressPhase phase) { Phase = phase; }
     }
     public partial class ProjectClient
     {
@@ -363,8 +372,10 @@ namespace IPSxCore
     }
     public partial class Summary
     {
-        public dynamic CreatedFiles { get; set; }
-        public virtual dynamic AddCreatedUrl(params object[] args) { throw new NotImplementedException(); }
+        /// <summary>How many files the run's destinations have created, and the addresses of those created (each once).</summary>
+        public int CreatedFiles { get; set; }
+        public List<string> CreatedUrls { get; } = new List<string>();
+        public void AddCreatedUrl(string url) { if (!CreatedUrls.Contains(url)) CreatedUrls.Add(url); }
     }
     public static partial class SystemVariables
     {
