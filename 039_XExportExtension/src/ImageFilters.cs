@@ -76,6 +76,17 @@ namespace XExportExtension
             return dpi > 0 ? dpi : 96;
         }
 
+        /// <summary>The image with each page that has no resolution (Mono reads 0 dpi, GDI+ on Windows 96) set to 96 dpi; its first page active.</summary>
+        internal static Bitmap Dpi(Bitmap bm)
+        {
+            for (int f = bm.GetFrameCount(FrameDimension.Page); f-- > 0; )
+            {
+                bm.SelectActiveFrame(FrameDimension.Page, f);
+                bm.SetResolution(Dpi(bm.HorizontalResolution), Dpi(bm.VerticalResolution));
+            }
+            return bm;
+        }
+
         /// <summary>An 8-bit gray copy, each pixel weighted from its red, green and blue.</summary>
         internal static Bitmap Gray(Bitmap src, Func<int, int, int, int> weigh)
         {

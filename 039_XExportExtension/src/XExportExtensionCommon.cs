@@ -437,7 +437,7 @@ namespace XExportExtension
             bm = null;
             try
             {
-                bm = new Bitmap(ms);
+                bm = Image.Dpi(new Bitmap(ms));
                 Bitmap bilevel = bm.RawFormat.Equals(ImageFormat.Tiff) && bm.GetFrameCount(FrameDimension.Page) == 1 ? Image.Bilevel(buf, 0, bm) : null;
                 if (bilevel != null) { bm.Dispose(); bm = bilevel; }
                 return true;
@@ -457,7 +457,7 @@ namespace XExportExtension
                     m_tmpfiles.Add(TmpPath);
                     tc.ConvertToLZW(TmpPath2, TmpPath);
 
-                    bm = new Bitmap(TmpPath);
+                    bm = Image.Dpi(new Bitmap(TmpPath));
                     return true;
                 }
                 catch

@@ -49,7 +49,7 @@ internal static class Batch
     public static string TiffFile(string file, params (int width, float dpi, int bits)[] pages) =>
         TiffFile(file, pages.Select(p => (p.width, 200, p.dpi, p.dpi, p.bits)).ToArray());
 
-    /// <summary>A TIFF file of pages of the given sizes, each at its horizontal and vertical resolution.</summary>
+    /// <summary>A TIFF file of pages of the given sizes, each at its horizontal and vertical resolution (none written for 0).</summary>
     public static string TiffFile(string file, params (int width, int height, float xdpi, float ydpi, int bits)[] pages)
     {
         Directory.CreateDirectory(Path.GetDirectoryName(file));
@@ -60,7 +60,7 @@ internal static class Batch
                 t.SetField(TiffTag.BITSPERSAMPLE, p.bits); t.SetField(TiffTag.SAMPLESPERPIXEL, p.bits == 1 ? 1 : 3);
                 t.SetField(TiffTag.PHOTOMETRIC, p.bits == 1 ? Photometric.MINISWHITE : Photometric.RGB);
                 t.SetField(TiffTag.COMPRESSION, p.bits == 1 ? Compression.CCITTFAX4 : Compression.LZW);
-                t.SetField(TiffTag.XRESOLUTION, p.xdpi); t.SetField(TiffTag.YRESOLUTION, p.ydpi); t.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH);
+                if (p.xdpi > 0) { t.SetField(TiffTag.XRESOLUTION, p.xdpi); t.SetField(TiffTag.YRESOLUTION, p.ydpi); t.SetField(TiffTag.RESOLUTIONUNIT, ResUnit.INCH); }
                 t.SetField(TiffTag.ROWSPERSTRIP, p.height); t.SetField(TiffTag.PLANARCONFIG, PlanarConfig.CONTIG); t.SetField(TiffTag.SUBFILETYPE, FileType.PAGE);
                 byte[] buf = new byte[(p.bits == 1 ? (p.width + 7) / 8 : p.width * 3) * p.height];
                 t.WriteEncodedStrip(0, buf, buf.Length);
