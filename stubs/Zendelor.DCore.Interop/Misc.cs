@@ -178,18 +178,23 @@ namespace Zendelor.DCore.Interop
         }
         /// <summary>The runtime's date string (yyyy-MM-dd) of a date value.</summary>
         public string DateFromVariant(object Value) { return Convert.ToDateTime(Value, CultureInfo.InvariantCulture).ToString("yyyy-MM-dd", CultureInfo.InvariantCulture); }
-        public object VariantFromDate(object Value) { return Convert.ToDateTime(Value, CultureInfo.InvariantCulture); }
+        public object VariantFromDate(object Value) { DateTime d; if (!ReadDate(Value, out d)) throw new FormatException("String was not recognized as a valid DateTime."); return d; }
         public int DayFromDate(object Value) { return Convert.ToDateTime(Value).Day; }
         public int MonthFromDate(object Value) { return Convert.ToDateTime(Value).Month; }
         public int YearFromDate(object Value) { return Convert.ToDateTime(Value).Year; }
         public int DayInYear(object Value) { return Convert.ToDateTime(Value).DayOfYear; }
         public int WeekDay(object Value) { return (int)Convert.ToDateTime(Value).DayOfWeek; }
         public int WeekInYear(object Value) { return CultureInfo.InvariantCulture.Calendar.GetWeekOfYear(Convert.ToDateTime(Value), CalendarWeekRule.FirstFourDayWeek, DayOfWeek.Monday); }
+        /// <summary>The date forms the fields hold, whatever the process culture: year-month-day and day.month.year, with one or two digits for day and month.</summary>
+        static bool ReadDate(object Value, out DateTime d)
+        {
+            if (Value is DateTime) { d = (DateTime)Value; return true; }
+            return DateTime.TryParseExact(Convert.ToString(Value, CultureInfo.InvariantCulture), new[] { "yyyy-M-d", "d.M.yyyy" }, CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces, out d);
+        }
         public bool SplitDate(object Value, ref object Year, ref object Month, ref object Day)
         {
-            // the date forms the fields hold, whatever the process culture; a value that is no date gives no parts (false), which the callers take as an empty date
-            DateTime d = Value is DateTime ? (DateTime)Value : default(DateTime);
-            if (!(Value is DateTime) && !DateTime.TryParseExact(Convert.ToString(Value, CultureInfo.InvariantCulture), new[] { "yyyy-MM-dd", "dd.MM.yyyy" }, CultureInfo.InvariantCulture, DateTimeStyles.AllowWhiteSpaces, out d)) return false;
+            // a value that is no date gives no parts (false), which the callers take as an empty date
+            DateTime d; if (!ReadDate(Value, out d)) return false;
             // the parts as the runtime's date strings give them: four-digit year, two-digit month and day
             Year = d.ToString("yyyy", CultureInfo.InvariantCulture); Month = d.ToString("MM", CultureInfo.InvariantCulture); Day = d.ToString("dd", CultureInfo.InvariantCulture); return true;
         }

@@ -1049,9 +1049,10 @@ Namespace Global.BRAROZO.ALRITO.SPAP
       Try
         TransferValue = False
 
-        Dim sValueFound As String
+        ' Its own error text: the class's collected errors are added to by LogError alone.
+        Dim sValueFound, sError As String
 
-        sValueFound = ""
+        sValueFound = "" : sError = ""
 
         ' Applies the row pattern again to the matched text alone and takes the group named by
         ' Source.
@@ -1679,6 +1680,7 @@ Found_SERIENGRUPPEN:
     Private Function ExpandRegions() As Boolean
       Try
         Dim TypeOfSearch As EDBSearchMode
+        Dim sError As String = ""
 
         'I didnt mix the process because when changing anything like the order in one part the other must
         'very carfully be taken to fit after. the logic comes first here.
