@@ -131,7 +131,8 @@ namespace cat
 			// a search string holds * and ? as wildcards where it need not be equal (DCat's Fuzzy mode with the asterisk option)
 			if (StringMode == ModeRegexp || StringMode == ModeGlob || (StringMode == ModeString && Quality != 0 && Pattern.IndexOfAny(new[] { '*', '?' }) >= 0))
 			{
-				string re = StringMode != ModeRegexp ? Regex.Escape(Norm(Pattern)).Replace(@"\*", ".*").Replace(@"\?", ".") : Pattern;
+				string re = StringMode != ModeRegexp ? Regex.Escape(Norm(Pattern)).Replace(@"\*", ".*").Replace(@"\?", ".")
+					: Regex.Replace(Pattern, @"\\.|[^\x00-\x7F]", m => m.Length > 1 ? m.Value : Norm(m.Value));   // a regular expression's letters as the key's are read, its escapes as written (the case is left to the option below)
 				var opt = (CharMode & (IgnoreCase | StdClasses)) != 0 ? RegexOptions.IgnoreCase : RegexOptions.None;
 				// a completion (Inside, Outside) leaves that end open
 				return Regex.IsMatch(Norm(key), (BoundStart >= Inside ? "" : "^") + "(?:" + re + ")" + (BoundStop >= Inside ? "" : "$"), opt | RegexOptions.CultureInvariant) ? 0 : -1;

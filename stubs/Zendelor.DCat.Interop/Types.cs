@@ -170,7 +170,7 @@ namespace Zendelor.DCat.Interop
         }
         public int CheckEntry(string table, string column, string value) { return ((object[])MatchEntry(table, column, value)).Length > 0 ? 1 : 0; }
         public int CheckEntries(string table, object columns, object values) { return ((object[])MatchEntries(table, columns, values)).Length > 0 ? 1 : 0; }
-        /// <summary>Rows whose columns contain the values (case-insensitive), or equal them where the column's flag has bit 0x1 (equal), or fit them as wildcard patterns where it has bit 0x8 (globbing) or the value holds a wildcard (* or ?) and bit 0x1 is off, from the value's start only (its end open) where it has bit 0x4 (from start), at most maxnumber (0: all); the other search modes are not told apart.</summary>
+        /// <summary>Rows whose columns contain the values (case-insensitive), or equal them where the column's flag has bit 0x1 (equal), or fit them as wildcard patterns where it has bit 0x8 (globbing) or the value holds a wildcard (* or ?) and bit 0x1 is off, from the cell's start only (its end open), with or without wildcards, where it has bit 0x4 (completion), at most maxnumber (0: all); the other search modes are not told apart.</summary>
         public object FullMatch(string table, object columns, object values, object flags, int maxnumber)
         {
             string[] c = Strings(columns), v = Strings(values);
@@ -183,6 +183,8 @@ namespace Zendelor.DCat.Interop
                 ? System.Text.RegularExpressions.Regex.IsMatch(Cell(t[i], col), "^" + System.Text.RegularExpressions.Regex.Escape(v[Math.Min(k, v.Length - 1)]).Replace("\\*", ".*").Replace("\\?", ".") + (flag(k, 4) ? "" : "$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 : equal(k)
                 ? string.Equals(Cell(t[i], col), v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase)
+                : flag(k, 4)
+                ? Cell(t[i], col).StartsWith(v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase)
                 : Cell(t[i], col).IndexOf(v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase) >= 0).All(x => x));
             if (maxnumber > 0) hits = hits.Take(maxnumber);
             return hits.Cast<object>().ToArray();
