@@ -6,7 +6,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.Interface.Services
 {
     /// <summary>
     /// Fixed pool of lowest-priority STA background threads that run queued callbacks in FIFO
-    /// order. The semaphore count equals the number of queued items.
+    /// order. The semaphore count is at least the number of queued items: a cancel leaves the
+    /// counts of the items it removed, and a worker woken to an empty queue waits again.
     /// </summary>
     public sealed class BackgroundWorker : IDisposable
     {
@@ -83,10 +84,9 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.Interface.Services
 
                 while (_queue.Count > 0)
                 {
-                    // Each item taken out consumes one semaphore count and each item put back
-                    // releases one, so count and queue length stay equal. Kept items keep their
-                    // order.
-                    _workWaiting.WaitOne();
+                    // Only the queue is rebuilt here, under its lock; the semaphore is left alone,
+                    // as a worker past its WaitOne may hold the count of any item. Kept items keep
+                    // their order.
                     WaitQueueItem item = _queue.Dequeue();
                     if (callback(refState, item.State))
                         state = item.State;
@@ -97,7 +97,6 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.Interface.Services
                 while (saveQueue.Count > 0)
                 {
                     _queue.Enqueue(saveQueue.Dequeue());
-                    _workWaiting.Release();
                 }
             }
             return state;
@@ -112,9 +111,14 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.Interface.Services
                     _workWaiting.WaitOne();
 
                     WaitQueueItem item;
-                    // A passed WaitOne stands for one queued item, so the queue is not empty here.
+                    // A passed WaitOne may stand for an item a cancel removed: on an empty queue
+                    // wait again.
                     lock (_queue)
+                    {
+                        if (_queue.Count == 0)
+                            continue;
                         item = _queue.Dequeue();
+                    }
 
                     ExecutionContext.Run(
                         item.Context,
