@@ -17,8 +17,8 @@ namespace IPSxCore
         private const string IndexHeader = "IPSx batch index 1";
 
         /// <summary>Saves the tree below node: images held only in memory are written into their batch's folder first (JPEG,
-        /// bitonal ones TIFF), then each node's record (name, type, item, the fields it shows - a Folder's own with its kind -,
-        /// file) into &lt;path&gt;.dat and its place in the tree (depth;type;offset;length of its record) into &lt;path&gt;.idx.</summary>
+        /// bitonal ones TIFF), then each node's record (name, fixed when the user gave it, type, item, the fields it shows - a
+        /// Folder's own with its kind -, file) into &lt;path&gt;.dat and its place in the tree (depth;type;offset;length of its record) into &lt;path&gt;.idx.</summary>
         public static void Save(Node node, string path)
         {
             string idx = Path.ChangeExtension(path, ".idx"), dat = Path.ChangeExtension(path, ".dat");
@@ -48,7 +48,7 @@ namespace IPSxCore
         private static XElement Record(Node node)
         {
             Item item = node.Item as Item;
-            var x = new XElement("Node", new XAttribute("name", node.Name ?? string.Empty), new XAttribute("deleted", node.IsDeleted));
+            var x = new XElement("Node", new XAttribute("name", node.Name ?? string.Empty), new XAttribute("deleted", node.IsDeleted), node.HasFixedName() ? new XAttribute("fixed", true) : null);
             if (node.Side is ImageSide) x.Add(new XAttribute("side", (ImageSide)node.Side));
             if (item != null) x.Add(new XAttribute("item", item.GetType().Name), new XAttribute("guid", item.Guid));
             var folder = item as ItemWithFields;
@@ -114,6 +114,7 @@ namespace IPSxCore
                 default: item = new Item(); break;
             }
             var node = new Node(type, (string)x.Attribute("name"), item) { IsDeleted = (bool)x.Attribute("deleted") };
+            if (x.Attribute("fixed") != null) node.Rename(node.Name, false, false);   // a name the user gave
             if (x.Attribute("side") != null) node.Side = (ImageSide)Enum.Parse(typeof(ImageSide), (string)x.Attribute("side"));
             if (item != null) item.Guid = Guid.Parse((string)x.Attribute("guid"));
             var folder = item as ItemWithFields;
