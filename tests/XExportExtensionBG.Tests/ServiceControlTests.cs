@@ -134,4 +134,29 @@ public class ServiceControlTests : IDisposable
             if (!server.HasExited) server.Kill();
         }
     }
+
+    [Fact]
+    public void Pdf_writer_out_of_process_sizes_a_page_without_resolution_at_96_dpi()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XPdfWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.AddTiffPage(file, (byte[])Batch.Document(960).Children[0].UserProperty["FScanImage"]);
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { "720x150 720x150@0,0" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
+    public void ImgWriter_out_of_process_resamples_a_page_without_resolution_from_96_dpi()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Interaction.CreateObject("Zendelor.XExportExtension.XImgWriter");
+        w.InitializeOutOfProcess(Batch.Connect(Path.Combine(dir, "store")));
+        w.ResultDPI = 192;
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 0f, 8), (400, 0f, 1), (500, 0f, 8)));
+        w.Close();
+        ((IDisposable)w).Dispose();
+        Assert.Equal(new[] { 600, 800, 1000 }, Batch.Widths(file));
+    }
 }

@@ -171,4 +171,25 @@ public class WriterTests : IDisposable
         Assert.Equal(message, e.Message);
         Assert.False(File.Exists(file));
     }
+
+    [Fact]
+    public void Pdf_writer_sizes_a_page_without_resolution_at_96_dpi()
+    {
+        string file = Path.Combine(dir, "out.pdf");
+        dynamic w = Writer("Zendelor.XExportExtension.XPdfWriter");
+        w.AddTiffPage(file, (byte[])Batch.Document(960).Children[0].UserProperty["FScanImage"]);
+        w.Close();
+        Assert.Equal(new[] { "720x150 720x150@0,0" }, Batch.PdfPages(file));
+    }
+
+    [Fact]
+    public void ImgWriter_resamples_a_page_without_resolution_from_96_dpi()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        w.ResultDPI = 192;
+        w.AddImage(file, Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 0f, 8), (400, 0f, 1), (500, 0f, 8)));
+        w.Close();
+        Assert.Equal(new[] { 600, 800, 1000 }, Batch.Widths(file));
+    }
 }
