@@ -177,15 +177,16 @@ namespace Zendelor.DCat.Interop
             object[] f = flags is System.Collections.IEnumerable && !(flags is string) ? ((System.Collections.IEnumerable)flags).Cast<object>().ToArray() : new[] { flags };
             Func<int, int, bool> flag = (k, bit) => f.Length > 0 && f[Math.Min(k, f.Length - 1)] != null && (Convert.ToInt32(f[Math.Min(k, f.Length - 1)]) & bit) != 0;   // the column's flag has that bit
             Func<int, bool> equal = k => flag(k, 1);
+            Func<int, string> value = k => v[Math.Min(k, v.Length - 1)];   // the column's value (the last for the columns beyond)
             var t = Rows(table);
-            Func<int, bool> glob = k => flag(k, 8) || (!equal(k) && v[Math.Min(k, v.Length - 1)].IndexOfAny(new[] { '*', '?' }) >= 0);   // * and ? wildcards
+            Func<int, bool> glob = k => flag(k, 8) || (!equal(k) && value(k).IndexOfAny(new[] { '*', '?' }) >= 0);   // * and ? wildcards
             var hits = Enumerable.Range(0, t.Count).Where(i => c.Select((col, k) => glob(k)
-                ? System.Text.RegularExpressions.Regex.IsMatch(Cell(t[i], col), "^" + System.Text.RegularExpressions.Regex.Escape(v[Math.Min(k, v.Length - 1)]).Replace("\\*", ".*").Replace("\\?", ".") + (flag(k, 4) ? "" : "$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
+                ? System.Text.RegularExpressions.Regex.IsMatch(Cell(t[i], col), "^" + System.Text.RegularExpressions.Regex.Escape(value(k)).Replace("\\*", ".*").Replace("\\?", ".") + (flag(k, 4) ? "" : "$"), System.Text.RegularExpressions.RegexOptions.IgnoreCase)
                 : equal(k)
-                ? string.Equals(Cell(t[i], col), v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase)
+                ? string.Equals(Cell(t[i], col), value(k), StringComparison.OrdinalIgnoreCase)
                 : flag(k, 4)
-                ? Cell(t[i], col).StartsWith(v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase)
-                : Cell(t[i], col).IndexOf(v[Math.Min(k, v.Length - 1)], StringComparison.OrdinalIgnoreCase) >= 0).All(x => x));
+                ? Cell(t[i], col).StartsWith(value(k), StringComparison.OrdinalIgnoreCase)
+                : Cell(t[i], col).IndexOf(value(k), StringComparison.OrdinalIgnoreCase) >= 0).All(x => x));
             if (maxnumber > 0) hits = hits.Take(maxnumber);
             return hits.Cast<object>().ToArray();
         }
