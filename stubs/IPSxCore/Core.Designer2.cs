@@ -298,7 +298,7 @@ namespace IPSxCore
     public partial class Image
     {
         /// <summary>An image of its own node (a preview): the node tells its side; its type is that of the pixels the image takes (Adopt).</summary>
-        public Image(ImageType type, object side) { new Node(ItemType.Child, type.ToString(), this) { Side = side }; }
+        public Image(ImageType type, ImageSide side) { new Node(ItemType.Child, type.ToString(), this) { Side = side }; }
         /// <summary>The operations (their settings' ids) applied to the image.</summary>
         public System.Collections.Generic.List<Guid> Operations { get; } = new System.Collections.Generic.List<Guid>();
         public void AddOperation(Guid operation) { if (!Operations.Contains(operation)) Operations.Add(operation); }
@@ -377,7 +377,7 @@ namespace IPSxCore
         internal bool Takes(Node node)
         {
             var image = node.Item as Image;
-            return image != null && (Side == ImageSide.None || Equals(node.Side, Side) || (!(node.Side is ImageSide) && Side == ImageSide.Front))
+            return image != null && (Side == ImageSide.None || node.Side == Side || (node.Side == ImageSide.None && Side == ImageSide.Front))
                 && (Type == null || Image.GetFromBpp(image.BitsPerPixel) == Type);
         }
     }

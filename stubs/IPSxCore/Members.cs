@@ -258,7 +258,7 @@ namespace IPSxCore
         public static dynamic Pending { get; set; }
         public List<Node> Children { get; set; } = new List<Node>();
         public bool IsDeleted { get; set; }
-        public dynamic Side { get; set; }
+        public ImageSide Side { get; set; } = ImageSide.None;
         /// <summary>Whether the node's name was given by the user (Rename, not generated), so that an export keeps it whole.</summary>
         public bool HasFixedName() { return _hasFixedName; }
         private bool _hasFixedName;

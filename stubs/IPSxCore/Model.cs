@@ -44,8 +44,8 @@ namespace IPSxCore
             get
             {
                 if (Value == null) return string.Empty;
-                if (Value is DateTime) return ((DateTime)Value).ToString("d", CultureInfo.CurrentCulture);
-                return Convert.ToString(Value, CultureInfo.CurrentCulture);
+                if (Value is DateTime) return ((DateTime)Value).ToString("d", CultureInfo);
+                return Convert.ToString(Value, CultureInfo);
             }
         }
     }

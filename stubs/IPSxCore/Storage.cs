@@ -49,7 +49,7 @@ namespace IPSxCore
         {
             Item item = node.Item as Item;
             var x = new XElement("Node", new XAttribute("name", node.Name ?? string.Empty), new XAttribute("deleted", node.IsDeleted), node.HasFixedName() ? new XAttribute("fixed", true) : null);
-            if (node.Side is ImageSide) x.Add(new XAttribute("side", (ImageSide)node.Side));
+            if (node.Side != ImageSide.None) x.Add(new XAttribute("side", node.Side));
             if (item != null) x.Add(new XAttribute("item", item.GetType().Name), new XAttribute("guid", item.Guid));
             var folder = item as ItemWithFields;
             if (folder != null && folder.Fields is FieldCollection) x.Add(new XAttribute("kind", (string)folder.Kind ?? string.Empty));

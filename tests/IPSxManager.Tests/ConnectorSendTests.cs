@@ -101,4 +101,56 @@ public class ConnectorSendTests : IDisposable
         Assert.Equal(ProgressPhase.Created, Progress.Phase);
         Assert.True(File.Exists(Path.Combine(_dir, "Invoice_0007.jpg")));
     }
+
+    // Issue 57: a stream of three documents of no batch, their pages made as the README makes them (no side), starts each
+    // document and page and names each file; the last image sends them (the connector's load error ends the send after the
+    // first, under its document's name).
+    [Fact]
+    public void DocumentsWhosePagesHaveNoSideAreEachStartedAndSent()
+    {
+        IPluginContext context = Begin("Document.Name");
+        foreach (string name in new[] { "Invoice_0001", "Invoice_0002", "Invoice_0003" })
+        {
+            var document = new Node(ItemType.Document, name, new Folder());
+            ((Folder)document.Item).SetKind(new IndexingType("Invoice"));
+            var page = new Node(ItemType.Page, "Page 1", new Page()) { Parent = document };
+            page.Children.Add(new Node(ItemType.Child, "front", new Image()) { Parent = page });
+            context.Stream.Global.Document = (Folder)document.Item;
+            context.Stream.Global.Page = (Page)page.Item;
+            string image = Path.Combine(_dir, "Scan" + name.Substring(7) + ".jpg");
+            File.WriteAllBytes(image, new byte[] { 0xFF, 0xD8, 0xFF, 0xD9 });
+            context.Stream.Global.Variables["OutImagePath"] = image;
+            context.Stream.LastImage = name.EndsWith("3");
+            if (!context.Stream.LastImage) _plugin.Run(context);
+        }
+
+        Assert.StartsWith(LoadError, Assert.Throws<UserException>(() => _plugin.Run(context)).Message);
+        Assert.Equal("Invoice_0001.jpg", Progress.PageName);
+        Assert.True(File.Exists(Path.Combine(_dir, "Invoice_0001.jpg")));
+    }
+
+    // Issue 57: a de-DE project's date and decimal fields are sent as the user typed them, whatever the process's culture.
+    [Fact]
+    public void DeDeDateAndDecimalAreSentAsTyped()
+    {
+        IPluginContext context = Begin(null);
+        Culture project = Culture.Current;
+        System.Globalization.CultureInfo process = System.Threading.Thread.CurrentThread.CurrentCulture;
+        try
+        {
+            Culture.Current = new Culture("de-DE");
+            System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("en-US");
+            var type = new IndexingType("Invoice");
+            type.Fields.Add(new FieldDescriptor("Date", new FieldType(BaseType.TypeDate), null));
+            type.Fields.Add(new FieldDescriptor("Total", new FieldType(BaseType.TypeDecimal), null));
+            var document = new Node(ItemType.Document, "Invoice_0001", new Folder());
+            ((Folder)document.Item).SetKind(type);
+            var fields = (FieldCollection)((Folder)document.Item).Fields;
+            fields[0].SetUserValue(document, "28.10.2026");
+            fields[1].SetUserValue(document, "1234,50");
+            var send = context.GetType().GetMethod("GetFieldValue", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+            Assert.Equal(new[] { "28.10.2026", "1234,50" }, fields.Select(f => (string)send.Invoke(context, new object[] { f, context.Settings })));
+        }
+        finally { Culture.Current = project; System.Threading.Thread.CurrentThread.CurrentCulture = process; }
+    }
 }
