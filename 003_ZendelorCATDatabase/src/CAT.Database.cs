@@ -513,7 +513,7 @@ namespace Zendelor.CAT.Database {
 			return _ItemExists(oTable.Name);
 		}
 		public void CopyTo(DataTable[] oTables, int iIdx) {
-			throw new ReadOnlyException("DataTableCollection.CopyTo");
+			_oList.CopyTo(oTables, iIdx);
 		}
 		public void Add(DataTable oTable) {
 			throw new ReadOnlyException("DataTableCollection.Add");
@@ -603,7 +603,7 @@ namespace Zendelor.CAT.Database {
 			return _ItemExists(oColumn.Name);
 		}
 		public void CopyTo(DataColumn[] oColumns, int iIdx) {
-			throw new ReadOnlyException("DataColumnCollection.CopyTo");
+			_oList.CopyTo(oColumns, iIdx);
 		}
 		public void Add(DataColumn oColumn) {
 			throw new ReadOnlyException("DataColumnCollection.Add");
@@ -750,13 +750,15 @@ namespace Zendelor.CAT.Database {
 			get { return true; }
 		}
 		public bool Contains(DataRow oRow) {
+			if (_oItems == null) return oRow.Index >= 0 && oRow.Index < _iCount;
 			return _oItems.Contains(oRow.Index);
 		}
 		public int IndexOf(DataRow oDataRow) {
+			if (_oItems == null) return (oDataRow.Index >= 0 && oDataRow.Index < _iCount) ? (Int32)oDataRow.Index : -1;
 			return _oItems.IndexOf(oDataRow.Index);
 		}
 		public void CopyTo(DataRow[] oRows, int iIdx) {
-			throw new ReadOnlyException("DataRowList.CopyTo");
+			for (int i = 0; i < Count; i++) oRows[iIdx + i] = _GetItem(i);
 		}
 		public void Add(DataRow oRow) {
 			throw new ReadOnlyException("DataRowList.Add");
@@ -1144,7 +1146,7 @@ namespace Zendelor.CAT.Database {
 			throw new CatException("Could not find key " + oDataValue.Index + "\n");
 		}
 		public void CopyTo(DataValue[] oKeys, int iIdx) {
-			throw new ReadOnlyException("DataValueList.CopyTo");
+			for (int i = 0; i < Count; i++) oKeys[iIdx + i] = _GetItem(i);
 		}
 		public void Add(DataValue oKey) {
 			throw new ReadOnlyException("DataValueList.Add");

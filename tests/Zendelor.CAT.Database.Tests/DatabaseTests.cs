@@ -66,6 +66,22 @@ namespace Zendelor.CAT.Database.Tests
         }
 
         [Fact]
+        public void TablesColumnsRowsAndValuesConvertToArrays()
+        {
+            using (var ds = new DataSet(_db))
+            {
+                DataTable t = ds.Tables["Vendors"];
+                Assert.Equal(new[] { "Vendors" }, ds.Tables.ToArray().Select(x => x.Name).ToArray());
+                Assert.Equal(new[] { "ID", "NAME", "CITY" }, t.Columns.ToList().Select(c => c.Name).ToArray());
+                DataRow[] rows = t.Rows.ToArray();
+                Assert.Equal("Schmidt KG", rows[2]["NAME"].ToString());
+                Assert.True(t.Rows.Contains(rows[2]));
+                Assert.Equal(2, t.Rows.IndexOf(rows[2]));
+                Assert.Equal(new[] { "Meier AG" }, new StringValueQuery(t.Columns["NAME"], "me", ECompletionMode.Behind).ResultList().ToArray().Select(v => v.ToString()).ToArray());
+            }
+        }
+
+        [Fact]
         public void DataManagerBuildsAndMirrorsADumpFromCsv()
         {
             string csv = Path.Combine(_share, "Units.csv"), dump = Path.Combine(_share, "built"), mirror = Path.Combine(_share, "mirror");
