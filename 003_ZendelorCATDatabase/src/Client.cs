@@ -380,7 +380,7 @@ namespace Zendelor.CAT.Database
 				{
 					if (_oSocket == null)
 					{
-						_oSocket = new System.Net.Sockets.Socket
+						System.Net.Sockets.Socket oSocket = new System.Net.Sockets.Socket
 						(System.Net.Sockets.AddressFamily.InterNetwork,
 						 System.Net.Sockets.SocketType.Stream,
 						 System.Net.Sockets.ProtocolType.Tcp);
@@ -391,7 +391,7 @@ namespace Zendelor.CAT.Database
 						{
 							try
 							{
-								_oSocket.Connect(_oIPEndPoint);
+								oSocket.Connect(_oIPEndPoint);
 
 								if (iTry > 0)
 								{
@@ -433,6 +433,7 @@ namespace Zendelor.CAT.Database
 							iTry++;
 						}
 
+						_oSocket = oSocket;
 						_oSocket.NoDelay = true;
 						_oNetworkStreamW = new System.Net.Sockets.NetworkStream(_oSocket);
 						_oNetworkStreamR = new System.Net.Sockets.NetworkStream(_oSocket);

@@ -82,6 +82,20 @@ namespace Zendelor.CAT.Database.Tests
         }
 
         [Fact]
+        public void AClientRetriesTheConnectionAfterAFailedOne()
+        {
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            listener.Start();
+            var endPoint = (System.Net.IPEndPoint)listener.LocalEndpoint;
+            listener.Stop();   // no dictionary server runs there yet
+            using (var client = new Client(endPoint, false))
+            {
+                Assert.Throws<System.Net.Sockets.SocketException>(() => client.GetServerState());
+                Assert.Throws<System.Net.Sockets.SocketException>(() => client.GetServerState());
+            }
+        }
+
+        [Fact]
         public void DataManagerBuildsAndMirrorsADumpFromCsv()
         {
             string csv = Path.Combine(_share, "Units.csv"), dump = Path.Combine(_share, "built"), mirror = Path.Combine(_share, "mirror");
