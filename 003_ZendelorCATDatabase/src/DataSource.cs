@@ -33,6 +33,7 @@ namespace Zendelor.CAT.Database
 			_sSourceCSV = oDbDsc.GetSource(iTab);
 			_sTable = oDbDsc.GetName(iTab);
 			_cSeparator = (char)oDbDsc.GetSeparator(iTab);
+			_oColumns = new List<ColumnDescription>();
 
 			int iCols = oDbDsc.GetColumns(iTab);
 			System.Diagnostics.Trace.WriteLine("table " + _sTable + " has " + iCols + " columns");
