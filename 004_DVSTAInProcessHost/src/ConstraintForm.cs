@@ -262,10 +262,9 @@ namespace DVSTAInProcessHost
 
 					foreach ( CodeElement child in codeClassLocation.CodeClass.Children )
 					{
-						// The existing members are compared with the name as typed, not with the
-						// adjusted method name, so a clash on the adjusted name is not caught
-						// here.
-						if ( child.Name == constraintName )
+						// The existing members are compared with the adjusted method name, which
+						// is the name the new method gets.
+						if ( child.Name == Utils.GetAllowedClassName( constraintName ) )
 						{
 							isDocumentConstraint = true;
 							break;
