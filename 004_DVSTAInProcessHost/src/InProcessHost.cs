@@ -175,7 +175,15 @@ namespace DVSTAInProcessHost
 
 							m_CID = new CID();
                             ShowBusyState(true);
-							m_CID.LoadFromFile(fileName, EPersistFormat.kRegistryFormat);
+							try
+							{
+								m_CID.LoadFromFile(fileName, EPersistFormat.kRegistryFormat);
+							}
+							catch (System.Exception ex)
+							{
+								Trace.WriteLine("InProcessHost.PipeListener error: " + ex.Message);
+								MessageBox.Show("InProcessHost.PipeListener error: " + ex.Message);
+							}
                             ShowBusyState(false);
 
 							UpdateScriptExplorer();
