@@ -181,12 +181,12 @@ namespace Zendelor.Configuration.ProviderXFS
             if (!Directory.Exists(objectPath))
             {
                 Directory.CreateDirectory(objectPath);
-                _rootDirExists = true;
             }
+            _rootDirExists = true;
 
             _rootItemExists = File.Exists(System.IO.Path.Combine(objectPath, CatalogFileName));
             
-            _writeHeaderStream = new FileStream(System.IO.Path.Combine(objectPath, CatalogFileName), FileMode.OpenOrCreate, FileAccess.Write);
+            _writeHeaderStream = new FileStream(System.IO.Path.Combine(objectPath, CatalogFileName), FileMode.Create, FileAccess.Write);
             _writtenDataItems = new Dictionary<string, DataItem>();
             _objectPath = objectPath;
 

@@ -69,6 +69,31 @@ public class PersistProviderXFSTests : IDisposable
     }
 
     [Fact]
+    public void RewrittenObjectHoldsOnlyItsNewItems()
+    {
+        string obj = Path.Combine(_root, "rewritten");
+        var p = CreateProvider();
+        p.SetRepositoryRoot(_root);
+        p.CreateObject(obj);
+        p.WriteHeader(new ObjectHeader());
+        p.WriteItem("a", new byte[] { 1 }, 1);
+        p.WriteItem("b", new byte[] { 2 }, 1);
+        p.CloseObject();
+
+        var q = CreateProvider();   // a fresh provider on the existing object
+        q.SetRepositoryRoot(_root);
+        q.CreateObject(obj);
+        q.WriteHeader(new ObjectHeader());
+        q.WriteItem("a", new byte[] { 3 }, 1);
+        Assert.True(q.ItemsExist());
+        q.CloseObject();
+        q.OpenObject(obj);
+        Assert.Equal(new[] { "a" }, q.GetItemList().ToArray());
+        Assert.Equal(new byte[] { 3 }, q.GetItemData("a"));
+        q.CloseObject();
+    }
+
+    [Fact]
     public void ItemBeforeHeaderIsRefused()
     {
         var p = CreateProvider();
