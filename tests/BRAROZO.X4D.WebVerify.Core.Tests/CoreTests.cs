@@ -101,6 +101,13 @@ public class CoreTests : IClassFixture<CoreFixture>
         Assert.Equal("de-DE", Attr(d, "/Root/I18N/Language", "LangName"));
     }
 
+    [Fact] // a connection's two-letter language gets its own LCID, also where the country code differs from it
+    public void LanguageToLcid()
+    {
+        Assert.Equal(1031, BRAROZO.X4D.WebVerify.Core.Controller.ConfigurationController.LanguageToMicrosoftLanguageId("de"));
+        Assert.Equal(1041, BRAROZO.X4D.WebVerify.Core.Controller.ConfigurationController.LanguageToMicrosoftLanguageId("ja"));
+    }
+
     [Fact] // job 7: the client event channel: an event fired on the server, fetched by its id; no id, no events
     public void ClientEvents()
     {

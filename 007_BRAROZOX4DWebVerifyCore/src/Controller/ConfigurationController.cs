@@ -604,7 +604,14 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             {
                 // A two-letter code is widened to a specific culture. For example, "de" becomes
                 // "de-DE" and "fr" becomes "fr-FR".
-                language = language + "-" + language.ToUpper();
+                try
+                {
+                    language = CultureInfo.CreateSpecificCulture(language).Name;
+                }
+                catch (Exception)
+                {
+                    language = language + "-" + language.ToUpper();
+                }
             }
             // Any culture name CultureInfo rejects keeps this default, because the catch below
             // swallows the error.
