@@ -225,6 +225,16 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
+    [Fact] // job 14 (behind the licence check): the comment a supervisor job keeps on its batch comes with the job's tree
+    public void BatchCommentIsInTheDocumentTree()
+    {
+        Zendelor.DCore.Interop.SuperDoc doc, page;
+        var p = BehindLicenceCheck(out doc, out page, false, folder => folder.Parent.set_UserProperty("VerifyComment", "see me"));
+        var tree = Xml(p.InvokeMethod("RestoreDocument?DocId=" + doc.Id));
+        Assert.Equal("see me", Attr(tree, "//SuperDoc[@Id='" + doc.Parent.Parent.Id + "']", "VerifyComment"));
+        p.InvokeMethod("Disconnect");
+    }
+
     /// <summary>A recognised document of the job opened in the verifier, its first page current.</summary>
     Program OpenRecognisedDocument(out BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc)
     {

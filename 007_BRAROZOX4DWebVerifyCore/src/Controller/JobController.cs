@@ -842,7 +842,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
 				superDocXml.SetAttribute("IsAttachment", superDoc.Kind == EDocKind.EDocKind_AttachedDoc ? "1" : "0");
 			}
 
-			if (superDoc.Level == 1 && superDoc.get_UserPropertySize("VerifyComment") > 0)
+			if ((superDoc.Level == 1 || superDoc.Level == 3) && superDoc.get_UserPropertySize("VerifyComment") > 0)
 			{
 				superDocXml.SetAttribute("VerifyComment", superDoc.get_UserProperty("VerifyComment").ToString());
 			}
