@@ -90,8 +90,8 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             int num = 0;
 
             bool l;
-            // If opening or writing fails, the writer is dropped and the loop searches again for
-            // the next free file name.
+            // If opening or writing fails, the writer is dropped; the loop searches again for
+            // the next free file name only if the file was created, else it stops.
             do
             {
                 // Picks the first unused three-digit suffix for this second, e.g.
@@ -110,7 +110,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 catch (Exception)
                 {
                     w = null;
-                    l = true;
+                    l = File.Exists(logfile);
                 }
             }
             while (l);
