@@ -265,7 +265,8 @@ namespace Zendelor.DRecoResult.Interop
         internal Finder(PagesClass pages, int page, int reco) { this.pages = pages; this.page = page; this.reco = reco; }
         private readonly Func<string, bool> accept = t => true;
         private Finder(PagesClass pages, int page, int reco, Func<string, bool> accept) : this(pages, page, reco) { this.accept = accept; }
-        public object[] GetWordsInBox(int left, int top, int right, int bottom) { return pages.GetWordsInBox(page, reco, left, top, right, bottom); }
+        /// <summary>The words (ITxtBox) whose box lies inside the given rectangle.</summary>
+        public object[] GetWordsInBox(int left, int top, int right, int bottom) { return Words().Where(w => w.Box.GetLeft() >= left && w.Box.GetTop() >= top && w.Box.GetRight() <= right && w.Box.GetBottom() <= bottom).Cast<object>().ToArray(); }
         public object[] GetWordsInBox(Box box) { return GetWordsInBox(box.GetLeft(), box.GetTop(), box.GetRight(), box.GetBottom()); }
 
         private IEnumerable<TxtBox> Words()

@@ -268,6 +268,15 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
+    [Fact] // job 11 (behind the licence check): a rectangle dragged with Shift over a word puts it into the current field, with no script hook
+    public void PickTextFromImageByRectangle()
+    {
+        BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
+        var p = OpenRecognisedDocument(out vc);
+        Assert.Equal("Acme", Attr(Xml(p.InvokeMethod("PeekRect?x1=0&y1=0&x2=30&y2=15&shiftKey=1")), "/Root/Fields/Field[@name='Vendor']", "text"));
+        p.InvokeMethod("Disconnect");
+    }
+
     [Fact] // job 12 (behind the licence check): the project script's search dialog, rows found in the master data, a row picked
     public void DatabaseLookup()
     {

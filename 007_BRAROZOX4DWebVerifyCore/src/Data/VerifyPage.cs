@@ -37,7 +37,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
         private Finder _finder = null;
         private Finder _dateFinder = null;
         private Finder _amountFinder = null;
-        private EVerifyDateFieldFormat _lastDateFormat = EVerifyDateFieldFormat.vDateMMDDYYYY;
+        private EVerifyDateFieldFormat _lastDateFormat = EVerifyDateFieldFormat.vDateDDMMYYYY;
         private int _lastDateSeparator = '.';
         private int _decimalSeparator1 = 0;
         private int _decimalSeparator2 = 0;
@@ -152,6 +152,9 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
         {
             loadRecoResult();
             Match retval = null;
+
+            if (_finder == null)
+                return retval;
 
             if (field.RegionType == ERegionType.vAmountField)
             {
@@ -294,7 +297,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                                 command.SetAttribute("Value", result.ToString());
                             }
                         }
-                        else if (onPeekEventFound && retValue != EPeekTextReturnValue.vulPeekRectAlreadyHandled)
+                        else if (retValue != EPeekTextReturnValue.vulPeekRectAlreadyHandled)
                         {
                             PeekRectAndApplyValues(x1, y1, x2, y2, ctrlKey, shiftKey, retValue, parentDocument);
                         }
