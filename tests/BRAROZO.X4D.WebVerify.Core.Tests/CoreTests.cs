@@ -108,6 +108,21 @@ public class CoreTests : IClassFixture<CoreFixture>
         Assert.Equal(1041, BRAROZO.X4D.WebVerify.Core.Controller.ConfigurationController.LanguageToMicrosoftLanguageId("ja"));
     }
 
+    [Fact] // a word list saved by the verifier loads back with its page and list indexes
+    public void TextItemsRoundTrip()
+    {
+        var items = new BRAROZO.X4D.WebVerify.Core.InterfaceImpl.TextItemsImpl();
+        items.AddWord("Acme", 1, 2, 3, 4, 2);
+        var word = (BRAROZO.X4D.WebVerify.Core.InterfaceImpl.WordImpl)((object[])items.Words)[0];
+        word.ListIndex = 5;
+        word.OriginalListIndex = 7;
+        byte[] buffer = items.SaveToBuffer();
+        var back = new BRAROZO.X4D.WebVerify.Core.InterfaceImpl.TextItemsImpl();
+        back.LoadFromBuffer(ref buffer);
+        word = (BRAROZO.X4D.WebVerify.Core.InterfaceImpl.WordImpl)((object[])back.Words)[0];
+        Assert.Equal(new[] { 2, 5, 7 }, new[] { word.PageIndex, word.ListIndex, word.OriginalListIndex });
+    }
+
     [Fact] // job 7: the client event channel: an event fired on the server, fetched by its id; no id, no events
     public void ClientEvents()
     {

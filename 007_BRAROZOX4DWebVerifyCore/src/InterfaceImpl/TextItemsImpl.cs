@@ -114,17 +114,17 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
                     newWord.DisplayText = displayText.GetValueString();
                 }
                 DNode listIndex = nodeWord.GetDescendant(SERIALIZE_TAG_WORD_LISTINDEX);
-                if (listIndex != null && listIndex.DataTypeEnum == EDatatypes.natString)
+                if (listIndex != null)
                 {
                     newWord.ListIndex = listIndex.GetValueInt();
                 }
                 IDNode originalListIndex = nodeWord.GetDescendant(SERIALIZE_TAG_WORD_ORIGINALLISTINDEX);
-                if (originalListIndex != null && originalListIndex.DataTypeEnum == EDatatypes.natString)
+                if (originalListIndex != null)
                 {
                     newWord.OriginalListIndex = originalListIndex.GetValueInt();
                 }
                 IDNode pageIndex = nodeWord.GetDescendant(SERIALIZE_TAG_WORD_PAGEINDEX);
-                if (pageIndex != null && pageIndex.DataTypeEnum == EDatatypes.natString)
+                if (pageIndex != null)
                 {
                     newWord.PageIndex = pageIndex.GetValueInt();
                 }
