@@ -21,6 +21,8 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
         private const int MB_YESNOCANCEL = 3;
         private const int MB_YESNO = 4;
         private const int MB_RETRYCANCEL = 5;
+        private const int MB_CANCELTRYCONTINUE = 6;
+        private const int MB_TYPEMASK = 0x0F;
 
         private const int IDABORT = 3;
         private const int IDCANCEL = 2;
@@ -75,6 +77,7 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
             mbOptions[MB_YESNOCANCEL] = new int[] { IDYES, IDNO, IDCANCEL };
             mbOptions[MB_YESNO] = new int[] { IDYES, IDNO };
             mbOptions[MB_RETRYCANCEL] = new int[] { IDRETRY, IDCANCEL };
+            mbOptions[MB_CANCELTRYCONTINUE] = new int[] { IDCANCEL, IDTRYAGAIN, IDCONTINUE };
 
             Dictionary<int, string> mbTitles = new Dictionary<int, string>();
             mbTitles[IDABORT] = Strings.Abort;
@@ -88,12 +91,12 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
             mbTitles[IDYES] = Strings.Yes;
             
             List<string> options = new List<string>();
-            foreach (int opt in mbOptions[Type])
+            foreach (int opt in mbOptions[Type & MB_TYPEMASK])
                 options.Add(mbTitles[opt]);
 
             string retVal = _verifyController.VerifyCoreInst.ShowMessageBox("WebVerify", Text, options.ToArray(), EMessageBoxOptions.mbXDefaultResult);
 
-            foreach (int nOpt in mbOptions[Type])
+            foreach (int nOpt in mbOptions[Type & MB_TYPEMASK])
             {
                 if (mbTitles[nOpt] == retVal)
                     return nOpt;
