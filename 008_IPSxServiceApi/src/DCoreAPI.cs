@@ -293,7 +293,7 @@ namespace IPSxServiceApi
                 // (component 0) is reconnected afterwards. IsConnected was checked before this
                 // switch.
                 Disconnect();
-                Connect(1);
+                if (!Connect(1)) throw LastException;
                 // Looks up an existing entry by the name without its application prefix and reuses
                 // its GUID, so the upload overwrites that configuration instead of adding a second
                 // one under a new id.
@@ -305,13 +305,16 @@ namespace IPSxServiceApi
                 // The stored name is built as in BuildScanConfigName, e.g. "I4X:Invoices:<guid>".
                 // Delete and download must rebuild exactly the same string to reach this entry.
                 DCore.Config.SetTenantComponentConfigurationData(applicationid,BuildScanConfigName( configGuid.ToString(), projectName), string.Empty, bytes);
-                Disconnect();
-                Connect(0);
             }
             catch (Exception ex)
             {
                 Log.TraceError(string.Format("SetScanConfiguration failed {0} - {1} - {2} - {3}", applicationid, projectName, filePath, ex.Message));
                 throw;
+            }
+            finally
+            {
+                Disconnect();
+                Connect(0);
             }
         }
 
@@ -380,20 +383,23 @@ namespace IPSxServiceApi
             try
             {
                 Disconnect();
-                Connect(1);
+                if (!Connect(1)) return false;
                 Log.TraceInformation(string.Format("BRAROZOJalnevo project delete {0} - {1} - {2}", applicationid, projectid, projectName));
                 // The name must match the one SetScanConfiguration stored, i.e. the unprefixed
                 // project name plus the same project id.
                 bool done = DCore.Config.DeleteTenantComponentConfiguration(applicationid, BuildScanConfigName(projectid, projectName));
                 Log.TraceInformation("BRAROZOJalnevo project delete " + (done ? "succeeded": "failed"));
-                Disconnect();
-                Connect(0);
                 return done;
             }
             catch (Exception ex)
             {
                 Log.TraceError(string.Format("DeleteScanConfiguration failed {0} - {1} - {2} - {3}", applicationid, projectName, projectid, ex.Message));
                 throw;
+            }
+            finally
+            {
+                Disconnect();
+                Connect(0);
             }
         }
 
@@ -779,6 +785,7 @@ namespace IPSxServiceApi
             {
                 // Documents hang under the unit, so StartBatch must have run first. Otherwise the
                 // failure ends in DiscardBatch.
+                _isColor = false;
                 _document = _unit.CreateChild();
                 if (_ittcEnabled) _document.StartProcessing();
 
@@ -920,6 +927,12 @@ namespace IPSxServiceApi
                 else if (image[1] != null)
                 {
                     WriteSheet(image[1], side);
+                }
+
+                if (_page == null)
+                {
+                    _page = _document.CreateChild();
+                    _page.State = EDocState.crStateScanned;
                 }
 
                 if (_page.Kind != EDocKind.crKindAttachment && attachment)

@@ -142,6 +142,34 @@ public class DCoreAPITests : IDisposable
     }
 
     [Fact]
+    public void BitonalPageAfterAColourDocumentKeepsItsImage()
+    {
+        var api = new DCoreAPI();
+        api.StartBatch(NewNode("Batch 1"), 1);
+        api.StartDocument(NewNode("Doc 1"));
+        api.WritePage(NewNode("P1"), new[] { Page(Color.Red), null, null }, false, ImageSide.Front);
+        api.EndPage();
+        api.EndDocument();
+        api.StartDocument(NewNode("Doc 2"));
+        api.WritePage(NewNode("P2"), new[] { new Image(new CImage(Idrs.Instance, new Bitmap(40, 30, System.Drawing.Imaging.PixelFormat.Format1bppIndexed))), null, null }, false, ImageSide.Front);
+        api.EndPage();
+        api.EndDocument();
+        api.EndBatch();
+
+        var wf = new ControllerClass();
+        wf.Attach(@"Test\Workflow");
+        wf.Connect();
+        try
+        {
+            Assert.True(wf.GetJob());
+            SuperDoc doc2 = wf.CurrentJob.SuperDoc.Children.Cast<SuperDoc>().Single().Children.Cast<SuperDoc>().Last();
+            SuperDoc page = doc2.Children.Cast<SuperDoc>().Single();
+            Assert.NotNull(((Sheet)page.ClassData).FrontPage[EImageTag.TagSCBImageObject]);
+        }
+        finally { wf.Detach(); }
+    }
+
+    [Fact]
     public void BatchWithAnUndefinedPropertyIsRefusedBeforeAnythingIsStored()
     {
         var api = new DCoreAPI();
