@@ -120,30 +120,25 @@ namespace IPSxServiceApi
             // Lazily created, so readers never see null, even after deserialization skips the
             // constructors.
             get { return _fullCounter ?? (_fullCounter = new BatchCounter()); }
-            // A null backing field makes the setter a no-op, so nothing is applied until the
-            // getter has been called once.
+            // A null backing field is created first, so the assigned values are always applied.
             set
             {
                 if (_fullCounter == null)
                 {
-                    return;
+                    _fullCounter = new BatchCounter();
                 }
 
-                // Only the first differing status is copied per assignment: OnError, then OnHold,
-                // then Processed. If OnError and OnHold both differ, OnHold keeps its old value
-                // until a later assignment.
+                // Every differing status is copied per assignment: OnError, OnHold and Processed.
                 if (_fullCounter[BatchStatus.OnError] != value[BatchStatus.OnError])
                 {
                     _fullCounter[BatchStatus.OnError] = value[BatchStatus.OnError];
                     OnPropertyChanged(() => BatchOnError);
-                    return;
                 }
 
                 if (_fullCounter[BatchStatus.OnHold] != value[BatchStatus.OnHold])
                 {
                     _fullCounter[BatchStatus.OnHold] = value[BatchStatus.OnHold];
                     OnPropertyChanged(() => BatchOnHold);
-                    return;
                 }
 
                 if (_fullCounter[BatchStatus.Processed] != value[BatchStatus.Processed])
@@ -1073,7 +1068,7 @@ namespace IPSxServiceApi
                 Description = other.Description;
             }
 
-            // The FullCounter setter copies at most one differing status per call, while
+            // The FullCounter setter copies every differing status, while
             // DailyCounter takes the other object's instance itself, not a copy.
             FullCounter = other.FullCounter;
             DailyCounter = other.DailyCounter;
@@ -1311,7 +1306,7 @@ namespace IPSxServiceApi
 
             // Reads Description and Activities until the reader leaves the element;
             // ReadElementContentAsString already advances the reader, so the node after
-            // Description is skipped by the following Read.
+            // Description is checked in the same pass.
             do
             {
                 if (xml.NodeType != XmlNodeType.Element)
@@ -1323,7 +1318,7 @@ namespace IPSxServiceApi
                 {
                     Description = xml.ReadElementContentAsString();
                 }
-                else if (xml.Name.Equals("Activities", StringComparison.InvariantCultureIgnoreCase))
+                if (xml.NodeType == XmlNodeType.Element && xml.Name.Equals("Activities", StringComparison.InvariantCultureIgnoreCase))
                 {
                     if (Activities == null)
                     {
@@ -1370,6 +1365,7 @@ namespace IPSxServiceApi
             xml.WriteAttributeString("name", Name);
             xml.WriteAttributeString("sampleImage", SampleImage);
             xml.WriteAttributeString("invoice", Invoice.ToString());
+            xml.WriteAttributeString("autoCheckout", AutoCheckout.ToString());
 
             xml.WriteAttributeString("shareProject", ShareProject.ToString());
             xml.WriteAttributeString("shareBatches", ShareBatches.ToString());

@@ -93,6 +93,18 @@ public class RepositoryAdministrationTests : IDisposable
         Assert.Equal(new[] { Role.Capture, Role.Validation }, again.GetRoles(project.Id).ToArray());
     }
 
+    [Fact]
+    public void ProjectIsLoadedAgainWithItsAutoCheckout()
+    {
+        var pm = Load();
+        var project = SaveProject(pm, "Invoices", Group.AllUserId, Group.SupervisorsId);
+        project.AutoCheckout = true;
+        pm.SaveProject(project);
+        var again = Load();
+        again.LoadManagedProjects(false);
+        Assert.True(again.FindProject(project.Id).AutoCheckout);
+    }
+
     // A project whose activities belong to a group is listed for its members and for an administrator
     // (a permission given through a group), and refused to anyone else; so are its batches, activity by activity.
     [Fact]
