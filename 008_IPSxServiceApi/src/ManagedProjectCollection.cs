@@ -92,7 +92,7 @@ namespace IPSxServiceApi
             // is looked up by Id.
             ManagedProject currentProject = currentProjects.FirstOrDefault(t => t.Id == projectCommon.Id);
             if (currentProject != null)
-               currentProject.Update(projectCommon, new ManagedProject.OnDelete(onDelete.Invoke));
+               currentProject.Update(projectCommon, onDelete == null ? null : new ManagedProject.OnDelete(onDelete.Invoke));
          }
          foreach (ManagedProject managedProject in addedProjects)
          {
