@@ -193,11 +193,11 @@ namespace IPSxServiceApi
             ManagedProjectServiceSettings settings = ManagedProjectServiceSettings.Settings;
             bool success = true;
             bool needLogout = false;
+            ManagedProjectRemoteService service = null;
             try
             {
                 if (enable)
                 {
-                    ManagedProjectRemoteService service = null;
                     ManagedProjectServer currentServer = settings.CurrentServer;
                     success = (currentServer != null);
                     if (success)
@@ -252,12 +252,15 @@ namespace IPSxServiceApi
                 IPSxCore.Log.TraceInformation("CheckRemoteService raises an exception: {0}", e.Message);
                 success = false;
             }
-            // On failure, the service currently held in RemoteService is closed when a session was
-            // opened, then unregistered and cleared.
-            if (success || RemoteService == null)
+            // On failure, a newly opened session is closed, and the service currently held in
+            // RemoteService is unregistered and cleared (callers take a null RemoteService as the
+            // failure).
+            if (success)
                 return;
             if (needLogout)
-                RemoteService.Close(false);
+                service.Close(false);
+            if (RemoteService == null)
+                return;
             if (Services.Contains(RemoteService))
                 Services.Remove(RemoteService);
             RemoteService = null;
