@@ -320,6 +320,10 @@ namespace IPSxServiceApi
 						{
 							Options[key] = xml.ReadElementContentAsString();
 						}
+						else
+						{
+							xml.Skip();
+						}
 					}
 					else if (xml.NodeType == XmlNodeType.Element && string.Equals(xml.Name, "Description", StringComparison.InvariantCultureIgnoreCase))
 					{
