@@ -111,6 +111,8 @@ namespace IPSxServiceApi
                     if(!service.TryLockProject(p, true))
                         throw new Exception(string.Format(Babl.GetString("ManagedProjectLockedError"), p.Name));
 
+                    try
+                    {
                     var path = Path.Combine(ProjectManager.LocalRepositoryPath, "Projects", p.Id.ToString());
                     if (p.Versions != null && p.Versions.Any())
                     {
@@ -122,7 +124,11 @@ namespace IPSxServiceApi
 
                     if (Directory.Exists(path))
                         storeFiles(path, p.Name, zip);
-                    service.TryUnlockProject(p, false);
+                    }
+                    finally
+                    {
+                        service.TryUnlockProject(p, false);
+                    }
 
                     service.Log(Babl.GetString("Exported"), p.Name, null, null, null);
 
