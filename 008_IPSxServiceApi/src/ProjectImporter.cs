@@ -96,6 +96,8 @@ namespace IPSxServiceApi
                 return string.Empty;
 
             var zip = ZipStorer.Open(zipPath, System.IO.FileAccess.Read);
+            try
+            {
 
             var last = String.Empty;
             var destinationProjectName = string.Empty;
@@ -143,6 +145,11 @@ namespace IPSxServiceApi
             if (!found)
                 return string.Empty;
             return destinationProjectName;
+            }
+            finally
+            {
+                zip.Close();
+            }
         }
 
         /// <summary>
