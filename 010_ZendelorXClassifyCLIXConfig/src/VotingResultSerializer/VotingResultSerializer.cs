@@ -690,6 +690,7 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                                 || (this.Reader.NodeType == System.Xml.XmlNodeType.CDATA)) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.Whitespace) 
                                 || (this.Reader.NodeType == System.Xml.XmlNodeType.SignificantWhitespace)))) {
+                        o.__ValueSpecified = true;
                         o.__Value = System.Xml.XmlConvert.ToDouble(this.Reader.ReadString());
                     }
                     else {
