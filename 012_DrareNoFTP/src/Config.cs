@@ -203,7 +203,7 @@ namespace DrareNo.FTP
                 HostKeyFingerprint = "";
                 KeyPath = "";
                 CertificatePath = "";
-                DisableStrictHostKeyVerification = true;
+                DisableStrictHostKeyVerification = false;
                 Target = new Wrapper(config);
             }
             public Connection(Config config, Connection connection)
