@@ -166,8 +166,7 @@ namespace DrareNo.FTP
         {
             if (sslPolicyErrors == SslPolicyErrors.None)
                 return true;
-            if ((sslPolicyErrors & SslPolicyErrors.RemoteCertificateChainErrors)
-                == SslPolicyErrors.RemoteCertificateChainErrors)
+            if (sslPolicyErrors == SslPolicyErrors.RemoteCertificateChainErrors)
             {
                 if (chain != null)
                 {
