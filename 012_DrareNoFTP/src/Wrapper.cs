@@ -161,7 +161,7 @@ namespace DrareNo.FTP
 
             if (label.Equals("disablestricthostkeyverification", StringComparison.InvariantCultureIgnoreCase))
 		    {
-                bool value2 = (value != null);
+                bool value2 = value != null && (value.Equals("true", StringComparison.InvariantCultureIgnoreCase) || value == "1");
                 if (value2 != _disableStrictHostKeyVerification)
                 {
                     Connected = Logged = false;
@@ -617,7 +617,7 @@ namespace DrareNo.FTP
 							switch (rule.Overwrite)
 							{
 								case Base.ConfigBase.OverWrite.Existing:
-									return;
+									continue;
 								case Base.ConfigBase.OverWrite.Rename:
 									var renamer = Base.Renamer.Init(name);
 									// Keep iterating until we find a document that does not exist
@@ -641,7 +641,7 @@ namespace DrareNo.FTP
 							switch (rule.Overwrite)
 							{
 								case Base.ConfigBase.OverWrite.Existing:
-									return;
+									continue;
 								case Base.ConfigBase.OverWrite.Rename:
 									var renamer = Base.Renamer.Init(name);
 									// Keep iterating until we find a document that does not exist
@@ -668,7 +668,7 @@ namespace DrareNo.FTP
 							switch (rule.Overwrite)
 							{
 								case Base.ConfigBase.OverWrite.Existing:
-									return;
+									continue;
 								case Base.ConfigBase.OverWrite.Rename:
 									var renamer = Base.Renamer.Init(name);
 									// Keep iterating until we find an object that does not exist

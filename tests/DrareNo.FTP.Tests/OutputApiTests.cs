@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using DrareNo;
 using DrareNo.Api;
 using Xunit;
@@ -68,6 +69,20 @@ public class OutputApiTests : IDisposable
         }
         Assert.Equal("first", File.ReadAllText(Path.Combine(served, "upload", "B_42", "a.txt")));
         Assert.Equal("second", File.ReadAllText(Path.Combine(served, "upload", "B_42", "b.txt")));
+    }
+
+    [Fact]
+    public void An_sftp_host_key_other_than_the_configured_fingerprint_is_refused()
+    {
+        using (var server = new SftpServer(dir, served))
+        {
+            Output output = Connector("protocol=\"2\" authmode=\"1\" server=\"127.0.0.1\" port=\"" + server.Port + "\" username=\"" + Environment.UserName
+                + "\" password=\"" + Crypto.Encrypt("") + "\" keyPath=\"" + server.KeyFile + "\" hostKeyFingerprint=\"" + string.Join(":", new string[16].Select(x => "00"))
+                + "\" disableStrictHostKeyVerification=\"0\"");
+            Assert.False(output.AddObject("Invoice", "inv", Files));
+            output.Terminate();
+        }
+        Assert.False(Directory.Exists(Path.Combine(served, "upload", "B_42")));
     }
 
     [Fact]
