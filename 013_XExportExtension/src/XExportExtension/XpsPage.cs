@@ -191,8 +191,7 @@ internal class XpsPage : IDisposable {
 
     /// <summary>
     /// Builds the semicolon-separated glyph list, e.g. "AB" could become "36;37". Each entry is
-    /// prefixed with ';' and the first one is stripped; an empty string would make the Remove
-    /// throw.
+    /// prefixed with ';' and the first one is stripped; an empty string gives an empty list.
     /// </summary>
     private string ComputeGlyphIndices(string fvalue, FontImage fi) {
         StringBuilder stb = new StringBuilder();
@@ -200,7 +199,9 @@ internal class XpsPage : IDisposable {
             int i = CharCodeToGlyphIndex(c, fi);
             stb.Append(";" + i.ToString());
         }
-        stb.Remove(0, 1);
+        if (stb.Length > 0) {
+            stb.Remove(0, 1);
+        }
         return stb.ToString();
     }
 
@@ -240,6 +241,7 @@ internal class XpsPage : IDisposable {
             WriteToStream(ximage.GetStream(), imagebytes);
         }
         else {
+            ncimg.Dispose();
             throw new ArgumentException("Illegal Image Format");
         }
 
@@ -261,14 +263,22 @@ internal class XpsPage : IDisposable {
         m_xmlWriter.WriteEndElement();
         m_xmlWriter.WriteEndElement();
         m_xmlWriter.WriteEndElement();  
+        ncimg.Dispose();
     }
 
     /// <summary>
     /// Closes FixedPage and commits the page; a closed writer makes repeat calls do nothing.
-    /// Nothing drawn means the writer is still at Start, and WriteEndElement would throw.
+    /// Nothing drawn means the writer is still at Start, so an empty FixedPage is opened first.
     /// </summary>
     internal void save() {
         if (((this.m_xmlWriter.WriteState) != System.Xml.WriteState.Closed)) {
+            if ((this.m_xmlWriter.WriteState) == System.Xml.WriteState.Start) {
+                m_xmlWriter.WriteStartElement("FixedPage");
+                m_xmlWriter.WriteAttributeString("Width", m_Width.ToString("####0.00", NumberFormatInfo.InvariantInfo));
+                m_xmlWriter.WriteAttributeString("Height", m_Height.ToString("####0.00", NumberFormatInfo.InvariantInfo));
+                m_xmlWriter.WriteAttributeString("xmlns", "http://schemas.microsoft.com/xps/2005/06");
+                m_xmlWriter.WriteAttributeString("xml:lang", "en-US");
+            }
             m_xmlWriter.WriteEndElement();
             m_xpagewriter.Commit();
             m_xmlWriter.Close();
