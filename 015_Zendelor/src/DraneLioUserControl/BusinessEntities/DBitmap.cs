@@ -64,6 +64,8 @@ namespace Zendelor.DraneLioUserControl.BusinessEntities
 
         private Image _image = null;
 
+        private System.IO.MemoryStream _stream = null;
+
         public System.Drawing.Image InternalImage
         {
             get
@@ -116,6 +118,10 @@ namespace Zendelor.DraneLioUserControl.BusinessEntities
 
             _image = null;
 
+            if (_stream != null)
+                _stream.Dispose();
+            _stream = null;
+
             myLog("Clear", "Exit function");
         }
 
@@ -148,9 +154,8 @@ namespace Zendelor.DraneLioUserControl.BusinessEntities
                     _image = Image.FromStream(ms);
 
                     // GDI+ may need the stream for the whole life of an image loaded from it, so
-                    // closing it here can break later frame or pixel access.
-                    ms.Close();
-                    ms.Dispose();
+                    // it is kept open and released in Clear.
+                    _stream = ms;
                 }
             }
 
@@ -180,8 +185,7 @@ namespace Zendelor.DraneLioUserControl.BusinessEntities
                 fs.Read(bay, 0, (int)fs.Length);
                 System.IO.MemoryStream ms = new System.IO.MemoryStream(bay);
                 _image = Image.FromStream(ms);
-                ms.Close();
-                ms.Dispose();
+                _stream = ms;
                 fs.Close();
                 fs.Dispose();
             }
