@@ -31,7 +31,19 @@ namespace Zendelor.DraneLioUserControl.BusinessEntities
         private void Dispose(bool disposing)
         {
             if (!_disposed)
+            {
                 Clear();
+                if (!string.IsNullOrEmpty(_tempTiffFile) && System.IO.File.Exists(_tempTiffFile))
+                {
+                    System.IO.FileInfo fi = new System.IO.FileInfo(_tempTiffFile);
+                    if (fi.IsReadOnly)
+                    {
+                        fi.IsReadOnly = false;
+                    }
+                    fi.Delete();
+                }
+                _tempTiffFile = null;
+            }
             _disposed = true;
         }
 
