@@ -255,17 +255,19 @@ namespace Zendelor.DraneLioUserControl.DGraphics
                         if (a.DrawUnscaled)
                         {
                             r = a.BoundingBox;
+                            Tools.DrawObjects(device, a, this, r);
                         }
                         else
                         {
                             r = a.ScaledBoundingBoxF(zoomfactor);
                             // Scaled annotations whose unscaled box lies wholly inside the active
                             // rectangle get no box, but their text is still drawn.
-                            if (activeRectangle != RectangleF.Empty && activeRectangle.Contains(a.BoundingBox))
-                                continue;
-                            r.Offset(offset);
+                            if (activeRectangle == RectangleF.Empty || !activeRectangle.Contains(a.BoundingBox))
+                            {
+                                r.Offset(offset);
+                                Tools.DrawObjects(device, a, this, r);
+                            }
                         }
-                        Tools.DrawObjects(device, a, this, r);
                     }
                     if ((Visible) && (ShowText) && (!string.IsNullOrEmpty(a.Text)))
                         a.DrawText(device, zoomfactor, textPath, a.FontSettings.UseDefaultFontSetting ? this.FontSettings.FontFamily : a.FontSettings.FontFamily,
