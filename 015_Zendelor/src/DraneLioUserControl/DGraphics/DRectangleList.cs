@@ -99,9 +99,9 @@ namespace Zendelor.DraneLioUserControl.DGraphics
         {
             foreach (DRectangle r in this)
             {
-                // Unlike annotations, rectangles are clipped by intersecting their scaled box, so
-                // any partial overlap is drawn.
-                if (visibleClipBounds.IntersectsWith(r.ScaledBoundingBoxF(zoomfactor)) && r.Visible)
+                // visibleClipBounds is the displayed page area, unscaled, so rectangles are
+                // clipped by intersecting their unscaled box, and any partial overlap is drawn.
+                if (visibleClipBounds.IntersectsWith(r.BoundingBox) && r.Visible)
                 {
                     RectangleF _scaled = r.ScaledBoundingBoxF(zoomfactor);
                     _scaled.Offset(offset);
