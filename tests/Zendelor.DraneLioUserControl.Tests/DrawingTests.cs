@@ -1,4 +1,6 @@
 using System.Drawing;
+using System.Drawing.Imaging;
+using System.Runtime.InteropServices;
 using Zendelor.DraneLioUserControl.DGraphics;
 using Xunit;
 
@@ -19,5 +21,31 @@ public class DrawingTests
         }
 
         Assert.Equal(Color.Black.ToArgb(), shot.GetPixel(20, 30).ToArgb());
+    }
+
+    [Fact]
+    public void RotatedRectangleStartsAtItsTopmostCorner()
+    {
+        RectangleF r = Tools.RotateRectangle(new RectangleF(0, 0, 20, 10), 90);
+
+        Assert.Equal(-5f, r.Top, 3);
+        Assert.Equal(20f, r.Height, 3);
+    }
+
+    [Fact]
+    public void InsertsNarrowBinaryBitmapAcrossAByteBoundary()
+    {
+        var target = new Bitmap(16, 1, PixelFormat.Format1bppIndexed);
+        var insert = new Bitmap(8, 1, PixelFormat.Format1bppIndexed);
+        BitmapData d = insert.LockBits(new Rectangle(0, 0, 8, 1), ImageLockMode.WriteOnly, insert.PixelFormat);
+        Marshal.WriteByte(d.Scan0, 0xFF);
+        insert.UnlockBits(d);
+
+        Tools.InsertBitmap(target, new Point(4, 0), insert);
+
+        d = target.LockBits(new Rectangle(0, 0, 16, 1), ImageLockMode.ReadOnly, target.PixelFormat);
+        byte[] row = { Marshal.ReadByte(d.Scan0, 0), Marshal.ReadByte(d.Scan0, 1) };
+        target.UnlockBits(d);
+        Assert.Equal(new byte[] { 0x0F, 0xF0 }, row);
     }
 }

@@ -40,7 +40,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
                 if (annBB.Fill || (!annBB.IsFilledByUser && annListBB.Fill)) {
                     // R2_COPYPEN is a plain overwrite, so GDI+ can draw it. Any other raster
                     // operation has to go through GDI32 on a raw device context.
-                    if ((annBB.Rop2Mode == ROP2Modes.R2_COPYPEN) || ((annListBB.Rop2Mode == ROP2Modes.R2_COPYPEN) && (annBB.UseDefaultFillSettings))) {
+                    if (((!annBB.UseDefaultFillSettings) && (annBB.Rop2Mode == ROP2Modes.R2_COPYPEN)) || ((annListBB.Rop2Mode == ROP2Modes.R2_COPYPEN) && (annBB.UseDefaultFillSettings))) {
                         if (borderPen != null) {
                             device.DrawRectangle(borderPen, rectToDraw.Left, rectToDraw.Top, rectToDraw.Width, rectToDraw.Height);
                             // Shrinks by half the pen width on each side so the fill lands inside
@@ -331,7 +331,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
             float maxX = Math.Max(Math.Max(Math.Max(pts[0].X, pts[1].X), pts[2].X), pts[3].X);
             float minY = Math.Min(Math.Min(Math.Min(pts[0].Y, pts[1].Y), pts[2].Y), pts[3].Y);
 
-            System.Drawing.RectangleF rect = new System.Drawing.RectangleF(new PointF(minX, maxY), new SizeF(maxX - minX, maxY - minY));
+            System.Drawing.RectangleF rect = new System.Drawing.RectangleF(new PointF(minX, minY), new SizeF(maxX - minX, maxY - minY));
 
             return rect;
 
@@ -430,6 +430,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
             // MemoryStream is not disposed here.
             System.IO.Stream outputStream = new MemoryStream();
             inputBmp.Save(outputStream, destFormat);
+            outputStream.Position = 0;
             Bitmap destBmp = new Bitmap(outputStream);
             return destBmp;
         }
@@ -661,6 +662,10 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
                     if (width0 < 9) {
                         for (int y = 0; y < rTarget.Height; y++) {
                             *scan0Target = (byte)((*scan0Target & andmask) | (byte)(*scan0Source >> l0));
+                            if (width0 + l0 > 8) {
+                                byte spillmask = (byte)(0xff >> end0);
+                                *(scan0Target + 1) = (byte)((*(scan0Target + 1) & spillmask) | ((byte)(*scan0Source << r0) & ~spillmask));
+                            }
                             scan0Target += offsetTarget;
                             scan0Source += offsetSource;
                         }
@@ -880,11 +885,11 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
             [FieldOffset(3)]
             public byte B3;
             public ARGBE(uint value) {
-                Value = value;
                 B0 = 0;
                 B1 = 0;
                 B2 = 0;
                 B3 = 0;
+                Value = value;
             }
         }
 
