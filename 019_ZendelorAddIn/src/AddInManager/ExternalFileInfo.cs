@@ -17,7 +17,7 @@ namespace Zendelor.AddIn.AddInManager {
 					// When the runtime type is not the interface itself, member lookup is
 					// redirected to the interface found on that type by the given name.
 					if ((System.String.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IExternalFileInfo") != 0)) {
-						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IExternalFileInfoClass");
+						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IExternalFileInfo");
 					}
 				}
 			}
