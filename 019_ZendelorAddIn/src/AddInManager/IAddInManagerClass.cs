@@ -34,7 +34,7 @@ namespace Zendelor.AddIn.AddInManager
 					// throws.
 					if (string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IAddInManager") != 0)
 					{
-						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IAddInManagerClass");
+						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IAddInManager");
 					}
 				}
 			}
