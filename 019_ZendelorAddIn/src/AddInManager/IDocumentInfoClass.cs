@@ -32,7 +32,7 @@ namespace Zendelor.AddIn.AddInManager
 					// exists, remoteType becomes null and member lookups throw.
 					if (string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IDocumentInfo") != 0)
 					{
-						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IDocumentInfoClass");
+						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IDocumentInfo");
 					}
 				}
 			}
