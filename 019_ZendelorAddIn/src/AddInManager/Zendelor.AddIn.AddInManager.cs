@@ -195,11 +195,9 @@ namespace Zendelor.AddIn.AddInManager
 				{
 					this.remoteType = value;
 					// An interface proxy expects the remote type to be the IFieldInfo interface
-					// itself. For any other type, it switches to the interface named
-					// "IFieldInfoClass" on that type. GetInterface returns null when no such
-					// interface exists, and then the first member lookup throws.
+					// itself. For any other type, it switches to that interface on that type.
 					if (string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IFieldInfo") != 0) {
-						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfoClass");
+						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfo");
 					}
 				}
 			}
@@ -418,10 +416,9 @@ namespace Zendelor.AddIn.AddInManager
 				{
 					this.remoteType = value;
 					// Same rule as the other interface proxy. The type is kept only if it is
-					// IDeployInfo; otherwise the interface named "IDeployInfoClass" is looked up,
-					// which may be null and makes later lookups throw.
+					// IDeployInfo; otherwise that interface is looked up on it.
 					if (string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IDeployInfo") != 0) {
-						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IDeployInfoClass");
+						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IDeployInfo");
 					}
 				}
 			}
