@@ -258,7 +258,7 @@ namespace Zendelor.AddIn
                     // when there is none, and every later member lookup then fails.
                     if ((string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IConstraintInfo") != 0))
                     {
-                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfoClass");
+                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfo");
                     }
                 }
             }
@@ -581,7 +581,7 @@ namespace Zendelor.AddIn
                     // there breaks every member lookup below.
                     if ((string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IFieldInfoList") != 0))
                     {
-                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfoListClass");
+                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfoList");
                     }
                 }
             }
