@@ -510,10 +510,11 @@ namespace Zendelor.AddIn.DContext
 
 		public Field ExtractDateFields(SuperDoc superdoc, RID Result, ref int SheetIndex)
 		{
-			// This calls ExtractDateFields twice, so SheetIndex holds the value set by the second
+			// This calls ExtractDateFields once, so SheetIndex holds the value set by that
 			// engine call.
-			if (this.m_InternalCOMObject.ExtractDateFields( superdoc==null ? null : superdoc.m_InternalCOMObject , Result==null ? null : Result.m_InternalDerivedCOMObject , ref SheetIndex ) == null) return null;
-			return new Field(this.m_InternalCOMObject.ExtractDateFields( superdoc==null ? null : superdoc.m_InternalCOMObject , Result==null ? null : Result.m_InternalDerivedCOMObject , ref SheetIndex ) );
+			var dateField = this.m_InternalCOMObject.ExtractDateFields( superdoc==null ? null : superdoc.m_InternalCOMObject , Result==null ? null : Result.m_InternalDerivedCOMObject , ref SheetIndex );
+			if (dateField == null) return null;
+			return new Field( dateField );
 		}
 
 		public bool ExtractAddress(SuperDoc superdoc, RID Result)
