@@ -707,12 +707,20 @@ namespace Zendelor.AddIn.DCore
         {
             EnsureSF2Engine();
             // Takes the native IUnknown address of the document and narrows it to a 32-bit int for
-            // the search engine. The reference obtained this way is not released here.
-            int sdDocPointer = (int)Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
-            var result = this._SF2Engine.ExecuteSearch(sdDocPointer, searchName);
-            if (result == null)
-                return null;
-            return new SearchResult(result);
+            // the search engine. The reference obtained this way is released after the search.
+            IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
+            try
+            {
+                int sdDocPointer = (int)pSdDoc;
+                var result = this._SF2Engine.ExecuteSearch(sdDocPointer, searchName);
+                if (result == null)
+                    return null;
+                return new SearchResult(result);
+            }
+            finally
+            {
+                Marshal.Release(pSdDoc);
+            }
         }
 
         /// <summary>
@@ -725,11 +733,19 @@ namespace Zendelor.AddIn.DCore
         public SearchResult ExecuteSearch(SuperDoc sdDoc, string searchName, string regExp)
         {
             EnsureSF2Engine();
-            int sdDocPointer = (int)Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
-            var result = this._SF2Engine.ExecuteSearch(sdDocPointer, searchName, regExp);
-            if (result == null)
-                return null;
-            return new SearchResult(result);
+            IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
+            try
+            {
+                int sdDocPointer = (int)pSdDoc;
+                var result = this._SF2Engine.ExecuteSearch(sdDocPointer, searchName, regExp);
+                if (result == null)
+                    return null;
+                return new SearchResult(result);
+            }
+            finally
+            {
+                Marshal.Release(pSdDoc);
+            }
         }
 
         /// <summary>
@@ -757,11 +773,19 @@ namespace Zendelor.AddIn.DCore
             string searchName, Dictionary<string, string> inputValues)
         {
             EnsureSF2Engine();
-            int sdDocPointer = (int)Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
-            var result = this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, inputValues);
-            if (result == null)
-                return null;
-            return new SearchResult(result);
+            IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
+            try
+            {
+                int sdDocPointer = (int)pSdDoc;
+                var result = this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, inputValues);
+                if (result == null)
+                    return null;
+                return new SearchResult(result);
+            }
+            finally
+            {
+                Marshal.Release(pSdDoc);
+            }
         }
 
         /// <summary>
@@ -777,14 +801,26 @@ namespace Zendelor.AddIn.DCore
             string searchName, RID rid)
         {
             EnsureSF2Engine();
-            int sdDocPointer = (int)Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
-            // Both the document and the RID are passed as raw integer addresses; a null rid throws
-            // NullReferenceException here before the engine is called.
-            int ridPointer = (int)Marshal.GetIUnknownForObject(rid.m_InternalDerivedCOMObject);
-            var result = this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, ridPointer);
-            if (result == null)
-                return null;
-            return new SearchResult(result);
+            IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
+            IntPtr pRid = IntPtr.Zero;
+            try
+            {
+                int sdDocPointer = (int)pSdDoc;
+                // Both the document and the RID are passed as raw integer addresses; a null rid throws
+                // NullReferenceException here before the engine is called.
+                pRid = Marshal.GetIUnknownForObject(rid.m_InternalDerivedCOMObject);
+                int ridPointer = (int)pRid;
+                var result = this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, ridPointer);
+                if (result == null)
+                    return null;
+                return new SearchResult(result);
+            }
+            finally
+            {
+                if (pRid != IntPtr.Zero)
+                    Marshal.Release(pRid);
+                Marshal.Release(pSdDoc);
+            }
         }
 
         /// <summary>
@@ -800,8 +836,16 @@ namespace Zendelor.AddIn.DCore
             // The RID is handed over by address while the search result is converted to the
             // engine's own type, so changes the engine makes to that copy are not seen in
             // searchResult.
-            int ridPointer = (int)Marshal.GetIUnknownForObject(result.m_InternalDerivedCOMObject);
-            return this._SF2Engine.SearchResultToRID(searchResult.ConvertToSF2SearchResult(), ridPointer);
+            IntPtr pRid = Marshal.GetIUnknownForObject(result.m_InternalDerivedCOMObject);
+            try
+            {
+                int ridPointer = (int)pRid;
+                return this._SF2Engine.SearchResultToRID(searchResult.ConvertToSF2SearchResult(), ridPointer);
+            }
+            finally
+            {
+                Marshal.Release(pRid);
+            }
         }
 
         /// <summary>
@@ -815,8 +859,16 @@ namespace Zendelor.AddIn.DCore
         public bool SearchResultToRID(SearchResult searchResult, RID result, string targetField)
         {
             EnsureSF2Engine();
-            int ridPointer = (int)Marshal.GetIUnknownForObject(result.m_InternalDerivedCOMObject);
-            return this._SF2Engine.SearchResultToRID(searchResult.ConvertToSF2SearchResult(), ridPointer, targetField);
+            IntPtr pRid = Marshal.GetIUnknownForObject(result.m_InternalDerivedCOMObject);
+            try
+            {
+                int ridPointer = (int)pRid;
+                return this._SF2Engine.SearchResultToRID(searchResult.ConvertToSF2SearchResult(), ridPointer, targetField);
+            }
+            finally
+            {
+                Marshal.Release(pRid);
+            }
         }
 
     }
