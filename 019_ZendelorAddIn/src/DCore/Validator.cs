@@ -35,8 +35,8 @@ namespace Zendelor.AddIn.DCore
         }
 
         /// <summary>
-        /// A validator built this way has no controller, so the private feature check would fail on
-        /// the controller access.
+        /// A validator built this way has no controller, so the private feature check reports the
+        /// feature as not supported.
         /// </summary>
         [global::System.CLSCompliant(false)]
         public Validator(Zendelor.DCore.Interop.ValidatorClass value)
@@ -143,6 +143,10 @@ namespace Zendelor.AddIn.DCore
             {
                 try
                 {
+                    if (m_Controller == null)
+                    {
+                        return false;
+                    }
                     return m_Controller.Config.IsFeatureSupported(FeatureName);
                 }
                 catch (System.NotSupportedException)
