@@ -312,8 +312,7 @@ namespace Zendelor.AddIn.Export
             // reachable.
             SuperDocInterop = null;
 
-            // Both branches build a RID from DRIDInterop, so a null COM result still yields a RID
-            // wrapper around null rather than null.
+            // A null COM result yields null rather than a RID wrapper around null.
             if (DRIDInterop != null)
             {
                 Zendelor.AddIn.DRID.RID result = new DRID.RID(DRIDInterop);
@@ -325,7 +324,7 @@ namespace Zendelor.AddIn.Export
             }
             else
             {
-                Zendelor.AddIn.DRID.RID result = new DRID.RID(DRIDInterop);
+                Zendelor.AddIn.DRID.RID result = null;
                 DRIDInterop = null;
                 Zendelor.AddIn.Export.Export.StartGarbageCollector();
                 return result;
