@@ -44,7 +44,7 @@ namespace Zendelor.AddIn {
                     // up by name on it; if it does not implement that name, GetInterface returns
                     // null and later reflection calls on remoteType will throw.
                     if ((string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IFieldInfo") != 0)) {
-                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfoClass");
+                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfo");
                     }
                 }
             }
