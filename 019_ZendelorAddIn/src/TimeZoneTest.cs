@@ -790,7 +790,7 @@ namespace Zendelor.AddIn
                     // bindings.
                     if ((string.CompareOrdinal(remoteType.FullName, "Zendelor.AddIn.AddInManager.IConstraintInfoList") != 0))
                     {
-                        this.remoteType = remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfoListClass");
+                        this.remoteType = remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfoList");
                     }
                 }
             }
