@@ -400,7 +400,7 @@ namespace Zendelor.AddIn.Verify
         #region Methods
 		/// <summary>
 		/// Edits to Words and the flags reach the COM object only when this method is called. Any
-		/// exception is swallowed. If it happens before LoadFromBuffer, the COM object keeps its
+		/// exception is passed on to the caller. If it happens before LoadFromBuffer, the COM object keeps its
 		/// old content; a null Words list or a word with a null BoundingBox is one case that
 		/// throws.
 		/// </summary>
@@ -456,6 +456,7 @@ namespace Zendelor.AddIn.Verify
             }
             catch (Exception)
             {
+                throw;
             }
         
         }
