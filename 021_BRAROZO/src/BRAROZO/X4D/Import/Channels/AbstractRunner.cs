@@ -79,7 +79,7 @@ namespace BRAROZO.X4D.Import.Channels
             // Stored as "{message|channel|client}".
             WarningMsg = "{" + WarningMsg + "|" + ChannelName + "|" + ClientName + "}";
             if (ClientId >= 0) Globals.mController.Config.SetClientParameter(ClientId, parameterName, WarningMsg);
-            else Globals.mController.Config.SetGlobalParameter(".CockpitWarning." + ConfigId.GetHashCode().ToString(), WarningMsg);
+            else Globals.mController.Config.SetGlobalParameter(parameterName, WarningMsg);
         }
 
         internal void ResetCockpitWarnings()
