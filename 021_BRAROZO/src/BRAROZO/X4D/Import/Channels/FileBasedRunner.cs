@@ -194,6 +194,7 @@ namespace BRAROZO.X4D.Import.Channels {
           }
         }
         batchSignalFileList = DuplicateSignalFiles.ToArray();
+        DuplicateSignalFiles.Clear();
       }
       else {
         //Get all supported BatchSignalFiles for this channel:
@@ -335,16 +336,19 @@ namespace BRAROZO.X4D.Import.Channels {
             case ESTATE.eError: {
                 System.IO.File.Delete(BatchSignalFile);
                 System.IO.File.WriteAllText(BatchPath, ErrorMessage);
+                iOk++;
                 break;
               }
             case ESTATE.eScanned: {
                 System.IO.File.Move(BatchSignalFile, BatchPath);
                 System.IO.File.SetLastWriteTime(BatchPath, DateTime.Now);
+                iOk++;
                 break;
               }
             case ESTATE.eImported: {
                 System.IO.File.Move(BatchSignalFile, BatchPath);
                 System.IO.File.SetLastWriteTime(BatchPath, DateTime.Now);
+                iOk++;
                 break;
               }
             // CreateNew on the target acts as a claim: if two importers race, the second fails
@@ -373,8 +377,8 @@ namespace BRAROZO.X4D.Import.Channels {
               throw new Exception("Unknown state '" + eState + "' for batch '" + batchID + "'. Unable to create corresponding signal file!");
           }
         }
-        // Only Importing increments iOk, so Error, Scanned and Imported transitions return eNone
-        // after moving the file and do not notify the script state.
+        // iOk stays 0 only when every marker was skipped; then eNone is returned and the script
+        // state is not notified.
         if (iOk == 0)
           return ESTATE.eNone;
         Connection.ScriptImportTools.Signal.State = (int)eState;
@@ -460,11 +464,11 @@ namespace BRAROZO.X4D.Import.Channels {
             // Layout 1 ignores marked-batch deletion entirely.
             if (maxBatchesToRemove < 0)
               break;
-            string[] dirPaths = Directory.GetDirectories(ImportDataPath);
+            string[] dirPaths = new string[] { ImportDataPath };
             for (int pp = 0; pp < dirPaths.Length; pp++) {
               dirPath = dirPaths[pp];
-              // The scan runs over the data folder itself, not dirPath, so it repeats once per
-              // subdirectory, and here the limit is checked before each file rather than after.
+              // The scan runs over the data folder itself, and here the limit is checked before
+              // each file rather than after.
               filesToRemove = Directory.GetFiles(ImportDataPath, "*" + SignalExtensions.dataFileExt);
               for (int ppp = 0; ppp < filesToRemove.Length; ppp++) {
                 importFile = filesToRemove[ppp];
