@@ -314,6 +314,16 @@ namespace BRAROZO.X4D.Import.Tests
         }
 
         [Fact]
+        public void Worker_DropsASignalLeftInImportByADeletedChannelAndImports()
+        {
+            string input = StdBatch(Path.Combine(Path.GetTempPath(), "gonein" + Guid.NewGuid().ToString("N")), "B1", "scanned");
+            string root = Store(() => StdChannel(input), signal: "B0\t2\t999\t\t-1\t-1");
+
+            Assert.Single(RunWorker(root, 1));
+            Assert.True(File.Exists(Path.Combine(input, "Signal", "B1.imported")));
+        }
+
+        [Fact]
         public void Worker_SendsNoImportedBatchToTrashWhenTheNextOneFails()
         {
             string input = StdBatch(StdBatch(Path.Combine(Path.GetTempPath(), "trin" + Guid.NewGuid().ToString("N")), "B1", "scanned"), "B2", "scanned");

@@ -587,6 +587,8 @@ namespace BRAROZO.X4D.Import.Channels
             if (!myImportModules.Contains(tempConfigId))
             {
                 Logging.ImportError("Configuration not Found: '" + tempConfigId + "' Unable to reset Signal for Batch '" + currentBatch + "' will ignore this Batch now!");
+                Connection.ScriptImportTools.Signal.Delete();
+                return EIMPORTSCRIPTRESULT.IMPORTSCRIPT_OK;
             }            
             if (currentBatch.Length == 0) Logging.ImportError("No Batch to resume found for : '" + tempConfigId + "' !");
 
