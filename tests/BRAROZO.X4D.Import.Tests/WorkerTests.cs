@@ -111,6 +111,17 @@ namespace BRAROZO.X4D.Import.Tests
         }
 
         [Fact]
+        public void Worker_ImportsStandardBatchFolderHoldingItsOwnSignal()
+        {
+            string input = StdBatch(Path.Combine(Path.GetTempPath(), "sigin" + Guid.NewGuid().ToString("N")), "B1", "scanned");
+            File.Move(Path.Combine(input, "Signal", "B1.scanned"), Path.Combine(input, "Data", "B1", "B1.scanned"));
+            string root = Store(() => { var s = StdChannel(Path.Combine(input, "Data")); s.SetPropertyValue(s.SignalInBatchFolder, true); return s; });
+
+            Assert.Single(RunWorker(root, 1));
+            Assert.True(File.Exists(Path.Combine(input, "Data", "B1", "B1.imported")));
+        }
+
+        [Fact]
         public void Worker_ImportsPlainFolderOfTiffAndPdfIntoQWFC()
         {
             string input = Path.Combine(Path.GetTempPath(), "plainin" + Guid.NewGuid().ToString("N"));

@@ -825,6 +825,8 @@ namespace BRAROZO.X4D.Import.Channels
             if (ImportDataPath.Length == 0 | !DirectoryExists(ImportDataPath))
                 return (string)Logging.NullError("Invalid import data path for configuration: '" + ConfigName + "' !");
 
+            if (SignalInBatchFolder)
+                return GetfirstBatch_IncludingSignal();
             return GetImportBatchFrom_SeparatedSignal();
 
         }
