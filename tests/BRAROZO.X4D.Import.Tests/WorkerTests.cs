@@ -302,6 +302,22 @@ namespace BRAROZO.X4D.Import.Tests
         }
 
         [Fact]
+        public void Worker_ImportsMailWhoseIndexHasMoreThanTheSixHeaderLines()
+        {
+            string input = Path.Combine(Path.GetTempPath(), "mail7in" + Guid.NewGuid().ToString("N"));
+            string mail = Path.Combine(input, "Data", "M1");
+            Directory.CreateDirectory(mail);
+            Directory.CreateDirectory(Path.Combine(input, "Signal"));
+            File.WriteAllText(Path.Combine(mail, "Mail.ind"), "From: alice@example.org\r\nTo: import@example.org\r\nCc:\r\nSubject: Invoice 43\r\nReceived: today\r\nDate: today\r\nX-Mailer: mua\r\n");
+            Page(Path.Combine(mail, "invoice.tif"), 60, 40);
+            File.WriteAllText(Path.Combine(input, "Signal", "M1.converted"), "");
+            string root = Store(() => { var m = new XMailFetcherConfig("mail"); m.SetPropertyValue(m.ImportPath, new DirectoryInfo(input)); return m; });
+
+            Assert.Single(RunWorker(root, 1));
+            Assert.Contains("Invoice 43", Documents(root));
+        }
+
+        [Fact]
         public void Worker_DeletesBatchesMarkedForDeletion()
         {
             string input = StdBatch(StdBatch(Path.Combine(Path.GetTempPath(), "delin" + Guid.NewGuid().ToString("N")), "B0", "delete"), "B1", "scanned");

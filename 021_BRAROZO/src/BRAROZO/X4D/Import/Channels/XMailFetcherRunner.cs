@@ -244,6 +244,8 @@ namespace BRAROZO.X4D.Import.Channels
               continue;
             if (!(IDX + 1 < line.Length))
               continue;
+            if (linenr >= headerProperties.Length)
+              continue;
             string value = line.Substring(IDX + 1).Trim();
             string[] tmp = line.Split(':');
             // Split always yields at least two parts here because the colon was found above, so
