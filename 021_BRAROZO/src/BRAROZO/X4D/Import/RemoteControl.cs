@@ -119,12 +119,17 @@ namespace BRAROZO.X4D.Import
         public override void ImportBatch(string batchId)
         {
             if (Program.mScheduler == null) return;
-            // Not reset if OnImportBatch throws, so every later call would return here without
-            // importing.
+            // Set only while OnImportBatch runs; cleared even when it throws.
             if (GuiImporting) return;
             GuiImporting = true;
-            Program.mScheduler.OnImportBatch(batchId);
-            GuiImporting = false;
+            try
+            {
+                Program.mScheduler.OnImportBatch(batchId);
+            }
+            finally
+            {
+                GuiImporting = false;
+            }
         }
 
         /// <summary>
@@ -140,10 +145,16 @@ namespace BRAROZO.X4D.Import
             // twice.
             if (GuiBatchList) return LastBatchList;
             GuiBatchList = true;
-            BatchList batchesList = Program.mScheduler.OnGetBatchList();
-            LastBatchList = batchesList;
-            GuiBatchList = false;
-            return batchesList;
+            try
+            {
+                BatchList batchesList = Program.mScheduler.OnGetBatchList();
+                LastBatchList = batchesList;
+                return batchesList;
+            }
+            finally
+            {
+                GuiBatchList = false;
+            }
         }
 
         protected override void Attached()
