@@ -625,9 +625,9 @@ namespace BRAROZO.X4D.LineDetection  // LineDetection General Namespace
                 if (!found)
                     rowPos = rowPosTemp;
 
-                if (rowPos < 1)
+                if (rowPos / nWidthByte < 1)
                     isInImageTop = false;
-                if (rowPos == height - 1)
+                if (rowPos / nWidthByte >= height - 2)
                     isInImageBottom = false;
 
                 pixelTop = 0;
@@ -702,8 +702,7 @@ namespace BRAROZO.X4D.LineDetection  // LineDetection General Namespace
                             isInImageBottom = false;
                     }
 
-                    bytePos = right / 8 - 1;
-                    bytePos++;
+                    bytePos = currentColumn / 8;
 
                     for (int bit = 6; bit >= 0; bit--)
                     {

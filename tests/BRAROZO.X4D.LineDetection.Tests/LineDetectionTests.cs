@@ -22,6 +22,19 @@ public class LineDetectionTests
         }
     }
 
+    [Fact]
+    public void LineSearch_ends_a_line_on_the_last_rows_where_it_is_drawn()
+    {
+        using (var bin = new ImageBin())
+        {
+            bin.Create(300, 200);
+            bin.OverwriteImageResolution(300, 300);
+            bin.FillRectBlack(new Int32Rect(50, 197, 155, 3));
+            List<LineDetection.Line> lines = new LineDetection().LineSearch(bin, new LineDetectionParameters { SearchVerticalLines = false });
+            Assert.Equal(205, Assert.Single(lines).right);
+        }
+    }
+
     // White 8-bit page with an L of two 3 px bars meeting at (100,100).
     private static byte[] Corner(int w, int h)
     {
