@@ -769,9 +769,9 @@ namespace BRAROZO.X4D.FSController
                 if (Convert.ToInt32(sValue) != 0)
                 {
                     sValue = GetAttribute(dn, "SplitTag");
-                    if (!string.IsNullOrEmpty(sValue))
+                    if (!string.IsNullOrEmpty(sValue) || string.IsNullOrEmpty(Tag))
                     {
-                        if (Convert.ToString(sValue) == Tag)
+                        if ((sValue ?? string.Empty) == Tag)
                         {
                             return true;
                         }
@@ -962,7 +962,7 @@ namespace BRAROZO.X4D.FSController
             string sVal = Convert.ToString(value);
             // A value that names an existing file in the batch folder is loaded as bytes into a
             // non-string property. The file is deleted only when delete is true.
-            if (File.Exists(Path.Combine(BatchDirectory, sVal)))
+            if (sVal.IndexOfAny(Path.GetInvalidPathChars()) < 0 && File.Exists(Path.Combine(BatchDirectory, sVal)))
             {
                 if (mController.Config.DocPropertyType(Target.Level, Convert.ToString(name)) != VbVarType.vbString)
                 {
@@ -1052,8 +1052,7 @@ namespace BRAROZO.X4D.FSController
                 {
                     string IPSErrorfilename = System.IO.Path.Combine(m_IPSConfigDir, FSController.IPSErrorFile);
                     // A null or empty message removes the error file, and any other message
-                    // replaces it. The loop retries without delay until the file operation
-                    // succeeds.
+                    // replaces it. A failed file operation is logged and not retried.
                     if (System.IO.File.Exists(IPSErrorfilename) && string.IsNullOrEmpty(msg))
                     {
                         System.IO.File.Delete(IPSErrorfilename);
@@ -1068,8 +1067,10 @@ namespace BRAROZO.X4D.FSController
                     }
                     Finished = true;
                 }
-                catch
+                catch (Exception ex)
                 {
+                    logError(ex, "ManageIPSErrorfile");
+                    Finished = true;
                 }
             } while (!Finished);
         }
@@ -1405,6 +1406,7 @@ namespace BRAROZO.X4D.FSController
                                     else if (Status == EPROCESSJOB.eSendToSupervisor || Status == EPROCESSJOB.eSendToDefaultSupervisor)
                                     {
                                         QNext = "QSupervisor";
+                                        isskipverify = false;
                                         logWorkflow("Send batch due to an error to Supervisor", sFonction);
                                         Status = EPROCESSJOB.eSendJob;
                                     }
@@ -1560,6 +1562,10 @@ namespace BRAROZO.X4D.FSController
                         {
                         }
                         firstconnect = false;
+                    }
+                    if (ewm.WaitOne(WaitTimeOut))
+                    {
+                        return;
                     }
                 }
             } while (true);
@@ -2321,6 +2327,10 @@ namespace BRAROZO.X4D.FSController
                     myRole = rkRoot.OpenSubKey(@"Verify\Verify_FS_1\ConnectorProfile");
                 }
                 rkRoot.Close();
+                if (myRole == null)
+                {
+                    return;
+                }
                 string wom_role = Convert.ToString(myRole.GetValue("WOM_Role", "", RegistryValueOptions.None));
                 myRole.Close();
                 // A leading "G" on WOM_Role is stripped before the queue name is built. For

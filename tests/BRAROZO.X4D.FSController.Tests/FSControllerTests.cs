@@ -209,6 +209,34 @@ namespace BRAROZO.X4D.FSController.Tests
             Assert.False((bool)made.Children[0]["SplitOut"]);
         }
 
+        [Fact] // a part marked SplitOut without a split tag is cut out in the last, untagged pass
+        public void UntaggedPartMarkedToSplitOut_IsCutIntoANewBatch()
+        {
+            Workflow(r =>
+            {
+                r.CreateChild("WFTABLE");
+                r.CreateChild("BATCH_SPLITTING").CreateChild("BATCH_ID_RULE").SetValueString("$(BatchId)_cut");
+            });
+            Controller import = Connected(@"Import\Test");
+            SuperDoc batch = import.CreateSuperDoc();
+            batch["BatchId"] = "B8";
+            SuperDoc cut = batch.CreateChild();
+            batch.CreateChild().CreateChild().CreateChild();
+            cut["SplitOut"] = true;
+            cut.CreateChild().CreateChild();
+            import.SendJob("QWFC", batch, 100);
+            FSController service = Start();
+            try
+            {
+                Assert.True(WaitFor(() => Directory.GetFiles(Path.Combine(Queues, "QConsole"), "*.xml").Length == 2));
+            }
+            finally
+            {
+                service.StopService();
+            }
+            Assert.Equal(1, Connected(@"Analyze\Test").GetSuperDoc(3, batch.Id, false).Children.Count);
+        }
+
         [Fact] // job: the workflow reloads when a CID is saved through the runtime (the file the profile's CIDFile names)
         public void CidSavedThroughTheRuntime_ReloadsTheWorkflow()
         {
