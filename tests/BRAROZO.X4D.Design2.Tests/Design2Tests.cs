@@ -62,6 +62,24 @@ public class Design2Tests
 	}
 
 	[Fact]
+	public void RenamedPageKeepsItsZonesReferenceImagesUnderTheNewName()
+	{
+		CID cid = new CIDClass();
+		CID_Helper.CreateNewDocumentTemplateInCid(cid, "Invoice");
+		CID_Helper.CreateNewPageTypeInCid(cid, "Invoice_PT1");
+		CID_Helper.CreateNewDocumentInCid(cid, "Invoice", "Invoice");
+		CID_Helper.CreateNewPageInCid(cid, "Invoice_1", "Invoice_PT1", "Invoice", "Invoice");
+		IRegion region = cid.Pages["Invoice_1"].Regions.Create("Group1", "Group1");
+		region.RegionType = ERegionType.ciCheckBoxGroup;
+		CID_Helper.UpdateGroupZoneInCustomNode(region, Group());
+
+		CID_Helper.RenameSingleZoneReferenceImagesAndPageNameFolder(cid.Pages["Invoice_1"], "project", "Invoice_1", "Invoice_2");
+
+		Assert.Equal(FilePathHelper.CombinePaths("project", "Images", "ReferenceImages", "Invoice_2", "ImageIndex_0", "Group1", "Yes.tif"),
+			CID_Helper.GetSingleZoneFromRegionCustomNode(region, "Yes").ReferenceImagePath);
+	}
+
+	[Fact]
 	public void OmrGroupEvaluatesCheckedAndUncheckedBox()
 	{
 		// the "Yes" box is filled (400 px, above the maximum: cancelled) in one image and crossed (about 100 px) in the other

@@ -1460,10 +1460,11 @@ namespace BRAROZO.X4D.Design2.CID_Helper
                                 string pathPageNameNew_group_single;
                                 // Paths are rebuilt under the new page name as ImageIndex_n/group
                                 // name/zone name.tif. Only the in-memory copy changes here;
-                                // nothing is written back to the region.
+                                // it is written back to the region after the loop.
                                 pathPageNameNew_group_single = FilePathHelper.CombinePaths(new string[] { projectRootPath, "Images", "ReferenceImages", pageName, "ImageIndex_" + imageIndex.ToString(), groupZoneName, singleZone.Name + ".tif" });
                                 singleZone.ReferenceImagePath = pathPageNameNew_group_single;
                             }
+                            UpdateGroupZoneInRegionCustomNode(region, groupZone);
                         }
                     }
                 }
