@@ -769,7 +769,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                                         if (tmpMag > distances[i])
                                         {
                                             distances.Insert(i, tmpMag);
-                                            resultList.Add(tmpList);
+                                            resultList.Insert(i, tmpList);
                                             valueWasAdded = true;
                                             break;
                                         }
