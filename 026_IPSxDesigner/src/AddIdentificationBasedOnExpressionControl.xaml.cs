@@ -50,7 +50,7 @@ namespace IPSxDesigner
 
             // Preselecting the first field lets IsValid pass without a click when any field
             // exists.
-            if (Zones.Count > 0)
+            if (Zones != null && Zones.Count > 0)
                 lstZones.SelectedIndex = 0;
 
             Operators.Add(new ExpressionItem("==", Babl.GetString("EqualsExpr")));
@@ -163,17 +163,16 @@ namespace IPSxDesigner
                     expression = "(!IsNullOrEmpty(" + expression + "))";
                 else
                 {
-                    // The operator is written out literally only when match case is on; otherwise
-                    // every comparison becomes a case-insensitive Equals, so "<" and ">" turn into
-                    // equality tests.
-                    if (cbxMatchCase.IsChecked.Value)
+                    // The operator is written out literally when match case is on or it is an
+                    // ordering operator; otherwise "==" and "!=" become a case-insensitive Equals.
+                    if (cbxMatchCase.IsChecked.Value || (!selectedOp.Code.Equals("==") && !selectedOp.Code.Equals("!=")))
                         expression = expression + " " + selectedOp.Code + " \"" + StringValue + "\"";
                     else
                         expression = "Equals(" + expression + ",\"" + StringValue + "\", true)";
 
-                    // The "!" is put before the whole expression, giving !Field != "x" with match
-                    // case on and !Equals(...) with it off.
-                    if (selectedOp.Code.Equals("!="))
+                    // The "!" is put before the Equals call only, giving !Equals(...) for "!=" with
+                    // match case off.
+                    if (selectedOp.Code.Equals("!=") && !cbxMatchCase.IsChecked.Value)
                         expression = "!" + expression;
                 }
 
