@@ -273,9 +273,9 @@ namespace IPSxDesigner
             if (_wizard.Settings == null)
             {
                 _wizard.Settings = stackOps;
-                // This count comes from Project.Current even when the stack was taken from the
-                // wizard's own project.
-                if (Project.Current.Pages.Count < 2)
+                // This count comes from the project the stack belongs to, which is the wizard's
+                // own project when it has one.
+                if (project.Pages.Count < 2)
                 {
                     _wizard.Settings.Parent = project.Operations;
                     if (_wizard.FromDesigner)
