@@ -402,6 +402,11 @@ namespace IPSxDesigner
           return false;
         }
 
+        if (operation.Code == "BatchNaming" || operation.Code == "DocumentNaming")
+        {
+          return true;
+        }
+
         if (operation.Code == "BatchSeparation" || operation.Code == "BatchIdentification")
         {
           return Project.Current != null && Project.Current.Batches.Count > 1;
