@@ -63,16 +63,16 @@ namespace IPSxDesigner
         }
 
         /// <summary>
-        /// The explicit colour boxes stay enabled only while Automatic is checked; otherwise they
+        /// The explicit colour boxes stay enabled only while Automatic is unchecked; otherwise they
         /// are greyed out.
         /// </summary>
         private void UpdateControls()
         {
             var automaticEnabled = Automatic.IsChecked == true;
 
-            Color.IsEnabled = automaticEnabled;
-            Grayscale.IsEnabled = automaticEnabled;
-            BlackAndWhite.IsEnabled = automaticEnabled;
+            Color.IsEnabled = !automaticEnabled;
+            Grayscale.IsEnabled = !automaticEnabled;
+            BlackAndWhite.IsEnabled = !automaticEnabled;
         }
 
         private void UpdateBpp(object sender, RoutedEventArgs e)
@@ -113,7 +113,7 @@ namespace IPSxDesigner
 
         public override bool IsValid()
         {
-            return Color.IsChecked == true || Grayscale.IsChecked == true || BlackAndWhite.IsChecked == true;
+            return Automatic.IsChecked == true || Color.IsChecked == true || Grayscale.IsChecked == true || BlackAndWhite.IsChecked == true;
         }
 
         public override bool Validate()
