@@ -175,16 +175,16 @@ namespace IPSxDesigner
                 else
                 {
                     // A case-sensitive comparison uses the operator as written, for example Zone.X
-                    // < "5". A case-insensitive one always becomes Equals(..., true), whatever
-                    // comparison operator was chosen.
-                    if (cbxMatchCase.IsChecked.Value)
+                    // < "5". A case-insensitive "==" or "!=" becomes Equals(..., true); ordering
+                    // operators are always written as chosen.
+                    if (cbxMatchCase.IsChecked.Value || (!item.Code.Equals("==") && !item.Code.Equals("!=")))
                         expression = expression + " " + item.Code + " \"" + StringValue + "\"";
                     else
                         expression = "Equals(" + expression + ",\"" + StringValue + "\", true)";
 
-                    // "!=" is produced by negating the whole expression. For example, !Zone.X !=
-                    // "A" when case-sensitive, or !Equals(Zone.X,"A", true) when not.
-                    if (item.Code.Equals("!="))
+                    // "!=" is written as Zone.X != "A" when case-sensitive, or produced by negating
+                    // the whole expression, !Equals(Zone.X,"A", true), when not.
+                    if (item.Code.Equals("!=") && !cbxMatchCase.IsChecked.Value)
                         expression = "!" + expression;
                 }
 
