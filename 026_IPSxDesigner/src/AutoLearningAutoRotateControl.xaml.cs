@@ -66,7 +66,7 @@ namespace IPSxDesigner
                         settings.Parent = Project.Current.Operations;
                     }
 
-                    // For each extract step before the Analyze step, Analyze is moved to that
+                    // At the first extract step before the Analyze step, Analyze is moved to that
                     // index and ApplyRotation is placed right after it, so that both run ahead of
                     // extraction.
                     for (int index = 0; index < Project.Current.Operations.Count; index++)
@@ -78,6 +78,7 @@ namespace IPSxDesigner
                             pos++;
                             // Move rotation
                             Project.Current.Operations.Move(pos, index + 1);
+                            break;
                         }
                     }
                 }
