@@ -7,6 +7,7 @@ namespace IPSxDesigner
     public partial class AutoLearningRotationControl : IPSxControls.WizardPageControl
     {
         AutoLearningContext context;
+        IPSxPlugin.StackElement rotateElement;
 
         public AutoLearningRotationControl(AutoLearningContext context)
         {
@@ -67,9 +68,10 @@ namespace IPSxDesigner
 
                     if (settingsImageProcessing != null)
                     {
-                        // Rotate is appended every time this page validates, with no check for an
-                        // existing Rotate step.
-                        IPSxPlugin.StackElement stackElement = settingsImageProcessing.Stack.Add("Rotate");
+                        // Rotate is appended once; later validations update the angle of that step.
+                        if (rotateElement == null)
+                            rotateElement = settingsImageProcessing.Stack.Add("Rotate");
+                        IPSxPlugin.StackElement stackElement = rotateElement;
                         stackElement.Settings.SetOption("Angle", angle.ToString());
                     }
                 }
