@@ -76,6 +76,8 @@ namespace IPSxDesigner
 
 			// These variables let the naming expression preview with real values for this batch
 			// type.
+			if (IPSxServiceApi.Project.Current == null)
+				return;
 			IPSxServiceApi.Project.Current.SetVariable("Batch.Type", name);
 			IPSxServiceApi.Project.Current.SetVariable("Batch.Counter", IPSxServiceApi.Project.Current.BatchCounterValue);
 			IPSxServiceApi.Project.Current.SetVariable("Batch.Counters[" + name + "]", IPSxServiceApi.Project.Current.GetCounter(IPSxCore.ItemType.Batch, name));
