@@ -483,19 +483,21 @@ namespace IPSxDesigner
             if (!Project.Current.WizardBased && _displayName != _initialName)
                 GlobalContext.SendEvent("RenameProject", _guid);
 
-            foreach (FieldDescriptor field in _wizard.BatchDefinition.Fields)
-                field.Culture = new Culture(_wizard.Project.Culture.Code);
+            if (_wizard.BatchDefinition != null)
+                foreach (FieldDescriptor field in _wizard.BatchDefinition.Fields)
+                    field.Culture = new Culture(_wizard.Project.Culture.Code);
 
-            foreach (FieldDescriptor field in _wizard.DocumentDefinition.Fields)
-            {
-                field.Culture = new Culture(_wizard.Project.Culture.Code);
+            if (_wizard.DocumentDefinition != null)
+                foreach (FieldDescriptor field in _wizard.DocumentDefinition.Fields)
+                {
+                    field.Culture = new Culture(_wizard.Project.Culture.Code);
 
-                if (field.Children.Count < 1)
-                    continue;
+                    if (field.Children.Count < 1)
+                        continue;
 
-                foreach (FieldDescriptor subField in field.Children)
-                    subField.Culture = new Culture(_wizard.Project.Culture.Code);
-            }
+                    foreach (FieldDescriptor subField in field.Children)
+                        subField.Culture = new Culture(_wizard.Project.Culture.Code);
+                }
 
             if (SystemVariables.AssemblyName == "IPSxForJalnevo")
             {
