@@ -105,8 +105,11 @@ namespace IPSxDesigner
 			if (dest == null)
 				return true;
 
-			_wizard.OutputType.ClearDestinations();
-			_wizard.OutputType.AddDestination(dest);
+			if (lstDestinations.Visibility == System.Windows.Visibility.Visible)
+			{
+				_wizard.OutputType.ClearDestinations();
+				_wizard.OutputType.AddDestination(dest);
+			}
 			if (_wizard.FindSummaryItem("OutputFormat") != null)
 			{
 				_wizard.FindSummaryItem("OutputFormat").Values.Clear();
@@ -302,7 +305,9 @@ namespace IPSxDesigner
 									// and stops once the reader leaves its depth, so a child
 									// element with the same name as an attribute (for example name
 									// or type) overrides that attribute.
-									while (xReader.Read() && xReader.Depth > depth)
+									if (!xReader.IsEmptyElement)
+										xReader.Read();
+									while (xReader.Depth > depth)
 									{
 										if (xReader.NodeType == XmlNodeType.Element)
 										{
@@ -318,7 +323,11 @@ namespace IPSxDesigner
 												freqd = xReader.ReadElementContentAsString();
 											else if (xReader.Name.Equals("multiple", StringComparison.InvariantCultureIgnoreCase))
 												fmult = xReader.ReadElementContentAsString();
+											else if (!xReader.Read())
+												break;
 										}
+										else if (!xReader.Read())
+											break;
 									}
 
 									// If groups
