@@ -395,18 +395,17 @@ namespace IPSxDesigner
 
             // Deleting the separator removes the first page of each new batch or document, which
             // is the page that triggered the split.
-            if (DeleteSeparator.IsChecked != true)
-                return true;
+            var deleteSeparator = DeleteSeparator.IsChecked == true;
 
             if (_onBatch)
             {
                 var batch = _wizard.GetBatchDefinition();
-                batch.DeleteFirstPage = true;
+                batch.DeleteFirstPage = deleteSeparator;
             }
             else
             {
                 var document = _wizard.GetDocumentDefinition();
-                document.DeleteFirstPage = true;
+                document.DeleteFirstPage = deleteSeparator;
             }
 
             return true;
