@@ -133,7 +133,7 @@ namespace IPSxDesigner
             else
             {
                 var targetDescriptor = item.DataContext as FieldDescriptor;
-                if (targetDescriptor == null)
+                if (targetDescriptor == null || targetDescriptor == reference)
                     return;
 
                 // The field is removed before the target index is read. With A,B,C,D, dropping A
