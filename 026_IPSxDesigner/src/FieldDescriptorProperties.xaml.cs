@@ -42,6 +42,10 @@ namespace IPSxDesigner
                     parent.Remove(descriptor);
                 }
             }
+            if (parent == null)
+            {
+                return;
+            }
             // index is the position of the last removed field, so it now points at the field that
             // followed it; clamp to the last remaining field when the deleted one was at the end.
             if (index >= parent.Count)
