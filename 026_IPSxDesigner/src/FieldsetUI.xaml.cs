@@ -95,6 +95,7 @@ namespace IPSxDesigner
         /// unselecting, owner lookup, focus reset) walk this set.
         /// </summary>
         private static ISet<FieldsetUI> _fieldsets = new HashSet<FieldsetUI>();
+        private readonly bool _storeInSet;
         private BitmapImage attachImageSource;
 
         /// <summary>
@@ -337,6 +338,14 @@ namespace IPSxDesigner
             if (ToolsMenu != null) ToolsMenu.DataContext = this;
 
             if (storeInSet) _fieldsets.Add(this);
+            _storeInSet = storeInSet;
+            Loaded += (s, e) =>
+            {
+                if (!_storeInSet) return;
+                _fieldsets.Add(this);
+                IsEnabled = !_isInputDisabled;
+            };
+            Unloaded += (s, e) => _fieldsets.Remove(this);
 
             attachImageSource = Application.Current.FindResource("MetroAttachImage") as BitmapImage;
         }
@@ -2680,7 +2689,6 @@ namespace IPSxDesigner
             if (textBox != null)
             {
                 if (field.Descriptor.IsMultiLines) text = text.Replace(";", Environment.NewLine);
-                textBox.Text = text;
                 if (IsSelectingText) textBox.SelectedText = text;
                 else
                 {
