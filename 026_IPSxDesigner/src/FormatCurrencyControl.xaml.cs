@@ -161,7 +161,7 @@ namespace IPSxDesigner
 			// cbxCulture_SelectionChanged, which builds the pattern lists. The Code match here is
 			// case-sensitive.
 			foreach (var c in Cultures)
-				if (c.Code.Equals(culture.Code))
+				if (culture != null && c.Code.Equals(culture.Code))
 				{
 					cbxCulture.SelectedItem = c;
 					break;
@@ -196,6 +196,8 @@ namespace IPSxDesigner
 		{
 			// Clearing the list resets the bound SelectedIndex, so the chosen index is saved here
 			// and restored after the refill.
+			if (culture == null)
+				return;
 			int cnp = currencyNegativePattern;
 			currencyNegativePatterns.Clear();
 			// CurrencyNegativePattern accepts 0 to 15. Each entry's index is the pattern value
@@ -205,7 +207,7 @@ namespace IPSxDesigner
 			{
 				// A fresh CultureInfo per entry keeps one pattern setting from carrying over to
 				// the next sample.
-				CultureInfo ci = new CultureInfo(culture.Info.LCID);
+				CultureInfo ci = new CultureInfo(culture.Info.Name);
 
 				ci.NumberFormat.CurrencySymbol = currencySymbol;
 				ci.NumberFormat.CurrencyDecimalDigits= DecimalDigits;
@@ -221,7 +223,7 @@ namespace IPSxDesigner
 			// CurrencyPositivePattern accepts 0 to 3, so the list always has four entries.
 			for (int i = 0; i < 4; i++)
 			{
-				CultureInfo ci = new CultureInfo(culture.Info.LCID);
+				CultureInfo ci = new CultureInfo(culture.Info.Name);
 
 				ci.NumberFormat.CurrencySymbol = currencySymbol;
 				ci.NumberFormat.CurrencyDecimalDigits = DecimalDigits;
@@ -242,7 +244,7 @@ namespace IPSxDesigner
 			// The symbol is reset only when the culture really changes, so a symbol typed by the
 			// user survives re-selecting the same culture, including the selection made in the
 			// constructor.
-			if (!c.Code.Equals(culture.Code, StringComparison.InvariantCultureIgnoreCase))
+			if (culture == null || !c.Code.Equals(culture.Code, StringComparison.InvariantCultureIgnoreCase))
 				currencySymbol = c.CurrencySymbol;
 			culture = c;
 
