@@ -100,7 +100,7 @@ namespace IPSxDesigner
             }
 
             foreach (var c in Cultures)
-				if (c.Code.Equals(culture.Code))
+				if (culture != null && c.Code.Equals(culture.Code))
 				{
 					cbxCulture.SelectedItem = c;
 					break;
@@ -159,7 +159,7 @@ namespace IPSxDesigner
 			Culture c = ((ComboBox)sender).SelectedItem as Culture;
 			// Only a real culture change reloads the list and replaces the pattern with its first
 			// entry. The constructor's own selection keeps the stored pattern.
-			if (!c.Code.Equals(culture.Code, StringComparison.InvariantCultureIgnoreCase))
+			if (culture == null || !c.Code.Equals(culture.Code, StringComparison.InvariantCultureIgnoreCase))
 			{
 				updatePatterns(c.Info);
 				if (DateTimePatterns.Count > 0)
