@@ -105,6 +105,7 @@ namespace IPSxDesigner
 			decimalDigits = global.NumberFormat.NumberDecimalDigits;
 			decimalSeparator = global.NumberFormat.NumberDecimalSeparator;
 			numberNegativePattern = global.NumberFormat.NumberNegativePattern;
+			culture = new Culture(global.Name, global);
 
 			if (wizard.FieldDescriptor != null)
 			{
@@ -161,7 +162,7 @@ namespace IPSxDesigner
 			{
 				// A new CultureInfo per entry keeps each sample independent of the previous
 				// pattern.
-				CultureInfo ci = new CultureInfo(culture.Info.LCID);
+				CultureInfo ci = new CultureInfo(culture.Info.Name);
 				ci.NumberFormat.NumberDecimalDigits = DecimalDigits;
 				ci.NumberFormat.NumberNegativePattern = i;
 				numberNegativePatterns.Add(string.Format(ci, "{0:N}", -1234));
