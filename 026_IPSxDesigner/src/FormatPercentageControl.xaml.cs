@@ -123,7 +123,7 @@ namespace IPSxDesigner
             // not itself in the Cultures list.
             foreach (var item in Cultures)
             {
-                if (item.Code.Equals(culture.Code))
+                if (culture != null && item.Code.Equals(culture.Code))
                 {
                     cbxCulture.SelectedItem = item;
                     return;
@@ -157,6 +157,7 @@ namespace IPSxDesigner
         }
         private void updatePatterns()
         {
+            if (culture == null) return;
             // Clearing the collection resets the combo's selected index, so the chosen pattern is
             // saved first and restored after the refill.
             var oldSelectedValue = numberNegativePattern;
@@ -167,7 +168,7 @@ namespace IPSxDesigner
             {
                 // A fresh CultureInfo is needed on each pass because only non-read-only instances
                 // allow NumberFormat to be changed.
-                var formatCulture = new CultureInfo(culture.Info.LCID);
+                var formatCulture = new CultureInfo(culture.Info.Name);
                 formatCulture.NumberFormat.NumberDecimalDigits = DecimalDigits;
                 formatCulture.NumberFormat.NumberNegativePattern = i;
                 numberNegativePatterns.Add(string.Format(formatCulture, "{0:N}", -1234));
