@@ -34,7 +34,8 @@ namespace IPSxControls
             Variables = variables;
             IndexingTypeCollection types = null;
             if (folder != null) {
-                foreach (Field field in folder.Fields) variables[folder.TypeName + "." + field.Name] = field.Value;
+                if (variables != null)
+                    foreach (Field field in folder.Fields) variables[folder.TypeName + "." + field.Name] = field.Value;
 
                 if (folder.Type == ItemType.Batch)
                 {
@@ -76,9 +77,9 @@ namespace IPSxControls
 			Current = this;
 			txtName.Focus();
 			txtName.SelectAll();
-			// Project.Current is read here without a null check, unlike the type-list branches
+			// Project.Current is null-checked here, as in the type-list branches
 			// above.
-			chkStartScan.IsChecked = Project.Current.IsStartScanAtCreationEnabled && _startScanning;
+			chkStartScan.IsChecked = Project.Current != null && Project.Current.IsStartScanAtCreationEnabled && _startScanning;
 		}
 
 		Folder folder;
