@@ -103,6 +103,7 @@ namespace IPSxDesigner
         /// </summary>
         public override void EndEdit()
         {
+            if (_operations == null) return;
             if (cbxRotation.SelectedIndex == 0)
                 _operations.Rotation = ImageOperations.RotationEnum.None;
             else if (cbxRotation.SelectedIndex == 1)
