@@ -69,7 +69,7 @@ namespace IPSxDesigner
 		private void Reload()
 		{
 			// The orientation is left unchanged while the node reports IsDirtyExternal.
-			if (Node.IsDirtyExternal)
+			if (Node == null || Node.IsDirtyExternal)
 				return;
 
 			Orientation = Node.OrientationInDegrees;
