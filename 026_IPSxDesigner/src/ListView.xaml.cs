@@ -585,6 +585,7 @@ namespace IPSxDesigner
             // _selection stops OnSelectionChanged from reacting to the IsSelected changes made
             // here. The walk runs in display order.
             _inRange = null;
+            _from = _from ?? _last;
             _selection = true;
             ClearSelection();
             foreach (Node node in Root.Node.Children)
@@ -982,7 +983,8 @@ namespace IPSxDesigner
             else if (Keyboard.IsKeyDown(Key.Home))
             {
                 e.Handled = true;
-                GotoFirst(Root.Node);
+                if (Root != null)
+                    GotoFirst(Root.Node);
             }
             else if (Keyboard.IsKeyDown(Key.PageUp))
             {
@@ -999,7 +1001,8 @@ namespace IPSxDesigner
             else if (Keyboard.IsKeyDown(Key.End))
             {
                 e.Handled = true;
-                GotoLast(Root.Node);
+                if (Root != null)
+                    GotoLast(Root.Node);
             }
             else if (Keyboard.IsKeyDown(Key.D1) || Keyboard.IsKeyDown(Key.NumPad1))
             {
@@ -1026,7 +1029,8 @@ namespace IPSxDesigner
             else if (_last == null && (Keyboard.IsKeyDown(Key.Up) || Keyboard.IsKeyDown(Key.Down) || Keyboard.IsKeyDown(Key.Left) || Keyboard.IsKeyDown(Key.Right)))
             {
                 // With no anchor yet, any arrow selects the first page instead of moving.
-                GotoFirst(Root.Node);
+                if (Root != null)
+                    GotoFirst(Root.Node);
             }
             else
             {
