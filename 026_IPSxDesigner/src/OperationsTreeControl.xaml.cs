@@ -427,12 +427,12 @@ namespace IPSxDesigner
                         image.Resolution);
                 }
 
-                if (UserSettings.Current.EnablePreviewInNavigator)
+                if (UserSettings.Current.EnablePreviewInNavigator && (context != null))
                 {
                     img = new Image(image.Node.ImageType, image.Node.Side);
                     // The preview image takes over the processed IDRS image. If RefreshProcessing
-                    // returned null because loading failed or the settings have no parent, context
-                    // is null here and this line throws.
+                    // returned null because loading failed or the settings have no parent, the
+                    // preview is skipped.
                     img.Adopt((context.IdrsImage as CImage), true);
                     foreach (var operation in image.Operations)
                         img.AddOperation(operation);
@@ -484,7 +484,7 @@ namespace IPSxDesigner
                 // With preview on, the backing field is set directly rather than through
                 // CurrentImage, so SetImage is not run again and the operations list is not
                 // rebuilt for the preview image.
-                if (UserSettings.Current.EnablePreviewInNavigator)
+                if (UserSettings.Current.EnablePreviewInNavigator && (context != null))
                     currentImage = img;
             }
         }
