@@ -312,7 +312,7 @@ namespace IPSxDesigner
             // before the checkbox below may change its group.
             GlobalContext.IsWatchedFolder = task != null && task.IsAutomatic;
             if (ctlWatchedFolders.IsVisible && task != null)
-                activities[0].AuthorizedGroup = ctlWatchedFolders.IsChecked == true ? Group.ServiceGroupId : Group.AllUserId;
+                task.AuthorizedGroup = ctlWatchedFolders.IsChecked == true ? Group.ServiceGroupId : Group.AllUserId;
 
             ManagedProject managedProject = ManagedProjectServiceFacade.ManagedProject;
             if (managedProject == null)
@@ -354,7 +354,7 @@ namespace IPSxDesigner
                 return;
             // Renames only when the managed project's name still matches this project's display
             // name, so a project that is not the managed one is never renamed through the service.
-            if (ManagedProjectServiceFacade.ManagedProject.Name != project.DisplayName)
+            if (ManagedProjectServiceFacade.ManagedProject?.Name != project.DisplayName)
                 return;
             // Data updates are paused around the rename callback and resumed afterwards; all three
             // static delegates must be assigned before a rename can reach here.
