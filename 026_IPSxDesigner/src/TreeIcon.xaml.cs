@@ -14,7 +14,8 @@ namespace IPSxDesigner {
         /// <summary>
         /// The node property.
         /// </summary>
-        public static readonly DependencyProperty NodeProperty = DependencyProperty.Register("Node", typeof(Node), typeof(TreeIcon));
+        public static readonly DependencyProperty NodeProperty = DependencyProperty.Register("Node", typeof(Node), typeof(TreeIcon),
+            new PropertyMetadata(null, (d, e) => { if (e.NewValue != null) ((TreeIcon) d).Update(); }));
 
         /// <summary>
         /// Image sources are cached in static fields, so the resource lookup runs only once, for
