@@ -567,7 +567,7 @@ namespace IPSxDesigner
            control = Keyboard.IsKeyDown(Key.LeftCtrl) || Keyboard.IsKeyDown(Key.RightCtrl);
       // Shift extends from the fixed _from anchor, Ctrl adds to the selection, and a plain click
       // makes the item both anchors.
-      if (shift)
+      if (shift && _from != null)
       {
         _last = item;
         SelectRange();
@@ -820,7 +820,7 @@ namespace IPSxDesigner
     {
       // Descends through last children, never into an Entity node, and selects the node where it
       // stops.
-      if (node.Children != null && node.Children.Count > 0 && node.Type != ItemType.Entity)
+      if (node.Children != null && node.Children.Count > 0 && node.Type != ItemType.Entity && (node == Root.Node || node.Item.IsExpanded))
       {
         GotoLast(node.Children.Last());
       }
@@ -903,13 +903,13 @@ namespace IPSxDesigner
       {
         Item next = null;
 
-        if (Keyboard.IsKeyDown(Key.Up))
+        if (Keyboard.IsKeyDown(Key.Up) && _last != null)
         {
           e.Handled = true;
           Node prev = _last.Node.GetPrevVisible();
           if (prev != null) next = prev.Item;
         }
-        if (Keyboard.IsKeyDown(Key.Down))
+        if (Keyboard.IsKeyDown(Key.Down) && _last != null)
         {
           e.Handled = true;
           Node prev = _last.Node.GetNextVisible();
