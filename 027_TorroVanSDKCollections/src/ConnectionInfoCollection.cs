@@ -272,23 +272,29 @@ namespace TorroVan.SDK.Collections
             // Takes the shared file mutex; the out flag tells whether it must be released at the
             // end, so nested calls from Load do not release a lock that Load still holds.
             configFileMutex.CustomAllocateMutex(out hasWaitedOneMutex);
-
-            // The TorroVan folder may not exist on first run; File.CreateText would fail without
-            // it.
-            if (!Directory.Exists(Path.GetDirectoryName(FileName)))
-                Directory.CreateDirectory(Path.GetDirectoryName(FileName));
-
-            XmlSerializer ser = new XmlSerializer(_Values.GetType());
-            // CreateText truncates the existing file, so the whole list is rewritten every time.
-            // An exception before the release leaves the mutex held.
-            StreamWriter writer = File.CreateText(FileName);
-            ser.Serialize(writer, _Values);
-            writer.Flush();
-            writer.Close();
-
-            if (!hasWaitedOneMutex)
+            try
             {
-                configFileMutex.CustomReleaseMutex();
+                // The TorroVan folder may not exist on first run; File.CreateText would fail without
+                // it.
+                if (!Directory.Exists(Path.GetDirectoryName(FileName)))
+                    Directory.CreateDirectory(Path.GetDirectoryName(FileName));
+
+                XmlSerializer ser = new XmlSerializer(_Values.GetType());
+                // CreateText truncates the existing file, so the whole list is rewritten every time.
+                // The writer and the mutex are released even when writing throws.
+                using (StreamWriter writer = File.CreateText(FileName))
+                {
+                    ser.Serialize(writer, _Values);
+                    writer.Flush();
+                    writer.Close();
+                }
+            }
+            finally
+            {
+                if (!hasWaitedOneMutex)
+                {
+                    configFileMutex.CustomReleaseMutex();
+                }
             }
         }
 
@@ -310,6 +316,8 @@ namespace TorroVan.SDK.Collections
             // process sees a half-migrated file.
             bool hasWaitedOneMutex = false;
             configFileMutex.CustomAllocateMutex(out hasWaitedOneMutex);
+            try
+            {
 
             // En cas de manque du fichier Configuration.xml pour la version 7.5.x
             if (!File.Exists(collection.FileName))
@@ -326,6 +334,7 @@ namespace TorroVan.SDK.Collections
                         var fileStream = storageHelper.OpenFile(collection.Old74FileName);
                         StreamReader reader = new StreamReader(fileStream);
                         string txt = reader.ReadToEnd();
+                        Directory.CreateDirectory(Path.GetDirectoryName(collection.FileName));
                         File.WriteAllText(collection.FileName, txt);
                         reader.Close();
                         fileStream.Close();
@@ -455,7 +464,7 @@ namespace TorroVan.SDK.Collections
                 fileStream.Dispose();
 
                 // désérialiser
-                collection._Values = SerializationHelper.DeserializeStringToObject<List<ConnectionInfo>>(txtContent);
+                collection._Values = SerializationHelper.DeserializeStringToObject<List<ConnectionInfo>>(txtContent) ?? new List<ConnectionInfo>();
             }
             // sinon créer une collection vide
             else
@@ -463,10 +472,14 @@ namespace TorroVan.SDK.Collections
                 collection._Values = new List<ConnectionInfo>();
             }
 
-            // Released only when this call acquired the mutex; an exception above leaves it held.
-            if (!hasWaitedOneMutex)
+            }
+            finally
             {
-                configFileMutex.CustomReleaseMutex();
+                // Released only when this call acquired the mutex, also when an exception occurs above.
+                if (!hasWaitedOneMutex)
+                {
+                    configFileMutex.CustomReleaseMutex();
+                }
             }
 
             return collection;

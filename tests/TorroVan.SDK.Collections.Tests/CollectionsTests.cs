@@ -85,5 +85,26 @@ namespace TorroVan.SDK.Collections.Tests
                 Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", previous);
             }
         }
+
+        [Fact]
+        public void SavedConnections_StartEmptyFromAnEmptyConfigurationFile()
+        {
+            string previous = Environment.GetEnvironmentVariable("XDG_CONFIG_HOME");
+            Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", folder);
+            try
+            {
+                Directory.CreateDirectory(Path.Combine(folder, "TorroVan"));
+                File.WriteAllText(Path.Combine(folder, "TorroVan", "configuration.xml"), "");
+
+                ConnectionInfoCollection saved = ConnectionInfoCollection.Load("test");
+                saved.Add("http://dms.example/", "DEMO", ConnectionMode.Normal, true);
+
+                Assert.Equal("DEMO", ConnectionInfoCollection.Load("test").GetStartupConnection().DatabaseName);
+            }
+            finally
+            {
+                Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", previous);
+            }
+        }
     }
 }
