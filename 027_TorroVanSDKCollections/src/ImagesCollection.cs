@@ -413,7 +413,7 @@ namespace TorroVan.SDK.Collections
                 string destPath = string.Empty;
                 string path = this.CombineImagePath(imageDir, imageObj.Name);
 
-                if (!Directory.Exists(imageDir))
+                if (!string.IsNullOrEmpty(imageDir) && !Directory.Exists(imageDir))
                 {
                     Directory.CreateDirectory(imageDir);
                 }

@@ -54,6 +54,24 @@ namespace TorroVan.SDK.Collections.Tests
         }
 
         [Fact]
+        public void ImagePath_WithAnEmptyFolderDownloadsIntoTheCurrentFolder()
+        {
+            File.WriteAllBytes(Path.Combine(folder, "theme", "logo16.gif"), new byte[] { 71, 73, 70 });
+            string previous = Environment.CurrentDirectory;
+            Environment.CurrentDirectory = folder;
+            try
+            {
+                string path = new ImagesCollection(Open()).GetImagePath("logo16.gif", "");
+
+                Assert.Equal(new byte[] { 71, 73, 70 }, File.ReadAllBytes(Path.Combine(folder, path)));
+            }
+            finally
+            {
+                Environment.CurrentDirectory = previous;
+            }
+        }
+
+        [Fact]
         public void ImagePath_RejectsANameLeavingTheFolder()
         {
             ImagesCollection images = new ImagesCollection(Open());
