@@ -208,12 +208,15 @@ namespace Zendelor.Configuration.XClassify
                         if (sWorkingDirectory.Equals(projectDir, StringComparison.OrdinalIgnoreCase))
                         {
                             trace("removeProjectFromDesignerCfg", "project path " + sWorkingDirectory + " found in DesignerCfg.xml");
-                            return;
+                            nodeProjectInfoDesignerCfg = projectDesinerCfgNode;
+                            break;
                         }
                     }
                     if (nodeProjectInfoDesignerCfg != null)
                     {
                         nodeProjectInfoDesignerCfg.RemoveFromGraph(true);
+                        dgDesignerCfg.WriteFormattedXML = true;
+                        dgDesignerCfg.SaveToXMLFile(designerCfgFilePath);
                     }
                     if (System.Runtime.InteropServices.Marshal.IsComObject(dgDesignerCfg)) System.Runtime.InteropServices.Marshal.FinalReleaseComObject(dgDesignerCfg);
                 }
