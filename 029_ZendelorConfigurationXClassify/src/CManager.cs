@@ -172,7 +172,7 @@ namespace Zendelor.Configuration.XClassify
 					if (String.IsNullOrEmpty(_cacheRootPar)) {
 						throw new ArgumentException("Cache directory must be specified");
 					}
-					_cacheRoot = Path.Combine(_cacheRootPar, _repositoryRoot.Replace(':', '_'));
+					_cacheRoot = Path.Combine(_cacheRootPar, _repositoryRoot.Replace(':', '_').TrimStart('\\', '/'));
 					if (!Directory.Exists(_cacheRoot)) {
 						Directory.CreateDirectory(_cacheRoot);
 					}
@@ -594,6 +594,7 @@ namespace Zendelor.Configuration.XClassify
 			createProvider(out mainProvider, out cacheProvider, false);
 
 			int totalSize = 0;
+			try {
 			int fa = mainProvider.OpenObject(objectPath);
 			if (_usingCacheProvider) {
 				// create subdir from objectPath and file access time
@@ -613,6 +614,7 @@ namespace Zendelor.Configuration.XClassify
 						throw new Exception("Unknown format " + pHeader.managerFormat + ", expected " + ManagerFormatVersion);
 					}
 					cacheProvider.CreateObject(pp);
+					try {
 					cacheProvider.WriteHeader(pHeader);
 					ReadOnlyCollection<string> itemList = mainProvider.GetItemList();
 					using (FileStream fs = new FileStream(destFile, FileMode.CreateNew, FileAccess.Write, FileShare.None, 65536)) {
@@ -624,6 +626,11 @@ namespace Zendelor.Configuration.XClassify
 							fs.Write(uncompressedData, 0, uncompressedData.Length);
 							totalSize += uncompressedData.Length;
 						}
+					}
+					} catch {
+						cacheProvider.CloseObject();
+						cacheProvider.RemoveObject(pp);
+						throw;
 					}
 					cacheProvider.CloseObject();
 				} else {
@@ -660,9 +667,11 @@ namespace Zendelor.Configuration.XClassify
 			}
 			// close providers
 			mainProvider.CloseObject();
+			} finally {
 			mainProvider.Dispose();
 			if (cacheProvider!=null) {
 				cacheProvider.Dispose();
+			}
 			}
 
 			return totalSize;

@@ -107,4 +107,20 @@ public class WomProviderTests : IDisposable
             Assert.Throws<InvalidOperationException>(() => sm.CreateProject("new"));
         }
     }
+
+    [Fact] // a copy into a file that exists already fails, and leaves no half-written cached object behind
+    public void FailedCopyToAFileLeavesNoHalfCachedObject()
+    {
+        WomServer.Prepare(_root);
+        using (IStorageManager sm = Open("WOM", "Main"))
+            Store(sm, "proj", "cached");
+        string file = Path.Combine(_root, "proj.dat");
+        File.WriteAllText(file, "");
+        using (CManager sm = (CManager)Open("FSCACHE::WOM", "Main", (object)new object[] { "FSCACHE::Location", Path.Combine(_root, "cache") }))
+        {
+            Assert.Throws<IOException>(() => sm.GetProjectDataAsFile("proj", file));
+            File.Delete(file);
+            Assert.True(sm.GetProjectDataAsFile("proj", file) > 0);
+        }
+    }
 }
