@@ -98,10 +98,10 @@ namespace Zendelor.Configuration.XClassify
       }
       DirectoryInfo _d = new DirectoryInfo(structPath);
       structPath = _d.FullName;
-      // After resolving to a full path a drive root like "C:\" splits into two parts, so this test
-      // alone would not exclude it.
+      // After resolving to a full path a drive root like "C:\" splits into two parts; having no
+      // parent excludes it.
       string[] parts = structPath.Split(Path.DirectorySeparatorChar);
-      if (parts.Length < 2)
+      if (parts.Length < 2 || _d.Parent == null)
       {
         errmsg = "directory path contains too few items";
         folder = structPath;
@@ -139,7 +139,7 @@ namespace Zendelor.Configuration.XClassify
         currentFolder = Environment.GetFolderPath(sf);
         // Only exact matches are refused; subfolders of special folders such as Documents are
         // allowed.
-        if (string.Equals(structPath, currentFolder, StringComparison.InvariantCultureIgnoreCase))
+        if (string.Equals(structPath.TrimEnd(Path.DirectorySeparatorChar), currentFolder, StringComparison.InvariantCultureIgnoreCase))
         {
           errmsg = "the directory to be deleted matches with the special folder " + sf.ToString();
           folder = currentFolder;
