@@ -306,11 +306,12 @@ namespace Zendelor.Configuration.XClassify
                 }
 
                 // Extract the project dir and calculate the total size related to the CLIX.
-                string usPath = Path.Combine(projectPath, csXCfgFolder);
-                // When Classification is missing the result is 0, and the CID and document sizes
-                // already summed are dropped.
+                string projectDir = isCidPath(projectPath) ? Path.GetDirectoryName(Path.GetDirectoryName(projectPath)) : projectPath;
+                string usPath = Path.Combine(projectDir, csXCfgFolder);
+                // When Classification is missing only the CID and document sizes already summed
+                // are returned.
                 if (!Directory.Exists(usPath))
-                    return 0;
+                    return totalFileSize;
 
                 DirectoryInfo usDir = new DirectoryInfo(usPath);
                 FileInfo[] usFiles = usDir.GetFiles("*.*", SearchOption.TopDirectoryOnly);

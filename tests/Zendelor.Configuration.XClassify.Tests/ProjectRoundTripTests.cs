@@ -57,6 +57,16 @@ public class ProjectRoundTripTests : IDisposable
         }
     }
 
+    [Fact] // not injected yet, so without a Classification folder: the size is still that of the project file
+    public void ProjectInfoCountsTheProjectFileOfANewProject()
+    {
+        using (CController ctl = new CController())
+        {
+            ctl.CreateProject("Sample", _root, ProjectType.Server, "none");
+            Assert.True(ctl.GetProjectInfo(Path.Combine(_root, "Sample")).ApproximateSize > 0);
+        }
+    }
+
     [Fact]
     public void ObjectItemWrittenThroughXfsIsReadBack()
     {
