@@ -42,7 +42,7 @@ namespace Zendelor.AddIn.Import
 		}
 
 		/// <summary>
-		/// Assumes every inner element is a string. An EFieldName operand 1 or a numeric operand 2
+		/// Assumes operand 1 and the operator are strings. An EFieldName operand 1
 		/// throws InvalidCastException, so a list built with an enum operand does not survive a
 		/// round trip unchanged.
 		/// </summary>
@@ -58,7 +58,7 @@ namespace Zendelor.AddIn.Import
 			{
 				Operand1 = (string)customitem[0];
 				strOperator = (string)customitem[1];
-				Operand2 = (string)customitem[2];
+				Operand2 = customitem[2];
 
 				ret.AddNewItem(Operand1, ImportFilterListItem.GetOpEnumFromDCoreRepresentation(strOperator), Operand2);
 			}
