@@ -94,6 +94,26 @@ public class ExtenderTests
         }
     }
 
+    [Fact]
+    public void ConstraintLooksTheKeyUpWhenTheProjectHasNoRejectCharacter()
+    {
+        using (var h = new Host())
+        {
+            h.Cid.BaseConfiguration.GlobalParameter.RejectChar = "";
+            h.MasterData("CREDITOR", new[] { "ID", "NAME" }, new[] { "200", "Widget Ltd" });
+            h.Field("Vendor", Host.Lookup(2, "CREDITOR", "NAME", null, "VendorId", "ID"));
+            h.Field("VendorId");
+            IExtender e = h.Start();
+            RID rid = h.Result();
+            ((IField)rid.Regions["Vendor"]).Value.Text = "Widget Ltd";
+            var dict = new Zendelor.Scripting.Interop.DictionaryClass();
+            foreach (string f in new[] { "Vendor", "VendorId" }) { object k = f, v = rid.Regions[f]; dict.Add(ref k, ref v); }
+            object result = null, parameters = new object[] { rid, dict };
+            Assert.True(e.OnFireDataScript(0, "EXTDR:SF2:Vendor", EDataEventType.EventTypeScript, null, ref result, ref parameters));
+            Assert.Equal("200", Host.Text(rid, "VendorId"));
+        }
+    }
+
     // job 34: verifier events
     [Fact]
     public void PrepareDbSearchHandsTheDialogTheTableAndInitialValues()

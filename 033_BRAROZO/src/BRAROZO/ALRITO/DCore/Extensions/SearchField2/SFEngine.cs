@@ -292,7 +292,7 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                 object catDb2Mode = this._ctr.get_ExtendedProperty("CATDB2Mode");
                 // The client is rejected only when the property is an explicit boolean false. A
                 // value of any other type lets it through.
-                if (catDb2Mode.GetType() == typeof(bool) && !(bool)catDb2Mode)
+                if (catDb2Mode is bool && !(bool)catDb2Mode)
                 {
                     throw new InvalidOperationException("Freetext searches definied but CATDB is not running in CATDB2 mode");
                 }
@@ -1066,7 +1066,7 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                 }
                 // A value that still contains a reject character is not looked up. The key field
                 // keeps its state, and only the targets are invalidated.
-                if (f1.Contains(RejectChar))
+                if (!String.IsNullOrEmpty(RejectChar) && f1.Contains(RejectChar))
                 {
                     markCtsFieldsInvalid(fields, f, f.Name + " is invalid");
                     return false;
@@ -2320,7 +2320,7 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                 }
                 else if (sf.SearchType == SearchType.Date || sf.SearchType == SearchType.Number)
                 {
-                    prepareSearch(search, sf);
+                    prepareSearch(search, sf, inputValues);
                     _t.traceDebug("Run", "call DoSimpleSearches()");
                     SimpleSearchResult simpleres = Engine.DoSimpleSearches(search, ft, null, _defaultFreetextName);
                     res = _matchMapper.SimpleResultToLookupMatch(_catdb, sf.PostProcessingSettings,  simpleres, resultTable, resultTableResultColumn, stepNo, clearTableComplement, verbose);
@@ -2392,7 +2392,7 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                         }
                     }
 
-                    prepareSearch(search, sf);
+                    prepareSearch(search, sf, inputValues);
                     _t.traceDebug("Run", "call DoSimpleSearches()");
                     SimpleSearchResult simpleres = Engine.DoSimpleSearches(search, ft, _catdb, _defaultFreetextName);
                     res = _matchMapper.SimpleResultToLookupMatch(_catdb, sf.PostProcessingSettings,  simpleres, resultTable, resultTableResultColumn, stepNo, clearTableComplement, verbose);
