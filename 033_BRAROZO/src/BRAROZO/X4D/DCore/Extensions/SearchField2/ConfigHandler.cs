@@ -36,6 +36,8 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
         {
             _project = new ProjectFake(cid);
             DocDefs2DocTemplates = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+            DocTemp2RegionsMapping.Clear();
+            _documentRegions.Clear();
 
             Dictionary<string, SearchField> fields = new Dictionary<string, SearchField>(StringComparer.OrdinalIgnoreCase);
 
@@ -65,8 +67,8 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                     _documentRegions.Add(iteratorRegionsOfDocument.CurrentItem.Template.Name);
                     iteratorRegionsOfDocument.Next();
                 }
-                // Add throws on a duplicate document template name; the mapping is never cleared,
-                // so a second call to LoadFields fails here too.
+                // Add throws on a duplicate document template name; the mapping is cleared at the
+                // start of each LoadFields call.
                 DocTemp2RegionsMapping.Add(documentTemplatesIterator.CurrentItem.Name, cache);
                 documentTemplatesIterator.Next();
             }
