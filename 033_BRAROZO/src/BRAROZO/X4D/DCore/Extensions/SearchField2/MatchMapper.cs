@@ -77,10 +77,9 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                         for (int i = 1; i < stack.Captures.Count; i++)
                         {
                             var c = stack.Captures[i];
-                            // The key is built only from the first capture of the stack, not from
-                            // c, so only the first of the later captures in a stack is ever
-                            // appended; the rest find this key already present.
-                            var desc1 = string.Format("   Page {0}, Line {1}, Row {2}: {3} ({4}:{5})", capture.PageIndex, capture.LocalLineIndex, capture.Index, capture.Value, capture.Deviation, capture.Result);
+                            // The key is built from c, so each later capture in a stack is
+                            // appended unless the same fragment was already seen.
+                            var desc1 = string.Format("   Page {0}, Line {1}, Row {2}: {3} ({4}:{5})", c.PageIndex, c.LocalLineIndex, c.Index, c.Value, c.Deviation, c.Result);
                             if (!results.Contains(desc1))
                             {
                                 results.Add(desc1);
