@@ -183,6 +183,15 @@ public class ExtenderTests
         Assert.Throws<Exception>(() => FieldSettings.LoadFromDNode(g.Root));
     }
 
+    [Fact]
+    public void FieldSettingsWithoutVerifySectionLoad()
+    {
+        var x = System.Xml.Linq.XElement.Parse(new FieldSettings().SaveToString());
+        x.Elements().Single(el => el.Name.LocalName == "VerifySettings").Remove();
+        FieldSettings back = FieldSettings.LoadFromString(x.ToString());
+        Assert.NotNull(back.VerifySettings.DbDialogSettings);
+    }
+
     // job 37: master data attached for a column match
     [Fact]
     public void ColumnMatchOnCompleteFillsTheTargetFromTheMasterDataRow()

@@ -84,11 +84,13 @@ namespace TalneNo.X4D.SearchFieldConfig.Settings
             return fs;
         }
         /// <summary>
-        /// Adds only the DbDialogSettings and TableExtSettings sections, and reads VerifySettings
-        /// directly to reach DbDialogSettings.
+        /// Adds only the VerifySettings, DbDialogSettings and TableExtSettings sections, ensuring
+        /// VerifySettings exists before DbDialogSettings is read.
         /// </summary>
         void checkAndFixAfterLoad()
         {
+            if (null == this.VerifySettings)
+                VerifySettings = new VerifyConfig();
             if (null == this.VerifySettings.DbDialogSettings)
             {
                 // if needed add dbdialog settings
