@@ -341,6 +341,8 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
 
             // Runs after the serialized configurations, so the reflected CONFIG properties
             // overwrite any matching values set by them.
+            try
+            {
             loadByReflection(dn, "CONFIG", typeof(SearchFieldConfig), this.FieldConfig);
 
             if (this._searchType == SearchType.Barcode)
@@ -361,6 +363,13 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
                     SearchFieldConfig curFieldCfg = this.FieldConfig.FindBindableObject(curStepNr);
                     loadByReflection(dn, "CONFIG_STEP_" + curStepNr, typeof(SearchFieldConfig), curFieldCfg);
                 }
+            }
+            }
+            catch (Exception ex)
+            {
+                Trace.WriteLine("SolutionDesigner::SearchField2::LoadFromDNode: " + this._fieldName + " - exception on loading cfg:\r\n" + ex.Message);
+                this.LoadErrorMessage = ex.Message;
+                return false;
             }
             
             return true;
