@@ -564,9 +564,10 @@ namespace Zendelor.XClassify.Configurator.SearchFields2.BusinessEntities
 				{
 					if (string.IsNullOrEmpty(TableSearchConfig.Table) || string.IsNullOrEmpty(value) || !TableSearchConfig.Table.Equals(value, StringComparison.OrdinalIgnoreCase))
 					{
-						// TableColumnInputValues is not cleared here, so entries for the removed
+						// TableColumnInputValues is cleared here too, so no entries for the removed
 						// columns stay in it.
 						TableSearchConfig.RemoveAllColumns();
+						if (TableColumnInputValues != null) TableColumnInputValues.Clear();
 						TableSearchConfig.Table = value;
 						if (!string.IsNullOrEmpty(TbResultColumn))
 						{
