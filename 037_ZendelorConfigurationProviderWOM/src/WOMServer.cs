@@ -354,13 +354,15 @@ namespace Zendelor.Configuration.ProviderWOM
     public bool Disposed { get { return _disposed; } }
 
     /// <summary>
-    /// Runs only once; after that, later calls do nothing whatever RefCount holds, and the
-    /// connection is closed only while _connId is positive.
+    /// Releases the server only when the last reference is disposed; after that, later calls do
+    /// nothing, and the connection is closed only while _connId is positive.
     /// </summary>
     protected void Dispose(bool disposing)
     {
       if (!_disposed)
       {
+        if (--RefCount > 0)
+          return;
         _disposed = true;
         PersistProviderWOM.safeTrace("WOMServer::Dispose", "disposing="+disposing);
         if (_connId > 0)
