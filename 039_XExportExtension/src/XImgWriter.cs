@@ -583,7 +583,7 @@ namespace XExportExtension
                     addThread.Start(Data);
                     // DoCallbackCommand gets the thread passed in, so this loop waits until the
                     // thread has actually started before handing it over.
-                    while (!addThread.IsAlive) 
+                    while (addThread.ThreadState == System.Threading.ThreadState.Unstarted) 
                     { 
                         System.Threading.Thread.Sleep(10);
                     }
@@ -1046,7 +1046,7 @@ namespace XExportExtension
                     throw new ApplicationException("File: " + Filename + " does not exists");
                 }
 				
-                using (BinaryReader br = new BinaryReader(File.Open(Filename,FileMode.Open)))
+                using (BinaryReader br = new BinaryReader(File.Open(Filename,FileMode.Open,FileAccess.Read,FileShare.ReadWrite)))
                 {
                     TiffBuffer = new byte[(int)br.BaseStream.Length];
                     br.Read(TiffBuffer,0,(int)br.BaseStream.Length);
@@ -1194,7 +1194,7 @@ namespace XExportExtension
                     Data.Add(cback); 
                     Thread addThread = new Thread(new ParameterizedThreadStart(AddPagesThread));		
                     addThread.Start(Data);
-                    while (!addThread.IsAlive) 
+                    while (addThread.ThreadState == System.Threading.ThreadState.Unstarted) 
                     { 
                         System.Threading.Thread.Sleep(10);
                     }

@@ -85,6 +85,18 @@ public class WriterTests : IDisposable
     }
 
     [Fact]
+    public void ImgWriter_adds_an_image_that_another_program_has_open()
+    {
+        string file = Path.Combine(dir, "out.tif");
+        string image = Batch.TiffFile(Path.Combine(dir, "in.tif"), (300, 100f, 8));
+        dynamic w = Writer("Zendelor.XExportExtension.XImgWriter");
+        using (new FileStream(image, FileMode.Open, FileAccess.Read, FileShare.Read))
+            w.AddImageEx(file, image, XExportExtension.EImageType.Color);
+        w.Close();
+        Assert.Equal(new[] { 300 }, Batch.Widths(file));
+    }
+
+    [Fact]
     public void ImgWriter_writes_a_1_bit_page_of_a_batch_as_jpeg()
     {
         string file = Path.Combine(dir, "out.tif");
