@@ -107,6 +107,7 @@ namespace XExportExtension
             m_xpsdoc.Close();
             // Close the package
             m_document.Close();
+            m_document = null;
         }
         public XpsPage AddPage() {
             if (aktpage != null) {
@@ -140,8 +141,8 @@ namespace XExportExtension
                 {
                     if (disposing)
                     {
-                        // Always true once the constructor has finished, so disposing always
-                        // closes the document.
+                        // Null once Close has run, so disposing closes the document only if
+                        // Close has not already done so.
                         if (m_document != null)
                         {
                             Close();
