@@ -190,7 +190,7 @@ namespace XExportExtension
 
         /// <summary>
         /// Builds the Indices value, for example "43;72;72" for three characters. An empty string
-        /// leaves nothing to strip, and Remove(0,1) then throws.
+        /// gives an empty value.
         /// </summary>
         private string ComputeGlyphIndices(string fvalue,FontImage fi)
         {
@@ -199,7 +199,8 @@ namespace XExportExtension
                 int idx=CharCodeToGlyphIndex(c,fi);
                 sb.Append(";"+idx.ToString());
             }
-            sb.Remove(0,1);
+            if (sb.Length > 0)
+                sb.Remove(0,1);
             return sb.ToString();
         }
         
@@ -291,6 +292,18 @@ namespace XExportExtension
         {
             if (m_xmlWriter.WriteState != WriteState.Closed)
             {
+                if (m_xmlWriter.WriteState == WriteState.Start)
+                {
+                    m_xmlWriter.WriteStartElement("FixedPage");
+                    m_xmlWriter.WriteAttributeString("Width",
+                                                     m_Width.ToString("####0.00", Glob.NumberFormatInfo.InvariantInfo));
+                    m_xmlWriter.WriteAttributeString("Height",
+                                                     m_Height.ToString("####0.00", Glob.NumberFormatInfo.InvariantInfo));
+                    m_xmlWriter.WriteAttributeString("xmlns",
+                                                     "http://schemas.microsoft.com/xps/2005/06");
+                    m_xmlWriter.WriteAttributeString("xml:lang",
+                                                     "en-US");
+                }
                 // Add the end tag for the FixedPage
                 m_xmlWriter.WriteEndElement();
                 // Flush the page changes to the document
