@@ -357,6 +357,7 @@ namespace Infragistics.Win.FormattedLinkLabel
                                     nbsp.SpaceCount = 1;
                                     currentNode.AddChildNode(nbsp);
                                 }
+                                break;
                             }
 
                             // Consecutive &edsp; references merge the same way. The break stops
