@@ -702,10 +702,10 @@ namespace Infragistics.Win.UltraWinDock
 			{
 				dockingArea = this.GetControl( this.UnusedWindowDockingAreas, inherited ) as WindowDockingArea;
 
-				// That recursive call already registers the new area and sets its owner, and the
-				// code below then does the same again for it.
+				// That recursive call already registers the new area and sets its owner, so it is
+				// returned as is.
 				if ( dockingArea == null || dockingArea.IsDisposed || dockingArea.Disposing)
-					dockingArea = this.CreateDockingArea( inherited, true );
+					return this.CreateDockingArea( inherited, true );
 				
 			}
 			else
@@ -817,7 +817,7 @@ namespace Infragistics.Win.UltraWinDock
 				dockableWindow = this.GetControl( this.UnusedDockableWindows, inherited ) as DockableWindow;
 
 				if ( dockableWindow == null || dockableWindow.IsDisposed || dockableWindow.Disposing)
-					dockableWindow = this.CreateDockableWindow( inherited, true );
+					return this.CreateDockableWindow( inherited, true );
 					
 			}
 			else
