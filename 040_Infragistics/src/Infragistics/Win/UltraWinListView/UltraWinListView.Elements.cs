@@ -1271,6 +1271,7 @@ namespace Infragistics.Win.UltraWinListView
 		{ 
 
 			if ( base.ShouldSerialize( ) ||
+				this.ShouldSerializeNullText( ) ||
 				this.ShouldSerializeSubItemAppearance( ) ||
 				this.ShouldSerializeSubItemsVisibleByDefault( ) )
 				return true;
@@ -1323,6 +1324,8 @@ namespace Infragistics.Win.UltraWinListView
 				Utils.SerializeProperty( info,"SubItemAppearance", this.subItemAppearanceHolder );
 			if ( this.ShouldSerializeSubItemsVisibleByDefault( ) )
 				Utils.SerializeProperty( info,"SubItemsVisibleByDefault", this.subItemsVisibleByDefault );
+			if ( this.ShouldSerializeNullText( ) )
+				Utils.SerializeProperty( info,"NullText", this.nullText );
 		}
 		#endregion //ISerializable methods
 
@@ -1347,6 +1350,10 @@ namespace Infragistics.Win.UltraWinListView
 						// subscribed to; the subscription is added in OnDeserialization.
 						this.subItemAppearanceHolder = 
 							 (AppearanceHolder)Utils.DeserializeProperty( entry, typeof(AppearanceHolder), this.subItemAppearanceHolder );					
+						break;
+					case "NullText":
+						this.nullText = 
+							(string)Utils.DeserializeProperty( entry, typeof(string), this.nullText );
 						break;
 					case "SubItemsVisibleByDefault":
 						this.subItemsVisibleByDefault = 
