@@ -395,7 +395,7 @@ namespace Infragistics.Win.UltraWinToolbars
 				return;
 
 			if (this.IsOpen)
-				this.MenuAgent.DropDown();
+				this.MenuAgent.CloseDropDown(false);
 		}
 
 		#endregion CloseUp
