@@ -172,7 +172,9 @@ namespace Infragistics.Win.UltraWinToolbars
             bool bottomEntireHeight = false;
             // In these four styles the buttons fill the whole Rect, border included. Other styles
             // lay them out inside the borders.
-            switch(this.ToolbarsManager.StyleResolved)
+            UltraToolbarsManager toolbarsManager = this.ToolbarsManager;
+            if (toolbarsManager != null)
+            switch(toolbarsManager.StyleResolved)
             {
                 case ToolbarStyle.ScenicRibbon:
                 case ToolbarStyle.Office2007:
@@ -218,8 +220,8 @@ namespace Infragistics.Win.UltraWinToolbars
         /// </summary>
         private PopupGalleryTool GalleryTool { get { return this.GetContext() as PopupGalleryTool; } }
         /// <summary>
-        /// Yields null when there is no gallery tool. DrawBackColor and InitAppearance check for
-        /// that null, but PositionChildElements dereferences it directly.
+        /// Yields null when there is no gallery tool. DrawBackColor, InitAppearance and
+        /// PositionChildElements check for that null.
         /// </summary>
         private UltraToolbarsManager ToolbarsManager { get { PopupGalleryTool tool = this.GalleryTool; return tool == null ? null : tool.ToolbarsManager; } }
     }
