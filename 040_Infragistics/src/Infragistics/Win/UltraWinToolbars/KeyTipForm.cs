@@ -1,6 +1,7 @@
 using System;
 using System.Drawing;
 using System.Drawing.Imaging;
+using System.Runtime.InteropServices;
 using System.Windows.Forms;
 using Infragistics.Win.AppStyling;
 
@@ -16,6 +17,9 @@ namespace Infragistics.Win.UltraWinToolbars
 		private const int WM_NCHITTEST = 0x0084;
 		private const int HTTRANSPARENT = -1;
 		private const int WS_DISABLED = 0x08000000;
+
+		[DllImport("gdi32.dll")]
+		private static extern bool DeleteDC(IntPtr hdc);
 
 		private KeyTipFormUIElement controlUIElement;
 		private KeyTipManager keyTipManager;
@@ -172,7 +176,7 @@ namespace Infragistics.Win.UltraWinToolbars
 				blend.AlphaFormat = NativeWindowMethods.AC_SRC_ALPHA;
 
 				hdcScreen = NativeWindowMethods.GetDC(IntPtr.Zero);
-				hBitmap = tempBitmap.GetHbitmap(Color.Black);
+				hBitmap = tempBitmap.GetHbitmap(Color.FromArgb(0));
 
 				hdcDest = NativeWindowMethods.CreateCompatibleDC(hdcScreen);
 				// The previous object is kept so it can be selected back before the DC is deleted.
@@ -198,7 +202,7 @@ namespace Infragistics.Win.UltraWinToolbars
 				if (hdcDest != IntPtr.Zero)
 				{
 					NativeWindowMethods.SelectObject(hdcDest, hdcOld);
-					NativeWindowMethods.DeleteObject(hdcDest);
+					DeleteDC(hdcDest);
 				}
 
 				if (hBitmap != IntPtr.Zero)
