@@ -658,9 +658,9 @@ namespace Infragistics.Win.UltraWinToolbars
 		[ EditorBrowsable( EditorBrowsableState.Advanced ) ]
 		public void ResetRecentHistoryButtonOffset( )
 		{
-			// The field is assigned directly, skipping the setter's cache invalidation and change
-			// notification.
-			this.recentHistoryButtonOffset = NavigationToolbarSettings.RECENT_HISTORY_OFFSET_DEFAULT;
+			// The value is assigned through the setter, so the cache is invalidated and the change
+			// is notified.
+			this.RecentHistoryButtonOffset = NavigationToolbarSettings.RECENT_HISTORY_OFFSET_DEFAULT;
 		}
 
 
