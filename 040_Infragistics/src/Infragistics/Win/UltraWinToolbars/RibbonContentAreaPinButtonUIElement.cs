@@ -29,6 +29,10 @@ namespace Infragistics.Win.UltraWinToolbars
         /// ForeColor trigger a recolour.
         /// </summary>
         private Color cachedImageForeColor = Color.Empty;
+        /// <summary>
+        /// The source image that was last recoloured.
+        /// </summary>
+        private Image cachedSourceImage;
         #endregion Member Variables
         #region Constructor
 
@@ -94,12 +98,14 @@ namespace Infragistics.Win.UltraWinToolbars
             if (appearanceData.HasPropertyBeenSet(AppearancePropFlags.ForeColor))
             {
                 Color fc = appearanceData.ForeColor;
-                // The image is recoloured only when the resolved fore colour differs from the
-                // cached one, not on every appearance pass.
-                if (!fc.Equals(this.cachedImageForeColor))
+                Image sourceImage = appearanceData.GetImage(null);
+                // The image is recoloured only when the resolved fore colour or the source image
+                // differs from the cached one, not on every appearance pass.
+                if (!fc.Equals(this.cachedImageForeColor) || sourceImage != this.cachedSourceImage)
                 {
                     cachedImageForeColor = appearanceData.ForeColor;    
-                    Bitmap imageAsBitmap = appearanceData.GetImage(null) as Bitmap;
+                    this.cachedSourceImage = sourceImage;
+                    Bitmap imageAsBitmap = sourceImage as Bitmap;
                     // Magenta pixels in the bitmap become the fore colour. A non-Bitmap image
                     // arrives here as null.
                     DrawUtility.ReplaceColor(ref imageAsBitmap, Color.Magenta, this.cachedImageForeColor);
