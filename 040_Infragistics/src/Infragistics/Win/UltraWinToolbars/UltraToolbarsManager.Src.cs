@@ -293,6 +293,8 @@ namespace Infragistics.Win.UltraWinToolbars
 						this.mdiParentManager.ActiveMdiChildManager = null;
 					}
 
+					this.mdiParentManager = value;
+
 					if (null != value)
 					{
 						value.ActiveMdiChildManager = this;
