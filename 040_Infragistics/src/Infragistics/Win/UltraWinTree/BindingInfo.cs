@@ -175,7 +175,7 @@ namespace Infragistics.Win.UltraWinTree
                     // Reset in finally so an exception from setting ActiveNode cannot leave this
                     // handler switched off for good.
                     this.inPositionChanged = true;
-                    this.treeControl.ActiveNode = this.GetActiveNode(this.parentBandName);	
+                    this.treeControl.ActiveNode = this.GetActiveNode(this.bandName);	
                 }
                 finally
                 {
