@@ -170,11 +170,10 @@ namespace Infragistics.Win.UltraWinTree
 			{
 				Size size = TouchUtilities.GetTouchElementSize( );
 				Rectangle rect = this.DrawingRect;
-				// The target's top-left sits half a touch size above and left of the indicator's
-				// top-left. For example, a 20x20 touch size and a drawing rect at (100,50) give
-				// the rectangle (90,40,20,20).
-				Rectangle touchTargetRect = new Rectangle( rect.X - size.Width / 2,
-					rect.Y - size.Height / 2, size.Width, size.Height );
+				// The target is centred on the indicator's centre. For example, a 20x20 touch
+				// size and a drawing rect of (100,50,10,10) give the rectangle (95,45,20,20).
+				Rectangle touchTargetRect = new Rectangle( rect.X + rect.Width / 2 - size.Width / 2,
+					rect.Y + rect.Height / 2 - size.Height / 2, size.Width, size.Height );
 
 				return touchTargetRect.Contains( point );
 			}
