@@ -203,9 +203,9 @@ namespace Infragistics.Win.UltraWinTree
 		/// <param name="index">Index of the image to remove.</param>
 		public void RemoveAt(int index)
 		{
-			// Removes by value, so if an equal item appears earlier, that earlier one is removed
-			// instead of the one at index.
-			Remove( this[index] );
+			// Removes the item at index, even if an equal item appears earlier.
+			List.RemoveAt( index );
+			NotifyPropChange( PropertyIds.LeftImages, null );
 		}
 
 		#endregion //IList implementation
