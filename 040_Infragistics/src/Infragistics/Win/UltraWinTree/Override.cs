@@ -160,6 +160,9 @@ namespace Infragistics.Win.UltraWinTree
 			// with all settings at default is not persisted.
 			return this.ShouldSerializeActiveNodeAppearance() ||
 				this.ShouldSerializeAllowAutoDragExpand() ||
+				this.ShouldSerializeDrawImageBackground() ||
+				this.ShouldSerializeGlyphPadding() ||
+				this.ShouldSerializeLabelEditAppearance() ||
 				this.ShouldSerializeAllowDelete() ||
 				this.ShouldSerializeAllowCopy() ||
 				this.ShouldSerializeAllowCut() ||
