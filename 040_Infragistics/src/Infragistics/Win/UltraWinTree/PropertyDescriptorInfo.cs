@@ -268,6 +268,8 @@ namespace Infragistics.Win.UltraWinTree
             // descriptors finds one with the same exact Name and PropertyType. Order is ignored.
             // PropertyDescriptorManager relies on this to share one wrapper per field layout.
             PropertyDescriptorInfo propInfo = obj as PropertyDescriptorInfo;
+            if (propInfo == null)
+                return false;
             PropertyDescriptorCollection propCollection = propInfo.PropertyDescriptorCollection;
             if (propCollection == null)
                 return false;
