@@ -49,6 +49,18 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 				{
 					_Image.Dispose();
 				}
+				try
+				{
+					File.Delete(_tempTiffFile);
+				}
+				catch (IOException ex)
+				{
+					safeTrace("Dispose", "temp file not deleted: " + ex.Message);
+				}
+				catch (UnauthorizedAccessException ex)
+				{
+					safeTrace("Dispose", "temp file not deleted: " + ex.Message);
+				}
 				// Pages is set to null, so any page access after Dispose throws.
 				_Pages = null;
 			}
@@ -243,10 +255,12 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 									foreach (TokenMatchInfo.MatchFragment current3 in current2.MatchFragmentCollection)
 									{
 										Rectangle first_line_bounds = Rectangle.FromLTRB(0, boundingBox2.Top, 1000, boundingBox2.Bottom);
+										TokenMatchInfo.BoundingBox fragmentBox = current3;
+										Rectangle fragment_bounds = Rectangle.FromLTRB(fragmentBox.Left, fragmentBox.Top, fragmentBox.Right, fragmentBox.Bottom);
 
-										if (all_bounds.IntersectsWith(first_line_bounds))
+										if (fragment_bounds.IntersectsWith(first_line_bounds))
 										{
-											all_bounds = Rectangle.Union(all_bounds, Rectangle.FromLTRB(boundingBox2.Left, boundingBox2.Top, boundingBox2.Right, boundingBox2.Bottom));
+											all_bounds = Rectangle.Union(all_bounds, fragment_bounds);
 										}
 									}
 
@@ -400,6 +414,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 				}
 				else if (recoIndex >= 0)
 				{
+					page.Words.Clear();
 					for (int line = 0; line < lines; ++line)
 					{
 						// The COM call returns an object array of word handles; the bounds are
