@@ -260,7 +260,9 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
       if (_rotatedImage != null)
       {
         // rotating the current Rotation.
+        Bitmap previousRotation = _rotatedImage;
         _rotatedImage = RotateImage(_rotatedImage, 90);
+        previousRotation.Dispose();
       }
       else
       {
@@ -417,15 +419,18 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
         #region Cut the rotated part.
         Rectangle outRect; // This is the rectangle that can be displayed without any black part image in it.
 
-        // Cropping uses the raw angle rather than the normalized one, so only the 0 to 360 range
-        // picks the intended band.
-        if (angle > 325 && angle < 360 || angle > 0 && angle < 45)
+        // Cropping uses the angle brought into the 0 to 360 range, so every angle picks its
+        // intended band.
+        float cropAngle = angle % 360;
+        if (cropAngle < 0)
+          cropAngle += 360;
+        if (cropAngle >= 315 && cropAngle < 360 || cropAngle >= 0 && cropAngle < 45)
           outRect = new Rectangle(0, 0, (int)width, (int)height);
 
-        else if (angle >= 45 && angle < 135)
+        else if (cropAngle >= 45 && cropAngle < 135)
           outRect = calculateRotatedRect(new Rectangle(0, 0, (int)width, (int)height), 90);
 
-        else if (angle >= 135 && angle <= 225)
+        else if (cropAngle >= 135 && cropAngle <= 225)
           outRect = calculateRotatedRect(new Rectangle(0, 0, (int)width, (int)height), 180);
         else
           outRect = calculateRotatedRect(new Rectangle(0, 0, (int)width, (int)height), 270);
