@@ -43,6 +43,18 @@ public class ViewTests
         }
     }
 
+    // job 1: a manual rotation right after loading, before a page is shown, does nothing
+    [Fact]
+    public void DocumentViewerRotatesNothingBeforeAPageIsShown()
+    {
+        using (var s = new Shell())
+        using (var viewer = new DTXViewer())
+        {
+            Assert.True(viewer.LoadDocument(s.Tif));
+            viewer.RotateImageManually();
+        }
+    }
+
     // job 3: the context menu's copy-word action copies the word of the current context to the clipboard
     [Fact]
     public void ContextMenuCopiesTheWordToTheClipboard()

@@ -342,7 +342,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 
         public void RotateImageManually()
         {
-            if (_xDocument != null)
+            if (_xDocument != null && _xPage != null)
             {
                 _xPage.RotateImageManually();
                 PictureBox.Visible = false;
@@ -674,6 +674,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
         {
             // This overload also makes the given page the current page of the viewer.
             _xPage = _xDocument.GetPage(pageIndex);
+            _pageIndex = pageIndex;
             return GetImageForClipboard();
         }
 
@@ -1041,7 +1042,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
             }
             // The scroll position stored here is the baseline that drag-panning in MouseMove adds
             // its offsets to.
-            _scrollPosition = panContainer.AutoScrollPosition;
+            _scrollPosition = new Point(-panContainer.AutoScrollPosition.X, -panContainer.AutoScrollPosition.Y);
         }
 
         private void panel1_Resize(object sender, System.EventArgs e)
@@ -1291,9 +1292,10 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
                 if (_mouseActionMode == MouseActionMode.CutImage)
                 {
                     // The cut area is applied when both ends of the drag are set, or when they
-                    // differ. A click at exactly (0,0) counts as "no click", because Point.Empty
-                    // is the "not set" marker.
-                    if ((_clickPosition != Point.Empty && _currentMousePosition != Point.Empty) || _clickPosition != _currentMousePosition)
+                    // differ, and the drag rectangle is not empty. A click at exactly (0,0) counts
+                    // as "no click", because Point.Empty is the "not set" marker.
+                    if (((_clickPosition != Point.Empty && _currentMousePosition != Point.Empty) || _clickPosition != _currentMousePosition)
+                        && _lastRect.Width > 0 && _lastRect.Height > 0)
                     {
                         // The drag rectangle is in zoomed picture-box pixels. Dividing by the zoom
                         // gives page-image pixels. For example, Left 300 at zoom 0.5 is image x
