@@ -53,6 +53,26 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.DocumentIma
 					this._Images.Clear();
 				}
 				this._Pages = null;
+				try
+				{
+					if ((_tempTiffFile != null)  &&  File.Exists(_tempTiffFile))
+					{
+						FileInfo fi = new FileInfo(_tempTiffFile);
+						if (fi.IsReadOnly)
+						{
+							fi.IsReadOnly = false;
+						}
+						fi.Delete();
+					}
+				}
+				catch (IOException ex)
+				{
+					safeTrace("Dispose", "temp file not deleted: " + ex.Message);
+				}
+				catch (UnauthorizedAccessException ex)
+				{
+					safeTrace("Dispose", "temp file not deleted: " + ex.Message);
+				}
 			}
 			this._disposed = true;
 		}
@@ -380,6 +400,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.DocumentIma
 				{
 					if (recoIndex >= 0)
 					{
+						page.Words.Clear();
 						for (int lineIndex = 0; lineIndex < numLines; lineIndex ++)
 						{
 							Array words =  (Array)ftResult.GetLine(pageIndex, recoIndex, lineIndex);
