@@ -1523,10 +1523,9 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 				{
 					BRAROZO.X4D.Controls.ViewerState viewerstate = new BRAROZO.X4D.Controls.ViewerState(viewer.x4dViewer);
 					X4DViewer.ImageRotationMode imagerotationMode = viewer.ImageRotMode;
-					// The custom regions are read from this view's viewer, not from the viewer
-					// passed in, so the saved state holds this view's regions whichever viewer is
-					// being saved.
-					CustomRegions customregions = X4D_Viewer.customregions;
+					// The custom regions are read from the viewer passed in, so the saved state
+					// holds the regions of the viewer being saved.
+					CustomRegions customregions = viewer.customregions;
 
 					viewer.X4DViewerStateComplete = new ViewerStateComplete(viewerstate, imagerotationMode, customregions);
 					_t.trace("SaveViewerState", "Viewer State saved\r\n");
