@@ -128,6 +128,21 @@ public class ViewTests
         }
     }
 
+    // job 6: a view that showed a result is emptied when the next document has none
+    [Fact]
+    public void MatchResultViewEmptiesTheChartForADocumentWithoutResult()
+    {
+        using (var s = new Shell())
+        {
+            Program.MakeMatchResult(s.Universe, s.Tif);
+            var view = s.Show(s.WorkItem.SmartParts.AddNew<MatchResultView>());
+            ((IMatchResultView)view).SetDocument(s.Universe, s.Tif);
+            ((IMatchResultView)view).SetDocument(s.Universe, "");
+            Shell.Pump();
+            Assert.Empty(Program.Find<ReportViewer>(view).Bars);
+        }
+    }
+
     // job 6: each classifier brings at most two new classes; a class's rows share the summed confidence
     [Fact]
     public void MatchResultItemsTakeTwoNewClassesPerClassifierAndSumTheirConfidence()

@@ -187,7 +187,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
             this.reportViewer1.LocalReport.LoadReportDefinition(rdlcStream);
             this.MatchResultItemBindingSource.DataSource = list;
             // The data source name must match the dataset name inside the report definition.
-            this.reportViewer1.LocalReport.DataSources.Add(new Microsoft.Reporting.WinForms.ReportDataSource("MatchResultView_MatchResultItem", MatchResultItemBindingSource.DataSource));
+            this.reportViewer1.LocalReport.DataSources.Add(new Microsoft.Reporting.WinForms.ReportDataSource("MatchResultView_MatchResultItem", MatchResultItemBindingSource));
             this.reportViewer1.RefreshReport();
         }     
 
