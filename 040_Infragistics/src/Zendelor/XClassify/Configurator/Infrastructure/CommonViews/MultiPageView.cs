@@ -125,8 +125,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
             RasterImageListItem item = e.Item;
             RasterImageList browser = item.ImageList;
             Graphics g = e.Graphics;
-            // FindThumbnail is used without a null check, so every loaded file name must exist in
-            // the current collection.
+            // FindThumbnail returns null for a file the current collection does not list; such an
+            // item is drawn with a gray frame.
             IThumbnailItem th = _thumbnailCollection.FindThumbnail(item.FileName);
 
             Rectangle rc = browser.GetItemRectangle(item);
@@ -158,7 +158,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 
             using (GraphicsPath path1 = CreateRoundRectanglePath(rc1, 8))
             {
-                Color orig1 = th.HighlightColor;
+                Color orig1 = th != null ? th.HighlightColor : Color.LightGray;
                 Color orig2 = Color.LightGray;
                 if (item.Selected)
                 {
