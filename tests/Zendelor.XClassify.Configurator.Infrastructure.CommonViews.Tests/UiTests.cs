@@ -116,6 +116,23 @@ public class UiTests
     }
 
     [Fact]
+    public void TargetClassComboReportsNoClickOnThePrompt()
+    {
+        var menuItem = new ToolStripMenuItem("Move to");
+        using (var mgr = new TargetClassCtxMenuMgr(menuItem, "doc-17", 3))
+        {
+            var clicks = new List<string>();
+            mgr.Click += (o, e) => clicks.Add(e.ItemTag);
+            mgr.SetStaticList(new[] { "1", "2", "3", "4" }, new[] { "Invoice", "Letter", "Order", "Memo" });
+            var combo = menuItem.DropDownItems.OfType<ToolStripComboBox>().Single();
+            combo.PerformClick();                 // the prompt is selected
+            combo.SelectedIndex = 3;
+            combo.PerformClick();
+            Assert.Equal(new[] { "3" }, clicks);
+        }
+    }
+
+    [Fact]
     public void TargetClassMenuLeavesItsItemsToTheFinalizer()
     {
         var menuItem = new ToolStripMenuItem("Move to");

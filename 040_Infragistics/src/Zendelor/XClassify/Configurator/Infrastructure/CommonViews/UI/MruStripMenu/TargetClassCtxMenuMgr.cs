@@ -362,7 +362,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.MruStrip
             {
                 // While the list is open, a click only picks an entry; nothing is reported until
                 // it closes.
-                if (!_tscb.ComboBox.DroppedDown)
+                ComboBoxItem selected = _tscb.SelectedItem as ComboBoxItem;
+                if (!_tscb.ComboBox.DroppedDown && (selected == null || selected.Tag != csPseudoComboItemTag))
                     _mgr.FireOnClick(sender, e);
             }
 
