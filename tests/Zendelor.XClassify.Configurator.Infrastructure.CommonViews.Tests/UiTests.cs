@@ -91,6 +91,17 @@ public class UiTests
         }
     }
 
+    [Fact]
+    public void RulesEditorIsClearedByAnEmptyText()
+    {
+        using (var editor = new RulesEditor())
+        {
+            editor.Text = "Invoice AND Letter";
+            editor.Text = "";
+            Assert.Equal("", editor.Text);
+        }
+    }
+
     // job 10: a short class list becomes menu entries, a long one a combo box; a click reports the class's tag
     [Fact]
     public void TargetClassMenuReportsTheChosenClass()

@@ -313,8 +313,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
             }
             set
             {
-                // Goes through SetText, so an empty string leaves the current text in place, and
-                // null throws before the try block.
+                // Goes through SetText, so an empty string clears the current text, and null
+                // throws before the try block.
                 SetText(value);
             }
         }
@@ -377,8 +377,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
 
         private void SetText(string Text)
         {
-            // Empty text skips everything, so no clear and no reprocessing happen.
-            if (Text.Length > 0)
+            // Empty text also goes through, so the box is cleared; null throws here.
+            if (Text.Length >= 0)
             {
                 try
                 {
