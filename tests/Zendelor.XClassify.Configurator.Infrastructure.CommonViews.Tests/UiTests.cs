@@ -231,6 +231,12 @@ public class UiTests
         public void Execute() => _a();
     }
 
+    [Fact]
+    public void GuardRefusesTheCurrentDirectoryGivenWithATrailingSeparator()
+    {
+        Assert.False(Zendelor.XClassify.Configurator.Infrastructure.Interface.Guard.DirectoryCanBeDeleted(Environment.CurrentDirectory + Path.DirectorySeparatorChar));
+    }
+
     // job 12: a failing command goes to the exception policy and the commands behind it still run
     [Fact]
     public void CommandQueueRunsTheCommandsBehindAFailingOne()

@@ -133,6 +133,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.Interface
         return false;
       }
 
+      directoryPath = directoryPath.TrimEnd(Path.DirectorySeparatorChar);
       string checkdir = Environment.CurrentDirectory;
       // This is a prefix test: the directory in use, or any directory above it, is refused, and so
       // is any sibling whose name extends the same prefix.
