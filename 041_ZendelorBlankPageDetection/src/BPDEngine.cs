@@ -41,6 +41,13 @@ namespace Zendelor.BlankPageDetection
         {
             _blankPagePar = blankPagePar;
 
+            // Drop the mask built from the previous parameters
+            if (_mask1bpp != null)
+            {
+                _mask1bpp.Dispose();
+                _mask1bpp = null;
+            }
+
             // Reset latest results
             ResetResults();
         }
