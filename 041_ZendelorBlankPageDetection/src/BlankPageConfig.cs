@@ -985,10 +985,7 @@ namespace Zendelor.BlankPageDetection
 			if (_isTestImageOn)
 			{
 				this.TSSPosition.Text = StringResources.PictureLoading;
-				FileStream fs = new FileStream(path, FileMode.Open);
-				Image newImage = Bitmap.FromStream(fs);
-				fs.Close();
-				fs.Dispose();
+				Image newImage = Bitmap.FromStream(new MemoryStream(File.ReadAllBytes(path)));
 				Image previousImage = this._parameter.Document;
 
 				if (this._testImage != null)
@@ -1151,6 +1148,10 @@ namespace Zendelor.BlankPageDetection
 					OnSaveSettings(this, new SaveSettingsEventArgs(this._parameter));
 					this._saveState = SaveState.Saved;
 				}
+			}
+			if (this._activeBlankPagePar != null)
+			{
+				this.OnSave(this._activeBlankPagePar);
 			}
 			this._isModified = false;
 		}
@@ -1496,6 +1497,10 @@ namespace Zendelor.BlankPageDetection
 		private void viewer_OnMouseMove(object sender, MouseClickEventArgs e)
 		{
 			Point imPoint = new Point((int)Math.Round(e.ControlLocation.X / _viewer.Zoom), (int)Math.Round(e.ControlLocation.Y / _viewer.Zoom));
+			if (this._detectionParameterView == null)
+			{
+				return;
+			}
 			this.TSSPosition.Text = "(" + imPoint.X.ToString() + "," + imPoint.Y.ToString() + ") [" + this._detectionParameterView.ViewGetPixel(imPoint) + "]";
 
 		
