@@ -46,7 +46,12 @@ namespace Zendelor.BlankPageDetection
 
         void IBlankPageDetection.SetImageFile(string fileName)
         {
-            _inputImage = new Bitmap(fileName);
+            Bitmap newImage = new Bitmap(fileName);
+            if (_inputImage != null)
+            {
+                _inputImage.Dispose();
+            }
+            _inputImage = newImage;
 
             // Reset latest results
             ResetResults();
