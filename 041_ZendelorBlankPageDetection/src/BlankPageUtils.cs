@@ -45,6 +45,13 @@ namespace Zendelor.BlankPageDetection
                 throw new Exception("The number of images (" + nondeleted + ") does not fit the number of blank page definitions (" + count + ").");
             }
 
+            // Look up all image indices by the old ids before any id is changed
+            int[] imageIdx = new int[count];
+            for (int ii = 0; ii < count; ++ii)
+            {
+                imageIdx[ii] = blankPageImages.IndexOf(blankPageParList[ii].id);
+            }
+
             // Reindex the sets
             int id = 1;
             for (int ii = 0; ii < count; ++ii)
@@ -52,7 +59,7 @@ namespace Zendelor.BlankPageDetection
                 // Change id. Do we have to figure out the index?
                 BlankPagePar p = blankPageParList[ii];
 
-                int idx = blankPageImages.IndexOf(p.id);
+                int idx = imageIdx[ii];
 
                 p.id = id;
 

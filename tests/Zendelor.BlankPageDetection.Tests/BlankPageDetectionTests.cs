@@ -85,6 +85,20 @@ namespace Zendelor.BlankPageDetection.Tests
         }
 
         [Fact]
+        public void ReindexKeepsEachImageWithItsDefinition()
+        {
+            var images = new BlankPageImages();
+            images.blankImageList.Add(new BlankPageImage { id = 2, fileName = "b.tif" });
+            images.blankImageList.Add(new BlankPageImage { id = 1, fileName = "a.tif" });
+            var pars = new BlankPagesPar();
+            pars.blankPageParList.Add(new BlankPagePar { id = 2, name = "B" });
+            pars.blankPageParList.Add(new BlankPagePar { id = 1, name = "A" });
+            BlankPageUtils.ReindexBlankPages(pars, images);
+            Assert.Equal("b.tif", images.blankImageList[images.IndexOf(pars.blankPageParList[0].id)].fileName);
+            Assert.Equal("a.tif", images.blankImageList[images.IndexOf(pars.blankPageParList[1].id)].fileName);
+        }
+
+        [Fact]
         public void LegacyEngineDetectsReverseSide()
         {
             var parameter = new DetectionParameter { Document = Page(200, 300, 0), Threshold = 5.00M, Method = DetectionMethod.CountAllPixel };
