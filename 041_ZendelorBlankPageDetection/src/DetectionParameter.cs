@@ -143,6 +143,7 @@ namespace Zendelor.BlankPageDetection
 			_method = s.Method;
 			_maskDataArray = s.MaskDataArray;
 			_lastMaskBitmap = s.LastMaskBitmap;
+			_detectionGeometry = s.detectionGeometry;
 		}
 
 		private bool _disposed = false;

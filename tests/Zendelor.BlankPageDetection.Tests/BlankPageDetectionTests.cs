@@ -99,6 +99,15 @@ namespace Zendelor.BlankPageDetection.Tests
         }
 
         [Fact]
+        public void StoredParametersKeepTheirGeometry()
+        {
+            var stream = new MemoryStream();
+            new DetectionParameter { detectionGeometry = DetectionGeometry.ApplyOnlyOnSameGeometry }.Serialize(stream);
+            stream.Position = 0;
+            Assert.Equal(DetectionGeometry.ApplyOnlyOnSameGeometry, new DetectionParameter(stream).detectionGeometry);
+        }
+
+        [Fact]
         public void LegacyEngineDetectsReverseSide()
         {
             var parameter = new DetectionParameter { Document = Page(200, 300, 0), Threshold = 5.00M, Method = DetectionMethod.CountAllPixel };
