@@ -427,7 +427,18 @@ namespace Zendelor.BlankPageDetection
 					thisIndex++;
 				}
 			}
-			return maskBitmap;
+			Bitmap resultBitmap = new Bitmap(this._width, this._height, PixelFormat.Format8bppIndexed);
+			resultBitmap.SetResolution(this._view.VerticalResolution, this._view.HorizontalResolution);
+			resultBitmap.Palette = maskBitmap.Palette;
+			BitmapData resultData = resultBitmap.LockBits(new Rectangle(0, 0, this._width, this._height),
+				ImageLockMode.WriteOnly, resultBitmap.PixelFormat);
+			for (int y = 0; y < this._height; y++)
+				Marshal.Copy(viewData, this.rowIndexLUT[y],
+					new IntPtr(resultData.Scan0.ToInt64() + (long)y * resultData.Stride), this._width);
+			resultBitmap.UnlockBits(resultData);
+			maskBitmap.Dispose();
+			gcViewData.Free();
+			return resultBitmap;
 		}
 		public unsafe Bitmap CreateMaskBitmask1bpp()
 		{
