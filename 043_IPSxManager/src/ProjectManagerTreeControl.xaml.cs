@@ -154,7 +154,7 @@ namespace IPSxManager
             var current = this.InputHitTest(info.DropPosition);
             // IsSubclassOf is false for an exact FrameworkElement, so only derived element types
             // are examined.
-            if (current.GetType().IsSubclassOf(typeof(FrameworkElement)))
+            if (current != null && current.GetType().IsSubclassOf(typeof(FrameworkElement)))
             {
                 var _element = current as FrameworkElement;
                 if (_element.DataContext is IHierarchicalData)
