@@ -43,6 +43,22 @@ namespace BRAROZO.X4D.Import.Common.Tests
         }
 
         [Fact]
+        public void XFileImporter_OverlaysBufferOnTheExistingPageWhenNotAppending()
+        {
+            string root;
+            Controller c = DCoreProfile.Connect(out root);
+            string tif = DCoreProfile.WritePage(root, "page.tif", ImageFormat.Tiff);
+            SuperDoc doc = c.CreateSuperDoc().CreateChild();
+            using (XFileImporter importer = new XFileImporter())
+            {
+                importer.Initialize(c);
+                importer.ImportPages(tif, XFileTypes.FrontTIFF, doc, true);
+                importer.ImportPages(File.ReadAllBytes(tif), XFileTypes.FrontTIFF, doc, false);
+            }
+            Assert.Equal(1, doc.Children.Count);
+        }
+
+        [Fact]
         public void XFileImporter_ImportsPdfPagesInOrderWithTheirTextLayer()
         {
             string root;

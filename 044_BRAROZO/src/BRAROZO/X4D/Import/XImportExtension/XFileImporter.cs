@@ -280,7 +280,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                 if (buffer == null) throw new ArgumentException("Buffer is not initialized");
 
                 MemoryStream stream = new MemoryStream(buffer);
-                internalImportPages(stream, PageNo, FileType, superdoc, true);
+                internalImportPages(stream, PageNo, FileType, superdoc, Append);
             }
             catch (System.Exception ex)
             {
@@ -319,7 +319,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
             try
             {
                 if (stream == null) throw new ArgumentException("Stream is not initialized");
-                internalImportPages(stream, PageNo, FileType, superdoc, true);
+                internalImportPages(stream, PageNo, FileType, superdoc, Append);
             }
             catch (System.Exception ex)
             {
@@ -557,7 +557,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
 
             // import only one page
 
-            if (PageNum >= 0)
+            if (PageNum >= 0 && xic != null)
             {
                 InternalImportPage(superdoc, Append, lFrontTIFF, lFrontEXTJPEG, lFrontEXTTIFF, lFrontJPEG, lRearTIFF, lRearEXTJPEG, lRearEXTTIFF, lRearJPEG, xic, ref childsd, ref ms, ref Pdftext, ref pdftextitem, PageNum);
             }
