@@ -128,8 +128,8 @@ namespace BRAROZO.X4D.Import.XImportExtension
         if (index >= decoder.Frames.Count)
           throw new System.IndexOutOfRangeException();
 
-        // Each frame is re-encoded into its own single-frame TIFF in memory, and the Bitmap is
-        // cloned so the returned image does not depend on the memory stream that is disposed here.
+        // Each frame is re-encoded into its own single-frame TIFF in memory; the memory stream
+        // stays open, as the returned Bitmap reads from it for its whole life.
         TiffBitmapEncoder encoder = new TiffBitmapEncoder();
         encoder.Compression = TiffCompressOption.Lzw;
         encoder.Frames.Add(decoder.Frames[index]);
@@ -137,11 +137,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
         MemoryStream mem = new MemoryStream();
         encoder.Save(mem);
         encoder = null;
-        Bitmap bitmap = new Bitmap(mem);
-        Bitmap retbm = (Bitmap)bitmap.Clone();
-        bitmap.Dispose();
-        mem.Dispose();
-        return retbm;
+        return new Bitmap(mem);
       }
       else
       {
@@ -229,15 +225,11 @@ namespace BRAROZO.X4D.Import.XImportExtension
         var buffer = new byte[bufferSize];
         Int32 bytesRead;
 
-        // The loop stops on the first short read, so a stream that returns fewer bytes than
-        // requested before its end would be cut off there.
+        // The loop reads until the stream reports its end, so short reads before the end are
+        // copied as well.
         using (var writer = new BinaryWriter(new FileStream(filename, FileMode.Create, FileAccess.Write, FileShare.None)))
         {
-          while ((bytesRead = m_image.Read(buffer, 0, buffer.Length)) == buffer.Length)
-          {
-            writer.Write(buffer, 0, bytesRead);
-          }
-          if (bytesRead > 0)
+          while ((bytesRead = m_image.Read(buffer, 0, buffer.Length)) > 0)
           {
             writer.Write(buffer, 0, bytesRead);
           }
@@ -338,9 +330,9 @@ namespace BRAROZO.X4D.Import.XImportExtension
           TiffBitmapEncoder encoder = new TiffBitmapEncoder();
           encoder.Compression = TiffCompressOption.Lzw;
 
-          // Takes every .tif in the folder. Since the folder was just recreated, these are only
-          // this conversion's pages, in file-name order.
-          m_files = Directory.GetFiles(m_Workpath, "*.tif", SearchOption.TopDirectoryOnly);
+          // Takes every .tif in the folder that carries this conversion's base name, so only this
+          // conversion's pages are counted, in file-name order.
+          m_files = Directory.GetFiles(m_Workpath, System.IO.Path.GetFileNameWithoutExtension(filename) + "*.tif", SearchOption.TopDirectoryOnly);
           Array.Sort(m_files, StringComparer.Ordinal);
         }
         else
