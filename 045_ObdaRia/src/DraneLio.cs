@@ -76,9 +76,8 @@ namespace ObdaRia
                         {
                             byte* psource = sourcePBar;
                             byte* prescale = rescalePBar;
-                            // Eight output bytes are written per source byte, so when the width is
-                            // not a multiple of 8 the last step writes up to 7 bytes past the
-                            // row's width, into the row padding or beyond.
+                            // Up to eight output bytes are written per source byte; positions past
+                            // the row's width are skipped when the width is not a multiple of 8.
                             for (int y = 0; y < imageWidth; y += 8)
                             {
                                 // The 1bpp source is inverted first, so a clear bit here means a
@@ -88,19 +87,19 @@ namespace ObdaRia
                                 int currentPixel = (255 - (*psource++));
                                 if ((currentPixel & 128) != 128) *prescale = 255;
                                 prescale++;
-                                if ((currentPixel & 64) != 64) *prescale = 255;
+                                if (y + 1 < imageWidth && (currentPixel & 64) != 64) *prescale = 255;
                                 prescale++;
-                                if ((currentPixel & 32) != 32) *prescale = 255;
+                                if (y + 2 < imageWidth && (currentPixel & 32) != 32) *prescale = 255;
                                 prescale++;
-                                if ((currentPixel & 16) != 16) *prescale = 255;
+                                if (y + 3 < imageWidth && (currentPixel & 16) != 16) *prescale = 255;
                                 prescale++;
-                                if ((currentPixel & 8) != 8) *prescale = 255;
+                                if (y + 4 < imageWidth && (currentPixel & 8) != 8) *prescale = 255;
                                 prescale++;
-                                if ((currentPixel & 4) != 4) *prescale = 255;
+                                if (y + 5 < imageWidth && (currentPixel & 4) != 4) *prescale = 255;
                                 prescale++;
-                                if ((currentPixel & 2) != 2) *prescale = 255;
+                                if (y + 6 < imageWidth && (currentPixel & 2) != 2) *prescale = 255;
                                 prescale++;
-                                if ((currentPixel & 1) != 1) *prescale = 255;
+                                if (y + 7 < imageWidth && (currentPixel & 1) != 1) *prescale = 255;
                                 prescale++;
                             }
                             sourcePBar += bmpData.Stride;
@@ -604,8 +603,8 @@ namespace ObdaRia
                         }
                         break;
                     default:
-                        // In the fallback the loop bounds come from the full image size again, not
-                        // the overlap with the mask.
+                        // In the fallback the loop bounds are again the overlap of the image and
+                        // the mask.
                         Bitmap tmp32Bitmap = new Bitmap(bmp.Width, bmp.Height, PixelFormat.Format24bppRgb);
                         tmp32Bitmap.SetResolution(bmp.HorizontalResolution, bmp.VerticalResolution);
                         Graphics g = Graphics.FromImage(tmp32Bitmap);
@@ -614,8 +613,8 @@ namespace ObdaRia
 
                         BitmapData tmp32Data = tmp32Bitmap.LockBits(new Rectangle(0, 0, tmp32Bitmap.Width, tmp32Bitmap.Height), ImageLockMode.ReadOnly, tmp32Bitmap.PixelFormat);
                         byte* ptmp32 = (byte*)tmp32Data.Scan0.ToPointer();
-                        imageHeight = tmp32Bitmap.Height;
-                        imageWidth = tmp32Bitmap.Width;
+                        imageHeight = Math.Min(tmp32Bitmap.Height, maskData.Height);
+                        imageWidth = Math.Min(tmp32Bitmap.Width, maskData.Width);
                         for (int y = 0; y < imageHeight; y++)
                         {
                             byte* ptmp32bits = ptmp32;

@@ -114,6 +114,18 @@ public class DraneLioTests
     }
 
     [Fact]
+    public void GrayFromBitonalKeepsNextRowWhenWidthIsNoMultipleOfEight()
+    {
+        var bw = Make(9, 2, PixelFormat.Format1bppIndexed);                 // row 0 white, row 1 black
+        var data = bw.LockBits(new Rectangle(0, 0, 9, 2), ImageLockMode.WriteOnly, bw.PixelFormat);
+        var rows = new byte[data.Stride * 2];
+        for (int i = 0; i < data.Stride; i++) rows[i] = 0xFF;
+        System.Runtime.InteropServices.Marshal.Copy(rows, 0, data.Scan0, rows.Length);
+        bw.UnlockBits(data);
+        Assert.Equal(9, DraneLio.CountThresholdedPixel(DraneLio.BitmapTo8BitGrayBitmap(bw), 100));
+    }
+
+    [Fact]
     public void BitonalImageGetsBitonalMask()
     {
         var mask = Make(16, 4, PixelFormat.Format24bppRgb);
