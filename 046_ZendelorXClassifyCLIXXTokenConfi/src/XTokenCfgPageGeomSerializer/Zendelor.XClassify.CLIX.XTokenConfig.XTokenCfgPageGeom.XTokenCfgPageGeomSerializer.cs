@@ -439,6 +439,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgPageGeomSerializer
 						// branch too, and parsing it throws. A second text node overwrites the
 						// first value.
 						pageBound.__Value = XmlConvert.ToInt32(base.Reader.ReadString());
+						pageBound.__ValueSpecified = true;
 					}
 					else
 					{
@@ -502,6 +503,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgPageGeomSerializer
 					{
 						// Same parsing and flag behaviour as the PageBound value.
 						startPage.__Value = XmlConvert.ToInt32(base.Reader.ReadString());
+						startPage.__ValueSpecified = true;
 					}
 					else
 					{
