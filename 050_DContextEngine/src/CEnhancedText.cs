@@ -568,7 +568,7 @@ namespace DContextEngine
                                                 }
                                                 else
                                                 {
-                                                    int mergeAmountCount = MergeAmountFields(ref f1, f2, f3, f4);
+                                                    int mergeAmountCount = MergeAmountFields(ref f1, Fields[f_left + 1], f3, f4);
                                                     if (mergeAmountCount != 0)
                                                     {
                                                         newFields.Add(f1);
