@@ -1144,20 +1144,25 @@ namespace DContextEngine
                 // address, footer and table steps. The catch block resets it when an exception is
                 // thrown.
                 m_PageMode = true;
-                CompleteDocResult(superdoc, DocResult);
-                m_PageMode = false;
-
-                // The front sheet is detached before the fields are copied back into the page
-                // result.
-                DocResult.Sheets[0].Front = null;
-                ContextGlobals.CopyFieldsToPageResult(DocResult, PageResult);
-
-                ContextGlobals.gcSearchFields.Clear();
-                foreach (string key in tmpSFs.Keys)
+                try
                 {
-                    ContextGlobals.gcSearchFields.Add(key, tmpSFs[key]);
+                    CompleteDocResult(superdoc, DocResult);
+                    m_PageMode = false;
+
+                    // The front sheet is detached before the fields are copied back into the page
+                    // result.
+                    DocResult.Sheets[0].Front = null;
+                    ContextGlobals.CopyFieldsToPageResult(DocResult, PageResult);
                 }
-                tmpSFs.Clear();
+                finally
+                {
+                    ContextGlobals.gcSearchFields.Clear();
+                    foreach (string key in tmpSFs.Keys)
+                    {
+                        ContextGlobals.gcSearchFields.Add(key, tmpSFs[key]);
+                    }
+                    tmpSFs.Clear();
+                }
 
                 // The document split runs only when DocSplitMode is not -1, the DocSplit region is
                 // mapped and designed, and at least one split field exists. An upper index of -1
@@ -1473,17 +1478,17 @@ namespace DContextEngine
 
             var regionTemplate = Externals.CIDRegionTemplate(FieldName);
 
-            var _prefix = ClassifierPrefix;
+            var _prefix = string.IsNullOrEmpty(Prefix) ? ClassifierPrefix : Prefix;
             string regionClassifierPrefix = null;
 
             // For a searched field, the prefix comes from its search definition. Otherwise it
             // depends on the region type: amounts and floats, dates, or a field's CAT
             // configuration when no global prefix is set.
-            if (BRAROZO.X4D.Context.Internal.SearchField.IsSearched(regionTemplate))
+            if (regionTemplate != null && BRAROZO.X4D.Context.Internal.SearchField.IsSearched(regionTemplate))
             {
                 regionClassifierPrefix = BRAROZO.X4D.Context.Internal.SearchField.GetClassifierPrefix(regionTemplate);
             }
-            else
+            else if (regionTemplate != null)
             {
                 switch (regionTemplate.RegionType)
                 {
@@ -1513,7 +1518,7 @@ namespace DContextEngine
                 }
             }
 
-            if (!string.IsNullOrEmpty(regionClassifierPrefix))
+            if (!string.IsNullOrEmpty(regionClassifierPrefix) && string.IsNullOrEmpty(Prefix))
                 _prefix = regionClassifierPrefix;
 
             string currentPrefix = Ft.CurrentRecoAlias;
@@ -1676,7 +1681,7 @@ namespace DContextEngine
 
         public Finders.IRecoItem PeekFieldText(int x, int y)
         {
-            return PeekField(x, y, true);
+            return PeekFieldText(x, y, true);
         }
         
         public Finders.IRecoItem PeekFieldText(int x, int y, bool WriteResult)
@@ -1880,7 +1885,7 @@ namespace DContextEngine
                 RegBase.ReInitializeDateRE();
                 
                 DContextEngine.Finders.FieldFinder FSearch = new DContextEngine.Finders.FieldFinder(ContextEnvironment.EnhancedText);
-                FSearch.SearchField(superdoc, DocResult, sf, null, true);
+                rslt = FSearch.SearchField(superdoc, DocResult, sf, null, true);
 
                 if (Result.RegionType == Zendelor.DRID.Interop.ERegionType.rtRID)
                 {
@@ -1940,7 +1945,15 @@ namespace DContextEngine
                 ContextEnvironment.Init(DocResult, superdoc);
                 CheckFieldMapping(DocResult);
                 CheckDatabaseMapping();
-                EHFindCreditor(superdoc, DocResult);
+                bool rslt = false;
+                try
+                {
+                    rslt = FindCreditor(superdoc, DocResult);
+                }
+                catch (Exception Ex)
+                {
+                    modDebug.log_error("FindCreditor", "Error " + Ex.ToString() + "\r\n" + Ex.StackTrace);
+                }
 
                 if (Result.RegionType == Zendelor.DRID.Interop.ERegionType.rtRID)
                 {
@@ -1948,7 +1961,7 @@ namespace DContextEngine
                     ContextGlobals.CopyFieldsToPageResult(DocResult, Result);
                 }
 
-                return false;
+                return rslt;
             }
             catch (Exception ex)
             {
@@ -3979,7 +3992,7 @@ namespace DContextEngine
             // sets the rounding scale. With 0.02 the text is ".02", so p = 3 - 0 - 1 = 2 and the
             // scale is 100. If the text holds no '.', the scale is 1 and the difference is rounded
             // to whole units.
-            s = ContextGlobals.gArithmeticTolerance.ToString("###.#####");
+            s = ContextGlobals.gArithmeticTolerance.ToString("###.#####", System.Globalization.CultureInfo.InvariantCulture);
             p = s.IndexOf('.');
             if (p < 0)
                 p = 0;

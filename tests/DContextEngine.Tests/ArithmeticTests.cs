@@ -146,4 +146,19 @@ public class ArithmeticTests
             Assert.Equal("", Text(rid, "TaxRate1"));                                                   // the rate stays empty
         }
     }
+
+    [Fact]
+    public void TaxRateToleranceHoldsUnderAGermanCulture()
+    {
+        var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+        using (var h = new Host())
+            try
+            {
+                Context ctx = Behind(h);
+                System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("de-DE");
+                RID rid = new RIDClass { Name = "Invoice" };
+                Assert.False(SetFooterTaxRate(ctx, rid, TaxFields(rid, "19.40"), "19", 100.0, 19.4));   // 0.40 off is beyond the tolerance 0.02
+            }
+            finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+    }
 }
