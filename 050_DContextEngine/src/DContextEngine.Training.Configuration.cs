@@ -258,13 +258,14 @@ namespace DContextEngine
                     var id_anchor = (string)Externals.WomDB.GetUserParameter("CustomSearch", rowid, "CRED_ID");
 
                     // The query matches every row with that key, including the first occurrence,
-                    // so the whole duplicate group is deleted rather than just the extras.
+                    // so only the marked row itself is deleted from the matches.
                     values = new object[] { new object[] { "CRED_ID", "=", id_anchor }, new object[] { "FIELD", "=", id_field }, new object[] { "FINGERPRINT_ID", "=", id_FINGERPRINT } };
                     int[] removerows = ConvertTo.IntArray(Externals.WomDB.GetUserParameterRowList("CustomSearch", values, null, null));
                     if (removerows != null)
                     {
                         foreach (var delrowid in removerows)
-                            Externals.WomDB.DeleteUserParameterTableRow("CustomSearch", delrowid);
+                            if (delrowid == rowid)
+                                Externals.WomDB.DeleteUserParameterTableRow("CustomSearch", delrowid);
                     }
                 }
 
@@ -1577,7 +1578,9 @@ namespace DContextEngine
             }
 
             // Expressions are generated only when the caller asked for the regexp format, so
-            // otherwise the stored REGEXP is an empty string.
+            // otherwise the existing expression is kept.
+            if (BuildRegExp && !bregexp)
+                StrangeExp = OldRegExpStr ?? "";
             BuildRegExp &= bregexp;
             if (BuildRegExp)
             {
@@ -2030,6 +2033,9 @@ namespace DContextEngine
                 }
 
                 values = GetTrainings(TrainingAnchor, field.Name);
+
+                if (values == null)
+                    return;
 
                 if ((UsesFingerprints) && (DocFingerPrint != null))
                 {
