@@ -84,7 +84,7 @@ namespace DContextEngine
 		{
 			int i = s.IndexOf(Delimiter);
 			if (i >= 0 && i < s.Length - 1)
-				if (Matching.Digit(s[i+0])) return s.Substring(i);
+				if (Matching.Digit(s[i+1])) return s.Substring(i);
 			return s;
 		}
 		internal static string FormatedRegExStr(string s)
