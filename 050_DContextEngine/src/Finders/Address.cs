@@ -999,7 +999,9 @@ namespace DContextEngine.Finders
 								Page.FillBoundingBox(NextComp.Box, CMatch.Index, CMatch.Index + CMatch.Value.Length-1, Line);
 								MLine.Add(NextComp);
 								MLine.Text += " " + NextComp.Text;
-								Companies.Add(CompleteCompanyInMultiLineAddress(CompanyMatch[0], MLine, ZipWord.Box.Left, LeftMarkers));
+								TypedItem CompanyItem = CompleteCompanyInMultiLineAddress(CompanyMatch[0], MLine, ZipWord.Box.Left, LeftMarkers);
+								if (CompanyItem != null)
+									Companies.Add(CompanyItem);
 							}
 							else
 							{
@@ -1010,7 +1012,9 @@ namespace DContextEngine.Finders
 									if (M0.Index + M0.Length < Line.Text.Length)
 										if (Line.Text[M0.Index + M0.Length] != ' ')
 											continue;
-									Companies.Add(CompleteCompanyInMultiLineAddress(M0, Line, ZipWord.Box.Left, LeftMarkers));
+									TypedItem CompanyItem = CompleteCompanyInMultiLineAddress(M0, Line, ZipWord.Box.Left, LeftMarkers);
+									if (CompanyItem != null)
+										Companies.Add(CompanyItem);
 								}
 							}
 						MatchCollection FatherHeadMatch = REFHead.Matches(Line.Text);
@@ -1446,7 +1450,7 @@ namespace DContextEngine.Finders
 				{
 					// A street found in the middle of a word counts only if a comma, colon or
 					// semicolon precedes it.
-					if (!",:;".Contains(BaseLine.Text.Substring(StreetIndex - 1, 1)))
+					if (StreetIndex < 1 || !",:;".Contains(BaseLine.Text.Substring(StreetIndex - 1, 1)))
 						return !StripString;
 				}
 			}
