@@ -32,6 +32,7 @@ namespace DContextEngine.Finders
         Dictionary<string, FItemFormater> CompanyFormaters;
 
         private FreeText PageFT = null;
+        private int PageNumber = 0;
 
         public AddressFinder()
         {
@@ -62,9 +63,8 @@ namespace DContextEngine.Finders
         }
 
         /// <summary>
-        /// Level 0 is a single page; higher levels are walked depth first. InitialPage is a value
-        /// copy, so the increment here does not reach the caller's counter, and nested children
-        /// restart from the parent's number.
+        /// Level 0 is a single page; higher levels are walked depth first. InitialPage is advanced
+        /// by the number of pages in each child, so nested children continue the numbering.
         /// </summary>
         private void DoSearch(SuperDoc SuperDoc, int InitialPage, List<Dictionary<string, IRecoItem>> Results)
         {
@@ -78,9 +78,20 @@ namespace DContextEngine.Finders
                 {
                     SuperDoc SubDoc = SuperDoc.Children[i];
                     DoSearch(SubDoc, InitialPage, Results);
-                    InitialPage++;
+                    InitialPage += CountPages(SubDoc);
                 }
             }
+        }
+
+        private int CountPages(SuperDoc Doc)
+        {
+            if (Doc.Level == 0)
+                return 1;
+
+            int Count = 0;
+            for (int i = 0; i < Doc.Children.Count; ++i)
+                Count += CountPages(Doc.Children[i]);
+            return Count;
         }
 
         private bool StreetFormaterBE(IRecoItem Candidate)
@@ -288,7 +299,7 @@ namespace DContextEngine.Finders
                 int CharIdx = Segments[MainSegment].CharIndex - line.CharIndex;
 
                 // Segments are joined with tabs so that the formatters can split them again.
-                IRecoItem OneLine = new RecoItemClass(Value, Value, Value, 0, line.LocalLineIndex, CharIdx, true, true, BoundingBox, -1, -1);
+                IRecoItem OneLine = new RecoItemClass(Value, Value, Value, PageNumber, line.LocalLineIndex, CharIdx, true, true, BoundingBox, -1, -1);
 
                 LinesToBeAssigned.Add(OneLine);
             }
@@ -353,6 +364,8 @@ namespace DContextEngine.Finders
             // PageFT is kept in a field because the formatters and CompleteBlockAddress read page
             // 0 of it.
             PageFT = Externals.FreeText.FromSD(SuperDoc, ContextGlobals.gClassifierPrefix);
+            PageNumber = PageNum;
+            int FirstNewResult = Results.Count;
 
             // Turns the enum name into the environment variable of the same name to get the common
             // program files folder.
@@ -490,7 +503,7 @@ namespace DContextEngine.Finders
                     }
                 }
 
-                IRecoItem OutputCountry = new RecoItemClass(CountryText, CountryText, CountryText, City.PageIndex, Zip.LineIndex, CountryLineCharPosition,
+                IRecoItem OutputCountry = new RecoItemClass(CountryText, CountryText, CountryText, PageNum, Zip.LineIndex, CountryLineCharPosition,
                                                         Zip.StartsAtSegment, City.EndsAtSegment, BoundingBox, Zip.Index, -1);
                 ResultSet.Add("COUNTRY", OutputCountry);
 
@@ -499,9 +512,9 @@ namespace DContextEngine.Finders
             ((BRAROZO.X4D.CAT.Internal.Hndl)set).Dispose();
 
             // Adressen vervollständigen
-            foreach (Dictionary<string, IRecoItem> ResultSet in Results)
+            foreach (Dictionary<string, IRecoItem> ResultSet in Results.Skip(FirstNewResult))
             {
-                // Done after all pages and matches, since street and company come from lines
+                // Done after all matches of this page, since street and company come from lines
                 // relative to each match.
                 CompleteAddress(ResultSet);
             }
