@@ -11,8 +11,8 @@ using Zendelor.DContext.Exceptions;
 namespace DContextEngine.Finders
 {
     /// <summary>
-    /// Only the base constructor gets the result; box and text come from word lookups with line
-    /// index 0, so the Line argument is kept only as TxtLine.
+    /// Only the base constructor gets the result; box and text come from word lookups with the
+    /// given line index, which is also kept as TxtLine.
     /// </summary>
     class RecoString : RecoAmount // Dummy class to pass single words as amounts
     {
@@ -23,8 +23,8 @@ namespace DContextEngine.Finders
         public RecoString(Pages RecoResult, int Page, int Line, int Word)
             : base(RecoResult, null)
         {
-            RecoBox = Dft.GetWordBox(Page, 0, Word);
-            RecoText = Dft.GetWordText(Page, 0, Word, 0);
+            RecoBox = Dft.GetWordBox(Page, Line, Word);
+            RecoText = Dft.GetWordText(Page, Line, Word, 0);
             TxtLine = Line;
             PageNum = Page;
         }
