@@ -129,6 +129,7 @@ namespace DContextEngine.Finders
                     }
                 }
             }
+            vRulesChecked = 0; // only good rules count towards the checks below
             foreach (string vKey in RuleAssemblies.Keys)
             {
                 string[] vSplt = vKey.Split(new char[] { '.' });
@@ -366,6 +367,7 @@ namespace DContextEngine.Finders
                     sw.Write(SourceCode);
                     sw.Close();
                     System.CodeDom.Compiler.CompilerResults Result = provider.CompileAssemblyFromFile(parms, sourceFileName);
+                    mut.ReleaseMutex();
                     mut.Close();
                     // The first compiler error is raised with its line and rule name; nothing is
                     // cached in that case.
