@@ -103,10 +103,9 @@ namespace DContextEngine.Finders
             // Steps back to the last word starting at or before RightWordIdx.
             ComboIndex--;
             R = WordStrIdx[ComboIndex].Box;
-            // This check compares the word found by the search above; the search stops before any
-            // word whose Index exceeds RightWordIdx, so after the step back this branch is
-            // expected not to run.
-            if (WordStrIdx[ComboIndex].Index > RightWordIdx)
+            // This check compares the word found by the search above; the branch runs when
+            // RightWordIdx lies inside that word, so its right edge is trimmed.
+            if (WordStrIdx[ComboIndex].Index + WordStrIdx[ComboIndex].Text.Length > RightWordIdx)
             {
                 C = RightWordIdx - WordStrIdx[ComboIndex].Index;
                 W = R.Right - R.Left;
