@@ -205,7 +205,7 @@ namespace DContextEngine.Finders
             gRidInp = ResInp;
             // gDft is rebuilt from the freetext, so the Pages argument to the other overload only
             // reaches here through that conversion.
-            gDft = ConvertTo.Pages(CFt.FreeText);
+            gDft = CFt == null ? null : ConvertTo.Pages(CFt.FreeText);
             gFreeText = CFt;
             // The result record is created before the page loop so every ProcessPage call writes
             // into the same RID.
