@@ -387,6 +387,8 @@ namespace DContextEngine.Finders
           foreach (DNode ChildItem in Conj.Children)
           {
             string Column = ChildItem.Name;
+            IgnoreLeft = !rt.IsTableColumn;
+            IgnoreRight = IgnoreLeft;
             string bufNeg = ChildItem.get_Attribute("Negation");
             bool Negation;
             if (!bool.TryParse(bufNeg, out Negation)) Negation = false;
