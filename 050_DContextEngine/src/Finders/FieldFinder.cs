@@ -1169,7 +1169,7 @@ namespace DContextEngine.Finders
                 {
                     Rectangle mergedRect = Rectangle.Union(firstCapture.BoundingBox, lastCapture.BoundingBox);
 
-                    var segments = FreeText.Pages[0].GetSegments(mergedRect);
+                    var segments = FreeText.Pages[firstCapture.PageIndex].GetSegments(mergedRect);
                     bool foundMatchingRowBrokenLine = false;
 
                     foreach (var segment in segments)
@@ -1519,7 +1519,7 @@ namespace DContextEngine.Finders
                     item = field;
                     RowId = field.CustomSearchRowId;
                 }
-                item = FoundKeys[0];
+                if (i < num2) continue;
                 string s;
                 if (sf.KeyMatchParams.Table.Length > 0 && sf.KeyMatchParams.ResultColumn.Length > 0)
                 {
