@@ -134,6 +134,8 @@ namespace DContextEngine.Finders
             DocStartPage = 0;
             CommaFactor = 1;
             DocLines.Clear();
+            AbovePage = -1;
+            AboveY = -1;
             ComputerInfo = new ComputerInfo();
             CurrentProcess = Process.GetCurrentProcess();
 
@@ -2819,6 +2821,7 @@ namespace DContextEngine.Finders
                         try {
                             // The values are sorted by position first. All later index comparisons
                             // (earlier or later, gaps, compactness) rely on this order.
+                            Values.RemoveAll(v => v.PageNum < 0);
                             Values.Sort(new ValuePosCompare());
                             BuildInvValues(TestTol);
                             // This guarantees that InvVal[0] exists. Zero-tax triples and
@@ -3195,21 +3198,22 @@ namespace DContextEngine.Finders
         /// <summary>
         /// This returns every subset sum of the given indices, with the contributing index lists.
         /// The indices are first narrowed to those within 10 of the first position where the list
-        /// stops being 0,1,2,…. More than 32 indices return an empty map. Subsets holding a zero or
+        /// stops counting up by one from its first entry. More than 32 indices return an empty map. Subsets holding a zero or
         /// a value and its negation are skipped. For example, 3 indices give 2^3 - 1 = 7 subsets.
         /// </summary>
         private Dictionary<long, List<List<int>>> ExtraSum(List<int> UnusedIndexes)
         {
+            int start = UnusedIndexes.Count > 0 ? UnusedIndexes[0] : 0;
             int i = -1;
             for (int k = 0; k < UnusedIndexes.Count; k++)
-                if (UnusedIndexes[k] != k)
+                if (UnusedIndexes[k] != start + k)
                 {
-                    i = k;
+                    i = start + k;
                     break;
                 }
             int lst = 0;
             if (i < 0)
-                i = UnusedIndexes.Count - 1;
+                i = start + UnusedIndexes.Count - 1;
             List<int> NewList = new List<int>();
             for (int j = 0; j < UnusedIndexes.Count; j++)
             {
@@ -3453,7 +3457,7 @@ namespace DContextEngine.Finders
                     {
                         if (!InvEps.ContainsKey(NegTot))
                             FillValue(NegTot);
-                        WriteIdxField(Regions, "RABATT", InvVal[NegTot][0], Columns);
+                        WriteIdxField(Regions, "RABATT", InvVal.ContainsKey(NegTot) ? InvVal[NegTot][0] : InvEps[NegTot][0], Columns);
                     }
                     if (nebenkosten == 0)
                         return;
