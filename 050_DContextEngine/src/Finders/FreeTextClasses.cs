@@ -63,7 +63,7 @@ namespace DContextEngine.Finders {
             // afterwards.
             for(int i = 0 ; i < X4DFreeText.RecoNames.Count() ; ++i) {
                 string RecoName = X4DFreeText.RecoNames[i];
-                if (RecoName != orgReco) this.X4DFreeText.CurrentRecoName = RecoName;
+                if (RecoName != this.X4DFreeText.CurrentRecoName) this.X4DFreeText.CurrentRecoName = RecoName;
                 for(int p = 0 ; p < this.X4DFreeText.Pages.Count ; ++p) {
                     // Characters whose right edge lies past 99% of the page width do not count as
                     // text that makes a baseline. Example: a page 2480 wide gives a limit of 2455.
