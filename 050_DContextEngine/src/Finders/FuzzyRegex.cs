@@ -51,9 +51,9 @@ namespace DContextEngine.Finders
             }
             CATRegularExpressions.Match myMatch = mt[0];
 
-            if (myMatch.Value == null) return strictMatch;
+            if (myMatch.Value == null) { ft.Dispose(); return strictMatch; }
 
-            if (myMatch.Groups.Count < 4) return strictMatch;
+            if (myMatch.Groups.Count < 4) { ft.Dispose(); return strictMatch; }
 
             string Found = myMatch.Groups[2].Value;
 
@@ -63,11 +63,12 @@ namespace DContextEngine.Finders
 
             Match tmpMatch = base.Match(Found);
 
-            if (veryAccurate) return tmpMatch;
+            if (veryAccurate) { ft.Dispose(); return tmpMatch; }
 
             // Otherwise the strict match length must be more than five times the total deviation.
             // Integer division truncates, e.g. 11 over 2 gives 5, which is rejected.
             if(tmpMatch.Success) veryAccurate = tmpMatch.Length / myMatch.Deviation > 5;
+            ft.Dispose();
 
             if (veryAccurate) return tmpMatch;
 
