@@ -42,7 +42,7 @@ namespace DContextEngine.Finders
                 MaxLength = Value.Length;
 
             if (value != null)
-                MaxLength = Math.Max(Value.Length, value.Length);
+                MaxLength = Math.Max(MaxLength, value.Length);
 
             if (MaxLength == 0)
                 return;
@@ -54,7 +54,7 @@ namespace DContextEngine.Finders
             base._Quality = (DMaxLength - ContextGlobals.LevenshteinValue(Value, value)) / DMaxLength;
 
             // consider , and .
-            InternalFormat = InternalFormat.Replace('.', ',');
+            InternalFormat = (InternalFormat ?? "").Replace('.', ',');
             // Tries again with dots in the expected format turned into commas and keeps the best
             // score, so a different decimal sign costs less.
             base._Quality = Math.Max(base._Quality, (DMaxLength - ContextGlobals.LevenshteinValue(InternalFormat, value)) / DMaxLength);
