@@ -314,9 +314,10 @@ namespace DContextEngine.Finders
             int iRecoLastLineNumber = this[this.Count - 1].Line;
             int firstLine= this.TopLine;
             int page = this[0].Page;
+            int lineOffset = RecoText.Pages[page].Lines[0].Segments[0].CommonLineIndex;
             for (int i = firstLine; i <= iRecoLastLineNumber; i++)
             {
-                BRAROZO.X4D.CAT.FreeText.Line line = RecoText.Pages[page].Lines[i];
+                BRAROZO.X4D.CAT.FreeText.Line line = RecoText.Pages[page].Lines[i - lineOffset];
                 foreach (BRAROZO.X4D.CAT.FreeText.Segment s in line.Segments)
                 {
                     int iStart = s.Index;
