@@ -188,8 +188,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                 if (o.__GlobalSpecified) {
                     this.WriteAttribute("Global", "", System.Xml.XmlConvert.ToString(((bool)(o.__Global))));
                 }
-                // Without __ValueSpecified the element is written empty. On reading, that leaves
-                // __ValueSpecified unset, provided the reader never sets the flag itself.
+                // Without __ValueSpecified the element is written empty.
                 if (o.__ValueSpecified) {
                     this.WriteValue(System.Xml.XmlConvert.ToString(o.__Value));
                 }
@@ -491,10 +490,8 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.Whitespace) 
                                 || (this.Reader.NodeType == System.Xml.XmlNodeType.SignificantWhitespace))))) {
-                        // This sets __Value only, never __ValueSpecified, so a PageBound read from
-                        // XML reports its value as unspecified unless the type sets the flag
-                        // itself.
                         o.__Value = System.Xml.XmlConvert.ToInt32(this.Reader.ReadString());
+                        o.__ValueSpecified = true;
                     }
                     else {
                         this.UnknownNode(((object)(o)), "");
@@ -558,8 +555,8 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.Whitespace) 
                                 || (this.Reader.NodeType == System.Xml.XmlNodeType.SignificantWhitespace))))) {
-                        // As with PageBound, the Specified flag for the value is not set here.
                         o.__Value = System.Xml.XmlConvert.ToInt32(this.Reader.ReadString());
+                        o.__ValueSpecified = true;
                     }
                     else {
                         this.UnknownNode(((object)(o)), "");
