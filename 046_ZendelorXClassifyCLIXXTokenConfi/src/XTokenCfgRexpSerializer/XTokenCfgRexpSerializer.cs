@@ -1217,6 +1217,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                                     || (Reader.NodeType == System.Xml.XmlNodeType.Whitespace)) 
                                     || (Reader.NodeType == System.Xml.XmlNodeType.SignificantWhitespace))) {
                             o.__Value = System.Xml.XmlConvert.ToInt32(Reader.ReadString());
+                            o.__ValueSpecified = true;
                         }
                         else {
                             UnknownNode(((object)(o)), @":");
@@ -1284,6 +1285,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                                     || (Reader.NodeType == System.Xml.XmlNodeType.Whitespace)) 
                                     || (Reader.NodeType == System.Xml.XmlNodeType.SignificantWhitespace))) {
                             o.__Value = System.Xml.XmlConvert.ToInt32(Reader.ReadString());
+                            o.__ValueSpecified = true;
                         }
                         else {
                             UnknownNode(((object)(o)), @":");
