@@ -357,7 +357,7 @@ namespace DContextEngine.Finders
                 // finished DLL on disk.
                 if (!createdNew)
                 {
-                    mut.WaitOne(30000);
+                    if (mut.WaitOne(30000)) mut.ReleaseMutex();
                     PrepareRule(SourceCode, GeneratorCode);
                 }
                 else
