@@ -90,6 +90,8 @@ namespace IPSxDesigner
 
             // These variables let the naming samples be previewed; for a definition named Invoice
             // the third variable is "Document.Counters[Invoice]".
+            if (Project.Current == null)
+                return;
             Project.Current.SetVariable("Document.Type", name);
             Project.Current.SetVariable("Document.Counter", Project.Current.DocumentCounterValue);
             Project.Current.SetVariable("Document.Counters[" + name + "]", Project.Current.GetCounter(ItemType.DocumentDefinition, name));
