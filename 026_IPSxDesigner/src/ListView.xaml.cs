@@ -935,9 +935,9 @@ namespace IPSxDesigner
 
         private void GotoFirst(Node node)
         {
-            // Descends through the first children of non-page nodes. An empty group is selected
-            // itself.
-            if (node.Children != null && node.Children.Count > 0 && node.Type != ItemType.Child)
+            // Descends through the first children of non-page nodes. An empty or collapsed group
+            // is selected itself.
+            if (node.Children != null && node.Children.Count > 0 && node.Type != ItemType.Child && (node == Root.Node || node.Item.IsExpanded))
             {
                 GotoFirst(node.Children.First());
             }
@@ -950,7 +950,7 @@ namespace IPSxDesigner
 
         private void GotoLast(Node node)
         {
-            if (node.Children != null && node.Children.Count > 0 && node.Type != ItemType.Child)
+            if (node.Children != null && node.Children.Count > 0 && node.Type != ItemType.Child && (node == Root.Node || node.Item.IsExpanded))
             {
                 GotoLast(node.Children.Last());
             }
