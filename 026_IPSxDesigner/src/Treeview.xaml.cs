@@ -853,7 +853,7 @@ namespace IPSxDesigner
       else if (Keyboard.IsKeyDown(Key.Home))
       {
         e.Handled = true;
-        GotoFirst(Root.Node);
+        if (Root != null) GotoFirst(Root.Node);
       }
       else if (Keyboard.IsKeyDown(Key.Prior))
       {
@@ -871,7 +871,7 @@ namespace IPSxDesigner
       else if (Keyboard.IsKeyDown(Key.End))
       {
         e.Handled = true;
-        GotoLast(Root.Node);
+        if (Root != null) GotoLast(Root.Node);
       }
       else if (Keyboard.IsKeyDown(Key.Left))
       {
