@@ -137,8 +137,7 @@ namespace IPSxDesigner
             if (this.BatchDefinition == null)
                 return true;
 
-            if (DeleteFirstPage())
-                this.BatchDefinition.DeleteFirstPage = true;
+            this.BatchDefinition.DeleteFirstPage = DeleteFirstPage();
 
             if (SetAsDefault.IsChecked != true)
                 return true;
