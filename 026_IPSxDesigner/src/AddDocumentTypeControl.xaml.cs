@@ -131,8 +131,7 @@ namespace IPSxDesigner
             if (DocumentDefinition == null)
                 return true;
 
-            if (DeleteFirstPage())
-                DocumentDefinition.DeleteFirstPage = true;
+            DocumentDefinition.DeleteFirstPage = DeleteFirstPage();
 
             if (SetAsDefault.IsChecked == true)
             {
