@@ -11,6 +11,7 @@ namespace IPSxDesigner
     public partial class AutoLearningAutoRotateControl : WizardPageControl
     {
         private AutoLearningContext context;
+        private bool rotationAdded;
 
         public AutoLearningAutoRotateControl(AutoLearningContext context)
         {
@@ -43,8 +44,10 @@ namespace IPSxDesigner
                     }
                 }
 
-                if(differentAngles)
+                // The steps are added once; validating the page again adds no second pair.
+                if(differentAngles && !rotationAdded)
                 {
+                    rotationAdded = true;
                     // Add detect on page level and then apply rotation on variable Image.Ocr.Angle
                     int pos = 0;
                     var factory = PluginManager.GetFactory("Analyze");
