@@ -105,6 +105,7 @@ namespace IPSxServiceApi
         public string GetName(int itemType, IDictionary<string, object> variables, string typeName = null)
         {
             string kind = itemType == ItemType.Batch ? "Batch" : "Document";
+            if (variables == null) variables = new Dictionary<string, object>();
             var types = itemType == ItemType.Batch ? Batches.Cast<dynamic>().ToList() : Documents.Cast<dynamic>().ToList();
             dynamic type = typeName != null ? types.FirstOrDefault(t => t.DisplayName == typeName)
                 : types.FirstOrDefault(t => Equals(t.IsDefault, true)) ?? types.FirstOrDefault();

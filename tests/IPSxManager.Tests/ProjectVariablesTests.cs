@@ -113,6 +113,13 @@ public class ProjectVariablesTests
         finally { Core.Context = null; }
     }
 
+    // Job 44 (new batch dialog): the dialog opened without variables names the batch all the same.
+    [Fact]
+    public void NewBatchIsNamedWithoutVariables()
+    {
+        Assert.Equal("Invoices", ProjectWithInvoiceBatch().GetName(ItemType.Batch, null));
+    }
+
     // Job 44 (new batch dialog): a naming with its type's counter gives each new batch of the type a name of its own.
     [Fact]
     public void NewBatchesAreNumberedByTheirTypesCounter()
