@@ -382,7 +382,7 @@ namespace Zendelor.Configuration.ProviderXFS
 
             if (_writeDataStream == null) {
                 _writeDataStream = new FileStream(System.IO.Path.Combine(_objectPath, DataFileName),
-                    FileMode.OpenOrCreate, FileAccess.Write);
+                    FileMode.Create, FileAccess.Write);
             }
 
             int position = (int)_writeDataStream.Position;
