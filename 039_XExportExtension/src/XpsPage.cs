@@ -248,6 +248,7 @@ namespace XExportExtension
 			}
              else
              {
+                bmp.Dispose();
                 throw new ArgumentException("Illegal Image Format");
 			}
             m_xmlWriter.WriteStartElement("Path");
@@ -282,6 +283,7 @@ namespace XExportExtension
             m_xmlWriter.WriteEndElement();
             m_xmlWriter.WriteEndElement();
             m_xmlWriter.WriteEndElement();
+            bmp.Dispose();
         }
 
         /// <summary>
