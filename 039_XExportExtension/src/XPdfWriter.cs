@@ -1188,7 +1188,7 @@ namespace XExportExtension
                     {
                         throw new ApplicationException("File: " + Filename + " does not exists");
                     }
-                    using (BinaryReader extbr = new BinaryReader(File.Open(Filename, FileMode.Open)))
+                    using (BinaryReader extbr = new BinaryReader(File.Open(Filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
                     {
                         extimage = new Byte[extbr.BaseStream.Length];
                         extbr.Read(extimage, 0, (Int32)extbr.BaseStream.Length);
@@ -1360,7 +1360,7 @@ namespace XExportExtension
                     throw;
                 }
                 // Out of process, the remote call runs on a worker thread. This thread waits until
-                // the worker is alive, then serves callbacks in DoCallbackCommand. Any exception
+                // the worker has started, then serves callbacks in DoCallbackCommand. Any exception
                 // the worker stored is rethrown here.
                 if (m_outofprocess)
                 {
@@ -1371,7 +1371,7 @@ namespace XExportExtension
                     parameters.Add(callback);
                     Thread t = new Thread(new ParameterizedThreadStart(AddPagesThread));
                     t.Start((object)parameters);
-                    while (!t.IsAlive)
+                    while (t.ThreadState == System.Threading.ThreadState.Unstarted)
                     {
                         Thread.Sleep(10);
                     };
@@ -2058,7 +2058,7 @@ namespace XExportExtension
                     parameters.Add(callback);
                     Thread t = new Thread(new ParameterizedThreadStart(AddPagesThread));
                     t.Start((object)parameters);
-                    while (!t.IsAlive)
+                    while (t.ThreadState == System.Threading.ThreadState.Unstarted)
                     {
                         Thread.Sleep(10);
                     };
