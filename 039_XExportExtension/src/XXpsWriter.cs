@@ -804,7 +804,7 @@ namespace XExportExtension
                 }
                 // The whole file is read into memory so the format can be detected from its bytes
                 // rather than from its extension.
-                using (BinaryReader br = new BinaryReader((Stream)File.Open(Filename, FileMode.Open)))
+                using (BinaryReader br = new BinaryReader((Stream)File.Open(Filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
                 {
                     filebytes = new byte[((int)br.BaseStream.Length)];
                     br.Read(filebytes, 0, (int)br.BaseStream.Length);
@@ -968,7 +968,7 @@ namespace XExportExtension
                 }
                 // Out of process, the helper does the work on a separate thread while this thread
                 // serves the helper's callback requests for superdoc data. Waiting until the
-                // thread is alive ensures the callback loop does not start before the helper call
+                // thread has started ensures the callback loop does not start before the helper call
                 // has been issued. Any exception the thread recorded is rethrown here.
                 if (m_outofprocess == true)
                 {
@@ -980,7 +980,7 @@ namespace XExportExtension
                     argv.Add(Callback);
                     Thread x = new Thread(AddPagesThread);
                     x.Start(argv);
-                    while (x.IsAlive == false)
+                    while (x.ThreadState == System.Threading.ThreadState.Unstarted)
                     {
                         Thread.Sleep(10);
                     }
