@@ -1202,9 +1202,7 @@ namespace XExportExtensionBG {
                     //could not add because image file does not exist
                     throw new System.ApplicationException("File: " + Filename + " does not exists");
                 }
-                // File.Open with only FileMode.Open requests read/write access, so a read-only
-                // source file fails here.
-                using (System.IO.BinaryReader br = new System.IO.BinaryReader(System.IO.File.Open(Filename, System.IO.FileMode.Open))) {
+                using (System.IO.BinaryReader br = new System.IO.BinaryReader(System.IO.File.Open(Filename, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite))) {
                     OriImage = new byte[br.BaseStream.Length];
                     br.Read(OriImage, 0, (int)br.BaseStream.Length);
                 }
@@ -1299,7 +1297,7 @@ namespace XExportExtensionBG {
                     //could not add because image file does not exist
                     throw new System.ApplicationException("File: " + Filename + " does not exists");
                 }
-                using (System.IO.BinaryReader br = new System.IO.BinaryReader(System.IO.File.Open(Filename, System.IO.FileMode.Open))) {
+                using (System.IO.BinaryReader br = new System.IO.BinaryReader(System.IO.File.Open(Filename, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite))) {
                     OriImage = new byte[br.BaseStream.Length];
                     br.Read(OriImage, 0, (int)br.BaseStream.Length);
                 }
@@ -1390,7 +1388,7 @@ namespace XExportExtensionBG {
                     //could not add because image file does not exist
                     throw new System.ApplicationException("File: " + Filename + " does not exists");
                 }
-                using (System.IO.BinaryReader br = new System.IO.BinaryReader(System.IO.File.Open(Filename, System.IO.FileMode.Open))) {
+                using (System.IO.BinaryReader br = new System.IO.BinaryReader(System.IO.File.Open(Filename, System.IO.FileMode.Open, System.IO.FileAccess.Read, System.IO.FileShare.ReadWrite))) {
                     OriImage = new byte[br.BaseStream.Length];
                     br.Read(OriImage, 0, (int)br.BaseStream.Length);
                 }
