@@ -1335,12 +1335,14 @@ namespace XExportExtension
             {
                 PageTiff.Save(mstream, encinfojpg, encParamsJPG);
                 PageTiff.Dispose();
+                mstream.Position = 0;
                 PageTiff = new Bitmap(mstream);
             }
             else if ((PageTiff.RawFormat.Guid != ImageFormat.Tiff.Guid) && (PageTiff.PixelFormat == PixelFormat.Format1bppIndexed))
             {
                 PageTiff.Save(mstream, encinfo, encParms);
                 PageTiff.Dispose();
+                mstream.Position = 0;
                 PageTiff = new Bitmap(mstream);
             }
             XpsPage xpspage = m_document.AddPage();
