@@ -72,7 +72,12 @@ namespace Zendelor.BlankPageDetection
                 throw new ArgumentException("A non-empty array of bytes as image expected", "arrayImage");
             }
             MemoryStream stream = new MemoryStream(byteArray);
-            _inputImage = new Bitmap(stream);            
+            Bitmap newImage = new Bitmap(stream);
+            if (_inputImage != null)
+            {
+                _inputImage.Dispose();
+            }
+            _inputImage = newImage;
 
             // Reset latest results
             ResetResults();
