@@ -1105,7 +1105,7 @@ namespace IPSxServiceApi
                 }
             }
 
-            Batches.Update(other.Batches, onDelete.Invoke);
+            Batches.Update(other.Batches, onDelete == null ? null : new HierarchicalDataCollection<ManagedBatch>.OnDelete(onDelete.Invoke));
 
             //copylocalstatistics
             ProcessesPerDay = other.ProcessesPerDay;
@@ -1115,7 +1115,7 @@ namespace IPSxServiceApi
             // Taken from the local collection after Batches.Update has merged the other project's
             // batches.
             BatchCount = Batches.Count;
-            Versions?.Update(other.Versions, onDelete.Invoke);
+            Versions?.Update(other.Versions, onDelete == null ? null : new HierarchicalDataCollection<Version>.OnDelete(onDelete.Invoke));
         }
 
         public override string ToString()
