@@ -45,7 +45,7 @@ namespace Zendelor.AddIn.AddInManager
                     // of culture.
                     if ((string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IConstraintInfoList") != 0))
                     {
-                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfoListClass");
+                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfoList");
                     }
                 }
             }
@@ -394,7 +394,7 @@ namespace Zendelor.AddIn.AddInManager
                     // replaced by the interface lookup result.
                     if ((string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IConstraintInfo") != 0))
                     {
-                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfoClass");
+                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IConstraintInfo");
                     }
                 }
             }
@@ -759,7 +759,7 @@ namespace Zendelor.AddIn.AddInManager
                     // replaced by the interface lookup.
                     if ((string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IFieldInfoList") != 0))
                     {
-                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfoListClass");
+                        this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IFieldInfoList");
                     }
                 }
             }
