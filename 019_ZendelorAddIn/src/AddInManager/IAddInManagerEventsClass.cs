@@ -30,7 +30,7 @@ namespace Zendelor.AddIn.AddInManager
 					// failed lookup leaves the type null.
 					if (string.CompareOrdinal(this.remoteType.FullName, "Zendelor.AddIn.AddInManager.IAddInManagerEvents") != 0)
 					{
-						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IAddInManagerEventsClass");
+						this.remoteType = this.remoteType.GetInterface("Zendelor.AddIn.AddInManager.IAddInManagerEvents");
 					}
 				}
 			}
