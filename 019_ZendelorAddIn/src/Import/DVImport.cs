@@ -215,9 +215,8 @@ namespace Zendelor.AddIn.Import
         }
 
         /// <summary>
-        /// Rebuilds the list from the engine's triples. Subject, operator and operand are all read
-        /// as strings, so the operand comes back as a string regardless of the type first sent.
-        /// Unknown operator text throws.
+        /// Rebuilds the list from the engine's triples. Subject and operator are read as strings,
+        /// the operand as the engine hands it back. Unknown operator text throws.
         /// </summary>
         internal static ImportFilterList CreateFromDCoreRepresentation(object[] arr)
         {
@@ -227,7 +226,7 @@ namespace Zendelor.AddIn.Import
             {
                 String subject = (String)filter[0];
                 String op = (String)filter[1];
-                object comparubleWithSubject = (String)filter[2];
+                object comparubleWithSubject = filter[2];
 
                 ret.AddNewItem(subject, ImportFilterListItem.GetOpEnumFromDCoreRepresentation(op), comparubleWithSubject);
             }
