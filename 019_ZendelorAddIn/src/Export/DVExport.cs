@@ -51,9 +51,8 @@ namespace Zendelor.AddIn.Export
         }
 
         /// <summary>
-        /// Rebuilds a list from the engine's form. Every slot is cast to string, so the subject
-        /// always comes back as a string name and the operand always as a string, whatever type was
-        /// sent. An unknown operator text throws.
+        /// Rebuilds a list from the engine's form. The subject always comes back as a string name,
+        /// the operand as the engine hands it back. An unknown operator text throws.
         /// </summary>
         internal static ExportFilterList CreateFromDCoreRepresentation(object[] arr)
         {
@@ -63,9 +62,8 @@ namespace Zendelor.AddIn.Export
             {
                 String subject = (String)filter[0];
                 String op = (String)filter[1];
-                // A non-string operand in the engine array throws an InvalidCastException here.
-                // The string then goes through the same allowed-type check as user input.
-                object comparubleWithSubject = (String)filter[2];
+                // The operand goes through the same allowed-type check as user input.
+                object comparubleWithSubject = filter[2];
 
                 ret.AddNewItem(subject, ExportFilterListItem.GetOpEnumFromDCoreRepresentation(op), comparubleWithSubject);
             }
@@ -303,8 +301,8 @@ namespace Zendelor.AddIn.Export
         }
 
         /// <summary>
-        /// Every slot is read as a string. The subject and operand therefore come back as strings
-        /// even when an enum or a number was sent, and an unknown operator text throws.
+        /// Subject and operator are read as strings, so the subject comes back as a string even
+        /// when an enum was sent; an unknown operator text throws.
         /// </summary>
         internal static ExportFilterSignalList CreateFromDCoreRepresentation(object[] arr)
         {
@@ -314,7 +312,7 @@ namespace Zendelor.AddIn.Export
             {
                 String subject = (string)filter[0];
                 String op = (string)filter[1];
-                object comparubleWithSubject = (string)filter[2];
+                object comparubleWithSubject = filter[2];
 
                 ret.AddNewItem(subject, ExportFilterSignalListItem.GetOpEnumFromDCoreRepresentation(op), comparubleWithSubject);
             }
