@@ -44,9 +44,9 @@ namespace Zendelor.AddIn.Export
 		}
 
 		/// <summary>
-		/// Inverse of GetDCoreRepresentation, but every operand is cast to string. An EFieldName
-		/// operand 1 or a non-string operand 2 in the input throws InvalidCastException, and an
-		/// unknown operator string throws.
+		/// Inverse of GetDCoreRepresentation, but operand 1 is cast to string. An EFieldName
+		/// operand 1 in the input throws InvalidCastException, and an unknown operator string
+		/// throws.
 		/// </summary>
 		internal static ExportFilterList CreateFromDCoreRepresentation(object[] arr)
 		{
@@ -60,9 +60,7 @@ namespace Zendelor.AddIn.Export
 			{
 				Operand1 = (string)customitem[0];
 				strOperator = (string)customitem[1];
-				// Operand 2 comes back as a string even if it was a number when it was sent, so a
-				// round trip does not preserve its type.
-				Operand2 = (string)customitem[2];
+				Operand2 = customitem[2];
 
 				ret.AddNewItem(Operand1, ExportFilterListItem.GetOpEnumFromDCoreRepresentation(strOperator), Operand2);
 			}
