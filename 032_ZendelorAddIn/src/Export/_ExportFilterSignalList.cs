@@ -42,9 +42,8 @@ namespace Zendelor.AddIn.Export
 		}
 
 		/// <summary>
-		/// Every element is cast to string. An ESignalAttribute operand 1 or a non-string operand 2
-		/// throws InvalidCastException, and an unknown operator string throws, so the input must
-		/// hold only strings.
+		/// Operand 1 and the operator are cast to string. An ESignalAttribute operand 1 throws
+		/// InvalidCastException, and an unknown operator string throws.
 		/// </summary>
 		internal static ExportFilterSignalList CreateFromDCoreRepresentation(object[] arr)
 		{
@@ -59,7 +58,7 @@ namespace Zendelor.AddIn.Export
 				Operand1 = (string)customitem[0];
 				strOperator = (string)customitem[1];
 				// A value sent as a number returns as a string after the round trip.
-				Operand2 = (string)customitem[2];
+				Operand2 = customitem[2];
 
 				ret.AddNewItem(Operand1, ExportFilterSignalListItem.GetOpEnumFromDCoreRepresentation(strOperator), Operand2);
 			}
