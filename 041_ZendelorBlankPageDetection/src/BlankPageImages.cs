@@ -292,7 +292,7 @@ namespace Zendelor.BlankPageDetection
         /// <summary>
         /// lässt beim Deserialisieren nur eigene und einfache Typen zu
         /// </summary>
-        private sealed class BlankPageImagesBinder : SerializationBinder
+        internal sealed class BlankPageImagesBinder : SerializationBinder
         {
             public override Type BindToType(string assemblyName, string typeName)
             {

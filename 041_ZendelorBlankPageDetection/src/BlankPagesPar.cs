@@ -6,7 +6,6 @@ namespace Zendelor.BlankPageDetection
     using System.Reflection;
     using System.Runtime.InteropServices;
 
-    using System.Runtime.Serialization;
     using System.Runtime.Serialization.Formatters.Binary;
 
     using System.Xml.Serialization;
@@ -78,47 +77,6 @@ namespace Zendelor.BlankPageDetection
             return requestingAssembly;
         }
 
-        // Limits the types that may be read from a configuration stream
-        private sealed class BlankPagesParBinder : SerializationBinder
-        {
-            public override Type BindToType(string assemblyName, string typeName)
-            {
-                Type type = Type.GetType(typeName + ", " + assemblyName);
-                if (type == null || !IsAllowedType(type))
-                {
-                    throw new SerializationException("Type not allowed in configuration: " + typeName);
-                }
-                return type;
-            }
-
-            private static bool IsAllowedType(Type type)
-            {
-                if (type.IsArray)
-                {
-                    return IsAllowedType(type.GetElementType());
-                }
-                if (type.IsGenericType)
-                {
-                    Type def = type.GetGenericTypeDefinition();
-                    if (def != typeof(List<>) && def != typeof(Nullable<>) && def.Assembly != typeof(BlankPagesPar).Assembly)
-                    {
-                        return false;
-                    }
-                    foreach (Type arg in type.GetGenericArguments())
-                    {
-                        if (!IsAllowedType(arg))
-                        {
-                            return false;
-                        }
-                    }
-                    return true;
-                }
-                return type.Assembly == typeof(BlankPagesPar).Assembly
-                    || type.IsValueType
-                    || type == typeof(string);
-            }
-        }
-
         // Binary deserialization
         public void Deserialize(Stream stream)
         {
@@ -127,7 +85,8 @@ namespace Zendelor.BlankPageDetection
                 AppDomain.CurrentDomain.AssemblyResolve += new ResolveEventHandler(CurrentDomain_AssemblyResolve);
 
                 BinaryFormatter b = new BinaryFormatter();
-                b.Binder = new BlankPagesParBinder();
+                // The same binder as BlankPageImages: only own and simple types may be created.
+                b.Binder = new BlankPageImages.BlankPageImagesBinder();
 
                 // Deserialize an object from a stream created by calling the Serialize method, 
                 // and create a new object with the specified values.                 
