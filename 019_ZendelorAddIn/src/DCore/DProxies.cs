@@ -705,14 +705,19 @@ namespace Zendelor.AddIn.DCore
 
         public SearchResult ExecuteSearch(SuperDoc sdDoc, string searchName)
         {
+            return SearchInDocument(sdDoc, sdDocPointer => this._SF2Engine.ExecuteSearch(sdDocPointer, searchName));
+        }
+
+        // Runs one of the engine's searches on the document and wraps its result (null if none).
+        private SearchResult SearchInDocument(SuperDoc sdDoc, Func<int, BRAROZO.X4D.SearchField2.Interface.SearchResult> search)
+        {
             EnsureSF2Engine();
             // Takes the native IUnknown address of the document and narrows it to a 32-bit int for
             // the search engine. The reference obtained this way is released after the search.
             IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
             try
             {
-                int sdDocPointer = (int)pSdDoc;
-                var result = this._SF2Engine.ExecuteSearch(sdDocPointer, searchName);
+                var result = search((int)pSdDoc);
                 if (result == null)
                     return null;
                 return new SearchResult(result);
@@ -732,20 +737,7 @@ namespace Zendelor.AddIn.DCore
         /// <returns>A search result for the specified search or null if no result was found.</returns>
         public SearchResult ExecuteSearch(SuperDoc sdDoc, string searchName, string regExp)
         {
-            EnsureSF2Engine();
-            IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
-            try
-            {
-                int sdDocPointer = (int)pSdDoc;
-                var result = this._SF2Engine.ExecuteSearch(sdDocPointer, searchName, regExp);
-                if (result == null)
-                    return null;
-                return new SearchResult(result);
-            }
-            finally
-            {
-                Marshal.Release(pSdDoc);
-            }
+            return SearchInDocument(sdDoc, sdDocPointer => this._SF2Engine.ExecuteSearch(sdDocPointer, searchName, regExp));
         }
 
         /// <summary>
@@ -772,20 +764,7 @@ namespace Zendelor.AddIn.DCore
         public SearchResult ExecuteSearchWithInputValues(SuperDoc sdDoc,
             string searchName, Dictionary<string, string> inputValues)
         {
-            EnsureSF2Engine();
-            IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
-            try
-            {
-                int sdDocPointer = (int)pSdDoc;
-                var result = this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, inputValues);
-                if (result == null)
-                    return null;
-                return new SearchResult(result);
-            }
-            finally
-            {
-                Marshal.Release(pSdDoc);
-            }
+            return SearchInDocument(sdDoc, sdDocPointer => this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, inputValues));
         }
 
         /// <summary>
@@ -800,27 +779,21 @@ namespace Zendelor.AddIn.DCore
         public SearchResult ExecuteSearchWithInputValues(SuperDoc sdDoc,
             string searchName, RID rid)
         {
-            EnsureSF2Engine();
-            IntPtr pSdDoc = Marshal.GetIUnknownForObject(sdDoc.m_InternalCOMObject);
-            IntPtr pRid = IntPtr.Zero;
-            try
+            return SearchInDocument(sdDoc, sdDocPointer =>
             {
-                int sdDocPointer = (int)pSdDoc;
                 // Both the document and the RID are passed as raw integer addresses; a null rid throws
                 // NullReferenceException here before the engine is called.
-                pRid = Marshal.GetIUnknownForObject(rid.m_InternalDerivedCOMObject);
-                int ridPointer = (int)pRid;
-                var result = this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, ridPointer);
-                if (result == null)
-                    return null;
-                return new SearchResult(result);
-            }
-            finally
-            {
-                if (pRid != IntPtr.Zero)
+                IntPtr pRid = Marshal.GetIUnknownForObject(rid.m_InternalDerivedCOMObject);
+                try
+                {
+                    int ridPointer = (int)pRid;
+                    return this._SF2Engine.ExecuteSearchWithInputValues(sdDocPointer, searchName, ridPointer);
+                }
+                finally
+                {
                     Marshal.Release(pRid);
-                Marshal.Release(pSdDoc);
-            }
+                }
+            });
         }
 
         /// <summary>
