@@ -976,7 +976,10 @@ namespace DContextEngine.Finders
                 break;
             }
 
-            // RefLine may still be -1 here if no kept line carries the anchor's line number.
+            // RefLine stays -1 if no kept line carries the anchor's line number, and the text is
+            // then returned without size trimming.
+            if (RefLine < 0)
+                return Text;
             int hSize = Text[RefLine].AverageCharSize;
             int hLastSize = hSize;
             if (RefLine > 0)
@@ -1271,9 +1274,9 @@ namespace DContextEngine.Finders
 
 			if (W.Box.Left < BeforeFirstX)
 			{
-				// The character count divides by the whole box width rather than by CharWidth, so
-				// it is 0 unless the point lies past the box's own width.
-				int NumChars = (BeforeFirstX - W.Box.Left) / W.Box.Width();
+				// The character count is the share of the box width left of the position, scaled
+				// by the number of characters in the word.
+				int NumChars = (BeforeFirstX - W.Box.Left) * Idx / W.Box.Width();
 				W.Text = W.Text.Substring(NumChars);
 				W.Box.Left += CharWidth * NumChars;
 			}
