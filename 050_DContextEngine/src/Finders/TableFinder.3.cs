@@ -669,7 +669,7 @@ namespace DContextEngine.Finders
                 for (int i = 0; i < cands.Count(); i++)
                 {
                     curReqPat += ";";
-                    if (cpTable.SearchFields[i].Required)
+                    if (cpTable.SearchFields[i < KeyIndex ? i : i + 1].Required)
                         curReqPat += cands[i];
                 }
 
@@ -780,7 +780,7 @@ namespace DContextEngine.Finders
 
         /// <summary>
         /// Sums the absolute line offsets of each pattern and keeps the patterns whose sum equals
-        /// the largest. For example, "0:-1;1:2" sums to 3.
+        /// the smallest. For example, "0:-1;1:2" sums to 3.
         /// </summary>
         private Dictionary<string, int> Reduce2MinimalDistance(Dictionary<string, int> CandidateLines)
         {
@@ -822,7 +822,7 @@ namespace DContextEngine.Finders
                     if (CandidateLines[key] == maxTotalSpan)
                         maxSpanCands.Add(key, maxTotalSpan);
                 }
-                CandidateLines = maxSpanCands;
+                CandidateLines = minSpanCands;
             }
             return CandidateLines;
         }
@@ -860,13 +860,13 @@ namespace DContextEngine.Finders
                         {
                             // An empty slot for a required field makes the pattern fail for that
                             // key value.
-                            if (cands[fi].Length == 0)
+                            if (cands[fi < KeyIndex ? fi : fi - 1].Length == 0)
                             {
                                 cont = false;
                                 break;
                             }
 
-                            var cand2 = cands[fi];
+                            var cand2 = cands[fi < KeyIndex ? fi : fi - 1];
                             var cand3 = cand2.Split(':');
 
                             var diffln = int.Parse(cand3[1]);

@@ -1,0 +1,74 @@
+using System;
+using System.Collections;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Linq;
+using System.Reflection;
+using System.Runtime.Serialization;
+using Xunit;
+using DContextEngine.Finders;
+
+/// <summary>The rules the geometric table search rests on, on the finder's own data.</summary>
+public class FinderTests
+{
+    const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.Instance;
+    static readonly Assembly Engine = typeof(TableFinder).Assembly;
+
+    /// <summary>A table finder whose columns are position (the key, required), text (optional) and total (required).</summary>
+    static TableFinder ItemTable()
+    {
+        var finder = (TableFinder)FormatterServices.GetUninitializedObject(typeof(TableFinder));
+        Type rd = Engine.GetType("DContextEngine.RegionDefinition");
+        var fields = (IList)Activator.CreateInstance(typeof(List<>).MakeGenericType(rd));
+        foreach (var f in new[] { Tuple.Create("Pos", true), Tuple.Create("Text", false), Tuple.Create("Total", true) })
+        {
+            object def = Activator.CreateInstance(rd, Any, null, new object[] { f.Item1, "" }, null);
+            rd.GetProperty("Required").SetValue(def, f.Item2);
+            fields.Add(def);
+        }
+        object cp = Activator.CreateInstance(Engine.GetType("DContextEngine.ContextParameters"), true);
+        cp.GetType().GetField("SearchFields").SetValue(cp, fields);
+        typeof(TableFinder).GetField("cpTable", Any).SetValue(finder, cp);
+        return finder;
+    }
+
+    static IRecoItem Item(string value, int line, int left, int right)
+    {
+        return (IRecoItem)Activator.CreateInstance(Engine.GetType("DContextEngine.Finders.RecoItemClass"),
+            new object[] { value, value, value, 0, line, 0, true, true, new Rectangle(left, 100 + 40 * line, right - left, 30) });
+    }
+
+    static Dictionary<string, int> Call(TableFinder finder, string method, params object[] args)
+    {
+        return (Dictionary<string, int>)typeof(TableFinder).GetMethod(method, Any).Invoke(finder, args);
+    }
+
+    [Fact]
+    public void TheTablePatternsSkipTheKeyColumnWhenItComesFirst()
+    {
+        // two rows on lines 3 and 4; the text runs into the total column
+        var candidates = new List<List<IRecoItem>>
+        {
+            new List<IRecoItem> { Item("1", 3, 100, 160), Item("2", 4, 100, 160) },
+            new List<IRecoItem> { Item("Schrauben", 3, 300, 950), Item("Muttern", 4, 300, 950) },
+            new List<IRecoItem> { Item("20.00", 3, 900, 1000), Item("5.00", 4, 900, 1000) },
+        };
+        var columns = candidates.Select(c => new List<List<IRecoItem>> { c }).ToList();
+        TableFinder finder = ItemTable();
+
+        object[] args = { 0, candidates, columns, 60L, null };
+        var patterns = Call(finder, "BuildPermutations", args);
+        Assert.Contains("0:0;0:0", patterns.Keys);
+        Assert.All(patterns.Keys, k => Assert.EndsWith(";0:0", k));   // the total, not the text, is required
+
+        var longest = Call(finder, "Reduce2LongestTable", 0, candidates, new Dictionary<string, int> { { "0:0;0:0", 0 }, { "0:1;0:1", 0 } }, columns);
+        Assert.Equal(new[] { "0:0;0:0" }, longest.Keys.ToArray());   // both totals lie on their key's line
+    }
+
+    [Fact]
+    public void TheTablePatternNearestTheKeyWins()
+    {
+        var nearest = Call(ItemTable(), "Reduce2MinimalDistance", new Dictionary<string, int> { { "0:0;0:1", 0 }, { "0:-1;0:2", 0 } });
+        Assert.Equal(new[] { "0:0;0:1" }, nearest.Keys.ToArray());
+    }
+}
