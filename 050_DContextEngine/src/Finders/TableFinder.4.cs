@@ -66,9 +66,9 @@ namespace DContextEngine.Finders
 							{
 								var dummy = Candidates[otherIdx][n2];
 								// Two columns are compared only on the same table row: the line of
-								// the other column's item plus its offset must equal this item's
-								// line plus this column's offset.
-								if (dummy.Line + otherLine != absLine2 + absLine) continue;
+								// the other column's item minus its offset must equal this item's
+								// line minus this column's offset.
+								if (dummy.Line - otherLine != absLine2 - absLine) continue;
 								foreach (var v in combinedBbox)
 								{
 									if (dummy.BoundingBox.IntersectsWith(v))
@@ -393,9 +393,9 @@ namespace DContextEngine.Finders
                             continue;
                         }
                     targetRow = rowIdx;
-                    // The stored index is the row before the first row that does not lie above the
+                    // The stored index is the first row that does not lie above the
                     // candidate.
-                    FoundBelow[candIdx] = rowIdx - 1;
+                    FoundBelow[candIdx] = rowIdx;
                     break;
                 }
                 if (lastPage)
