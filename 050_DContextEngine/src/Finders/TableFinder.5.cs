@@ -200,6 +200,8 @@ namespace DContextEngine.Finders
                             // Inside a switch within the foreach, continue skips the region
                             // entirely. Region types other than the five listed never become
                             // search fields.
+                            NewSearchOrderSet.RemoveAt(NewSearchOrderSet.Count - 1);
+                            SearchFieldNames.RemoveAt(SearchFieldNames.Count - 1);
                             continue;
                     }
                     // SF2 is the type left in place for ciLine columns, because the switch below
