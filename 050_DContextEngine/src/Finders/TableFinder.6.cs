@@ -620,7 +620,7 @@ namespace DContextEngine.Finders
                     {
                         TableItems line = oTable[lineIndex];
                         if (line.TableLine) continue;
-                        for (int FieldIndex = 0; FieldIndex < cpTable.SearchFields.Count; FieldIndex++)
+                        for (int FieldIndex = 1; FieldIndex < cpTable.SearchFields.Count; FieldIndex++)
                         {
                             if (line.FieldCandIndex[FieldIndex] < 0) continue;
                             line.TableLine = true; // part1: flag as to be accepted
