@@ -713,6 +713,7 @@ namespace DContextEngine.Finders
                             || (test == 0 && gNum == 0 && xxx2 < maxdeltaleft && cdelta == delta))
                     {
                         maxcdelta = xxx;
+                        maxdeltaleft = xxx2;
                         gNum = test;
                         foundiIndex = k;
                     }
@@ -767,13 +768,15 @@ namespace DContextEngine.Finders
                 double d = Math.Max(field.RegExp.Length, field.Precision + 2);
                 if (field.DefaultExport != null)
                     d = Math.Max(d, field.DefaultExport.Length);
-                double delta = Math.Min(field.GeoAbsolute.Width / d * 2.5, gSegmentMergeWidth);
+                int geoLeft = field.GeoAbsolute.Left * RecoText.Pages[0].ResolutionX / 300;
+                int geoRight = field.GeoAbsolute.Right * RecoText.Pages[0].ResolutionX / 300;
+                double delta = Math.Min((geoRight - geoLeft) / d * 2.5, gSegmentMergeWidth);
                 for (k = 0; k <= Line.Count - 1; k++)
                 {
                     IRecoItem neu;
                     neu = Line[k];
-                    if ((Math.Abs(field.GeoAbsolute.Left - neu.Left) < delta)
-                        || (Math.Abs(neu.Right - field.GeoAbsolute.Right) < delta))
+                    if ((Math.Abs(geoLeft - neu.Left) < delta)
+                        || (Math.Abs(neu.Right - geoRight) < delta))
                     {
                         idx = k;
                         return idx;
