@@ -717,10 +717,10 @@ namespace DContextEngine.Finders
                             else
                             {
                                 Logger.Log ($"Check OK but a misalignment count of {totalMisalingmentCount:F}for line: {CurrentLineContent}");
-                                if (totalMisalingmentCount < minMisalignmentCount)
+                                if (totalMisalingmentCount <= minMisalignmentCount)
                                 {
                                     int CurrentArithmeticScore = GetArithmeticScore(CurrentLine);    
-                                    if (CurrentArithmeticScore < SubOptimalLineMaxSummedPhysicalCeiling)
+                                    if (CurrentArithmeticScore < SubOptimalLineMaxSummedPhysicalCeiling || totalMisalingmentCount < minMisalignmentCount)
                                     {
                                         maxTableItems = CurrentLine.Clone();
                                         minMisalignmentCount = totalMisalingmentCount;
