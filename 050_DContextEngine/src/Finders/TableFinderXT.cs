@@ -220,7 +220,7 @@ namespace DContextEngine.Finders
 							}
 							// Ergebnis: zsm. gesetztes Artikelnummernfeld
 							FreeText.SegmentMergeWidth = SegmentMergeWidth;
-							return f1;
+							return f2;
 						}
 					}
 				}
@@ -326,6 +326,7 @@ namespace DContextEngine.Finders
                                     break;
                                 }
                             }
+                            ret = a;
                             // Only the first text run is returned; the outer loop stops after it.
                             break;
                         }
@@ -627,8 +628,8 @@ namespace DContextEngine.Finders
 					SortClass1.Sort(Results, 0, Results.Count - 1);
 					
 					// After sorting, the candidate with the most rows comes first. If most is
-					// empty, Results is empty as well and this index throws.
-					TextTable Result1 = Results[0]; 
+					// empty, Results is empty as well and Result1 stays null.
+					TextTable Result1 = Results.Count > 0 ? Results[0] : null; 
 
 					if (ContextBase.gFieldMapping.PosArticleNumber.Length > 0) 
 					{
