@@ -133,9 +133,9 @@ namespace DContextEngine.Finders
             vL.Top = top;
             vL.Right = right;
             vL.Bottom = bottom;
-            // The loop stops before Ubound, so the last search-field slot is not carried into the
+            // The loop runs through Ubound, so every search-field slot is carried into the
             // Line.
-            for (int n=0; n < FieldCandIndex.Ubound; n++) vL.FieldCandIndex[n] = FieldCandIndex[n];
+            for (int n=0; n <= FieldCandIndex.Ubound; n++) vL.FieldCandIndex[n] = FieldCandIndex[n];
             return vL;
         }
 
