@@ -7,8 +7,9 @@ using System.Reflection;
 using System.Runtime.Serialization;
 using Xunit;
 using DContextEngine.Finders;
+using Zendelor.LibDGraph2.Interop;
 
-/// <summary>The rules the geometric table search rests on, on the finder's own data.</summary>
+/// <summary>The rules the geometric table search and the creditor search rest on, on the finders' own data.</summary>
 public class FinderTests
 {
     const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Static | BindingFlags.Instance;
@@ -70,5 +71,14 @@ public class FinderTests
     {
         var nearest = Call(ItemTable(), "Reduce2MinimalDistance", new Dictionary<string, int> { { "0:0;0:1", 0 }, { "0:-1;0:2", 0 } });
         Assert.Equal(new[] { "0:0;0:1" }, nearest.Keys.ToArray());
+    }
+
+    [Fact]
+    public void ACreditorColumnMissingFromTheMappingIsLeftOut()
+    {
+        var creditor = (Creditor)FormatterServices.GetUninitializedObject(typeof(Creditor));
+        DGraph cfg = new DGraphClass();
+        cfg.Root.CreateDescendant("TABLES/BANK/TAB_NAME").SetValueString("Stamm_Bank");
+        Assert.Null(typeof(Creditor).GetMethod("CheckMasterColumn", Any).Invoke(creditor, new object[] { cfg, "Stamm_Bank", "TABLES/BANK/COL_COUNTRYCODE" }));
     }
 }

@@ -371,7 +371,7 @@ namespace DContextEngine.Finders
             DNode tmpDNode = Cfg.Root.GetDescendant(TableName); 
             if (tmpDNode == null) return CheckMessage("No DatabaseMapping for table " + TableName + " - Table is excluded from search!" ); else {
             string TabName = ((IDNode)tmpDNode).GetValueString();
-                if ( TabName==null) CheckMessage("No DatabaseMapping for table " + TableName + " - Table is excluded from search!" );
+                if ( TabName==null) return CheckMessage("No DatabaseMapping for table " + TableName + " - Table is excluded from search!" );
                 if ( TabName.Length == 0) CheckMessage("No DatabaseMapping for table " + TableName + " - Table is excluded from search!");
 
                 if (!CatDB4Context.TableExists(TabName))
@@ -387,8 +387,11 @@ namespace DContextEngine.Finders
             if (Column == null)
                 return CheckMessage("No DatabaseMapping for column " + Column + " - Column is excluded from search!");
 
-            string ColName = ((IDNode)((IDNode)Cfg.Root).GetDescendant(Column)).GetValueString();
-            if ( ColName==null)  CheckMessage("No DatabaseMapping for column " + Column + " - Column is excluded from search!");
+            DNode ColNode = Cfg.Root.GetDescendant(Column);
+            if (ColNode == null)
+                return CheckMessage("No DatabaseMapping for column " + Column + " - Column is excluded from search!");
+            string ColName = ((IDNode)ColNode).GetValueString();
+            if ( ColName==null)  return CheckMessage("No DatabaseMapping for column " + Column + " - Column is excluded from search!");
             if ( ColName.Length == 0) CheckMessage("No DatabaseMapping for column " + Column + " - Column is excluded from search!");
 
             if (!CatDB4Context.ColumnExists(TableName, ColName))
@@ -588,6 +591,7 @@ namespace DContextEngine.Finders
 
                 TypedItem TcItem = new TypedItem(ItemType.IBAN, Item.Line, Item.Page);
                 TcItem.Text = CatDB4Context.Select(IBAN.Table, IBAN.IBAN, IBanCode[0]);
+                TcItem.Index = Item.Index;
                 TcItem.Box.Top = Item.Top;
                 TcItem.Box.Left = Item.Left;
                 TcItem.Box.Right = Item.Right;
@@ -686,10 +690,10 @@ namespace DContextEngine.Finders
                     // Several printed positions can share the same code, so each code keeps a list
                     // of hits. CreateCreditors and FindExistingCreditors look up this list by the
                     // master data value.
-                    if (!BankCodeList.ContainsKey(SearchStr))
-                        BankCodeList.Add(SearchStr, new List<TypedItem>());
+                    if (!BankCodeList.ContainsKey(CatStr))
+                        BankCodeList.Add(CatStr, new List<TypedItem>());
 
-                    BankCodeList[SearchStr].Add(tci);
+                    BankCodeList[CatStr].Add(tci);
 
                 }
 
@@ -1366,10 +1370,10 @@ namespace DContextEngine.Finders
 
 
                     // Check digit = 11 − (sum mod 11). In the example, 67 mod 11 = 1 and 11 − 1 =
-                    // 10. A result of 10 or 11 can never equal a single digit, so such readings
-                    // are always skipped below.
+                    // 10. A result of 11 becomes 0. A result of 10 can never equal a single digit,
+                    // so such readings are always skipped below.
                     cs %= 11;
-                    cs = 11 - cs;
+                    cs = (11 - cs) % 11;
 
                     int StartIndex = SearchMatch.Index;
                     int EndIndex = StartIndex + SearchMatch.Length;
@@ -1827,7 +1831,8 @@ namespace DContextEngine.Finders
                                     RowClass TcRow = new RowClass();
                                     TcRow[ItemType.BankCode] = BankCode;
                                     TcRow[ItemType.BankAccount] = BankAccount;
-                                    RowCandidates.Add(RowNumber, TcRow);
+                                    if (!RowCandidates.ContainsKey(RowNumber))
+                                        RowCandidates.Add(RowNumber, TcRow);
                                     break;
                                 } // if LineNum
                         } // if in Bankcodelist
