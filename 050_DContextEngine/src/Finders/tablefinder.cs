@@ -833,6 +833,7 @@ namespace DContextEngine.Finders
                         break;
                     case CRegionType.Formatted:
                     case CRegionType.DBLookup:
+                    case CRegionType.SF2:
                         fields[i] = RidField.Value.Text;
                         break;
                 }
