@@ -149,9 +149,10 @@ namespace DContextEngine
 
             // Drops one character just past the current match length and rematches; indices of the
             // result are relative to the shortened text, not the original input.
-            for(string work = input.Substring(myMatch.Index); work.Length > myMatch.Length; work = work.Remove(myMatch.Length,1), myMatch = base.Match(work)) { };
+            System.Text.RegularExpressions.Match lastMatch = myMatch;
+            for(string work = input.Substring(myMatch.Index); myMatch.Success && work.Length > myMatch.Length; lastMatch = myMatch, work = work.Remove(myMatch.Length,1), myMatch = base.Match(work)) { };
 
-            return myMatch;
+            return myMatch.Success ? myMatch : lastMatch;
 
 
         }
