@@ -266,7 +266,7 @@ namespace DContextEngine
 								tmpMessage = "** Candidate '" + value + "' matched RegExp, but was rejected by CandidateCheckEvent";
 							}
 						}
-						else if (MatchParams.CandidateCheckFunc != null)
+						if (!bCandidateCheckHandled && MatchParams.CandidateCheckFunc != null)
 						{
 							bRetVal = MatchParams.ExecCandidateCheckFunc(value);
 							if (!bRetVal)
