@@ -93,10 +93,10 @@ namespace DContextEngine
 
                 this.value = nv;
 
-                // Width is scaled by the share of characters not taken by nv. Example: f.value of
-                // 6 chars, nv of 2 chars, width 60 gives dfac 0.667, n = 40 and Right = Left + 40.
+                // Width is scaled by the share of characters taken by nv. Example: f.value of
+                // 6 chars, nv of 2 chars, width 60 gives dfac 0.333, n = 20 and Right = Left + 20.
                 // f.value must not be empty.
-                Double dfac = (double)((double)f.value.Length - (double)this.value.Length) / (double)f.value.Length;
+                Double dfac = (double)((double)this.value.Length) / (double)f.value.Length;
                 int n = (int)(dfac * (f.Right - f.Left));
                 this.Right = f.Left + n;
             }
@@ -128,7 +128,7 @@ namespace DContextEngine
 
                 this.value = nv;
 
-                // Same scaling as AssignLeft, but it moves Left and keeps f.Right. Example: 6
+                // Scales by the share not taken by nv, moves Left and keeps f.Right. Example: 6
                 // chars, nv of 4 chars, width 60 gives n = 20 and Left = f.Left + 20.
                 Double dfac = (double)((double)f.value.Length - (double)this.value.Length) / (double)f.value.Length;
                 int n = (int)(dfac * (f.Right - f.Left));

@@ -21,4 +21,16 @@ public class ContextTests
             Assert.Equal("No license ContextEngine found", complete.Message);
         }
     }
+
+    [Fact]
+    public void ASplitFieldGivesEachPartItsShareOfTheBox()
+    {
+        var f = new field { value = "AB1234", Left = 100, Right = 160 };
+        var left = new field();
+        left.AssignLeft(f, "AB");
+        var right = new field();
+        right.AssignRight(f, "1234");
+        Assert.Equal(120, left.Right);
+        Assert.Equal(120, right.Left);
+    }
 }
