@@ -312,7 +312,8 @@ namespace DContextEngine
     {
       try
       {
-        pRejectChar = "@";
+        if (string.IsNullOrEmpty(pRejectChar))
+          pRejectChar = "@";
 
         string SignRE = @"[-\+]";
         string SignREn = SignRE + "?";
@@ -513,7 +514,7 @@ namespace DContextEngine
       pCurrenciesClient = Externals.ClientId;
 
       // The built-in currencies are always present, and master data keys only extend them. The
-      // currency keys are not lowercased here, while the lookups lowercase the search text.
+      // currency keys are lowercased here, as the lookups lowercase the search text.
       pCurrencies = new System.Collections.Generic.HashSet<string>();
       pCurrencies.Add("eur");
       pCurrencies.Add("euro");
@@ -537,7 +538,7 @@ namespace DContextEngine
           try
           {
             if (data.Length > 0)
-              if (!pCurrencies.Contains(data)) pCurrencies.Add(data);
+              if (!pCurrencies.Contains(data.ToLower())) pCurrencies.Add(data.ToLower());
           }
           catch
           {
@@ -628,7 +629,7 @@ namespace DContextEngine
           for (i = 0; i <= locs.GetUpperBound(0); i++)
           {
             data = CatDB4Context.Select(table[t], column[t], locs[i]);
-            data = data.ToLower();
+            data = data.ToLower().Replace("ü", "u");
             try
             {
               if (!pGoodWords.Contains(data)) pGoodWords.Add(data);
@@ -827,7 +828,7 @@ namespace DContextEngine
       // A currency directly preceded or followed by a letter is rejected, so it must stand as its
       // own token. For example "eurox" yields no match for "euro".
       if (i > 0)
-        if (Matching.Alpha(Searchtext[i]))
+        if (Matching.Alpha(Searchtext[i - 1]))
           return li;
       ls = cur.Length;
       if ((i + ls) < Searchtext.Length)
