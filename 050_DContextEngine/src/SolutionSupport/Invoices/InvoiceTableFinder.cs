@@ -322,7 +322,8 @@ namespace DContextEngine.SolutionSupport.Invoices
                     }
                 }
                 indexToRemove = -1;
-                for (j = Workingtable.Rows.Count - 1; j >= Math.Max(Workingtable.Rows.Count - 3, 0); j--)
+                int LowestRowToCheck = Math.Max(Workingtable.Rows.Count - 3, 0);
+                for (j = Workingtable.Rows.Count - 1; j >= LowestRowToCheck; j--)
                 {
                     Row = Workingtable.Rows[j];
                     QuantityText = ((IField)modBase.GetOutputRegion(Row, Fieldmapping.PosQuantity)).Value.Text;
@@ -482,6 +483,7 @@ namespace DContextEngine.SolutionSupport.Invoices
                 do
                 {
                     Reiterate = false;
+                    NumberOfAmounts.Clear();
                     for (int j = Workingtable.Rows.Count - 1; j >= 0; j--)
                     {
                         theRow = Workingtable.Rows[j];
@@ -496,7 +498,7 @@ namespace DContextEngine.SolutionSupport.Invoices
                             {
                                 if (!NumberOfAmounts.ContainsKey(SearchField.Name)) NumberOfAmounts.Add(SearchField.Name, 0);
                                 // Counts, per amount column, the rows whose text contains a
-                                // decimal point. The count keeps growing on each pass of the do
+                                // decimal point. The count starts again on each pass of the do
                                 // loop.
                                 if (RegionText.Contains('.')) NumberOfAmounts[SearchField.Name]++;
                             }
