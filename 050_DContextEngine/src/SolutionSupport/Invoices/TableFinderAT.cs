@@ -133,6 +133,7 @@ namespace DContextEngine.SolutionSupport.Invoices
                 //find the absolute right most column of values
                 //and put them in a sortable thing
                 VarArray<field> mostRightAmounts = GetMostRightAmountsFromPage(SheetIndex, Items);
+                if (mostRightAmounts.Count == 0) continue;
                 ISortClass<field> sorter = new BubbleSort<field>();
                 sorter.CompFunc = new CompFieldsRight();
                 // Sorting by right edge puts amounts of one column next to each other, which the
@@ -231,11 +232,11 @@ namespace DContextEngine.SolutionSupport.Invoices
                         {
                             IRow row = PositionData.Rows[i2];
                             if (row.SheetIndex < ActField.SheetIndex) continue;
-                            // The new row goes in front of the first existing row at or below the
-                            // amount's top, which keeps the table in reading order. Rows from
-                            // earlier sheets are skipped. If no row matches, Create(-1) appends
-                            // the row at the end.
-                            if (row.BoundingBox.Top >= ActField.Top)
+                            // The new row goes in front of the first existing row on a later sheet
+                            // or at or below the amount's top, which keeps the table in reading
+                            // order. Rows from earlier sheets are skipped. If no row matches,
+                            // Create(-1) appends the row at the end.
+                            if (row.SheetIndex > ActField.SheetIndex || row.BoundingBox.Top >= ActField.Top)
                             {
                                 newRow = PositionData.Rows.Create(i2); break;
                             }
