@@ -475,6 +475,7 @@ namespace DContextEngine.SolutionSupport.Invoices
                                 }
 
                             }
+                            feld = tmpfeld;
 
                             break;
 
@@ -635,8 +636,10 @@ namespace DContextEngine.SolutionSupport.Invoices
                         fc_tabint.Left = tableField.Value.BoundingBox.Left;
                         fc_tabint.Right = tableField.Value.BoundingBox.Right;
                         fc_tabint.value = tableField.Value.Text;
-                        // Add throws if two rows map to the same line key, -1 included.
-                        linenr2tablerow.Add(GetFieldlinenr(fc_tabint, items), tablerow.Index);
+                        // Only the first row that maps to a line key, -1 included, is stored.
+                        int linekey = GetFieldlinenr(fc_tabint, items);
+                        if (!linenr2tablerow.ContainsKey(linekey))
+                            linenr2tablerow.Add(linekey, tablerow.Index);
 
                     }
 
@@ -763,18 +766,21 @@ namespace DContextEngine.SolutionSupport.Invoices
                     ISortClass<TextTable> qs1 = new BubbleSort<TextTable>();
                     qs1.CompFunc = ct;
                     // After sorting with CompTextTable, index 0 is taken as the best table.
-                    // varpretable must not be empty here; that holds only when at least one
-                    // candidate survived the filtering.
-                    qs1.Sort(varpretable, 0, varpretable.Count - 1);
+                    // When no candidate survived the filtering, varpretable is empty and no
+                    // table is taken.
+                    if (varpretable.Count > 0)
+                        qs1.Sort(varpretable, 0, varpretable.Count - 1);
 
                     // einfach die Erste (beste Table) nehmen!!!
-                    pretable1 = varpretable[0];
+                    pretable1 = varpretable.Count > 0 ? varpretable[0] : null;
                     // Rows that already exist on this page get the article number and text taken
                     // from their own text line. The line is found through linenr2tablerow.
                     if (ContextBase.gFieldMapping.PosArticleNumber.Length > 0)
                     {
                         foreach (int key in linenr2tablerow.Keys)
                         {
+                            if (!items.ContainsKey(key))
+                                continue;
                             tablerow = tmpTable.Rows[linenr2tablerow[key]];
                             fc_tabint = GetArticleNumber(null, items[key].CompleteLine);
                             if (fc_tabint != null)
@@ -796,6 +802,8 @@ namespace DContextEngine.SolutionSupport.Invoices
                     {
                         foreach (int key in linenr2tablerow.Keys)
                         {
+                            if (!items.ContainsKey(key))
+                                continue;
                             tablerow = tmpTable.Rows[linenr2tablerow[key]];
                             // The text search starts right of the article number box of the row.
                             // When no number was found, that box is the one the row already had.
@@ -864,9 +872,8 @@ namespace DContextEngine.SolutionSupport.Invoices
                                 for (j = 0; j <= sf.Count - 1; j++)
                                 {
                                     // Search fields whose name starts with "ZZZZZ" are not filled.
-                                    // Substring(0, 5) throws for names shorter than five
-                                    // characters.
-                                    if (sf[j].Name.Substring(0, 5) != "ZZZZZ")
+                                    // Names shorter than five characters are filled as usual.
+                                    if (!sf[j].Name.StartsWith("ZZZZZ", StringComparison.Ordinal))
                                     {
                                         if (sf[j].Name != ContextBase.gFieldMapping.PosTotalNetAmount)
                                         {
