@@ -70,6 +70,22 @@ public class InvoiceHelperTests
     }
 
     [Fact]
+    public void VATIdFinderChecksTheBulgarianSwissAndFinnishCheckDigits()
+    {
+        var f = new VATIdFinder();
+        string vat = "BG123456786";      // nine digits
+        Assert.True(f.Check(ref vat));
+        vat = "CHE123456788";
+        Assert.True(f.Check(ref vat));
+        vat = "CHE123456785";            // wrong check digit
+        Assert.False(f.Check(ref vat));
+        vat = "FI10000020";              // weighted sum divisible by 11, check digit 0
+        Assert.True(f.Check(ref vat));
+        vat = "FI10000021";
+        Assert.False(f.Check(ref vat));
+    }
+
+    [Fact]
     public void VATIdFinderFindsTheIdsOfADocument()
     {
         using (var h = new Host())

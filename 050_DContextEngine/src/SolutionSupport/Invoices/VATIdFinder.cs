@@ -378,7 +378,7 @@ namespace DContextEngine.SolutionSupport.Invoices
 			string NumberStr = Id.Substring(2).Trim();
 			while (NumberStr.Contains(" "))
 				NumberStr = NumberStr.Remove(NumberStr.IndexOf(' '), 1);
-			if (NumberStr.Length != 10)
+			if (NumberStr.Length != 9 && NumberStr.Length != 10)
 				return false;
 			NumberStr = ConvertTo.Numeric(NumberStr);
 			long number;
@@ -403,6 +403,7 @@ namespace DContextEngine.SolutionSupport.Invoices
 				if (cc != dig[8])
 					return false;
 				Id = "BG" + NumberStr;
+				return true;
 			}
 			if (NumberStr.Length != 10)
 				return false;
@@ -475,10 +476,10 @@ namespace DContextEngine.SolutionSupport.Invoices
 				return false;
 			string NumberStr = Id.Substring(3, 9);
 			int[] dig = Digits(NumberStr);
-			int factor = 543765;
+			int[] factor = { 5, 4, 3, 2, 7, 6, 5, 4 };
 			int sum = 0;
 			for (int i = 0; i < 8; i++)
-				sum += factor * dig[i];
+				sum += factor[i] * dig[i];
 			sum %= 11;
 			sum = 11 - sum;
 			if (sum == 10)
@@ -1051,7 +1052,7 @@ namespace DContextEngine.SolutionSupport.Invoices
 				sum += dig[i] * factors[i];
 			int cc = 11 - sum % 11;
 			if (cc == 11)
-				cc = 1;
+				cc = 0;
 			if (cc == 10)
 				return false;
 			if (cc != dig[7])
