@@ -247,7 +247,7 @@ namespace DContextEngine
                 {
                     // The loop bound only caps the number of removals. Each pass looks at index 0
                     // of the shortened string.
-                    for (i = 1; i <= strValue.Length; i++)
+                    for (i = strValue.Length; i >= 1; i--)
                     {
                         if (MatchParams.TrimChars.Contains(strValue[0].ToString()))
                             strValue = strValue.Remove(0, 1);
