@@ -134,6 +134,7 @@ namespace DContextEngine
                             foreach (int idx_loopVariable in idarr)
                             {
                                 id = idx_loopVariable;
+                                subencodings[subencodings.GetUpperBound(0)] = "5"; // 5 for k5ToCaseStructureWithMapping
 
                                 //Take cstr of our id except the last as before
                                 subvalues[subvalues.GetUpperBound(0) - 1] = CatDB4Context.Select(tableName, subfields[subfields.GetUpperBound(0) - 1], id);
