@@ -122,7 +122,9 @@ namespace BRAROZO.X4D.Imaging
         public override void OverwriteImageResolution(double xResolution, double yResolution)
         {
             // Allocates a native image if none exists, and narrows the values to float.
-            m_ImageBin.ObtainNative()->SetImageOrigin((float)xResolution, (float)yResolution);
+            m_ImageBin.ObtainNative();
+            ImagingHelpers.SetXResolution(m_ImageBin, (float)xResolution);
+            ImagingHelpers.SetYResolution(m_ImageBin, (float)yResolution);
         }
 
         public override IntPtr HImage
