@@ -85,7 +85,8 @@ namespace BRAROZO.X4D.Imaging
 		{
 			unsafe
 			{
-				Module1.SetGreyOrigin(this.m_ImageGrey.ObtainNative(), (float)xResolution, (float)yResolution);
+				Module1.cSetImageXRES(this.m_ImageGrey, (float)xResolution);
+				Module1.cSetImageYRES(this.m_ImageGrey, (float)yResolution);
 			}
 		}
 
