@@ -700,9 +700,10 @@ namespace Zendelor.AddIn.AddInManager
         {
             try
             {
-                // CloseIDE returns true once the IDE is closed, so CancelDefault is true exactly
-                // when this handler already quit the IDE, and the IDE's own exit is suppressed.
-                CancelDefault = CloseIDE(EIDECloseMode.AllowCancel);
+                // CloseIDE either quits the IDE itself or the user cancelled the close, so the
+                // IDE's own exit is always suppressed.
+                CloseIDE(EIDECloseMode.AllowCancel);
+                CancelDefault = true;
             }
             catch (Exception e)
             {
