@@ -89,6 +89,24 @@ public partial class AddInManagerTests : IClassFixture<AddInFixture>
         manager.CleanUp();
     }
 
+    [Fact]
+    public void ConnectingAnotherController_LogsToTheNewController()
+    {
+        using (RegistryKey cp = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Server\AddInTests2\ConnectorProfile"))
+            cp.SetValue("Root", Path.Combine(f.Root, "Second"));
+        var second = new ControllerClass();
+        second.Attach(@"Server\AddInTests2");
+        Manager manager = f.CreateManager();
+        manager.Connect(f.Controller);
+        manager.Connect(second);
+        try
+        {
+            string log = File.ReadAllText(Directory.GetFiles(Path.Combine(f.Root, "Second", "Log"), "*.log")[0]);
+            Assert.Contains("AddInManager connected", log);
+        }
+        finally { manager.CleanUp(); }
+    }
+
     /// <summary>A storage manager below the root's folder of that name, with the data-script add-in "Orders" made from a VB template.</summary>
     StorageManager CreateOrdersAddIn(string folder)
     {

@@ -93,8 +93,6 @@ namespace Zendelor.AddIn.AddInManager
 			// line below is still logged on every call.
 			if (m_Controller != Controller)
 			{
-            Logging.Connect(Controller);
-            Logging.LogMessage(Logging.ELogLevel.Debug, "Connecting AddInManager");
 				// A different controller replaces the current one. All environments are first
 				// disconnected from the old controller and then connected to the new one, so none
 				// stays bound to a stale controller.
@@ -102,6 +100,8 @@ namespace Zendelor.AddIn.AddInManager
 				{
 					Disconnect();
 				}
+            Logging.Connect(Controller);
+            Logging.LogMessage(Logging.ELogLevel.Debug, "Connecting AddInManager");
 
 				m_Controller = Controller;
 
@@ -943,7 +943,7 @@ namespace Zendelor.AddIn.AddInManager
             Trace.WriteLine("AddInManager.PipeListener error: " + ex.Message);
             // An exception here ends the background thread. After that, no further process ids are
             // received for the rest of the process lifetime.
-            throw new Exception("AddInManager.PipeListener error: " + ex.Message) ;
+            return;
          }
       }
       private int LoadMapID(ImportConfigs.Configurations.BasicConfiguration bConf)
