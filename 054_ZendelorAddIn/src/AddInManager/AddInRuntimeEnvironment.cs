@@ -479,7 +479,9 @@ namespace Zendelor.AddIn.AddInManager
                 EnsureConnected();
                 if (this.m_AddIn != null)
                 {
+                    int clientID = this.m_ClientID;
                     UnloadAddIn();
+                    this.m_ClientID = clientID;
                 }
 
                 // Create AddIn
