@@ -396,6 +396,8 @@ namespace Zendelor.AddIn.AddInManager
             {
                 Logging.LogMessage(Logging.ELogLevel.Debug, "Unload debug addin");
 
+                m_AddInDebugProcess.AddInProcessExited -= new EventHandler(addInProcess_AddInProcessExited);
+
                 // Gives the add-in up to 30 seconds to unload before the collection is cleared.
                 m_DebugAddIn.Unload(30000);
                 m_DebugCollection.Clear();
