@@ -29,7 +29,8 @@ namespace BRAROZO.X4D.WebVerify.Standalone
             public void close() { r.OutputStream.Close(); }
             public void redirectTo(string tgt)
             {
-                tgt = req.Url.OriginalString+(req.Url.OriginalString.EndsWith("/")?"":"/")+tgt;
+                string basePath = req.Url.GetLeftPart(UriPartial.Path);
+                tgt = basePath+(basePath.EndsWith("/")?"":"/")+tgt+req.Url.Query;
                 r.StatusCode=301;
                 r.AddHeader("Location", tgt);
                 // Closing the response sends the 301 at once, so nothing may be written after a

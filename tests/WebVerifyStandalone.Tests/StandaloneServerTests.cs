@@ -28,6 +28,16 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
         }
     }
 
+    [Fact] // job 1: the root's query goes with the redirect, after the start page's path
+    public void RootWithQueryRedirectsToStartWithThatQuery()
+    {
+        using (var r = server.Get("?Lang=de-DE"))
+        {
+            Assert.Equal(301, (int)r.StatusCode);
+            Assert.EndsWith("/start?Lang=de-DE", r.Headers["Location"]);
+        }
+    }
+
     [Fact] // job 1: a port in use ends the program with exit code 1
     public void PortInUseGivesExitCode1()
     {
