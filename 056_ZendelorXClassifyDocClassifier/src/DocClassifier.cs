@@ -1136,6 +1136,7 @@ namespace Zendelor.XClassify.DocClassifier
 				checkDisposed("LoadClassifier");
 
 				trace("LoadClassifier", "universePath={0}", universePath);
+				_universeLoaded = false;
 
 				// disable autoLoad if controller was set - override custom Capabilities and DB config
 				if (_controller != null)

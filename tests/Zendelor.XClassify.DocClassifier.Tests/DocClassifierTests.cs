@@ -61,6 +61,24 @@ public class DocClassifierTests : IDisposable
     }
 
     [Fact]
+    public void FailedReloadLeavesNoUniverseLoaded()
+    {
+        string untrained = Path.Combine(_root, "Untrained");
+        var sm = new Zendelor.Configuration.XClassify.CManager();
+        ((Zendelor.Configuration.Framework.IStorageManager)sm).OpenStorage("XFS");
+        ((Zendelor.Configuration.Framework.IStorageManager)sm).SetRepositoryRoot(untrained);
+        using (var dd = new Zendelor.Configuration.XClassify.DDRoot("U", untrained, sm)) dd.Save();
+        using (DocClassifier dc = new DocClassifier())
+        {
+            dc.LoadClassifier(Universe.Create(_root));
+            Assert.Contains("not trained", Assert.ThrowsAny<COMException>(() => dc.LoadClassifier(untrained)).Message);
+            SuperDoc doc = new SuperDocClass { Level = 1 };
+            Page(doc, "invoice total amount due");
+            Assert.Contains("not loaded", Assert.ThrowsAny<COMException>(() => dc.ClassifySuperDocByFreetext(doc)).Message);
+        }
+    }
+
+    [Fact]
     public void ControllerWithoutLicenceIsRefused()
     {
         using (DocClassifier dc = new DocClassifier())
