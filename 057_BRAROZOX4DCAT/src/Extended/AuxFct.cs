@@ -108,7 +108,10 @@ namespace BRAROZO.X4D.CAT.Extended
 
 			int[] oNodeList		= oData.GetNamedSuccArr(sNode);
 
-			// Throws if GetNamedSuccArr returns null.
+			// No matching nodes gives null.
+			if (oNodeList == null)
+				return null;
+
 			foreach(int i in oNodeList)
 			{
 				oData.SetToNode(i);
