@@ -366,6 +366,16 @@ namespace BRAROZO.X4D.CAT.Tests
 				Assert.Equal("hammer,Hamburg", Completed("ham"));
 			}
 		}
+
+		[Fact]
+		public void DateSearchConfigurationBufferKeepsItsMonthNames()
+		{
+			var date = new Extended.DateSearch();
+			date.MonthNames[1].Add("Febr");
+			var back = new Extended.DateSearch();
+			Internal.Hidden.SetConfiguration(back, Internal.Hidden.GetConfiguration(date));
+			Assert.Equal(new[] { "Febr" }, back.MonthNames[1].ToArray());
+		}
 	}
 
 	internal static class DataSetLoad

@@ -669,7 +669,27 @@ namespace BRAROZO.X4D.CAT.Extended
 			// rebuild may have set.
 			_bAllowNoSepD = oData.GetChildValBool("AllowNoSep", _bAllowNoSepD);
 			_bUseDefaultSepRexp = oData.GetChildValBool("UseDefaultSepRexp", _bUseDefaultSepRexp);
-			WriteMonths(oData);
+			if (oData.SetToSucc("Months"))
+			{
+				_oMonthList = new List<string>[12];
+				for (int i = 0; i < 12; i++)
+				{
+					List<string> oMonths = new List<string>();
+					int[] iMonths = oData.GetNamedSuccArr(string.Format("Month_{0,2:00}", i + 1));
+					foreach (int iMonth in iMonths)
+					{
+						oData.SetToNode(iMonth);
+						string sMonth = oData.GetValStr();
+						oData.SetToPred();
+						if (!string.IsNullOrEmpty(sMonth))
+						{
+							oMonths.Add(sMonth);
+						}
+					}
+					_oMonthList[i] = (oMonths.Count > 0) ? oMonths : null;
+				}
+				oData.SetToPred();
+			}
 			if (oData.IsNode())
 			{
 				oData.SetAttVal("Type", "DateSearch");
