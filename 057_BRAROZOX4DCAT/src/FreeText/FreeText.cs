@@ -626,7 +626,7 @@ namespace BRAROZO.X4D.CAT.FreeText
             // it.
             if ( iPage < 0 || iPage >= _oPageList.Count ) return null;
 
-            if ( iPage >= _oFtxt.PageCount() ) return FillPage(iPage);
+            if ( iPage >= _oFtxt.PageCount() && !AutoFill ) return FillPage(iPage);
             return _oPageList[iPage];
         }
 
@@ -739,7 +739,7 @@ namespace BRAROZO.X4D.CAT.FreeText
             if ( iDstPage < _oPageList.Count ) _oPageList[iDstPage] = oPage;
             else
             {
-                Msg.Assert(iDstPage != _oPageList.Count, "CheckPageCount", "FreeText.AddPage");
+                Msg.Assert(iDstPage == _oPageList.Count, "CheckPageCount", "FreeText.AddPage");
                 _oPageList.Add(oPage);
             }
 
@@ -851,10 +851,10 @@ namespace BRAROZO.X4D.CAT.FreeText
             // Lazy case: Create from requested page upto end of range
             for (int i = iPage; i < iEnd; ++ i)
             {
-                if ( _oPageFreeTexts[i] == null ) 
+                if ( _oPageFreeTexts[i] == null ) CreatePageFreeText(i);
+                if ( iPage < i && _oPageFreeTexts[iPage]._oFtxt.PageCount() <= i - iPage )
                 {
-                    CreatePageFreeText(i);
-                    if ( iPage < i ) _oPageFreeTexts[iPage].AddPage(_oPageFreeTexts[i]._oPages, 0);
+                    _oPageFreeTexts[iPage].AddPage(_oPageFreeTexts[i]._oPages, 0);
                 }
             }
 
