@@ -376,6 +376,21 @@ namespace BRAROZO.X4D.CAT.Tests
 			Internal.Hidden.SetConfiguration(back, Internal.Hidden.GetConfiguration(date));
 			Assert.Equal(new[] { "Febr" }, back.MonthNames[1].ToArray());
 		}
+
+		[Fact]
+		public void StepRegionAndSearchAreaBothKeepTheirExcludedParts()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Kunde 1001", "Rechnung 4711", "Auftrag 5555"));
+				var cfg = new Search.Configuration { SearchArea = new FT.Region() };
+				cfg.SearchArea.AddExcludingRectangle(new System.Drawing.Rectangle(0, 125, 2480, 30));   // the second line
+				var step = new Search.RexpSearch(@"\d{4}") { Options = new RegularExpressions.Options() };
+				step.Options.Region.AddExcludingRectangle(new System.Drawing.Rectangle(0, 95, 2480, 30));   // the first line
+				cfg.SimpleSearchList.Add(step);
+				Assert.Equal("5555", string.Join(",", Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.SelectMany(x => x.Captures).Select(c => c.Value)));
+			}
+		}
 	}
 
 	internal static class DataSetLoad

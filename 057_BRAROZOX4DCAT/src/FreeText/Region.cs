@@ -199,10 +199,10 @@ namespace BRAROZO.X4D.CAT.FreeText
 				else
 					{
 					CheckPercentFlag(o);
-					aBoxSub = Glb.Intersection(this.GetExclBoxes(), o.GetExclBoxes());
-					_oExclBoxes.Clear();
-					// An empty exclusion intersection excludes nothing, so the list is left empty.
-					if(aBoxSub.Length>0 && !aBoxSub[0].IsEmpty)
+					aBoxSub = o.GetExclBoxes();
+					_oExclBoxes = new List<Box>(_oExclBoxes);
+					// Every area excluded by either region stays excluded.
+					if(aBoxSub.Length>0)
 						{
 						_oExclBoxes.AddRange(aBoxSub);
 						}
