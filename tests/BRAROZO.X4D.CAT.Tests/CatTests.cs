@@ -391,6 +391,22 @@ namespace BRAROZO.X4D.CAT.Tests
 				Assert.Equal("5555", string.Join(",", Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.SelectMany(x => x.Captures).Select(c => c.Value)));
 			}
 		}
+
+		[Fact]
+		public void RecognitionIsWrittenToAFileNamedWithoutAFolder()
+		{
+			string f = "cat057_" + Path.GetRandomFileName() + ".dft";
+			try
+			{
+				Inputs.Recognised("Invoice 4711").WriteToFile(f);
+				using (var ft = new FT.FreeText())
+				{
+					ft.ReadFromFile(f);
+					Assert.Equal(1, ft.PageCount);
+				}
+			}
+			finally { File.Delete(f); }
+		}
 	}
 
 	internal static class DataSetLoad

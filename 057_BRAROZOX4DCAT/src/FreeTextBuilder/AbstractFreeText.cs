@@ -408,7 +408,7 @@ namespace BRAROZO.X4D.CAT.FreeTextBuilder
       string sDir = Path.GetDirectoryName(sFile);
       // Creates the target directory when it is missing, so the file write does not fail on a
       // missing path.
-      if (!Directory.Exists(sDir))
+      if (!string.IsNullOrEmpty(sDir) && !Directory.Exists(sDir))
       {
         Directory.CreateDirectory(sDir);
       }
