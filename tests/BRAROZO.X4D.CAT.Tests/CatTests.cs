@@ -407,6 +407,42 @@ namespace BRAROZO.X4D.CAT.Tests
 			}
 			finally { File.Delete(f); }
 		}
+
+		[Fact]
+		public void PageTextIsReadBeforeAnyOtherCallLoadsThePage()
+		{
+			using (var ft = new FT.FreeText())
+			using (var doc = new Iface.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Invoice 4711", "Meier AG"));
+				doc.ReadFromBuffer(ft.WriteToBuffer());
+				Assert.Contains("Meier AG", doc.Pages[0].Value);
+			}
+		}
+
+		[Fact]
+		public void UniqueCompletionsKeepNoMoreThanTheMaximum()
+		{
+			using (var ft = new FT.FreeText())
+			using (var doc = new Iface.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("hammer Hamburg"));
+				doc.ReadFromBuffer(ft.WriteToBuffer());
+				Assert.Single(doc.Pages[0].Completions("ham", 1, true).Sippets);
+			}
+		}
+
+		[Fact]
+		public void NearestSegmentIsFoundOnTheLineThePointIsOn()
+		{
+			using (var ft = new FT.FreeText())
+			using (var doc = new Iface.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Invoice 4711", "Meier AG"));
+				doc.ReadFromBuffer(ft.WriteToBuffer());
+				Assert.Equal("Meier", doc.Pages[0].NearestSegment(new System.Drawing.Point(120, 140)).Value);   // second line, 130..150 px
+			}
+		}
 	}
 
 	internal static class DataSetLoad

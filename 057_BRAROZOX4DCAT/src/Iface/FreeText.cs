@@ -238,11 +238,10 @@ namespace BRAROZO.X4D.CAT.Iface {
 		{
 			// A negative index from FindNearestSeg means no segment was found.
 			if( iBeg < 0 ) return null;
-			int				iLine = _oPage.LocalLineIndex;
-
-			foreach( Segment oSegment in this.Lines[iLine].Segments )
+			foreach( Line oLine in this.Lines )
+			foreach( Segment oSegment in oLine.Segments )
 			{
-				// Returns the first segment on the line that starts at or after iBeg, or the first
+				// Returns the first segment on the page that starts at or after iBeg, or the first
 				// that ends after it, whichever comes first.
 				if( oSegment.Beg >= iBeg || iBeg < oSegment.End )
 				{
@@ -464,7 +463,7 @@ namespace BRAROZO.X4D.CAT.Iface {
 			get { return _oParent; }
 		}
 		public string Value {
-			get { return _oPage.Value; }
+			get { Init();  return _oPage.Value; }
 		}
 		public ReadOnlyCollection<Line> Lines {
 			get { return _GetLines(); }
@@ -803,7 +802,7 @@ namespace BRAROZO.X4D.CAT.Iface {
 
 						for( int i = 1; i < oSnippets.Count; i++ )
 						{
-							if( iMaxCount > 0 && iCandidate >= iMaxCount ) break;
+							if( iMaxCount > 0 && iCandidate + 1 >= iMaxCount ) break;
 
 							if( Snippet.Cmp( oSnippets[iCandidate], oSnippets[i] ) < 0 )
 							{
