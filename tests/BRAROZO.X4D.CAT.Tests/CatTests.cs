@@ -443,6 +443,20 @@ namespace BRAROZO.X4D.CAT.Tests
 				Assert.Equal("Meier", doc.Pages[0].NearestSegment(new System.Drawing.Point(120, 140)).Value);   // second line, 130..150 px
 			}
 		}
+
+		[Fact]
+		public void ConfiguredSearchReportsTheErrorsOfItsFind()
+		{
+			var cfg = new Search.Configuration();
+			var step = new Search.RexpSearch(@"Rechnungs?nummer") { Options = new RegularExpressions.Options() };
+			step.Options.MaxDeviation._iGlb = 100;
+			cfg.SimpleSearchList.Add(step);
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Rechnungsnumer: 4711"));
+				Assert.Equal(100, Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.Single().Doubt);
+			}
+		}
 	}
 
 	internal static class DataSetLoad

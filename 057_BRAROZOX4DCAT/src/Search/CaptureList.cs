@@ -43,6 +43,10 @@ namespace BRAROZO.X4D.CAT.Search
 				oStack = new CaptureStack ();
 				// The stack shares the list object of the capture list rather than copying it.
 				oStack._oStack = oList._oEntries;
+				foreach (Capture oCapture in oList._oEntries)
+				{
+					oStack._iDist += oCapture._iDist;
+				}
 				// Stack index equals its position in the new entry list, giving stable ordering on
 				// ties.
 				oStack._iIdx = _oEntries.Count;
