@@ -457,6 +457,14 @@ namespace BRAROZO.X4D.CAT.Tests
 				Assert.Equal(100, Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.Single().Doubt);
 			}
 		}
+
+		[Fact]
+		public void ColumnSearchTakesTheLoadedSelection()
+		{
+			var col = new Search.ColumnSearch("Vendors", "NAME") { BestSelection = Search.ColumnSearch.SelectionMode.GeometricalFirst };
+			col.SetConfiguration(new Search.ColumnSearch("Vendors", "NAME").GetConfiguration());
+			Assert.Equal(Search.ColumnSearch.SelectionMode.Undefined, col.BestSelection);
+		}
 	}
 
 	internal static class DataSetLoad

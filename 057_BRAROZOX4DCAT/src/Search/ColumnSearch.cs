@@ -44,6 +44,7 @@ namespace BRAROZO.X4D.CAT.Search
 
 			Table = null;
 			Column = null;
+			BestSelection = SelectionMode.Undefined;
 		}
 
         /// <summary>
