@@ -465,6 +465,23 @@ namespace BRAROZO.X4D.CAT.Tests
 			col.SetConfiguration(new Search.ColumnSearch("Vendors", "NAME").GetConfiguration());
 			Assert.Equal(Search.ColumnSearch.SelectionMode.Undefined, col.BestSelection);
 		}
+
+		[Fact]
+		public void CascadedDateSearchLeavesTheSearchAreaAsConfigured()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				ft.ReadFromAbstract(Inputs.Recognised("Datum 01.02.2024"));
+				var cfg = new Search.Configuration { SearchArea = new FT.Region() };
+				cfg.SearchArea.AddIncludingRectangle(new System.Drawing.Rectangle(0, 0, 2480, 1000));
+				cfg.SimpleSearchList.Add(new Search.RexpSearch("Datum"));
+				cfg.SimpleSearchList.Add(new Search.DateSearch { SearchDirection = Search.SearchDirection.East });
+				string sCfg = cfg.GetConfiguration();
+				Search.CaptureStack chain = Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.Single();
+				Assert.Equal(new[] { "Datum", "2024-02-01" }, chain.Captures.Select(c => c.Result).ToArray());
+				Assert.Equal(sCfg, cfg.GetConfiguration());
+			}
+		}
 	}
 
 	internal static class DataSetLoad

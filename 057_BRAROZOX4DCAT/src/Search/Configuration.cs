@@ -1046,7 +1046,7 @@ namespace BRAROZO.X4D.CAT.Search
             // intersected with SearchArea, and no overlap gives null.
             if (oDateSearch.Region == null)
             {
-                if (SearchArea != null) { oDateSearch.Region = SearchArea; }
+                if (SearchArea != null) { oDateSearch.Region = Region.Copy(SearchArea); }
             }
             else if (SearchArea != null && !Intersect(oDateSearch.Region, SearchArea, oFreeText)) { return null; }
             oDateSearch.Region = AddExcluding(oDateSearch.Region, oExcluding);
@@ -1076,7 +1076,7 @@ namespace BRAROZO.X4D.CAT.Search
 
             if (oNumberSearch.Region == null)
             {
-                if (SearchArea != null) { oNumberSearch.Region = SearchArea; }
+                if (SearchArea != null) { oNumberSearch.Region = Region.Copy(SearchArea); }
             }
             else if (SearchArea != null && !Intersect(oNumberSearch.Region, SearchArea, oFreeText)) { return null; }
             oNumberSearch.Region = AddExcluding(oNumberSearch.Region, oExcluding);
@@ -1307,9 +1307,10 @@ namespace BRAROZO.X4D.CAT.Search
 
             MatchCombInfo oRes = null;
             int iRow = oMatch.Row.Index;
+            int iStratIdx = (oStrat == null ? _NullStrategyIndex() : oStrat._iStratIdx);
             foreach (CaptureCombination oCaptureComb in oMatch.CaptureCombinations)
             {
-                MatchCombInfo oCombInfo = new MatchCombInfo(oCaptureComb, iRow, oStrat._iStratIdx, oPossibleLines, oOccupiedLines, oLineFlags);
+                MatchCombInfo oCombInfo = new MatchCombInfo(oCaptureComb, iRow, iStratIdx, oPossibleLines, oOccupiedLines, oLineFlags);
                 if (!oCombInfo.Valid(SimpleLookup.VerticalLines)) { continue; }
                 // Cmp places null last, so the first valid combination always replaces null. A
                 // rank below 0 stops after the first combination tried.
@@ -1317,6 +1318,15 @@ namespace BRAROZO.X4D.CAT.Search
                 if (oStrat != null && oStrat.Rank < 0) { break; }
             }
             return oRes;
+        }
+        private int _NullStrategyIndex()
+        {
+            for (int i = 0; i < SimpleLookup.StrategyCount; i++)
+            {
+                Strategy oStrat = SimpleLookup.GetStrategy(i);
+                if (oStrat != null && oStrat.Indices.Length == 0) { return i; }
+            }
+            return 0;
         }
         private void _AddToMatchList(Lookup oLookup, Strategy oStrat, List<MatchCombInfo> oMatchList, HashSet<int> oPossibleLines, HashSet<int> oOccupiedLines, Dictionary<int, BitVector32> oLineFlags, bool bDebugMatch)
         {
