@@ -482,6 +482,14 @@ namespace BRAROZO.X4D.CAT.Tests
 				Assert.Equal(sCfg, cfg.GetConfiguration());
 			}
 		}
+
+		[Fact]
+		public void DateSeparatorsWithTheQuestionMarkSurviveTheirString()
+		{
+			var date = new Search.DateSearch { SeparatorList = new System.Collections.Generic.List<string> { "?", "." } };
+			var back = new Search.DateSearch { Separators = date.Separators };
+			Assert.Equal(new[] { "?", "." }, back.SeparatorList.ToArray());
+		}
 	}
 
 	internal static class DataSetLoad

@@ -140,6 +140,7 @@ internal List<string> SepStrToList( string sSepStr )
             s += Aux.IntToString( i );
             iChr++;
          }
+         if (s == "")  s = Aux.IntToString( _iSepListEsc );
       }
       else  s = Aux.IntToString( i );
       olist.Add( s );
@@ -148,8 +149,8 @@ internal List<string> SepStrToList( string sSepStr )
 }
 
 /// <summary>
-/// Inverse of SepStrToList: single characters are appended as they are, longer strings are wrapped
-/// in the escape code, and empty entries are skipped.
+/// Inverse of SepStrToList: single characters are appended as they are (the escape code itself as
+/// two escape codes), longer strings are wrapped in the escape code, and empty entries are skipped.
 /// </summary>
 internal string SepListToStr( List<string> oSepList )
 {
@@ -163,7 +164,7 @@ internal string SepListToStr( List<string> oSepList )
       if (l == 0)  continue;
       if (l == 1)
       {
-         sr += ss;
+         sr += ss == sEsc ? sEsc+sEsc : ss;
       }
       else sr += sEsc+ss+sEsc;
    }
