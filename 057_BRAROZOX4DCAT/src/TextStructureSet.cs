@@ -84,7 +84,7 @@ namespace BRAROZO.X4D.CAT
             }
             bool[] ai3Visited = new bool [oStructMap[oStructMap.Count - 1]];
             // Marks the start item so cycles back to it stop the recursion.
-            ai3Visited [iIndex + iNth] = true;
+            ai3Visited [oStructMap[iIndex] + iNth] = true;
 
             AddStructEntries (oStruct, iNth, sTarget, ai3Visited, ai3Found, oStructMap, oResult);
 
@@ -129,11 +129,11 @@ namespace BRAROZO.X4D.CAT
             for (int iI = 0; iI < oItems.Indices.Count; iI += 1)
             {
                 iNth = oItems.Indices [iI];
-                int index = iIndex + iNth;
-                if (index < 0) continue;
-                if (index >= oMap.Count) continue;
+                int index = oMap[iIndex] + iNth;
+                if (iNth < 0) continue;
+                if (iNth >= oTempStruct.TextItems.Count) continue;
 
-                int iTempIndex = oMap[index];
+                int iTempIndex = index;
                 if (iTempIndex<0) continue;
                 if (iTempIndex>=oVisited.Length) continue;
 
