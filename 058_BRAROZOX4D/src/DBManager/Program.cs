@@ -34,8 +34,8 @@ namespace BRAROZO.X4D.DBManager
         }
 
         /// <summary>
-        /// Returns -1 when a client id cannot be resolved or the batch fails. Exceptions are only
-        /// traced, so they still return 0.
+        /// Returns -1 when a client id cannot be resolved or the batch fails. Exceptions are
+        /// traced and also return -1.
         /// </summary>
         static int RunWorker()
         {
@@ -81,6 +81,7 @@ namespace BRAROZO.X4D.DBManager
             catch (Exception e)
             {
                 Utils.SafeTrace("RunWorker", e.ToString());
+                iExit = -1;
             }
             return iExit;
         }
