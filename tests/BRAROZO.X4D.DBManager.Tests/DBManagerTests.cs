@@ -214,6 +214,28 @@ public class DBManagerTests
         oCtr.Detach();
     }
 
+    // A DBPath given on the queue is an old configuration: the next update migrates it while the client's tables are loaded.
+    [Fact]
+    public void RebuildAfterADBPathCommandKeepsTheClientsTables()
+    {
+        NewStore("OldCfg");
+        Controller oCtr = Attach();
+        int iCommands = oCtr.CreatePrivateQueue("Commands");
+        int iReplies = oCtr.CreatePrivateQueue("Replies");
+
+        Process oProc = Start();
+        try
+        {
+            Send(oCtr, iCommands, iReplies, "DBPath", "//localhost/OldCfg/Default");
+            Send(oCtr, iCommands, iReplies, "Rebuild", null);
+            Assert.Contains("State=UpdateDone", Replies(oCtr, iReplies, "UpdateDone"));
+            Send(oCtr, iCommands, iReplies, "Terminate", null);
+            Assert.True(oProc.WaitForExit(60000), "Terminate did not end the loop");
+        }
+        finally { Stop(oProc); }
+        oCtr.Detach();
+    }
+
     // Job 4: the window connects with the WOM profile and lists the clients.
     [Fact]
     public void WindowConnectsAndListsTheClients()

@@ -184,9 +184,9 @@ namespace BRAROZO.X4D.DBManager
                 if (oGlb == null)
                     return iLogDepth;
                 Config oConfig = (oGlb as IGlb).CreateConfig();
-                // The delegate passed here is not stored anywhere, so nothing roots it after this
-                // call.
-                IntPtr pOutputFct = bNoOutput ? IntPtr.Zero : Marshal.GetFunctionPointerForDelegate(new OutputFct(AuxLogFct));
+                // The delegate passed here is kept in _oOutputFct, so it stays alive while the
+                // native side holds the pointer.
+                IntPtr pOutputFct = bNoOutput ? IntPtr.Zero : Marshal.GetFunctionPointerForDelegate(_oOutputFct ?? (_oOutputFct = new OutputFct(AuxLogFct)));
                 (oConfig as IConfig).CreateChildStr("OutputFctPtr", pOutputFct.ToString());
                 (oGlb as IGlb).Eval("SetOutputFct", oConfig);
             }
@@ -1244,11 +1244,10 @@ namespace BRAROZO.X4D.DBManager
                                         continue;
                                     foreach (Node oFmt in oColNode.GetChildren("FORMAT_CONFIG"))
                                     {
-                                        // The text comes from the COLUMN node, not the
-                                        // FORMAT_CONFIG node, so it is added once for each
-                                        // FORMAT_CONFIG child. Text that does not start with "<"
-                                        // is taken as Base64-encoded UTF-8.
-                                        string _sXml = oColNode.Value;
+                                        // The text comes from each FORMAT_CONFIG node. Text that
+                                        // does not start with "<" is taken as Base64-encoded
+                                        // UTF-8.
+                                        string _sXml = oFmt.Value;
                                         if (!string.IsNullOrEmpty(_sXml))
                                         {
                                             if (!_sXml.StartsWith("<"))
@@ -1435,7 +1434,11 @@ namespace BRAROZO.X4D.DBManager
             {
                 LogDebug(LOG_ENTERLEAVE, "ReadOldConfig", "enter");
                 if (!Program.Switch.SloppyCvt && !SingleClient)
-                    oClient.ClearConfig();
+                {
+                    oClient.SrcPath = null;
+                    oClient.DstPath = null;
+                    oClient.TmpPath = null;
+                }
                 string sDBPath = GetDBPath(oClient);
                 sDBPath = NormalizeSystemDBPath(sDBPath, "ReadOldConfig");
                 if (string.IsNullOrEmpty(sDBPath))
@@ -2846,10 +2849,10 @@ namespace BRAROZO.X4D.DBManager
                     {
                         if ((i % 12) == 0)
                             LogWorkflow(csFunction, "waiting for valid masterdata root path");
-                        if (DisconnectRequested())
-                            return false;
                     }
                     else _sRootPath = NormalizePath(_sShare, csFunction, false);
+                    if ((_sRootPath == null) && DisconnectRequested())
+                        return false;
                     ++i;
                 }
             }
@@ -2950,6 +2953,7 @@ namespace BRAROZO.X4D.DBManager
         private Client _oCurrClient;
         private bool _bBreak;
         private int _iCatVer;
+        private OutputFct _oOutputFct;
         private const string csTraceName = "Worker";
         // Debug level of the enter/leave lines, the same as Eval and Apply use in DCoreBase.
         private const int LOG_ENTERLEAVE = 6;
