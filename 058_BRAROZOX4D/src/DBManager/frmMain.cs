@@ -305,6 +305,7 @@ namespace BRAROZO.X4D.DBManager
 					_oThread = null;
 					btnLoopStep.Enabled = true;
 					btnLoop.Enabled = true;
+					btnBreak.Enabled = true;
 				}
 
 				if (_oWorker != null) {
@@ -906,6 +907,7 @@ namespace BRAROZO.X4D.DBManager
 				case ThreadType.Looping:
 					mydebug("loop has terminated");
 					btnLoop.Enabled = true;
+					btnBreak.Enabled = true;
 					btnLoopStep.Enabled = true;
 					break;
 			}
