@@ -169,6 +169,15 @@ public class DBManagerTests
         Assert.NotEqual(0, Run("-build", "-clientname=Nobody"));
     }
 
+    [Fact]
+    public void SwitchGivenByNameAloneIsNotRead()
+    {
+        string sVal = "x";
+
+        Assert.False(Utils.ReadSwitch("-share", "share", ref sVal));
+        Assert.Equal("x", sVal);
+    }
+
     // Job 1: the headless loop updates the polling client and ends when DCore asks it to disconnect.
     [Fact]
     public void HeadlessLoopUpdatesPollingClientsUntilDisconnectRequested()

@@ -62,8 +62,9 @@ namespace BRAROZO.X4D.DBTools
                 return false;
 
             // Skips the name plus one separator character of any kind, so "-debug:3" and
-            // "-debug=3" both give "3". A bare "-name" with nothing after it throws, because the
-            // start index is past the end.
+            // "-debug=3" both give "3". A bare "-name" with nothing after it is not accepted.
+            if (sArg.Length <= sSwitch.Length)
+                return false;
             sVal = sArg.Substring(sSwitch.Length + 1);
             // Removes a leading quote together with the last character, whatever that is:
             // "\"C:\\x\"" gives "C:\\x".
