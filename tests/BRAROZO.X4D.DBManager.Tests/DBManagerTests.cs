@@ -178,6 +178,16 @@ public class DBManagerTests
         Assert.Equal("x", sVal);
     }
 
+    [Fact]
+    public void StringDeclaredAsUtf16Loads()
+    {
+        Xml.Document oDoc = new Xml.Document();
+
+        oDoc.LoadFromString("<?xml version=\"1.0\" encoding=\"utf-16\"?><Root><A>\u00e4</A></Root>");
+
+        Assert.Equal("\u00e4", oDoc.Root.GetChild("A").Value);
+    }
+
     // Job 1: the headless loop updates the polling client and ends when DCore asks it to disconnect.
     [Fact]
     public void HeadlessLoopUpdatesPollingClientsUntilDisconnectRequested()

@@ -33,7 +33,9 @@ namespace BRAROZO.X4D.DBTools
             }
             public void LoadFromString(string sXml)
             {
-                LoadFromBuffer(Encoding.UTF8.GetBytes(sXml));
+                LoadXml(sXml);
+                if(!HasChildNodes)
+                    Init();         // need init to get things going properly
             }
 
             public byte[] SaveToBuffer()
@@ -41,12 +43,13 @@ namespace BRAROZO.X4D.DBTools
                 MemoryStream oMem = new MemoryStream();
                 Save(oMem);
 
-                // This assumes Save wrote a three-byte UTF-8 byte order mark, because the first
-                // three bytes are always dropped. The Seek has no effect on ToArray.
+                // The first three bytes are dropped only when Save wrote a UTF-8 byte order mark.
+                // The Seek has no effect on ToArray.
                 oMem.Seek(3, SeekOrigin.Begin); // skip UTF-8 sig.
                 byte[] oAll = oMem.ToArray();
-                byte[] oTrim = new byte[oAll.Length - 3];
-                Array.Copy(oAll, 3, oTrim, 0, oTrim.Length);
+                int iSkip = (oAll.Length >= 3 && oAll[0] == 0xEF && oAll[1] == 0xBB && oAll[2] == 0xBF) ? 3 : 0;
+                byte[] oTrim = new byte[oAll.Length - iSkip];
+                Array.Copy(oAll, iSkip, oTrim, 0, oTrim.Length);
 
                 return oTrim;
             }
