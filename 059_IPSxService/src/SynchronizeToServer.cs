@@ -380,6 +380,7 @@ namespace IPSxService
             }
 
             clientManagedBatch.HistoryLog = serverManagedBatch.HistoryLog;
+            clientManagedBatch.Name = serverManagedBatch.Name;
             clientManagedBatch.Size = serverManagedBatch.Size;
             clientManagedBatch.ImageCount = serverManagedBatch.ImageCount;
             Log.TraceInformation( $"{serverManagedBatch.Name}: size {serverManagedBatch.Size} Bytes - {serverManagedBatch.ImageCount} images" );
@@ -631,6 +632,8 @@ namespace IPSxService
                 _backgroundActivityCounter.SetOff();
                 return;
             }
+            try
+            {
             // Metadata is sent only when something visible differs; otherwise just the content
             // state is saved.
             if ( ( serverManagedBatch.BatchActivityStatus != clientManagedBatch.BatchActivityStatus )
@@ -659,6 +662,14 @@ namespace IPSxService
                 clientManagedBatch.ContentState = ContentState.ServiceFailed;
                 Service.SaveManagedBatchState( clientManagedBatch );
                 Service.TryUnlockBatch( projectId, clientManagedBatch, true );
+            }
+            }
+            catch
+            {
+                Service.TryUnlockBatch( projectId, clientManagedBatch, true );
+                Server.TryUnlockBatch( projectId, serverManagedBatch, true );
+                _backgroundActivityCounter.SetOff();
+                throw;
             }
             Server.TryUnlockBatch( projectId, serverManagedBatch, true );
             _updated = true;
@@ -726,7 +737,7 @@ namespace IPSxService
                 }
                 // A deletion requested locally while the download ran takes precedence, and the
                 // completed state is not written over it.
-                if (Service.LoadManagedBatchState(clientManagedBatch) != ContentState.ServiceDelete)
+                if (Service.LoadManagedBatchState(clientManagedBatch) != ContentState.ServiceDeleted)
                 {
                     clientManagedBatch.ContentState = ContentState.ServiceComplete;
                     Service.SaveManagedBatchState(clientManagedBatch);
@@ -1083,7 +1094,7 @@ namespace IPSxService
         IInterprocessCounter _backgroundActivityCounter = new InterprocessCounter();
         bool _updated;
         readonly ProjectTOIdComparer _projectIdTOComparer = new ProjectTOIdComparer();
-        HashSet<Guid> _firstTimeSet;
+        HashSet<Guid> _firstTimeSet = new HashSet<Guid>();
 
 
         /// <summary>

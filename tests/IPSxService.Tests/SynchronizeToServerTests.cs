@@ -79,6 +79,19 @@ public class SynchronizeToServerTests : IDisposable
     }
 
     [Fact]
+    public void SyncBuiltFromGivenServicesDownloadsASharedProject()
+    {
+        Guid id = AddProject(_server, "Invoices", true);
+        Settings("secret");
+        ManagedProjectServiceFacade.SetRemoteService(true);
+        var sync = new SynchronizeToServer((ProjectManagerRemoteService)ManagedProjectServiceFacade.RemoteService, new ManagedProjectLocalService(User.AutoSyncUser));
+
+        sync.Run();
+
+        Assert.True(File.Exists(Path.Combine(_client, "LocalProjects", "Projects", id + ".ipmx")));
+    }
+
+    [Fact]
     public void SharedLocalProjectGoneFromTheServerIsDeletedAndUnsharedOneKept()
     {
         string local = Path.Combine(_client, "LocalProjects");
