@@ -909,6 +909,11 @@ namespace Zendelor.DCat2
 			// load the database:
 			_sBasePath = sBasePath;
 			Aux.Msg(sFct, "database opened at " + sBasePath);
+			if (_oDataSet != null)
+			{
+				_oDataSet.Dispose();
+				_oDataSet = null;
+			}
 			_oDataSet = new DataSet(sBasePath);
 
 
