@@ -416,11 +416,13 @@ namespace Zendelor.AddIn.AddInManager
         [ComVisible(false)]
         public void LoadFromDGraph(DGraph dg)
         {
-            // When dg is non-null, the "AddIns" descendant is dereferenced without a null check.
+            // A missing "AddIns" descendant results in an empty repository.
             ClearRepository();
             if (dg != null)
             {
                 DNode dnRepoNode = dg.GetDescendant(CNAddIns);
+                if (dnRepoNode == null)
+                    return;
                 bool HasDataScripts = false;
 
                 // The old format has children but no "AddIn" nodes. In that format each child's

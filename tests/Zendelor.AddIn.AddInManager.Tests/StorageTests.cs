@@ -87,6 +87,16 @@ public class StorageTests
     }
 
     [Fact]
+    public void CustomNodeWithoutAddInsGivesAnEmptyRepository()
+    {
+        var cid = (CID)new CIDClass();
+        cid.BaseConfiguration.set_CustomNode("VSTA", new Zendelor.LibDGraph2.Interop.DGraph());
+        var sm = new StorageManagerSimple();
+        sm.SetCID(cid);
+        Assert.Empty(sm.AddIns);
+    }
+
+    [Fact]
     public void StoreWithoutCidThrows()
     {
         Assert.Throws<Exception>(() => new StorageManagerSimple().Store());
