@@ -181,7 +181,9 @@ namespace Zendelor.AddIn.AddInManager
 				 {
 					 // The target path is checked so that an entry name such as "..\x" cannot
 					 // write outside TargetPath.
-					 Stream outstream = new FileStream(GetEntryTargetPath(TargetPath, item.Name), FileMode.Create, FileAccess.Write);
+					 string sEntryPath = GetEntryTargetPath(TargetPath, item.Name);
+					 Directory.CreateDirectory(Path.GetDirectoryName(sEntryPath));
+					 Stream outstream = new FileStream(sEntryPath, FileMode.Create, FileAccess.Write);
 					 // BufferSize must be positive; a zero-length buffer makes Read return 0 at
 					 // once and the entry ends up empty.
 					 byte[] data = new byte[BufferSize];

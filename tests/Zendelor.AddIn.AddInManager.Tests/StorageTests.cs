@@ -126,4 +126,21 @@ public class StorageTests
         }
         Assert.Throws<IOException>(() => Utils.UnZipArchive(bad, outDir, 16));
     }
+
+    [Fact]
+    public void UnZipMakesTheFolderOfANestedEntry()
+    {
+        var dir = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N"));
+        Directory.CreateDirectory(dir);
+        string zip = Path.Combine(dir, "n.zip");
+        using (var zs = new ZipOutputStream(File.Create(zip)))
+        {
+            zs.PutNextEntry(new ZipEntry("sub/a.txt"));
+            zs.Write(new byte[] { 65, 66 }, 0, 2);
+        }
+        var outDir = Path.Combine(dir, "out");
+        Directory.CreateDirectory(outDir);
+        Utils.UnZipArchive(zip, outDir, 16);
+        Assert.Equal("AB", File.ReadAllText(Path.Combine(outDir, "sub", "a.txt")));
+    }
 }
