@@ -101,8 +101,8 @@ namespace BRAROZO.X4D.Import.Control
         {
             ImportInstanceController _importInstance;
             /// <summary>
-            /// Only this endpoint's flag gates commands. The controller flag alone does not block a
-            /// second connection from attaching.
+            /// Only this endpoint's flag gates commands. The controller flag also blocks a second
+            /// connection from attaching.
             /// </summary>
             internal bool _isAttached = false;
 
@@ -240,10 +240,10 @@ namespace BRAROZO.X4D.Import.Control
                             else if (c.Name == "Attach")
                             {
                                 // A second Attach on the same endpoint is an AttachError. Attach
-                                // from a different endpoint is not rejected, because only this
-                                // endpoint's flag is checked.
+                                // from a different endpoint is also rejected while the controller
+                                // is attached.
                                 supported = true;
-                                if (!_isAttached)
+                                if (!_isAttached && !_importInstance._isAttached)
                                 {
                                     // Both flags are set before the Attached callback runs, so the
                                     // derived class sees the attached state.
