@@ -312,10 +312,12 @@ namespace Zendelor.Imaging
 			Rectangle intersection = Rectangle.Intersect(
 				new Rectangle(insertLocation.X, insertLocation.Y, insertDib.Width, insertDib.Height),
 				new Rectangle(0, 0, bmp.Width, bmp.Height));
+			if (intersection.IsEmpty)
+				return;
 			if (intersection.Size != insertDib.Size)
 			{
 				insertDib = (Bitmap)BitmapFromBitmap(insertDib,
-					new Rectangle(0, 0, intersection.Width, intersection.Height));
+					new Rectangle(intersection.X - insertLocation.X, intersection.Y - insertLocation.Y, intersection.Width, intersection.Height));
 			}
 
 			BitmapData picData = bmp.LockBits(
@@ -418,7 +420,7 @@ namespace Zendelor.Imaging
 				Point.Empty,
 				srcBmp.Size));
 			if (intersection.IsEmpty)
-				return new Bitmap(0, 0, srcBmp.PixelFormat);
+				return null;
 			Bitmap bmp = new Bitmap(
 				intersection.Width,
 				intersection.Height,
@@ -558,19 +560,19 @@ namespace Zendelor.Imaging
 
 			Point[] calcPolyPoints = new Point[] {
 				new Point(r.Left, r.Top),
-				new Point(r.Width, r.Top),
-				new Point(r.Left, r.Height),
-				new Point(r.Width, r.Height)};
+				new Point(r.Right, r.Top),
+				new Point(r.Left, r.Bottom),
+				new Point(r.Right, r.Bottom)};
 
 			Matrix rect_matrix = new Matrix();
-			rect_matrix.RotateAt(angle, new Point(r.Width / 2, r.Height / 2), MatrixOrder.Append);
+			rect_matrix.RotateAt(angle, new Point(r.Left + r.Width / 2, r.Top + r.Height / 2), MatrixOrder.Append);
 			rect_matrix.TransformPoints(calcPolyPoints);
 
 			int minX = Math.Min(Math.Min(Math.Min(calcPolyPoints[0].X, calcPolyPoints[1].X), calcPolyPoints[2].X), calcPolyPoints[3].X);
 			int maxY = Math.Max(Math.Max(Math.Max(calcPolyPoints[0].Y, calcPolyPoints[1].Y), calcPolyPoints[2].Y), calcPolyPoints[3].Y);
 			int maxX = Math.Max(Math.Max(Math.Max(calcPolyPoints[0].X, calcPolyPoints[1].X), calcPolyPoints[2].X), calcPolyPoints[3].X);
 			int minY = Math.Min(Math.Min(Math.Min(calcPolyPoints[0].Y, calcPolyPoints[1].Y), calcPolyPoints[2].Y), calcPolyPoints[3].Y);
-			Rectangle newRect = new Rectangle(new Point(minX, maxY), new Size(maxX - minX, maxY - minY));
+			Rectangle newRect = new Rectangle(new Point(minX, minY), new Size(maxX - minX, maxY - minY));
 
 			return newRect;
 		}
@@ -612,19 +614,19 @@ namespace Zendelor.Imaging
 		{
 			PointF[] calcPolyPoints = new PointF[] {
 				new PointF(r.Left, r.Top),
-				new PointF(r.Width, r.Top),
-				new PointF(r.Left, r.Height),
-				new PointF(r.Width, r.Height)};
+				new PointF(r.Right, r.Top),
+				new PointF(r.Left, r.Bottom),
+				new PointF(r.Right, r.Bottom)};
 
 			System.Drawing.Drawing2D.Matrix rect_matrix = new System.Drawing.Drawing2D.Matrix();
-			rect_matrix.RotateAt(angle, new PointF(r.Width / 2, r.Height / 2), MatrixOrder.Append);
+			rect_matrix.RotateAt(angle, new PointF(r.Left + r.Width / 2, r.Top + r.Height / 2), MatrixOrder.Append);
 			rect_matrix.TransformPoints(calcPolyPoints);
 
 			float minX = Math.Min(Math.Min(Math.Min(calcPolyPoints[0].X, calcPolyPoints[1].X), calcPolyPoints[2].X), calcPolyPoints[3].X);
 			float maxY = Math.Max(Math.Max(Math.Max(calcPolyPoints[0].Y, calcPolyPoints[1].Y), calcPolyPoints[2].Y), calcPolyPoints[3].Y);
 			float maxX = Math.Max(Math.Max(Math.Max(calcPolyPoints[0].X, calcPolyPoints[1].X), calcPolyPoints[2].X), calcPolyPoints[3].X);
 			float minY = Math.Min(Math.Min(Math.Min(calcPolyPoints[0].Y, calcPolyPoints[1].Y), calcPolyPoints[2].Y), calcPolyPoints[3].Y);
-			RectangleF newRect = new RectangleF(new PointF(minX, maxY), new SizeF(maxX - minX, maxY - minY));
+			RectangleF newRect = new RectangleF(new PointF(minX, minY), new SizeF(maxX - minX, maxY - minY));
 
 			return newRect;
 		}

@@ -133,6 +133,43 @@ public class ImagingTests
         AssertColor(Color.Blue, part.GetPixel(2, 1));
     }
 
+    // 1bpp, each row the same bytes.
+    static Bitmap Bits1(int w, int h, params byte[] row)
+    {
+        var bmp = Page(w, h, PixelFormat.Format1bppIndexed);
+        var data = bmp.LockBits(new Rectangle(0, 0, w, h), ImageLockMode.WriteOnly, bmp.PixelFormat);
+        for (int y = 0; y < h; y++)
+            System.Runtime.InteropServices.Marshal.Copy(row, 0, data.Scan0 + y * data.Stride, row.Length);
+        bmp.UnlockBits(data);
+        return bmp;
+    }
+
+    [Fact]
+    public void InsertLeftOfThePagePlacesTheInsertsVisiblePart()
+    {
+        Bitmap page = Bits1(16, 4, 0x00, 0x00);
+        // Left 8 columns black, right 8 white; only the white half lies on the page.
+        Editing.InsertBitmap(page, new Point(-8, 0), Bits1(16, 4, 0x00, 0xFF));
+        AssertColor(Color.White, page.GetPixel(0, 0));
+        AssertColor(Color.White, page.GetPixel(7, 3));
+        AssertColor(Color.Black, page.GetPixel(8, 0));
+    }
+
+    [Fact]
+    public void InsertOffThePageChangesNothing()
+    {
+        Bitmap page = Bits1(16, 4, 0x00, 0x00);
+        Editing.InsertBitmap(page, new Point(20, 0), Bits1(8, 4, 0xFF));
+        AssertColor(Color.Black, page.GetPixel(15, 0));
+    }
+
+    [Fact]
+    public void RotatedRectTurnsAboutItsOwnCentre()
+    {
+        Assert.Equal(new Rectangle(20, 10, 20, 40), Editing.CalculateRotatedRect(new Rectangle(10, 20, 40, 20), 90));
+        Assert.Equal(new Rectangle(20, 10, 20, 40), Rectangle.Round(Editing.RotateRectangle(new RectangleF(10, 20, 40, 20), 90)));
+    }
+
     [Fact]
     public void OverlaysWithCornerColourTransparent()
     {
