@@ -34,24 +34,15 @@ namespace Zendelor.Imaging
 			var bmp = (Bitmap)image;
 			BitmapData bmpData = bmp.LockBits(new Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadOnly, bmp.PixelFormat);
 
-			// Stride is already a byte count per row, so dividing by 8 copies only an eighth of
-			// the locked rows' bytes; for a stride of 400 and 100 rows that is 50 bytes of 40000.
-			long bytes = bmpData.Stride / 8 * bmpData.Height;
+			// Stride is already a byte count per row, so the buffer holds every locked row's bytes.
+			long bytes = bmpData.Stride * bmpData.Height;
 			byte[] values = new byte[bytes];
 
 
 			var ptr = bmpData.Scan0;
 			Marshal.Copy(ptr, values, 0, (int)bytes);
-			// Writes the copied bytes to a fixed path on the C: drive on every call; the call
-			// throws if that path cannot be created.
-			FileStream write = new FileStream("c:/test2.tiff", FileMode.Create, FileAccess.Write);
-			write.Write(values, 0, (int)bytes);
-			write.Close();
 
 			bmp.UnlockBits(bmpData);
-
-			// Saves the bitmap to a second fixed path on the C: drive after the bits are unlocked.
-			bmp.Save("c:/test1.tiff");
 
 			return values;
 		}

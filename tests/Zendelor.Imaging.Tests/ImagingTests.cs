@@ -171,6 +171,16 @@ public class ImagingTests
     }
 
     [Fact]
+    public void RawBytesHoldEveryRow()
+    {
+        Bitmap bmp = Halves(10, 6);
+        byte[] raw = IO.BitmapToByteArray(bmp);
+        Assert.Equal(32 * 6, raw.Length);
+        // Row 5, last pixel: blue (B, G, R).
+        Assert.Equal(new byte[] { 255, 0, 0 }, new[] { raw[5 * 32 + 27], raw[5 * 32 + 28], raw[5 * 32 + 29] });
+    }
+
+    [Fact]
     public void OverlaysWithCornerColourTransparent()
     {
         var dest = new Bitmap(10, 10);
