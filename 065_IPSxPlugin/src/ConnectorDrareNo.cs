@@ -1068,6 +1068,7 @@ namespace IPSxPlugin
                                     string param = $"\"{cfgFile}\" \"/execute:{xmlFile}\" \"/target:{settings.Target?.Replace("\"", string.Empty)}\" \"/error:{errFile}\"";
 
                                     Process exeProcess = Process.Start(new ProcessStartInfo(exe) { Arguments = param, CreateNoWindow = true, UseShellExecute = false, WindowStyle = ProcessWindowStyle.Hidden, RedirectStandardOutput = true });
+                                    exeProcess.StandardOutput.ReadToEnd();
                                     exeProcess.WaitForExit();
 
                                     if (exeProcess.ExitCode != 0)
@@ -1189,7 +1190,7 @@ namespace IPSxPlugin
 
                                 _output.SetParameter("option.formatId", settings.FormatId);
 
-                                if (_output.AddObject(document.IndexingType.Name, objectName, tmpName ?? p.Path))
+                                if (_output.AddObject((document ?? batch)?.IndexingType.Name, objectName, tmpName ?? p.Path))
                                 {
                                     Stream.Global.Summary.CreatedFiles++;
                                     AppEvent appAddLocationEvent = new AppEvent("addLocation", settings);
