@@ -34,14 +34,12 @@ namespace BRAROZO.X4D.AnalyzeEvents
         }
 
         /// <summary>
-        /// Builds and immediately disposes a temporary wrapper, leaving this instance's native
-        /// pointer null, so every property on it throws "Invalid Reader Parameter".
+        /// Delegates to the constructor taking an empty name and no image preprocessing, so this
+        /// instance owns its own native reader parameter.
         /// </summary>
         internal ReaderPar()
+            : this("", ImagePreprocessing.None)
         {
-            using (ReaderPar readerPar = new ReaderPar("", ImagePreprocessing.None))
-            {
-            }
         }
 
         internal static unsafe CAEReaderPar* ToNative(ReaderPar readerPar)
