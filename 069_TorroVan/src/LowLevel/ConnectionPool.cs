@@ -170,7 +170,7 @@ namespace TorroVan.LowLevel
             {
                 if (connection != null) { connection.Close(); }
                 // The slot reserved above is given back when opening the socket fails.
-                lock (this) { this.CurConnections--; }
+                lock (this) { this.CurConnections--; Monitor.PulseAll(this); }
                 throw ex;
             }
 
@@ -186,7 +186,7 @@ namespace TorroVan.LowLevel
                     // A failed login closes the connection and gives its slot back before
                     // rethrowing.
                     connection.Close();
-                    lock (this) { this.CurConnections--; }
+                    lock (this) { this.CurConnections--; Monitor.PulseAll(this); }
                     throw ex;
                 }
             }
