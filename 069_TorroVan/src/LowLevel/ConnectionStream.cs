@@ -97,11 +97,15 @@ namespace TorroVan.LowLevel
                 li.OnBehalfOf = new MCode();
                 li.OnBehalfOf.Code = si.getOnBehalfOf();
 
-                // Only TRUST_LOGIN is replayed through the trustee call. Every other mode,
-                // including ticket logins, is replayed as a full-credentials login.
+                // TRUST_LOGIN is replayed through the trustee call and TICKET_LOGIN through the
+                // ticket call. Every other mode is replayed as a full-credentials login.
                 if (si.getMode() == SessionInformation.TRUST_LOGIN)
                 {
                     API.Server.LoginFromTrustee(li, this);
+                }
+                else if (si.getMode() == SessionInformation.TICKET_LOGIN)
+                {
+                    API.Server.LoginWithTicket(li, this);
                 }
                 else
                 {
