@@ -43,7 +43,7 @@ namespace TorroVan.LowLevel
             httpRequest.ServerCertificateValidationCallback += this.CertificateValidation;
             if (httpRequest != null && this.RequestCookieContainer != null)
             {
-                httpRequest.CookieContainer = cookieContainer;
+                httpRequest.CookieContainer = this.RequestCookieContainer;
             }
             request.Method = method;
             return request;
