@@ -44,6 +44,16 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void SessionCopy_KeepsTheDataLanguage_AndEqualsTheOriginal()
+        {
+            SessionInformation session = new SessionInformation(SessionInformation.NORMAL_LOGIN, null, "admin", "pw", null, "FR");
+            SessionInformation copy = new SessionInformation(session);
+
+            Assert.Equal("FR", copy.getDataLanguage());
+            Assert.Equal(session, copy);
+        }
+
+        [Fact]
         public void RemoteCall_FillsTheResultMessage()
         {
             MDatabaseInfo info = Open("admin").GetService<IDatabaseService>().Load(new MCode("DEMO"));

@@ -150,6 +150,7 @@ namespace TorroVan.LowLevel
             onBehalfOf = old.onBehalfOf;
             language = old.language;
             locale = old.locale;
+            dataLanguage = old.dataLanguage;
             if (old.userInfo != null)
             {
                 userInfo = new MUserInfo(old.userInfo);
@@ -231,7 +232,7 @@ namespace TorroVan.LowLevel
                 return false;
             }
             SessionInformation si = (SessionInformation)o;
-            Boolean dbEquals = false;
+            Boolean dbEquals = true;
             if (databaseInfo == null && si.databaseInfo != null)
             {
                 return false;
