@@ -44,7 +44,9 @@ namespace TorroVan.Messages
       Acl = toCopy.Acl != null ? (MCode)Activator.CreateInstance(toCopy.Acl.GetType(), new object[] { toCopy.Acl }) : null;
       // A new list is built, so adding or removing roles on the copy leaves the source list
       // unchanged.
-      Roles = new List<MAccessControlListRoleInstance>(toCopy.Roles);
+      Roles = new List<MAccessControlListRoleInstance>();
+      foreach (MAccessControlListRoleInstance entry in toCopy.Roles)
+        Roles.Add(entry != null ? (MAccessControlListRoleInstance)Activator.CreateInstance(entry.GetType(), new object[] { entry }) : null);
     }
 
     /// <summary>
