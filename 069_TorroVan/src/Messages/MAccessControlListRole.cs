@@ -50,8 +50,12 @@ namespace TorroVan.Messages
       Code = toCopy.Code != null ? (MCode)Activator.CreateInstance(toCopy.Code.GetType(), new object[] { toCopy.Code }) : null;
       // New lists are built, so adding or removing entries on the copy leaves the source lists
       // unchanged.
-      Labels = new List<MLocalizedLabel>(toCopy.Labels);
-      Descriptions = new List<MLocalizedDescription>(toCopy.Descriptions);
+      Labels = new List<MLocalizedLabel>();
+      foreach (MLocalizedLabel entry in toCopy.Labels)
+        Labels.Add(entry != null ? (MLocalizedLabel)Activator.CreateInstance(entry.GetType(), new object[] { entry }) : null);
+      Descriptions = new List<MLocalizedDescription>();
+      foreach (MLocalizedDescription entry in toCopy.Descriptions)
+        Descriptions.Add(entry != null ? (MLocalizedDescription)Activator.CreateInstance(entry.GetType(), new object[] { entry }) : null);
     }
 
     /// <summary>
