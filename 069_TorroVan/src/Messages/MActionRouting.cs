@@ -24,9 +24,13 @@ namespace TorroVan.Messages
 
 		public MActionRouting(MActionRouting toCopy) : base(toCopy)
 		{
-			// The copy gets its own list, but the conditions in it are the same instances as in
-			// the source, so changing one condition shows in both actions.
-			Conditions = new System.Collections.Generic.List<MActionRoutingCondition>(toCopy.Conditions);
+			// The copy gets its own list, and each condition in it is a copy of the one in the
+			// source, so changing one condition does not show in the other action.
+			Conditions = new System.Collections.Generic.List<MActionRoutingCondition>();
+			foreach (MActionRoutingCondition c in toCopy.Conditions)
+			{
+				Conditions.Add((MActionRoutingCondition)Activator.CreateInstance(c.GetType(), c));
+			}
 		}
 
 		#region Initialization & cloning
