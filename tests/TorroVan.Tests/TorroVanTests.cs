@@ -1,5 +1,6 @@
 using System;
 using System.IO;
+using System.Linq;
 using System.Text;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
@@ -60,6 +61,24 @@ namespace TorroVan.Tests
 
             Assert.Equal("DEMO", info.Code.Code);
             Assert.Equal(new[] { "EN", "FR" }, new[] { info.Languages[0].Language, info.Languages[1].Language });
+        }
+
+        private static T ReadJson<T>(string json) where T : IMessage, new()
+        {
+            // Positioned on the object's start, as ConnectionWeb hands a result to ReadFromJSON.
+            Newtonsoft.Json.JsonTextReader reader = new Newtonsoft.Json.JsonTextReader(new StringReader(json));
+            reader.Read();
+            T message = new T();
+            message.ReadFromJSON(new DeserializationContext(reader, new ErrorBag()));
+            return message;
+        }
+
+        [Fact]
+        public void CodeList_IsReadFromJson()
+        {
+            MCodeList list = ReadJson<MCodeList>("{\"codes\":[{\"code\":\"A\"},{\"code\":\"B\"}]}");
+
+            Assert.Equal(new[] { "A", "B" }, list.Codes.Select(c => c.Code).ToArray());
         }
 
         [Fact]

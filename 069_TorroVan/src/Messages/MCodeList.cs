@@ -180,7 +180,7 @@ namespace TorroVan.Messages
       // Loops until the closing brace of this object. The reader is expected to be positioned
       // inside the object already.
       while (context.JsonTextReader.TokenType != JsonToken.EndObject) {
-        if (context.JsonTextReader.TokenType == JsonToken.StartObject) {
+        if (context.JsonTextReader.TokenType == JsonToken.PropertyName) {
           if (!ReadFromJSONElem(context)) {
             // Unrecognised entries are skipped as a whole, so that the nested content is not
             // misread as this object's fields.
