@@ -25,12 +25,12 @@ public class MDCObjectFullVersionInfo : MDCObjectVersionInfo
 		this. InitializeSpecificFields();	}
 
 	/// <summary>
-	/// Binary is not copied, so the copy keeps the fresh empty BinaryData from the field
-	/// initializer.
+	/// Binary is taken from the source, so the copy carries the same binary payload.
 	/// </summary>
 	public MDCObjectFullVersionInfo(MDCObjectFullVersionInfo toCopy) :
 		base((MDCObjectVersionInfo) toCopy)
 	{
+		this. Binary = toCopy. Binary;
 		} 
 
 	public override void Initialize()
