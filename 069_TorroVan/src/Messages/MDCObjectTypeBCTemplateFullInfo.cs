@@ -42,6 +42,7 @@ namespace TorroVan.Messages
     public MDCObjectTypeBCTemplateFullInfo(MDCObjectTypeBCTemplateFullInfo toCopy)
       : base(toCopy)
     {
+      DataAsRawBinary = toCopy.DataAsRawBinary;
     }
     #endregion
 
