@@ -96,11 +96,27 @@ namespace TorroVan.Messages
 		}
 		
 		/// <summary>
-		/// This type adds no fields that need resetting; all of them start as null, meaning the
+		/// Resets every field of this type to null, meaning the
 		/// criterion is not applied.
 		/// </summary>
 		private void InitializeSpecificFields()
 		{
+			CodeContaining = null;
+			LabelContaining = null;
+			DescriptionContaining = null;
+			OfClass = null;
+			FilterOnIndexCard = null;
+			IsRoot = null;
+			IsOrphan = null;
+			CanBeCreatedAnywhere = null;
+			CanBeQuicksearched = null;
+			CanHaveCrossLinks = null;
+			CanHaveSavedQueryData = null;
+			HasShortcutData = null;
+			ParentsOf = null;
+			ChildrenOf = null;
+			RelatedToIndexModel = null;
+			UsingDefaultACL = null;
 		}
 		
 		/// <summary>
