@@ -175,7 +175,7 @@ namespace TorroVan.Messages
       // Reads until this object's EndObject token. Unknown entries are skipped whole at the Skip
       // call.
       while (context.JsonTextReader.TokenType != JsonToken.EndObject) {
-        if (context.JsonTextReader.TokenType == JsonToken.StartObject) {
+        if (context.JsonTextReader.TokenType == JsonToken.PropertyName) {
           if (!ReadFromJSONElem(context)) {
             context.JsonTextReader.Skip();
           }
