@@ -227,7 +227,7 @@ namespace TorroVan.Messages
       // Stops at this object's EndObject. Unknown entries are skipped with Skip so that their
       // contents are not dispatched.
       while (context.JsonTextReader.TokenType != JsonToken.EndObject) {
-        if (context.JsonTextReader.TokenType == JsonToken.StartObject) {
+        if (context.JsonTextReader.TokenType == JsonToken.PropertyName) {
           if (!ReadFromJSONElem(context)) {
             context.JsonTextReader.Skip();
           }
