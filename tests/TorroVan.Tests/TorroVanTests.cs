@@ -89,6 +89,15 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void DatabaseConnection_IsReadFromJson()
+        {
+            MDatabaseConnection connection = ReadJson<MDatabaseConnection>("{\"driver\":\"h2\",\"url\":\"jdbc:h2:demo\"}");
+
+            Assert.Equal("h2", connection.Driver);
+            Assert.Equal("jdbc:h2:demo", connection.Url);
+        }
+
+        [Fact]
         public void Call_TheServerCannotServe_IsASystemError()
         {
             IServiceFactory factory = Open("admin");

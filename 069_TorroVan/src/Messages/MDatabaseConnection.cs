@@ -183,7 +183,7 @@ namespace TorroVan.Messages
     public virtual void ReadFromJSON(DeserializationContext context) {
       // Reads fields until this object's EndObject. Unknown entries are skipped entirely.
       while (context.JsonTextReader.TokenType != JsonToken.EndObject) {
-        if (context.JsonTextReader.TokenType == JsonToken.StartObject) {
+        if (context.JsonTextReader.TokenType == JsonToken.PropertyName) {
           if (!ReadFromJSONElem(context)) {
             context.JsonTextReader.Skip();
           }
