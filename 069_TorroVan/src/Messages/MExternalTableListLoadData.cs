@@ -74,6 +74,9 @@ namespace TorroVan.Messages {
 		/// </summary>
 		private void InitializeSpecificFields()
 		{
+			this.Instance = null;
+			this.Entry = null;
+			this.Filters = null;
 		}
 	}
 }
