@@ -92,6 +92,9 @@ namespace TorroVan.Messages
 
     private void InitializeSpecificFields()
     {
+      CodeContaining = null;
+      LabelContaining = null;
+      DescriptionContaining = null;
     }
     #endregion
     #region serialization
