@@ -61,6 +61,8 @@ namespace TorroVan.Messages
 
         private void InitializeSpecificFields()
         {
+            EventCode = null;
+            FormData = null;
         }
 
         /// <summary>
