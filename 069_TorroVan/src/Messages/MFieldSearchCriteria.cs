@@ -55,8 +55,10 @@ namespace TorroVan.Messages
         /// </summary>
         public virtual void Initialize()
         {
-            // This does not clear Operator or Values, so a reused object keeps its old operator
-            // and any values already in the list.
+            // Operator and Values go back to their defaults, so a reused object keeps no old
+            // operator and no values already in the list.
+            Operator = null;
+            Values = new List<string>();
             InitializeSpecificFields();
         }
         /// <summary>
