@@ -47,12 +47,12 @@ namespace TorroVan.Messages
     }
 
     /// <summary>
-    /// Copy constructor. Fullname is copied; Data is the new BinaryData created by the field
-    /// initializer.
+    /// Copy constructor. Fullname is copied; Data refers to the same BinaryData as the source.
     /// </summary>
     public MImage(MImage toCopy) : base()
     {
       Fullname = toCopy.Fullname;
+      Data = toCopy.Data;
       Name = toCopy.Name;
       LastModified = toCopy.LastModified;
     }
