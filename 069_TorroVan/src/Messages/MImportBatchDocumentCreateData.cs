@@ -37,6 +37,7 @@ namespace TorroVan.Messages {
 		/// <param name="toCopy">instance to copy</param>
 		public MImportBatchDocumentCreateData(MImportBatchDocumentCreateData toCopy) : base(toCopy) {
 			Filename = toCopy.Filename;
+			Binary = toCopy.Binary;
 		}
 
 		#region Initialise Methods
