@@ -31,6 +31,7 @@ namespace TorroVan.Messages {
 		/// </summary>
 		/// <param name="toCopy">instance to copy</param>
 		public MImportBatchDocumentFullInfo(MImportBatchDocumentFullInfo toCopy) : base(toCopy) {
+			Binary = toCopy.Binary;
 		}
 
 		#region Initialise Methods
