@@ -106,6 +106,16 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void IndexGroup_SetValuesForField_ReplacesAllOldValues()
+        {
+            MIndexGroup group = new MIndexGroup();
+            group.SetValuesForField("F", "a", "b", "c");
+            group.SetValuesForField("F", "x");
+
+            Assert.Equal(new[] { "x" }, group.GetValuesForField("F").ToArray());
+        }
+
+        [Fact]
         public void StandardImportBatch_StagesADocumentFileOverRest()
         {
             Connection connection = Open("admin").Connection;

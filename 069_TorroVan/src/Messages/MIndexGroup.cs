@@ -395,6 +395,7 @@ namespace TorroVan.Messages
 				}
 			}
 
+			Fields = newFields;
 			if (values == null)
 			{
 				//Nothing else to be set.
