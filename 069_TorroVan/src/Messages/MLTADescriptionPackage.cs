@@ -68,7 +68,7 @@ namespace TorroVan.Messages
 			// A new list is built, so adding or removing languages on the copy leaves the source's
 			// list unchanged.
 			this.Languages = new System.Collections.Generic.List<System.String>(toCopy.Languages);
-			this.UserGroups = new System.Collections.Generic.List<TorroVan.Messages.MLTAUserGroup>(toCopy.UserGroups);
+			this.UserGroups = new System.Collections.Generic.List<TorroVan.Messages.MLTAUserGroup>(toCopy.UserGroups.Select(g => g == null ? null : (TorroVan.Messages.MLTAUserGroup)System.Activator.CreateInstance(g.GetType(), new System.Object[]{g})));
 		}
 
 		/// <summary>
