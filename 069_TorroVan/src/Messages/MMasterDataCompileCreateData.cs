@@ -45,9 +45,9 @@ namespace TorroVan.Messages {
 		/// <param name="toCopy">Copy from</param>
 		public MMasterDataCompileCreateData(MMasterDataCompileCreateData toCopy) 
 		{	
-			// Only the date is copied. The copy keeps the empty BinaryData from its field
-			// initializer.
+			// The date and the BinaryData are copied.
 			this.MasterDataDate = toCopy.MasterDataDate;
+			this.BinaryData = toCopy.BinaryData;
 		}
 
 		/// <summary>
