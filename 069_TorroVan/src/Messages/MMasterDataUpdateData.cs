@@ -39,6 +39,7 @@ namespace TorroVan.Messages {
 		/// <param name="toCopy">Copy from</param>
 		public MMasterDataUpdateData(MMasterDataUpdateData toCopy) : base(toCopy)
 		{	
+			this.BinaryData = toCopy.BinaryData;
 		}
 
 		/// <summary>
