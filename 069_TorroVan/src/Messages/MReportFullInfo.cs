@@ -29,6 +29,7 @@ namespace TorroVan.Messages
 			this.FileName = toCopy.FileName;
 			this.MimeType = toCopy.MimeType;
 			this.Size = toCopy.Size;
+			this.Binary = toCopy.Binary;
 		}
 
 		public override void Initialize()
