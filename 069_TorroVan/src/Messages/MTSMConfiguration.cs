@@ -354,7 +354,7 @@ public class MTSMConfiguration : TorroVan.LowLevel.IMessage
     /// </summary>
     public virtual void ReadFromJSON(DeserializationContext context)
     {
-        // Truncated input without an EndObject stops advancing and never exits this loop.
+        // Truncated input without an EndObject ends this loop when the reader runs out of tokens.
         while (context.JsonTextReader.TokenType != JsonToken.EndObject)
         {
             // Value tokens are not dispatched; the element readers consume them.
@@ -365,7 +365,8 @@ public class MTSMConfiguration : TorroVan.LowLevel.IMessage
                     context.JsonTextReader.Skip();
             }
             // Steps past the value just consumed or skipped.
-            context.JsonTextReader.Read();
+            if (!context.JsonTextReader.Read())
+                break;
         }
         // no return necessary, we've handled our element...
     }
