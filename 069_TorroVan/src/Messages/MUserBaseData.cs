@@ -368,7 +368,7 @@ public class MUserBaseData : TorroVan.LowLevel.IMessage
     /// </summary>
     public virtual void ReadFromJSON(DeserializationContext context)
     {
-        // Truncated input without an EndObject stops advancing and never exits this loop.
+        // Truncated input without an EndObject ends the loop once the reader has no more tokens.
         while (context.JsonTextReader.TokenType != JsonToken.EndObject)
         {
             // Value tokens are not dispatched; the element readers consume them.
@@ -379,7 +379,8 @@ public class MUserBaseData : TorroVan.LowLevel.IMessage
                     context.JsonTextReader.Skip();
             }
             // Steps past the value just consumed or skipped.
-            context.JsonTextReader.Read();
+            if (!context.JsonTextReader.Read())
+                break;
         }
         // no return necessary, we've handled our element...
     }
