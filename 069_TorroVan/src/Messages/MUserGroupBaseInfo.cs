@@ -320,7 +320,10 @@ using System;
                 }
                 // Moves past the current token. The reader is left on the closing brace, which the
                 // caller then owns.
-                context.JsonTextReader.Read();
+                if (!context.JsonTextReader.Read())
+                {
+                    break;
+                }
             }
         }
 
