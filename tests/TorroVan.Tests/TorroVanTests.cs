@@ -139,6 +139,17 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void WorkflowForm_SetValuesForField_KeepsOtherGroups()
+        {
+            MWFForm form = new MWFForm();
+            form.SetValueForField("G", 0, "F", 0, "first");
+            form.SetValuesForField("G", 1, "F", "second");
+
+            Assert.Equal(new[] { "first" }, form.GetValuesForField("G", 0, "F").ToArray());
+            Assert.Equal(new[] { "second" }, form.GetValuesForField("G", 1, "F").ToArray());
+        }
+
+        [Fact]
         public void RestCall_OnAMissingItem_ThrowsTheServerError()
         {
             Connection connection = Open("admin").Connection;

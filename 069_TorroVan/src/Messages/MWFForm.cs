@@ -260,9 +260,16 @@ namespace TorroVan.Messages
 		// If you already have the values, use this function to store them
         public void SetValuesForField(string groupName, int groupNo, string fieldName, params string[] values)
         {
-        	// This removes the field from every group in the form, not only the target group, so
-        	// values stored in other groups are lost too.
-        	RemoveAllValuesForField(fieldName);
+        	// Only the target group loses its existing values for this field.
+        	MWFFieldGroup target = FindGroup(groupName, groupNo, false);
+        	if(target != null)
+        	{
+        		for(int j = target.Fields.Count - 1; j >= 0; --j)
+        		{
+        			if(target.Fields[j].Code.Code.Equals(fieldName))
+        				target.Fields.RemoveAt(j);
+        		}
+        	}
         	if(values == null)
         		return;
             for(int i = 0; i < values.Length; ++i)
