@@ -338,7 +338,8 @@ namespace TorroVan.Messages
 				if (context.JsonTextReader.TokenType == Newtonsoft.Json.JsonToken.PropertyName)
 					if (!ReadFromJSONElem(context))
 						context.JsonTextReader.Skip();
-				context.JsonTextReader.Read();
+				if (!context.JsonTextReader.Read())
+					break;
 			}
 		}
 
