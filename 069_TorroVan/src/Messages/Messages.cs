@@ -229,7 +229,9 @@ public class MAuthorityListEntryNotificationLogInfo : TorroVan.LowLevel.IMessage
             }
             // Moves past the current token. After a known or skipped property this leaves the
             // reader on the next property name or on the closing EndObject.
-            context.JsonTextReader.Read();
+            if (!context.JsonTextReader.Read()) {
+                break;
+            }
         }
     }
 
