@@ -407,6 +407,7 @@ namespace TorroVan.Messages
 		}
 		public MDCObjectFullRenditionInfo(MDCObjectFullRenditionInfo toCopy) : base(toCopy)
 		{
+			this.Binary = toCopy.Binary;
 		}
 		public override void Initialize()
 		{
