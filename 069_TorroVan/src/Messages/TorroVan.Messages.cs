@@ -188,13 +188,13 @@ namespace TorroVan.Messages
 		}
 
 		/// <summary>
-		/// Only the base fields are copied here. BinaryData keeps the new empty instance from its
-		/// field initializer and does not take the source's value.
+		/// The base fields are copied, and BinaryData takes the source's instance.
 		/// </summary>
 		public MAIProcessingXSUpdateData(MAIProcessingXSUpdateData toCopy)
 			:
 			base(toCopy)
 		{
+			this.BinaryData = toCopy.BinaryData;
 		}
 
 		public override void Initialize()
