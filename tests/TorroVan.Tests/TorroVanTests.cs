@@ -160,6 +160,18 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void AclRoleUserFilter_Simplified_KeepsItsChildFilters()
+        {
+            MDCObjectSearchFilterOnAclRoleUser filter = new MDCObjectSearchFilterOnAclRoleUser();
+            filter.Filters.Add(new MDCObjectSearchFilterOnField { Field = new MCode("F"), Operator = MDCObjectSearchFilterOnField.OPERATOR_IS_SPECIFIED });
+            filter.Filters.Add(new MDCObjectSearchFilterOnField { Field = new MCode("G") });
+
+            MDCObjectSearchFilterGroup simplified = (MDCObjectSearchFilterGroup)filter.computeSimplifiedCopy();
+
+            Assert.Equal("F", ((MDCObjectSearchFilterOnField)simplified.Filters.Single()).Field.Code);
+        }
+
+        [Fact]
         public void PathParameters_AreEncodedAndDecodedBack()
         {
             string encoded = TorroVanPathParameterCodec.EncodePathParameter("a/b_é", Encoding.UTF8);

@@ -217,25 +217,37 @@ namespace TorroVan.Messages {
         /// Useless group/empty then return null
         /// Useless child element are set to NULL (if possible)</summary>
         public override TorroVan.Messages.MDCObjectSearchFilterBase computeSimplifiedCopy() {
-            // Returning null here signals that a filter with neither Role nor User set adds
-            // nothing to the search, so the caller can drop it. Only when both are null does this
-            // happen.
+            // Returning null here signals that a filter with neither Role nor User set and no
+            // child filters adds nothing to the search, so the caller can drop it. The copy below
+            // is dropped the same way when every child filter simplifies to null.
             if (((this.Role == null) 
-                        && (this.User == null))) {
+                        && (this.User == null) 
+                        && (this.Filters.Count == 0))) {
                 return null;
             }
             else {
                 Messages.MDCObjectSearchFilterOnAclRoleUser copied = new Messages.MDCObjectSearchFilterOnAclRoleUser();
                 copied.Operator = this.Operator;
-                // The copy gets a new empty list whose capacity is sized from this.Filters.Count,
-                // but no child filter is carried over, so the simplified copy never holds any
-                // sub-filters.
+                // The copy gets a new list whose capacity is sized from this.Filters.Count, and
+                // each child filter is carried over as its simplified copy, leaving out children
+                // that simplify to null.
                 copied.Filters = new System.Collections.Generic.List<Messages.MDCObjectSearchFilterBase>(this.Filters.Count);
+                foreach (Messages.MDCObjectSearchFilterBase child in this.Filters) {
+                    Messages.MDCObjectSearchFilterBase simplifiedChild = child.computeSimplifiedCopy();
+                    if (simplifiedChild != null) {
+                        copied.Filters.Add(simplifiedChild);
+                    }
+                }
                 // Role and User are shared by reference with the original, unlike the copy
                 // constructor, which creates new MCode instances, so a later change to either
                 // MCode is seen by both objects.
                 copied.Role = this.Role;
                 copied.User = this.User;
+                if (((copied.Role == null) 
+                            && (copied.User == null) 
+                            && (copied.Filters.Count == 0))) {
+                    return null;
+                }
                 return copied;
             }
         }
