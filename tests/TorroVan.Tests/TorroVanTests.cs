@@ -4,6 +4,7 @@ using System.Linq;
 using System.Text;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
+using TorroVan.Security;
 using TorroVan.Services;
 using TorroVan.Tools;
 using TorroVan.Types;
@@ -186,6 +187,12 @@ namespace TorroVan.Tests
             string value = new TorroVanMessageSerializer().SerializeUrlParameter(new MSIBatchSearchCriteria { LabelContaining = "a b", State = new MState("Creating") }, true, Encoding.UTF8);
 
             Assert.Equal("{\"labelContaining\":\"a b\",\"state\":\"Creating\"}", Uri.UnescapeDataString(value.Replace("+", " ")));
+        }
+
+        [Fact]
+        public void SecurityRuleOnObjectLogs_NamesAKnownResource()
+        {
+            Assert.Same(BaseResource.LOGS_ON_OBJECTS, BaseResource.GetFromCode(MSecurityRule.RESOURCE_LOGS_ON_OBJECTS));
         }
     }
 }
