@@ -201,8 +201,8 @@ namespace TorroVan.Security
         }
 
         /// <summary>
-        /// Roles the ACL instance assigns directly to the login. An anonymous session always gets
-        /// an empty list.
+        /// Roles the ACL instance assigns directly to the current user (the acting-for user if set).
+        /// An anonymous session always gets an empty list.
         /// </summary>
         public IList<String> ResolveUserRolesForCurrentUser(MAccessControlListInstanceInfo aclInstanceInfo)
         {
@@ -213,7 +213,7 @@ namespace TorroVan.Security
             }
             foreach (MAccessControlListRoleInstance role in aclInstanceInfo.Roles)
             {
-                if (role.User != null && role.User.Code.Equals(dcc.GetSessionInformation().getLogin()))
+                if (role.User != null && role.User.Code.Equals(String.IsNullOrEmpty(dcc.GetSessionInformation().getOnBehalfOf()) ? dcc.GetSessionInformation().getLogin() : dcc.GetSessionInformation().getOnBehalfOf()))
                 {
                     result.Add(role.Role.Code);
                 }
