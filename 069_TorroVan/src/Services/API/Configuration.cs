@@ -166,10 +166,10 @@ namespace TorroVan.Services.API {
 		/// Permet de lire la configuration d'une extension
 		/// </summary>
 		public static void LoadExtensionConfiguration(TorroVan.Messages.MExtensionConfiguration extensionConfiguration, TorroVan.LowLevel.Connection connection) {
-			// Unlike the other loads, this uses CallNone with true and returns nothing; the same
-			// MExtensionConfiguration object is passed as the argument, and no result object is
-			// filled here.
-			connection.CallNone(true, "Configuration", "loadExtensionConfiguration", new string[] { "extensionConfiguration" }, new Type[] { typeof(TorroVan.Messages.MExtensionConfiguration) }, new TorroVan.LowLevel.IMessage[] { extensionConfiguration });
+			// Unlike the other loads, this uses true and returns nothing; the same
+			// MExtensionConfiguration object is passed as the argument and is filled in place
+			// with the server reply.
+			connection.CallSingle(true, "Configuration", "loadExtensionConfiguration", new string[] { "extensionConfiguration" }, new Type[] { typeof(TorroVan.Messages.MExtensionConfiguration) }, new TorroVan.LowLevel.IMessage[] { extensionConfiguration }, extensionConfiguration);
 		}
 	}
 }
