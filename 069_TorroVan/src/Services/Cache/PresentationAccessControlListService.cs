@@ -77,7 +77,7 @@ namespace TorroVan.Services.Cache
 			}
 		}
 		/// <summary>
-		/// Instance info is cached apart from the full list and is never evicted by the writes
+		/// Instance info is cached apart from the full list and is evicted by the writes
 		/// below.
 		/// </summary>
 		public MAccessControlListInstanceInfo LoadInstance(MCode code)
@@ -99,21 +99,25 @@ namespace TorroVan.Services.Cache
 			// throws.
 			this.cache.Remove(thisinstance);
 			this.cacheFull.Remove(string.Empty);
+			this.cacheInstance.Remove(thisinstance);
 			accessControlListService.Update(thisinstance, data);		}
 		public void Desactivate(MCode thisinstance)
 		{
 			this.cache.Remove(thisinstance);
 			this.cacheFull.Remove(string.Empty);
+			this.cacheInstance.Remove(thisinstance);
 			accessControlListService.Desactivate(thisinstance);		}
 		public void Reactivate(MCode thisinstance)
 		{
 			this.cache.Remove(thisinstance);
 			this.cacheFull.Remove(string.Empty);
+			this.cacheInstance.Remove(thisinstance);
 			accessControlListService.Reactivate(thisinstance);		}
 		public void Delete(MCode thisinstance)
 		{
 			this.cache.Remove(thisinstance);
 			this.cacheFull.Remove(string.Empty);
+			this.cacheInstance.Remove(thisinstance);
 			accessControlListService.Delete(thisinstance);		}
 	}
 }
