@@ -301,5 +301,22 @@ namespace TorroVan.Tests
             Assert.False(batch.IsEventAvailable("Imported", "retry"));
             Assert.Throws<FSMException>(() => batch.GetNextState("Imported", "retry"));
         }
+
+        [Fact]
+        public void CachedAuthorityList_ShowsItsUpdate()
+        {
+            IAuthorityListService lists = Open("admin").GetCacheService<IAuthorityListService>();
+            MAuthorityListCreateData data = new MAuthorityListCreateData { Code = new MCode("COUNTRIES") };
+            data.Entries.Add(new MAuthorityListEntryData { Code = new MCode("FR") });
+            MCode code = lists.Create(data);
+            lists.Load(code);
+            MAuthorityListData update = new MAuthorityListData();
+            update.Entries.Add(new MAuthorityListEntryData { Code = new MCode("FR") });
+            update.Entries.Add(new MAuthorityListEntryData { Code = new MCode("DE") });
+
+            lists.Update(code, update);
+
+            Assert.Equal(new[] { "FR", "DE" }, lists.Load(code).Entries.Select(e => e.Code.Code).ToArray());
+        }
     }
 }

@@ -20,7 +20,7 @@ namespace TorroVan.Services.Cache
 			this.cache = new TorroVan.DataCache.Cache<MCode, MAuthorityListInfo>();
 		}
 		/// <summary>
-		/// Create, Update and the entry methods leave the cache untouched, so Load can return data
+		/// Create and the entry methods leave the cache untouched, so Load can return data
 		/// from before these changes.
 		/// </summary>
 		public MCode Create(MAuthorityListCreateData authorityList)
@@ -59,10 +59,12 @@ namespace TorroVan.Services.Cache
 			this.cache.Remove(thisinstance);
 			authorityListService.Delete(thisinstance);		}
 		public void Update(MCode thisinstance, MAuthorityListData data)
-		{		authorityListService.Update(thisinstance, data);
+		{		this.cache.Remove(thisinstance);
+			authorityListService.Update(thisinstance, data);
 		}
 		public void PartialUpdate(MCode thisinstance, MAuthorityListPartialUpdateData partialData)
-		{		authorityListService.PartialUpdate(thisinstance, partialData);
+		{		this.cache.Remove(thisinstance);
+			authorityListService.PartialUpdate(thisinstance, partialData);
 		}
 		public MCode AddEntry(MCode thisinstance, MAuthorityListEntryData entry)
 		{			return authorityListService.AddEntry(thisinstance, entry);
