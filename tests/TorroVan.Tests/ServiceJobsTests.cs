@@ -318,5 +318,17 @@ namespace TorroVan.Tests
 
             Assert.Equal(new[] { "FR", "DE" }, lists.Load(code).Entries.Select(e => e.Code.Code).ToArray());
         }
+
+        [Fact]
+        public void CachedDocument_ShowsItsLogicalDeletion()
+        {
+            IDCObjectService documents = Open("admin").GetCacheService<IDCObjectService>();
+            MCode folder = documents.Create(new MDCObjectPosition { Reference = new MCode("root"), Position = "IN" }, new MDCObjectCreateData());
+            string before = documents.LoadShortInfo(folder).State.Code;
+
+            documents.LogicalDelete(folder);
+
+            Assert.Equal(new DCObjectFSM().GetNextState(before, DCObjectFSM.EVENT_LOGICALDELETE), documents.LoadShortInfo(folder).State.Code);
+        }
     }
 }

@@ -295,26 +295,40 @@ namespace TorroVan.Services.Cache
 		}
 
 		/// <summary>
-		/// Cache entries are not removed here, so details loaded before the move can be returned
-		/// until they expire.
+		/// Cache entries are removed after the move, so later loads return the new position.
 		/// </summary>
 		public void Move(MCode thisinstance, MDCObjectPosition position)
 		{
 			dcobjectService.Move(thisinstance, position);
+
+			cacheShortInfo.Remove(thisinstance);
+			cacheIndexCardInfo.Remove(thisinstance);
+			cacheInfo.Remove(thisinstance);
+			cacheFullInfo.Remove(thisinstance);
 		}
 
 		/// <summary>
-		/// Cache entries are not removed here, so earlier loads of this object can still be served
-		/// until they expire.
+		/// Cache entries are removed after the call, so later loads of this object return its
+		/// current state.
 		/// </summary>
 		public void LogicalDelete(MCode thisinstance)
 		{
 			dcobjectService.LogicalDelete(thisinstance);
+
+			cacheShortInfo.Remove(thisinstance);
+			cacheIndexCardInfo.Remove(thisinstance);
+			cacheInfo.Remove(thisinstance);
+			cacheFullInfo.Remove(thisinstance);
 		}
 
 		public void LogicalUndelete(MCode thisinstance)
 		{
 			dcobjectService.LogicalUndelete(thisinstance);
+
+			cacheShortInfo.Remove(thisinstance);
+			cacheIndexCardInfo.Remove(thisinstance);
+			cacheInfo.Remove(thisinstance);
+			cacheFullInfo.Remove(thisinstance);
 		}
 
 		/// <summary>
@@ -601,26 +615,39 @@ namespace TorroVan.Services.Cache
 		}
 
 		/// <summary>
-		/// Rendition changes do not touch the caches, so earlier loads can still be served until
-		/// they expire.
+		/// Rendition changes remove the object's cache entries, so later loads show the current
+		/// renditions.
 		/// </summary>
 		public MCode SetRendition(MCode thisinstance, MDCObjectRenditionCreateData data)
 		{
-			return dcobjectService.SetRendition(thisinstance, data);
+			MCode result = dcobjectService.SetRendition(thisinstance, data);
+			cacheShortInfo.Remove(thisinstance);
+			cacheIndexCardInfo.Remove(thisinstance);
+			cacheInfo.Remove(thisinstance);
+			cacheFullInfo.Remove(thisinstance);
+			return result;
 		}
 
 		public void DeleteRendition(MCode thisinstance, MCode rendition)
 		{
 			dcobjectService.DeleteRendition(thisinstance, rendition);
+			cacheShortInfo.Remove(thisinstance);
+			cacheIndexCardInfo.Remove(thisinstance);
+			cacheInfo.Remove(thisinstance);
+			cacheFullInfo.Remove(thisinstance);
 		}
 
 		/// <summary>
-		/// Cache entries are not removed here, so earlier loads can still be served until they
-		/// expire.
+		/// Cache entries are removed after the server delete succeeds.
 		/// </summary>
 		public void PrivilegeDelete(MCode thisinstance, MDCObjectPrivilegeDeleteData reason)
 		{
 			dcobjectService.PrivilegeDelete(thisinstance, reason);
+
+			cacheShortInfo.Remove(thisinstance);
+			cacheIndexCardInfo.Remove(thisinstance);
+			cacheInfo.Remove(thisinstance);
+			cacheFullInfo.Remove(thisinstance);
 		}
 
 		public IList<MCode> SearchIdOfReplacements(MCode replacedObject)
@@ -644,11 +671,20 @@ namespace TorroVan.Services.Cache
 		}
 
 		/// <summary>
-		/// Neither object's cache entries are removed here.
+		/// Both objects' cache entries are removed here.
 		/// </summary>
 		public void Replace(MCode thisinstance, MCode replacement)
 		{
 			dcobjectService.Replace(thisinstance, replacement);
+
+			cacheShortInfo.Remove(thisinstance);
+			cacheIndexCardInfo.Remove(thisinstance);
+			cacheInfo.Remove(thisinstance);
+			cacheFullInfo.Remove(thisinstance);
+			cacheShortInfo.Remove(replacement);
+			cacheIndexCardInfo.Remove(replacement);
+			cacheInfo.Remove(replacement);
+			cacheFullInfo.Remove(replacement);
 		}
 
 		public IList<MGroupTreeNode> SearchGroupTree(MDCObjectUnifiedSearchCriteria criteria, MCodeList fields)
