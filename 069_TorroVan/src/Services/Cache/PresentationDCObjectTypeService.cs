@@ -55,7 +55,9 @@ namespace TorroVan.Services.Cache
 
         public MCode Create(MDCObjectTypeCreateData tmpparamdata)
         {
-            return this.dcobjectTypeService.Create(tmpparamdata);
+            MCode created = this.dcobjectTypeService.Create(tmpparamdata);
+            this.cacheFull.Remove(string.Empty);
+            return created;
         }
 
         public IList<MCode> SearchCode(MDCObjectTypeSearchCriteria tmpparamcriteria)
@@ -118,27 +120,31 @@ namespace TorroVan.Services.Cache
             // The service call runs before the cache entry is removed, so if the call throws, the
             // old cached value stays in place.
             this.dcobjectTypeService.Update(tmpthisinstance, tmpparamdata);
-            // Only the per-code entry is dropped; the full list under the empty-string key keeps
-            // the old copy, and the next Load re-fetches that single code from the service.
+            // The per-code entry and the full list under the empty-string key are both dropped,
+            // and the next Load re-fetches the full list from the service.
             this.cache.Remove(tmpthisinstance);
+            this.cacheFull.Remove(string.Empty);
         }
 
         public void Desactivate(MCode tmpthisinstance)
         {
             this.dcobjectTypeService.Desactivate(tmpthisinstance);
             this.cache.Remove(tmpthisinstance);
+            this.cacheFull.Remove(string.Empty);
         }
 
         public void Reactivate(MCode tmpthisinstance)
         {
             this.dcobjectTypeService.Reactivate(tmpthisinstance);
             this.cache.Remove(tmpthisinstance);
+            this.cacheFull.Remove(string.Empty);
         }
 
         public void Delete(MCode tmpthisinstance)
         {
             this.dcobjectTypeService.Delete(tmpthisinstance);
             this.cache.Remove(tmpthisinstance);
+            this.cacheFull.Remove(string.Empty);
         }
 
         public MDCObjectTypeBCTemplateFullInfo LoadBinaryContentTemplate(MCode tmpthisinstance, MCode templateCode)
