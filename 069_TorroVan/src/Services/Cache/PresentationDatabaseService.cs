@@ -43,7 +43,7 @@ namespace TorroVan.Services.Cache
 			}
 		}
 		/// <summary>
-		/// Register and AddLanguage do not evict; the new database code is not cached yet.
+		/// Register does not evict; the new database code is not cached yet.
 		/// </summary>
 		public MCode Register(MDatabaseCreateData data)
 		{			return databaseService.Register(data);
@@ -58,11 +58,13 @@ namespace TorroVan.Services.Cache
 		{			return databaseService.GetConfigurationDirectory();
 		}
 		/// <summary>
-		/// AddLanguage leaves any cached entry for this database in place, so Load can return the
-		/// old language set.
+		/// AddLanguage evicts any cached entry for this database, so Load returns the
+		/// current language set.
 		/// </summary>
 		public void AddLanguage(MCode thisinstance, MDatabaseLanguageToAdd languageToAdd)
-		{		databaseService.AddLanguage(thisinstance, languageToAdd);
+		{
+			this.cache.Remove(thisinstance);
+			databaseService.AddLanguage(thisinstance, languageToAdd);
 		}
 		public void UpdateLanguage(MCode thisinstance, MDatabaseLanguageToUpdate languageToUpdate)
 		{
