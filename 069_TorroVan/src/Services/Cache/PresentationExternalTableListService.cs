@@ -15,7 +15,7 @@ namespace TorroVan.Services.Cache
         // service implemented
         private IExternalTableListService externalTableListService;
         /// <summary>
-        /// Per-code cache filled lazily by Load; no method in this class removes entries.
+        /// Per-code cache filled lazily by Load; Update, Desactivate, Reactivate and Delete clear the entry for their code.
         /// </summary>
         private Cache<MCode, MExternalTableListInfo> cache;
 
@@ -42,8 +42,7 @@ namespace TorroVan.Services.Cache
 
         /// <summary>
         /// The first Load of a code calls the service and stores the result; later calls return the
-        /// stored object, including after Update, Desactivate, Reactivate or Delete on the same
-        /// code, since those leave the cache untouched.
+        /// stored object until Update, Desactivate, Reactivate or Delete on the same code clears it.
         /// </summary>
         public MExternalTableListInfo Load(MCode code)
         {
@@ -84,21 +83,25 @@ namespace TorroVan.Services.Cache
         public void Update(MCode tmpthisinstance, MExternalTableListData data)
         {
             externalTableListService.Update(tmpthisinstance, data);
+            cache.Put(tmpthisinstance, null);
         }
 
         public void Desactivate(MCode tmpthisinstance)
         {
             externalTableListService.Desactivate(tmpthisinstance);
+            cache.Put(tmpthisinstance, null);
         }
 
         public void Reactivate(MCode tmpthisinstance)
         {
             externalTableListService.Reactivate(tmpthisinstance);
+            cache.Put(tmpthisinstance, null);
         }
 
         public void Delete(MCode tmpthisinstance)
         {
             externalTableListService.Delete(tmpthisinstance);
+            cache.Put(tmpthisinstance, null);
         }
     }
 }
