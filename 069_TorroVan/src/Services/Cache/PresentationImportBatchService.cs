@@ -14,8 +14,8 @@ namespace TorroVan.Services.Cache
     {
         private IImportBatchService importBatchService;
         /// <summary>
-        /// Full batch info cached per batch code and filled only by Load; no member removes
-        /// entries.
+        /// Full batch info cached per batch code and filled only by Load; members that change a
+        /// batch clear its entry by storing null.
         /// </summary>
         private Cache<MCode, MImportBatchFullInfo> cache;
 
@@ -43,9 +43,8 @@ namespace TorroVan.Services.Cache
         }
 
         /// <summary>
-        /// Once loaded, a batch is served from memory even after AddDocument, CommitCreate,
-        /// UpdateBatch, Retry, Cancel or Delete on the same code, because none of those touch the
-        /// cache.
+        /// Once loaded, a batch is served from memory even after AddDocument or CommitCreate on the
+        /// same code, because those do not touch the cache.
         /// </summary>
         MImportBatchFullInfo IImportBatchService.Load(MCode id)
         {
@@ -103,31 +102,39 @@ namespace TorroVan.Services.Cache
         void IImportBatchService.UpdateBatch(MCode tmpthisinstance, MImportBatchUpdateData data)
         {
             importBatchService.UpdateBatch(tmpthisinstance, data);
+            cache.Put(tmpthisinstance, null);
         }
 
         void IImportBatchService.UpdateDocument(MCode tmpthisinstance, MString document, MImportBatchDocumentUpdateData data)
         {
             importBatchService.UpdateDocument(tmpthisinstance, document, data);
+            cache.Put(tmpthisinstance, null);
         }
 
         void IImportBatchService.DeleteDocument(MCode tmpthisinstance, MString document)
         {
             importBatchService.DeleteDocument(tmpthisinstance, document);
+            cache.Put(tmpthisinstance, null);
         }
 
         MImportBatchInfo IImportBatchService.Retry(MCode tmpthisinstance)
         {
-            return importBatchService.Retry(tmpthisinstance);
+            MImportBatchInfo result = importBatchService.Retry(tmpthisinstance);
+            cache.Put(tmpthisinstance, null);
+            return result;
         }
 
         MImportBatchInfo IImportBatchService.Cancel(MCode tmpthisinstance)
         {
-            return importBatchService.Cancel(tmpthisinstance);
+            MImportBatchInfo result = importBatchService.Cancel(tmpthisinstance);
+            cache.Put(tmpthisinstance, null);
+            return result;
         }
 
         void IImportBatchService.Delete(MCode tmpthisinstance)
         {
             importBatchService.Delete(tmpthisinstance);
+            cache.Put(tmpthisinstance, null);
         }
 
         #endregion
