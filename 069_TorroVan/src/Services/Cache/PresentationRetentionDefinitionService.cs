@@ -49,7 +49,9 @@ namespace TorroVan.Services.Cache
 		#region Actions 
 		public MCode Create(MRetentionDefinitionCreateData tmpparamdefinition)
 		{
-			return this.retentionDefinitionService.Create(tmpparamdefinition);
+			MCode result = this.retentionDefinitionService.Create(tmpparamdefinition);
+			this.cacheFull.Remove(string.Empty);
+			return result;
 		}
 		#endregion
 		#region State
@@ -112,13 +114,13 @@ namespace TorroVan.Services.Cache
 		#endregion
 		#region Updates 
 		/// <summary>
-		/// Only the per-code entry is evicted. The full list stays as it was when it was first
-		/// loaded.
+		/// Both the per-code entry and the full list are evicted.
 		/// </summary>
 		public void Update(MCode tmpthisinstance, MRetentionDefinitionUpdateData tmpparamdefinition)
 		{
 			this.retentionDefinitionService.Update(tmpthisinstance,tmpparamdefinition);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		#endregion
 		#region Changing State 
@@ -126,6 +128,7 @@ namespace TorroVan.Services.Cache
 		{
 			this.retentionDefinitionService.Desactivate(tmpthisinstance);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		public void Reactivate(MCode tmpthisinstance)
 		{
@@ -136,6 +139,7 @@ namespace TorroVan.Services.Cache
 		{
 			this.retentionDefinitionService.Delete(tmpthisinstance);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		#endregion
 		#endregion 
