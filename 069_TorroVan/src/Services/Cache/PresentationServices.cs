@@ -71,11 +71,11 @@ namespace TorroVan.Services.Cache {
 		
 		
 		/// <summary>
-		/// This changes the engine's state but leaves the cached record, so Load may return it as
-		/// it was before.
+		/// This changes the engine's state, so the cached record is evicted after the remote call.
 		/// </summary>
 		public void ActivateReadOnly(TorroVan.Messages.MCode thisinstance) {
 			this.storageEnginesService.ActivateReadOnly(thisinstance);
+			this.cache.Remove(thisinstance);
 		}
 	}
 	
@@ -320,7 +320,7 @@ namespace TorroVan.Services.Cache {
 		}
 		
 		/// <summary>
-		/// Unassign, Split, Transfer and Diffuse do not evict the cache, so Load can return the
+		/// Unassign, Split and Diffuse do not evict the cache, so Load can return the
 		/// task as it stood before these calls.
 		/// </summary>
 		public void Unassign(TorroVan.Messages.MCode thisinstance, TorroVan.Messages.MTaskData data) {
@@ -336,6 +336,7 @@ namespace TorroVan.Services.Cache {
 		
 		public void Transfer(TorroVan.Messages.MCode thisinstance, TorroVan.Messages.MTaskMoveData data) {
 			this.taskService.Transfer(thisinstance, data);
+            this.cache.Remove(thisinstance);
 		}
 		
 		public TorroVan.Messages.MCode GetTransferBasketForReject(TorroVan.Messages.MCode taskCode) {
