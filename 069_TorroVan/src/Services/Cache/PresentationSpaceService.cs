@@ -101,12 +101,13 @@ namespace TorroVan.Services.Cache
 		#endregion
 		#region Update
 		/// <summary>
-		/// Update forwards the change but evicts nothing. Until a deactivate, reactivate or delete
-		/// happens, Load may keep returning the chunk as it was first cached.
+		/// Update forwards the change and evicts the cached chunk, so the next Load fetches
+		/// the chunk again.
 		/// </summary>
 		public void Update(MCode tmpthisinstance,MChunkData chunkData)
 		{
 			this.spaceService.Update(tmpthisinstance,chunkData);
+			this.cache.Remove(tmpthisinstance);
 		}
 		#endregion
 		#endregion
