@@ -32,7 +32,7 @@ namespace TorroVan.Tools
             // method returns null.
             webRequest.AllowAutoRedirect = false;
 
-            HttpWebResponse response = (HttpWebResponse)webRequest.GetResponse();
+            using (HttpWebResponse response = (HttpWebResponse)webRequest.GetResponse())
             // Any status other than OK returns null. Error statuses make GetResponse throw instead
             // of reaching this check.
             if (response.StatusCode == HttpStatusCode.OK)
