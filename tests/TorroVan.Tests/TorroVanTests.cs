@@ -194,5 +194,20 @@ namespace TorroVan.Tests
         {
             Assert.Same(BaseResource.LOGS_ON_OBJECTS, BaseResource.GetFromCode(MSecurityRule.RESOURCE_LOGS_ON_OBJECTS));
         }
+
+        [Fact]
+        public void UpdatableTranslations_AreTheLastTranslationsOnly()
+        {
+            MDCObjectTypeVersionOptions options = new MDCObjectTypeVersionOptions { LanguageMode = MDCObjectTypeVersionOptions.LANGUAGEMODE_MULTIPLE, TranslationEvolution = MDCObjectTypeVersionOptions.TRANSLATIONEVOLUTION_LINE };
+            MDCObjectVersionInfo root = new MDCObjectVersionInfo { VersionType = MDCObjectVersionData.VERSIONTYPE_ROOT };
+            MDCObjectVersionInfo major = new MDCObjectVersionInfo { VersionType = MDCObjectVersionData.VERSIONTYPE_MAJOR };
+            root.Versions.Add(major);
+
+            Assert.False(VersionTools.AreUpdatableTranslations(options, root));
+
+            MDCObjectVersionInfo translation = new MDCObjectVersionInfo { VersionType = MDCObjectVersionData.VERSIONTYPE_TRANSLATION };
+            major.Versions.Add(translation);
+            Assert.Same(translation, VersionTools.GetUpdatableTranslations(options, root).Single());
+        }
     }
 }

@@ -417,7 +417,7 @@ namespace TorroVan.Tools
 
         /// <summary>
         /// Collects leaf nodes, since every non-null child returns true and so blocks its parent;
-        /// the flag is passed down but does not change which nodes are added.
+        /// the flag is passed down and only leaves within a translation branch are added.
         /// </summary>
         static bool AddUpdatableTranslations(IList<MDCObjectVersionInfo> versions, MDCObjectVersionInfo parent, bool inTranslationBranch)
         {
@@ -431,7 +431,7 @@ namespace TorroVan.Tools
             }
 
 
-            if (!versionFound)
+            if (!versionFound && inTranslationBranch)
             {
                 versions.Add(parent);
             }
