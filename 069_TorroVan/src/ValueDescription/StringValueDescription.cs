@@ -31,8 +31,8 @@ namespace TorroVan.ValueDescription
 
 		public string RegularExpression
 		{
-			// Throws when no pattern is set, because the expression is null.
-			get { return AllowedRegularExpression.ToString(); }
+			// Returns null when no pattern is set.
+			get { return AllowedRegularExpression == null ? null : AllowedRegularExpression.ToString(); }
 		}
 
 		public long? MaxAllowedLength
