@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using System.Text;
+using Newtonsoft.Json;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
 using TorroVan.Security;
@@ -208,6 +209,23 @@ namespace TorroVan.Tests
             MDCObjectVersionInfo translation = new MDCObjectVersionInfo { VersionType = MDCObjectVersionData.VERSIONTYPE_TRANSLATION };
             major.Versions.Add(translation);
             Assert.Same(translation, VersionTools.GetUpdatableTranslations(options, root).Single());
+        }
+
+        [Fact]
+        public void JsonDate_WrittenDateOnly_IsReadBack()
+        {
+            MDelegationData delegation = new MDelegationData { StartDate = new DateTime(2024, 1, 15), EndDate = new DateTime(2024, 2, 1) };
+            StringWriter json = new StringWriter();
+            delegation.WriteToJSON(new SerializationContext(new JsonTextWriter(json)), typeof(MDelegationData));
+            JsonTextReader reader = new JsonTextReader(new StringReader(json.ToString()));
+            reader.Read();
+            reader.Read();
+            MDelegationData read = new MDelegationData();
+
+            read.ReadFromJSON(new DeserializationContext(reader, new ErrorBag()));
+
+            Assert.Equal(delegation.StartDate, read.StartDate);
+            Assert.Equal(delegation.EndDate, read.EndDate);
         }
     }
 }

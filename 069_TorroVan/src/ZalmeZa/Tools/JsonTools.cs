@@ -152,7 +152,7 @@ namespace ZalmeZa.Tools
 			Context.JsonTextReader.Read();
 			string value = Context.JsonTextReader.Value == null ? null : (Context.JsonTextReader.Value).ToString();
 			if (value != null)
-				return DateTime.ParseExact (value, "s", CultureInfo.InvariantCulture);
+				return DateTime.ParseExact (value, new string[] { "yyyy-MM-dd", "s" }, CultureInfo.InvariantCulture, DateTimeStyles.None);
 			else
 				return null;
 		}
@@ -206,7 +206,10 @@ namespace ZalmeZa.Tools
 
 			while ( true )
 			{
-				Context.JsonTextReader.Read();
+				if (!Context.JsonTextReader.Read())
+				{
+					throw new JsonReaderException ("Unable to decode message -- unexpected end of stream");
+				}
 				// Only string tokens are kept; numbers, nulls and nested values are skipped
 				// silently until the closing bracket.
 				if ( Context.JsonTextReader.TokenType == JsonToken.String)
