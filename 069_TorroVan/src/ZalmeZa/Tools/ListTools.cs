@@ -84,7 +84,8 @@ namespace ZalmeZa.Tools
 
 			while ( true )
 			{
-				Context.JsonTextReader.Read();
+				if ( !Context.JsonTextReader.Read() )
+					throw new Newtonsoft.Json.JsonReaderException ("Unable to decode message -- unexpected end of stream");
 				// Each array item must be an object; other token types are skipped without being
 				// read as messages.
 				if ( Context.JsonTextReader.TokenType == Newtonsoft.Json.JsonToken.StartObject )
