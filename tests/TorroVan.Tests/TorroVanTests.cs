@@ -1,7 +1,10 @@
 using System;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
+using System.Threading;
+using System.Xml;
 using Newtonsoft.Json;
 using TorroVan.LowLevel;
 using TorroVan.Messages;
@@ -223,6 +226,43 @@ namespace TorroVan.Tests
             MDelegationData read = new MDelegationData();
 
             read.ReadFromJSON(new DeserializationContext(reader, new ErrorBag()));
+
+            Assert.Equal(delegation.StartDate, read.StartDate);
+            Assert.Equal(delegation.EndDate, read.EndDate);
+        }
+
+        private static T XmlRoundTrip<T>(T message) where T : IMessage, new()
+        {
+            StringWriter text = new StringWriter();
+            message.WriteToXML(new SerializationContext(new XmlTextWriter(text)), "m", typeof(T));
+            XmlTextReader reader = new XmlTextReader(new StringReader(text.ToString()));
+            reader.MoveToContent();
+            T read = new T();
+            read.ReadFromXML(new DeserializationContext(reader, new ErrorBag()));
+            return read;
+        }
+
+        [Fact]
+        public void XmlDecimal_WrittenUnderACommaCulture_IsReadBack()
+        {
+            CultureInfo culture = Thread.CurrentThread.CurrentCulture;
+            Thread.CurrentThread.CurrentCulture = new CultureInfo("fr-FR");
+            try
+            {
+                Assert.Equal(1.5m, XmlRoundTrip(new MWeightedTheme { Weight = 1.5m }).Weight);
+            }
+            finally
+            {
+                Thread.CurrentThread.CurrentCulture = culture;
+            }
+        }
+
+        [Fact]
+        public void XmlDate_WrittenDateOnly_IsReadBack()
+        {
+            MDelegationData delegation = new MDelegationData { StartDate = new DateTime(2024, 1, 15), EndDate = new DateTime(2024, 2, 1) };
+
+            MDelegationData read = XmlRoundTrip(delegation);
 
             Assert.Equal(delegation.StartDate, read.StartDate);
             Assert.Equal(delegation.EndDate, read.EndDate);

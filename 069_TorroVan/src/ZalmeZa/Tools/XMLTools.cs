@@ -39,8 +39,6 @@ namespace ZalmeZa.Tools
         public static void WriteMandatoryIntInElement(int i, SerializationContext context, string tagname)
         {
             context.XmlTextWriter.WriteStartElement(tagname);
-            // Written with the current culture, while the decimal reader parses with the invariant
-            // culture.
             context.XmlTextWriter.WriteString(i.ToString());
             context.XmlTextWriter.WriteEndElement();
         }
@@ -56,7 +54,7 @@ namespace ZalmeZa.Tools
         public static void WriteMandatoryDecimalInElement(decimal d, SerializationContext context, string tagname)
         {
             context.XmlTextWriter.WriteStartElement(tagname);
-            context.XmlTextWriter.WriteString(d.ToString());
+            context.XmlTextWriter.WriteString(d.ToString(CultureInfo.InvariantCulture));
             context.XmlTextWriter.WriteEndElement();
         }
 
@@ -298,7 +296,7 @@ namespace ZalmeZa.Tools
             string s = context.XmlTextReader.ReadString();
             if (s != null)
             {
-                return DateTime.ParseExact(s, "s", CultureInfo.InvariantCulture);
+                return DateTime.ParseExact(s, new string[] { "yyyy-MM-dd", "yyyy-MM-dd HH:mm:ss", "s" }, CultureInfo.InvariantCulture, DateTimeStyles.None);
             }
             return null;
         }
