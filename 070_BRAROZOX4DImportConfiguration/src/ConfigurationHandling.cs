@@ -182,7 +182,7 @@ namespace BRAROZO.X4D.Import.Configuration
                     return null;
 
                 // More than one system configuration is treated as ambiguous and gives null.
-                if (cfgList.Length > 1)
+                if (cfgList.Length != 1)
                     return null;
 
                 byte[] buffer = new byte[0];
@@ -296,8 +296,12 @@ namespace BRAROZO.X4D.Import.Configuration
                 // stale copy. Check and set happen under the shared lock. The plain exception
                 // carries no lock details.
                 LoadDGraphFromConfig();
+                int ownVersion = ConfigVersion;
+                int storedVersion = GetConfigVersion();
                 if (isLocked())
                     throw new ConfigurationIsLocked();
+                if (ownVersion < storedVersion)
+                    ConfigVersion = storedVersion;
 
                 DNode ic = mConfiguration.GetDescendant("ImportChannels");
                 ic.set_Attribute("Locked", "true");
@@ -307,6 +311,8 @@ namespace BRAROZO.X4D.Import.Configuration
                 // Writing the lock attributes bumps ConfigVersion. Other holders of older versions
                 // will then fail on saveToX4D until they reload.
                 SaveCurrentConfig();
+                if (ownVersion < storedVersion)
+                    ConfigVersion = ownVersion;
             }
             return true;
         }

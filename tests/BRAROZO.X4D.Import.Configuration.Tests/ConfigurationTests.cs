@@ -60,6 +60,17 @@ namespace BRAROZO.X4D.Import.Configuration.Tests
         }
 
         [Fact]
+        public void LockOnAnOutdatedInstanceKeepsItOutdated()
+        {
+            string file = NewConfigFile();
+            ConfigurationHandling first = new ConfigurationHandling(file);
+            new ConfigurationHandling(file).AddImportConfiguration(new StandardImportConfig("a"));
+            first.Lock("user", "test");
+            first.RemoveAllImportConfigurations();
+            Assert.Throws<OutDatedException>(() => first.saveToX4D());
+        }
+
+        [Fact]
         public void DeletionScheduleIsOfferedOnlyForDeletionByAge()
         {
             StandardImportConfig config = new StandardImportConfig("n");
