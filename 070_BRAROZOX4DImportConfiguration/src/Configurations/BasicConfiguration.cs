@@ -52,7 +52,7 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations {
                 string key = property.Name;
                 while (key.StartsWith("\t")) key = key.Remove(0, 1);
                 _properties.Add(key, property);
-                DeclaredProperties.Add(property.Name);
+                DeclaredProperties.Add(key);
             }
         }
 
