@@ -84,6 +84,16 @@ namespace BRAROZO.X4D.Import.Configuration.Tests
         }
 
         [Fact]
+        public void StandardChannelOffersItsFolderAndFileSettings()
+        {
+            StandardImportConfig config = new StandardImportConfig("n");
+            Assert.Contains(config.DataFolder, config.GetAllowedProperties(true));
+            Assert.Contains(config.SignalFolder, config.GetAllowedProperties(true));
+            config.SetPropertyValue(config.SignalInBatchFolder, true);
+            Assert.DoesNotContain(config.SignalFolder, config.GetAllowedProperties(true));
+        }
+
+        [Fact]
         public void RollBackRestoresTheCommittedValue()
         {
             PlainFolderConfig config = new PlainFolderConfig();

@@ -63,6 +63,15 @@ namespace BRAROZO.X4D.Import.Configuration.Configurations
                 l.Add(DeletionSchedule);
             l.Add(Priority);
             l.Add(ProcesssInfo);
+            l.Add(SignalInBatchFolder);
+            // SignalFolder is listed only when signals are not kept in the batch folder.
+            if (!(bool)SignalInBatchFolder.Value)
+                l.Add(SignalFolder);
+            l.Add(DataFolder);
+            l.Add(JobFileName);
+            l.Add(JobFileExtension);
+            l.Add(DataFileExtension);
+            l.Add(ReportMissingSignals);
             l.Add(ReformatImages);
             l.Add(BatchProperties);
 
