@@ -110,8 +110,8 @@ namespace BRAROZO.X4D.Import.Configuration
             {
                 // classname is GetType().Name with no namespace. throwOnError=true makes a lookup
                 // failure throw instead of returning null.
-                Type importType = System.Reflection.Assembly.GetExecutingAssembly().GetType(classname, true);
-                retVal = (ImportParameterType)importType.GetConstructor(new Type[] { typeof(string) }).Invoke(new object[] { typename });
+                Type importType = System.Reflection.Assembly.GetExecutingAssembly().GetType(typeof(ImportParameterType).FullName + "+" + classname, true);
+                retVal = (ImportParameterType)importType.GetConstructor(System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic, null, new Type[] { typeof(string) }, null).Invoke(new object[] { typename });
                 retVal._Deserialize(data);
             }
             return retVal;

@@ -104,6 +104,14 @@ namespace BRAROZO.X4D.Import.Configuration.Tests
         }
 
         [Fact]
+        public void UnknownEnumerationTypeIsRebuiltFromItsText()
+        {
+            var type = (ImportParameterType.ImportParameterSimpleEnumerationType)ImportParameterType.Deserialize("ImportParameterSimpleEnumerationType|papersize|1|2|A4|2|6|Letter|");
+            Assert.Equal("A4", type.Values[1]);
+            Assert.Equal("Letter", type.Values[2]);
+        }
+
+        [Fact]
         public void AvailableChannelTypesAreListed()
         {
             var types = new ConfigurationHandling(NewConfigFile()).GetAllAvailableChannelTypes().Values;
