@@ -145,7 +145,10 @@ namespace BRAROZO.X4D.Import.Configuration {
                 Type type = Type.GetType(typeName);
                 if (type == null) {
                     CodeTypeReference typeReference = new CodeTypeReference(typeName);
-                    type = typeReference.GetType();
+                    foreach (System.Reflection.Assembly assembly in AppDomain.CurrentDomain.GetAssemblies()) {
+                        type = assembly.GetType(typeName);
+                        if (type != null) break;
+                    }
                 }
                 ValueType = type;
             } catch (Exception) {

@@ -104,6 +104,14 @@ namespace BRAROZO.X4D.Import.Configuration.Tests
         }
 
         [Fact]
+        public void StoredPropertyKeepsATypeOutsideTheCoreLibrary()
+        {
+            DNode node = new DGraphClass().CreateDescendant("/Property");
+            new Property("Import_Test_Address", typeof(Uri), true, null, null, new Uri("http://localhost/")).SaveAsDNode(node);
+            Assert.Equal(typeof(Uri), new Property(node).ValueType);
+        }
+
+        [Fact]
         public void UnknownEnumerationTypeIsRebuiltFromItsText()
         {
             var type = (ImportParameterType.ImportParameterSimpleEnumerationType)ImportParameterType.Deserialize("ImportParameterSimpleEnumerationType|papersize|1|2|A4|2|6|Letter|");
