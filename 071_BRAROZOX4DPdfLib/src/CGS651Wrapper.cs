@@ -161,8 +161,9 @@ namespace BRAROZO.X4D.PdfLib
         }
 
         /// <summary>
-        /// The run begins, then continues with slices, then ends. Any nonzero result stops the
-        /// sequence and is returned, so the end call is skipped after a failure.
+        /// The run begins, then continues with slices, then ends. Any nonzero result, other than
+        /// e_NeedInput from a slice, stops the sequence and is returned, so the end call is
+        /// skipped after a failure.
         /// </summary>
         public int RunScript(string script)
         {
@@ -177,7 +178,7 @@ namespace BRAROZO.X4D.PdfLib
             while (maxStringPartLength < length)
             { 
                 result = processStringContinue(script, maxStringPartLength);
-                if (result != 0)
+                if (result != 0 && result != e_NeedInput)
                     return result;
                 length -= maxStringPartLength; 
                 script = script.Substring(maxStringPartLength); 
@@ -185,7 +186,7 @@ namespace BRAROZO.X4D.PdfLib
             // This sends the remaining slice. For an empty script it sends a zero-length slice,
             // and the begin and end calls still run.
             result = processStringContinue(script, (uint)length);
-            if (result != 0)
+            if (result != 0 && result != e_NeedInput)
                 return result; 
             return processStringEnd(); 
         }
