@@ -217,6 +217,7 @@ namespace BRAROZO.X4D.PdfLib
                 {
                     throw new System.ApplicationException("err_InvalidParams");
                 }
+                destfile = this.getFileName(destfile);
 
                 //resolution X
                 string rx_str = this.findArg("/rx:", argc, argv);
