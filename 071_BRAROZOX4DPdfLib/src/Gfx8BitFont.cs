@@ -379,15 +379,15 @@ namespace BRAROZO.X4D.PdfLib
 						} else if((name.Length>=2&&name.Length<=4)&&(System.Char.IsDigit(name[0])&&System.Char.IsDigit(name[1]))&&!charKeyed
 						)
 						{
-							u=Convert.ToInt32(name);
+							u=parseLeadingDigits(name);
 						} else if((name.Length>=3&&name.Length<=5)&&(System.Char.IsDigit(name[1])&&System.Char.IsDigit(name[2]))
 						)
 						{
-							u=Convert.ToInt32(name.Substring(1));
+							u=parseLeadingDigits(name.Substring(1));
 						} else if((name.Length>=4&&name.Length<=6)&&System.Char.IsDigit(name[2])&&System.Char.IsDigit(name[3])
 						 )
 						{
-							u=Convert.ToInt32(name.Substring(2));
+							u=parseLeadingDigits(name.Substring(2));
 						} else if((name.Length>=7)&&name[0]=='u'&&name[1]=='n'&&name[2]=='i'&&Statics.IsXDigit(name[3])&&Statics.IsXDigit(name[4])&&Statics.IsXDigit(name[5])&&Statics.IsXDigit(name[6])
 						)
 						{
@@ -579,6 +579,17 @@ namespace BRAROZO.X4D.PdfLib
 		public bool HasEncoding { get { return hasEncoding; } }
 		public bool UsesMacRomanEnc { get { return usesMacRomanEnc; } }
 		public double getWidth(byte c) { return widths[c]; }
+
+		// Reads the leading ASCII decimal digits of s, or 0 if there are none.
+		private static int parseLeadingDigits(string s)
+		{
+			int n=0;
+			while(n<s.Length&&s[n]>='0'&&s[n]<='9')
+			{
+				++n;
+			}
+			return n>0?Convert.ToInt32(s.Substring(0,n)):0;
+		}
 
 		public int[] getCodeToGIDMap(FoFiTrueType ff)
 		{
