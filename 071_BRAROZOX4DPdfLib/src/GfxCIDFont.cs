@@ -442,9 +442,9 @@ namespace BRAROZO.X4D.PdfLib
 					while((j-i)>1)
 					{
 						int k=(i+j)/2;
-						// This search compares last rather than first, unlike the horizontal
+						// This search compares first, like the horizontal
 						// search above.
-						if(widths.excepsV[k].last<=cid)
+						if(widths.excepsV[k].first<=cid)
 						{
 							i=k;
 						} else
