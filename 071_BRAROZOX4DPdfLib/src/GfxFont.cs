@@ -230,7 +230,8 @@ namespace BRAROZO.X4D.PdfLib
         // not embedded.
         public bool getEmbeddedFontID(PdfObject.Ref embID)
         {
-            embID = embFontID;
+            embID.num = embFontID.num;
+            embID.gen = embFontID.gen;
             return embFontID.num >= 0;
         }
 
@@ -419,7 +420,7 @@ namespace BRAROZO.X4D.PdfLib
             }
 
             // look for an external font file with a Base-14 name
-            if (ps && !isCIDFont() && ((Gfx8BitFont)this).base14 != null)
+            if (!ps && !isCIDFont() && ((Gfx8BitFont)this).base14 != null)
             {
                 base14Name = ((Gfx8BitFont)this).base14.base14Name;
                 if ((path = GlobalParams.globalParams.findFontFile(base14Name)) != null)
