@@ -23,7 +23,20 @@ namespace BRAROZO.X4D.PdfLib
             {
                 if (obj == null)
                     throw new ArgumentNullException("Object cannot be null");
-                return (T)Process(obj, new Dictionary<object, object>());
+                return (T)Process(obj, new Dictionary<object, object>(new ReferenceComparer()));
+            }
+
+            private sealed class ReferenceComparer : IEqualityComparer<object>
+            {
+                public new bool Equals(object x, object y)
+                {
+                    return ReferenceEquals(x, y);
+                }
+
+                public int GetHashCode(object obj)
+                {
+                    return System.Runtime.CompilerServices.RuntimeHelpers.GetHashCode(obj);
+                }
             }
             
             /// <summary>
@@ -47,18 +60,26 @@ namespace BRAROZO.X4D.PdfLib
                     {
                         return circular[obj];
                     }
-                    // Drops the trailing two characters: "System.Int32[]" gives "System.Int32".
-                    string typeName = type.FullName.Substring(0, type.FullName.Length - 2);
-                    Type elementType = Type.GetType(string.Concat(typeName, ", ",
-                       type.Assembly.FullName));
+                    // The element type of the array: "System.Int32[]" gives "System.Int32".
+                    Type elementType = type.GetElementType();
                     var array = obj as Array;
-                    Array copied = Array.CreateInstance(elementType, array.Length);
+                    int[] lengths = new int[array.Rank];
+                    for (int d = 0; d < array.Rank; d++)
+                        lengths[d] = array.GetLength(d);
+                    Array copied = Array.CreateInstance(elementType, lengths);
                     // Registered before the elements are copied, so an element pointing back at
                     // this array gets the copy.
                     circular[obj] = copied;
                     for (int i = 0; i < array.Length; i++)
                     {
-                        var elementValue = array.GetValue(i);
+                        int[] indices = new int[array.Rank];
+                        int rest = i;
+                        for (int d = array.Rank - 1; d >= 0; d--)
+                        {
+                            indices[d] = rest % lengths[d];
+                            rest /= lengths[d];
+                        }
+                        var elementValue = array.GetValue(indices);
                         object copy = null;
                         if (elementValue != null && circular.ContainsKey(elementValue))
                         {
@@ -68,7 +89,7 @@ namespace BRAROZO.X4D.PdfLib
                         {
                             copy = Process(elementValue, circular);
                         }
-                        copied.SetValue(copy, i);
+                        copied.SetValue(copy, indices);
                     }
                     return Convert.ChangeType(copied, obj.GetType());
                 }
@@ -83,7 +104,10 @@ namespace BRAROZO.X4D.PdfLib
                     // Registered before the fields are walked, so a cycle back to this object
                     // resolves to the copy.
                     circular[obj] = toret;
-                    System.Reflection.FieldInfo[] fields = type.GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance);
+                    var fieldList = new List<System.Reflection.FieldInfo>();
+                    for (Type t = type; t != null; t = t.BaseType)
+                        fieldList.AddRange(t.GetFields(System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.DeclaredOnly));
+                    System.Reflection.FieldInfo[] fields = fieldList.ToArray();
                     foreach (System.Reflection.FieldInfo field in fields)
                     {
                         object fieldValue = field.GetValue(obj);
