@@ -316,7 +316,7 @@ namespace BRAROZO.X4D.PdfLib
             }
             else
             {
-                color0 = vertices[v].color;
+                Array.Copy(vertices[v].color.c, color0.c, vertices[v].color.c.Length);
             }
 
             v = triangles[i][1];
@@ -332,7 +332,7 @@ namespace BRAROZO.X4D.PdfLib
             }
             else
             {
-                color1 = vertices[v].color;
+                Array.Copy(vertices[v].color.c, color1.c, vertices[v].color.c.Length);
             }
 
             v = triangles[i][2];
@@ -348,7 +348,7 @@ namespace BRAROZO.X4D.PdfLib
             }
             else
             {
-                color2 = vertices[v].color;
+                Array.Copy(vertices[v].color.c, color2.c, vertices[v].color.c.Length);
             }
         }
 
