@@ -61,7 +61,7 @@ namespace BRAROZO.X4D.PdfLib
         {
             buf = buf.Trim();
             var p = buf.IndexOf(' ');
-            return int.TryParse(buf.Substring(0, p > 0 ? p : buf.Length), NumberStyles.AllowLeadingWhite|NumberStyles.AllowTrailingWhite, CultureInfo.InvariantCulture, out u);
+            return int.TryParse(buf.Substring(0, p > 0 ? p : buf.Length), NumberStyles.AllowLeadingWhite|NumberStyles.AllowTrailingWhite|NumberStyles.AllowLeadingSign, CultureInfo.InvariantCulture, out u);
         }
         /// <summary>
         /// ASCII '0' to '9' only; other Unicode digits are not accepted.
