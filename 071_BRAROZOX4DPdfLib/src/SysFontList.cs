@@ -292,6 +292,7 @@ internal class SysFontInfo : System.Object {  // SysFontInfo instances hold info
       } 
 
       // enumerate each installed font
+      try {
       foreach(string tempRef1 in regKey.GetValueNames())
       {
          kName = tempRef1;
@@ -319,9 +320,10 @@ internal class SysFontInfo : System.Object {  // SysFontInfo instances hold info
               // The file is loaded once per name, and only the first family is inspected, so every
               // name from a collection file gets the character set of that first family.
               PrivateFontCollection pfc = new PrivateFontCollection();
+              Font font = null;
+              try {
               pfc.AddFontFile(fontPath);
               FontFamily family = pfc.Families[0];
-              Font font;
               // Probing styles in this order picks any style the family has, because constructing
               // a Font with an unavailable style throws.
               FontStyle fontStyle = FontStyle.Regular;
@@ -348,12 +350,20 @@ internal class SysFontInfo : System.Object {  // SysFontInfo instances hold info
               } 
               // Both objects are disposed per name; a Font built from a PrivateFontCollection must
               // be released before the collection.
-              font.Dispose();
-              pfc.Dispose();
+              } catch (Exception) {
+                // a font file that cannot be loaded or used is skipped
+              } finally {
+                if (font != null) {
+                  font.Dispose();
+                }
+                pfc.Dispose();
+              }
             }
          }
       }  // for each k
+      } finally {
       regKey.Close();
+      }
     }
 
     //------------------------------------------------------------------------
