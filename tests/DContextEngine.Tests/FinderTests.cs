@@ -64,6 +64,9 @@ public class FinderTests
 
         var longest = Call(finder, "Reduce2LongestTable", 0, candidates, new Dictionary<string, int> { { "0:0;0:0", 0 }, { "0:1;0:1", 0 } }, columns);
         Assert.Equal(new[] { "0:0;0:0" }, longest.Keys.ToArray());   // both totals lie on their key's line
+
+        var apart = Call(finder, "ReduceOverlappingCandidates", 0, candidates, new Dictionary<string, int> { { "0:0;0:0", 0 }, { ";0:0", 0 } }, columns);
+        Assert.Equal(new[] { ";0:0" }, apart.Keys.ToArray());        // text and total overlap, key and text don't
     }
 
     [Fact]

@@ -23,7 +23,7 @@ namespace DContextEngine.Finders
 	public partial class TableFinder : ITableFinder
 	{
 		#region  ReduceOverlappingCandidates
-		private Dictionary<string, int> ReduceOverlappingCandidates(List<List<IRecoItem>> Candidates, Dictionary<string, int> CandidateLines, List<List<List<IRecoItem>>> CandidateColumns)
+		private Dictionary<string, int> ReduceOverlappingCandidates(int KeyIndex, List<List<IRecoItem>> Candidates, Dictionary<string, int> CandidateLines, List<List<List<IRecoItem>>> CandidateColumns)
 		{
 			// With zero or one pattern there is nothing to compare, so the dictionary is returned
 			// unchanged.
@@ -44,12 +44,12 @@ namespace DContextEngine.Finders
 					if (string.IsNullOrEmpty(pat)) continue;
 					string[] colPattern = pat.Split(new[] {':'});
 					// Each non-empty part has the form "trimmedIndex:relativeLine", with one part
-					// per column in column order. Only the relative line is needed to align rows
-					// here.
+					// per column other than the key, in column order. Only the relative line is
+					// needed to align rows here.
 					int absLine = int.Parse(colPattern[1]);
-					for (int i2 = 0; i2 < Candidates[colIdx].Count; i2++)
+					for (int i2 = 0; i2 < Candidates[colIdx < KeyIndex ? colIdx : colIdx + 1].Count; i2++)
 					{
-						var otherCandidate = Candidates[colIdx][i2];
+						var otherCandidate = Candidates[colIdx < KeyIndex ? colIdx : colIdx + 1][i2];
 						List<Rectangle> combinedBbox = new List<Rectangle>();
 						if (otherCandidate == null) continue;
 						combinedBbox.Add(otherCandidate.BoundingBox);
@@ -62,9 +62,9 @@ namespace DContextEngine.Finders
 							string[] otherParts = parts[otherIdx].Split(new[] {':'});
 							int otherLine = int.Parse(otherParts[1]);
 							
-							for (int n2 = 0; n2 < Candidates[otherIdx].Count; n2++)
+							for (int n2 = 0; n2 < Candidates[otherIdx < KeyIndex ? otherIdx : otherIdx + 1].Count; n2++)
 							{
-								var dummy = Candidates[otherIdx][n2];
+								var dummy = Candidates[otherIdx < KeyIndex ? otherIdx : otherIdx + 1][n2];
 								// Two columns are compared only on the same table row: the line of
 								// the other column's item minus its offset must equal this item's
 								// line minus this column's offset.
@@ -145,7 +145,7 @@ namespace DContextEngine.Finders
 			// nothing survives, the method returns before Workingtable is cleared, so the previous
 			// rows stay.
 			allCandidates = ReduceKeyOverlappingCandidates(keyColIdx, Candidates, allCandidates, trimmedCandidates);
-			allCandidates = ReduceOverlappingCandidates(Candidates, allCandidates, trimmedCandidates);
+			allCandidates = ReduceOverlappingCandidates(keyColIdx, Candidates, allCandidates, trimmedCandidates);
 			allCandidates = Reduce2LongestTable(keyColIdx, Candidates, allCandidates, trimmedCandidates);
 			allCandidates = Reduce2MinimalLineSpan(allCandidates);
 			allCandidates = Reduce2MostTopLines(allCandidates);
@@ -183,8 +183,8 @@ namespace DContextEngine.Finders
 				{
 					if (colIdx == keyColIdx) continue;
 
-					if (linePattern[colIdx].Length == 0) continue;
-					string absolutePattern = linePattern[colIdx];
+					if (linePattern[colIdx < keyColIdx ? colIdx : colIdx - 1].Length == 0) continue;
+					string absolutePattern = linePattern[colIdx < keyColIdx ? colIdx : colIdx - 1];
 					string[] pattern = absolutePattern.Split(new[] {':'});
 					int relativeLine = int.Parse(pattern[1]);
 					int trimmedCandidateIndex = int.Parse(pattern[0]);
