@@ -504,10 +504,11 @@ namespace DContextEngine.Finders
 						field.Left = outfield.Value.BoundingBox.Left;
 						field.Right = outfield.Value.BoundingBox.Right;
 						field.value = outfield.Value.Text;
-						// Maps a page line number to an existing output row. Add fails on a
-						// duplicate key, so two rows whose amounts fall on the same line raise an
-						// error here.
-						dictAmountlines.Add(GetFieldlinenr(field, PageAmounts), outline.Index);
+						// Maps a page line number to an existing output row. Only the first row
+						// that maps to a line key, -1 included, is stored.
+						int linekey = GetFieldlinenr(field, PageAmounts);
+						if (!dictAmountlines.ContainsKey(linekey))
+							dictAmountlines.Add(linekey, outline.Index);
 					}
 				}
 
@@ -637,6 +638,8 @@ namespace DContextEngine.Finders
 						foreach (int lnr in dictAmountlines.Keys)
 						{
 							lineid = lnr;
+							if (!PageAmounts.ContainsKey(lineid))
+								continue;
 							outline = table.Rows[dictAmountlines[lineid]];
 							res = GetArticleNumber(null, PageAmounts[lineid].CompleteLine);
 							if (res != null) 
@@ -657,6 +660,8 @@ namespace DContextEngine.Finders
                         foreach (int lnr in dictAmountlines.Keys)
 						{
                             lineid = lnr;
+							if (!PageAmounts.ContainsKey(lineid))
+								continue;
 							outline = table.Rows[dictAmountlines[lineid]];
 							res = GetArticleText(PageAmounts[lineid].CompleteLine, 
 								((IField)outline.Regions[ContextBase.gFieldMapping.PosArticleNumber]).Value.BoundingBox.Right);
