@@ -44,7 +44,8 @@ namespace DContextEngine.Finders
 
 		String CheckMasterColumn(DGraph Cfg, String TableName, String Column)
 		{
-			Column = Cfg.Root.GetDescendant("/address/tab/" + Column).GetValueString();
+			DNode ColNode = Cfg.Root.GetDescendant("/address/tab/" + Column);
+			Column = ColNode == null ? null : ColNode.GetValueString();
 			// A missing configuration value returns null and makes the caller fall back to the
 			// bundled lists.
 			if (Column != null & !CatDB4Context.ColumnExists(TableName, Column))
