@@ -374,11 +374,13 @@ namespace DContextEngine
 						{
 							Guete2 = 1;
 							bRetVal = true;
+							bCandidateCheckHandled = false;
 							if (ContextBase.gVSTAControlled)
 							{
 								FireRetVal = false;
 								if (MatchParams.FireCandidateCheckEvent(value, ref FireRetVal))
 								{
+									bCandidateCheckHandled = true;
 									bRetVal = FireRetVal;
 								}
 								if (!bRetVal)
@@ -388,7 +390,7 @@ namespace DContextEngine
 									tmpMessage = "** Candidate '" + value + "' matched RegExp, but was rejected by CandidateCheckEvent";
 								}
 							}
-							else if (MatchParams.CandidateCheckFunc != null)
+							if (!bCandidateCheckHandled && MatchParams.CandidateCheckFunc != null)
 							{
 								bRetVal = MatchParams.ExecCandidateCheckFunc(value);
 								if (!bRetVal)
