@@ -143,28 +143,28 @@ namespace DContextEngine.SolutionSupport.Invoices
                                 IField TotalAmountField = null;
                                 IField DiscountRateField = null;
 
-                                if (Fieldmapping.PosQuantity.Substring(0, 5) != "ZZZZZ")
+                                if (!Fieldmapping.PosQuantity.StartsWith("ZZZZZ", StringComparison.Ordinal))
                                     QuantityField = (IField)modBase.GetOutputRegion(Row, Fieldmapping.PosQuantity);
                                 else
                                 {
                                     IRow TableRow = Targettable.Rows[j];
                                     QuantityField = (IField)modBase.GetOutputRegion(TableRow, Fieldmapping.PosQuantity);
                                 }
-                                if (Fieldmapping.PosSinglePrice.Substring(0, 5) != "ZZZZZ")
+                                if (!Fieldmapping.PosSinglePrice.StartsWith("ZZZZZ", StringComparison.Ordinal))
                                     SinglePriceField = (IField)modBase.GetOutputRegion(Row, Fieldmapping.PosSinglePrice);
                                 else
                                 {
                                     IRow TableRow = Targettable.Rows[j];
                                     SinglePriceField = (IField)modBase.GetOutputRegion(TableRow, Fieldmapping.PosSinglePrice);
                                 }
-                                if (Fieldmapping.PosTotalNetAmount.Substring(0, 5) != "ZZZZZ")
+                                if (!Fieldmapping.PosTotalNetAmount.StartsWith("ZZZZZ", StringComparison.Ordinal))
                                     TotalAmountField = (IField)modBase.GetOutputRegion(Row, Fieldmapping.PosTotalNetAmount);
                                 else
                                 {
                                     IRow TableRow = Workingtable.Rows[j];
                                     TotalAmountField = (IField)modBase.GetOutputRegion(TableRow, Fieldmapping.PosTotalNetAmount);
                                 }
-                                if (Fieldmapping.PosDiscountRate.Substring(0, 5) != "ZZZZZ")
+                                if (!Fieldmapping.PosDiscountRate.StartsWith("ZZZZZ", StringComparison.Ordinal))
                                     DiscountRateField = (IField)modBase.GetOutputRegion(Row, Fieldmapping.PosDiscountRate);
                                 else
                                 {
