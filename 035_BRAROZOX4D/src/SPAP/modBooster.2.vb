@@ -497,6 +497,7 @@ Module modBooster
                     mySearchMode(mySearchMode.GetUpperBound(0)) = ZendeLor.AddIn.DCAT.EDBSearchMode.DBOr
                     'as searchResult is dependant on all the other columns we search first for this one and then the others combined
                     For Each iSearchResult As Integer In searchResultTemp
+                        mySearchMode(mySearchMode.GetUpperBound(0)) = ZendeLor.AddIn.DCAT.EDBSearchMode.DBOr
                         ' The second-to-last value is replaced by what that column holds in the
                         ' row just found. This ties the final search to the record matched by the
                         ' earlier columns, not to the raw input.
