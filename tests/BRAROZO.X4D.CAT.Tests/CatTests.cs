@@ -490,6 +490,30 @@ namespace BRAROZO.X4D.CAT.Tests
 			var back = new Search.DateSearch { Separators = date.Separators };
 			Assert.Equal(new[] { "?", "." }, back.SeparatorList.ToArray());
 		}
+
+		[Fact]
+		public void TableSearchLeavesTheSearchAreaAsConfigured()
+		{
+			string share, db = global::CAT.Tests.MasterData.Make(out share);
+			try
+			{
+				using (var ds = new DataSet())
+				using (var ft = new FT.FreeText())
+				{
+					ds.LoadFromDirectory(db);
+					ft.ReadFromAbstract(Inputs.Recognised("Lieferant Meier AG", "Hamburg"));
+					var tab = new Search.Configuration { SimpleLookup = new Search.TableSearch("Vendors"), SearchArea = new FT.Region() };
+					tab.SearchArea.AddIncludingRectangle(new System.Drawing.Rectangle(0, 0, 2480, 1000));
+					tab.SearchArea.AddExcludingRectangle(new System.Drawing.Rectangle(0, 500, 100, 100));
+					tab.SimpleLookup.Add("NAME").Options.Region = null;   // the column takes the search area
+					string sCfg = tab.GetConfiguration();
+					for (int i = 0; i < 2; i++)
+						Assert.Equal("Meier AG", Search.Engine.DoSimpleSearches(tab, ft, ds).CaptureStacks.Single().Captures.Single().Value);
+					Assert.Equal(sCfg, tab.GetConfiguration());
+				}
+			}
+			finally { Directory.Delete(share, true); }
+		}
 	}
 
 	internal static class DataSetLoad

@@ -1840,9 +1840,9 @@ namespace BRAROZO.X4D.CAT.Search
                         if (SearchArea != null)
                         {
                             if (oColumnSearch.Options == null) { oColumnSearch.Options = new Database.Options(); }
-                            // A null region takes SearchArea itself, which is then intersected
-                            // with itself.
-                            if (oColumnSearch.Options.Region == null) { oColumnSearch.Options.Region = SearchArea; }
+                            // A null region takes a copy of SearchArea, which is then intersected
+                            // with SearchArea.
+                            if (oColumnSearch.Options.Region == null) { oColumnSearch.Options.Region = Region.Copy(SearchArea); }
                             if (!oColumnSearch.Options.Region.Intersect(SearchArea, iPageTotalCnt))
                             {
                                 return oRes;
