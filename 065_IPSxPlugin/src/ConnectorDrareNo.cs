@@ -1139,7 +1139,7 @@ namespace IPSxPlugin
 
                             if (files.Count > 0)
                             {
-                                if (_output.AddObject(document.IndexingType.Name, objectName, files))
+                                if (_output.AddObject((document ?? batch)?.IndexingType.Name, objectName, files))
                                 {
                                     Stream.Global.Summary.CreatedFiles += files.Count;
                                     AppEvent appAddLocationEvent = new AppEvent("addLocation", settings);
