@@ -48,4 +48,22 @@ public class DrawingTests
         target.UnlockBits(d);
         Assert.Equal(new byte[] { 0x0F, 0xF0 }, row);
     }
+
+    [Fact]
+    public void InsertLeftOfTheTargetPlacesTheInsertsVisiblePart()
+    {
+        var target = new Bitmap(16, 1, PixelFormat.Format1bppIndexed);
+        var insert = new Bitmap(16, 1, PixelFormat.Format1bppIndexed);
+        insert.SetResolution(300, 300);   // a scanned page's; a new Bitmap under Mono has 0 dpi
+        BitmapData d = insert.LockBits(new Rectangle(0, 0, 16, 1), ImageLockMode.WriteOnly, insert.PixelFormat);
+        Marshal.WriteByte(d.Scan0, 1, 0xFF);   // right half set
+        insert.UnlockBits(d);
+
+        Tools.InsertBitmap(target, new Point(-8, 0), insert);
+
+        d = target.LockBits(new Rectangle(0, 0, 16, 1), ImageLockMode.ReadOnly, target.PixelFormat);
+        byte[] row = { Marshal.ReadByte(d.Scan0, 0), Marshal.ReadByte(d.Scan0, 1) };
+        target.UnlockBits(d);
+        Assert.Equal(new byte[] { 0xFF, 0x00 }, row);
+    }
 }

@@ -317,13 +317,14 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
         }
 
         /// <summary>
-        /// Float version of the corner rotation above, with the same assumptions about the corners.
+        /// Float version of the corner rotation above, taking the real corners and centre, so a
+        /// rectangle that does not start at the origin turns about its own centre.
         /// </summary>
         private static System.Drawing.RectangleF calculateRotatedRect(System.Drawing.RectangleF r, float angle) {
-            PointF[] pts = { new PointF(r.Left, r.Top) , new PointF(r.Width, r.Top) , new PointF(r.Left, r.Height) , new PointF(r.Width, r.Height) };
+            PointF[] pts = { new PointF(r.Left, r.Top) , new PointF(r.Right, r.Top) , new PointF(r.Left, r.Bottom) , new PointF(r.Right, r.Bottom) };
 
             Matrix img = new Matrix();
-            img.RotateAt(angle, new PointF(r.Width / 2.0f, r.Height / 2.0f), MatrixOrder.Append);
+            img.RotateAt(angle, new PointF(r.Left + r.Width / 2.0f, r.Top + r.Height / 2.0f), MatrixOrder.Append);
             img.TransformPoints(pts);
 
             float minX = Math.Min(Math.Min(Math.Min(pts[0].X, pts[1].X), pts[2].X), pts[3].X);
@@ -618,10 +619,11 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
             if (bmp == null || insertBmp == null) return;
             if (bmp.PixelFormat != insertBmp.PixelFormat) return;
 
-            // The insert is clipped to the target bounds, and the source is cropped to match from
-            // its top-left corner.
+            // The insert is clipped to the target bounds, and the source is cropped to the part
+            // that lies on the target.
             Rectangle rTarget = Rectangle.Intersect(new Rectangle(insertLocation.X, insertLocation.Y, insertBmp.Width, insertBmp.Height), new Rectangle(0, 0, bmp.Width, bmp.Height));
-            if (rTarget.Size != insertBmp.Size) insertBmp = (Bitmap)BitmapFromBitmap(insertBmp, new Rectangle(0, 0, rTarget.Width, rTarget.Height));
+            if (rTarget.IsEmpty) return;
+            if (rTarget.Size != insertBmp.Size) insertBmp = (Bitmap)BitmapFromBitmap(insertBmp, new Rectangle(rTarget.X - insertLocation.X, rTarget.Y - insertLocation.Y, rTarget.Width, rTarget.Height));
             #region
             BitmapData bmpdata = bmp.LockBits(new Rectangle(0, 0, bmp.Width, bmp.Height), ImageLockMode.ReadWrite, bmp.PixelFormat); //Der alte wird verändert
             byte* scan0Target = (byte*)bmpdata.Scan0.ToPointer();
@@ -712,13 +714,13 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
 
         /// <summary>
         /// Returns a copy of region clipped to the source, with the same pixel format and
-        /// resolution. An empty intersection gives a 0x0 bitmap.
+        /// resolution. An empty intersection gives null.
         /// </summary>
         public static unsafe Image BitmapFromBitmap(Image srcBmpt, Rectangle region) {
             Bitmap srcBmp = (Bitmap)srcBmpt;
             if (srcBmp == null) return null;
             Rectangle bmpRegion = Rectangle.Intersect(region, new Rectangle(0, 0, srcBmp.Width, srcBmp.Height));
-            if (bmpRegion.IsEmpty) return new Bitmap(0, 0, srcBmp.PixelFormat);
+            if (bmpRegion.IsEmpty) return null;
             Bitmap resultBmp = new Bitmap(bmpRegion.Width, bmpRegion.Height, srcBmp.PixelFormat);
             resultBmp.SetResolution(srcBmp.HorizontalResolution, srcBmp.VerticalResolution);
             BitmapData srcbmpdata = srcBmp.LockBits(new Rectangle(0, 0, srcBmp.Width, srcBmp.Height), ImageLockMode.ReadOnly, srcBmp.PixelFormat);
