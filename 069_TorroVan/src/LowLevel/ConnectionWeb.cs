@@ -221,11 +221,15 @@ namespace TorroVan.LowLevel
                 MLogin.OnBehalfOf.Code = si.getOnBehalfOf();
 
 
-                // Only trust logins use the trustee service. Every other mode, including ticket
-                // logins, goes through the full-credentials service.
+                // Trust logins use the trustee service and ticket logins the ticket service. Every
+                // other mode goes through the full-credentials service.
                 if( si.getMode() == SessionInformation.TRUST_LOGIN )
                 {
                     Server.LoginFromTrustee(MLogin, this);
+                }
+                else if( si.getMode() == SessionInformation.TICKET_LOGIN )
+                {
+                    Server.LoginWithTicket(MLogin, this);
                 }
                 else
                 {
