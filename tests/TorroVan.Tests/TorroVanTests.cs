@@ -186,6 +186,17 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void IndexCard_SetValuesForField_KeepsOtherGroups()
+        {
+            MIndexCard card = new MIndexCard();
+            card.SetValueForField("G", 0, "F", 0, "first");
+            card.SetValuesForField("G", 1, "F", "second");
+
+            Assert.Equal(new[] { "first" }, card.GetValuesForField("G", 0, "F").ToArray());
+            Assert.Equal(new[] { "second" }, card.GetValuesForField("G", 1, "F").ToArray());
+        }
+
+        [Fact]
         public void QueryParameters_AreUrlEncodedJson()
         {
             string value = new TorroVanMessageSerializer().SerializeUrlParameter(new MSIBatchSearchCriteria { LabelContaining = "a b", State = new MState("Creating") }, true, Encoding.UTF8);

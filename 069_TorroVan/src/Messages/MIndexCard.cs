@@ -307,12 +307,14 @@ namespace TorroVan.Messages {
 		}
 
 		/// <summary>
-		/// The field is cleared in all groups first, so after the loop the values sit at numbers 0
-		/// to n-1 in the chosen group. A null array only clears; an empty one clears and may still
+		/// The field is cleared in the chosen group first, so after the loop the values sit at
+		/// numbers 0 to n-1 there. A null array only clears; an empty one clears and may still
 		/// create nothing.
 		/// </summary>
 		public void SetValuesForField(string groupName, int groupNo, string fieldName, params string[] values) {
-			RemoveAllValuesForField(new MCode(fieldName));
+			MIndexGroup indexGroup = FindGroup(groupName, groupNo, false);
+			if(null!=indexGroup)
+				indexGroup.SetValuesForField(fieldName, null);
 			if(null==values)
 				return;
 			for(int i=0;i<values.Length;i++) {
