@@ -25,10 +25,10 @@ namespace TorroVan.Messages {
 		}
 		
 		public MLTABinaryData(MLTABinaryData toCopy) {
-			// The copy rebuilds only the sequence marker; the copy's binary field is the fresh
-			// empty instance from its initializer, not the source's content.
+			// The copy rebuilds the sequence marker and takes the source's binary content.
 			this.Seq = ((toCopy.Seq == null) ? null : ((TorroVan.Messages.MLTASEQ)(System.Activator.CreateInstance(toCopy.Seq.GetType(), new object[] {
 								(toCopy.Seq as TorroVan.Messages.MLTASEQ)}))));
+			this.Binary = toCopy.Binary;
 		}
 		
 		public virtual void Initialize() {
