@@ -40,6 +40,7 @@ namespace TorroVan.Messages {
         public MDCObjectMergeOptions ( MDCObjectMergeOptions toCopy ) {
             // Building ObjectsToMerge manually
             ObjectsToMerge = new List<MCode> (toCopy.ObjectsToMerge) ;
+            Binary = toCopy.Binary ;
         }
 
         public virtual void Initialize () {
