@@ -45,14 +45,13 @@ namespace TorroVan.Messages
 		/// <summary>
 		/// Nested messages are copied through their runtime type's copy constructor, so a subclass
 		/// instance stays a subclass; each such type needs a public constructor taking one instance
-		/// of itself. DataAsRawBinary is not copied and keeps the fresh empty instance from its
-		/// initializer.
+		/// of itself. DataAsRawBinary takes the source's instance.
 		/// </summary>
 		public MBinaryContentCreateData (MBinaryContentCreateData toCopy)
 		{
 			BaseInfo = toCopy.BaseInfo != null ? (MBinaryContentBaseInfo)Activator.CreateInstance(toCopy.BaseInfo.GetType(), new Object[] { toCopy.BaseInfo }) : null;
 			CheckData = toCopy.CheckData != null ? (MBinaryContentCheckData)Activator.CreateInstance(toCopy.CheckData.GetType(), new Object[] { toCopy.CheckData }) : null;
-			// DataAsRawBinary omitted
+			DataAsRawBinary = toCopy.DataAsRawBinary;
 			Storage = toCopy.Storage;
 			// Copied as a nullable value, so an unset flag stays unset in the copy rather than
 			// becoming false.
