@@ -29,6 +29,7 @@ namespace TorroVan.Messages
 
         public MBinaryContent(MBinaryContent toCopy)
         {
+			Binary = toCopy.Binary;
 		}
         #endregion
 
