@@ -20,11 +20,11 @@ public class MDCObjectNoteFullInfo : MDCObjectNoteInfo
 	}
 
 	/// <summary>
-	/// The copy does not copy Binary. The copy keeps the fresh empty BinaryData from the field
-	/// initializer, not the source's content.
+	/// Binary is taken from the source, so the copy carries the same binary content.
 	/// </summary>
 	public MDCObjectNoteFullInfo(MDCObjectNoteFullInfo typeToCopy) : base(typeToCopy)
 	{
+		this.Binary = typeToCopy.Binary;
 	}
 
 	public override void Initialize()
