@@ -134,6 +134,7 @@ namespace TorroVan.Services.Cache
 		{
 			this.retentionDefinitionService.Reactivate(tmpthisinstance);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		public void Delete(MCode tmpthisinstance)
 		{
