@@ -324,12 +324,18 @@ namespace BRAROZO.X4D.Import.Configuration
                 // Unlock does not check who holds the lock. It clears the attributes whether or
                 // not the configuration was locked.
                 LoadDGraphFromConfig();
+                int ownVersion = ConfigVersion;
+                int storedVersion = GetConfigVersion();
+                if (ownVersion < storedVersion)
+                    ConfigVersion = storedVersion;
                 DNode ic = mConfiguration.GetDescendant("ImportChannels");
                 ic.set_Attribute("Locked", "false");
                 ic.set_Attribute("lockedbyUser", "");
                 ic.set_Attribute("lockedbyComponent", "");
                 ic.set_Attribute("lockedSince", "");
                 SaveCurrentConfig();
+                if (ownVersion < storedVersion)
+                    ConfigVersion = ownVersion;
             }
             return true;
         }

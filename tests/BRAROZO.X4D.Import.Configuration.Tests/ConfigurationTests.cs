@@ -71,6 +71,18 @@ namespace BRAROZO.X4D.Import.Configuration.Tests
         }
 
         [Fact]
+        public void UnLockOnAnOutdatedInstanceKeepsItOutdated()
+        {
+            string file = NewConfigFile();
+            ConfigurationHandling first = new ConfigurationHandling(file);
+            first.Lock("user", "test");
+            new ConfigurationHandling(file).AddImportConfiguration(new StandardImportConfig("a"));
+            first.UnLock();
+            first.RemoveAllImportConfigurations();
+            Assert.Throws<OutDatedException>(() => first.saveToX4D());
+        }
+
+        [Fact]
         public void DeletionScheduleIsOfferedOnlyForDeletionByAge()
         {
             StandardImportConfig config = new StandardImportConfig("n");
