@@ -362,7 +362,7 @@ namespace DContextEngine.SolutionSupport.Invoices
                                 }
                             }
                             FreeText.SegmentMergeWidth = oldmerge;
-                            return feld;
+                            return tmpfeld;
 
                         }
 
