@@ -1256,6 +1256,8 @@ namespace DContextEngine.SolutionSupport.Invoices
                         else
                             fields[w] = Convert.ToDateTime(DateText);
                         break;
+                    case CRegionType.Formatted:
+                    case CRegionType.SF2:
                     case CRegionType.DBLookup:
                         fields[w] = ((IField)row.Regions[cpTable.SearchFields[w].Name]).Value.Text;
                         break;
