@@ -98,12 +98,11 @@ namespace XExportExtension
                 catch { throw; }
             }
         }
-        public void DrawString(string fvalue, System.Drawing.Font font,
-                               Color b, System.Drawing.RectangleF rect)
+        /// <summary>
+        /// Opens the FixedPage element with the page's size, unless it is already open.
+        /// </summary>
+        private void OpenFixedPage()
         {
-            FontImage fi = null;
-            // Only the first draw call on a page opens the FixedPage element; DrawImage repeats
-            // the same block, so either call may come first.
             if (m_xmlWriter.WriteState == WriteState.Start)
             {
                 m_xmlWriter.WriteStartElement("FixedPage");
@@ -117,6 +116,15 @@ namespace XExportExtension
                 m_xmlWriter.WriteAttributeString("xml:lang",
                                                  "en-US");
             }
+        }
+
+        public void DrawString(string fvalue, System.Drawing.Font font,
+                               Color b, System.Drawing.RectangleF rect)
+        {
+            FontImage fi = null;
+            // Only the first draw call on a page opens the FixedPage element, so either call may
+            // come first.
+            OpenFixedPage();
             Uri fontUri = null;
             // Fonts are matched by name only, so two fonts with the same name but different style
             // or size share one embedded image.
@@ -207,19 +215,7 @@ namespace XExportExtension
 
         public void DrawImage(Bitmap image, double x, double y)
         {
-            if (m_xmlWriter.WriteState == WriteState.Start)
-            {
-                m_xmlWriter.WriteStartElement("FixedPage");
-                m_xmlWriter.WriteAttributeString("Width",
-                                                 m_Width.ToString("####0.00", Glob.NumberFormatInfo.InvariantInfo));
-                m_xmlWriter.WriteAttributeString("Height",
-                                                 m_Height.ToString("####0.00", Glob.NumberFormatInfo.InvariantInfo));
-                m_xmlWriter.WriteAttributeString("xmlns",
-                                                 "http://schemas.microsoft.com/xps/2005/06");
-                // Must be named xml:lang as above, not just lang
-                m_xmlWriter.WriteAttributeString("xml:lang",
-                                                 "en-US");
-            }
+            OpenFixedPage();
             string pathdata="";
             XpsImage imresc = null;
             MemoryStream ms = new MemoryStream();
@@ -294,18 +290,7 @@ namespace XExportExtension
         {
             if (m_xmlWriter.WriteState != WriteState.Closed)
             {
-                if (m_xmlWriter.WriteState == WriteState.Start)
-                {
-                    m_xmlWriter.WriteStartElement("FixedPage");
-                    m_xmlWriter.WriteAttributeString("Width",
-                                                     m_Width.ToString("####0.00", Glob.NumberFormatInfo.InvariantInfo));
-                    m_xmlWriter.WriteAttributeString("Height",
-                                                     m_Height.ToString("####0.00", Glob.NumberFormatInfo.InvariantInfo));
-                    m_xmlWriter.WriteAttributeString("xmlns",
-                                                     "http://schemas.microsoft.com/xps/2005/06");
-                    m_xmlWriter.WriteAttributeString("xml:lang",
-                                                     "en-US");
-                }
+                OpenFixedPage();
                 // Add the end tag for the FixedPage
                 m_xmlWriter.WriteEndElement();
                 // Flush the page changes to the document

@@ -119,10 +119,10 @@ internal class XpsPage : IDisposable {
         }
     }
     
-    public void DrawString(string fvalue, System.Drawing.Font font, System.Drawing.Color b, RectangleF rect) {
-        FontImage fontimage = null;
-
-        // The first draw call on the page opens the FixedPage root with the dimensions set so far.
+    /// <summary>
+    /// Opens the FixedPage root with the page's size, unless it is already open.
+    /// </summary>
+    private void OpenFixedPage() {
         if ((this.m_xmlWriter.WriteState) == System.Xml.WriteState.Start) {
             m_xmlWriter.WriteStartElement("FixedPage");
             m_xmlWriter.WriteAttributeString("Width", m_Width.ToString("####0.00", NumberFormatInfo.InvariantInfo));
@@ -130,6 +130,13 @@ internal class XpsPage : IDisposable {
             m_xmlWriter.WriteAttributeString("xmlns", "http://schemas.microsoft.com/xps/2005/06");
             m_xmlWriter.WriteAttributeString("xml:lang", "en-US");
         }
+    }
+    
+    public void DrawString(string fvalue, System.Drawing.Font font, System.Drawing.Color b, RectangleF rect) {
+        FontImage fontimage = null;
+
+        // The first draw call on the page opens the FixedPage root with the dimensions set so far.
+        OpenFixedPage();
 
         Uri fonturi = null;
         // A font already embedded by an earlier page is reused, but this page still needs its own
@@ -206,13 +213,7 @@ internal class XpsPage : IDisposable {
     }
 
     public void DrawImage(System.Drawing.Bitmap image, double x, double y) {
-        if ((this.m_xmlWriter.WriteState) == System.Xml.WriteState.Start) {
-            m_xmlWriter.WriteStartElement("FixedPage");
-            m_xmlWriter.WriteAttributeString("Width", m_Width.ToString("####0.00", NumberFormatInfo.InvariantInfo));
-            m_xmlWriter.WriteAttributeString("Height", m_Height.ToString("####0.00", NumberFormatInfo.InvariantInfo));
-            m_xmlWriter.WriteAttributeString("xmlns", "http://schemas.microsoft.com/xps/2005/06");
-            m_xmlWriter.WriteAttributeString("xml:lang", "en-US");
-        }
+        OpenFixedPage();
 
         string data = "";
 
@@ -272,13 +273,7 @@ internal class XpsPage : IDisposable {
     /// </summary>
     internal void save() {
         if (((this.m_xmlWriter.WriteState) != System.Xml.WriteState.Closed)) {
-            if ((this.m_xmlWriter.WriteState) == System.Xml.WriteState.Start) {
-                m_xmlWriter.WriteStartElement("FixedPage");
-                m_xmlWriter.WriteAttributeString("Width", m_Width.ToString("####0.00", NumberFormatInfo.InvariantInfo));
-                m_xmlWriter.WriteAttributeString("Height", m_Height.ToString("####0.00", NumberFormatInfo.InvariantInfo));
-                m_xmlWriter.WriteAttributeString("xmlns", "http://schemas.microsoft.com/xps/2005/06");
-                m_xmlWriter.WriteAttributeString("xml:lang", "en-US");
-            }
+            OpenFixedPage();
             m_xmlWriter.WriteEndElement();
             m_xpagewriter.Commit();
             m_xmlWriter.Close();
