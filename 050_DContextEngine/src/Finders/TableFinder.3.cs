@@ -858,15 +858,15 @@ namespace DContextEngine.Finders
                             continue;
                         if (cpTable.SearchFields[(int)fi].Required)
                         {
+                            var cand2 = cands[fi < KeyIndex ? fi : fi - 1];
                             // An empty slot for a required field makes the pattern fail for that
                             // key value.
-                            if (cands[fi < KeyIndex ? fi : fi - 1].Length == 0)
+                            if (cand2.Length == 0)
                             {
                                 cont = false;
                                 break;
                             }
 
-                            var cand2 = cands[fi < KeyIndex ? fi : fi - 1];
                             var cand3 = cand2.Split(':');
 
                             var diffln = int.Parse(cand3[1]);

@@ -47,9 +47,10 @@ namespace DContextEngine.Finders
 					// per column other than the key, in column order. Only the relative line is
 					// needed to align rows here.
 					int absLine = int.Parse(colPattern[1]);
-					for (int i2 = 0; i2 < Candidates[colIdx < KeyIndex ? colIdx : colIdx + 1].Count; i2++)
+					var colCandidates = Candidates[colIdx < KeyIndex ? colIdx : colIdx + 1];
+					for (int i2 = 0; i2 < colCandidates.Count; i2++)
 					{
-						var otherCandidate = Candidates[colIdx < KeyIndex ? colIdx : colIdx + 1][i2];
+						var otherCandidate = colCandidates[i2];
 						List<Rectangle> combinedBbox = new List<Rectangle>();
 						if (otherCandidate == null) continue;
 						combinedBbox.Add(otherCandidate.BoundingBox);
@@ -62,9 +63,10 @@ namespace DContextEngine.Finders
 							string[] otherParts = parts[otherIdx].Split(new[] {':'});
 							int otherLine = int.Parse(otherParts[1]);
 							
-							for (int n2 = 0; n2 < Candidates[otherIdx < KeyIndex ? otherIdx : otherIdx + 1].Count; n2++)
+							var otherCandidates = Candidates[otherIdx < KeyIndex ? otherIdx : otherIdx + 1];
+							for (int n2 = 0; n2 < otherCandidates.Count; n2++)
 							{
-								var dummy = Candidates[otherIdx < KeyIndex ? otherIdx : otherIdx + 1][n2];
+								var dummy = otherCandidates[n2];
 								// Two columns are compared only on the same table row: the line of
 								// the other column's item minus its offset must equal this item's
 								// line minus this column's offset.
@@ -183,8 +185,8 @@ namespace DContextEngine.Finders
 				{
 					if (colIdx == keyColIdx) continue;
 
-					if (linePattern[colIdx < keyColIdx ? colIdx : colIdx - 1].Length == 0) continue;
 					string absolutePattern = linePattern[colIdx < keyColIdx ? colIdx : colIdx - 1];
+					if (absolutePattern.Length == 0) continue;
 					string[] pattern = absolutePattern.Split(new[] {':'});
 					int relativeLine = int.Parse(pattern[1]);
 					int trimmedCandidateIndex = int.Parse(pattern[0]);
