@@ -296,12 +296,8 @@ namespace BRAROZO.X4D.Import.Configuration
                 // stale copy. Check and set happen under the shared lock. The plain exception
                 // carries no lock details.
                 LoadDGraphFromConfig();
-                int ownVersion = ConfigVersion;
-                int storedVersion = GetConfigVersion();
                 if (isLocked())
                     throw new ConfigurationIsLocked();
-                if (ownVersion < storedVersion)
-                    ConfigVersion = storedVersion;
 
                 DNode ic = mConfiguration.GetDescendant("ImportChannels");
                 ic.set_Attribute("Locked", "true");
@@ -310,9 +306,7 @@ namespace BRAROZO.X4D.Import.Configuration
                 ic.set_Attribute("lockedSince", DateTime.Now.ToString());
                 // Writing the lock attributes bumps ConfigVersion. Other holders of older versions
                 // will then fail on saveToX4D until they reload.
-                SaveCurrentConfig();
-                if (ownVersion < storedVersion)
-                    ConfigVersion = ownVersion;
+                SaveOverStoredVersion();
             }
             return true;
         }
@@ -324,20 +318,27 @@ namespace BRAROZO.X4D.Import.Configuration
                 // Unlock does not check who holds the lock. It clears the attributes whether or
                 // not the configuration was locked.
                 LoadDGraphFromConfig();
-                int ownVersion = ConfigVersion;
-                int storedVersion = GetConfigVersion();
-                if (ownVersion < storedVersion)
-                    ConfigVersion = storedVersion;
                 DNode ic = mConfiguration.GetDescendant("ImportChannels");
                 ic.set_Attribute("Locked", "false");
                 ic.set_Attribute("lockedbyUser", "");
                 ic.set_Attribute("lockedbyComponent", "");
                 ic.set_Attribute("lockedSince", "");
-                SaveCurrentConfig();
-                if (ownVersion < storedVersion)
-                    ConfigVersion = ownVersion;
+                SaveOverStoredVersion();
             }
             return true;
+        }
+
+        // Saves the just reloaded graph on top of the stored version. An instance that was
+        // already outdated gets its own version back, so it still counts as outdated.
+        private void SaveOverStoredVersion()
+        {
+            int ownVersion = ConfigVersion;
+            int storedVersion = GetConfigVersion();
+            if (ownVersion < storedVersion)
+                ConfigVersion = storedVersion;
+            SaveCurrentConfig();
+            if (ownVersion < storedVersion)
+                ConfigVersion = ownVersion;
         }
 
         //we store and read this information always from DGraph
