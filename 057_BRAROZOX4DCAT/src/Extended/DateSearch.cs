@@ -554,6 +554,38 @@ namespace BRAROZO.X4D.CAT.Extended
 			}
 		}
 		
+		// Reads the names under a "Months" node into a new month list; without that node the
+		// list stays as it is.
+		private void ReadMonths(Data oData)
+		{
+			if (!oData.SetToSucc("Months"))
+				return;
+			_oMonthList = new List<string>[12];
+			for (int i = 0; i < 12; i++)
+			{
+				_oMonthList[i] = new List<string>();
+				string sChildName = string.Format("Month_{0,2:00}", i + 1);
+				int[] iMonths = oData.GetNamedSuccArr(sChildName);
+				foreach (int iMonth in iMonths)
+				{
+					oData.SetToNode(iMonth);
+					string sMonth = oData.GetValStr();
+					oData.SetToPred();
+					if (!string.IsNullOrEmpty(sMonth))
+					{
+						_oMonthList[i].Add(sMonth);
+					}
+				}
+				// A month with no non-empty names goes back to null so WriteMonths and Clone
+				// treat it as unset.
+				if (_oMonthList[i].Count == 0)
+				{
+					_oMonthList[i] = null;
+				}
+			}
+			oData.SetToPred();
+		}
+
 		private void WriteMonths(Data oData)
 		{
 			// The "Months" section is written only when at least one month has a name, so an
@@ -669,27 +701,7 @@ namespace BRAROZO.X4D.CAT.Extended
 			// rebuild may have set.
 			_bAllowNoSepD = oData.GetChildValBool("AllowNoSep", _bAllowNoSepD);
 			_bUseDefaultSepRexp = oData.GetChildValBool("UseDefaultSepRexp", _bUseDefaultSepRexp);
-			if (oData.SetToSucc("Months"))
-			{
-				_oMonthList = new List<string>[12];
-				for (int i = 0; i < 12; i++)
-				{
-					List<string> oMonths = new List<string>();
-					int[] iMonths = oData.GetNamedSuccArr(string.Format("Month_{0,2:00}", i + 1));
-					foreach (int iMonth in iMonths)
-					{
-						oData.SetToNode(iMonth);
-						string sMonth = oData.GetValStr();
-						oData.SetToPred();
-						if (!string.IsNullOrEmpty(sMonth))
-						{
-							oMonths.Add(sMonth);
-						}
-					}
-					_oMonthList[i] = (oMonths.Count > 0) ? oMonths : null;
-				}
-				oData.SetToPred();
-			}
+			ReadMonths(oData);
 			if (oData.IsNode())
 			{
 				oData.SetAttVal("Type", "DateSearch");
@@ -971,32 +983,7 @@ namespace BRAROZO.X4D.CAT.Extended
 			_oSeps = Separators.LoadFromXML(oData);
 			// All month slots start as null; without a "Months" node no custom names remain.
 			_oMonthList = new List<string>[12];
-			if (oData.SetToSucc("Months"))
-			{
-				for (int i = 0; i < 12; i++)
-				{
-					_oMonthList[i] = new List<string>();
-					string sChildName = string.Format("Month_{0,2:00}", i + 1);
-					iDates = oData.GetNamedSuccArr(sChildName);
-					foreach (int iDate in iDates)
-					{
-						oData.SetToNode(iDate);
-						string sMonth = oData.GetValStr();
-						oData.SetToPred();
-						if (!string.IsNullOrEmpty(sMonth))
-						{
-							_oMonthList[i].Add(sMonth);
-						}
-					}
-					// A month with no non-empty names goes back to null so WriteMonths and Clone
-					// treat it as unset.
-					if (_oMonthList[i].Count == 0)
-					{
-						_oMonthList[i] = null;
-					}
-				}
-				oData.SetToPred();
-			}
+			ReadMonths(oData);
 			// A fresh Region is read and kept only if it is not trivial.
 			Region = new Region();
 			Region.LoadFromXML(oData);
