@@ -93,10 +93,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                string result = null;
-                result = this._baseFolder;
-                
-                return result;
+                return this._baseFolder;
             }
         }
 
@@ -104,10 +101,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                string result = null;
-                result = this._universeName;
-                
-                return result;
+                return this._universeName;
             }
             set
             {
@@ -125,10 +119,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                CustomRules result = null;
-                result = this._customRules;
-                
-                return result;
+                return this._customRules;
             }
         }
 
@@ -136,10 +127,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                FingerprintClusterServer result = null;
-                result = this._fpClusterServer;
-                
-                return result;
+                return this._fpClusterServer;
             }
         }
 
@@ -147,10 +135,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                FingerprintRules result = null;
-                result = this._fingerprintRules;
-                
-                return result;
+                return this._fingerprintRules;
             }
         }
 
@@ -158,10 +143,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                XTokenServer result = null;
-                result = this._xtokenServer;
-                
-                return result;
+                return this._xtokenServer;
             }
         }
 
@@ -169,10 +151,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                string result = null;
-                result = this._recoId;
-                
-                return result;
+                return this._recoId;
             }
         }
 
@@ -180,10 +159,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                string result = null;
-                result = this._freetextName;
-                
-                return result;
+                return this._freetextName;
             }
         }
 
@@ -209,10 +185,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                string result = null;
-                result = this._databasePath;
-                
-                return result;
+                return this._databasePath;
             }
         }
 
@@ -221,7 +194,6 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = false;
                 int p;
 
                 // Availability depends only on a non-empty path; the database itself is not
@@ -234,8 +206,7 @@ namespace Zendelor.XClassify.CLIX
                 {
                     p = 0;
                 }
-                result = (byte)p != 0;
-                return result;
+                return (byte)p != 0;
             }
         }
 

@@ -31,9 +31,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetTotalRuns(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetTotalRuns(this.m_pCallBack);
             }
         }
 
@@ -41,9 +39,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetActualRun(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualRun(this.m_pCallBack);
             }
         }
 
@@ -88,9 +84,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = Module1.CallBackGetActualEngineId(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualEngineId(this.m_pCallBack);
             }
         }
 
@@ -98,9 +92,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetTotalClasses(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetTotalClasses(this.m_pCallBack);
             }
         }
 
@@ -108,9 +100,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetActualClasses(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualClasses(this.m_pCallBack);
             }
         }
 
@@ -118,9 +108,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = Module1.CallBackGetActualClassId(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualClassId(this.m_pCallBack);
             }
         }
 
@@ -130,8 +118,7 @@ namespace Zendelor.XClassify.CLIX
             {
                 // Getters do not check for disposal; reading after Dispose passes a null callback
                 // to native code.
-                string result = Module1.ToManagedString(Module1.CallBackGetActualClassName(this.m_pCallBack));
-                return result;
+                return Module1.ToManagedString(Module1.CallBackGetActualClassName(this.m_pCallBack));
             }
         }
 
@@ -139,9 +126,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetTotalDocs(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetTotalDocs(this.m_pCallBack);
             }
         }
 
@@ -149,9 +134,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetActualDocs(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualDocs(this.m_pCallBack);
             }
         }
 
@@ -159,9 +142,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = Module1.CallBackGetActualDocId(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualDocId(this.m_pCallBack);
             }
         }
 
@@ -169,9 +150,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                string result = null;
-                result = Module1.ToManagedString(Module1.CallBackGetActualDocName(this.m_pCallBack));
-                return result;
+                return Module1.ToManagedString(Module1.CallBackGetActualDocName(this.m_pCallBack));
             }
         }
 
@@ -179,9 +158,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetTotalPages(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetTotalPages(this.m_pCallBack);
             }
         }
 
@@ -189,9 +166,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetActualPages(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualPages(this.m_pCallBack);
             }
         }
 
@@ -199,9 +174,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetActualPageIndex(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetActualPageIndex(this.m_pCallBack);
             }
         }
 
@@ -209,9 +182,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                uint result = 0;
-                result = Module1.CallBackGetDocPages(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetDocPages(this.m_pCallBack);
             }
         }
 
@@ -222,9 +193,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                double result = 0.0;
-                result = Module1.CallBackGetRunTime(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetRunTime(this.m_pCallBack);
             }
         }
 
@@ -233,9 +202,7 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = false;
-                result = Module1.CallBackIsRunFinished(this.m_pCallBack);
-                return result;
+                return Module1.CallBackIsRunFinished(this.m_pCallBack);
             }
         }
 

@@ -23,8 +23,7 @@ namespace Zendelor.XClassify.CLIX
 
         public override string ToString()
         {
-            string result = null;
-            result = string.Empty;
+            string result = string.Empty;
 
             // Native error details, when present, come before the standard exception text, one per
             // line.
@@ -43,9 +42,8 @@ namespace Zendelor.XClassify.CLIX
             }
 
             result = result + base.ToString();
-            string retVal = result;
             
-            return retVal;
+            return result;
         }
     }
 }

@@ -90,8 +90,7 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = Module1.CallBackIsInit(this.m_pCallBack);
-                return result;
+                return Module1.CallBackIsInit(this.m_pCallBack);
             }
         }
 
@@ -133,9 +132,7 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = false;
-                result = Module1.CallBackIsInit(this.m_pCallBack);
-                return result;
+                return Module1.CallBackIsInit(this.m_pCallBack);
             }
         }
 
@@ -147,9 +144,7 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = false;
-                result = Module1.CallBackIsFinish(this.m_pCallBack);
-                return result;
+                return Module1.CallBackIsFinish(this.m_pCallBack);
             }
         }
 
@@ -158,9 +153,7 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = false;
-                result = Module1.CallBackIsRunStarted(this.m_pCallBack);
-                return result;
+                return Module1.CallBackIsRunStarted(this.m_pCallBack);
             }
         }
 
@@ -169,9 +162,7 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = false;
-                result = Module1.CallBackIsRunFinished(this.m_pCallBack);
-                return result;
+                return Module1.CallBackIsRunFinished(this.m_pCallBack);
             }
         }
 
@@ -179,11 +170,9 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
                 // The native unsigned count is cast to int, so values above int.MaxValue show up
                 // as negative.
-                result = (int)Module1.CallBackGetTotalRuns(this.m_pCallBack);
-                return result;
+                return (int)Module1.CallBackGetTotalRuns(this.m_pCallBack);
             }
         }
 
@@ -191,9 +180,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = (int)Module1.CallBackGetTotalSteps(this.m_pCallBack);
-                return result;
+                return (int)Module1.CallBackGetTotalSteps(this.m_pCallBack);
             }
         }
 
@@ -201,9 +188,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = (int)Module1.CallBackGetCurrentRun(this.m_pCallBack);
-                return result;
+                return (int)Module1.CallBackGetCurrentRun(this.m_pCallBack);
             }
         }
 
@@ -211,9 +196,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = (int)Module1.CallBackGetCurrentStep(this.m_pCallBack);
-                return result;
+                return (int)Module1.CallBackGetCurrentStep(this.m_pCallBack);
             }
         }
 
@@ -221,13 +204,10 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                ProgressRunId result = 0;
                 CDDInterface.ProgressCallBackRun p = Module1.CallBackGetRunId(this.m_pCallBack);
                 // A direct cast, so the native and managed enums must keep the same numeric
                 // values.
-                result = (ProgressRunId)p;
-
-                return result;
+                return (ProgressRunId)p;
             }
         }
 
@@ -235,10 +215,8 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                ProgressStepId result = 0;
                 CDDInterface.CallBackStep p = Module1.CallBackGetStepId(this.m_pCallBack);
-                result = (ProgressStepId)p;
-                return result;
+                return (ProgressStepId)p;
             }
         }
 
@@ -249,11 +227,8 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                ProgressStepId result = 0;
                 CDDInterface.CallBackStep p = Module1.CallBackGetStepInfoId(this.m_pCallBack);
-                result = (ProgressStepId)p;
-
-                return result;
+                return (ProgressStepId)p;
             }
         }
 
@@ -261,10 +236,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                // The initial -1 is always overwritten by the native value.
-                result = Module1.CallBackGetStepInfo(this.m_pCallBack);
-                return result;
+                return Module1.CallBackGetStepInfo(this.m_pCallBack);
             }
         }
 

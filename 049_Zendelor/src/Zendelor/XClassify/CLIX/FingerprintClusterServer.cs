@@ -34,8 +34,7 @@ namespace Zendelor.XClassify.CLIX
         public ReadOnlyCollection<FingerprintId> GetClusterFingerprints(int clusterId)
         {
             // Passing both flags returns every member of the cluster, representative or not.
-            ReadOnlyCollection<FingerprintId> result = this.GetClusterFingerprints(clusterId, (ClusterMemberFlags.NonClusterRepresentative | ClusterMemberFlags.ClusterRepresentative));
-            return result;
+            return this.GetClusterFingerprints(clusterId, (ClusterMemberFlags.NonClusterRepresentative | ClusterMemberFlags.ClusterRepresentative));
         }
 
         internal unsafe void checkDisposed(sbyte* methodName)

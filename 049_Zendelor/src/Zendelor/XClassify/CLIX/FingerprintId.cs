@@ -20,9 +20,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = this._docId;
-                return result;
+                return this._docId;
             }
         }
 
@@ -30,9 +28,7 @@ namespace Zendelor.XClassify.CLIX
         {
             get
             {
-                int result = -1;
-                result = this._pageIndex;
-                return result;
+                return this._pageIndex;
             }
         }
 
@@ -41,7 +37,6 @@ namespace Zendelor.XClassify.CLIX
             [return: MarshalAs(UnmanagedType.U1)]
             get
             {
-                bool result = false;
                 int p;
 
                 // Both parts must be non-negative to count as set; FP[3:-1] is empty.
@@ -53,8 +48,7 @@ namespace Zendelor.XClassify.CLIX
                 {
                     p = 1;
                 }
-                result = (byte)p != 0;
-                return result;
+                return (byte)p != 0;
             }
         }
 
@@ -67,31 +61,19 @@ namespace Zendelor.XClassify.CLIX
             {
                 // A default FingerprintId is (0, 0), which is not empty; only Empty gives (-1,
                 // -1).
-                FingerprintId result = new FingerprintId();
-                FingerprintId newFpId = new FingerprintId(-1, -1);
-                result = newFpId;
-                return result;
+                return new FingerprintId(-1, -1);
             }
         }
 
         public override string ToString()
         {
-            string result = null;
-            int p;
-            int q;
-
-            q = this._pageIndex;
-            p = this._docId;
             // For example docId 12, page 0 gives "FP[12:0]".
-            result = "FP[" + p.ToString() + ":" + q.ToString() + "]";
-            
-            return result;
+            return "FP[" + this._docId.ToString() + ":" + this._pageIndex.ToString() + "]";
         }
 
         [return: MarshalAs(UnmanagedType.U1)]
         public bool Equals(FingerprintId other)
         {
-            bool result = false;
             int p;
 
             // Compares both fields, so two different empty ids such as (-1, 5) and (-2, 0) are not
@@ -104,9 +86,7 @@ namespace Zendelor.XClassify.CLIX
             {
                 p = 0;
             }
-            result = (byte)p != 0;
-            
-            return result;
+            return (byte)p != 0;
         }
 
         private int _docId;
