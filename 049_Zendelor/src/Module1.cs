@@ -9,12 +9,10 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCallBack(void* pData, CDDInterface.CCallBack* oRes)
     {
-        bool result;
         CCallBackGateway* constPtr = (CCallBackGateway*)pData;
         // pData is the gateway, whose first field is the GC handle. The handle target must be set
         // before the engine invokes this, or the cast dereferences null.
-        result = GetGcHandleTarget((GcRoot*)constPtr).onCallback(oRes);
-        return result;
+        return GetGcHandleTarget((GcRoot*)constPtr).onCallback(oRes);
     }
 
     internal static unsafe void NoOp(sbyte* source)
@@ -387,15 +385,15 @@ internal partial class Module1
             // The source offset is taken against the current buffer before PrepareBuffer can
             // reallocate it. The difference is read as unsigned, so a source that starts before
             // the buffer wraps to a large value and falls through to the direct copy.
-            uint num1 = (uint)GetCapacity(pIn);
-            uint num2 = (uint)(int)(pszSrc - GetBuffer(pIn));
+            uint capacity = (uint)GetCapacity(pIn);
+            uint sourceOffset = (uint)(int)(pszSrc - GetBuffer(pIn));
             sbyte* pszBuffer = PrepareBuffer(pIn, nLength);
             // A source that lies inside this string's own buffer is addressed again from the
             // prepared buffer. For example, a source at offset 3 is copied from pszBuffer + 3,
             // because the old pointer may no longer be valid after reallocation.
-            if (num2 <= num1)
+            if (sourceOffset <= capacity)
             {
-                CopyChars(pszBuffer, (uint)GetLength(pIn), pszBuffer + (int)num2, nLength);
+                CopyChars(pszBuffer, (uint)GetLength(pIn), pszBuffer + (int)sourceOffset, nLength);
             }
             else
             {
