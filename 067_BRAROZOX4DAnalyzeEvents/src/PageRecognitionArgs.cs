@@ -59,7 +59,7 @@ namespace BRAROZO.X4D.AnalyzeEvents
             if (!m_bDisposed)
             {
                 m_bDisposed = true;
-                IDisposable disposable = (object)m_ReaderPars as IDisposable;
+                IDisposable disposable = m_ReaderPars as IDisposable;
                 if (disposable != null)
                 {
                     disposable.Dispose();

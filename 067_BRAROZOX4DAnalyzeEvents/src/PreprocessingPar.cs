@@ -124,7 +124,7 @@ namespace BRAROZO.X4D.AnalyzeEvents
             if (!m_bDisposed)
             {
                 m_bDisposed = true;
-                IDisposable disposable = (object)m_IPreprocessingPar as IDisposable;
+                IDisposable disposable = m_IPreprocessingPar as IDisposable;
                 if (disposable != null)
                 {
                     disposable.Dispose();
@@ -270,7 +270,7 @@ namespace BRAROZO.X4D.AnalyzeEvents
                 m_bDisposed = true;
                 // List<T> does not implement IDisposable, so this branch is never taken; the
                 // cached wrappers are dropped, not disposed.
-                IDisposable disposable = (object)m_PreprocessingPars as IDisposable;
+                IDisposable disposable = m_PreprocessingPars as IDisposable;
                 if (disposable != null)
                 {
                     disposable.Dispose();

@@ -67,7 +67,7 @@ namespace BRAROZO.X4D.AnalyzeEvents
             if (!m_bDisposed)
             {
                 m_bDisposed = true;
-                IDisposable disposable = (object)m_IEnginePar as IDisposable;
+                IDisposable disposable = m_IEnginePar as IDisposable;
                 if (disposable != null)
                 {
                     disposable.Dispose();
@@ -237,7 +237,7 @@ namespace BRAROZO.X4D.AnalyzeEvents
                 m_bDisposed = true;
                 // List<T> is not IDisposable, so cached ReaderPar wrappers are released, not
                 // disposed.
-                IDisposable disposable = (object)m_ReaderPars as IDisposable;
+                IDisposable disposable = m_ReaderPars as IDisposable;
                 if (disposable != null)
                 {
                     disposable.Dispose();
