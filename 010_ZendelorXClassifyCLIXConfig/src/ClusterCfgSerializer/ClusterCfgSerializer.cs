@@ -187,7 +187,7 @@ namespace Zendelor.XClassify.CLIX.Config.ClusterCfgSerializer {
 				// Attributes other than namespace declarations go to UnknownNode.
 				while (this.Reader.MoveToNextAttribute()) {
 					if (!this.IsXmlnsAttribute(this.Reader.Name)) {
-						this.UnknownNode(((object)(o)));
+						this.UnknownNode(o);
 					}
 				}
 				this.Reader.MoveToElement();
@@ -235,11 +235,11 @@ namespace Zendelor.XClassify.CLIX.Config.ClusterCfgSerializer {
 							paramsRead[3] = true;
 						}
 						else {
-							this.UnknownNode(((object)(o)), @"http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClassUsage, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClusterMinSize, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxClusterCount, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxPages");
+							this.UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClassUsage, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClusterMinSize, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxClusterCount, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxPages");
 						}
 					}
 					else {
-						this.UnknownNode(((object)(o)), @"http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClassUsage, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClusterMinSize, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxClusterCount, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxPages");
+						this.UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClassUsage, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:ClusterMinSize, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxClusterCount, http://schema.zendelor.de/XClassify/CLIX/ClusterCfg.xsd:MaxPages");
 					}
 					this.Reader.MoveToContent();
 					// Throws if a pass through the loop does not move the reader forward, so

@@ -273,7 +273,7 @@ namespace Zendelor.XClassify.CLIX.Config.CustomRulesSerializer {
                         // Namespace declarations are attributes too, and they must not be reported
                         // as unknown.
                         if ((this.IsXmlnsAttribute(this.Reader.Name) == false)) {
-                            this.UnknownNode(((object)(o)), ":Excluding");
+                            this.UnknownNode(o, ":Excluding");
                         }
                     }
                 }
@@ -305,7 +305,7 @@ namespace Zendelor.XClassify.CLIX.Config.CustomRulesSerializer {
                             paramsRead[1] = true;
                         }
                         else {
-                            this.UnknownNode(((object)(o)), "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
+                            this.UnknownNode(o, "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
                         }
                     }
                     else {
@@ -320,7 +320,7 @@ namespace Zendelor.XClassify.CLIX.Config.CustomRulesSerializer {
                             o.__Value = tmp20;
                         }
                         else {
-                            this.UnknownNode(((object)(o)), "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
+                            this.UnknownNode(o, "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
                         }
                     }
                     this.Reader.MoveToContent();
@@ -387,7 +387,7 @@ namespace Zendelor.XClassify.CLIX.Config.CustomRulesSerializer {
                             }
                             else {
                                 if ((this.IsXmlnsAttribute(this.Reader.Name) == false)) {
-                                    this.UnknownNode(((object)(o)), ":Fct, :Negate, :Conf");
+                                    this.UnknownNode(o, ":Fct, :Negate, :Conf");
                                 }
                             }
                         }
@@ -418,7 +418,7 @@ namespace Zendelor.XClassify.CLIX.Config.CustomRulesSerializer {
                             }
                         }
                         else {
-                            this.UnknownNode(((object)(o)), "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
+                            this.UnknownNode(o, "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
                         }
                     }
                     else {
@@ -432,7 +432,7 @@ namespace Zendelor.XClassify.CLIX.Config.CustomRulesSerializer {
                             o.__Value = tmp22;
                         }
                         else {
-                            this.UnknownNode(((object)(o)), "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
+                            this.UnknownNode(o, "http://schema.zendelor.de/xclassify/config/CustomRule.xsd:Arg");
                         }
                     }
                     this.Reader.MoveToContent();

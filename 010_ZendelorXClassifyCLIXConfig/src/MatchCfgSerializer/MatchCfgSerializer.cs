@@ -194,7 +194,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchCfgSerializer {
 				// attributes.
 				while (Reader.MoveToNextAttribute()) {
 					if (!IsXmlnsAttribute(Reader.Name)) {
-						UnknownNode((object)o);
+						UnknownNode(o);
 					}
 				}
 				Reader.MoveToElement();
@@ -216,11 +216,11 @@ namespace Zendelor.XClassify.CLIX.Config.MatchCfgSerializer {
 							if (a_0_0 == null) Reader.Skip(); else a_0_0.Add(Read2_Classifier(false, true));
 						}
 						else {
-							UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Classifier");
+							UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Classifier");
 						}
 					}
 					else {
-					UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Classifier");
+					UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Classifier");
 					}
 					Reader.MoveToContent();
 					CheckReaderCount(ref whileIterations0, ref readerCount0);
@@ -264,7 +264,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchCfgSerializer {
 						paramsRead[0] = true;
 					}
 					else if (!IsXmlnsAttribute(Reader.Name)) {
-						UnknownNode((object)o, @":Id");
+						UnknownNode(o, @":Id");
 					}
 				}
 
@@ -294,11 +294,11 @@ namespace Zendelor.XClassify.CLIX.Config.MatchCfgSerializer {
 							paramsRead[2] = true;
 						}
 						else {
-							UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Engine, http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Use");
+							UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Engine, http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Use");
 						}
 					}
 					else {
-						UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Engine, http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Use");
+						UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Engine, http://schema.zendelor.de/xclassify/config/MatchCfg.xsd:Use");
 					}
 					Reader.MoveToContent();
 					CheckReaderCount(ref whileIterations1, ref readerCount1);

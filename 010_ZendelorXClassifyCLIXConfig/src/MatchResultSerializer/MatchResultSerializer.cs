@@ -267,7 +267,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                 // event handler is attached.
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -314,7 +314,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                                     paramsRead[2] = true;
                                 }
                                 else {
-                                UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Classifier, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
+                                UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Classifier, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
                                 }
                                 }
                             }
@@ -322,7 +322,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                     else {
                     // Text and other non-element content inside MatchResult is passed to
                     // UnknownNode. Whitespace and comments were already skipped by MoveToContent.
-                    UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Classifier, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
+                    UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Classifier, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
                     }
                     Reader.MoveToContent();
                     // Throws if an iteration did not advance the reader. This guards against an
@@ -349,7 +349,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                 bool[] paramsRead = new bool[6];
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -409,7 +409,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                                                 paramsRead[5] = true;
                                             }
                                             else {
-                                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:EngineId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ClassId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Conf, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:DocId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:CustomRuleId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:WordSetId");
+                                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:EngineId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ClassId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Conf, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:DocId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:CustomRuleId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:WordSetId");
                                             }
                                             }
                                         }
@@ -418,7 +418,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                             }
                         }
                     else {
-                    UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:EngineId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ClassId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Conf, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:DocId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:CustomRuleId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:WordSetId");
+                    UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:EngineId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ClassId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Conf, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:DocId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:CustomRuleId, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:WordSetId");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations18, ref readerCount18);
@@ -461,7 +461,7 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                         paramsRead[1] = true;
                     }
                     else if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode((object)o, @":Id, :Name");
+                        UnknownNode(o, @":Id, :Name");
                         }
                     }
                 Reader.MoveToElement();
@@ -495,13 +495,13 @@ namespace Zendelor.XClassify.CLIX.Config.MatchResultSerializer {
                                     paramsRead[4] = true;
                                 }
                                 else {
-                                UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Matches, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
+                                UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Matches, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
                                 }
                                 }
                             }
                         }
                     else {
-                    UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Matches, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
+                    UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:MatchItem, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:Matches, http://schema.zendelor.de/XClassify/CLIX/MatchResult.xsd:ResultClassId");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations20, ref readerCount20);

@@ -534,7 +534,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -566,12 +566,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Words, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokens");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Words, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokens");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Words, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokens");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Words, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokens");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations0, ref readerCount0);
@@ -608,7 +608,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -633,12 +633,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XToken");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XToken");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XToken");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XToken");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations1, ref readerCount1);
@@ -676,7 +676,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -718,12 +718,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokenId, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Match, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Type");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokenId, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Match, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Type");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokenId, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Match, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Type");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:XTokenId, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Match, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Type");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations2, ref readerCount2);
@@ -761,7 +761,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -806,12 +806,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:MatchFragment, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:RowId");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:MatchFragment, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:RowId");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:MatchFragment, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:RowId");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:MatchFragment, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:RowId");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations3, ref readerCount3);
@@ -842,7 +842,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -902,12 +902,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Text");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Text");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Text");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Text");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations4, ref readerCount4);
@@ -942,7 +942,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -968,12 +968,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations5, ref readerCount5);
@@ -1011,7 +1011,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -1051,12 +1051,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:BoundingBox, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Id, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:BoundingBox, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Id, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:BoundingBox, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Id, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:BoundingBox, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Id, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Word");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations6, ref readerCount6);
@@ -1094,7 +1094,7 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -1149,12 +1149,12 @@ namespace Zendelor.XClassify.CLIX.Config.TokenMatchInfoSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom");
+                            UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom");
+                        UnknownNode(o, @"http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Page, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Reco, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Left, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Right, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Top, http://schema.zendelor.de/xclassify/config/TokenMatchInfo.xsd:Bottom");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations7, ref readerCount7);

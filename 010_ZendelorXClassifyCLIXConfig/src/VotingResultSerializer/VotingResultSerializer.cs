@@ -341,7 +341,7 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                 // passed over, and anything else goes to the unknown-node handling.
                 while (this.Reader.MoveToNextAttribute()) {
                     if ((this.IsXmlnsAttribute(this.Reader.Name) == false)) {
-                        this.UnknownNode(((object)(o)));
+                        this.UnknownNode(o);
                     }
                 }
                 this.Reader.MoveToElement();
@@ -373,11 +373,11 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                         else {
                             // Any child other than Classifier in the schema namespace is reported
                             // as unknown, with the expected name given for diagnostics.
-                            this.UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Classifier");
+                            this.UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Classifier");
                         }
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Classifier");
+                        this.UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Classifier");
                     }
                     // This skips whitespace and comments between children so the next iteration
                     // sees an element or the end tag.
@@ -450,7 +450,7 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                         paramsRead[2] = true;
                     }
                     else if ((this.IsXmlnsAttribute(this.Reader.Name) == false)) {
-                        this.UnknownNode(((object)(o)), ":Id, :Name, :Engine");
+                        this.UnknownNode(o, ":Id, :Name, :Engine");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -504,11 +504,11 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                             paramsRead[6] = true;
                         }
                         else {
-                            this.UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Class, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Hits, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Rejects, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Substitutions");
+                            this.UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Class, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Hits, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Rejects, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Substitutions");
                         }
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Class, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Hits, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Rejects, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Substitutions");
+                        this.UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Class, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Hits, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Rejects, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Substitutions");
                     }
                     this.Reader.MoveToContent();
                     this.CheckReaderCount(ref whileIterations1, ref readerCount1);
@@ -555,7 +555,7 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                         paramsRead[0] = true;
                     }
                     else if ((this.IsXmlnsAttribute(this.Reader.Name) == false)) {
-                        this.UnknownNode(((object)(o)), ":Id");
+                        this.UnknownNode(o, ":Id");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -619,11 +619,11 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                             paramsRead[6] = true;
                         }
                         else {
-                            this.UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Confidence, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Covariance, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:DocCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:HitCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:MatchCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:RestConfidence");
+                            this.UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Confidence, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Covariance, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:DocCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:HitCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:MatchCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:RestConfidence");
                         }
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Confidence, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Covariance, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:DocCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:HitCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:MatchCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:RestConfidence");
+                        this.UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Confidence, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:Covariance, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:DocCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:HitCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:MatchCount, http://schema.zendelor.de/XClassify/CLIX/VotingResult.xsd:RestConfidence");
                     }
                     this.Reader.MoveToContent();
                     this.CheckReaderCount(ref whileIterations2, ref readerCount2);
@@ -665,7 +665,7 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                         paramsRead[0] = true;
                     }
                     else if ((this.IsXmlnsAttribute(this.Reader.Name) == false)) {
-                        this.UnknownNode(((object)(o)), ":Id");
+                        this.UnknownNode(o, ":Id");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -684,7 +684,7 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
                         // A nested element inside Covariance is unknown, because the value is text
                         // only.
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     else if ((((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || (this.Reader.NodeType == System.Xml.XmlNodeType.CDATA)) 
@@ -694,7 +694,7 @@ namespace Zendelor.XClassify.CLIX.Config.VotingResultSerializer {
                         o.__Value = System.Xml.XmlConvert.ToDouble(this.Reader.ReadString());
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     this.CheckReaderCount(ref whileIterations3, ref readerCount3);

@@ -330,7 +330,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                 // otherwise ignored.
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)o));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -373,11 +373,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                             else http___schema_zendelor_de_XClassify_CLIX_XTokenCfgBarcode_xsdGeometryCollection_a.Add(Read6_Geometry(false, true));
                         }
                         else {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:TypeRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ValueRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Geometry");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:TypeRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ValueRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Geometry");
                         }
                     }
                     else {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:TypeRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ValueRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Geometry");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:TypeRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ValueRexp, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Geometry");
                     }
                     Reader.MoveToContent();
                     // This throws if an iteration did not advance the reader, which stops an
@@ -407,7 +407,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                 global::Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcode.RangeCollection http___schema_zendelor_de_XClassify_CLIX_XTokenCfgBarcode_xsdRangeCollection_a = (global::Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcode.RangeCollection)o.@__RangeCollection;
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)o));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -426,11 +426,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                             else http___schema_zendelor_de_XClassify_CLIX_XTokenCfgBarcode_xsdRangeCollection_a.Add(Read5_Range(false, true));
                         }
                         else {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Range");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Range");
                         }
                     }
                     else {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Range");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Range");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations1, ref readerCount1);
@@ -459,7 +459,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                 bool[] paramsRead = new bool[3];
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)o));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -491,11 +491,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                             paramsRead[2] = true;
                         }
                         else {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ROI");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ROI");
                         }
                     }
                     else {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ROI");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:ROI");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations2, ref readerCount2);
@@ -522,7 +522,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                 bool[] paramsRead = new bool[4];
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)o));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -557,11 +557,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                             paramsRead[3] = true;
                         }
                         else {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Height");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Height");
                         }
                     }
                     else {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Height");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Height");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations3, ref readerCount3);
@@ -588,7 +588,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                 bool[] paramsRead = new bool[3];
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)o));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -618,11 +618,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                             paramsRead[2] = true;
                         }
                         else {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Value");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Value");
                         }
                     }
                     else {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Value");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Value");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations4, ref readerCount4);
@@ -649,7 +649,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                 bool[] paramsRead = new bool[2];
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)o));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -673,11 +673,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgBarcodeSerializer {
                             paramsRead[1] = true;
                         }
                         else {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase");
                         }
                     }
                     else {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgBarcode.xsd:IgnoreCase");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations5, ref readerCount5);

@@ -512,7 +512,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -563,14 +563,14 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Geometry");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Geometry");
                         }
                     }
                     else
                     {
                         // Text, comments and other non-element nodes between children go to
                         // UnknownNode and are skipped.
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Geometry");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Table, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Column, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:MapColumn, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Geometry");
                     }
                     Reader.MoveToContent();
                     // This guards against a loop that never advances. If an unknown-node handler
@@ -614,7 +614,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -639,12 +639,12 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Range");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Range");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Range");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Range");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations6, ref readerCount6);
@@ -680,7 +680,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -728,12 +728,12 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:ROI");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:ROI");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:ROI");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:PageCount, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:ROI");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations7, ref readerCount7);
@@ -769,7 +769,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -820,12 +820,12 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Height");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Height");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Height");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Left, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Top, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Width, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Height");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations8, ref readerCount8);
@@ -861,7 +861,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -904,12 +904,12 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Value");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Value");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Value");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Value");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations9, ref readerCount9);
@@ -946,7 +946,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                 {
                     if (!IsXmlnsAttribute(Reader.Name))
                     {
-                        UnknownNode((object)o);
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -1019,12 +1019,12 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgDatabaseSerializer
                         }
                         else
                         {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StopAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Quality");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StopAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Quality");
                         }
                     }
                     else
                     {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StopAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Quality");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Name, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:StopAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgDatabase.xsd:Quality");
                     }
                     Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations10, ref readerCount10);

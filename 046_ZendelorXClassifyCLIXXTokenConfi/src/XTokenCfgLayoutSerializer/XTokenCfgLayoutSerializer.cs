@@ -298,7 +298,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                 // is reported as unknown and not stored.
                 while (this.Reader.MoveToNextAttribute()) {
                     if (!this.IsXmlnsAttribute(this.Reader.Name)) {
-                        this.UnknownNode(((object)(o)));
+                        this.UnknownNode(o);
                     }
                 }
                 this.Reader.MoveToElement();
@@ -347,14 +347,14 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                             paramsRead[3] = true;
                         }
                         else {
-                            this.UnknownNode(((object)(o)), "http://schema.xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:ClusterId, http:" +
+                            this.UnknownNode(o, "http://schema.xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:ClusterId, http:" +
                                     "//schema.xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:StartPage, http://schema" +
                                     ".xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:PageBound, http://schema.xclassify" +
                                     ".example/XClassify/CLIX/XTokenCfgLayout.xsd:Mode");
                         }
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "http://schema.xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:ClusterId, http:" +
+                        this.UnknownNode(o, "http://schema.xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:ClusterId, http:" +
                                 "//schema.xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:StartPage, http://schema" +
                                 ".xclassify.example/XClassify/CLIX/XTokenCfgLayout.xsd:PageBound, http://schema.xclassify" +
                                 ".example/XClassify/CLIX/XTokenCfgLayout.xsd:Mode");
@@ -401,7 +401,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                         paramsRead[0] = true;
                     }
                     else if (!this.IsXmlnsAttribute(this.Reader.Name)) {
-                        this.UnknownNode(((object)(o)), ":Global");
+                        this.UnknownNode(o, ":Global");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -417,7 +417,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                             && (this.Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     string tmp468 = null;
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     else if (((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
@@ -429,7 +429,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                         o.__Value = tmp468;
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     this.CheckReaderCount(ref whileIterations467, ref readerCount467);
@@ -469,7 +469,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                         paramsRead[0] = true;
                     }
                     else if (!this.IsXmlnsAttribute(this.Reader.Name)) {
-                        this.UnknownNode(((object)(o)), ":Global");
+                        this.UnknownNode(o, ":Global");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -484,7 +484,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                 while (((this.Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (this.Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     else if (((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
@@ -494,7 +494,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                         o.__ValueSpecified = true;
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     this.CheckReaderCount(ref whileIterations469, ref readerCount469);
@@ -534,7 +534,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                         paramsRead[0] = true;
                     }
                     else if (!this.IsXmlnsAttribute(this.Reader.Name)) {
-                        this.UnknownNode(((object)(o)), ":Global");
+                        this.UnknownNode(o, ":Global");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -549,7 +549,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                 while (((this.Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (this.Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     else if (((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
@@ -559,7 +559,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgLayoutSerializer {
                         o.__ValueSpecified = true;
                     }
                     else {
-                        this.UnknownNode(((object)(o)), "");
+                        this.UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     this.CheckReaderCount(ref whileIterations470, ref readerCount470);

@@ -518,7 +518,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 // declarations is reported as unknown.
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)(o)));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -634,7 +634,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                                                                         // An element that is unexpected, or that repeats a
                                                                         // child already read, goes here. The list names the
                                                                         // elements that were expected, for the error event.
-                                                                        UnknownNode(((object)(o)), @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:Definition, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StopAtWord");
+                                                                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:Definition, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StopAtWord");
                                                                     }
                                                                 }
                                                             }
@@ -651,7 +651,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     else {
                         // Non-element content between children, such as stray text, is reported
                         // the same way.
-                        UnknownNode(((object)(o)), @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:Definition, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StopAtWord");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:Definition, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StartAtWord, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgRexp.xsd:StopAtWord");
                     }
                     Reader.MoveToContent();
                     // This stops the loop with an exception if an iteration did not advance the
@@ -701,7 +701,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -724,7 +724,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
                         // Child elements are not allowed inside a limit element. Only text or
                         // CDATA is read.
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -735,7 +735,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__Value = tmp2;
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -780,7 +780,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -796,7 +796,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -808,7 +808,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__Value = System.Xml.XmlConvert.ToBoolean(Reader.ReadString());
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -849,7 +849,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -865,7 +865,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -875,7 +875,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__Value = System.Xml.XmlConvert.ToBoolean(Reader.ReadString());
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -920,7 +920,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -936,7 +936,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -949,7 +949,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__Value = System.Xml.XmlConvert.ToInt32(Reader.ReadString());
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -990,7 +990,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -1006,7 +1006,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -1018,7 +1018,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__Value = System.Xml.XmlConvert.ToInt32(Reader.ReadString());
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -1059,7 +1059,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -1075,7 +1075,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -1085,7 +1085,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__Value = System.Xml.XmlConvert.ToInt32(Reader.ReadString());
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -1126,7 +1126,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -1142,7 +1142,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -1152,7 +1152,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__Value = System.Xml.XmlConvert.ToInt32(Reader.ReadString());
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -1193,7 +1193,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -1209,7 +1209,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -1220,7 +1220,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__ValueSpecified = true;
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();
@@ -1261,7 +1261,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                     }
                     else {
                         if (!IsXmlnsAttribute(Reader.Name)) {
-                            UnknownNode(((object)(o)), @":Global");
+                            UnknownNode(o, @":Global");
                         }
                     }
                 }
@@ -1277,7 +1277,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                 while (((Reader.NodeType != System.Xml.XmlNodeType.EndElement) 
                             && (Reader.NodeType != System.Xml.XmlNodeType.None))) {
                     if ((Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((object)(o)), @":");
+                        UnknownNode(o, @":");
                     }
                     else {
                         if (((((Reader.NodeType == System.Xml.XmlNodeType.Text) 
@@ -1288,7 +1288,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgRexpSerializer {
                             o.__ValueSpecified = true;
                         }
                         else {
-                            UnknownNode(((object)(o)), @":");
+                            UnknownNode(o, @":");
                         }
                     }
                     Reader.MoveToContent();

@@ -354,7 +354,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                     // The root element takes no attributes of its own, so every attribute except
                     // namespace declarations is reported as unknown.
                     if (!IsXmlnsAttribute(this.Reader.Name)) {
-                        UnknownNode(((System.Object)(o)));
+                        UnknownNode(o);
                     }
                 }
                 this.Reader.MoveToElement();
@@ -403,12 +403,12 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         else {
                             // The expected list is used only in the unknown-node report. It does
                             // not constrain which elements are accepted.
-                            UnknownNode(((System.Object)(o)), "http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:Word, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxMappedLocDist," +
+                            UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:Word, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxMappedLocDist," +
                                         " http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxMappedPercent");
                         }
                     }
                     else {
-                        UnknownNode(((System.Object)(o)), "http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:Word, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxMappedLocDist," +
+                        UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:Word, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxMappedLocDist," +
                                     " http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenCfgWord.xsd:MaxMappedPercent");
                     }
                     this.Reader.MoveToContent();
@@ -452,7 +452,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                     else if (!IsXmlnsAttribute(this.Reader.Name)) {
                         // Any attribute other than Global and namespace declarations is reported,
                         // not stored.
-                        UnknownNode(((System.Object)(o)), ":Global");
+                        UnknownNode(o, ":Global");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -469,7 +469,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                 while (((System.Xml.XmlNodeType.EndElement != (System.Xml.XmlNodeType)(this.Reader.NodeType)) 
                             && (System.Xml.XmlNodeType.None != (System.Xml.XmlNodeType)(this.Reader.NodeType)))) {
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     else if (((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
@@ -480,7 +480,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         o.__Value = System.Xml.XmlConvert.ToInt32(this.Reader.ReadString());
                     }
                     else {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations1, ref readerCount1);
@@ -514,7 +514,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         paramsRead[0] = true;
                     }
                     else if (!IsXmlnsAttribute(this.Reader.Name)) {
-                        UnknownNode(((System.Object)(o)), ":Global");
+                        UnknownNode(o, ":Global");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -529,7 +529,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                 while (((System.Xml.XmlNodeType.EndElement != (System.Xml.XmlNodeType)(this.Reader.NodeType)) 
                             && (System.Xml.XmlNodeType.None != (System.Xml.XmlNodeType)(this.Reader.NodeType)))) {
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     else if (((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
@@ -538,7 +538,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         o.__Value = System.Xml.XmlConvert.ToInt32(this.Reader.ReadString());
                     }
                     else {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations2, ref readerCount2);
@@ -572,7 +572,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         paramsRead[0] = true;
                     }
                     else if (!IsXmlnsAttribute(this.Reader.Name)) {
-                        UnknownNode(((System.Object)(o)), ":Global");
+                        UnknownNode(o, ":Global");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -587,7 +587,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                 while (((System.Xml.XmlNodeType.EndElement != (System.Xml.XmlNodeType)(this.Reader.NodeType)) 
                             && (System.Xml.XmlNodeType.None != (System.Xml.XmlNodeType)(this.Reader.NodeType)))) {
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     else if (((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
@@ -596,7 +596,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         o.__Value = System.Xml.XmlConvert.ToInt32(this.Reader.ReadString());
                     }
                     else {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations3, ref readerCount3);
@@ -630,7 +630,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         paramsRead[0] = true;
                     }
                     else if (!IsXmlnsAttribute(this.Reader.Name)) {
-                        UnknownNode(((System.Object)(o)), ":Global");
+                        UnknownNode(o, ":Global");
                     }
                 }
                 this.Reader.MoveToElement();
@@ -645,7 +645,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                 while (((System.Xml.XmlNodeType.EndElement != (System.Xml.XmlNodeType)(this.Reader.NodeType)) 
                             && (System.Xml.XmlNodeType.None != (System.Xml.XmlNodeType)(this.Reader.NodeType)))) {
                     if ((this.Reader.NodeType == System.Xml.XmlNodeType.Element)) {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     else if (((this.Reader.NodeType == System.Xml.XmlNodeType.Text) 
                                 || ((this.Reader.NodeType == System.Xml.XmlNodeType.CDATA) 
@@ -654,7 +654,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenCfgWordSerializer {
                         o.__Value = System.Xml.XmlConvert.ToInt32(this.Reader.ReadString());
                     }
                     else {
-                        UnknownNode(((System.Object)(o)), "");
+                        UnknownNode(o, "");
                     }
                     this.Reader.MoveToContent();
                     CheckReaderCount(ref whileIterations4, ref readerCount4);

@@ -224,7 +224,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgLayoutSerializer {
           // Namespace declarations are allowed. Every other attribute is reported as unknown and
           // then ignored.
           if (!IsXmlnsAttribute(Reader.Name)) {
-            UnknownNode((object)o);
+            UnknownNode(o);
           }
         }
 
@@ -267,11 +267,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgLayoutSerializer {
               paramsRead[2] = true;
             }
             else {
-              UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:Mode");
+              UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:Mode");
             }
           }
           else {
-            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:Mode");
+            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd:Mode");
           }
           Reader.MoveToContent();
           // Stops the loop with an exception if an iteration does not move the reader forward.

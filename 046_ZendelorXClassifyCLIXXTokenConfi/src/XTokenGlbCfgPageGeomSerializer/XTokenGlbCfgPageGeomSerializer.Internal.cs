@@ -216,7 +216,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgPageGeomSerializer
                 // than rejected.
                 while (Reader.MoveToNextAttribute()) {
                     if (!IsXmlnsAttribute(Reader.Name)) {
-                        UnknownNode(((object)(o)));
+                        UnknownNode(o);
                     }
                 }
                 Reader.MoveToElement();
@@ -253,12 +253,12 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgPageGeomSerializer
                             paramsRead[1] = true;
                         }
                         else {
-                            UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd:StartPage, htt" +
+                            UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd:StartPage, htt" +
                                     "p://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd:PageBound");
                         }
                     }
                     else {
-                        UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd:StartPage, htt" +
+                        UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd:StartPage, htt" +
                                 "p://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd:PageBound");
                     }
                     Reader.MoveToContent();

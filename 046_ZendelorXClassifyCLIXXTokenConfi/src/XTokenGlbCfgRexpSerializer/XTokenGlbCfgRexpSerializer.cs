@@ -193,7 +193,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgRexpSerializer
                 Boolean[] paramsRead = new Boolean[10];
 
                 while (Reader.MoveToNextAttribute()) 
-                    if (!paramsRead[0] && !IsXmlnsAttribute(Reader.Name)) UnknownNode((object)o);
+                    if (!paramsRead[0] && !IsXmlnsAttribute(Reader.Name)) UnknownNode(o);
 
                 Reader.MoveToElement();
                 // An empty element yields a default instance with every Specified flag false, so a
@@ -286,11 +286,11 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgRexpSerializer
                             paramsRead[9] = true;
                         }
                         else {
-                            UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:WordBoundOnly");
+                            UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:WordBoundOnly");
                         }
                     }
                     else {
-                        UnknownNode((object)o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:WordBoundOnly");
+                        UnknownNode(o, @"http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:StartPage, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:PageBound, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxMatches, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxLocDist, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:MaxPercent, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreCase, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreBlanks, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:IgnoreChars, http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgRexp.xsd:WordBoundOnly");
                     }
                     Reader.MoveToContent();
                     // This guard stops the loop if an iteration did not move the reader forward,

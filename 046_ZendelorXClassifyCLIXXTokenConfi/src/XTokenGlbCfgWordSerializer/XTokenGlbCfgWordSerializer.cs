@@ -208,7 +208,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgWordSerializer {
                 // reported as unknown and otherwise ignored.
                 while (this.Reader.MoveToNextAttribute()) {
                     if ((!IsXmlnsAttribute(this.Reader.Name) == true)) {
-                        UnknownNode(((object)(o)));
+                        UnknownNode(o);
                     }
                 }
                 this.Reader.MoveToElement();
@@ -264,7 +264,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgWordSerializer {
                                     else {
                                         // Unexpected child elements, and any repeats, are reported
                                         // through UnknownNode and skipped, so reading goes on.
-                                        UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxLocDist, " +
+                                        UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxLocDist, " +
                                                 "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxMappedLocDist, " +
                                                 "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxPercent, " +
                                                 "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxMappedPercent");
@@ -276,7 +276,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgWordSerializer {
                     else {
                         // Text or other non-element content between children is reported the same
                         // way.
-                        UnknownNode(((object)(o)), "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxLocDist, " +
+                        UnknownNode(o, "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxLocDist, " +
                                 "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxMappedLocDist, " +
                                 "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxPercent, " +
                                 "http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgWord.xsd:MaxMappedPercent");
