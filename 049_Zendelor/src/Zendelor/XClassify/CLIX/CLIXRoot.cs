@@ -38,10 +38,9 @@ namespace Zendelor.XClassify.CLIX
         [SpecialName]
         protected void raise__onProgress(object value0, ClixProgressEventArgs value1)
         {
-            CLIXRoot.ClixProgressEventHandler eClixProgressEventHandler = null;
             // Copying the delegate to a local first means an unsubscribe on another thread between
             // the check and the call cannot cause a null call.
-            eClixProgressEventHandler = this._onProgressHandler;
+            CLIXRoot.ClixProgressEventHandler eClixProgressEventHandler = this._onProgressHandler;
             if (eClixProgressEventHandler != null)
             {
                 eClixProgressEventHandler.Invoke(value0, value1);
@@ -81,8 +80,7 @@ namespace Zendelor.XClassify.CLIX
         [SpecialName]
         protected void raise_OnCallback(object value0, ClixCallbackEventArgs value1)
         {
-            CLIXRoot.CallbackEventHandler eCallbackEventHandler = null;
-            eCallbackEventHandler = this._onCallbackHandler;
+            CLIXRoot.CallbackEventHandler eCallbackEventHandler = this._onCallbackHandler;
             if (eCallbackEventHandler != null)
             {
                 eCallbackEventHandler.Invoke(value0, value1);

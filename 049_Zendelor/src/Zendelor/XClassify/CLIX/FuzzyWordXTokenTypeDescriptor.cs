@@ -34,8 +34,7 @@ namespace Zendelor.XClassify.CLIX
 		{
 			// The same descriptor instance is returned on every call; it is created once in the
 			// constructor, so callers share it and never get null.
-			IXTokenDescriptor descr = this._xtDescriptor;
-			return descr;
+			return this._xtDescriptor;
 		}
 
 		/// <summary>
@@ -44,8 +43,7 @@ namespace Zendelor.XClassify.CLIX
 		public virtual object GetConfigurationDialog()
 		{
 			// Null tells the caller that this XToken type has no configuration dialog to show.
-			object dialog = null;
-			return dialog;
+			return null;
 		}
 
 		//----- internal methods -------------------------------------
