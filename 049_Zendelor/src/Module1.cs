@@ -930,21 +930,21 @@ internal partial class Module1
         void* ptr = LoadResource(hInstance, hResource);
         if (ptr == null)
             return null;
-        ATL.ATLSTRINGRESOURCEIMAGE* resourcebelonghere1 = (ATL.ATLSTRINGRESOURCEIMAGE*)LockResource(ptr);
-        if (resourcebelonghere1 == null)
+        ATL.ATLSTRINGRESOURCEIMAGE* image = (ATL.ATLSTRINGRESOURCEIMAGE*)LockResource(ptr);
+        if (image == null)
             return null;
-        ATL.ATLSTRINGRESOURCEIMAGE* resourcebelonghere2 = (ATL.ATLSTRINGRESOURCEIMAGE*)((byte*)resourcebelonghere1 + (int)SizeofResource(hInstance, hResource));
+        ATL.ATLSTRINGRESOURCEIMAGE* imageEnd = (ATL.ATLSTRINGRESOURCEIMAGE*)((byte*)image + (int)SizeofResource(hInstance, hResource));
         // String resources are stored in blocks of 16. Each entry is a UTF-16 count followed by
         // that many characters, so skipping one entry advances count * 2 + 2 bytes. For example,
         // id 37 is entry 5 of block 3, and the loop skips 5 entries. The end check stops the walk
         // at the end of the resource data.
-        for (uint index = id & 15U; index > 0U && resourcebelonghere1 < resourcebelonghere2; --index)
-            resourcebelonghere1 = (ATL.ATLSTRINGRESOURCEIMAGE*)((byte*)resourcebelonghere1 + (*(ushort*)resourcebelonghere1 * 2 + 2));
+        for (uint index = id & 15U; index > 0U && image < imageEnd; --index)
+            image = (ATL.ATLSTRINGRESOURCEIMAGE*)((byte*)image + (*(ushort*)image * 2 + 2));
         // A zero-length entry is reported as not found, so an empty string resource loads as
         // failure.
-        return resourcebelonghere1 >= resourcebelonghere2 || *(ushort*)resourcebelonghere1 == 0
+        return image >= imageEnd || *(ushort*)image == 0
             ? null
-            : resourcebelonghere1;
+            : image;
     }
 
     internal static unsafe ATL.ATLSTRINGRESOURCEIMAGE* FindStringResource(HINSTANCE__* hInstance, uint id)
