@@ -9,10 +9,10 @@ internal partial class Module1
     [return: MarshalAs(UnmanagedType.U1)]
     internal static unsafe bool InvokeCallBack(void* pData, CDDInterface.CCallBack* oRes)
     {
-        CCallBackGateway* constPtr = (CCallBackGateway*)pData;
+        CCallBackGateway* gateway = (CCallBackGateway*)pData;
         // pData is the gateway, whose first field is the GC handle. The handle target must be set
         // before the engine invokes this, or the cast dereferences null.
-        return GetGcHandleTarget((GcRoot*)constPtr).onCallback(oRes);
+        return GetGcHandleTarget((GcRoot*)gateway).onCallback(oRes);
     }
 
     internal static unsafe void NoOp(sbyte* source)
@@ -90,8 +90,7 @@ internal partial class Module1
     internal static unsafe ATL.CString* AssignString(ATL.CString* pIn, ATL.CString* strSrc)
     {
         AssignString((ATL.CSimpleString*)pIn, (ATL.CSimpleString*)strSrc);
-        ATL.CString* constPtr = pIn;
-        return constPtr;
+        return pIn;
     }
 
     internal static unsafe sbyte* GetStringBuffer(ATL.CSimpleString* pIn)
@@ -181,8 +180,7 @@ internal partial class Module1
     internal static unsafe ATL.CString* AssignString(ATL.CString* pIn, sbyte* pszSrc)
     {
         AssignString((ATL.CSimpleString*)pIn, pszSrc);
-        ATL.CString* constPtr = pIn;
-        return constPtr;
+        return pIn;
     }
 
     internal static unsafe ATL.CSimpleString* AssignString(ATL.CSimpleString* pIn, ATL.CSimpleString* strSrc)
@@ -840,8 +838,7 @@ internal partial class Module1
         {
             EmptyString((ATL.CSimpleString*)pIn);
         }
-        ATL.CString* constPtr = pIn;
-        return constPtr;
+        return pIn;
     }
 
     internal static unsafe int GetUtf8Length(ushort* pszSource)
