@@ -50,8 +50,7 @@ Public Class CDatabaseCreditor_AccPay
     ''' </summary>
     Public Property Name() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.Name
-            Return Result
+            Return ContextDatabaseCreditorMapping.Name
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.Name = value
@@ -60,8 +59,7 @@ Public Class CDatabaseCreditor_AccPay
 
     Public Property ColumnId() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.ColumnId
-            Return Result
+            Return ContextDatabaseCreditorMapping.ColumnId
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.ColumnId = value
@@ -70,8 +68,7 @@ Public Class CDatabaseCreditor_AccPay
 
     Public Property ColumnCountryCode() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.ColumnCountryCode
-            Return Result
+            Return ContextDatabaseCreditorMapping.ColumnCountryCode
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.ColumnCountryCode = value
@@ -80,8 +77,7 @@ Public Class CDatabaseCreditor_AccPay
 
     Public Property ColumnBankNumber() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.ColumnBankNumber
-            Return Result
+            Return ContextDatabaseCreditorMapping.ColumnBankNumber
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.ColumnBankNumber = value
@@ -90,8 +86,7 @@ Public Class CDatabaseCreditor_AccPay
 
     Public Property ColumnAccountNumber() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.ColumnAccountNumber
-            Return Result
+            Return ContextDatabaseCreditorMapping.ColumnAccountNumber
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.ColumnAccountNumber = value
@@ -100,8 +95,7 @@ Public Class CDatabaseCreditor_AccPay
 
     Public Property ColumnIBAN() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.ColumnIBAN
-            Return Result
+            Return ContextDatabaseCreditorMapping.ColumnIBAN
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.ColumnIBAN = value
@@ -110,8 +104,7 @@ Public Class CDatabaseCreditor_AccPay
 
     Public Property ColumnSalesTaxId() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.ColumnSalesTaxId
-            Return Result
+            Return ContextDatabaseCreditorMapping.ColumnSalesTaxId
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.ColumnSalesTaxId = value
@@ -120,8 +113,7 @@ Public Class CDatabaseCreditor_AccPay
 
     Public Property ColumnTaxId() As String
         Get
-            Dim Result = ContextDatabaseCreditorMapping.ColumnTaxId
-            Return Result
+            Return ContextDatabaseCreditorMapping.ColumnTaxId
         End Get
         Friend Set(ByVal value As String)
             ContextDatabaseCreditorMapping.ColumnTaxId = value

@@ -223,8 +223,7 @@ Public Class CFieldMapping_AccPay
     ''' </summary>
     Public Property CreditorId() As String
         Get
-            Dim value As String = _ContextFieldMapping.CreditorId
-            Return value
+            Return _ContextFieldMapping.CreditorId
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.CreditorId = value
@@ -232,8 +231,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property CreditorBankNumber() As String
         Get
-            Dim value As String = _ContextFieldMapping.CreditorBankNumber
-            Return value
+            Return _ContextFieldMapping.CreditorBankNumber
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.CreditorBankNumber = value
@@ -241,8 +239,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property CreditorAccountNumber() As String
         Get
-            Dim value As String = _ContextFieldMapping.CreditorAccountNumber
-            Return value
+            Return _ContextFieldMapping.CreditorAccountNumber
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.CreditorAccountNumber = value
@@ -250,8 +247,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property CreditorIBAN() As String
         Get
-            Dim value As String = _ContextFieldMapping.CreditorIBAN
-            Return value
+            Return _ContextFieldMapping.CreditorIBAN
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.CreditorIBAN = value
@@ -259,8 +255,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property CreditorSalesTaxId() As String
         Get
-            Dim value As String = _ContextFieldMapping.CreditorSalesTaxId
-            Return value
+            Return _ContextFieldMapping.CreditorSalesTaxId
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.CreditorSalesTaxId = value
@@ -268,8 +263,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property CreditorTaxId() As String
         Get
-            Dim value As String = _ContextFieldMapping.CreditorTaxId
-            Return value
+            Return _ContextFieldMapping.CreditorTaxId
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.CreditorTaxId = value
@@ -277,8 +271,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property DocumentDate() As String
         Get
-            Dim value As String = _ContextFieldMapping.DocumentDate
-            Return value
+            Return _ContextFieldMapping.DocumentDate
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.DocumentDate = value
@@ -286,8 +279,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property Currency1() As String
         Get
-            Dim value As String = _ContextFieldMapping.Currency1
-            Return value
+            Return _ContextFieldMapping.Currency1
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.Currency1 = value
@@ -295,8 +287,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property NetAmount1() As String
         Get
-            Dim value As String = _ContextFieldMapping.NetAmount1
-            Return value
+            Return _ContextFieldMapping.NetAmount1
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.NetAmount1 = value
@@ -304,8 +295,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxAmount1() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxAmount1
-            Return value
+            Return _ContextFieldMapping.TaxAmount1
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxAmount1 = value
@@ -313,8 +303,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxRate1() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxRate1
-            Return value
+            Return _ContextFieldMapping.TaxRate1
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxRate1 = value
@@ -322,8 +311,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property NetAmount2() As String
         Get
-            Dim value As String = _ContextFieldMapping.NetAmount2
-            Return value
+            Return _ContextFieldMapping.NetAmount2
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.NetAmount2 = value
@@ -331,8 +319,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxAmount2() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxAmount2
-            Return value
+            Return _ContextFieldMapping.TaxAmount2
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxAmount2 = value
@@ -340,8 +327,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxRate2() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxRate2
-            Return value
+            Return _ContextFieldMapping.TaxRate2
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxRate2 = value
@@ -349,8 +335,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property NetAmount3() As String
         Get
-            Dim value As String = _ContextFieldMapping.NetAmount3
-            Return value
+            Return _ContextFieldMapping.NetAmount3
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.NetAmount3 = value
@@ -358,8 +343,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxAmount3() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxAmount3
-            Return value
+            Return _ContextFieldMapping.TaxAmount3
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxAmount3 = value
@@ -367,8 +351,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxRate3() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxRate3
-            Return value
+            Return _ContextFieldMapping.TaxRate3
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxRate3 = value
@@ -376,8 +359,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property NetAmount4() As String
         Get
-            Dim value As String = _ContextFieldMapping.NetAmount4
-            Return value
+            Return _ContextFieldMapping.NetAmount4
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.NetAmount4 = value
@@ -385,8 +367,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxAmount4() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxAmount4
-            Return value
+            Return _ContextFieldMapping.TaxAmount4
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxAmount4 = value
@@ -394,8 +375,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TaxRate4() As String
         Get
-            Dim value As String = _ContextFieldMapping.TaxRate4
-            Return value
+            Return _ContextFieldMapping.TaxRate4
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TaxRate4 = value
@@ -403,8 +383,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property GrossAmount() As String
         Get
-            Dim value As String = _ContextFieldMapping.GrossAmount
-            Return value
+            Return _ContextFieldMapping.GrossAmount
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.GrossAmount = value
@@ -412,8 +391,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property ValueOfGoods() As String
         Get
-            Dim value As String = _ContextFieldMapping.ValueOfGoods
-            Return value
+            Return _ContextFieldMapping.ValueOfGoods
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.ValueOfGoods = value
@@ -421,8 +399,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property Discount() As String
         Get
-            Dim value As String = _ContextFieldMapping.Discount
-            Return value
+            Return _ContextFieldMapping.Discount
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.Discount = value
@@ -430,8 +407,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property ExtraCharges1() As String
         Get
-            Dim value As String = _ContextFieldMapping.ExtraCharges1
-            Return value
+            Return _ContextFieldMapping.ExtraCharges1
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.ExtraCharges1 = value
@@ -439,8 +415,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property ExtraCharges2() As String
         Get
-            Dim value As String = _ContextFieldMapping.ExtraCharges2
-            Return value
+            Return _ContextFieldMapping.ExtraCharges2
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.ExtraCharges2 = value
@@ -448,8 +423,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property ExtraCharges3() As String
         Get
-            Dim value As String = _ContextFieldMapping.ExtraCharges3
-            Return value
+            Return _ContextFieldMapping.ExtraCharges3
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.ExtraCharges3 = value
@@ -457,8 +431,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property DocSplitId() As String
         Get
-            Dim value As String = _ContextFieldMapping.DocSplitId
-            Return value
+            Return _ContextFieldMapping.DocSplitId
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.DocSplitId = value
@@ -470,8 +443,7 @@ Public Class CFieldMapping_AccPay
     ''' </summary>
     Public Property ServiceDate() As String
         Get
-            Dim value As String = _ServiceDate
-            Return value
+            Return _ServiceDate
         End Get
         Set(ByVal value As String)
             _ServiceDate = value
@@ -479,8 +451,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property CountrySpecificCode() As String
         Get
-            Dim value As String = _CountrySpecificCode
-            Return value
+            Return _CountrySpecificCode
         End Get
         Set(ByVal value As String)
             _CountrySpecificCode = value
@@ -488,8 +459,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property DueDate() As String
         Get
-            Dim value As String = _DueDate
-            Return value
+            Return _DueDate
         End Get
         Set(ByVal value As String)
             _DueDate = value
@@ -497,8 +467,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property TableOfPositionData() As String
         Get
-            Dim value As String = _ContextFieldMapping.TableOfPositionData
-            Return value
+            Return _ContextFieldMapping.TableOfPositionData
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.TableOfPositionData = value
@@ -506,8 +475,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosQuantity() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosQuantity
-            Return value
+            Return _ContextFieldMapping.PosQuantity
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosQuantity = value
@@ -515,8 +483,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosQuantityUnit() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosQuantityUnit
-            Return value
+            Return _ContextFieldMapping.PosQuantityUnit
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosQuantityUnit = value
@@ -524,8 +491,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosSinglePrice() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosSinglePrice
-            Return value
+            Return _ContextFieldMapping.PosSinglePrice
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosSinglePrice = value
@@ -533,8 +499,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosDiscount() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosDiscount
-            Return value
+            Return _ContextFieldMapping.PosDiscount
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosDiscount = value
@@ -542,8 +507,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosDiscountRate() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosDiscountRate
-            Return value
+            Return _ContextFieldMapping.PosDiscountRate
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosDiscountRate = value
@@ -551,8 +515,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosExtraCharge() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosExtraCharge
-            Return value
+            Return _ContextFieldMapping.PosExtraCharge
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosExtraCharge = value
@@ -560,8 +523,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosPricingUnit() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosPricingUnit
-            Return value
+            Return _ContextFieldMapping.PosPricingUnit
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosPricingUnit = value
@@ -572,8 +534,7 @@ Public Class CFieldMapping_AccPay
     ''' </summary>
     Public Property PosTaxAmount() As String
         Get
-            Dim value As String = _PosTaxAmount
-            Return value
+            Return _PosTaxAmount
         End Get
         Set(ByVal value As String)
             _PosTaxAmount = value
@@ -581,8 +542,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosTaxRate() As String
         Get
-            Dim value As String = _PosTaxRate
-            Return value
+            Return _PosTaxRate
         End Get
         Set(ByVal value As String)
             _PosTaxRate = value
@@ -590,8 +550,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosTotalNetAmount() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosTotalNetAmount
-            Return value
+            Return _ContextFieldMapping.PosTotalNetAmount
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosTotalNetAmount = value
@@ -599,8 +558,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosArticleNumber() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosArticleNumber
-            Return value
+            Return _ContextFieldMapping.PosArticleNumber
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosArticleNumber = value
@@ -608,8 +566,7 @@ Public Class CFieldMapping_AccPay
     End Property
     Public Property PosArticleText() As String
         Get
-            Dim value As String = _ContextFieldMapping.PosArticleText
-            Return value
+            Return _ContextFieldMapping.PosArticleText
         End Get
         Set(ByVal value As String)
             _ContextFieldMapping.PosArticleText = value
@@ -657,8 +614,7 @@ Public Class CFieldMapping_AccPay
             ' type, not the declared type.
             Dim objPropertyInfo As PropertyInfo = objType.GetProperty("CompanyCode")
             If Not IsNothing(objPropertyInfo) Then
-                Dim value As String = CStr(objPropertyInfo.GetValue(_ContextFieldMapping, Nothing))
-                Return value
+                Return CStr(objPropertyInfo.GetValue(_ContextFieldMapping, Nothing))
             End If
 
             ' Reached only when the context type has no CompanyCode property.

@@ -136,8 +136,7 @@ Namespace SPAP
     Public ReadOnly Property Version() As String
 
         Get
-            Dim s As String = csVersion
-            Return s
+            Return csVersion
         End Get
     End Property
 
@@ -211,16 +210,14 @@ Namespace SPAP
 
     Public ReadOnly Property DatabaseNames() As CDatabaseMapping_AccPay
         Get
-            Dim r As CDatabaseMapping_AccPay = gDatabaseMapping
-            Return r
+            Return gDatabaseMapping
         End Get
     End Property
 
 
     Public ReadOnly Property FieldMapping() As CFieldMapping_AccPay
         Get
-            Dim r As CFieldMapping_AccPay = gFieldMapping
-            Return r
+            Return gFieldMapping
         End Get
     End Property
 
