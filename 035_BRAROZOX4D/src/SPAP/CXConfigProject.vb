@@ -187,7 +187,7 @@ Friend Class CXConfigProject
                     ' that load are kept, and nothing is re-read from the CID.
                     If Filename = m_LastProjectVersion Then
                         ' Its the same project version as before - do nothing and return to caller"
-                        LogMessage("LoadProject", "Project is again the same version, do nothing " & Filename, False, CType(1024, ELogMsgCategory))
+                        LogMessage("LoadProject", "Project is again the same version, do nothing " & Filename, False, ELogMsgCategory.crMsgDebug)
                         Return True
                     End If
 
@@ -204,9 +204,9 @@ Friend Class CXConfigProject
                     If CustomDGraph Is Nothing Then
                         CustomDGraph = DXBooster.ObjectFactory.CreateDGraph()
                         m_Cid.BaseConfiguration.CustomNode(gSPCore.CID_ConfigNode) = m_XConfig.DGraph
-                        LogMessage("LoadProject", "No Config in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, CType(1024, ELogMsgCategory))
+                        LogMessage("LoadProject", "No Config in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, ELogMsgCategory.crMsgDebug)
                     Else
-                        LogMessage("LoadProject", "Config in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, CType(1024, ELogMsgCategory))
+                        LogMessage("LoadProject", "Config in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, ELogMsgCategory.crMsgDebug)
                     End If
                     Dim msg As String = ""
                     m_XConfig.SetNewRoot(CustomDGraph, msg)
@@ -218,9 +218,9 @@ Friend Class CXConfigProject
                     If CustomDGraph2 Is Nothing Then
                         CustomDGraph2 = DXBooster.ObjectFactory.CreateDGraph()
                         m_Cid.BaseConfiguration.CustomNode(gSPCore.CID_LanguageNode) = m_XLanguage.DGraph
-                        LogMessage("LoadProject", "No language settings in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, CType(1024, ELogMsgCategory))
+                        LogMessage("LoadProject", "No language settings in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, ELogMsgCategory.crMsgDebug)
                     Else
-                        LogMessage("LoadProject", "Language settings in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, CType(1024, ELogMsgCategory))
+                        LogMessage("LoadProject", "Language settings in Jalnevo_" & m_Cid.Control.CurrentVersion.Major & "_" & m_Cid.Control.CurrentVersion.Minor & "_" & m_Cid.Control.CurrentVersion.Revision, False, ELogMsgCategory.crMsgDebug)
                     End If
                     msg = ""
                     m_XLanguage.SetNewRoot(CustomDGraph2, msg)

@@ -239,19 +239,19 @@ Partial Friend Class ConstraintHandler
                 If bEmptyDues1 = False Then
                     gbmsg = gBooster.GetErrorPattern(51, "Regionen von Zahlungsziel 1 dürfen nicht leer sein", "")
 
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDate1, CType(9, EError))
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDays1, CType(9, EError))
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountAmount1, CType(9, EError))
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountPercent1, CType(9, EError))
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDate1, EError.riConstraintFailed)
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDays1, EError.riConstraintFailed)
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountAmount1, EError.riConstraintFailed)
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountPercent1, EError.riConstraintFailed)
 
                 End If
                 If bEmptyDues2 = False Then
                     gbmsg = gBooster.GetErrorPattern(52, "Regionen von Zahlungsziel 2 dürfen nicht leer sein", "")
 
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDate2, CType(9, EError))
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDays2, CType(9, EError))
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountAmount2, CType(9, EError))
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountPercent2, CType(9, EError))
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDate2, EError.riConstraintFailed)
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDays2, EError.riConstraintFailed)
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountAmount2, EError.riConstraintFailed)
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountPercent2, EError.riConstraintFailed)
 
                 End If
 
@@ -259,8 +259,8 @@ Partial Friend Class ConstraintHandler
                 If bEmptyDuesNet = False Then
                     gbmsg = gBooster.GetErrorPattern(53, "Regionen von Zahlungsziel Netto dürfen nicht leer sein", "")
 
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDateNet, CType(9, EError))
-                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDaysNet, CType(9, EError))
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDateNet, EError.riConstraintFailed)
+                    SetContrainMessageIfEmpty(gbmsg, RegionDiscountTargetDaysNet, EError.riConstraintFailed)
 
                 End If
 
@@ -528,10 +528,10 @@ Partial Friend Class ConstraintHandler
                     IsDate1LessThanDate2 = False
                     ' bError1 and bError2 choose which of the two fields gets the message.
                     If bError1 Then
-                        gRegionMessages.Region_State_Set(oDate1, EState.eState_Erkannt, CType(9, EError), Msg)
+                        gRegionMessages.Region_State_Set(oDate1, EState.eState_Erkannt, EError.riConstraintFailed, Msg)
                     End If
                     If bError2 Then
-                        gRegionMessages.Region_State_Set(oDate2, EState.eState_Erkannt, CType(9, EError), Msg)
+                        gRegionMessages.Region_State_Set(oDate2, EState.eState_Erkannt, EError.riConstraintFailed, Msg)
                     End If
                 End If
             End If

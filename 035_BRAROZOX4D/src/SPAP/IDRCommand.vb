@@ -352,7 +352,7 @@ Namespace SPAP
 
                 'If no dactylogram text was passed, read the content of the area from the document
                 If dactylogramField.Value.Text = "" Then
-                    Dim oArea As Field = gContextEngine.PeekArea(sdDoc, dactylogramField.Value.SheetIndex, dactylogramField.Value.BoundingBox, 1, CType(2, Zendelor.AddIn.DCID.ERegionType), 2)
+                    Dim oArea As Field = gContextEngine.PeekArea(sdDoc, dactylogramField.Value.SheetIndex, dactylogramField.Value.BoundingBox, 1, Zendelor.AddIn.DCID.ERegionType.ciLine, 2)
                     ' The dactylogram takes the whole peeked value, while the safeguard below
                     ' takes only the text.
                     dactylogramField.Value.AssignEx(oArea.Value)
@@ -364,7 +364,7 @@ Namespace SPAP
                     Dim dactylogramSafeguardField As Field = GetResultField(Result, gFieldMapping.DactylogramSafeguard)
                     boundingBoxSafeguard.CopyTo(dactylogramSafeguardField)
                     If dactylogramSafeguardField.Value.Text = "" Then
-                        Dim oArea As Field = gContextEngine.PeekArea(sdDoc, dactylogramSafeguardField.Value.SheetIndex, dactylogramSafeguardField.Value.BoundingBox, 1, CType(2, Zendelor.AddIn.DCID.ERegionType), 2)
+                        Dim oArea As Field = gContextEngine.PeekArea(sdDoc, dactylogramSafeguardField.Value.SheetIndex, dactylogramSafeguardField.Value.BoundingBox, 1, Zendelor.AddIn.DCID.ERegionType.ciLine, 2)
                         dactylogramSafeguardField.Value.Text = oArea.Value.Text
                         ' safeguardText is filled only when the text was read from the document.
                         ' When the caller supplied SAFEGUARD_TEXT, the reply returns "".

@@ -814,7 +814,7 @@ Namespace SPAP
                                 bFoundPageDivider = True
                                 bFixDiv = True
                                 oBarcodeRegio.Value.Text = Barcode
-                                LogMessage("ContainsBarcode2Split", "Found fix document divider " & Barcode, False, CType(1024, ELogMsgCategory))
+                                LogMessage("ContainsBarcode2Split", "Found fix document divider " & Barcode, False, ELogMsgCategory.crMsgDebug)
                                 GoTo ContainsBarcode2Split_Exit
                             End If
                         Next Barcode
@@ -850,7 +850,7 @@ Namespace SPAP
                             ' Fount a possible id (Trained Barcode ID)
                             OldDocId = Barcode
                             oBarcodeRegio.Value.Text = Barcode
-                            LogMessage("ContainsBarcode2Split", "Found valid barcode on page " & Barcode & " which matched RE: " & SPAP.Config.gl_ValidVariableBarcodeRE, False, CType(1024, ELogMsgCategory))
+                            LogMessage("ContainsBarcode2Split", "Found valid barcode on page " & Barcode & " which matched RE: " & SPAP.Config.gl_ValidVariableBarcodeRE, False, ELogMsgCategory.crMsgDebug)
                             bFoundPageDivider = True
                             GoTo ContainsBarcode2Split_Exit
                         End If
@@ -1070,7 +1070,7 @@ ContainsAttachmentBarcode_Exit:
                                                 sDocId = m_Page.Sheet.Id
                                                 PagePropertyBarcode = gSPCore.LoadDocModelProperty(sI, "Barcode", "")
                                                 If PagePropertyBarcode <> "" Then
-                                                    LogMessage("WhereAmIInDoc", "Found barcode on page level : " & PagePropertyBarcode, False, CType(1024, ELogMsgCategory))
+                                                    LogMessage("WhereAmIInDoc", "Found barcode on page level : " & PagePropertyBarcode, False, ELogMsgCategory.crMsgDebug)
                                                 End If
 
 
@@ -1098,7 +1098,7 @@ ContainsAttachmentBarcode_Exit:
 
                                                 DocPropertyBarcode = gSPCore.LoadDocModelProperty(SC, "Barcode", "")
                                                 If DocPropertyBarcode <> "" Then
-                                                    LogMessage("WhereAmIInDoc", "Found barcode on doc level : " & DocPropertyBarcode, False, CType(1024, ELogMsgCategory))
+                                                    LogMessage("WhereAmIInDoc", "Found barcode on doc level : " & DocPropertyBarcode, False, ELogMsgCategory.crMsgDebug)
                                                 End If
 
                                                 ' Detect the AttachmentPage property from fingerprint
@@ -1112,7 +1112,7 @@ ContainsAttachmentBarcode_Exit:
                                                     If MyIsNumeric(AttachmentPagePropertyValue) Then
                                                         DocLevelAttachment = CInt(AttachmentPagePropertyValue)
                                                         If DocLevelAttachment > 0 Then
-                                                            LogMessage("WhereAmIInDoc", "Found Attachmentlevel barcode on doc level : " & DocLevelAttachment, False, CType(1024, ELogMsgCategory))
+                                                            LogMessage("WhereAmIInDoc", "Found Attachmentlevel barcode on doc level : " & DocLevelAttachment, False, ELogMsgCategory.crMsgDebug)
                                                         End If
                                                     End If
                                                 End If

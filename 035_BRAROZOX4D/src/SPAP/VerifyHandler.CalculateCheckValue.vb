@@ -59,8 +59,8 @@ Namespace SPAP
             If result.Regions.ItemExists(FieldName) Then
                 Dim oField As Field = result.Regions(FieldName).ToField()
                 oField.Clear()
-                oField.ErrorState = CType(0, EError)
-                oField.State = CType(5, EState)
+                oField.ErrorState = EError.riNoError
+                oField.State = EState.riApproved
                 oField.Alternatives.Clear()
             End If
         End Sub

@@ -91,24 +91,24 @@ Partial Friend Class VerifyHandler
 					' Shortcuts are (EKeyShift, EKeyCode) pairs, and a key code is reused only
 					' with a different shift value, e.g. 120 with shift 0 here and shift 8 for
 					' clearing a group or column; keep each pair distinct when adding a shortcut.
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionRowInExtraCharge", 89, "Zeile in NK umwandeln", CType(0, EKeyShift), CType(113, EKeyCode))
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionAddRow", 90, "Zeile zu vorheriger Zeile addieren", CType(0, EKeyShift), CType(114, EKeyCode))
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionAddExtraChargeToValueOfGood", 91, "NK/Rabatt auf Warenwert anrechnen", CType(0, EKeyShift), CType(116, EKeyCode))
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionSumExtraCharge", 92, "NK zusammenziehen", CType(0, EKeyShift), CType(117, EKeyCode))
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionFillPosNetAll", 93, "Menge und gesamt Preis anhand Einzelpreis ableiten", CType(16, EKeyShift), CType(77, EKeyCode))
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionFillColumn", 94, "Tabellenspalte füllen", CType(0, EKeyShift), CType(120, EKeyCode))
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionClearGroupOrColumn", 95, "Maske/Tabellenspalte löschen", CType(8, EKeyShift), CType(120, EKeyCode))
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionRowInExtraCharge", 89, "Zeile in NK umwandeln", EKeyShift.vfKeyShiftNone, EKeyCode.vfKeyF2)
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionAddRow", 90, "Zeile zu vorheriger Zeile addieren", EKeyShift.vfKeyShiftNone, EKeyCode.vfKeyF3)
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionAddExtraChargeToValueOfGood", 91, "NK/Rabatt auf Warenwert anrechnen", EKeyShift.vfKeyShiftNone, EKeyCode.vfKeyF5)
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionSumExtraCharge", 92, "NK zusammenziehen", EKeyShift.vfKeyShiftNone, EKeyCode.vfKeyF6)
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionFillPosNetAll", 93, "Menge und gesamt Preis anhand Einzelpreis ableiten", EKeyShift.vfAlt, EKeyCode.vfKeyM)
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionFillColumn", 94, "Tabellenspalte füllen", EKeyShift.vfKeyShiftNone, EKeyCode.vfKeyF9)
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionClearGroupOrColumn", 95, "Maske/Tabellenspalte löschen", EKeyShift.vfControl, EKeyCode.vfKeyF9)
 					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionReplaceTableWithPositionInformation", 96, "Tabelle ersetzen anhand Bestellnummer und Ekpo")
 					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionReplaceTableFromValueOfGoods", 97, "Tabelle ersetzen anhand des Warenwertes")
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCredIdFromOrdernumber", 98, "Lieferanten Id aus Bestellnummer ableiten", CType(8, EKeyShift), CType(112, EKeyCode))
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCalculateField", 131, "Feld neu berechnen", CType(16, EKeyShift), CType(67, EKeyCode))
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCredIdFromOrdernumber", 98, "Lieferanten Id aus Bestellnummer ableiten", EKeyShift.vfControl, EKeyCode.vfKeyF1)
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCalculateField", 131, "Feld neu berechnen", EKeyShift.vfAlt, EKeyCode.vfKeyC)
 					' The calculation entries exist only in the native verify client.
 					If (CVerifyGUI.IsNativeVerify(VerifyCore)) Then
-						VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCalculate", 132, "Berechne", CType(16, EKeyShift), CType(84, EKeyCode))
-						VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCalculateCurrent", 133, "Berechne mit aktuellem Feld", CType(16, EKeyShift), CType(82, EKeyCode))
+						VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCalculate", 132, "Berechne", EKeyShift.vfAlt, EKeyCode.vfKeyT)
+						VerInt_AddSubMenuEntry(Vf_Functions, "FunctionCalculateCurrent", 133, "Berechne mit aktuellem Feld", EKeyShift.vfAlt, EKeyCode.vfKeyR)
 					End If
 					' Kind of "undo/cancel" for verifier
-					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionHandleNonInvoiceDoc", 262, "Dokument nicht als Rechnung verarbeiten", CType(8, EKeyShift), CType(78, EKeyCode))
+					VerInt_AddSubMenuEntry(Vf_Functions, "FunctionHandleNonInvoiceDoc", 262, "Dokument nicht als Rechnung verarbeiten", EKeyShift.vfControl, EKeyCode.vfKeyN)
 
 				End If
 			End If
@@ -119,14 +119,14 @@ Partial Friend Class VerifyHandler
 
 				' The short resubmission entry needs the "SplitOut" document property at index 1.
 				If CoreApplication.Config.DocPropertyExists(1, "SplitOut") Then
-					VerInt_AddSubMenuEntry(Vf_Workflow, "WorkflowWait1", 106, "Dokument auf kurzzeitige Wiedervorlage legen", CType(16, EKeyShift), CType(121, EKeyCode))
+					VerInt_AddSubMenuEntry(Vf_Workflow, "WorkflowWait1", 106, "Dokument auf kurzzeitige Wiedervorlage legen", EKeyShift.vfAlt, EKeyCode.vfKeyF10)
 				End If
 
 				VerInt_AddSubMenuEntry(Vf_Workflow, "WorkflowSupervisor", 256, "Dokument markieren und später zum Supervisor schicken")
 				' The omitted KeyShift takes its default 0, so this differs from WorkflowWait1
 				' (16) and WorkflowAnalyzeNow (8) only by shift.
-				VerInt_AddSubMenuEntry(Vf_Workflow, "WorkflowSupervisorWithComment", 259, "Dokument kommentiert markieren und später zum Supervisor schicken", , CType(121, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Workflow, "WorkflowAnalyzeNow", 108, "Stapel sofort neu analysieren", CType(8, EKeyShift), CType(121, EKeyCode))
+				VerInt_AddSubMenuEntry(Vf_Workflow, "WorkflowSupervisorWithComment", 259, "Dokument kommentiert markieren und später zum Supervisor schicken", , EKeyCode.vfKeyF10)
+				VerInt_AddSubMenuEntry(Vf_Workflow, "WorkflowAnalyzeNow", 108, "Stapel sofort neu analysieren", EKeyShift.vfControl, EKeyCode.vfKeyF10)
 
 			End If
 			' ------------------------------------------------------
@@ -136,9 +136,9 @@ Partial Friend Class VerifyHandler
 				AndAlso ((IsSupervisor = True) Or ((IsSupervisor = False) And (AccPayGlobals.Globals.SPAP.Config.gl_ShowCreditorSpecificaOnlyInSupervisor = False))) _
 				 AndAlso VerInt_AddMenuEntry(Vf_Training, 163, "Training", 7) Then
 
-				VerInt_AddSubMenuEntry(Vf_Training, "TrainingTrainField", 99, "Feld trainieren", CType(0, EKeyShift), CType(123, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Training, "TrainingTrainFieldNoCheck", 174, "Feld trainieren ohne Inhaltsprüfung", CType(16, EKeyShift), CType(123, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Training, "TrainingDeleteTrainField", 100, "Feld-Training stornieren", CType(8, EKeyShift), CType(123, EKeyCode))
+				VerInt_AddSubMenuEntry(Vf_Training, "TrainingTrainField", 99, "Feld trainieren", EKeyShift.vfKeyShiftNone, EKeyCode.vfKeyF12)
+				VerInt_AddSubMenuEntry(Vf_Training, "TrainingTrainFieldNoCheck", 174, "Feld trainieren ohne Inhaltsprüfung", EKeyShift.vfAlt, EKeyCode.vfKeyF12)
+				VerInt_AddSubMenuEntry(Vf_Training, "TrainingDeleteTrainField", 100, "Feld-Training stornieren", EKeyShift.vfControl, EKeyCode.vfKeyF12)
 				VerInt_AddSubMenuEntry(Vf_Training, "TrainingDeleteAllTrainField", 175, "Alle Feld-Trainings löschen")
 
 				If AccPayGlobals.Globals.SPAP.Config.EnabledFields.Dactylogram.isEnabled = True Then
@@ -154,10 +154,10 @@ Partial Friend Class VerifyHandler
 
 				' The four reload entries share key code 122 and differ by shift only: 0, 8, 24
 				' and 16.
-				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadAll", 101, "Trainierte Felder neu laden", , CType(122, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadToday", 102, "Aktuell trainierte Felder neu laden", CType(8, EKeyShift), CType(122, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadSinceBatch", 103, "Geändertes Feldtraining neu laden (since Batch)", CType(24, EKeyShift), CType(122, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadLastVerify", 104, "Geändertes Feldtraining neu laden (last Verify)", CType(16, EKeyShift), CType(122, EKeyCode))
+				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadAll", 101, "Trainierte Felder neu laden", , EKeyCode.vfKeyF11)
+				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadToday", 102, "Aktuell trainierte Felder neu laden", EKeyShift.vfControl, EKeyCode.vfKeyF11)
+				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadSinceBatch", 103, "Geändertes Feldtraining neu laden (since Batch)", CType(24, EKeyShift), EKeyCode.vfKeyF11)
+				VerInt_AddSubMenuEntry(Vf_Training, "TrainingReloadLastVerify", 104, "Geändertes Feldtraining neu laden (last Verify)", EKeyShift.vfAlt, EKeyCode.vfKeyF11)
 
 			End If
 
@@ -168,10 +168,10 @@ Partial Friend Class VerifyHandler
 			   AndAlso ((IsSupervisor = True) Or ((IsSupervisor = False) And (AccPayGlobals.Globals.SPAP.Config.gl_ShowCreditorSpecificaOnlyInSupervisor = False))) _
 			   AndAlso VerInt_AddMenuEntry(Vf_Clearing, 162, "Bestätigung", 7) Then
 
-				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingAdd", 109, "Bestätigungsfeld aktivieren", CType(16, EKeyShift), CType(116, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingAddComment", 110, "Bestätigungsfeld mit Kommentar aktivieren", CType(16, EKeyShift), CType(117, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingDelete", 111, "Bestätigungsfeldaktivierung löschen", CType(16, EKeyShift), CType(118, EKeyCode))
-				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingSuppress", 112, "Bestätigungsfeld unterdrücken", CType(16, EKeyShift), CType(119, EKeyCode))
+				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingAdd", 109, "Bestätigungsfeld aktivieren", EKeyShift.vfAlt, EKeyCode.vfKeyF5)
+				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingAddComment", 110, "Bestätigungsfeld mit Kommentar aktivieren", EKeyShift.vfAlt, EKeyCode.vfKeyF6)
+				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingDelete", 111, "Bestätigungsfeldaktivierung löschen", EKeyShift.vfAlt, EKeyCode.vfKeyF7)
+				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingSuppress", 112, "Bestätigungsfeld unterdrücken", EKeyShift.vfAlt, EKeyCode.vfKeyF8)
 				VerInt_AddSubMenuEntry(Vf_Clearing, "ClearingGlobals.SPAP.VisitedRegions", 254, "Besuchte Regionenspeicher löschen")
 
 			End If
@@ -265,13 +265,13 @@ Partial Friend Class VerifyHandler
 
 		' The returned position is what sub-entries attach to; nothing is stored when the text is
 		' empty.
-		VF_Menu.ParentPosition = VerifyCore.AddMenuEntry(LT.Text, "", MenuIndex, -1, CType(0, EKeyShift), CType(0, EKeyCode), False)
+		VF_Menu.ParentPosition = VerifyCore.AddMenuEntry(LT.Text, "", MenuIndex, -1, EKeyShift.vfKeyShiftNone, EKeyCode.vfKeyNone, False)
 		VF_Menu.ParentMenuIndex = MenuIndex
 
 		Return True
 	End Function
 
-	Private Function VerInt_AddSubMenuEntry(ByVal VF_Menu As CVerifyMenuWrapper, ByVal MenuIdentifier As String, ByVal MenuTextID As Integer, ByVal MenuTextComment As String, Optional KeyShift As EKeyShift = CType(0, EKeyShift), Optional KeyCode As EKeyCode = CType(0, EKeyCode)) As Boolean
+	Private Function VerInt_AddSubMenuEntry(ByVal VF_Menu As CVerifyMenuWrapper, ByVal MenuIdentifier As String, ByVal MenuTextID As Integer, ByVal MenuTextComment As String, Optional KeyShift As EKeyShift = EKeyShift.vfKeyShiftNone, Optional KeyCode As EKeyCode = EKeyCode.vfKeyNone) As Boolean
 		Dim V As Integer
 
 		Dim LT As CLanguageTransformer = Utils.Config.GetErrorPattern(MenuTextID, MenuTextComment, "")

@@ -454,10 +454,10 @@ Namespace SPAP
                 ' With no note, a blank string is sent in place of the note shown for the previous
                 ' field.
                 If IsNothing(strMsg) Or strMsg = "" Then
-                    CVerifyCorePointer.VerifyCore.SendStringMessage("                                           ", 0, CType(0, EMessageType))
+                    CVerifyCorePointer.VerifyCore.SendStringMessage("                                           ", 0, EMessageType.vfUnknownMessage)
 
                 Else
-                    CVerifyCorePointer.VerifyCore.SendStringMessage(strMsg, 0, CType(2, EMessageType))
+                    CVerifyCorePointer.VerifyCore.SendStringMessage(strMsg, 0, EMessageType.vfWarningMessage)
                 End If
             End If
         End Sub
