@@ -26,10 +26,10 @@ Module modDebug
     ''' stored back under the same key or it is lost.
     ''' </summary>
     Structure Reporttype
-        Dim v0 As Integer  ' number of calls
-        Dim v1 As Double   ' number of milliseconds
-        Dim v2 As Boolean  ' is started
-        Dim v3 As Double   ' start time
+        Dim Calls As Integer  ' number of calls
+        Dim Milliseconds As Double   ' number of milliseconds
+        Dim IsStarted As Boolean  ' is started
+        Dim StartTime As Double   ' start time
     End Structure
 
     ''' <summary>
@@ -230,8 +230,8 @@ Module modDebug
     End Sub
 
     ''' <summary>
-    ''' Entries that were started but never stopped have v0 = 0 and are skipped, which also avoids
-    ''' dividing by zero. For example, v0 = 4 and v1 = 2000 reports "4 calls, 2 secs, 500 ms/call".
+    ''' Entries that were started but never stopped have Calls = 0 and are skipped, which also avoids
+    ''' dividing by zero. For example, Calls = 4 and Milliseconds = 2000 reports "4 calls, 2 secs, 500 ms/call".
     ''' </summary>
     Public Sub tPerfReport()
         Try
@@ -239,11 +239,11 @@ Module modDebug
             Dim func As String
             For Each func In dcPerfs.Keys
                 Dim act As Reporttype = dcPerfs.Item(func)
-                If (act.v0 > 0) Then
+                If (act.Calls > 0) Then
                     ' The report goes through log_debug, so it reaches the core log only when bit
                     ' 1 of gDebug is also set.
-                    log_debug("PerfReport", func & ": " & act.v0 & " calls, " & _
-                        act.v1 / 1000 & " secs, " & act.v1 / act.v0 & " ms/call")
+                    log_debug("PerfReport", func & ": " & act.Calls & " calls, " & _
+                        act.Milliseconds / 1000 & " secs, " & act.Milliseconds / act.Calls & " ms/call")
                 End If
             Next
         Catch ex As Exception
@@ -263,10 +263,10 @@ Module modDebug
             ' The first start for a name creates the entry already running, with no calls counted
             ' yet.
             If Not dcPerfs.ContainsKey(func) Then
-                rep.v0 = 0
-                rep.v1 = 0
-                rep.v2 = True
-                rep.v3 = CoreApplication.Utilities.GetTimerTick()
+                rep.Calls = 0
+                rep.Milliseconds = 0
+                rep.IsStarted = True
+                rep.StartTime = CoreApplication.Utilities.GetTimerTick()
                 dcPerfs.Add(func, rep)
                 Return
             End If
@@ -274,11 +274,11 @@ Module modDebug
             rep = dcPerfs.Item(func)
             ' A second start before the matching stop keeps the earlier start time, so repeated or
             ' nested starts are timed from the first start.
-            If rep.v2 Then
+            If rep.IsStarted Then
                 Return
             End If
-            rep.v2 = True
-            rep.v3 = CoreApplication.Utilities.GetTimerTick()
+            rep.IsStarted = True
+            rep.StartTime = CoreApplication.Utilities.GetTimerTick()
             dcPerfs.Item(func) = rep
         Catch ex As Exception
             If IsNothing(ex.InnerException) Then
@@ -299,17 +299,17 @@ Module modDebug
                 Return
             End If
             Dim rep As Reporttype = dcPerfs.Item(func)
-            If rep.v2 = False Then
+            If rep.IsStarted = False Then
                 Return
             End If
-            rep.v2 = False
-            rep.v0 = rep.v0 + 1
+            rep.IsStarted = False
+            rep.Calls = rep.Calls + 1
 
             Dim tmp As Double = CoreApplication.Utilities.GetTimerTick()
-            ' The elapsed time since v3 is added to v1, and each completed start/stop pair raises
-            ' v0 by one.
-            tmp = CoreApplication.Utilities.TimerTickDiff(tmp, rep.v3)
-            rep.v1 = rep.v1 + tmp
+            ' The elapsed time since StartTime is added to Milliseconds, and each completed start/stop pair raises
+            ' Calls by one.
+            tmp = CoreApplication.Utilities.TimerTickDiff(tmp, rep.StartTime)
+            rep.Milliseconds = rep.Milliseconds + tmp
             dcPerfs.Item(func) = rep
         Catch ex As Exception
             If IsNothing(ex.InnerException) Then
