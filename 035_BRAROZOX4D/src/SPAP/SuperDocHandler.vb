@@ -63,12 +63,12 @@ Friend Class SuperDocHandler
                                                     For Each row As Zendelor.AddIn.DRID.Row In r_r.ToTable.Rows
                                                         For Each reg As Zendelor.AddIn.DRID.Region In row.Regions
                                                             reg.State = Zendelor.AddIn.DRID.EState.eStateReady
-                                                            reg.ErrorState = 0
+                                                            reg.ErrorState = Zendelor.AddIn.DRID.EError.riNoError
                                                         Next
                                                     Next
                                                 End If
                                                 r_r.State = Zendelor.AddIn.DRID.EState.eStateReady
-                                                r_r.ErrorState = 0
+                                                r_r.ErrorState = Zendelor.AddIn.DRID.EError.riNoError
                                             Next
                                             D.State = Zendelor.AddIn.DCore.EDocState.eDocStateChecked
                                             D.ErrorState = 0

@@ -229,7 +229,7 @@ Partial Class VerifyHandler
                     Dim _TableRegionName As String = ""
 
                     If (Not IsNothing(Field.Parent)) Then
-                        If (Field.Parent.RegionType = 4) Then
+                        If (Field.Parent.RegionType = ERegionType.riTable) Then
                             _TableRegionName = Field.Parent.Name
                         End If
                     End If
@@ -288,7 +288,7 @@ Partial Class VerifyHandler
                     ' The table region name is filled only when the parent has region type 4.
                     ' Otherwise an empty name is passed on.
                     If (Not IsNothing(Field.Parent)) Then
-                        If (Field.Parent.RegionType = 4) Then
+                        If (Field.Parent.RegionType = ERegionType.riTable) Then
                             _TableRegionName = Field.Parent.Name
                         End If
                     End If
@@ -356,7 +356,7 @@ Partial Class VerifyHandler
                     Dim _TableRegionName As String = ""
 
                     If (Not IsNothing(Field.Parent)) Then
-                        If (Field.Parent.RegionType = 4) Then
+                        If (Field.Parent.RegionType = ERegionType.riTable) Then
                             _TableRegionName = Field.Parent.Name
                         End If
                     End If
@@ -417,7 +417,7 @@ Partial Class VerifyHandler
                     Dim _TableRegionName As String = ""
 
                     If (Not IsNothing(Field.Parent)) Then
-                        If (Field.Parent.RegionType = 4) Then
+                        If (Field.Parent.RegionType = ERegionType.riTable) Then
                             _TableRegionName = Field.Parent.Name
                         End If
                     End If
@@ -472,7 +472,7 @@ Partial Class VerifyHandler
                     Dim _TableRegionName As String = ""
 
                     If (Not IsNothing(Field.Parent)) Then
-                        If (Field.Parent.RegionType = 4) Then
+                        If (Field.Parent.RegionType = ERegionType.riTable) Then
                             _TableRegionName = Field.Parent.Name
                         End If
                     End If

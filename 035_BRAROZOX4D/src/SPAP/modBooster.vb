@@ -134,7 +134,7 @@ Class CCalculate
                     Dim rField As DRID.Field = m_Result.Regions.Item(m_Platzhalter).ToField
                     ' Only region type 2 is read; any other type is reported as not valid and
                     ' yields 0.
-                    If rField.RegionType = 2 Then
+                    If rField.RegionType = DRID.ERegionType.riField Then
                         Dim Val As String = rField.Value.Text
                         ' In these states the text is taken as entered. If MyIsNumeric rejects it,
                         ' 0 is returned with no message.
