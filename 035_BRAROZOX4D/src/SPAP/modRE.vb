@@ -1024,7 +1024,7 @@ Module modRE
             End If
 
             ' Move first 4 chars to end of the string
-            IBAN = CStr(Mid(IBAN, 5)) & CStr(Left(IBAN, 4))
+            IBAN = Mid(IBAN, 5) & Left(IBAN, 4)
 
             ' For example, "AB12CDEF" becomes "CDEFAB12" and then the digits "12131415101112".
             Dim I As String = ""
