@@ -1041,14 +1041,14 @@ namespace Zendelor.AddIn.AddInManager
                     }
 
                     //get user parameter "VSTADebugging"
-                    object obj = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", new object[] { new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddIn.AddInType) } }, null, 1000));
-                    object[] listRows = (System.Object[])obj;
+                    object debugRows = DebugTableRows.Of(m_Controller.Config.GetUserParameterRowList("VSTADebugging", new object[] { new object[] { "ADDIN_TYPE", "=", Utils.GetNameForAddInType(m_AddIn.AddInType) } }, null, 1000));
+                    object[] listRows = (System.Object[])debugRows;
 
                     SelectDebugHostForm form = new SelectDebugHostForm();
                     form.listHosts.Items.Clear();
 
                     //read the list of still running hosts from the user parameter table VSTADebugging
-                    if (obj != null)
+                    if (debugRows != null)
                     {
                         foreach (object row in listRows)
                         {
@@ -1083,12 +1083,12 @@ namespace Zendelor.AddIn.AddInManager
                                             {
                                                 roleClient += " [" + comment + "]";
                                             }
-                                            DebugListItem item1 = new
+                                            DebugListItem attachItem = new
                                                 DebugListItem(roleClient, rowId, debugURI, role, processID, DebugMode.Attach);
-                                            item1.Group = form.listHosts.Groups["grpAttach"];
-                                            item1.SubItems.Add(m_ClientName + " (" + hostClientId.ToString() + ")");
-                                            item1.SubItems.Add(connectionId.ToString());
-                                            form.listHosts.Items.Add(item1);
+                                            attachItem.Group = form.listHosts.Groups["grpAttach"];
+                                            attachItem.SubItems.Add(m_ClientName + " (" + hostClientId.ToString() + ")");
+                                            attachItem.SubItems.Add(connectionId.ToString());
+                                            form.listHosts.Items.Add(attachItem);
                                         }
                                         else
                                         {
@@ -1111,12 +1111,12 @@ namespace Zendelor.AddIn.AddInManager
                                                 }
                                             }
                                             string roleClient = role + " - Wait for client " + m_ClientName + " -";                                                
-                                            DebugListItem item2 = new
+                                            DebugListItem waitAttachItem = new
                                                 DebugListItem(roleClient, rowId, "-WAITFORNEXTINSTANCEATTACH-", role, processID, DebugMode.WaitAttach);
-                                            item2.Group = form.listHosts.Groups["grpWaitAttach"];
-                                            item2.SubItems.Add(hostClientName);
-                                            item2.SubItems.Add(connectionId.ToString());
-                                            form.listHosts.Items.Add(item2);
+                                            waitAttachItem.Group = form.listHosts.Groups["grpWaitAttach"];
+                                            waitAttachItem.SubItems.Add(hostClientName);
+                                            waitAttachItem.SubItems.Add(connectionId.ToString());
+                                            form.listHosts.Items.Add(waitAttachItem);
                                         }
                                     }
                                 }

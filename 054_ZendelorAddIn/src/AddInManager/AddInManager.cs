@@ -814,11 +814,11 @@ namespace Zendelor.AddIn.AddInManager
       private IDocumentInfo[] GetDocumentInfosIntern()
       {
          string AddInKeyDataScript = AddInRuntimeEnvironment.GetAddInKey(EAddInType.EAddInTypeVALIDATION, -1);
-         AddInRuntimeEnvironment tmp = null;
+         AddInRuntimeEnvironment dataScriptEnvironment = null;
          // This returns an empty array, rather than throwing, when the data script add-in is
          // missing, null, or has no remote object.
-         if ((!m_dictAddInRuntimeEnvironment.TryGetValue(AddInKeyDataScript, out tmp)) ||
-            tmp == null || tmp.RemoteObject == null)
+         if ((!m_dictAddInRuntimeEnvironment.TryGetValue(AddInKeyDataScript, out dataScriptEnvironment)) ||
+            dataScriptEnvironment == null || dataScriptEnvironment.RemoteObject == null)
          {
             Logging.LogMessage(Logging.ELogLevel.Debug, "Warning: Data script addin not loaded!");
             return new IDocumentInfo[0];

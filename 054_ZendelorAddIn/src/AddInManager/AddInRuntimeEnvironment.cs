@@ -1304,15 +1304,15 @@ namespace Zendelor.AddIn.AddInManager
                     {
                         Zendelor.DCID.Interop.IDocument doc = m_Controller.Config.CID.Documents[Identifier];
                         // Passes true so the template lookup cannot fall back again.
-                        bool flag = ExistsDataEvent(EDataHandlerType.etTemplate, EventName, doc.Template.Name, ClientID, true);
-                        cExistsDataEvent.Add(sKey, flag);
-                        return flag;
+                        bool exists = ExistsDataEvent(EDataHandlerType.etTemplate, EventName, doc.Template.Name, ClientID, true);
+                        cExistsDataEvent.Add(sKey, exists);
+                        return exists;
                     }
                     if (HandlerType == EDataHandlerType.etDocumentCIxtractInterface)
                     {
-                        bool flag = ExistsDataEvent(HandlerType, EventName, "", ClientID, true);
-                        cExistsDataEvent.Add(sKey, flag);
-                        return flag;
+                        bool exists = ExistsDataEvent(HandlerType, EventName, "", ClientID, true);
+                        cExistsDataEvent.Add(sKey, exists);
+                        return exists;
                     }
                     else
                     {

@@ -28,26 +28,26 @@ namespace Zendelor.AddIn.AddInManager
             TIMUtils.m_TypeInfrastructureManager = CDVSTAHostItemsInitializer.CreateTypeInfrastructureManager();
             TypeInfrastructureManager typeInfrastructureManager = CElteZoInitializer.CreateTypeInfrastructureManager();
 
-            foreach (var item1 in typeInfrastructureManager.CanonicalNameToTypeMap)
+            foreach (var entry in typeInfrastructureManager.CanonicalNameToTypeMap)
             {
                // Skipping existing keys prevents Dictionary.Add from throwing when both sources
                // register a name.
-               if (!TIMUtils.m_TypeInfrastructureManager.CanonicalNameToTypeMap.ContainsKey(item1.Key))
-                  TIMUtils.m_TypeInfrastructureManager.CanonicalNameToTypeMap.Add(item1.Key, item1.Value);
+               if (!TIMUtils.m_TypeInfrastructureManager.CanonicalNameToTypeMap.ContainsKey(entry.Key))
+                  TIMUtils.m_TypeInfrastructureManager.CanonicalNameToTypeMap.Add(entry.Key, entry.Value);
             }
 
-            foreach (var item1 in typeInfrastructureManager.TypeToCanonicalNameMap)
+            foreach (var entry in typeInfrastructureManager.TypeToCanonicalNameMap)
             {
-               if (!TIMUtils.m_TypeInfrastructureManager.TypeToCanonicalNameMap.ContainsKey(item1.Key))
-                  TIMUtils.m_TypeInfrastructureManager.TypeToCanonicalNameMap.Add(item1.Key, item1.Value);
+               if (!TIMUtils.m_TypeInfrastructureManager.TypeToCanonicalNameMap.ContainsKey(entry.Key))
+                  TIMUtils.m_TypeInfrastructureManager.TypeToCanonicalNameMap.Add(entry.Key, entry.Value);
             }
 
             // The alias map is merged as well, even though the host item initializer adds no
             // aliases.
-            foreach (var item1 in typeInfrastructureManager.TypeAliasMap)
+            foreach (var entry in typeInfrastructureManager.TypeAliasMap)
             {
-               if (!TIMUtils.m_TypeInfrastructureManager.TypeAliasMap.ContainsKey(item1.Key))
-                  TIMUtils.m_TypeInfrastructureManager.TypeAliasMap.Add(item1.Key, item1.Value);
+               if (!TIMUtils.m_TypeInfrastructureManager.TypeAliasMap.ContainsKey(entry.Key))
+                  TIMUtils.m_TypeInfrastructureManager.TypeAliasMap.Add(entry.Key, entry.Value);
             }
          }
 

@@ -56,22 +56,22 @@ namespace TorroVan.DataCache
 		/// </summary>
 		public V Get(K key)
 		{
-			CacheItem<V> tmp = null;
+			CacheItem<V> item = null;
 			lock (_locker)
 			{
 				if (items.ContainsKey(key))
 				{
-					tmp = items[key];
+					item = items[key];
 					// Expiry is only checked on read; an expired entry stays in memory until
 					// someone reads or removes it.
-					if (tmp.expirationTime.CompareTo(DateTime.Now) < 0)
+					if (item.expirationTime.CompareTo(DateTime.Now) < 0)
 					{
 						items.Remove(key);
 						return default(V);
 					} 
 					else
 					{
-						return tmp.data;
+						return item.data;
 					}
 				}
 				else
