@@ -80,8 +80,7 @@ namespace Zendelor.AddIn
          {
             // A new adapter is made on every call and uses this provider's type infrastructure
             // manager, so the application's types must be registered in it.
-            RemoteObjectAdapter rAdapter = new RemoteObjectAdapter(this.application.GetType(), this.application, this.TypeInfrastructureManager);
-            return rAdapter;
+            return new RemoteObjectAdapter(this.application.GetType(), this.application, this.TypeInfrastructureManager);
          }
 
          // If we don't know the requested Type, throw ArgumentOutOfRangeException

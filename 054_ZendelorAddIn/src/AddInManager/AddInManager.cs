@@ -339,8 +339,7 @@ namespace Zendelor.AddIn.AddInManager
 
       public ConstraintInfoList GetConstraints(string DocumentName)
       {
-         ConstraintInfoList infores = GetConstraintsIntern(DocumentName);
-         return infores;
+         return GetConstraintsIntern(DocumentName);
       }
 
       public bool IsFeatureSupported(string feature)
@@ -356,8 +355,7 @@ namespace Zendelor.AddIn.AddInManager
 
       public bool ExistsConstraint(string DocumentName, string ConstraintName)
       {
-         bool infores = this.ExistsConstraintIntern(DocumentName, ConstraintName);
-         return infores;
+         return this.ExistsConstraintIntern(DocumentName, ConstraintName);
       }
 
       public EConstraintReturnValue FireConstraint(string DocumentName, string ConstraintName, object Result, ref object[] Parameters)
@@ -449,8 +447,7 @@ namespace Zendelor.AddIn.AddInManager
          {
             throw new Exception("FireConstraint error: Error occured during interpretation of second parameter: " + ex.Message);
          }
-         EConstraintReturnValue infores = FireConstraint(DocumentName, ConstraintName, rid, fieldNames, fieldType, fieldInPtr);
-         return infores;
+         return FireConstraint(DocumentName, ConstraintName, rid, fieldNames, fieldType, fieldInPtr);
       }
 
       public EConstraintReturnValue FireConstraint(string DocumentName, string ConstraintName, DRID.Interop.RID Result, string[] FieldNames, bool[] FieldType, long[][] FieldInPtr)

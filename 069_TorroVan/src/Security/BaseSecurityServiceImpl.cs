@@ -115,8 +115,7 @@ namespace TorroVan.Security
             Boolean userIsAnonymous = dcc.GetSessionInformation().IsAnonymous();
             IList<String> userRoles = this.ResolveUserRolesForCurrentUser(aclInstanceInfo);
             IList<String> groupRoles = this.ResolveGroupRolesForCurrentUser(aclInstanceInfo);
-            Boolean result = HasPermissionOptimized(right, ressource, objectType, aclInfo, userIsAnonymous, userRoles, groupRoles);
-            return result;
+            return HasPermissionOptimized(right, ressource, objectType, aclInfo, userIsAnonymous, userRoles, groupRoles);
         }
 
         public Boolean HasBasePermissionOnObject(MDCObjectShortInfo shortInfo, BaseRight right)
