@@ -57,7 +57,7 @@ namespace TorroVan.Messages
         {
             // Direct children sit one level below the start element; deeper nodes belong to nested
             // values and are passed over by the loop.
-            int num = context.XmlTextReader.Depth + 1;
+            int depth = context.XmlTextReader.Depth + 1;
             // A self-closing element has no children and no end tag, so reading on would consume
             // the parent's following content.
             if (context.XmlTextReader.IsEmptyElement)
@@ -67,7 +67,7 @@ namespace TorroVan.Messages
             while (true)
             {
                 context.XmlTextReader.Read();
-                if (context.XmlTextReader.Depth == num && context.XmlTextReader.NodeType == XmlNodeType.Element)
+                if (context.XmlTextReader.Depth == depth && context.XmlTextReader.NodeType == XmlNodeType.Element)
                 {
                     // The tag name is pushed so warnings raised while reading this child name
                     // where they happened, and popped whatever the child returns.
@@ -80,7 +80,7 @@ namespace TorroVan.Messages
                     }
                     context.ErrorBag.PopContext();
                 }
-                else if (context.XmlTextReader.Depth < num)
+                else if (context.XmlTextReader.Depth < depth)
                 {
                     // Rising above the child depth means this element's end tag was reached, which
                     // ends the object.

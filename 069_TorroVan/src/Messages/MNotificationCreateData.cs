@@ -53,7 +53,7 @@ namespace TorroVan.Messages
         /// </summary>
         public override void ReadFromXML(DeserializationContext context)
         {
-            int num = context.XmlTextReader.Depth + 1;
+            int depth = context.XmlTextReader.Depth + 1;
             // A self-closing element has no end tag, so reading further would consume the parent's
             // next node.
             if (context.XmlTextReader.IsEmptyElement)
@@ -63,7 +63,7 @@ namespace TorroVan.Messages
             while (true)
             {
                 context.XmlTextReader.Read();
-                if (context.XmlTextReader.Depth == num && context.XmlTextReader.NodeType == XmlNodeType.Element)
+                if (context.XmlTextReader.Depth == depth && context.XmlTextReader.NodeType == XmlNodeType.Element)
                 {
                     context.ErrorBag.PushContext(context.XmlTextReader.Name);
                     if (!ReadFromXMLElem(context))
@@ -72,7 +72,7 @@ namespace TorroVan.Messages
                     }
                     context.ErrorBag.PopContext();
                 }
-                else if (context.XmlTextReader.Depth < num)
+                else if (context.XmlTextReader.Depth < depth)
                 {
                     break;
                 }

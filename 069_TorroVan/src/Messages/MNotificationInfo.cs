@@ -51,7 +51,7 @@ namespace TorroVan.Messages
         /// </summary>
         public override void ReadFromXML(DeserializationContext context)
         {
-            int num = context.XmlTextReader.Depth + 1;
+            int depth = context.XmlTextReader.Depth + 1;
             // Self-closing element: no children and no end tag, so nothing more may be read.
             if (context.XmlTextReader.IsEmptyElement)
             {
@@ -60,7 +60,7 @@ namespace TorroVan.Messages
             while (true)
             {
                 context.XmlTextReader.Read();
-                if (context.XmlTextReader.Depth == num && context.XmlTextReader.NodeType == XmlNodeType.Element)
+                if (context.XmlTextReader.Depth == depth && context.XmlTextReader.NodeType == XmlNodeType.Element)
                 {
                     context.ErrorBag.PushContext(context.XmlTextReader.Name);
                     if (!ReadFromXMLElem(context))
@@ -69,7 +69,7 @@ namespace TorroVan.Messages
                     }
                     context.ErrorBag.PopContext();
                 }
-                else if (context.XmlTextReader.Depth < num)
+                else if (context.XmlTextReader.Depth < depth)
                 {
                     break;
                 }

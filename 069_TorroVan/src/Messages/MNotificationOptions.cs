@@ -60,7 +60,7 @@ namespace TorroVan.Messages
         /// </summary>
         public virtual void ReadFromXML(DeserializationContext context)
         {
-            int num = context.XmlTextReader.Depth + 1;
+            int depth = context.XmlTextReader.Depth + 1;
             // A self-closing element has no children and no end tag, so returning here keeps the
             // reader from running into the parent's content.
             if (context.XmlTextReader.IsEmptyElement)
@@ -70,7 +70,7 @@ namespace TorroVan.Messages
             while (true)
             {
                 context.XmlTextReader.Read();
-                if (context.XmlTextReader.Depth == num && context.XmlTextReader.NodeType == XmlNodeType.Element)
+                if (context.XmlTextReader.Depth == depth && context.XmlTextReader.NodeType == XmlNodeType.Element)
                 {
                     context.ErrorBag.PushContext(context.XmlTextReader.Name);
                     if (!ReadFromXMLElem(context))
@@ -81,7 +81,7 @@ namespace TorroVan.Messages
                     }
                     context.ErrorBag.PopContext();
                 }
-                else if (context.XmlTextReader.Depth < num)
+                else if (context.XmlTextReader.Depth < depth)
                 {
                     break;
                 }

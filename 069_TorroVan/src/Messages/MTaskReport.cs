@@ -138,29 +138,29 @@ namespace TorroVan.Messages
             // The four list wrappers are always written, even when a list is empty, so an empty
             // filter comes out as an empty element rather than being left out.
             context.XmlTextWriter.WriteStartElement("operators");
-            foreach(MCode tmp0 in Operators)
+            foreach(MCode operatorCode in Operators)
             {
                 // Each item is written with MCode as the expected type, so a subclass item also
                 // gets an sdstype attribute.
-                tmp0.WriteToXML(context, "operator", typeof(MCode));
+                operatorCode.WriteToXML(context, "operator", typeof(MCode));
             }
             context.XmlTextWriter.WriteEndElement();
             context.XmlTextWriter.WriteStartElement("creators");
-            foreach(MCode tmp1 in Creators)
+            foreach(MCode creator in Creators)
             {
-                tmp1.WriteToXML(context, "creator", typeof(MCode));
+                creator.WriteToXML(context, "creator", typeof(MCode));
             }
             context.XmlTextWriter.WriteEndElement();
             context.XmlTextWriter.WriteStartElement("supervisors");
-            foreach(MCode tmp2 in Supervisors)
+            foreach(MCode supervisor in Supervisors)
             {
-                tmp2.WriteToXML(context, "supervisor", typeof(MCode));
+                supervisor.WriteToXML(context, "supervisor", typeof(MCode));
             }
             context.XmlTextWriter.WriteEndElement();
             context.XmlTextWriter.WriteStartElement("types");
-            foreach(MCode tmp3 in Types)
+            foreach(MCode typeCode in Types)
             {
-                tmp3.WriteToXML(context, "type", typeof(MCode));
+                typeCode.WriteToXML(context, "type", typeof(MCode));
             }
             context.XmlTextWriter.WriteEndElement();
             // Dates go through the optional helper, which also handles a null value.
@@ -207,32 +207,32 @@ namespace TorroVan.Messages
             // JSON reader are not written here, since array items carry no name.
             context.JsonTextWriter.WritePropertyName("operators");
             context.JsonTextWriter.WriteStartArray();
-            foreach(MCode tmp0 in Operators)
+            foreach(MCode operatorCode in Operators)
             {
                 // Items use the overload without a root name because array elements are unnamed
                 // objects.
-                tmp0.WriteToJSON(context, typeof(MCode));
+                operatorCode.WriteToJSON(context, typeof(MCode));
             }
             context.JsonTextWriter.WriteEndArray();
             context.JsonTextWriter.WritePropertyName("creators");
             context.JsonTextWriter.WriteStartArray();
-            foreach(MCode tmp1 in Creators)
+            foreach(MCode creator in Creators)
             {
-                tmp1.WriteToJSON(context, typeof(MCode));
+                creator.WriteToJSON(context, typeof(MCode));
             }
             context.JsonTextWriter.WriteEndArray();
             context.JsonTextWriter.WritePropertyName("supervisors");
             context.JsonTextWriter.WriteStartArray();
-            foreach(MCode tmp2 in Supervisors)
+            foreach(MCode supervisor in Supervisors)
             {
-                tmp2.WriteToJSON(context, typeof(MCode));
+                supervisor.WriteToJSON(context, typeof(MCode));
             }
             context.JsonTextWriter.WriteEndArray();
             context.JsonTextWriter.WritePropertyName("types");
             context.JsonTextWriter.WriteStartArray();
-            foreach(MCode tmp3 in Types)
+            foreach(MCode typeCode in Types)
             {
-                tmp3.WriteToJSON(context, typeof(MCode));
+                typeCode.WriteToJSON(context, typeof(MCode));
             }
             context.JsonTextWriter.WriteEndArray();
             JSONTools.WriteOptionalDateTimeInElement(BeginDate, context, "beginDate");
