@@ -230,21 +230,21 @@ namespace Zendelor.AddIn.AddInManager
 
                 foreach (object id in ids)
                 {
-                    int idd = (int)id;
-                    object conid = m_Controller.Config.GetUserParameter("VSTADebugging", idd, "CONNECTION_ID");
-                    int conid2 = -1;
+                    int waitRowId = (int)id;
+                    object conid = m_Controller.Config.GetUserParameter("VSTADebugging", waitRowId, "CONNECTION_ID");
+                    int connectionId = -1;
 
                     // A null or DBNull connection id counts as -1, meaning the waiter accepts a
                     // host on any connection.
                     if (conid != null && conid.GetType() != typeof(DBNull))
                     {
-                        conid2 = (int)conid;
+                        connectionId = (int)conid;
                     }
-                    if ((conid2 == -1) || (conid2 == m_ConnectionId))
+                    if ((connectionId == -1) || (connectionId == m_ConnectionId))
                     { //we have to check because all VSTA process have to be watched
 
-                        string pipeID = (string)m_Controller.Config.GetUserParameter("VSTADebugging", idd, "PIPE_ID");
-                        string debugUri = (string)m_Controller.Config.GetUserParameter("VSTADebugging", idd, "DEBUG_URI");
+                        string pipeID = (string)m_Controller.Config.GetUserParameter("VSTADebugging", waitRowId, "PIPE_ID");
+                        string debugUri = (string)m_Controller.Config.GetUserParameter("VSTADebugging", waitRowId, "DEBUG_URI");
                         int iHostProcessId = Process.GetCurrentProcess().Id;
                         // DataScript waiters are signalled without a role check; every other type
                         // needs one of the waiter's roles to match this controller's role string.
@@ -289,14 +289,14 @@ namespace Zendelor.AddIn.AddInManager
                             {
                                 // The waiter row is deleted whether signalling worked or not, so a
                                 // dead waiter is not tried again.
-                                try { m_Controller.Config.DeleteUserParameterTableRow("VSTADebugging", idd); }
+                                try { m_Controller.Config.DeleteUserParameterTableRow("VSTADebugging", waitRowId); }
                                 catch (Exception ex) { Trace.WriteLine(ex); }
                             }
 
                         }
                         else
                         {
-                            string sRoles = (string)m_Controller.Config.GetUserParameter("VSTADebugging", idd, "ROLE");
+                            string sRoles = (string)m_Controller.Config.GetUserParameter("VSTADebugging", waitRowId, "ROLE");
                             // ROLE can hold several roles separated by semicolons; each is
                             // compared to the whole role string of this controller.
                             string[] ss = sRoles.Split(';');
@@ -338,7 +338,7 @@ namespace Zendelor.AddIn.AddInManager
                                     }
                                     finally
                                     {
-                                        try { m_Controller.Config.DeleteUserParameterTableRow("VSTADebugging", idd); }
+                                        try { m_Controller.Config.DeleteUserParameterTableRow("VSTADebugging", waitRowId); }
                                         catch (Exception ex) { Trace.WriteLine(ex); }
                                     }
                                 }

@@ -498,10 +498,10 @@ namespace Zendelor.AddIn.AddInManager
                     Logging.LogMessage(Logging.ELogLevel.Debug3, "  Property " + curPath + curProp.Name + ": " + ss);
                     if (curProp.Name == "CopyToOutputDirectory")
                     {
-                        string s1 = "0";
+                        string copyToOutput = "0";
                         try
                         {
-                            s1 = curProp.Value.ToString();
+                            copyToOutput = curProp.Value.ToString();
                         }
                         catch (Exception)
                         {
@@ -509,7 +509,7 @@ namespace Zendelor.AddIn.AddInManager
                         }
                         // In Visual Studio, a CopyToOutputDirectory of 0 means "never copy". An
                         // unreadable value is also treated as 0, so that file is not recorded.
-                        if (s1 != "0")
+                        if (copyToOutput != "0")
                         {
                             //Copy to output, add file
                             AddIn.AddExtraFile(curPath + curItemName);
