@@ -717,26 +717,26 @@ namespace TorroVan.LowLevel
             // is empty so the receiver can still see the end.
             for (bool lastChunk = false; !lastChunk; )
             {
-                int j = 0;
-                int k = MAX_CHUNK_SIZE;
+                int filled = 0;
+                int remaining = MAX_CHUNK_SIZE;
 
                 // The buffer is filled across several Read calls if needed, because a short read
                 // does not mean end of stream. Only a return of 0 does.
-                while (k != 0)
+                while (remaining != 0)
                 {
-                    int n = input.Read(buffer, j, k);
+                    int n = input.Read(buffer, filled, remaining);
 
                     if (n == 0)
                     {
                         // EOF reached - send last chunk (may be empty)
 
-                        SendInt(j);
-                        soutput.Write(buffer, 0, j);
+                        SendInt(filled);
+                        soutput.Write(buffer, 0, filled);
                         return;
                     }
 
-                    j += n;
-                    k -= n;
+                    filled += n;
+                    remaining -= n;
                 }
 
                 // Send regular chunk

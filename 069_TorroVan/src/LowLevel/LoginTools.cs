@@ -35,7 +35,7 @@ namespace TorroVan.LowLevel
             byte[] bytes = enc.GetBytes(password);
             MD5CryptoServiceProvider md5 = new MD5CryptoServiceProvider();
             byte[] hash = md5.ComputeHash(bytes);
-            logininf.Password = DecodeHexStr(hash);
+            logininf.Password = ToHexString(hash);
         }
 
         public static void CompleteLoginInfWithRSAPassword(MLogin logininf, string password)
@@ -67,19 +67,19 @@ namespace TorroVan.LowLevel
             return Convert.ToBase64String(passwordEncoded);
         }
 
-        private static string DecodeHexStr(Byte[] buf)
+        private static string ToHexString(Byte[] buf)
         {
-            int i = buf.Length;
-            int j = 0;
+            int remaining = buf.Length;
+            int index = 0;
             StringWriter sb = new StringWriter();
-            while (i-- > 0)
+            while (remaining-- > 0)
             {
-                byte byte0 = buf[j++];
-                int k;
-                k = byte0 >> 4 & 0xf;
-                sb.Write((char)((k < 10) ? 48 + k : 87 + k));
-                k = byte0 & 0xf;
-                sb.Write((char)((k < 10) ? 48 + k : 87 + k));
+                byte value = buf[index++];
+                int nibble;
+                nibble = value >> 4 & 0xf;
+                sb.Write((char)((nibble < 10) ? 48 + nibble : 87 + nibble));
+                nibble = value & 0xf;
+                sb.Write((char)((nibble < 10) ? 48 + nibble : 87 + nibble));
             }
 
             return sb.ToString();
