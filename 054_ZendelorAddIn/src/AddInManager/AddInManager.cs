@@ -391,19 +391,19 @@ namespace Zendelor.AddIn.AddInManager
             fieldType = new bool[sdfields.Count];
             fieldInPtr = new long[sdfields.Count][];
             long sdptr;
-            object[] Fe = (object[])sdfields.Keys();
-            object[] Fa = (object[])sdfields.Items();
-            for (int fieldix = 0; fieldix < Fe.Length; fieldix++)
+            object[] keys = (object[])sdfields.Keys();
+            object[] items = (object[])sdfields.Items();
+            for (int fieldix = 0; fieldix < keys.Length; fieldix++)
             {
-               string fieldName = (string)Fe[fieldix];
-               object field = Fa[fieldix];
+               string fieldName = (string)keys[fieldix];
+               object field = items[fieldix];
                // A null field becomes an empty pointer list marked as not being a single value.
                if (field == null)
                {
-                  long[] fullptrs = new long[0];
+                  long[] emptyPtrs = new long[0];
                   fieldNames[fieldix] = fieldName;
                   fieldType[fieldix] = false;
-                  fieldInPtr[fieldix] = fullptrs;
+                  fieldInPtr[fieldix] = emptyPtrs;
                }
                else if (!field.GetType().IsArray)
                {
@@ -413,12 +413,12 @@ namespace Zendelor.AddIn.AddInManager
                   IntPtr ptr = Marshal.GetIUnknownForObject(field);
                   sdptr = ptr.ToInt64();
                   Marshal.Release(ptr);
-                  long[] String_ptrs = new long[] { sdptr };
+                  long[] objectPtrs = new long[] { sdptr };
                   fieldNames[fieldix] = fieldName;
                   // The value true marks a single object. Arrays and nulls use false, so the
                   // receiver tells them apart by this flag together with the pointer count.
                   fieldType[fieldix] = true;
-                  fieldInPtr[fieldix] = String_ptrs;
+                  fieldInPtr[fieldix] = objectPtrs;
                }
                else
                {
@@ -426,10 +426,10 @@ namespace Zendelor.AddIn.AddInManager
                   long[] SplistPtr = new long[splist.Length];
                   for (int ix = 0; ix < splist.Length; ix++)
                   {
-                     object o = splist[ix];
-                     if (o != null)
+                     object element = splist[ix];
+                     if (element != null)
                      {
-                        IntPtr ptr = Marshal.GetIUnknownForObject(o);
+                        IntPtr ptr = Marshal.GetIUnknownForObject(element);
                         sdptr = ptr.ToInt64();
                         Marshal.Release(ptr);
                      }
