@@ -232,12 +232,12 @@ namespace Zendelor.AddIn.AddInManager
             // The integer division happens before the cast, so the value is whole mebibytes
             // rounded down. For example, 78 643 199 bytes gives 74, not 75.0, and anything under 1
             // MiB gives 0.
-            double ff = Math.Round((double)(size_all / 1048576L), 1);
+            double sizeMB = Math.Round((double)(size_all / 1048576L), 1);
             // Above 50 MB the user must confirm with Yes. Any other answer makes the check return
             // false, and totals up to 50 MB pass silently.
-            if (ff > 50)
+            if (sizeMB > 50)
             {
-                if (MessageBox.Show("Warning: The file size of all addin assemblies and external files in this project is " + ff.ToString() + " MB.\r\n\r\nThis will lead to increased component starting and job switching time. If you are sure to upload this configuration press Yes otherwise No.", "Warning", MessageBoxButtons.YesNo) != DialogResult.Yes)
+                if (MessageBox.Show("Warning: The file size of all addin assemblies and external files in this project is " + sizeMB.ToString() + " MB.\r\n\r\nThis will lead to increased component starting and job switching time. If you are sure to upload this configuration press Yes otherwise No.", "Warning", MessageBoxButtons.YesNo) != DialogResult.Yes)
                     return false;
             }
 
@@ -250,19 +250,19 @@ namespace Zendelor.AddIn.AddInManager
 
 
             long size_all = GetDeploySize();
-            double ff = Math.Round((double)(size_all / 1048576L), 1);
+            double sizeMB = Math.Round((double)(size_all / 1048576L), 1);
             string message = "";
-            if (ff > 50)
-                message = "Warning: The file size of all addin assemblies and external files in this project is " + ff.ToString() + " MB.\r\n\r\nThis will lead to increased component starting and job switching time.";
+            if (sizeMB > 50)
+                message = "Warning: The file size of all addin assemblies and external files in this project is " + sizeMB.ToString() + " MB.\r\n\r\nThis will lead to increased component starting and job switching time.";
             else
             {
                 message = "The file size of all addin assemblies and external files in this project is: ";
-                // Because of the truncation above, ff is less than 1 only when the total is below
+                // Because of the truncation above, sizeMB is less than 1 only when the total is below
                 // 1 MiB.
-                if (ff < 1)
+                if (sizeMB < 1)
                     message += " less than 1 MB";
                 else
-                    message += ff.ToString() + " MB";
+                    message += sizeMB.ToString() + " MB";
             }
             MessageBox.Show(message, "Size report", MessageBoxButtons.OK);
         }
