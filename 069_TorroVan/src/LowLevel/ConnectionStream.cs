@@ -541,13 +541,13 @@ namespace TorroVan.LowLevel
         /// </summary>
         void ReceiveFileAndCopyToStream(Stream output)
         {
-            bool foo = false;
-            while (!foo)
+            bool lastChunk = false;
+            while (!lastChunk)
             {
                 int toReceive = ReceiveInt();
                 if (toReceive != MAX_CHUNK_SIZE)
                 {
-                    foo = true;
+                    lastChunk = true;
                 }
                 // The stream may return a chunk in several partial reads. A zero-length read
                 // before the chunk is complete means the stream ended mid-chunk.
