@@ -29,6 +29,6 @@ namespace IPSxServiceApi
             OnPropertyChanged("Pages");
         }
         /// <summary>The project's images come from files (its input is no scanner), so names can use the file's and folder's names.</summary>
-        public bool ScanFromFiles { get { return InputType != null && !((string)InputType.Name ?? "").StartsWith("InputScan", StringComparison.InvariantCultureIgnoreCase); } }
+        public bool ScanFromFiles { get { return InputType != null && !(InputType.Name ?? "").StartsWith("InputScan", StringComparison.InvariantCultureIgnoreCase); } }
     }
 }

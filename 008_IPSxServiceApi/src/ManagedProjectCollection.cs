@@ -29,7 +29,7 @@ namespace IPSxServiceApi
       {
          get
          {
-            return Application.Current.TryFindResource((object) "ProjectsSmallImage") as System.Windows.Media.ImageSource;
+            return Application.Current.TryFindResource("ProjectsSmallImage") as System.Windows.Media.ImageSource;
          }
       }
 
@@ -47,7 +47,7 @@ namespace IPSxServiceApi
       }
 
       public ManagedProjectCollection(IHierarchicalData parent)
-         : this((XmlReader) null, parent)
+         : this(null, parent)
       {
       }
 
@@ -83,7 +83,7 @@ namespace IPSxServiceApi
          foreach (ManagedProject managedProject in removedProjects)
          {
             onDelete?.Invoke(managedProject);
-            managedProject.Parent = (IHierarchicalData) null;
+            managedProject.Parent = null;
             this.OnPropertyChanged("Children");
          }
          foreach (ManagedProject projectCommon in commonProjects)
@@ -96,7 +96,7 @@ namespace IPSxServiceApi
          }
          foreach (ManagedProject managedProject in addedProjects)
          {
-            managedProject.Parent = (IHierarchicalData) this;
+            managedProject.Parent = this;
             this.OnPropertyChanged("Children");
          }
       }

@@ -297,7 +297,7 @@ namespace IPSxServiceApi
             // Download totals count only the bytes actually copied.
             if (FileEqualsSync(localDestination, remoteSource))
             {
-                return (int) 0;
+                return 0;
             }
 
             if (_isLocal)
@@ -439,7 +439,7 @@ namespace IPSxServiceApi
                 // An empty local project folder is an error, so nothing is pruned or uploaded.
                 if (files == null || !files.Any())
                 {
-                    throw new Exception(string.Format(Babl.GetString("NoFilesProjectDirError"), (object) projectPath));
+                    throw new Exception(string.Format(Babl.GetString("NoFilesProjectDirError"), projectPath));
                 }
                 //Si el proyecto está compartido, no borrar ninguno de los archivos del servicio
                 if (!isNew && !managedProject.ShareProject)

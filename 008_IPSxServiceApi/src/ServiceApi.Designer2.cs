@@ -79,7 +79,7 @@ namespace IPSxServiceApi
         /// <summary>The project's variable of that name (ignoring case), or null when nothing in the project sets it.</summary>
         public Variable FindVariable(string name)
         {
-            return GetVariables().FirstOrDefault(v => string.Equals((string)v.FullName, name, StringComparison.InvariantCultureIgnoreCase));
+            return GetVariables().FirstOrDefault(v => string.Equals(v.FullName, name, StringComparison.InvariantCultureIgnoreCase));
         }
 
         /// <summary>Gives a variable the value the program's expressions read (the designer shows naming samples with it).</summary>

@@ -34,7 +34,7 @@ namespace IPSxPlugin
     /// <summary>Binarises the pages that have no black-and-white image yet, on settings.Threads threads.</summary>
     private void Execute()
     {
-      Parallel.ForEach(this.pages.Where(p => p.BlackAndWhiteImage == null).ToList(), new ParallelOptions { MaxDegreeOfParallelism = (int) this.settings.Threads },
+      Parallel.ForEach(this.pages.Where(p => p.BlackAndWhiteImage == null).ToList(), new ParallelOptions { MaxDegreeOfParallelism = this.settings.Threads },
         page => this.Binarize(page, page.Image));
     }
   }

@@ -39,10 +39,10 @@ namespace IPSxPlugin
     private const int CounterTimeout = 200;
     
     public OutputContext(OutputSettings settings)
-      : base((Settings) settings)
+      : base(settings)
     {
       this.isInitialized = false;
-      this.reader = (IDRSNET.CPageRecognition) null;
+      this.reader = null;
       this.outputPath = string.Empty;
       this.pageCount = 0;
       this.totalPageCount = 0;
@@ -131,8 +131,8 @@ namespace IPSxPlugin
     private static IPSxCore.Image? GetBitonal(Node? parent)
     {
       if (null == parent?.Children)
-        return (IPSxCore.Image) null;
-      IPSxCore.Image img = (IPSxCore.Image) null;
+        return null;
+      IPSxCore.Image img = null;
       foreach (Node node in parent.Children)
       {
         if (node.Item is IPSxCore.Image image && image.BitsPerPixel == 1)
@@ -332,7 +332,7 @@ namespace IPSxPlugin
         writer.WriteEndElement();
         writer.Flush();
         writer.Close();
-        System.Diagnostics.Process p = this.Launch(string.Format("-exec \"{0}\" \"{1}\" \"{2}\" {3}", (object) SystemVariables.ApplicationName, (object) SystemVariables.AppRootDir, (object) path, (object) pluginName));
+        System.Diagnostics.Process p = this.Launch(string.Format("-exec \"{0}\" \"{1}\" \"{2}\" {3}", SystemVariables.ApplicationName, SystemVariables.AppRootDir, path, pluginName));
         // Standard error is read asynchronously from the start so a full pipe cannot block the
         // helper while this loop waits.
         Task<string> errorTask = p.StandardError.ReadToEndAsync();
@@ -438,12 +438,12 @@ namespace IPSxPlugin
       {
         this.reader.ResetOCRParameters();
         this.reader.Dispose();
-        this.reader = (IDRSNET.CPageRecognition) null;
+        this.reader = null;
       }
       if (this.proc == null)
         return;
       this.proc.Dispose();
-      this.proc = (IDRSNET.CResize) null;
+      this.proc = null;
     }
 
     public void Abort()
