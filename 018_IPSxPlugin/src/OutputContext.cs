@@ -300,12 +300,12 @@ namespace IPSxPlugin
         string path = Path.Combine(this.outputPath + ".Images", "config.xml");
         XmlWriter writer = XmlWriter.Create(path, IPSxCore.Extensions.Xml.Settings);
         writer.WriteStartElement("Config");
-        int num1 = this.settings.Threads;
+        int threads = this.settings.Threads;
         // With Threads below 1, all but two processors are used; on a machine with 8 processors
         // that is 6.
-        if (num1 < 1)
-          num1 = Environment.ProcessorCount - 2;
-        writer.WriteAttributeString("threads", num1.ToString());
+        if (threads < 1)
+          threads = Environment.ProcessorCount - 2;
+        writer.WriteAttributeString("threads", threads.ToString());
         writer.WriteAttributeString("smoothing", SystemVariables.BinarizationSmoothing.ToString());
         writer.WriteAttributeString("threshold", SystemVariables.BinarizationThreshold.ToString());
         writer.WriteAttributeString("DocumentPdfThread", SystemVariables.OutputDocumentPdfThreadCount.ToString());
@@ -387,8 +387,7 @@ namespace IPSxPlugin
       }
       this.Stream.Global.AddOutputDocument(this.outputPath);
       Summary summary = this.Stream.Global.Summary;
-      int num = summary.TemporaryFiles;
-      summary.TemporaryFiles = num + 1;
+      ++summary.TemporaryFiles;
       this._files.Clear();
     }
 
@@ -413,9 +412,9 @@ namespace IPSxPlugin
         {
           CPdfOutputParameters outputParameters = (CPdfOutputParameters) parameters;
           string withoutExtension = Path.GetFileNameWithoutExtension(this.outputPath);
-          string path1 = Path.Combine(Path.GetDirectoryName(this.outputPath), withoutExtension + ".xml");
-          if (File.Exists(path1))
-            outputParameters.BookHeadFootFilePath = path1;
+          string bookmarkConfig = Path.Combine(Path.GetDirectoryName(this.outputPath), withoutExtension + ".xml");
+          if (File.Exists(bookmarkConfig))
+            outputParameters.BookHeadFootFilePath = bookmarkConfig;
           else
             outputParameters.BookmarksMode = eBookmarksMode.eBookmarksNone;
         }
@@ -457,14 +456,14 @@ namespace IPSxPlugin
 
     public void End()
     {
-      bool flag = false;
+      bool closed = false;
       try
       {
         // A negative total image count means the total is unknown, so the document is closed here
         // even without counted pages.
         if (this.Stream.Global.ImageTotalCount < 0 || this.pageCount > 0)
           this.EndDocument();
-        flag = true;
+        closed = true;
       }
       catch (Exception ex)
       {
@@ -473,7 +472,7 @@ namespace IPSxPlugin
       string path = this.outputPath;
       this.Free();
       // Only when closing the document failed is a leftover output file deleted.
-      if (flag || !File.Exists(path))
+      if (closed || !File.Exists(path))
         return;
       File.Delete(path);
     }
