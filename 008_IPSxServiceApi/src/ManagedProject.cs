@@ -1099,9 +1099,9 @@ namespace IPSxServiceApi
                 for (int index = 0; index < Activities.Count; index++)
                 {
                     Activity current = Activities[index];
-                    Activity other1 = other.Activities[index];
-                    current.AuthorizedGroupRefs = other1.AuthorizedGroupRefs;
-                    current.ExecutionMode = other1.ExecutionMode;
+                    Activity otherActivity = other.Activities[index];
+                    current.AuthorizedGroupRefs = otherActivity.AuthorizedGroupRefs;
+                    current.ExecutionMode = otherActivity.ExecutionMode;
                 }
             }
 

@@ -967,16 +967,16 @@ namespace IPSxDesigner
             }
 
             // The field's own image is preferred; the node's first image is the fallback.
-            Node node2 = field.Image;
-            if (node2 == null)
+            Node imageNode = field.Image;
+            if (imageNode == null)
             {
-                node2 = node.Find(ItemType.Image);
-                if (node2 == null)
+                imageNode = node.Find(ItemType.Image);
+                if (imageNode == null)
                 {
                     return null;
                 }
             }
-            IPSxCore.Image image = node2.Item as IPSxCore.Image;
+            IPSxCore.Image image = imageNode.Item as IPSxCore.Image;
             return image?.GetBitmapSource();
         }
 

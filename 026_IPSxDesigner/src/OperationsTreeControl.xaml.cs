@@ -569,12 +569,12 @@ namespace IPSxDesigner
 
             // The cast result is used without a null check, so every ImageProcessing operation
             // reaching this point has to be an OperationStackSettings or this throws.
-            OperationStackSettings settings1 = settings as OperationStackSettings;
-            bool storeImage = settings1.StoreImage;
+            OperationStackSettings stackSettings = settings as OperationStackSettings;
+            bool storeImage = stackSettings.StoreImage;
             // StoreImage is switched off only while the plugin runs for the preview and then put
             // back to its prior value. If Begin, Run, End or Free throws, the restore is skipped
             // and the setting stays false.
-            settings1.StoreImage = false;
+            stackSettings.StoreImage = false;
             
             // The plugin lifecycle runs in a fixed order, Begin, then Stream assigned, then Run,
             // End and Free. The stream has to be set before Run so the plugin works on the preview
@@ -585,7 +585,7 @@ namespace IPSxDesigner
             plugin.End(context);
             plugin.Free(context);
 
-            settings1.StoreImage = storeImage;
+            stackSettings.StoreImage = storeImage;
         }
 
         public ImageViewer ImageViewer
