@@ -35,7 +35,7 @@ public class ConnectorSendTests : IDisposable
 
     string LoadError { get { return "The connector " + Path.Combine(_dir, "DrareNo.FTP.dll"); } }
 
-    // Issue 50: a batch typed as the field-entry panel does it, checked in and out (Storage), sends each of its documents under
+    // A batch typed as the field-entry panel does it, checked in and out (Storage), sends each of its documents under
     // the connector's file name expression of the batch's and the document's names and fields.
     [Fact]
     public void StoredBatchSendsTheNamesOfTheBatchAndOfEachDocument()
@@ -82,7 +82,7 @@ public class ConnectorSendTests : IDisposable
         finally { TypesContext.BatchTypes = batchTypes; TypesContext.DocumentTypes = documentTypes; }
     }
 
-    // Issue 50: a stream of one image with its output file, in a document of its own, sends the file (named after the
+    // A stream of one image with its output file, in a document of its own, sends the file (named after the
     // document, its counter kept) up to the connector, with no exception of the core on the way.
     [Fact]
     public void StreamOfOneImageSendsItsFile()
@@ -102,7 +102,7 @@ public class ConnectorSendTests : IDisposable
         Assert.True(File.Exists(Path.Combine(_dir, "Invoice_0007.jpg")));
     }
 
-    // Issue 57: a stream of three documents of no batch, their pages made as the README makes them (no side), starts each
+    // A stream of three documents of no batch, their pages made as the README makes them (no side), starts each
     // document and page and names each file; the last image sends them (the connector's load error ends the send after the
     // first, under its document's name).
     [Fact]
@@ -129,7 +129,7 @@ public class ConnectorSendTests : IDisposable
         Assert.True(File.Exists(Path.Combine(_dir, "Invoice_0001.jpg")));
     }
 
-    // Issue 57: a de-DE project's date and decimal fields are sent as the user typed them, whatever the process's culture.
+    // A de-DE project's date and decimal fields are sent as the user typed them, whatever the process's culture.
     [Fact]
     public void DeDeDateAndDecimalAreSentAsTyped()
     {

@@ -19,7 +19,7 @@ public class DesignerJobPathTests
         return Path.Combine(Path.GetTempPath(), "ipsx-jobs-" + Guid.NewGuid().ToString("N"), name);
     }
 
-    // Job 44 (new batch dialog): the project loaded is the core's context, which names a new batch after its type.
+    // New batch dialog: the project loaded is the core's context, which names a new batch after its type.
     [Fact]
     public void LoadedProjectNamesNewBatches()
     {
@@ -38,7 +38,7 @@ public class DesignerJobPathTests
         finally { Project.UnloadCurrent(); }
     }
 
-    // Job 32 (auto-learning, barcode page): the zone the page makes in the extraction gives the image variable of its name.
+    // Auto-learning, barcode page: the zone the page makes in the extraction gives the image variable of its name.
     [Fact]
     public void LearnedBarcodeZoneGivesItsVariable()
     {
@@ -52,7 +52,7 @@ public class DesignerJobPathTests
         Assert.NotNull(project.FindVariable("Image.Barcode"));
     }
 
-    // Job 37 (batch and document types): the types set as default are those new items and custom separations take.
+    // Batch and document types: the types set as default are those new items and custom separations take.
     [Fact]
     public void TypesSetAsDefaultAreTheDefaultTypes()
     {
@@ -65,7 +65,7 @@ public class DesignerJobPathTests
         IndexingTypeCollection.ClearDefault();
     }
 
-    // Job 30 (create-project wizard) and 41 (a zone's page condition): a type's fields are reached as a definition's, and
+    // Create-project wizard and a zone's page condition: a type's fields are reached as a definition's, and
     // the page type made for a zone's condition is the project's.
     [Fact]
     public void TypesFieldsAreTheDefinitionsAndNewPageTypeIsTheProjects()
@@ -81,7 +81,7 @@ public class DesignerJobPathTests
         Assert.Same(page, project.Pages.Single());
     }
 
-    // Job 42/43 (field-entry panel, browser): a folder given a type has one set of fields, read alike as folder and as item.
+    // Field-entry panel, browser: a folder given a type has one set of fields, read alike as folder and as item.
     [Fact]
     public void FolderTypedHasTheTypesFields()
     {
@@ -96,7 +96,7 @@ public class DesignerJobPathTests
         Assert.Equal("Amount", ((FieldCollection)folder.Fields).Single().Name);
     }
 
-    // Job 41 (image operations): the operations chosen are added to the stack in order, with their options, and the
+    // Image operations: the operations chosen are added to the stack in order, with their options, and the
     // preview loads the sample image.
     [Fact]
     public void ChosenImageOperationsAreStackedAndSampleLoads()
@@ -122,7 +122,7 @@ public class DesignerJobPathTests
         }
     }
 
-    // Job 35 (output types): the naming read from the definition is an expression the naming wizard copies and edits.
+    // Output types: the naming read from the definition is an expression the naming wizard copies and edits.
     [Fact]
     public void OutputTypeNamingIsAnExpression()
     {

@@ -6,7 +6,7 @@ using Xunit;
 // The non-visual model logic that the designer's panels (026, WPF) run: what runs here under Mono.
 public class DesignerLogicTests
 {
-    // Job 36/44: the project properties panel and the Save-As dialog rename a project only to a valid name.
+    // The project properties panel and the Save-As dialog rename a project only to a valid name.
     [Fact]
     public void ProjectNameMustNotBeBlankNorHoldFileNameCharacters()
     {
@@ -21,7 +21,7 @@ public class DesignerLogicTests
         Assert.Equal(Babl.GetString("ErrNameInvalidCharacters"), reason);
     }
 
-    // Job 36: an input type the panel adds takes the project's input types as its parent and so lands in that list.
+    // An input type the panel adds takes the project's input types as its parent and so lands in that list.
     [Fact]
     public void InputTypeGivenTheProjectsInputTypesAsParentIsAddedToThem()
     {
@@ -33,7 +33,7 @@ public class DesignerLogicTests
         Assert.Same(type, Assert.Single(project.InputTypes));
     }
 
-    // Job 36: the panel sets both counters to -1 to show the ones stored in the project's counters file.
+    // The panel sets both counters to -1 to show the ones stored in the project's counters file.
     [Fact]
     public void CounterSetToMinusOneIsReadAgainFromTheProjectFolder()
     {
@@ -56,7 +56,7 @@ public class DesignerLogicTests
         finally { System.IO.Directory.Delete(dir, true); }
     }
 
-    // Job 29/30: the wizard gives its blank definitions the first name no definition of the project bears.
+    // The wizard gives its blank definitions the first name no definition of the project bears.
     [Fact]
     public void WizardDefinitionNamesSkipNamesTheProjectHas()
     {
@@ -67,7 +67,7 @@ public class DesignerLogicTests
         Assert.Equal("Lot 1", project.GetUniqueBatchDefinitionName("Lot"));
     }
 
-    // Job 37: the fields panel's Add makes a descriptor with the collection's default name in that collection.
+    // The fields panel's Add makes a descriptor with the collection's default name in that collection.
     [Fact]
     public void NewFieldDescriptorLandsInItsCollectionUnderAFreeName()
     {
@@ -80,7 +80,7 @@ public class DesignerLogicTests
         Assert.NotEqual(first.Name, second.Name);
     }
 
-    // Job 35: an output type added to the project's output types is named apart from the others and holds its destinations.
+    // An output type added to the project's output types is named apart from the others and holds its destinations.
     [Fact]
     public void OutputTypeIsNamedApartAndKeepsItsDestinations()
     {
@@ -99,7 +99,7 @@ public class DesignerLogicTests
         added.RemoveDestination(destination);
         Assert.Empty(added.Destinations);
     }
-    // Job 45: the parameters panel adds a parameter under a free name; the project then finds it by name and value.
+    // The parameters panel adds a parameter under a free name; the project then finds it by name and value.
     [Fact]
     public void ParameterAddedInThePanelIsFoundInTheProject()
     {

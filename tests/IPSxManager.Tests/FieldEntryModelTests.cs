@@ -16,7 +16,7 @@ public class FieldEntryModelTests
         return ((FieldCollection)folder.Fields)[0];
     }
 
-    // Job 42: a value typed into the panel is kept as the field's type, validated, and a wrong one is overruled by the user.
+    // A value typed into the panel is kept as the field's type, validated, and a wrong one is overruled by the user.
     [Fact]
     public void UserValueIsValidatedAndCanBeOverruled()
     {
@@ -47,7 +47,7 @@ public class FieldEntryModelTests
         Assert.True(field.IsValid);
     }
 
-    // Job 42, table commands: rows are added after the last and deleted at the current one, each row a field per column.
+    // Table commands: rows are added after the last and deleted at the current one, each row a field per column.
     [Fact]
     public void TableRowsAreAddedAndDeleted()
     {
@@ -68,7 +68,7 @@ public class FieldEntryModelTests
         Assert.True(field.Validate());
     }
 
-    // Job 43: the tree's arrow keys go through the nodes shown (the children of expanded ones only).
+    // The tree's arrow keys go through the nodes shown (the children of expanded ones only).
     [Fact]
     public void ArrowKeysFollowTheExpandedNodes()
     {
@@ -85,7 +85,7 @@ public class FieldEntryModelTests
         Assert.Null(batch.GetPrevVisible());
     }
 
-    // Job 43, drag and drop: a page goes beside a page or into a document, never into itself or below itself.
+    // Drag and drop: a page goes beside a page or into a document, never into itself or below itself.
     [Fact]
     public void ItemIsDroppedBesideItsKindOrIntoItsHoldersKind()
     {
@@ -100,7 +100,7 @@ public class FieldEntryModelTests
         Assert.False(page.Item.CanDrop(root.Item));
     }
 
-    // Job 29: the expression wizard builds a condition from an operator and its terms, and the text it gives evaluates.
+    // The expression wizard builds a condition from an operator and its terms, and the text it gives evaluates.
     [Fact]
     public void ExpressionWizardGivesTheTextOfWhatWasChosen()
     {
@@ -119,7 +119,7 @@ public class FieldEntryModelTests
         public BooleanExpression Expression { get; set; }
     }
 
-    // Jobs 30/31: the wizards set an operation's options by name from text; one the settings lack is kept aside.
+    // The wizards set an operation's options by name from text; one the settings lack is kept aside.
     [Fact]
     public void OptionsAreSetByNameFromText()
     {

@@ -26,7 +26,7 @@ public class IndexFieldExportTests
         finally { plugin.Free(context); }
     }
 
-    // Job 20 (065): a batch with index fields is exported as far as the registration check, which refuses.
+    // The connector (065): a batch with index fields is exported as far as the registration check, which refuses.
     [Fact]
     public void BatchWithIndexFieldsIsExportedUpToTheRegistrationCheck()
     {
@@ -38,7 +38,7 @@ public class IndexFieldExportTests
         finally { Directory.Delete(dir, true); }
     }
 
-    // Issue 47: a batch typed as the field-entry panel does it, stored and read back as check-in and check-out do, is exported
+    // A batch typed as the field-entry panel does it, stored and read back as check-in and check-out do, is exported
     // with the connector's other settings at their defaults up to the registration check (with no connector: its fields are sent,
     // then the batch's start fails with the load's error).
     [Fact]

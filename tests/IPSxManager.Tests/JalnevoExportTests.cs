@@ -3,7 +3,7 @@ using Xunit;
 
 public class JalnevoExportTests
 {
-    // Job 25: the export goes either to a folder or to an application, never both.
+    // The export goes either to a folder or to an application, never both.
     [Fact]
     public void ChoosingTheFolderTargetDropsTheApplicationTarget()
     {

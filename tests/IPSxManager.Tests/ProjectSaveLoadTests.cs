@@ -12,7 +12,7 @@ using Xunit;
 // program hosts the plug-in.
 public class ProjectSaveLoadTests
 {
-    // Jobs 30/41/44 (create-project wizard, image operations, naming): the types' naming, the operations that have no
+    // Create-project wizard, image operations, naming: the types' naming, the operations that have no
     // factory here and a table field's columns come back from the file; a handler plug-in folder does not stop the load.
     [Fact]
     public void SavedProjectKeepsNamingOperationsAndTableColumns()
@@ -110,7 +110,7 @@ public class ProjectSaveLoadTests
         finally { File.Delete(path + ".idx"); File.Delete(path + ".dat"); }
     }
 
-    // Job 20 (065 in the program): with the host application set before the plug-in is made, an export refused for one of
+    // The connector (065) in the program: with the host application set before the plug-in is made, an export refused for one of
     // two destinations asks the host whether the others go on.
     [Fact]
     public void ExportUnderAHostAsksTheHostWhenADestinationFails()

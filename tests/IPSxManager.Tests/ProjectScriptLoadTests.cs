@@ -19,7 +19,7 @@ public class ProjectScriptLoadTests : IDisposable
         try { Directory.Delete(_dir, true); } catch (IOException) { }
     }
 
-    // Issue 47 (script functions outside the designer): a project copied elsewhere (as published and downloaded) and
+    // Script functions outside the designer: a project copied elsewhere (as published and downloaded) and
     // opened with a plain new Project(path, true) names its batch through its script; the next project loaded drops it.
     [Fact]
     public void LoadedProjectNamesBatchesThroughItsScript()
@@ -46,7 +46,7 @@ public class ProjectScriptLoadTests : IDisposable
         Assert.False(new StringExpression("Function.Code(1)").Parse());
     }
 
-    // Issue 47: an unloaded project leaves no script function callable.
+    // An unloaded project leaves no script function callable.
     [Fact]
     public void UnloadedProjectLeavesNoScriptFunction()
     {

@@ -21,7 +21,7 @@ public class ProjectVariablesTests
         return project;
     }
 
-    // Job 46 (naming variables of the wizards): the catalogue holds the counters and fields of the project's types; an
+    // Naming variables of the wizards: the catalogue holds the counters and fields of the project's types; an
     // expression of type Boolean lists no text variable, but a Boolean field.
     [Fact]
     public void VariablesHoldTheTypesCountersAndFields()
@@ -36,7 +36,7 @@ public class ProjectVariablesTests
         Assert.Contains(project.GetVariables("Boolean"), v => v.FullName == "Batch.Paid");
     }
 
-    // Job 31/37 (page type and separation pages): Page.IsBlank and a zone's variable exist only once an enabled operation sets them.
+    // Page type and separation pages: Page.IsBlank and a zone's variable exist only once an enabled operation sets them.
     [Fact]
     public void OperationsVariablesComeFromEnabledOperationsOnly()
     {
@@ -54,7 +54,7 @@ public class ProjectVariablesTests
         Assert.Empty(project.GetZones());
     }
 
-    // Job 31 (add page type): the sample the wizard adds to a new page type is one of the type's images.
+    // Add page type: the sample the wizard adds to a new page type is one of the type's images.
     [Fact]
     public void SampleAddedToNewPageTypeIsItsImage()
     {
@@ -65,7 +65,7 @@ public class ProjectVariablesTests
         Assert.Equal("Form.tif", Assert.Single((IEnumerable<ImageDefinition>)page.Images).DisplayName);
     }
 
-    // Job 34/46 (input types, naming): an input type names its plug-in by its name, and file input offers file and folder names.
+    // Input types, naming: an input type names its plug-in by its name, and file input offers file and folder names.
     [Fact]
     public void FileInputOffersFileNamesToNaming()
     {
@@ -77,7 +77,7 @@ public class ProjectVariablesTests
         Assert.False(project.ScanFromFiles);
     }
 
-    // Job 42 (field-entry panel): a zone dropped on the panel becomes a field's source while the project's AutoCapture is Yes.
+    // Field-entry panel: a zone dropped on the panel becomes a field's source while the project's AutoCapture is Yes.
     [Fact]
     public void AutoCaptureFollowsTheProjectParameter()
     {
@@ -88,7 +88,7 @@ public class ProjectVariablesTests
         Assert.True(project.AutoCapture);
     }
 
-    // Job 37 (batch type panel): a variable the panel sets is what the program's expressions read.
+    // Batch type panel: a variable the panel sets is what the program's expressions read.
     [Fact]
     public void VariableSetIsReadByExpressions()
     {
@@ -98,7 +98,7 @@ public class ProjectVariablesTests
         Assert.True((bool)condition.Evaluate(GlobalContext.Instance.Variables, false));
     }
 
-    // Job 44 (new batch dialog): a type without naming names its batches after itself; no type gives the kind.
+    // New batch dialog: a type without naming names its batches after itself; no type gives the kind.
     [Fact]
     public void NewBatchIsNamedAfterItsType()
     {
@@ -113,14 +113,14 @@ public class ProjectVariablesTests
         finally { Core.Context = null; }
     }
 
-    // Job 44 (new batch dialog): the dialog opened without variables names the batch all the same.
+    // New batch dialog: the dialog opened without variables names the batch all the same.
     [Fact]
     public void NewBatchIsNamedWithoutVariables()
     {
         Assert.Equal("Invoices", ProjectWithInvoiceBatch().GetName(ItemType.Batch, null));
     }
 
-    // Job 44 (new batch dialog): a naming with its type's counter gives each new batch of the type a name of its own.
+    // New batch dialog: a naming with its type's counter gives each new batch of the type a name of its own.
     [Fact]
     public void NewBatchesAreNumberedByTheirTypesCounter()
     {
@@ -133,7 +133,7 @@ public class ProjectVariablesTests
         Assert.Equal("Mail 2", project.GetName(ItemType.Batch, new VariableCollection(), "Mail"));
     }
 
-    // Job 37/41 (page panel, samples): a page type identified by fingerprint keeps the fingerprint operation running.
+    // Page panel, samples: a page type identified by fingerprint keeps the fingerprint operation running.
     [Fact]
     public void FingerprintOperationRunsWhilePageTypeUsesFingerprints()
     {
@@ -152,7 +152,7 @@ public class ProjectVariablesTests
         Assert.False((bool)operation.IsEnabled);
     }
 
-    // Job 35/39 (output destinations, data-source types): a connector destination is also a data source of the project.
+    // Output destinations, data-source types: a connector destination is also a data source of the project.
     [Fact]
     public void ConnectorDestinationIsADataSourceWhileItIsThere()
     {
@@ -174,7 +174,7 @@ public class ProjectVariablesTests
         Assert.Empty((IEnumerable<DataSourceType>)project.DataSourceTypes);
     }
 
-    // Job 52's panel and the designer helper (19, 37): the data context lists the types the project has now.
+    // The Excel data-source panel (052) and the designer helper: the data context lists the types the project has now.
     [Fact]
     public void DataContextListsTheProjectsBatchTypes()
     {
@@ -187,7 +187,7 @@ public class ProjectVariablesTests
         finally { Core.Context = null; }
     }
 
-    // Job 38 (script types): a script compiles to its functions, typed by their results; a faulty one gives errors.
+    // Script types: a script compiles to its functions, typed by their results; a faulty one gives errors.
     [Fact]
     public void ScriptsCompileToFunctionsOrErrors()
     {

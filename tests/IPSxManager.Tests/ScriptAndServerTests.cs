@@ -28,7 +28,7 @@ public class ScriptAndServerTests : IDisposable
         try { Directory.Delete(_dir, true); } catch (IOException) { }
     }
 
-    // Job 38 (script types, test of a function): a Visual Basic script's function is what Function.<name>(…) calls.
+    // Script types, test of a function: a Visual Basic script's function is what Function.<name>(…) calls.
     [Fact]
     public void ScriptFunctionIsCalledFromAnExpression()
     {
@@ -45,7 +45,7 @@ public class ScriptAndServerTests : IDisposable
         Assert.Equal(3, Convert.ToInt32(call.Evaluate(new VariableCollection(), false)));
     }
 
-    // Issue 47: a Visual Basic script compiles as a VB project does, with Microsoft.VisualBasic imported and referenced.
+    // A Visual Basic script compiles as a VB project does, with Microsoft.VisualBasic imported and referenced.
     [Fact]
     public void VisualBasicScriptCallsTheVisualBasicRuntime()
     {
@@ -60,7 +60,7 @@ public class ScriptAndServerTests : IDisposable
         Assert.Equal("MAIL", new StringExpression("Function.Shout(\"mail\")").Evaluate(new VariableCollection(), false));
     }
 
-    // Issue 47 (licence check): an export refused registration at its send is refused again at the next Run of its context; the
+    // Licence check: an export refused registration at its send is refused again at the next Run of its context; the
     // stream names no batch or document (as 065's import hands images on), so the run reaches the connector's naming settings
     // first, at their defaults, and the refusal reaches the caller with its message.
     [Fact]
@@ -82,7 +82,7 @@ public class ScriptAndServerTests : IDisposable
         Assert.Throws<UserException>(() => plugin.Run(context));
     }
 
-    // Job 8 of 043 (connect to a project server): the server's users come over into <repository>/LocalProjects/Server.
+    // Connect to a project server: the server's users come over into <repository>/LocalProjects/Server.
     [Fact]
     public void ConnectionCopiesTheServersUsers()
     {

@@ -5,7 +5,7 @@ using IPSxCore;
 using IPSxPlugin;
 using Xunit;
 
-// Issue 50: a document the user named (Rename, not generated) keeps its fixed name through the batch storage (check-in and
+// A document the user named (Rename, not generated) keeps its fixed name through the batch storage (check-in and
 // check-out), so 065 sends it under its whole name where it drops the counter of a generated one.
 public class StoredFixedNameTests : IDisposable
 {

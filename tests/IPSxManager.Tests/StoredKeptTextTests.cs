@@ -7,7 +7,7 @@ using IPSxCore;
 using IPSxServiceApi;
 using Xunit;
 
-// Issue 50: a batch typed as the field-entry panel does it in a project's culture - values its types read, texts they don't
+// A batch typed as the field-entry panel does it in a project's culture - values its types read, texts they don't
 // (kept as text, invalid) and one overruled - is checked in and out through 008 (local service, repository below the temp
 // folder) with every value and validation state.
 public class StoredKeptTextTests : IDisposable

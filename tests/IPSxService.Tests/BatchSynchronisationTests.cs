@@ -9,7 +9,7 @@ using IPSxService;
 using IPSxServiceApi;
 using Xunit;
 
-/// <summary>The project server connection (job 9), file transfers with it (job 10) and the service's batch synchronisation (job 24),
+/// <summary>The project server connection, file transfers with it and the service's batch synchronisation,
 /// against the project server stand-in on 127.0.0.1; client and server repositories below the temp folder.</summary>
 [Collection("IPSx service")]
 public class BatchSynchronisationTests : IDisposable
