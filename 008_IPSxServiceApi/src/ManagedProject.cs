@@ -420,7 +420,7 @@ namespace IPSxServiceApi
         {
             // The lock waits up to 30 seconds; if it times out, nothing is created and no error is
             // raised.
-            if (Monitor.TryEnter(this, 30000))
+            if (Monitor.TryEnter(this, ProjectManager.Timeout))
             {
                 try
                 {
@@ -449,7 +449,7 @@ namespace IPSxServiceApi
                 VersionCollection versions;
                 // If the 30-second lock wait times out, the getter returns null, so callers must
                 // handle null even when versions exist.
-                if (Monitor.TryEnter(this, 30000))
+                if (Monitor.TryEnter(this, ProjectManager.Timeout))
                 {
                     try
                     {
@@ -547,7 +547,7 @@ namespace IPSxServiceApi
 
             // Returns null when the lock is not taken within 30 seconds, and also when the service
             // is null or returns no activities.
-            if (Monitor.TryEnter(this, 30000))
+            if (Monitor.TryEnter(this, ProjectManager.Timeout))
             {
                 try
                 {

@@ -230,7 +230,7 @@ namespace IPSxPlugin
     {
       if (!File.Exists(path))
         return 0;
-      for (int index = 0; index < 10; ++index)
+      for (int index = 0; index < CounterRetry; ++index)
       {
         int result;
         try
@@ -239,7 +239,7 @@ namespace IPSxPlugin
         }
         catch
         {
-          Thread.Sleep(200);
+          Thread.Sleep(CounterTimeout);
           continue;
         }
         return result;
@@ -252,7 +252,7 @@ namespace IPSxPlugin
     /// </summary>
     protected void SetCounter(string path, int value)
     {
-      for (int index = 0; index < 10; ++index)
+      for (int index = 0; index < CounterRetry; ++index)
       {
         try
         {
@@ -260,7 +260,7 @@ namespace IPSxPlugin
         }
         catch
         {
-          Thread.Sleep(200);
+          Thread.Sleep(CounterTimeout);
           continue;
         }
         return;
