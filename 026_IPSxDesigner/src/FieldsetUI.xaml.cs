@@ -1578,8 +1578,7 @@ namespace IPSxDesigner
         /// </summary>
         private string GetAutomationName(Field field)
         {
-            string result = field.IsValid ? "valid" : "invalid";
-            return result;
+            return field.IsValid ? "valid" : "invalid";
         }
 
         private RichTextBox CreateRichTextBox(Field field)
