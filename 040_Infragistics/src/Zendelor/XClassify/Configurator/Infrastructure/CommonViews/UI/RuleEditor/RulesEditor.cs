@@ -31,29 +31,25 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
             // be lost.
             add
             {
-                EventHandler a = _textChangedHandler;
-            EventHandler b,c;
-            bool d;
+                EventHandler current = _textChangedHandler;
+            EventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (EventHandler)Delegate.Combine(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _textChangedHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (EventHandler)Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _textChangedHandler, updated, expected);
+            } while (current != expected);
             }
             remove
             {
-                EventHandler a = _textChangedHandler;
-            EventHandler b, c;
-            bool d;
+                EventHandler current = _textChangedHandler;
+            EventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (EventHandler)Delegate.Remove(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _textChangedHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (EventHandler)Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _textChangedHandler, updated, expected);
+            } while (current != expected);
             }
         }
 
@@ -66,29 +62,25 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
         {
             add
             {
-                EventHandler a = _contextChangedHandler;
-            EventHandler b,c;
-            bool d;
+                EventHandler current = _contextChangedHandler;
+            EventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (EventHandler)Delegate.Combine(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _contextChangedHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (EventHandler)Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _contextChangedHandler, updated, expected);
+            } while (current != expected);
             }
             remove
             {
-                EventHandler a = _contextChangedHandler;
-            EventHandler b, c;
-            bool d;
+                EventHandler current = _contextChangedHandler;
+            EventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (EventHandler)Delegate.Remove(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _contextChangedHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (EventHandler)Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _contextChangedHandler, updated, expected);
+            } while (current != expected);
             }
         }
 
@@ -97,29 +89,25 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
         {
             add
             {
-                KeyEventHandler a = _keyDownHandler;
-            KeyEventHandler b,c;
-            bool d;
+                KeyEventHandler current = _keyDownHandler;
+            KeyEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (KeyEventHandler)Delegate.Combine(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _keyDownHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (KeyEventHandler)Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _keyDownHandler, updated, expected);
+            } while (current != expected);
             }
             remove
             {
-                KeyEventHandler a = _keyDownHandler;
-            KeyEventHandler b, c;
-            bool d;
+                KeyEventHandler current = _keyDownHandler;
+            KeyEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (KeyEventHandler)Delegate.Remove(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _keyDownHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (KeyEventHandler)Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _keyDownHandler, updated, expected);
+            } while (current != expected);
             }
         }
 
@@ -128,29 +116,25 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
         {
             add
             {
-                KeyEventHandler a = _keyUpHandler;
-            KeyEventHandler b,c;
-            bool d;
+                KeyEventHandler current = _keyUpHandler;
+            KeyEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (KeyEventHandler)Delegate.Combine(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _keyUpHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (KeyEventHandler)Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _keyUpHandler, updated, expected);
+            } while (current != expected);
             }
             remove
             {
-                KeyEventHandler a = _keyUpHandler;
-            KeyEventHandler b, c;
-            bool d;
+                KeyEventHandler current = _keyUpHandler;
+            KeyEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (KeyEventHandler)Delegate.Remove(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _keyUpHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (KeyEventHandler)Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _keyUpHandler, updated, expected);
+            } while (current != expected);
             }
         }
 
@@ -159,29 +143,25 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
         {
             add
             {
-                KeyPressEventHandler a = _keyPressHandler;
-            KeyPressEventHandler b,c;
-            bool d;
+                KeyPressEventHandler current = _keyPressHandler;
+            KeyPressEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (KeyPressEventHandler)Delegate.Combine(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _keyPressHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (KeyPressEventHandler)Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _keyPressHandler, updated, expected);
+            } while (current != expected);
             }
             remove
             {
-                KeyPressEventHandler a = _keyPressHandler;
-            KeyPressEventHandler b, c;
-            bool d;
+                KeyPressEventHandler current = _keyPressHandler;
+            KeyPressEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (KeyPressEventHandler)Delegate.Remove(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _keyPressHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (KeyPressEventHandler)Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _keyPressHandler, updated, expected);
+            } while (current != expected);
             }
         }
 
@@ -190,29 +170,25 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
         {
             add
             {
-                MouseEventHandler a = _mouseUpHandler;
-            MouseEventHandler b,c;
-            bool d;
+                MouseEventHandler current = _mouseUpHandler;
+            MouseEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (MouseEventHandler)Delegate.Combine(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _mouseUpHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (MouseEventHandler)Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _mouseUpHandler, updated, expected);
+            } while (current != expected);
             }
             remove
             {
-                MouseEventHandler a = _mouseUpHandler;
-            MouseEventHandler b, c;
-            bool d;
+                MouseEventHandler current = _mouseUpHandler;
+            MouseEventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (MouseEventHandler)Delegate.Remove(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _mouseUpHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (MouseEventHandler)Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _mouseUpHandler, updated, expected);
+            } while (current != expected);
             }
         }
 
@@ -224,29 +200,25 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.RuleEdit
         {
             add
             {
-                EventHandler a = _lineCountChangedHandler;
-            EventHandler b,c;
-            bool d;
+                EventHandler current = _lineCountChangedHandler;
+            EventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (EventHandler)Delegate.Combine(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _lineCountChangedHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (EventHandler)Delegate.Combine(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _lineCountChangedHandler, updated, expected);
+            } while (current != expected);
             }
             remove
             {
-                EventHandler a = _lineCountChangedHandler;
-            EventHandler b, c;
-            bool d;
+                EventHandler current = _lineCountChangedHandler;
+            EventHandler expected, updated;
 
                 do {
-                b = a;
-                c = (EventHandler)Delegate.Remove(b, value);
-                    a = System.Threading.Interlocked.CompareExchange(ref _lineCountChangedHandler, c, b);
-                d = ((a != b));
-            } while (d);
+                expected = current;
+                updated = (EventHandler)Delegate.Remove(expected, value);
+                    current = System.Threading.Interlocked.CompareExchange(ref _lineCountChangedHandler, updated, expected);
+            } while (current != expected);
             }
         }
         #endregion
