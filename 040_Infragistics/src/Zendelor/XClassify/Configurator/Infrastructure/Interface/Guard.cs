@@ -64,8 +64,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.Interface
     {
 	    string msg;
       string folder;
-      bool directoryOkToDelet = directoryCanBeDeleted(directoryPath, out msg, out folder);
-      if (!directoryOkToDelet)
+      if (!directoryCanBeDeleted(directoryPath, out msg, out folder))
       {
 				Trace.WriteLine("XClassify.Configurator.Guard.ThrowIfDirectoryCanNotBeDeleted fails for " + directoryPath);
         // A refusal is reported as DirectoryNotFoundException, with the reason and the offending
