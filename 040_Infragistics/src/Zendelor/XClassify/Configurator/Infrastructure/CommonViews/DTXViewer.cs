@@ -685,14 +685,14 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
         {
             try
             {
-                Image image = new Bitmap((int)_xPage.PageImage.Width, (int)_xPage.PageImage.Height);
+                Image image = new Bitmap(_xPage.PageImage.Width, _xPage.PageImage.Height);
                 Graphics graphics = Graphics.FromImage(image);
                 graphics.InterpolationMode = InterpolationMode.Low;
 
                 // The clipboard image is rendered at zoom 1, so it has the page's full pixel size.
                 // This local variable hides the viewer's own zoom.
                 float _zoom = 1;
-                Rectangle renderRect = new Rectangle(0, 0, (int)_xPage.PageImage.Width, (int)_xPage.PageImage.Height);
+                Rectangle renderRect = new Rectangle(0, 0, _xPage.PageImage.Width, _xPage.PageImage.Height);
 
                 using (Pen renderPen = new System.Drawing.Pen(Color.White))
                 {
