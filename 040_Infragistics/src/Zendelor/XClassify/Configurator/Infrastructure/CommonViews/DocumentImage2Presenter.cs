@@ -228,10 +228,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
         {
            // Checks both the configuration (_c.cfg) and the injected project before calling
            // Universe. Without them the list is empty, so no token menu entries appear.
-           bool x = _c != null && _c.cfg != null && _project != null;
-
-           List<int> ret = x ? Universe.GetXTokenTypesForVizOnDocImage() : new List<int>();
-           return ret;
+           return (_c != null && _c.cfg != null && _project != null) ? Universe.GetXTokenTypesForVizOnDocImage() : new List<int>();
         }
 
         internal List<TokenHitInfo> GetTokenList(IViewableDocument document, int tokenTypeId)
@@ -258,8 +255,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
 
         internal CustomRegions GetCustomRegions()
         {
-            CustomRegions ret = _customRegions;
-            return ret;
+            return _customRegions;
         }
 
         internal void SetCustomRegions(CustomRegions customRegions)
