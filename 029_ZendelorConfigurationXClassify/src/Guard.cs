@@ -96,12 +96,12 @@ namespace Zendelor.Configuration.XClassify
         folder = structPath;
         return false;
       }
-      DirectoryInfo _d = new DirectoryInfo(structPath);
-      structPath = _d.FullName;
+      DirectoryInfo directoryInfo = new DirectoryInfo(structPath);
+      structPath = directoryInfo.FullName;
       // After resolving to a full path a drive root like "C:\" splits into two parts; having no
       // parent excludes it.
       string[] parts = structPath.Split(Path.DirectorySeparatorChar);
-      if (parts.Length < 2 || _d.Parent == null)
+      if (parts.Length < 2 || directoryInfo.Parent == null)
       {
         errmsg = "directory path contains too few items";
         folder = structPath;
@@ -123,9 +123,9 @@ namespace Zendelor.Configuration.XClassify
       // extend directory up to its parent, e.g. if SysDir is C:\WINDOWS\system32
       // limit dir will be C:\WINDOWS
       // Mono reports no system directory; then there is none to protect.
-      DirectoryInfo _d2 = string.IsNullOrEmpty(currentFolder) ? null : new DirectoryInfo(currentFolder);
+      DirectoryInfo systemDirectoryInfo = string.IsNullOrEmpty(currentFolder) ? null : new DirectoryInfo(currentFolder);
       // Widening to the parent protects the whole Windows folder, not only system32.
-      currentFolder = _d2 == null ? null : _d2.Parent.FullName;
+      currentFolder = systemDirectoryInfo == null ? null : systemDirectoryInfo.Parent.FullName;
       if (currentFolder != null && structPath.StartsWith(currentFolder, StringComparison.InvariantCultureIgnoreCase))
       {
         errmsg = "can not delete the directory within the system directory";
