@@ -215,21 +215,21 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 				{
 					while (enumerator.MoveNext())
 					{
-						TokenHitInfo current = enumerator.Current;
-						int num = 0;
-						TokenMatchInfo.XToken xToken = current.XToken;
-						XWord word2 = null;
-						foreach (TokenMatchInfo.Match current2 in xToken.MatchCollection)
+						TokenHitInfo tokenHit = enumerator.Current;
+						int matchCount = 0;
+						TokenMatchInfo.XToken xToken = tokenHit.XToken;
+						XWord lastWord = null;
+						foreach (TokenMatchInfo.Match match in xToken.MatchCollection)
 						{
-							if (current2.MatchFragmentCollection.Count > 0)
+							if (match.MatchFragmentCollection.Count > 0)
 							{
-								if (string.IsNullOrEmpty(current2.Word))
+								if (string.IsNullOrEmpty(match.Word))
 								{
-									foreach (TokenMatchInfo.MatchFragment current3 in current2.MatchFragmentCollection)
+									foreach (TokenMatchInfo.MatchFragment fragment in match.MatchFragmentCollection)
 									{
-										if (current3.Page == i)
+										if (fragment.Page == i)
 										{
-											TokenMatchInfo.BoundingBox boundingBox = current3;
+											TokenMatchInfo.BoundingBox boundingBox = fragment;
 											// FromLTRB treats Right and Bottom as exclusive, so
 											// fragment rectangles here come out one pixel narrower
 											// and shorter than the inclusive conversion used for
@@ -238,24 +238,24 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 											bounds.Inflate(2, 2);
 											XWord word = new XWord();
 											word.BoundingBox = bounds;
-											word.Text = current3.Text;
-											word.XTokenName = current.Name;
+											word.Text = fragment.Text;
+											word.XTokenName = tokenHit.Name;
 											word.XTokenTypeId = xtokenTypeId;
 											page.XTokens.Add(word);
-											num++;
+											matchCount++;
 										}
 									}
 								}
 								else
 								{
 									Rectangle all_bounds = Rectangle.Empty;
-									TokenMatchInfo.BoundingBox boundingBox2 = current2.MatchFragmentCollection[0];
-									all_bounds = Rectangle.FromLTRB(boundingBox2.Left, boundingBox2.Top, boundingBox2.Right, boundingBox2.Bottom);
+									TokenMatchInfo.BoundingBox firstFragmentBox = match.MatchFragmentCollection[0];
+									all_bounds = Rectangle.FromLTRB(firstFragmentBox.Left, firstFragmentBox.Top, firstFragmentBox.Right, firstFragmentBox.Bottom);
 
-									foreach (TokenMatchInfo.MatchFragment current3 in current2.MatchFragmentCollection)
+									foreach (TokenMatchInfo.MatchFragment fragment in match.MatchFragmentCollection)
 									{
-										Rectangle first_line_bounds = Rectangle.FromLTRB(0, boundingBox2.Top, 1000, boundingBox2.Bottom);
-										TokenMatchInfo.BoundingBox fragmentBox = current3;
+										Rectangle first_line_bounds = Rectangle.FromLTRB(0, firstFragmentBox.Top, 1000, firstFragmentBox.Bottom);
+										TokenMatchInfo.BoundingBox fragmentBox = fragment;
 										Rectangle fragment_bounds = Rectangle.FromLTRB(fragmentBox.Left, fragmentBox.Top, fragmentBox.Right, fragmentBox.Bottom);
 
 										if (fragment_bounds.IntersectsWith(first_line_bounds))
@@ -264,54 +264,54 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 										}
 									}
 
-									// word2 is the last highlight added for this token on this
+									// lastWord is the last highlight added for this token on this
 									// page; a match whose combined box overlaps it is skipped, so
 									// overlapping matches of one token do not stack.
-									if (word2 != null)
+									if (lastWord != null)
 									{
-										if (all_bounds.IntersectsWith(word2.BoundingBox))
+										if (all_bounds.IntersectsWith(lastWord.BoundingBox))
 										{
 											//an overlapping token highlight already exists, ignore this token
-											safeTrace("LoadXTokens", "  ignore match " + current2.Word + " due overlapping");
+											safeTrace("LoadXTokens", "  ignore match " + match.Word + " due overlapping");
 											continue;
 										}
 									}
 
-									foreach (TokenMatchInfo.MatchFragment current3 in current2.MatchFragmentCollection)
+									foreach (TokenMatchInfo.MatchFragment fragment in match.MatchFragmentCollection)
 									{
-										if (current3.Page == i)
+										if (fragment.Page == i)
 										{
-											// The overlap test is repeated here because word2
+											// The overlap test is repeated here because lastWord
 											// changes after the first fragment on this page is
 											// added, so a match with several fragments on the page
 											// adds only one highlight.
-											if (word2 == null || !all_bounds.IntersectsWith(word2.BoundingBox))
+											if (lastWord == null || !all_bounds.IntersectsWith(lastWord.BoundingBox))
 											{
 												Rectangle bounds = all_bounds;
 												bounds.Inflate(2, 2);
 
 												XWord word = new XWord();
 												word.BoundingBox = bounds;
-												word.Text = current2.Word;
-												word.XTokenName = current.Name;
-												if (!string.IsNullOrEmpty(current2.FullType))
+												word.Text = match.Word;
+												word.XTokenName = tokenHit.Name;
+												if (!string.IsNullOrEmpty(match.FullType))
 												{
-													word.XTokenName += " '" + current2.FullType + "'";
+													word.XTokenName += " '" + match.FullType + "'";
 												}
 
 												word.XTokenTypeId = xtokenTypeId;
 												page.XTokens.Add(word);
-												num++;
+												matchCount++;
 
-												safeTrace("LoadXTokens", "  add match " + current2.Word + " " + bounds.ToString());
+												safeTrace("LoadXTokens", "  add match " + match.Word + " " + bounds.ToString());
 
-												word2 = word;
+												lastWord = word;
 											}
 										}
 									}
 								}
 							}
-							safeTrace("LoadXTokens", num.ToString() + " matches created for " + current.Name);
+							safeTrace("LoadXTokens", matchCount.ToString() + " matches created for " + tokenHit.Name);
 						}
 					}
 				}
