@@ -101,8 +101,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 			{
 				while (enumerator.MoveNext())
 				{
-					XPage current = enumerator.Current;
-					current.ResetImage(showOriginalImage);
+					XPage page = enumerator.Current;
+					page.ResetImage(showOriginalImage);
 				}
 			}
 		}
@@ -174,8 +174,8 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 				{
 					while (enumerator.MoveNext())
 					{
-						TokenHitInfo current = enumerator.Current;
-						TokenMatchInfo.WordToken wordToken = current.WordToken;
+						TokenHitInfo tokenHit = enumerator.Current;
+						TokenMatchInfo.WordToken wordToken = tokenHit.WordToken;
 						// Only single-box word tokens are shown; tokens whose box collection holds
 						// zero or several entries are dropped on every page.
 						if (wordToken.BoundingBoxCollection.Count == 1)
@@ -342,17 +342,17 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 				{
 					while (enumerator.MoveNext())
 					{
-						DocImageViewEventArgs.DocumentRegion current = enumerator.Current;
-						if (current.PageIndex == i)
+						DocImageViewEventArgs.DocumentRegion region = enumerator.Current;
+						if (region.PageIndex == i)
 						{
-							Rectangle boundingBox = current.BoundingBox;
+							Rectangle boundingBox = region.BoundingBox;
 							XWord word = new XWord();
 							Rectangle bounds = new Rectangle(boundingBox.Left, boundingBox.Top, boundingBox.Right - boundingBox.Left + 1, boundingBox.Bottom - boundingBox.Top + 1);
 							bounds.Inflate(2, 2);
 							word.BoundingBox = bounds;
-							word.Text = current.Text;
+							word.Text = region.Text;
 							word.XTokenTypeId = xtokenTypeId;
-							word.XTokenName = current.TooltipText;
+							word.XTokenName = region.TooltipText;
 							page.CustomRegions.Add(word);
 						}
 					}
