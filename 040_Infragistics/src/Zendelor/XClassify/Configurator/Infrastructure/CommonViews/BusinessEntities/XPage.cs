@@ -344,7 +344,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
 
       // In the first and third quadrants the projections come from the width and height as they
       // are, and in the other two they swap.
-      if (tempAngle >= 0 && tempAngle < 1.5707963267948966 || tempAngle >= 3.141592653589793 && tempAngle < 4.71238898038469)
+      if (tempAngle >= 0 && tempAngle < Math.PI / 2 || tempAngle >= Math.PI && tempAngle < 4.71238898038469)
       {
         w1 = Math.Abs(Math.Cos(tempAngle)) * width;
         w2 = Math.Abs(Math.Sin(tempAngle)) * width;
@@ -376,7 +376,7 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
         //after we've created the graphcis object work out each corner of our image
         //and store them away for use in the DrawImage Below.
         //these were worked out using good old highschool trig.
-        if ((tempAngle) >= 0 && (tempAngle) < 1.5707963267948966)
+        if ((tempAngle) >= 0 && (tempAngle) < Math.PI / 2)
         {
           // DrawImage takes the destination corners for the upper-left, upper-right and lower-left
           // of the source, in that order, and each quadrant has its own set.
@@ -385,14 +385,14 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.BusinessEnt
             new Point(bitmapWidth,(int)w2),
             new Point(0,(int)h1)};
         }
-        else if (tempAngle >= 1.5707963267948966 && tempAngle < 3.141592653589793)
+        else if (tempAngle >= Math.PI / 2 && tempAngle < Math.PI)
         {
           destinationPoints = new Point[]{
             new Point(bitmapWidth,(int)w2),
             new Point((int)w1,bitmapHeight),
             new Point((int)h2,0)};
         }
-        else if (tempAngle >= 3.141592653589793 && tempAngle < 4.71238898038469)
+        else if (tempAngle >= Math.PI && tempAngle < 4.71238898038469)
         {
           destinationPoints = new Point[]{
             new Point((int)w1,bitmapHeight),
