@@ -387,8 +387,7 @@ namespace Zendelor.Configuration.XClassify
         {
             // The repository root is passed as it stands; it stays null unless
             // SetProjectsRepositoryRoot was called first.
-            IProject project = new Project(_repositoryRoot, projectPath, _persistenceManager);
-            return project;
+            return new Project(_repositoryRoot, projectPath, _persistenceManager);
         }
         public void SaveProject(IProject project, bool doBackup)
         {

@@ -80,8 +80,7 @@ namespace Zendelor.Configuration.XClassify
 
 		private Assembly CurrentDomain_AssemblyResolve(object sender, ResolveEventArgs args)
 		{
-			Assembly a = ResolveAssembly(args.Name);
-			return a;
+			return ResolveAssembly(args.Name);
 		}
 
 		private bool _assemblyResolveHooked;
