@@ -1004,16 +1004,16 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews
             // When the zoomed image is wider than the panel, a horizontal scrollbar appears. The
             // height available for centring then shrinks by the scrollbar's height. The same
             // applies to the width, using the vertical scrollbar.
-            int vscroll = (size.Width <= panContainer.Width) ? 0 : getSystemMetrics(SM_CYHSCROLL);
-            int px = panContainer.Height - vscroll;
-            int hscroll = (size.Height <= panContainer.Height) ? 0 : getSystemMetrics(SM_CXVSCROLL);
-            int py = panContainer.Width - hscroll;
+            int hscroll = (size.Width <= panContainer.Width) ? 0 : getSystemMetrics(SM_CYHSCROLL);
+            int availableHeight = panContainer.Height - hscroll;
+            int vscroll = (size.Height <= panContainer.Height) ? 0 : getSystemMetrics(SM_CXVSCROLL);
+            int availableWidth = panContainer.Width - vscroll;
 
             // An image smaller than the panel is centred. For example, with a 800x600 panel and a
             // 400x300 image, x = 200 and y = 150. A negative result means the image overflows on
             // that axis.
-            int y = (int)((px - size.Height) / 2d);
-            int x = (int)((py - size.Width + 0) / 2d);
+            int y = (int)((availableHeight - size.Height) / 2d);
+            int x = (int)((availableWidth - size.Width + 0) / 2d);
 
             PictureBox.Size = size;
             int hs = panContainer.HorizontalScroll.Value;
