@@ -50,24 +50,24 @@ namespace BRAROZO.X4D.LineDetection
       AnchorPoint_LowerLeftCorner = Corner_bottom_left, AnchorPoint_LowerRightCorner = Corner_bottom_right, AnchorPoint_Cross = Cross,
       AnchorPoint_VerticalEdge_Middle = Edge_top, AnchorPoint_VerticalEdge_Left = Edge_left, AnchorPoint_VerticalEdge_Right = Edge_right,
       AnchorPoint_HorizontalEdge = Edge_bottom, AnchorPoint_None = None,
-      // AnchorPoints.2.cs
+      // AnchorPoints.CoordinateChecks.cs
       IsTopLeftAnchorPoint = Corner_top_left, IsTopRightAnchorPoint = Corner_top_right, IsBottomLeftAnchorPoint = Corner_bottom_left,
       IsBottomRightAnchorPoint = Corner_bottom_right, IsTopAnchorPoint = Edge_top, IsLeftAnchorPoint = Edge_left, IsRightAnchorPoint = Edge_right,
       IsBottomAnchorPoint = Edge_bottom, IsCross = Cross,
-      // AnchorPoints.3.cs
+      // AnchorPoints.PartnerChecks.cs
       top_left = Corner_top_left, top_right = Corner_top_right, bottom_left = Corner_bottom_left, bottom_right = Corner_bottom_right, cross = Cross,
       edge_top = Edge_top, edge_left = Edge_left, edge_right = Edge_right, edge_bottom = Edge_bottom,
-      // AnchorPoints.4.cs
+      // AnchorPoints.ReferenceSearch.cs
       AnchorPoint_top_left = Corner_top_left, AnchorPoint_top_right = Corner_top_right, AnchorPoint_bottom_left = Corner_bottom_left,
       AnchorPoint_bottom_right = Corner_bottom_right, AnchorPoint_cross = Cross, AnchorPoint_edge_top = Edge_top, AnchorPoint_edge_left = Edge_left,
       AnchorPoint_edge_right = Edge_right, AnchorPoint_edge_bottom = Edge_bottom, AnchorPoint_edge_right_bottom = None,
-      // AnchorPoints.5.cs
+      // AnchorPoints.BottomRightReferences.cs
       PartnerTop = Edge_right, PartnerTopLeft = Corner_top_right, TopLeft = Edge_bottom, BottomLeft = Corner_bottom_left, PartnerBottomLeft = Cross,
       PartnerRight = Edge_left, PartnerLeft = Edge_top, PartnerBottom = Corner_top_left, BOTTOM = None,
-      // AnchorPoints.6.cs
+      // AnchorPoints.BottomAndLeftEdgeReferences.cs
       Edge_Top = Cross, Edge_Bottom_Right = Edge_top, Edge_Right = Edge_right, Edge_Left = Edge_bottom, Edge_Bottom_Left = Corner_bottom_left,
       Edge_Top_Left = Edge_left, Edge_Bottom = Corner_top_left, Edge_Top_Right = Corner_bottom_right, Undefined = None,
-      // AnchorPoints.7.cs
+      // AnchorPoints.TopCornerReferences.cs
       Angle_left = Corner_top_left, Angle_right = Corner_top_right, Angle_top = Corner_bottom_left, Angle_bottom = Corner_bottom_right,
       DoublePeak_right = Edge_top, DoublePeak_bot = Edge_left, DoublePeak_left = Edge_right, DoublePeak_top = Edge_bottom,
       // AnchorPoints.CompleteAnchorPointListReference.cs
