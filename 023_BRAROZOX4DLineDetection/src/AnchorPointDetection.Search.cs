@@ -73,7 +73,7 @@ namespace BRAROZO.X4D.LineDetection
       // AnchorPoints.CompleteAnchorPointListReference.cs
       Vertical_Left_Down = Cross, T_Structure_Left_Missing = Edge_right, Vertical_Right_Down = Edge_bottom, T_Structure_Right_Missing = Corner_bottom_right,
       T_Structure_Bottom_Missing = Edge_top, Vertical_Left_Top = Edge_left, T_Structure_Top_Missing = Corner_top_left, Empty = None,
-      // ALRITO AnchorPoints.cs
+      // AnchorPoints.RightAndTopEdgeReferences.cs
       PNP_ANCHOR_RIGHT_BOTTOM = Edge_right, PNP_ANCHOR_RIGHT_TOP = Corner_top_right, PNP_ANCHOR_LEFT_BOTTOM = Cross, PNP_ANCHOR_LEFT_TOP = Edge_left,
       PNP_ANCHOR_NON_SYMMETRY_LEFT_BOTTOM_RIGHT_TOP = Edge_top, PNP_ANCHOR_NON_SYMMETRY_LEFT_TOP_RIGHT_BOTTOM = Corner_top_left,
       PNP_ANCHOR_BOTTOM_LEFT = Edge_bottom, PNP_ANCHOR_TOP_LEFT = Corner_bottom_right, PNP_ANCHOR_CORNER = None,
