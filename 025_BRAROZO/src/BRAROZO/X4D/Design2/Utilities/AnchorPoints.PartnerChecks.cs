@@ -15,80 +15,80 @@ namespace BRAROZO.X4D.Design2.Utilities
         /// </summary>
         private static void FindRelevantAnchorPoints_Combine_AnchorPoints(ref AnchorPointList relevantAnchorPointList, double thresholdDistCombination, int displayLineLength)
         {
-            ConnectedLines item = new ConnectedLines();
-            ConnectedLines lines2 = new ConnectedLines();
+            ConnectedLines anchorpoint1 = new ConnectedLines();
+            ConnectedLines anchorpoint2 = new ConnectedLines();
             try
             {
                 for (int i = 0; i < relevantAnchorPointList.Count; i++)
                 {
-                    item = relevantAnchorPointList[i];
+                    anchorpoint1 = relevantAnchorPointList[i];
                     for (int j = i + 1; j < relevantAnchorPointList.Count; j++)
                     {
-                        lines2 = relevantAnchorPointList[j];
-                        double difference = GetDistance(item, lines2, AnchorPointDetection.LineDirections.horizontal);
+                        anchorpoint2 = relevantAnchorPointList[j];
+                        double horizontalDistance = GetDistance(anchorpoint1, anchorpoint2, AnchorPointDetection.LineDirections.horizontal);
                         // GetDistance yields -1 only when it catches an exception. Returning here
                         // stops the whole merge and keeps whatever merges were already written
                         // into the list.
-                        if (difference == -1.0)
+                        if (horizontalDistance == -1.0)
                         {
                             return;
                         }
-                        double num4 = GetDistance(item, lines2, AnchorPointDetection.LineDirections.vertical);
-                        if (num4 == -1.0)
+                        double verticalDistance = GetDistance(anchorpoint1, anchorpoint2, AnchorPointDetection.LineDirections.vertical);
+                        if (verticalDistance == -1.0)
                         {
                             return;
                         }
                         // Both axis distances must be strictly below the threshold, and the types
                         // must match. A threshold of 0 therefore never merges anything.
-                        if (((item.AnchorPointType == lines2.AnchorPointType) && (difference < thresholdDistCombination)) && (num4 < thresholdDistCombination))
+                        if (((anchorpoint1.AnchorPointType == anchorpoint2.AnchorPointType) && (horizontalDistance < thresholdDistCombination)) && (verticalDistance < thresholdDistCombination))
                         {
-                            Int32Rect border = new Int32Rect();
+                            Int32Rect horizontalRect = new Int32Rect();
                             // The new horizontal line is the bounding box of both horizontal
                             // lines. For example, lines at X 10, width 30 and X 25, width 40 give
                             // X 10 and width max(40, 65) - 10 = 55.
-                            border.X = Math.Min(item.HorizontalLine.X, lines2.HorizontalLine.X);
-                            border.Y = Math.Min(item.HorizontalLine.Y, lines2.HorizontalLine.Y);
-                            border.Width = Math.Abs((int) (Math.Max(item.HorizontalLine.X + item.HorizontalLine.Width, lines2.HorizontalLine.X + lines2.HorizontalLine.Width) - border.X));
-                            border.Height = Math.Abs((int) (Math.Max(item.HorizontalLine.Y + item.HorizontalLine.Height, lines2.HorizontalLine.Y + lines2.HorizontalLine.Height) - border.Y));
+                            horizontalRect.X = Math.Min(anchorpoint1.HorizontalLine.X, anchorpoint2.HorizontalLine.X);
+                            horizontalRect.Y = Math.Min(anchorpoint1.HorizontalLine.Y, anchorpoint2.HorizontalLine.Y);
+                            horizontalRect.Width = Math.Abs((int) (Math.Max(anchorpoint1.HorizontalLine.X + anchorpoint1.HorizontalLine.Width, anchorpoint2.HorizontalLine.X + anchorpoint2.HorizontalLine.Width) - horizontalRect.X));
+                            horizontalRect.Height = Math.Abs((int) (Math.Max(anchorpoint1.HorizontalLine.Y + anchorpoint1.HorizontalLine.Height, anchorpoint2.HorizontalLine.Y + anchorpoint2.HorizontalLine.Height) - horizontalRect.Y));
                             // The box is then resized to the display length for this mark type. An
                             // empty result aborts the merge at this point.
-                            border = ChangeAnchorPointLength(border, item.AnchorPointType, AnchorPointDetection.LineDirections.horizontal, displayLineLength);
-                            if (border == Int32Rect.Empty)
+                            horizontalRect = ChangeAnchorPointLength(horizontalRect, anchorpoint1.AnchorPointType, AnchorPointDetection.LineDirections.horizontal, displayLineLength);
+                            if (horizontalRect == Int32Rect.Empty)
                             {
                                 return;
                             }
-                            Int32Rect rect2 = new Int32Rect();
-                            rect2.X = Math.Min(item.VerticalLine.X, lines2.VerticalLine.X);
-                            rect2.Y = Math.Min(item.VerticalLine.Y, lines2.VerticalLine.Y);
-                            rect2.Width = Math.Abs((int) (Math.Max(item.VerticalLine.X + item.VerticalLine.Width, lines2.VerticalLine.X + lines2.VerticalLine.Width) - rect2.X));
-                            rect2.Height = Math.Abs((int) (Math.Max(item.VerticalLine.Y + item.VerticalLine.Height, lines2.VerticalLine.Y + lines2.VerticalLine.Height) - rect2.Y));
-                            rect2 = ChangeAnchorPointLength(rect2, item.AnchorPointType, AnchorPointDetection.LineDirections.vertical, displayLineLength);
-                            if (rect2 == Int32Rect.Empty)
+                            Int32Rect verticalRect = new Int32Rect();
+                            verticalRect.X = Math.Min(anchorpoint1.VerticalLine.X, anchorpoint2.VerticalLine.X);
+                            verticalRect.Y = Math.Min(anchorpoint1.VerticalLine.Y, anchorpoint2.VerticalLine.Y);
+                            verticalRect.Width = Math.Abs((int) (Math.Max(anchorpoint1.VerticalLine.X + anchorpoint1.VerticalLine.Width, anchorpoint2.VerticalLine.X + anchorpoint2.VerticalLine.Width) - verticalRect.X));
+                            verticalRect.Height = Math.Abs((int) (Math.Max(anchorpoint1.VerticalLine.Y + anchorpoint1.VerticalLine.Height, anchorpoint2.VerticalLine.Y + anchorpoint2.VerticalLine.Height) - verticalRect.Y));
+                            verticalRect = ChangeAnchorPointLength(verticalRect, anchorpoint1.AnchorPointType, AnchorPointDetection.LineDirections.vertical, displayLineLength);
+                            if (verticalRect == Int32Rect.Empty)
                             {
                                 return;
                             }
                             // The merged mark takes its type and line directions from the first
                             // mark of the pair.
-                            ConnectedLines lines3 = new ConnectedLines();
-                            lines3.HorizontalLine.Direction = item.HorizontalLine.Direction;
-                            lines3.HorizontalLine.X = border.X;
-                            lines3.HorizontalLine.Y = border.Y;
-                            lines3.HorizontalLine.Width = border.Width;
-                            lines3.HorizontalLine.Height = border.Height;
-                            lines3.VerticalLine.Direction = item.VerticalLine.Direction;
-                            lines3.VerticalLine.X = rect2.X;
-                            lines3.VerticalLine.Y = rect2.Y;
-                            lines3.VerticalLine.Width = rect2.Width;
-                            lines3.VerticalLine.Height = rect2.Height;
-                            lines3.AnchorPointType = item.AnchorPointType;
+                            ConnectedLines mergedAnchorPoint = new ConnectedLines();
+                            mergedAnchorPoint.HorizontalLine.Direction = anchorpoint1.HorizontalLine.Direction;
+                            mergedAnchorPoint.HorizontalLine.X = horizontalRect.X;
+                            mergedAnchorPoint.HorizontalLine.Y = horizontalRect.Y;
+                            mergedAnchorPoint.HorizontalLine.Width = horizontalRect.Width;
+                            mergedAnchorPoint.HorizontalLine.Height = horizontalRect.Height;
+                            mergedAnchorPoint.VerticalLine.Direction = anchorpoint1.VerticalLine.Direction;
+                            mergedAnchorPoint.VerticalLine.X = verticalRect.X;
+                            mergedAnchorPoint.VerticalLine.Y = verticalRect.Y;
+                            mergedAnchorPoint.VerticalLine.Width = verticalRect.Width;
+                            mergedAnchorPoint.VerticalLine.Height = verticalRect.Height;
+                            mergedAnchorPoint.AnchorPointType = anchorpoint1.AnchorPointType;
                             // j is removed before i. Because j > i, removing j first keeps index i
                             // pointing at the first mark, so the merged mark can be inserted in
                             // its place.
                             relevantAnchorPointList.RemoveAt(j);
                             relevantAnchorPointList.RemoveAt(i);
-                            relevantAnchorPointList.Insert(i, lines3);
-                            item = relevantAnchorPointList[i];
-                            // The merged mark replaces item, and the mark that slid down into slot
+                            relevantAnchorPointList.Insert(i, mergedAnchorPoint);
+                            anchorpoint1 = relevantAnchorPointList[i];
+                            // The merged mark replaces anchorpoint1, and the mark that slid down into slot
                             // j has not been compared yet. Stepping j back makes the loop test it
                             // against the merged mark, so a chain of close marks folds into one
                             // entry.
@@ -112,33 +112,33 @@ namespace BRAROZO.X4D.Design2.Utilities
             try
             {
                 int i;
-                int num2;
+                int j;
                 // One flag per mark, indexed like the list; marks are only flagged here and
                 // removed in a second pass so indices stay stable while pairs are compared.
-                int[] numArray = Enumerable.Repeat<int>(0, relevantAnchorPointList.Count).ToArray<int>();
+                int[] isOverlapping = Enumerable.Repeat<int>(0, relevantAnchorPointList.Count).ToArray<int>();
                 for (i = 0; i < relevantAnchorPointList.Count; i++)
                 {
-                    Int32Rect otherSide = GeometryAndMath.GetRect(relevantAnchorPointList[i]);
-                    if (otherSide == Int32Rect.Empty)
+                    Int32Rect rect1 = GeometryAndMath.GetRect(relevantAnchorPointList[i]);
+                    if (rect1 == Int32Rect.Empty)
                     {
                         // Returning here happens before any removal, so an empty rectangle leaves
                         // the whole list untouched.
                         return;
                     }
-                    for (num2 = i + 1; num2 < relevantAnchorPointList.Count; num2++)
+                    for (j = i + 1; j < relevantAnchorPointList.Count; j++)
                     {
-                        Int32Rect rect2 = GeometryAndMath.GetRect(relevantAnchorPointList[num2]);
+                        Int32Rect rect2 = GeometryAndMath.GetRect(relevantAnchorPointList[j]);
                         if (rect2 == Int32Rect.Empty)
                         {
                             return;
                         }
-                        if (GeometryAndMath.IntersectsWith(otherSide, rect2))
+                        if (GeometryAndMath.IntersectsWith(rect1, rect2))
                         {
                             // Both partners of the overlap are flagged. The break ends the inner
                             // scan at the first overlap found for mark i, so later overlaps of i
                             // are found only when those later marks take their own turn as i.
-                            numArray[i] = 1;
-                            numArray[num2] = 1;
+                            isOverlapping[i] = 1;
+                            isOverlapping[j] = 1;
                             break;
                         }
                     }
@@ -148,7 +148,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                 // them.
                 for (i = relevantAnchorPointList.Count - 1; i >= 0; i--)
                 {
-                    if (numArray[i] == 1)
+                    if (isOverlapping[i] == 1)
                     {
                         relevantAnchorPointList.RemoveAt(i);
                     }
@@ -167,16 +167,16 @@ namespace BRAROZO.X4D.Design2.Utilities
         /// </summary>
         private static int GetDifference(ConnectedLines anchorpoint1, ConnectedLines anchorpoint2, AnchorPointDetection.LineDirections direction)
         {
-            int num = -1;
+            int difference = -1;
             try
             {
                 if (direction == AnchorPointDetection.LineDirections.horizontal)
                 {
-                    num = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
+                    difference = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
                 }
                 else if (direction == AnchorPointDetection.LineDirections.vertical)
                 {
-                    num = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
+                    difference = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
                 }
             }
             catch (Exception exception)
@@ -184,7 +184,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                 safeTrace("GetDifference(ConnectedLines, ConnectedLines, AnchorPointDetection.LineDirections)", "exception occurs\r\n" + exception.ToString());
                 return -1;
             }
-            return num;
+            return difference;
         }
 
         /// <summary>
@@ -196,13 +196,13 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                int num = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
-                int num2 = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
-                if (num > num2)
+                int differenceY = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
+                int differenceX = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
+                if (differenceY > differenceX)
                 {
                     return AnchorPointDetection.LineDirections.vertical;
                 }
-                if (num < num2)
+                if (differenceY < differenceX)
                 {
                     return AnchorPointDetection.LineDirections.horizontal;
                 }
@@ -222,16 +222,16 @@ namespace BRAROZO.X4D.Design2.Utilities
         /// </summary>
         private static double GetDistance(ConnectedLines anchorpoint1, ConnectedLines anchorpoint2, AnchorPointDetection.LineDirections direction)
         {
-            double num = -1.0;
+            double distance = -1.0;
             try
             {
                 if (direction == AnchorPointDetection.LineDirections.horizontal)
                 {
-                    num = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
+                    distance = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
                 }
                 else if (direction == AnchorPointDetection.LineDirections.vertical)
                 {
-                    num = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
+                    distance = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
                 }
             }
             catch (Exception exception)
@@ -239,7 +239,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                 safeTrace("GetDistance(ConnectedLines, ConnectedLines, AnchorPointDetection.LineDirections)", "exception occurs\r\n" + exception.ToString());
                 return -1.0;
             }
-            return num;
+            return distance;
         }
 
         /// <summary>
@@ -247,7 +247,7 @@ namespace BRAROZO.X4D.Design2.Utilities
         /// </summary>
         private static bool HasPartnerAnchorPoints(AnchorPointList list, ConnectedLines anchorpoint, double thresholdOffset)
         {
-            bool flag = false;
+            bool result = false;
             try
             {
                 if (anchorpoint.AnchorPointType == AnchorPointDetection.AnchorPointType.bottom_left)
@@ -292,7 +292,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                 safeTrace("HasPartnerAnchorPoints(AnchorPointList, ConnectedLines, double)", "exception occurs\r\n" + exception.ToString());
                 return false;
             }
-            return flag;
+            return result;
         }
 
         /// <summary>
@@ -303,42 +303,42 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                bool flag = false;
-                bool flag2 = false;
-                bool flag3 = false;
-                List<AnchorPointDetection.AnchorPointType> list2 = new List<AnchorPointDetection.AnchorPointType> {
+                bool result = false;
+                bool flag_right = false;
+                bool flag_top = false;
+                List<AnchorPointDetection.AnchorPointType> anchorpointType = new List<AnchorPointDetection.AnchorPointType> {
                     AnchorPointDetection.AnchorPointType.bottom_right,
                     AnchorPointDetection.AnchorPointType.edge_bottom
                 };
                 // Looks to the right for a bottom right corner or a bottom edge mark.
-                AnchorPointList list3 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, list2, thresholdOffset);
-                if (list3 == null)
+                AnchorPointList searchResult_right = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, anchorpointType, thresholdOffset);
+                if (searchResult_right == null)
                 {
                     return false;
                 }
-                if (list3.Count > 0)
+                if (searchResult_right.Count > 0)
                 {
-                    flag2 = true;
+                    flag_right = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_left);
-                list2.Add(AnchorPointDetection.AnchorPointType.top_left);
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_left);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.top_left);
                 // The same list object is cleared and refilled, so each search sees only the types
                 // added just before it.
-                AnchorPointList list4 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, list2, thresholdOffset);
-                if (list4 == null)
+                AnchorPointList searchResult_top = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, anchorpointType, thresholdOffset);
+                if (searchResult_top == null)
                 {
                     return false;
                 }
-                if (list4.Count > 0)
+                if (searchResult_top.Count > 0)
                 {
-                    flag3 = true;
+                    flag_top = true;
                 }
-                if (flag2 || flag3)
+                if (flag_right || flag_top)
                 {
-                    flag = true;
+                    result = true;
                 }
-                return flag;
+                return result;
             }
             catch (Exception exception)
             {
@@ -351,41 +351,41 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                bool flag = false;
-                bool flag2 = false;
-                bool flag3 = false;
-                List<AnchorPointDetection.AnchorPointType> list2 = new List<AnchorPointDetection.AnchorPointType> {
+                bool result = false;
+                bool flag_left = false;
+                bool flag_top = false;
+                List<AnchorPointDetection.AnchorPointType> anchorpointType = new List<AnchorPointDetection.AnchorPointType> {
                     AnchorPointDetection.AnchorPointType.bottom_left,
                     AnchorPointDetection.AnchorPointType.edge_bottom
                 };
                 // Mirror of the bottom left case: looks left along the bottom, then up the right
                 // side.
-                AnchorPointList list3 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, list2, thresholdOffset);
-                if (list3 == null)
+                AnchorPointList searchResult_left = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, anchorpointType, thresholdOffset);
+                if (searchResult_left == null)
                 {
                     return false;
                 }
-                if (list3.Count > 0)
+                if (searchResult_left.Count > 0)
                 {
-                    flag2 = true;
+                    flag_left = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.top_right);
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_right);
-                AnchorPointList list4 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, list2, thresholdOffset);
-                if (list4 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.top_right);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_right);
+                AnchorPointList searchResult_top = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, anchorpointType, thresholdOffset);
+                if (searchResult_top == null)
                 {
                     return false;
                 }
-                if (list4.Count > 0)
+                if (searchResult_top.Count > 0)
                 {
-                    flag3 = true;
+                    flag_top = true;
                 }
-                if (flag2 || flag3)
+                if (flag_left || flag_top)
                 {
-                    flag = true;
+                    result = true;
                 }
-                return flag;
+                return result;
             }
             catch (Exception exception)
             {
@@ -402,67 +402,67 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                bool flag = false;
-                bool flag2 = false;
-                bool flag3 = false;
-                bool flag4 = false;
-                bool flag5 = false;
-                List<AnchorPointDetection.AnchorPointType> list2 = new List<AnchorPointDetection.AnchorPointType> {
+                bool result = false;
+                bool flag_bottom = false;
+                bool flag_left = false;
+                bool flag_right = false;
+                bool flag_top = false;
+                List<AnchorPointDetection.AnchorPointType> anchorpointType = new List<AnchorPointDetection.AnchorPointType> {
                     AnchorPointDetection.AnchorPointType.edge_bottom,
                     AnchorPointDetection.AnchorPointType.cross
                 };
                 // Below, a bottom edge mark or another cross counts.
-                AnchorPointList list3 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, list2, thresholdOffset);
-                if (list3 == null)
+                AnchorPointList searchResult_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
+                if (searchResult_bottom == null)
                 {
                     return false;
                 }
-                if (list3.Count > 0)
+                if (searchResult_bottom.Count > 0)
                 {
-                    flag2 = true;
+                    flag_bottom = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_left);
-                list2.Add(AnchorPointDetection.AnchorPointType.cross);
-                AnchorPointList list4 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, list2, thresholdOffset);
-                if (list4 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_left);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.cross);
+                AnchorPointList searchResult_left = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, anchorpointType, thresholdOffset);
+                if (searchResult_left == null)
                 {
                     return false;
                 }
-                if (list4.Count > 0)
+                if (searchResult_left.Count > 0)
                 {
-                    flag3 = true;
+                    flag_left = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_right);
-                list2.Add(AnchorPointDetection.AnchorPointType.cross);
-                AnchorPointList list5 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, list2, thresholdOffset);
-                if (list5 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_right);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.cross);
+                AnchorPointList searchResult_right = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, anchorpointType, thresholdOffset);
+                if (searchResult_right == null)
                 {
                     return false;
                 }
-                if (list5.Count > 0)
+                if (searchResult_right.Count > 0)
                 {
-                    flag4 = true;
+                    flag_right = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_top);
-                list2.Add(AnchorPointDetection.AnchorPointType.cross);
-                AnchorPointList list6 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, list2, thresholdOffset);
-                if (list6 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_top);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.cross);
+                AnchorPointList searchResult_top = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, anchorpointType, thresholdOffset);
+                if (searchResult_top == null)
                 {
                     return false;
                 }
-                if (list6.Count > 0)
+                if (searchResult_top.Count > 0)
                 {
-                    flag5 = true;
+                    flag_top = true;
                 }
                 // Any single direction with a result makes the cross count as partnered.
-                if (((flag2 || flag3) || flag4) || flag5)
+                if (((flag_bottom || flag_left) || flag_right) || flag_top)
                 {
-                    flag = true;
+                    result = true;
                 }
-                return flag;
+                return result;
             }
             catch (Exception exception)
             {
@@ -478,52 +478,52 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                bool flag = false;
-                bool flag2 = false;
-                bool flag3 = false;
-                bool flag4 = false;
-                List<AnchorPointDetection.AnchorPointType> list2 = new List<AnchorPointDetection.AnchorPointType> {
+                bool result = false;
+                bool flag_left = false;
+                bool flag_right = false;
+                bool flag_top = false;
+                List<AnchorPointDetection.AnchorPointType> anchorpointType = new List<AnchorPointDetection.AnchorPointType> {
                     AnchorPointDetection.AnchorPointType.bottom_left,
                     AnchorPointDetection.AnchorPointType.edge_bottom
                 };
-                AnchorPointList list3 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, list2, thresholdOffset);
-                if (list3 == null)
+                AnchorPointList searchResult_left = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, anchorpointType, thresholdOffset);
+                if (searchResult_left == null)
                 {
                     return false;
                 }
-                if (list3.Count > 0)
+                if (searchResult_left.Count > 0)
                 {
-                    flag2 = true;
+                    flag_left = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.bottom_right);
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_bottom);
-                AnchorPointList list4 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, list2, thresholdOffset);
-                if (list4 == null)
-                {
-                    return false;
-                }
-                if (list4.Count > 0)
-                {
-                    flag3 = true;
-                }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.cross);
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_top);
-                AnchorPointList list5 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, list2, thresholdOffset);
-                if (list5 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.bottom_right);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_bottom);
+                AnchorPointList searchResult_right = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, anchorpointType, thresholdOffset);
+                if (searchResult_right == null)
                 {
                     return false;
                 }
-                if (list5.Count > 0)
+                if (searchResult_right.Count > 0)
                 {
-                    flag4 = true;
+                    flag_right = true;
                 }
-                if ((flag2 || flag3) || flag4)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.cross);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_top);
+                AnchorPointList searchResult_top = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, anchorpointType, thresholdOffset);
+                if (searchResult_top == null)
                 {
-                    flag = true;
+                    return false;
                 }
-                return flag;
+                if (searchResult_top.Count > 0)
+                {
+                    flag_top = true;
+                }
+                if ((flag_left || flag_right) || flag_top)
+                {
+                    result = true;
+                }
+                return result;
             }
             catch (Exception exception)
             {
@@ -540,52 +540,52 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                bool flag = false;
-                bool flag2 = false;
-                bool flag3 = false;
-                bool flag4 = false;
-                List<AnchorPointDetection.AnchorPointType> list2 = new List<AnchorPointDetection.AnchorPointType> {
+                bool result = false;
+                bool flag_bottom = false;
+                bool flag_right = false;
+                bool flag_top = false;
+                List<AnchorPointDetection.AnchorPointType> anchorpointType = new List<AnchorPointDetection.AnchorPointType> {
                     AnchorPointDetection.AnchorPointType.bottom_left,
                     AnchorPointDetection.AnchorPointType.edge_left
                 };
-                AnchorPointList list3 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, list2, thresholdOffset);
-                if (list3 == null)
+                AnchorPointList searchResult_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
+                if (searchResult_bottom == null)
                 {
                     return false;
                 }
-                if (list3.Count > 0)
+                if (searchResult_bottom.Count > 0)
                 {
-                    flag2 = true;
+                    flag_bottom = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_right);
-                list2.Add(AnchorPointDetection.AnchorPointType.cross);
-                AnchorPointList list4 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, list2, thresholdOffset);
-                if (list4 == null)
-                {
-                    return false;
-                }
-                if (list4.Count > 0)
-                {
-                    flag3 = true;
-                }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.top_left);
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_left);
-                AnchorPointList list5 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, list2, thresholdOffset);
-                if (list5 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_right);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.cross);
+                AnchorPointList searchResult_right = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, anchorpointType, thresholdOffset);
+                if (searchResult_right == null)
                 {
                     return false;
                 }
-                if (list5.Count > 0)
+                if (searchResult_right.Count > 0)
                 {
-                    flag4 = true;
+                    flag_right = true;
                 }
-                if ((flag2 || flag3) || flag4)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.top_left);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_left);
+                AnchorPointList searchResult_top = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, anchorpointType, thresholdOffset);
+                if (searchResult_top == null)
                 {
-                    flag = true;
+                    return false;
                 }
-                return flag;
+                if (searchResult_top.Count > 0)
+                {
+                    flag_top = true;
+                }
+                if ((flag_bottom || flag_right) || flag_top)
+                {
+                    result = true;
+                }
+                return result;
             }
             catch (Exception exception)
             {
@@ -601,52 +601,52 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                bool flag = false;
-                bool flag2 = false;
-                bool flag3 = false;
-                bool flag4 = false;
-                List<AnchorPointDetection.AnchorPointType> list2 = new List<AnchorPointDetection.AnchorPointType> {
+                bool result = false;
+                bool flag_bottom = false;
+                bool flag_left = false;
+                bool flag_top = false;
+                List<AnchorPointDetection.AnchorPointType> anchorpointType = new List<AnchorPointDetection.AnchorPointType> {
                     AnchorPointDetection.AnchorPointType.bottom_right,
                     AnchorPointDetection.AnchorPointType.edge_right
                 };
-                AnchorPointList list3 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, list2, thresholdOffset);
-                if (list3 == null)
+                AnchorPointList searchResult_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
+                if (searchResult_bottom == null)
                 {
                     return false;
                 }
-                if (list3.Count > 0)
+                if (searchResult_bottom.Count > 0)
                 {
-                    flag2 = true;
+                    flag_bottom = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_left);
-                list2.Add(AnchorPointDetection.AnchorPointType.cross);
-                AnchorPointList list4 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, list2, thresholdOffset);
-                if (list4 == null)
-                {
-                    return false;
-                }
-                if (list4.Count > 0)
-                {
-                    flag3 = true;
-                }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.top_right);
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_right);
-                AnchorPointList list5 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, list2, thresholdOffset);
-                if (list5 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_left);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.cross);
+                AnchorPointList searchResult_left = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, anchorpointType, thresholdOffset);
+                if (searchResult_left == null)
                 {
                     return false;
                 }
-                if (list5.Count > 0)
+                if (searchResult_left.Count > 0)
                 {
-                    flag4 = true;
+                    flag_left = true;
                 }
-                if ((flag2 || flag3) || flag4)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.top_right);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_right);
+                AnchorPointList searchResult_top = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Top, anchorpoint, NextPartnerType.Top, anchorpointType, thresholdOffset);
+                if (searchResult_top == null)
                 {
-                    flag = true;
+                    return false;
                 }
-                return flag;
+                if (searchResult_top.Count > 0)
+                {
+                    flag_top = true;
+                }
+                if ((flag_bottom || flag_left) || flag_top)
+                {
+                    result = true;
+                }
+                return result;
             }
             catch (Exception exception)
             {
@@ -663,52 +663,52 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                bool flag = false;
-                bool flag2 = false;
-                bool flag3 = false;
-                bool flag4 = false;
-                List<AnchorPointDetection.AnchorPointType> list2 = new List<AnchorPointDetection.AnchorPointType> {
+                bool result = false;
+                bool flag_bottom = false;
+                bool flag_left = false;
+                bool flag_right = false;
+                List<AnchorPointDetection.AnchorPointType> anchorpointType = new List<AnchorPointDetection.AnchorPointType> {
                     AnchorPointDetection.AnchorPointType.edge_bottom,
                     AnchorPointDetection.AnchorPointType.cross
                 };
-                AnchorPointList list3 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, list2, thresholdOffset);
-                if (list3 == null)
+                AnchorPointList searchResult_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
+                if (searchResult_bottom == null)
                 {
                     return false;
                 }
-                if (list3.Count > 0)
+                if (searchResult_bottom.Count > 0)
                 {
-                    flag2 = true;
+                    flag_bottom = true;
                 }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.top_left);
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_top);
-                AnchorPointList list4 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, list2, thresholdOffset);
-                if (list4 == null)
-                {
-                    return false;
-                }
-                if (list4.Count > 0)
-                {
-                    flag3 = true;
-                }
-                list2.Clear();
-                list2.Add(AnchorPointDetection.AnchorPointType.top_right);
-                list2.Add(AnchorPointDetection.AnchorPointType.edge_top);
-                AnchorPointList list5 = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, list2, thresholdOffset);
-                if (list5 == null)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.top_left);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_top);
+                AnchorPointList searchResult_left = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, anchorpointType, thresholdOffset);
+                if (searchResult_left == null)
                 {
                     return false;
                 }
-                if (list5.Count > 0)
+                if (searchResult_left.Count > 0)
                 {
-                    flag4 = true;
+                    flag_left = true;
                 }
-                if ((flag2 || flag3) || flag4)
+                anchorpointType.Clear();
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.top_right);
+                anchorpointType.Add(AnchorPointDetection.AnchorPointType.edge_top);
+                AnchorPointList searchResult_right = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, anchorpointType, thresholdOffset);
+                if (searchResult_right == null)
                 {
-                    flag = true;
+                    return false;
                 }
-                return flag;
+                if (searchResult_right.Count > 0)
+                {
+                    flag_right = true;
+                }
+                if ((flag_bottom || flag_left) || flag_right)
+                {
+                    result = true;
+                }
+                return result;
             }
             catch (Exception exception)
             {

@@ -19,29 +19,29 @@ namespace BRAROZO.X4D.Design2.Utilities {
                 bool result = false;
                 bool flag_bottom = false;
                 bool flag_right = false;
-                AnchorPointList searchResult_right_bottom;
-                AnchorPointList searchResult_edge_bottom;
+                AnchorPointList searchResult_bottom;
+                AnchorPointList searchResult_right;
                 List<AnchorPointType> anchorpointType = new List<AnchorPointType>();
                 anchorpointType.Add(AnchorPointType.AnchorPoint_bottom_left);
                 anchorpointType.Add(AnchorPointType.AnchorPoint_edge_left);
                 // The anchor point is passed as both search origins because only one direction
                 // from it is checked.
-                searchResult_right_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
+                searchResult_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
                 // A null result means the search failed, and the method then answers false even if
                 // a partner exists in the other direction.
-                if (searchResult_right_bottom == null) //there is an error exists...
+                if (searchResult_bottom == null) //there is an error exists...
                     return false;
-                if (searchResult_right_bottom.Count > 0)
+                if (searchResult_bottom.Count > 0)
                     flag_bottom = true;
 
                 // The type list is reused, so it is cleared before the second search.
                 anchorpointType.Clear();
                 anchorpointType.Add(AnchorPointType.AnchorPoint_top_right);
                 anchorpointType.Add(AnchorPointType.AnchorPoint_edge_top);
-                searchResult_edge_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, anchorpointType, thresholdOffset);
-                if (searchResult_edge_bottom == null) //there is an error exists...
+                searchResult_right = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Right, anchorpoint, NextPartnerType.Right, anchorpointType, thresholdOffset);
+                if (searchResult_right == null) //there is an error exists...
                     return false;
-                if (searchResult_edge_bottom.Count > 0)
+                if (searchResult_right.Count > 0)
                     flag_right = true;
 
                 //result value
@@ -69,27 +69,27 @@ namespace BRAROZO.X4D.Design2.Utilities {
                 bool result = false;
                 bool flag_bottom = false;
                 bool flag_left = false;
-                AnchorPointList searchResult_left_bottom;
-                AnchorPointList searchResult_edge_bottom;
+                AnchorPointList searchResult_bottom;
+                AnchorPointList searchResult_left;
                 List<AnchorPointType> anchorpointType = new List<AnchorPointType>();
 
                 anchorpointType.Add(AnchorPointType.AnchorPoint_bottom_right);
                 anchorpointType.Add(AnchorPointType.AnchorPoint_edge_right);
                 // Mirror of the top-left check: below, look for bottom_right or edge_right.
-                searchResult_left_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
-                if (searchResult_left_bottom == null) //there is an error exists...
+                searchResult_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Bottom, anchorpoint, NextPartnerType.Bottom, anchorpointType, thresholdOffset);
+                if (searchResult_bottom == null) //there is an error exists...
                     return false;
-                if (searchResult_left_bottom.Count > 0)
+                if (searchResult_bottom.Count > 0)
                     flag_bottom = true;
 
                 anchorpointType.Clear();
                 anchorpointType.Add(AnchorPointType.AnchorPoint_top_left);
                 anchorpointType.Add(AnchorPointType.AnchorPoint_edge_top);
                 // To the left, look for top_left or edge_top.
-                searchResult_edge_bottom = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, anchorpointType, thresholdOffset);
-                if (searchResult_edge_bottom == null) //there is an error exists...
+                searchResult_left = SearchNextAnchorPoint(list, anchorpoint, NextPartnerType.Left, anchorpoint, NextPartnerType.Left, anchorpointType, thresholdOffset);
+                if (searchResult_left == null) //there is an error exists...
                     return false;
-                if (searchResult_edge_bottom.Count > 0)
+                if (searchResult_left.Count > 0)
                     flag_left = true;
 
                 //result value
