@@ -429,9 +429,9 @@ namespace BRAROZO.X4D.Design2.Utilities
         /// <returns>Image with common pixels between Image rect and Image whole</returns>
         private static Image LayerImages(Image referenceImage, Image singleZoneImage)
         {
-            bool flag1 = false;
-            bool flag2 = false;
-            bool flag3 = false;
+            bool skipRow = false;
+            bool useTwoStepSearch = false;
+            bool skipColumn = false;
             byte temp;
             Image resultImage = new Image();
             ImageBin inputImageBinSingleZoneImage;
@@ -442,8 +442,8 @@ namespace BRAROZO.X4D.Design2.Utilities
             //actuale punteggio
             int punteggio;
             //vertical and horizontal shift of the best punteggio
-            int punteggio1 = 0;
-            int punteggio2 = 0;
+            int bestShiftY = 0;
+            int bestShiftX = 0;
 
             try
             {
@@ -458,7 +458,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                     //we can't evaluate all shifts: the computation time becomes too big: 
                     //if the difference of the images dimensions is more the 500 pixel the time is too high;
                     //in this case we find the best shift with a two steps procedure
-                    flag2 = ((inputImageBinSingleZoneImage.Height - referenceImage.Height + 1) * (inputImageBinSingleZoneImage.Width - referenceImage.Width + 1) > 500);
+                    useTwoStepSearch = ((inputImageBinSingleZoneImage.Height - referenceImage.Height + 1) * (inputImageBinSingleZoneImage.Width - referenceImage.Width + 1) > 500);
 
                     //single zone image: avoid creation of a shared pixelArray
                     // (we faced a strange error about not safety when we used
@@ -471,7 +471,7 @@ namespace BRAROZO.X4D.Design2.Utilities
                     int[] binary_rep_ref;
                     int[] binary_rep_image;
                     //-------------------------------------------------
-                    if (!flag2)
+                    if (!useTwoStepSearch)
                         for (int i = 0; i < (inputImageBinSingleZoneImage.Height - referenceImage.Height + 1); i++)//max differenece between heights/max possible vertical shift
                         {
                             for (int j = 0; j < (inputImageBinSingleZoneImage.Width - referenceImage.Width + 1); j++)//as above but with widths/horizontal
@@ -504,27 +504,27 @@ namespace BRAROZO.X4D.Design2.Utilities
                                 if (punteggio > maxPunteggio)
                                 {
                                     maxPunteggio = punteggio;
-                                    punteggio1 = i;
-                                    punteggio2 = j;
+                                    bestShiftY = i;
+                                    bestShiftX = j;
                                 }
                             }
                         }
-                    else if (flag2)
+                    else if (useTwoStepSearch)
                     {
                         //two steps procedure
-                        flag1 = false;
-                        flag3 = false;
+                        skipRow = false;
+                        skipColumn = false;
                         //we do the same loop with bigger steps
                         for (int i = 0; i < (inputImageBinSingleZoneImage.Height - referenceImage.Height + 1); i++)
                         {
-                            if (!flag1)
+                            if (!skipRow)
                             {
                                 for (int j = 0; j < (inputImageBinSingleZoneImage.Width - referenceImage.Width + 1); j++)
                                 {
-                                    // flag3 toggles on every column and is not reset per row. With
+                                    // skipColumn toggles on every column and is not reset per row. With
                                     // an odd number of column offsets, the evaluated column parity
                                     // alternates from one evaluated row to the next.
-                                    if (!flag3)
+                                    if (!skipColumn)
                                     {
                                         sourceRectSingleZoneImage = new Int32Rect(j, i, referenceImage.Width, referenceImage.Height);
                                         zoned_image_array = ((ImageBin)inputImageBinSingleZoneImage.CopyRect(sourceRectSingleZoneImage)).GetPixelArray(PixelArrayFormat.DraneLio2_PixelArrayFormat_White);
@@ -548,32 +548,32 @@ namespace BRAROZO.X4D.Design2.Utilities
                                         if (punteggio > maxPunteggio)
                                         {
                                             maxPunteggio = punteggio;
-                                            punteggio1 = i;
-                                            punteggio2 = j;
+                                            bestShiftY = i;
+                                            bestShiftX = j;
                                         }
-                                        flag3 = true;
+                                        skipColumn = true;
                                     }
-                                    else if (flag3)
+                                    else if (skipColumn)
                                     {
-                                        flag3 = false;
+                                        skipColumn = false;
                                     }
                                 }
 
-                                flag1 = true;
+                                skipRow = true;
                             }
-                            else if (flag1)
+                            else if (skipRow)
                             {
-                                flag1 = false;
+                                skipRow = false;
                             }
                         }
                     }
 
                 }
 
-                // Rows map to i and columns to j, so the rectangle takes punteggio2 as X and
-                // punteggio1 as Y. The result is the zone pixels under the best placement, with
+                // Rows map to i and columns to j, so the rectangle takes bestShiftX as X and
+                // bestShiftY as Y. The result is the zone pixels under the best placement, with
                 // the reference's size.
-                sourceRectRef = new Int32Rect(punteggio2, punteggio1, referenceImage.Width, referenceImage.Height);
+                sourceRectRef = new Int32Rect(bestShiftX, bestShiftY, referenceImage.Width, referenceImage.Height);
                 resultImage = new Image((ImageBin)inputImageBinSingleZoneImage.CopyRect(sourceRectRef));
             }
             catch (Exception x)
