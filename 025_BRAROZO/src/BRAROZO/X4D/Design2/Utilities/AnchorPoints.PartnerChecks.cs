@@ -48,8 +48,8 @@ namespace BRAROZO.X4D.Design2.Utilities
                             // X 10 and width max(40, 65) - 10 = 55.
                             horizontalRect.X = Math.Min(anchorpoint1.HorizontalLine.X, anchorpoint2.HorizontalLine.X);
                             horizontalRect.Y = Math.Min(anchorpoint1.HorizontalLine.Y, anchorpoint2.HorizontalLine.Y);
-                            horizontalRect.Width = Math.Abs((int) (Math.Max(anchorpoint1.HorizontalLine.X + anchorpoint1.HorizontalLine.Width, anchorpoint2.HorizontalLine.X + anchorpoint2.HorizontalLine.Width) - horizontalRect.X));
-                            horizontalRect.Height = Math.Abs((int) (Math.Max(anchorpoint1.HorizontalLine.Y + anchorpoint1.HorizontalLine.Height, anchorpoint2.HorizontalLine.Y + anchorpoint2.HorizontalLine.Height) - horizontalRect.Y));
+                            horizontalRect.Width = Math.Abs(Math.Max(anchorpoint1.HorizontalLine.X + anchorpoint1.HorizontalLine.Width, anchorpoint2.HorizontalLine.X + anchorpoint2.HorizontalLine.Width) - horizontalRect.X);
+                            horizontalRect.Height = Math.Abs(Math.Max(anchorpoint1.HorizontalLine.Y + anchorpoint1.HorizontalLine.Height, anchorpoint2.HorizontalLine.Y + anchorpoint2.HorizontalLine.Height) - horizontalRect.Y);
                             // The box is then resized to the display length for this mark type. An
                             // empty result aborts the merge at this point.
                             horizontalRect = ChangeAnchorPointLength(horizontalRect, anchorpoint1.AnchorPointType, AnchorPointDetection.LineDirections.horizontal, displayLineLength);
@@ -60,8 +60,8 @@ namespace BRAROZO.X4D.Design2.Utilities
                             Int32Rect verticalRect = new Int32Rect();
                             verticalRect.X = Math.Min(anchorpoint1.VerticalLine.X, anchorpoint2.VerticalLine.X);
                             verticalRect.Y = Math.Min(anchorpoint1.VerticalLine.Y, anchorpoint2.VerticalLine.Y);
-                            verticalRect.Width = Math.Abs((int) (Math.Max(anchorpoint1.VerticalLine.X + anchorpoint1.VerticalLine.Width, anchorpoint2.VerticalLine.X + anchorpoint2.VerticalLine.Width) - verticalRect.X));
-                            verticalRect.Height = Math.Abs((int) (Math.Max(anchorpoint1.VerticalLine.Y + anchorpoint1.VerticalLine.Height, anchorpoint2.VerticalLine.Y + anchorpoint2.VerticalLine.Height) - verticalRect.Y));
+                            verticalRect.Width = Math.Abs(Math.Max(anchorpoint1.VerticalLine.X + anchorpoint1.VerticalLine.Width, anchorpoint2.VerticalLine.X + anchorpoint2.VerticalLine.Width) - verticalRect.X);
+                            verticalRect.Height = Math.Abs(Math.Max(anchorpoint1.VerticalLine.Y + anchorpoint1.VerticalLine.Height, anchorpoint2.VerticalLine.Y + anchorpoint2.VerticalLine.Height) - verticalRect.Y);
                             verticalRect = ChangeAnchorPointLength(verticalRect, anchorpoint1.AnchorPointType, AnchorPointDetection.LineDirections.vertical, displayLineLength);
                             if (verticalRect == Int32Rect.Empty)
                             {
@@ -172,11 +172,11 @@ namespace BRAROZO.X4D.Design2.Utilities
             {
                 if (direction == AnchorPointDetection.LineDirections.horizontal)
                 {
-                    difference = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
+                    difference = Math.Abs(anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y);
                 }
                 else if (direction == AnchorPointDetection.LineDirections.vertical)
                 {
-                    difference = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
+                    difference = Math.Abs(anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X);
                 }
             }
             catch (Exception exception)
@@ -196,8 +196,8 @@ namespace BRAROZO.X4D.Design2.Utilities
         {
             try
             {
-                int differenceY = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
-                int differenceX = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
+                int differenceY = Math.Abs(anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y);
+                int differenceX = Math.Abs(anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X);
                 if (differenceY > differenceX)
                 {
                     return AnchorPointDetection.LineDirections.vertical;
@@ -227,11 +227,11 @@ namespace BRAROZO.X4D.Design2.Utilities
             {
                 if (direction == AnchorPointDetection.LineDirections.horizontal)
                 {
-                    distance = Math.Abs((int) (anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X));
+                    distance = Math.Abs(anchorpoint1.VerticalLine.X - anchorpoint2.VerticalLine.X);
                 }
                 else if (direction == AnchorPointDetection.LineDirections.vertical)
                 {
-                    distance = Math.Abs((int) (anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y));
+                    distance = Math.Abs(anchorpoint1.HorizontalLine.Y - anchorpoint2.HorizontalLine.Y);
                 }
             }
             catch (Exception exception)
