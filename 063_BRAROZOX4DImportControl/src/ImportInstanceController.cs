@@ -524,8 +524,7 @@ namespace BRAROZO.X4D.Import.Control
         public BatchList GetListOfBatches(BasicConfiguration conf)
         {
             // conf is not used. This only delegates to the parameterless overload.
-            BatchList val = GetListOfBatches();
-            return val;
+            return GetListOfBatches();
         }
 
         /// <summary>

@@ -943,8 +943,7 @@ namespace Zendelor.WomStatistics.Utils
 				return null;
 
 			object[] clientParametersRowIds = (object[])clientParametersRowIdArray;
-			List<int> rowIds = new List<object>(clientParametersRowIds).ConvertAll(o => Convert.ToInt32(o));
-			return rowIds;
+			return new List<object>(clientParametersRowIds).ConvertAll(o => Convert.ToInt32(o));
 		}
 
 		/// <summary>

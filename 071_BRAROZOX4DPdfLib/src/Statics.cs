@@ -105,8 +105,7 @@ namespace BRAROZO.X4D.PdfLib
         {
             fixed (byte* lpBuffer1 = buffer1, lpBuffer2 = buffer2)
             {
-                int result = NativeMethods.memcmp(new IntPtr(lpBuffer1), new IntPtr(lpBuffer2), count);
-                return result;
+                return NativeMethods.memcmp(new IntPtr(lpBuffer1), new IntPtr(lpBuffer2), count);
             }
         }
 

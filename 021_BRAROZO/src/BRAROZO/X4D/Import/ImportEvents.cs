@@ -79,9 +79,7 @@ namespace BRAROZO.X4D.Import
       object mierg = mi.Invoke(Globals.mController.ScriptManager, eventData);
       // FireCompEvent writes the handler's result back into the argument array, so slot 1 is read
       // after the call.
-      object retVal = (object)eventData[1];
-
-      return retVal;
+      return eventData[1];
     }
 
     private EIMPORTSCRIPTRESULT SimpleBatchFireReturningResult(string EventName, string BatchId)

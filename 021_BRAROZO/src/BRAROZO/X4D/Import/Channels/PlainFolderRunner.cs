@@ -30,8 +30,7 @@ namespace BRAROZO.X4D.Import.Channels
             {
                 // The root path setting is stored as a DirectoryInfo, and the cast fails if the
                 // setting holds another type.
-                string ret = ((DirectoryInfo)Config["Import_FileChannels_RootPath"]).FullName;
-                return ret;
+                return ((DirectoryInfo)Config["Import_FileChannels_RootPath"]).FullName;
             }
         }
 
@@ -543,9 +542,7 @@ namespace BRAROZO.X4D.Import.Channels
             if(maxFilesPerBatch<1)
                 return null;
 
-            string firstFile=GetFirstFileAsBatch();
-
-            return firstFile;
+            return GetFirstFileAsBatch();
         }
 
         /// <summary>

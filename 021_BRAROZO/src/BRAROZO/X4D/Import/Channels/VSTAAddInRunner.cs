@@ -102,13 +102,11 @@ namespace BRAROZO.X4D.Import.Channels
         /// <returns></returns>
         public override EIMPORTSCRIPTRESULT ImportBatch(string ID)
         {
-            EIMPORTSCRIPTRESULT eReturn = ScriptHandler.FireEventOnImportBatch(ID);
-            return eReturn;
+            return ScriptHandler.FireEventOnImportBatch(ID);
         }
         public EIMPORTSCRIPTRESULT BatchError(int ErrNumber, string Id)
         {
-            EIMPORTSCRIPTRESULT eReturn = ScriptHandler.FireEventOnImportError(ErrNumber, Id);
-            return eReturn;
+            return ScriptHandler.FireEventOnImportError(ErrNumber, Id);
         }
 
         public override EIMPORTSCRIPTRESULT DeleteBatch(string ID)

@@ -87,8 +87,7 @@ namespace BRAROZO.ALRITO.Design2.IPS
                 singleZone.ReferenceImagePath = referenceImagePath;
                 // Returns the cropped zone as 8 bits per pixel, which is the format the buffer
                 // overloads expect.
-                byte[] image = singleZoneImage.GetPixelArray(PixelArrayFormat.Format8BppPixels);
-                return image;
+                return singleZoneImage.GetPixelArray(PixelArrayFormat.Format8BppPixels);
             }
             catch (Exception ex)
             {
