@@ -1,6 +1,7 @@
 using Zendelor.DCID.Interop;
 using Zendelor.LibDGraph2.Interop;
 using BRAROZO.X4D.Design2.OMR;
+using BRAROZO.X4D.Design2.CID_Helper.Constants;
 using System.Globalization;
 using System.Windows;
 
@@ -18,18 +19,18 @@ namespace BRAROZO.X4D.Design2.CID_Helper
             byte[] groupZoneBuffer = new BRAROZO.X4D.Serializer.Serializer().WriteToBinaryBuffer(groupZone);
             DGraph groupZoneCustomNode = new DGraph();
             groupZoneCustomNode.LoadFromBinaryBuffer(ref groupZoneBuffer);
-            region["GroupZone"] = groupZoneCustomNode;
+            region[CID_Constants.RegionCustomNode_GroupZone] = groupZoneCustomNode;
         }
 
         private static void UpdateRegionRelations_SourceBBox(IRegion region, GroupZone groupZone)
         {
-            UpdateRegionRelations(region, "SourceBBox", RectText(groupZone.BoundingBox));
-            UpdateRegionRelations(region, "SourceBBoxDesigner", RectText(groupZone.BoundingBoxInReferenceImage));
+            UpdateRegionRelations(region, CID_Constants.RegionCustomNode_Relations_SourceBBox, RectText(groupZone.BoundingBox));
+            UpdateRegionRelations(region, CID_Constants.RegionCustomNode_Relations_SourceBBoxDesigner, RectText(groupZone.BoundingBoxInReferenceImage));
         }
 
         private static void UpdateRegionRelations_SourceName(IRegion region, GroupZone groupZone)
         {
-            UpdateRegionRelations(region, "SourceName", groupZone.Name);
+            UpdateRegionRelations(region, CID_Constants.RegionCustomNode_Relations_SourceName, groupZone.Name);
         }
 
         private static void UpdateRegionRelations(IRegion region, string property, string value)
