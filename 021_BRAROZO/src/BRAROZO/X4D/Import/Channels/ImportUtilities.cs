@@ -108,7 +108,7 @@ namespace BRAROZO.X4D.Import.Channels
                 // are always kept.
                 if (!ClientsById.ContainsKey(itChanDef.ClientId) && itChanDef.ClientId > 0) continue;
                 if (!itChanDef.IsEnabled) continue;
-                Type type = ((object)itChanDef).GetType();
+                Type type = itChanDef.GetType();
                 // Throws KeyNotFoundException for a configuration type that is not mapped here,
                 // including subclasses of the mapped types.
                 ConfigTypes configType = mapToId[type];
