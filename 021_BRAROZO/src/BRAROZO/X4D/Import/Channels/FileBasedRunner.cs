@@ -282,9 +282,8 @@ namespace BRAROZO.X4D.Import.Channels {
               ext = SignalExtensions.extImporting;
 
             foreach (string batchSignalFile in batchSignalFileList) {
-              string tS = batchSignalFile;
-              if (tS.EndsWith(ext)) {
-                BatchSignalFile = tS;
+              if (batchSignalFile.EndsWith(ext)) {
+                BatchSignalFile = batchSignalFile;
                 break;
               }
             }
@@ -293,11 +292,10 @@ namespace BRAROZO.X4D.Import.Channels {
         foreach (string tBatchID in BatchIDs) {
           if (!bOne) {
             foreach (string batchSignalFile in batchSignalFileList) {
-              string tS = batchSignalFile;
               // Otherwise the source is the first file whose path contains "<separator><id>.", with the
               // match ignoring case.
-              if (tS.ToLower().Contains(Path.DirectorySeparatorChar + tBatchID.ToLower() + ".")) {
-                BatchSignalFile = tS;
+              if (batchSignalFile.ToLower().Contains(Path.DirectorySeparatorChar + tBatchID.ToLower() + ".")) {
+                BatchSignalFile = batchSignalFile;
                 break;
               }
             }
