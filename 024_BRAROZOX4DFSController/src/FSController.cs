@@ -1385,10 +1385,10 @@ namespace BRAROZO.X4D.FSController
                                     // is not read again on later passes.
                                     if (string.IsNullOrEmpty(skipverify) && mController.Config.DocPropertyExists((int)EDocLevel.crBatch, "WFParam2"))
                                     {
-                                        string no2 = Convert.ToString(dcBatch["WFParam2"]);
-                                        no2 = (string.IsNullOrEmpty(no2) ? "notset" : no2);
-                                        PutSourceAttribut(dcBatch, no2, "FS_SkipVerify");
-                                        skipverify = no2;
+                                        string wfParam2 = Convert.ToString(dcBatch["WFParam2"]);
+                                        wfParam2 = (string.IsNullOrEmpty(wfParam2) ? "notset" : wfParam2);
+                                        PutSourceAttribut(dcBatch, wfParam2, "FS_SkipVerify");
+                                        skipverify = wfParam2;
                                     }
                                     isskipverify = skipverify.Equals("SKIPVERIFY", StringComparison.InvariantCultureIgnoreCase);
                                     // end skipverify
