@@ -81,10 +81,9 @@ namespace BRAROZO.X4D.Design2.Utilities
         public static Image ImageNoiseRemoval(Image imageRect, Image imageComplete)
         {
 
-            // Noise thresholds are tuned at 300 dpi in both directions, the same value as
-            // Parameters.REFERENCE_DPI_X and REFERENCE_DPI_Y.
-            int MAX_IMAGE_DPI_X = 300;
-            int MAX_IMAGE_DPI_Y = 300;
+            // Noise thresholds are tuned at the reference resolution (300 dpi) in both directions.
+            int MAX_IMAGE_DPI_X = Parameters.REFERENCE_DPI_X;
+            int MAX_IMAGE_DPI_Y = Parameters.REFERENCE_DPI_Y;
             int NumPixelNoiseRemoval = Parameters.MAX_NUMBER_PIXEL_NOISE_REMOVAL;
 
             Array arrayPixel;
