@@ -159,7 +159,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                 // example, instance 7 uses "...\Work00007\". An existing folder is wiped so
                 // leftovers from an earlier run are not reused.
                 this.WorkPath = System.IO.Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Zendelor", "XImportExtension", "Work")
-                + ((DCInterop._Config)((DCInterop._Controller)Application).Config).InstanceId.ToString("00000")
+                + Application.Config.InstanceId.ToString("00000")
                 + System.IO.Path.DirectorySeparatorChar;
                 if (System.IO.Directory.Exists(WorkPath)) DeleteDirectory(WorkPath);
                 System.IO.Directory.CreateDirectory(WorkPath);
@@ -501,7 +501,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
 
             // Only level 0 and level 1 superdocs are accepted. Level 1 places frames on its
             // children, and level 0 receives the image itself.
-            if (((DCInterop._SuperDoc)(superdoc)).Level > 1)
+            if (superdoc.Level > 1)
                 throw new ArgumentException("Neither a Document nor a Page superdoc");
 
             if ((FileType & XFileTypes.FrontTIFF) == XFileTypes.FrontTIFF) lFrontTIFF = true;
@@ -538,15 +538,15 @@ namespace BRAROZO.X4D.Import.XImportExtension
                 I = xic.GetImageCount();
 
                 // import into a sheet - just take the first.
-                if (((DCInterop._SuperDoc)(superdoc)).Level == 0 && (I > 1))
+                if (superdoc.Level == 0 && (I > 1))
                     if (PageNum < 0) throw new ArgumentException("Tried to insert multi Frame image into sheet superdoc not allowed");
 
-                if (((DCInterop._SuperDoc)(superdoc)).Level == 1)
+                if (superdoc.Level == 1)
                 {
                     // When overlaying, page i overwrites existing child i, so the count is capped
                     // at the number of children to keep the index in range. When appending, every
                     // frame gets a new child.
-                    I = (Append) ? I : Math.Min(((DCInterop._DocCollection)((DCInterop._SuperDoc)(superdoc)).Children).Count, I);
+                    I = (Append) ? I : Math.Min(superdoc.Children.Count, I);
                 }
                 else
                 {
@@ -579,7 +579,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
             {
                 if (!String.IsNullOrEmpty(m_OrgPath))
                 {
-                    if (((DCInterop._SuperDoc)(superdoc)).Level == 0)
+                    if (superdoc.Level == 0)
                     {
                         childsd = superdoc;
                     }
@@ -587,7 +587,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     {
                         // For a level 1 target, the raw file goes on the first child, which is
                         // created when the target has no children yet.
-                        childsd = ((DCInterop._DocCollection)((DCInterop._SuperDoc)(superdoc)).Children).Count == 0 ? ((DCInterop._SuperDoc)(superdoc)).CreateChild() : ((DCInterop._DocCollection)((DCInterop._SuperDoc)(superdoc)).Children)[0];
+                        childsd = superdoc.Children.Count == 0 ? superdoc.CreateChild() : superdoc.Children[0];
                     }
 
                     //
@@ -605,9 +605,9 @@ namespace BRAROZO.X4D.Import.XImportExtension
                         b.Read(buf, 0, (int)b.BaseStream.Length);
                     }
 
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty(lFrontRAW ? "FExtImage" : "RExtImage", buf);
+                    childsd.set_UserProperty(lFrontRAW ? "FExtImage" : "RExtImage", buf);
 
-                    int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, lFrontRAW ? "FExtPath" : "RExtPath");
+                    int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, lFrontRAW ? "FExtPath" : "RExtPath");
                     // A path longer than the configured property size is only logged and not
                     // stored, so a truncated path is never written. Because of the length check,
                     // the Substring below always copies the full path.
@@ -616,9 +616,9 @@ namespace BRAROZO.X4D.Import.XImportExtension
                         System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of FExtPath in the document model!");
                     }
                     else
-                        ((DCInterop._SuperDoc)(childsd)).set_UserProperty(lFrontRAW ? "FExtPath" : "RExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                        childsd.set_UserProperty(lFrontRAW ? "FExtPath" : "RExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
 
-                    ((DCInterop._SuperDoc)(childsd)).Dispose();
+                    childsd.Dispose();
                 }
             }
         }
@@ -692,11 +692,11 @@ namespace BRAROZO.X4D.Import.XImportExtension
             }
 
             // import into a sheet - just take the first.
-            if ((((DCInterop._SuperDoc)(superdoc)).Level == 1))
+            if ((superdoc.Level == 1))
             {
                 // When appending, each frame gets a new child. When overlaying, frame i replaces
                 // the images of existing child i, which the caller capped to the child count.
-                childsd = (Append) ? ((DCInterop._SuperDoc)(superdoc)).CreateChild() : ((DCInterop._DocCollection)((DCInterop._SuperDoc)(superdoc)).Children)[i];
+                childsd = (Append) ? superdoc.CreateChild() : superdoc.Children[i];
             }
             else
             // import into a document
@@ -755,19 +755,19 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     // save the image as Tiff
                     Ccitt4Tiff.Save(m, ms, this.encinfo, this.encParms);
                     // attach to the superdoc
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FScanImage", ms.ToArray());
+                    childsd.set_UserProperty("FScanImage", ms.ToArray());
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
                         // This size is looked up at level 0, while the other path properties use
                         // the child's own level.
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(0, "FScanPath");
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(0, "FScanPath");
                         if (maxsize < m_OrgPath.Length)
                         {
                             System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of FScanPath in the document model!");
                         }
                         else
-                            ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FScanPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                            childsd.set_UserProperty("FScanPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
 
                     m.Dispose();
@@ -775,10 +775,10 @@ namespace BRAROZO.X4D.Import.XImportExtension
 
                     // FDocText is written only when the document model defines that property at
                     // the child's level, so models without it import images only.
-                    if (((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyExists(((DCInterop._SuperDoc)(childsd)).Level, "FDocText")
+                    if (gCtr.Config.DocPropertyExists(childsd.Level, "FDocText")
                         && Pdftext != null)
                     {
-                        ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FDocText", Pdftext);
+                        childsd.set_UserProperty("FDocText", Pdftext);
                     }
                 }
                 catch (System.Exception ex)
@@ -811,14 +811,14 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     // save the image as jpeg
                     m.Save(ms, this.encinfojpg, this.encParamsJPG);
                     // attach to the superdoc
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FJpegImage", ms.ToArray());
+                    childsd.set_UserProperty("FJpegImage", ms.ToArray());
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
                         // Unlike the other paths, the JPEG path is cut to the configured size
                         // instead of being skipped when too long.
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, "FJpegPath");
-                        ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FJpegPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, "FJpegPath");
+                        childsd.set_UserProperty("FJpegPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
 
                     m.Dispose();
@@ -855,17 +855,17 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     // saved with CCITT4.
                     encParms.Param[0] = encparmComp;
                     // attach to the superdoc
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FExtImage", ms.ToArray());
+                    childsd.set_UserProperty("FExtImage", ms.ToArray());
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, "FExtPath");
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, "FExtPath");
                         if (maxsize < m_OrgPath.Length)
                         {
                             System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of FExtPath in the document model!");
                         }
                         else
-                            ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                            childsd.set_UserProperty("FExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
 
                     n.Dispose();
@@ -905,20 +905,20 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     // save the image as jpeg
                     n.Save(ms, this.encinfojpg, this.encParamsJPG);
                     // attach to the superdoc
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FExtImage", ms.ToArray());
+                    childsd.set_UserProperty("FExtImage", ms.ToArray());
 
                     n.Dispose();
                     ms.Dispose();
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, "FExtPath");
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, "FExtPath");
                         if (maxsize < m_OrgPath.Length)
                         {
                             System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of FExtPath in the document model!");
                         }
                         else
-                            ((DCInterop._SuperDoc)(childsd)).set_UserProperty("FExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                            childsd.set_UserProperty("FExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
                 }
                 catch (System.Exception ex)
@@ -968,26 +968,26 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     Ccitt4Tiff.Save(m, ms, this.encinfo, this.encParms);
                     // attach to the superdoc
 
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RScanImage", ms.ToArray());
+                    childsd.set_UserProperty("RScanImage", ms.ToArray());
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, "RScanPath");
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, "RScanPath");
                         if (maxsize < m_OrgPath.Length)
                         {
                             System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of RScanPath in the document model!");
                         }
                         else
-                            ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RScanPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                            childsd.set_UserProperty("RScanPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
 
                     m.Dispose();
                     ms.Dispose();
 
-                    if (((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyExists(((DCInterop._SuperDoc)(childsd)).Level, "RDocText")
+                    if (gCtr.Config.DocPropertyExists(childsd.Level, "RDocText")
                         && Pdftext != null)
                     {
-                        ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RDocText", Pdftext);
+                        childsd.set_UserProperty("RDocText", Pdftext);
                     }
                 }
                 catch (System.Exception ex)
@@ -1020,12 +1020,12 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     // save the image as jpeg
                     n.Save(ms, this.encinfojpg, this.encParamsJPG);
                     // attach to the superdoc
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RJpegImage", ms.ToArray());
+                    childsd.set_UserProperty("RJpegImage", ms.ToArray());
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, "RJpegPath");
-                        ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RJpegPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, "RJpegPath");
+                        childsd.set_UserProperty("RJpegPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
 
                     n.Dispose();
@@ -1058,17 +1058,17 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     encParms.Param[0] = encparmComp;
 
                     // attach to the superdoc
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RExtImage", ms.ToArray());
+                    childsd.set_UserProperty("RExtImage", ms.ToArray());
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, "RExtPath");
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, "RExtPath");
                         if (maxsize < m_OrgPath.Length)
                         {
                             System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of RExtPath in the document model!");
                         }
                         else
-                            ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                            childsd.set_UserProperty("RExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
 
                     n.Dispose();
@@ -1103,20 +1103,20 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     // save the image as jpeg
                     n.Save(ms, this.encinfojpg, this.encParamsJPG);
                     // attach to the superdoc
-                    ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RExtImage", ms.ToArray());
+                    childsd.set_UserProperty("RExtImage", ms.ToArray());
 
                     n.Dispose();
                     ms.Dispose();
 
                     if (!String.IsNullOrEmpty(m_OrgPath))
                     {
-                        int maxsize = ((DCInterop._Config)((DCInterop._Controller)gCtr).Config).DocPropertyMaxSize(((DCInterop._SuperDoc)(childsd)).Level, "RExtPath");
+                        int maxsize = gCtr.Config.DocPropertyMaxSize(childsd.Level, "RExtPath");
                         if (maxsize < m_OrgPath.Length)
                         {
                             System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of RExtPath in the document model!");
                         }
                         else
-                            ((DCInterop._SuperDoc)(childsd)).set_UserProperty("RExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
+                            childsd.set_UserProperty("RExtPath", m_OrgPath.Substring(0, Math.Min(m_OrgPath.Length, maxsize)));
                     }
                 }
                 catch (System.Exception ex)
@@ -1126,7 +1126,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                 }
             }
 
-            ((DCInterop._SuperDoc)(childsd)).Dispose();
+            childsd.Dispose();
             b.Dispose();
             // Each page decodes a full bitmap plus encoded copies, so a forced collection after
             // every page limits memory growth on long multi-page imports.
