@@ -344,7 +344,7 @@ namespace BRAROZO.X4D.Import.Channels
         {
             // Level 3 documents get the client id stamped when the client is a real one (id above
             // 0).
-            if (SuperDoc.Level == 3 && ClientId > 0) SuperDoc.set_UserProperty("ClientId", ClientId);
+            if (SuperDoc.Level == (int)EDocLevel.crBatch && ClientId > 0) SuperDoc.set_UserProperty("ClientId", ClientId);
 
             // Properties unknown to the document go into a zipped graph
             DGraph graph = new DGraphClass();

@@ -501,7 +501,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
 
             // Only level 0 and level 1 superdocs are accepted. Level 1 places frames on its
             // children, and level 0 receives the image itself.
-            if (superdoc.Level > 1)
+            if (superdoc.Level > (int)DCInterop.EDocLevel.crDocument)
                 throw new ArgumentException("Neither a Document nor a Page superdoc");
 
             if ((FileType & XFileTypes.FrontTIFF) == XFileTypes.FrontTIFF) lFrontTIFF = true;
@@ -538,10 +538,10 @@ namespace BRAROZO.X4D.Import.XImportExtension
                 I = xic.GetImageCount();
 
                 // import into a sheet - just take the first.
-                if (superdoc.Level == 0 && (I > 1))
+                if (superdoc.Level == (int)DCInterop.EDocLevel.crSheet && (I > 1))
                     if (PageNum < 0) throw new ArgumentException("Tried to insert multi Frame image into sheet superdoc not allowed");
 
-                if (superdoc.Level == 1)
+                if (superdoc.Level == (int)DCInterop.EDocLevel.crDocument)
                 {
                     // When overlaying, page i overwrites existing child i, so the count is capped
                     // at the number of children to keep the index in range. When appending, every
@@ -579,7 +579,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
             {
                 if (!String.IsNullOrEmpty(m_OrgPath))
                 {
-                    if (superdoc.Level == 0)
+                    if (superdoc.Level == (int)DCInterop.EDocLevel.crSheet)
                     {
                         childsd = superdoc;
                     }
@@ -692,7 +692,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
             }
 
             // import into a sheet - just take the first.
-            if ((superdoc.Level == 1))
+            if ((superdoc.Level == (int)DCInterop.EDocLevel.crDocument))
             {
                 // When appending, each frame gets a new child. When overlaying, frame i replaces
                 // the images of existing child i, which the caller capped to the child count.
