@@ -437,7 +437,7 @@ namespace BRAROZO.X4D.FSController
                                     // of 20, a 25-character Id becomes 19 characters long.
                                     bid = bid.Substring(0, (mController.Config.DocPropertyMaxSize(lvlBatch, "BatchId")) - 1);
                                 }
-                                ((_SuperDoc)dcNB)["BatchId"] = bid;
+                                dcNB["BatchId"] = bid;
                             }
                             dcChild1 = dcNB.CreateChild();
 
@@ -507,7 +507,7 @@ namespace BRAROZO.X4D.FSController
                                         logWarning(@"BatchId " + bid + " too long - will be truncated", "cutBatchByTag");
                                         bid = bid.Substring(0, (mController.Config.DocPropertyMaxSize(lvlBatch, "BatchId")) - 1);
                                     }
-                                    ((_SuperDoc)dcNB)["BatchId"] = bid;
+                                    dcNB["BatchId"] = bid;
                                 }
                             }
                             // Pages at level lvlBatch-2 that come from the same parent document,
@@ -680,14 +680,14 @@ namespace BRAROZO.X4D.FSController
 
                     if (resetsplitflags)
                     {
-                        ((_SuperDoc)child1)["SplitTag"] = string.Empty;
+                        child1["SplitTag"] = string.Empty;
                         if (child1.Level == (int)EDocLevel.crProject)
                         {
-                            ((_SuperDoc)child1)["TargetId"] = 0;
+                            child1["TargetId"] = 0;
                         }
                         else
                         {
-                            ((_SuperDoc)child1)["SplitOut"] = false;
+                            child1["SplitOut"] = false;
                         }
                     }
                 }
@@ -711,11 +711,11 @@ namespace BRAROZO.X4D.FSController
                 // are reset, and TargetId exists only at project level.
                 if (resetsplitflags && sd.Level != (int)EDocLevel.crBatch)
                 {
-                    ((_SuperDoc)sd)["SplitTag"] = string.Empty;
-                    ((_SuperDoc)sd)["SplitOut"] = false;
+                    sd["SplitTag"] = string.Empty;
+                    sd["SplitOut"] = false;
                     if (sd.Level == (int)EDocLevel.crProject)
                     {
-                        ((_SuperDoc)sd)["TargetId"] = 0;
+                        sd["TargetId"] = 0;
                     }
                 }
             }
@@ -853,14 +853,14 @@ namespace BRAROZO.X4D.FSController
                     {
                         try
                         {
-                            ((_SuperDoc)dcBase)["SplitTag"] = string.Empty;
+                            dcBase["SplitTag"] = string.Empty;
                         }
                         catch (Exception)
                         {
                         }
                         try
                         {
-                            ((_SuperDoc)dcBase)["SplitOut"] = false;
+                            dcBase["SplitOut"] = false;
                         }
                         catch (Exception)
                         {
@@ -876,14 +876,14 @@ namespace BRAROZO.X4D.FSController
                         {
                             try
                             {
-                                ((_SuperDoc)dcProject)["SplitTag"] = string.Empty;
+                                dcProject["SplitTag"] = string.Empty;
                             }
                             catch (Exception)
                             {
                             }
                             try
                             {
-                                ((_SuperDoc)dcProject)["SplitOut"] = false;
+                                dcProject["SplitOut"] = false;
                             }
                             catch (Exception)
                             {
@@ -970,7 +970,7 @@ namespace BRAROZO.X4D.FSController
                     {
                         Byte[] dgBuf = new Byte[fs.Length];
                         fs.Read(dgBuf, 0, (int)fs.Length);
-                        ((_SuperDoc)Target)[Convert.ToString(name)] = dgBuf;
+                        Target[Convert.ToString(name)] = dgBuf;
                     }
                     if (delete)
                     {
@@ -979,7 +979,7 @@ namespace BRAROZO.X4D.FSController
                     return;
                 }
             }
-            ((_SuperDoc)Target)[Convert.ToString(name)] = sVal;
+            Target[Convert.ToString(name)] = sVal;
             return;
         }
 
@@ -1446,7 +1446,7 @@ namespace BRAROZO.X4D.FSController
                                             // again.
                                             if (!string.IsNullOrEmpty(ResetValue))
                                             {
-                                                ((_SuperDoc)dcBatch)[ResetValue] = string.Empty;
+                                                dcBatch[ResetValue] = string.Empty;
                                             }
                                             mController.SendJob(QNext, dcBatch, JobCommand);
                                             logWorkflow(string.Format("Send batch to {0}", QNext), sFonction);
@@ -1457,7 +1457,7 @@ namespace BRAROZO.X4D.FSController
                                         logWorkflow("Action = FreeJob", sFonction);
                                         if (!string.IsNullOrEmpty(ResetValue))
                                         {
-                                            ((_SuperDoc)dcBatch)[ResetValue] = string.Empty;
+                                            dcBatch[ResetValue] = string.Empty;
                                         }
                                         dcBatch.Dispose();
                                     }
@@ -1932,7 +1932,7 @@ namespace BRAROZO.X4D.FSController
                 }
                 dg.Root[Attrname] = value;
                 CByte = dg.SaveToZippedBinaryBuffer();
-                ((_SuperDoc)sd)["UnregisteredProperties"] = CByte;
+                sd["UnregisteredProperties"] = CByte;
             }
             catch (Exception ex)
             {
@@ -2520,7 +2520,7 @@ namespace BRAROZO.X4D.FSController
                         // size of 255, a 300-character message is stored as 254 characters.
                         sVerifyComment = sVerifyComment.Substring(0, gVerifyCommentPropSize - 1);
                     }
-                    ((_SuperDoc)dcBatch)["VerifyComment"] = sVerifyComment;
+                    dcBatch["VerifyComment"] = sVerifyComment;
                 }
             }
             catch (Exception ex)
