@@ -18,7 +18,7 @@ namespace BRAROZO.X4D.Import.Control
         internal void CreatePrivateQueue()
         {
             // Creates a private queue for the controller's own ComponentRole and keeps its id.
-            mQueueID = ((_Controller)mDCoreController).CreatePrivateQueue(((_Controller)mDCoreController).ComponentRole);
+            mQueueID = mDCoreController.CreatePrivateQueue(mDCoreController.ComponentRole);
         }
 
         internal Boolean ReceiveQueueMessage()

@@ -40,12 +40,12 @@ namespace BRAROZO.X4D.Import.Channels
 
         internal static int GetClientIdByName(string Name)
         {
-            return ((_Config)Globals.mController.Config).GetClientIdByName(Name);
+            return Globals.mController.Config.GetClientIdByName(Name);
         }
         internal static string GetClientNameById(int Id)
         {
             if (!ClientIsEnabled(Id)) return null;
-            return ((_Config)Globals.mController.Config).GetClientNameById(Id);
+            return Globals.mController.Config.GetClientNameById(Id);
         }
         #endregion
 
@@ -72,7 +72,7 @@ namespace BRAROZO.X4D.Import.Channels
         /// <returns></returns> 
 		internal static bool DocPropertyExists(int Level, string Name)
         {
-            return ((_Config)Globals.mController.Config).DocPropertyExists(Level, Name);
+            return Globals.mController.Config.DocPropertyExists(Level, Name);
         }
 
         internal static XFileImporter CreateImportExtension()
@@ -141,7 +141,7 @@ namespace BRAROZO.X4D.Import.Channels
             get
             {
                 // 3 = batch level
-                return ((_Config)Globals.mController.Config).DocPropertyMaxSize(3, "BatchId");               
+                return Globals.mController.Config.DocPropertyMaxSize(3, "BatchId");               
             }        
         }
 
