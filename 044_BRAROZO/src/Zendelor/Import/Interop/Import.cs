@@ -99,7 +99,7 @@ namespace Zendelor.Import.Interop
             if (property.EndsWith("Image"))
             {
                 string pathProperty = property.Substring(0, property.IndexOf("Image")) + "Path";
-                int maxSize = Globals.mController.Config.DocPropertyMaxSize(0, "FScanPath");
+                int maxSize = Globals.mController.Config.DocPropertyMaxSize((int)EDocLevel.crSheet, "FScanPath");
                 if (maxSize < file.Length)
                     Logging.LogWarning("The path \"" + file + "\" exceeds the size " + maxSize + ". Please increase the size of " + pathProperty + " in the document model!");
                 else

@@ -167,7 +167,7 @@ namespace BRAROZO.X4D.Import.Channels
               return;
             int i = PageProperty.IndexOf("Image");
             String PropertyPath = String.Concat(PageProperty.Substring(0, i), "Path");
-            int MaxSize = Globals.mController.Config.DocPropertyMaxSize(0, "FScanPath");
+            int MaxSize = Globals.mController.Config.DocPropertyMaxSize((int)EDocLevel.crSheet, "FScanPath");
             if (MaxSize < FileName.Length)
                 Logging.LogWarning("The path \"" + FileName
                     + "\" exceeds the size " + MaxSize + ". Please increase the size of "

@@ -141,7 +141,7 @@ namespace BRAROZO.X4D.Import.Channels
             get
             {
                 // 3 = batch level
-                return Globals.mController.Config.DocPropertyMaxSize(3, "BatchId");               
+                return Globals.mController.Config.DocPropertyMaxSize((int)EDocLevel.crBatch, "BatchId");               
             }        
         }
 

@@ -761,7 +761,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
                     {
                         // This size is looked up at level 0, while the other path properties use
                         // the child's own level.
-                        int maxsize = gCtr.Config.DocPropertyMaxSize(0, "FScanPath");
+                        int maxsize = gCtr.Config.DocPropertyMaxSize((int)DCInterop.EDocLevel.crSheet, "FScanPath");
                         if (maxsize < m_OrgPath.Length)
                         {
                             System.Diagnostics.Debug.WriteLine("The path \"" + m_OrgPath + "\" exceeds the size " + maxsize + ". Please increase the size of FScanPath in the document model!");
