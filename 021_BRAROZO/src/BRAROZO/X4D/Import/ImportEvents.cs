@@ -76,7 +76,7 @@ namespace BRAROZO.X4D.Import
 
       MethodInfo mi;
       mi = Globals.mController.ScriptManager.GetType().GetMethod("FireCompEvent", FireCompEventSignature);
-      object mierg = mi.Invoke(Globals.mController.ScriptManager, eventData);
+      mi.Invoke(Globals.mController.ScriptManager, eventData);
       // FireCompEvent writes the handler's result back into the argument array, so slot 1 is read
       // after the call.
       return eventData[1];
