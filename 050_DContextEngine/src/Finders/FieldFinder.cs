@@ -168,19 +168,19 @@ namespace DContextEngine.Finders
                 IRow irowN2 = (IRow)null;
                 modDebug.log_debug2("AxSearchFieldInTable", "Init above row");
                 modDebug.log_debug2("AxSearchFieldInTable", "Value: 0" + modDebug.PrintIValue(ivalue));
-                int index1 = 0;
+                int topRowIndex = 0;
                 // Find the first row whose bottom is at or below the top of the first alternative,
                 // or which lies on a later sheet. The walk below assumes alternatives are in
                 // document order.
-                while (index1 <= pegr_td.Rows.Count - 1)
+                while (topRowIndex <= pegr_td.Rows.Count - 1)
                 {
-                    if ((double)ivalue.BoundingBox.Top <= (double)pegr_td.Rows[index1].BoundingBox.Bottom && ivalue.SheetIndex == pegr_td.Rows[index1].SheetIndex || ivalue.SheetIndex < pegr_td.Rows[index1].SheetIndex)
+                    if ((double)ivalue.BoundingBox.Top <= (double)pegr_td.Rows[topRowIndex].BoundingBox.Bottom && ivalue.SheetIndex == pegr_td.Rows[topRowIndex].SheetIndex || ivalue.SheetIndex < pegr_td.Rows[topRowIndex].SheetIndex)
                     {
-                        irowP1 = pegr_td.Rows[index1];
-                        modDebug.log_debug2("AxSearchFieldInTable", "Start above row: " + index1.ToString() + modDebug.PrintRowBBox(irowP1));
-                        if (pegr_td.Rows.Count > index1 + 1)
+                        irowP1 = pegr_td.Rows[topRowIndex];
+                        modDebug.log_debug2("AxSearchFieldInTable", "Start above row: " + topRowIndex.ToString() + modDebug.PrintRowBBox(irowP1));
+                        if (pegr_td.Rows.Count > topRowIndex + 1)
                         {
-                            irowP2 = pegr_td.Rows[index1 + 1];
+                            irowP2 = pegr_td.Rows[topRowIndex + 1];
                             break;
                         }
                         else
@@ -191,8 +191,8 @@ namespace DContextEngine.Finders
                     }
                     else
                     {
-                        modDebug.log_debug2("AxSearchFieldInTable", "Skip row: " + index1.ToString() + modDebug.PrintRowBBox(pegr_td.Rows[index1]));
-                        checked { ++index1; }
+                        modDebug.log_debug2("AxSearchFieldInTable", "Skip row: " + topRowIndex.ToString() + modDebug.PrintRowBBox(pegr_td.Rows[topRowIndex]));
+                        checked { ++topRowIndex; }
                     }
                 }
                 ivalue = irid.Alternatives[irid.Alternatives.Count - 1];
@@ -200,16 +200,16 @@ namespace DContextEngine.Finders
                 modDebug.log_debug2("AxSearchFieldInTable", "Value: " + (irid.Alternatives.Count - 1).ToString() + modDebug.PrintIValue(ivalue));
                 // The same from the bottom: the last row whose top is at or above the bottom of
                 // the last alternative.
-                int index2 = pegr_td.Rows.Count - 1;
-                while (index2 >= 0)
+                int bottomRowIndex = pegr_td.Rows.Count - 1;
+                while (bottomRowIndex >= 0)
                 {
-                    if ((double)ivalue.BoundingBox.Bottom >= (double)pegr_td.Rows[index2].BoundingBox.Top && ivalue.SheetIndex == pegr_td.Rows[index2].SheetIndex || ivalue.SheetIndex > pegr_td.Rows[index2].SheetIndex)
+                    if ((double)ivalue.BoundingBox.Bottom >= (double)pegr_td.Rows[bottomRowIndex].BoundingBox.Top && ivalue.SheetIndex == pegr_td.Rows[bottomRowIndex].SheetIndex || ivalue.SheetIndex > pegr_td.Rows[bottomRowIndex].SheetIndex)
                     {
-                        irowN1 = pegr_td.Rows[index2];
-                        modDebug.log_debug2("AxSearchFieldInTable", "Start below row: " + index2.ToString() + modDebug.PrintRowBBox(irowN1));
-                        if (index2 > 0)
+                        irowN1 = pegr_td.Rows[bottomRowIndex];
+                        modDebug.log_debug2("AxSearchFieldInTable", "Start below row: " + bottomRowIndex.ToString() + modDebug.PrintRowBBox(irowN1));
+                        if (bottomRowIndex > 0)
                         {
-                            irowN2 = pegr_td.Rows[index2 - 1];
+                            irowN2 = pegr_td.Rows[bottomRowIndex - 1];
                             break;
                         }
                         else
@@ -220,16 +220,16 @@ namespace DContextEngine.Finders
                     }
                     else
                     {
-                        modDebug.log_debug2("AxSearchFieldInTable", "Skip row: " + index2.ToString() + modDebug.PrintRowBBox(pegr_td.Rows[index2]));
-                        checked { index2 += -1; }
+                        modDebug.log_debug2("AxSearchFieldInTable", "Skip row: " + bottomRowIndex.ToString() + modDebug.PrintRowBBox(pegr_td.Rows[bottomRowIndex]));
+                        checked { bottomRowIndex += -1; }
                     }
                 }
                 modDebug.log_debug2("AxSearchFieldInTable", "Calculate all above relations");
-                int index3 = 0;
-                while (index3 <= irid.Alternatives.Count - 1)
+                int aboveValueIndex = 0;
+                while (aboveValueIndex <= irid.Alternatives.Count - 1)
                 {
-                    ivalue = irid.Alternatives[index3];
-                    modDebug.log_debug2("AxSearchFieldInTable", "Value: " + index3.ToString() + modDebug.PrintIValue(ivalue));
+                    ivalue = irid.Alternatives[aboveValueIndex];
+                    modDebug.log_debug2("AxSearchFieldInTable", "Value: " + aboveValueIndex.ToString() + modDebug.PrintIValue(ivalue));
                     // Advance the above-row while the value starts below it. Then also move to the
                     // next row if that row is closer to the value's bottom edge, so each value is
                     // related to its nearest row above.
@@ -281,19 +281,19 @@ namespace DContextEngine.Finders
                     }
                     if (irowP1 == null)
                     {
-                        relArr[index3].Valid = false;
+                        relArr[aboveValueIndex].Valid = false;
                     }
                     else
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Selected above row: " + irowP1.Index.ToString() + modDebug.PrintRowBBox(irowP1));
-                        relArr[index3].Valid = true;
-                        relArr[index3].RowIndex = irowP1.Index;
-                        relArr[index3].MatchCount = 0;
+                        relArr[aboveValueIndex].Valid = true;
+                        relArr[aboveValueIndex].RowIndex = irowP1.Index;
+                        relArr[aboveValueIndex].MatchCount = 0;
                         // A row on another sheet gives no usable geometric offset. The relation
                         // stays valid but is flagged so later steps skip it.
                         if (irowP1.SheetIndex != ivalue.SheetIndex)
                         {
-                            relArr[index3].IsOnNextPage = true;
+                            relArr[aboveValueIndex].IsOnNextPage = true;
                             modDebug.log_debug2("AxSearchFieldInTable", "-> row on next page");
                         }
                         else
@@ -302,20 +302,20 @@ namespace DContextEngine.Finders
                             // net-amount field. Left and Right are both measured against that
                             // field's right edge, Top and Bottom against its bottom.
                             irid2 = (IField)irowP1.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
-                            relArr[index3].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
-                            relArr[index3].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
-                            relArr[index3].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
-                            relArr[index3].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
+                            relArr[aboveValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
+                            relArr[aboveValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
+                            relArr[aboveValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
+                            relArr[aboveValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
                         }
                     }
-                    checked { ++index3; }
+                    checked { ++aboveValueIndex; }
                 }
                 modDebug.log_debug2("AxSearchFieldInTable", "Calculate all below relations");
-                int index4 = irid.Alternatives.Count - 1;
-                while (index4 >= 0)
+                int belowValueIndex = irid.Alternatives.Count - 1;
+                while (belowValueIndex >= 0)
                 {
-                    ivalue = irid.Alternatives[index4];
-                    modDebug.log_debug2("AxSearchFieldInTable", "Value: " + index4.ToString() + modDebug.PrintIValue(ivalue));
+                    ivalue = irid.Alternatives[belowValueIndex];
+                    modDebug.log_debug2("AxSearchFieldInTable", "Value: " + belowValueIndex.ToString() + modDebug.PrintIValue(ivalue));
                     // The mirror image for rows below, walked backwards through the alternatives.
                     while (irowN1 != null)
                     {
@@ -365,55 +365,55 @@ namespace DContextEngine.Finders
                     }
                     if (irowN1 == null)
                     {
-                        relArr3[index4].Valid = false;
+                        relArr3[belowValueIndex].Valid = false;
                     }
                     else
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Selected below row: " + irowN1.Index.ToString() + modDebug.PrintRowBBox(irowN1));
-                        relArr3[index4].Valid = true;
-                        relArr3[index4].RowIndex = irowN1.Index;
-                        relArr3[index4].MatchCount = 0;
+                        relArr3[belowValueIndex].Valid = true;
+                        relArr3[belowValueIndex].RowIndex = irowN1.Index;
+                        relArr3[belowValueIndex].MatchCount = 0;
                         if (irowN1.SheetIndex != ivalue.SheetIndex)
                         {
-                            relArr3[index4].IsOnNextPage = true;
+                            relArr3[belowValueIndex].IsOnNextPage = true;
                             modDebug.log_debug2("AxSearchFieldInTable", "-> row on next page");
                         }
                         else
                         {
                             irid2 = (IField)irowN1.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
-                            relArr3[index4].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
-                            relArr3[index4].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
-                            relArr3[index4].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
-                            relArr3[index4].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
+                            relArr3[belowValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
+                            relArr3[belowValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
+                            relArr3[belowValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
+                            relArr3[belowValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
                         }
                     }
-                    checked { index4 += -1; }
+                    checked { belowValueIndex += -1; }
                 }
-                int num1 = 0;
-                int index5 = 0;
-                while (index5 <= irid.Alternatives.Count - 1)
+                int valuesInsideRow = 0;
+                int insideValueIndex = 0;
+                while (insideValueIndex <= irid.Alternatives.Count - 1)
                 {
                     // A value whose above and below rows are the same lies inside that row. With
                     // PositionSearchMode bit 2 set, only such values are kept, and the search
                     // stops when there are none.
-                    if (relArr[index5].Valid && relArr3[index5].Valid && relArr[index5].RowIndex == relArr3[index5].RowIndex)
+                    if (relArr[insideValueIndex].Valid && relArr3[insideValueIndex].Valid && relArr[insideValueIndex].RowIndex == relArr3[insideValueIndex].RowIndex)
                     {
-                        checked { ++num1; }
+                        checked { ++valuesInsideRow; }
                     }
                     else if ((sf.PositionSearchMode & 2) == 2)
                     {
-                        modDebug.log_debug2("AxSearchFieldInTable", "PositionSearchMode 2: Relations " + index5.ToString() + " outside rows => deleted");
-                        relArr[index5].Valid = false;
-                        relArr3[index5].Valid = false;
+                        modDebug.log_debug2("AxSearchFieldInTable", "PositionSearchMode 2: Relations " + insideValueIndex.ToString() + " outside rows => deleted");
+                        relArr[insideValueIndex].Valid = false;
+                        relArr3[insideValueIndex].Valid = false;
                     }
-                    checked { ++index5; }
+                    checked { ++insideValueIndex; }
                 }
-                modDebug.log_debug2("AxSearchFieldInTable", "Ratio of values inside row: " + Math.Round((double)num1 / (double)pegr_td.Rows.Count, 2, MidpointRounding.AwayFromZero).ToString());
-                if ((sf.PositionSearchMode & 2) == 2 && num1 == 0)
+                modDebug.log_debug2("AxSearchFieldInTable", "Ratio of values inside row: " + Math.Round((double)valuesInsideRow / (double)pegr_td.Rows.Count, 2, MidpointRounding.AwayFromZero).ToString());
+                if ((sf.PositionSearchMode & 2) == 2 && valuesInsideRow == 0)
                     return bResult;
-                int num2 = -1;
-                int num3 = 0;
-                int num4 = 0;
+                int bestRowPattern = -1;
+                int bestRowPatternMatches = 0;
+                int rowPatternCount = 0;
                 TGeomRelation[] relArr4;
                 TGeomRelation relAbove;
                 TGeomRelation relBelow;
@@ -427,39 +427,39 @@ namespace DContextEngine.Finders
                     // A row pattern is the offset between the net-amount fields of two consecutive
                     // rows on the same sheet. There is one slot per adjacent pair.
                     relArr4 = new TGeomRelation[pegr_td.Rows.Count - 1];
-                    int index6 = 0;
-                    while (index6 <= pegr_td.Rows.Count - 2)
+                    int pairIndex = 0;
+                    while (pairIndex <= pegr_td.Rows.Count - 2)
                     {
-                        irow = pegr_td.Rows[index6];
-                        irow4 = pegr_td.Rows[index6 + 1];
+                        irow = pegr_td.Rows[pairIndex];
+                        irow4 = pegr_td.Rows[pairIndex + 1];
                         if (irow.SheetIndex == irow4.SheetIndex)
                         {
-                            checked { ++num4; }
+                            checked { ++rowPatternCount; }
                             irid2 = (IField)irow.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
                             irid3 = (IField)irow4.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
-                            relArr4[index6].Valid = false;
+                            relArr4[pairIndex].Valid = false;
                             if (irid2 != null && irid3 != null)
                             {
-                                relArr4[index6].Left = irid3.BoundingBox.Left - irid2.Value.BoundingBox.Right;
-                                relArr4[index6].Top = irid3.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
-                                relArr4[index6].Right = irid3.BoundingBox.Right - irid2.Value.BoundingBox.Right;
-                                relArr4[index6].Bottom = irid3.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
-                                relArr4[index6].Valid = true;
+                                relArr4[pairIndex].Left = irid3.BoundingBox.Left - irid2.Value.BoundingBox.Right;
+                                relArr4[pairIndex].Top = irid3.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
+                                relArr4[pairIndex].Right = irid3.BoundingBox.Right - irid2.Value.BoundingBox.Right;
+                                relArr4[pairIndex].Bottom = irid3.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
+                                relArr4[pairIndex].Valid = true;
                             }
                         }
-                        checked { ++index6; }
+                        checked { ++pairIndex; }
                     }
-                    int index7 = 0;
-                    while (index7 <= pegr_td.Rows.Count - 2)
+                    int patternIndex = 0;
+                    while (patternIndex <= pegr_td.Rows.Count - 2)
                     {
-                        relSel = relArr4[index7];
+                        relSel = relArr4[patternIndex];
                         if (relSel.Valid)
                         {
-                            int index8 = 0;
-                            while (index8 <= pegr_td.Rows.Count - 2)
+                            int scoredPairIndex = 0;
+                            while (scoredPairIndex <= pegr_td.Rows.Count - 2)
                             {
-                                irow = pegr_td.Rows[index8];
-                                irow4 = pegr_td.Rows[index8 + 1];
+                                irow = pegr_td.Rows[scoredPairIndex];
+                                irow4 = pegr_td.Rows[scoredPairIndex + 1];
                                 if (irow.SheetIndex == irow4.SheetIndex)
                                 {
                                     irid2 = (IField)irow.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
@@ -474,85 +474,85 @@ namespace DContextEngine.Finders
                                         // reproduces, with 30% horizontal and 70% vertical
                                         // coverage.
                                         if (MatchValueToSearchArea((int)irid3.BoundingBox.Left, (int)irid3.BoundingBox.Top, (int)irid3.BoundingBox.Right, (int)irid3.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
-                                            checked { ++relArr4[index7].MatchCount; }
+                                            checked { ++relArr4[patternIndex].MatchCount; }
                                     }
                                 }
-                                checked { ++index8; }
+                                checked { ++scoredPairIndex; }
                             }
                         }
-                        if (!relArr4[index7].Valid)
+                        if (!relArr4[patternIndex].Valid)
                         {
-                            modDebug.log_debug2("AxSearchFieldInTable", "Row pattern " + index7.ToString() + ": - Page break -");
+                            modDebug.log_debug2("AxSearchFieldInTable", "Row pattern " + patternIndex.ToString() + ": - Page break -");
                         }
                         else
                         {
-                            modDebug.log_debug2("AxSearchFieldInTable", "Row pattern " + index7.ToString() + ": Matched rows " + relArr4[index7].MatchCount.ToString());
-                            if (relArr4[index7].MatchCount > num3)
+                            modDebug.log_debug2("AxSearchFieldInTable", "Row pattern " + patternIndex.ToString() + ": Matched rows " + relArr4[patternIndex].MatchCount.ToString());
+                            if (relArr4[patternIndex].MatchCount > bestRowPatternMatches)
                             {
-                                num2 = index7;
-                                num3 = relArr4[index7].MatchCount;
+                                bestRowPattern = patternIndex;
+                                bestRowPatternMatches = relArr4[patternIndex].MatchCount;
                             }
                         }
-                        checked { ++index7; }
+                        checked { ++patternIndex; }
                     }
                 }
-                modDebug.log_debug2("AxSearchFieldInTable", "Rows: " + pegr_td.Rows.Count.ToString() + ", Row pattern count: " + num4.ToString());
-                if (num4 > 0)
+                modDebug.log_debug2("AxSearchFieldInTable", "Rows: " + pegr_td.Rows.Count.ToString() + ", Row pattern count: " + rowPatternCount.ToString());
+                if (rowPatternCount > 0)
                 {
                     // The best pattern is used only when it fits at least 80% of same-sheet pairs.
                     // Example: 8 of 10 pairs gives 0.8 and it is kept; 7 of 10 drops it.
-                    if ((double)num3 / (double)num4 >= 0.8)
+                    if ((double)bestRowPatternMatches / (double)rowPatternCount >= 0.8)
                     {
-                        modDebug.log_debug2("AxSearchFieldInTable", "Selected row pattern: " + num2.ToString());
+                        modDebug.log_debug2("AxSearchFieldInTable", "Selected row pattern: " + bestRowPattern.ToString());
                     }
                     else
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Ratio to low, no row pattern selected");
-                        num2 = -1;
+                        bestRowPattern = -1;
                     }
                 }
                 else
-                    num2 = -1;
-                int index9 = 0;
-                while (index9 <= irid.Alternatives.Count - 1)
+                    bestRowPattern = -1;
+                int laterValueIndex = 0;
+                while (laterValueIndex <= irid.Alternatives.Count - 1)
                 {
-                    int index10 = 0;
-                    while (index10 <= index9 - 1)
+                    int earlierValueIndex = 0;
+                    while (earlierValueIndex <= laterValueIndex - 1)
                     {
-                        relAbove = relArr[index9];
-                        relBelow = relArr3[index9];
+                        relAbove = relArr[laterValueIndex];
+                        relBelow = relArr3[laterValueIndex];
                         // Relations nearly identical, at 80% rectangle coverage, to an earlier one
                         // are dropped so the same offset is not counted twice. The +10000 shift
                         // keeps all coordinates positive for the coverage helper.
-                        if (relAbove.Valid && !relAbove.IsOnNextPage && (relArr[index10].Valid && !relArr[index10].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relAbove.Left + 10000, relAbove.Top + 10000, relAbove.Right + 10000, relAbove.Bottom + 10000, relArr[index10].Left + 10000, relArr[index10].Top + 10000, relArr[index10].Right + 10000, relArr[index10].Bottom + 10000) >= 0.8)
+                        if (relAbove.Valid && !relAbove.IsOnNextPage && (relArr[earlierValueIndex].Valid && !relArr[earlierValueIndex].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relAbove.Left + 10000, relAbove.Top + 10000, relAbove.Right + 10000, relAbove.Bottom + 10000, relArr[earlierValueIndex].Left + 10000, relArr[earlierValueIndex].Top + 10000, relArr[earlierValueIndex].Right + 10000, relArr[earlierValueIndex].Bottom + 10000) >= 0.8)
                         {
-                            relArr[index9].Valid = false;
-                            modDebug.log_debug2("AxSearchFieldInTable", "Eliminate above relation " + index9.ToString() + " due to relation " + index10.ToString());
+                            relArr[laterValueIndex].Valid = false;
+                            modDebug.log_debug2("AxSearchFieldInTable", "Eliminate above relation " + laterValueIndex.ToString() + " due to relation " + earlierValueIndex.ToString());
                         }
-                        if (relBelow.Valid && !relBelow.IsOnNextPage && (relArr3[index10].Valid && !relArr3[index10].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relBelow.Left + 10000, relBelow.Top + 10000, relBelow.Right + 10000, relBelow.Bottom + 10000, relArr3[index10].Left + 10000, relArr3[index10].Top + 10000, relArr3[index10].Right + 10000, relArr3[index10].Bottom + 10000) >= 0.8)
+                        if (relBelow.Valid && !relBelow.IsOnNextPage && (relArr3[earlierValueIndex].Valid && !relArr3[earlierValueIndex].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relBelow.Left + 10000, relBelow.Top + 10000, relBelow.Right + 10000, relBelow.Bottom + 10000, relArr3[earlierValueIndex].Left + 10000, relArr3[earlierValueIndex].Top + 10000, relArr3[earlierValueIndex].Right + 10000, relArr3[earlierValueIndex].Bottom + 10000) >= 0.8)
                         {
-                            relArr3[index9].Valid = false;
-                            modDebug.log_debug2("AxSearchFieldInTable", "Eliminate below relation " + index9.ToString() + " due to relation " + index10.ToString());
+                            relArr3[laterValueIndex].Valid = false;
+                            modDebug.log_debug2("AxSearchFieldInTable", "Eliminate below relation " + laterValueIndex.ToString() + " due to relation " + earlierValueIndex.ToString());
                         }
-                        checked { ++index10; }
+                        checked { ++earlierValueIndex; }
                     }
-                    checked { ++index9; }
+                    checked { ++laterValueIndex; }
                 }
                 IRow irowAbove = (IRow)null;
                 IRow irowAtPos = pegr_td.Rows[0];
                 IRow irowBelow = pegr_td.Rows.Count <= 1 ? (IRow)null : pegr_td.Rows[1];
-                int index11 = 0;
-                while (index11 <= pegr_td.Rows.Count - 1)
+                int rowIndex = 0;
+                while (rowIndex <= pegr_td.Rows.Count - 1)
                 {
                     irid2 = (IField)irowAtPos.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
                     if (irid2 != null)
                     {
                         // Calc Above (Row - 1) to this Row, if Ralation is working, search a value inside Row
-                        int index12 = 0;
-                        while (index12 <= irid.Alternatives.Count - 1)
+                        int relationIndex = 0;
+                        while (relationIndex <= irid.Alternatives.Count - 1)
                         {
-                            relAbove = relArr[index12];
-                            relBelow = relArr3[index12];
+                            relAbove = relArr[relationIndex];
+                            relBelow = relArr3[relationIndex];
                             if (relAbove.Valid && !relAbove.IsOnNextPage)
                             {
                                 foreach (IValue ivalue1 in irid.Alternatives)
@@ -564,15 +564,15 @@ namespace DContextEngine.Finders
                                         // previous row.
                                         if ((double)ivalue1.BoundingBox.Top <= (double)irowAtPos.BoundingBox.Bottom)
                                         {
-                                            bool flag3 = true;
+                                            bool outsideNeighbourRow = true;
                                             if (irowAbove != null)
                                             {
                                                 if ((double)ivalue1.BoundingBox.Top <= (double)irowAbove.BoundingBox.Bottom && ivalue1.SheetIndex == irowAbove.SheetIndex)
                                                 {
-                                                    flag3 = false;
+                                                    outsideNeighbourRow = false;
                                                 }
                                             }
-                                            if (flag3)
+                                            if (outsideNeighbourRow)
                                             {
                                                 int Value1 = irid2.BoundingBox.Right + relAbove.Left;
                                                 int Value2 = irid2.BoundingBox.Bottom + relAbove.Top;
@@ -580,26 +580,26 @@ namespace DContextEngine.Finders
                                                 int n = irid2.BoundingBox.Bottom + relAbove.Bottom;
                                                 if (MatchValueToSearchArea((int)ivalue1.BoundingBox.Left, (int)ivalue1.BoundingBox.Top, (int)ivalue1.BoundingBox.Right, (int)ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
-                                                    checked { ++relArr[index12].MatchCount; }
-                                                    modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue1.Text + ", above relation " + index12.ToString());
+                                                    checked { ++relArr[relationIndex].MatchCount; }
+                                                    modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
                                                 }
                                             }
                                         }
                                         else if ((double)ivalue1.BoundingBox.Top > (double)irowAtPos.BoundingBox.Bottom)
                                         {
-                                            if (irowBelow == null || num2 == -1)
+                                            if (irowBelow == null || bestRowPattern == -1)
                                                 break;
                                             if (irowBelow.SheetIndex != irowAtPos.SheetIndex + 1)
                                                 break;
-                                            relSel = relArr4[num2];
+                                            relSel = relArr4[bestRowPattern];
                                             int Value1 = irid2.BoundingBox.Right + relSel.Right + relAbove.Left;
                                             int Value2 = irid2.BoundingBox.Bottom + relSel.Bottom + relAbove.Top;
                                             int Value3 = irid2.BoundingBox.Right + relSel.Right + relAbove.Right;
                                             int n = irid2.BoundingBox.Bottom + relSel.Bottom + relAbove.Bottom;
                                             if (MatchValueToSearchArea((int)ivalue1.BoundingBox.Left, (int)ivalue1.BoundingBox.Top, (int)ivalue1.BoundingBox.Right, (int)ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
-                                                checked { ++relArr[index12].MatchCount; }
-                                                modDebug.log_debug2("AxSearchFieldInTable", "Virtual row " + irowAtPos.Index.ToString() + " + 1: Matched Value " + ivalue1.Text + ", above relation " + index12.ToString());
+                                                checked { ++relArr[relationIndex].MatchCount; }
+                                                modDebug.log_debug2("AxSearchFieldInTable", "Virtual row " + irowAtPos.Index.ToString() + " + 1: Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
                                             }
                                         }
                                     }
@@ -609,10 +609,10 @@ namespace DContextEngine.Finders
                             }
                             if (relBelow.Valid && !relBelow.IsOnNextPage)
                             {
-                                int num5 = irid.Alternatives.Count - 1;
-                                while (num5 >= 0)
+                                int alternativeIndex = irid.Alternatives.Count - 1;
+                                while (alternativeIndex >= 0)
                                 {
-                                    ivalue = irid.Alternatives[num5];
+                                    ivalue = irid.Alternatives[alternativeIndex];
                                     if (ivalue.SheetIndex == irowAtPos.SheetIndex)
                                     {
                                         // The mirror test for below relations. Virtual rows are
@@ -620,15 +620,15 @@ namespace DContextEngine.Finders
                                         // sheet.
                                         if ((double)ivalue.BoundingBox.Bottom >= (double)irowAtPos.BoundingBox.Top)
                                         {
-                                            bool flag3 = true;
+                                            bool outsideNeighbourRow = true;
                                             if (irowBelow != null)
                                             {
                                                 if ((double)ivalue.BoundingBox.Bottom >= (double)irowBelow.BoundingBox.Top && ivalue.SheetIndex == irowBelow.SheetIndex)
                                                 {
-                                                    flag3 = false;
+                                                    outsideNeighbourRow = false;
                                                 }
                                             }
-                                            if (flag3)
+                                            if (outsideNeighbourRow)
                                             {
                                                 int Value1 = irid2.BoundingBox.Right + relBelow.Left;
                                                 int Value2 = irid2.BoundingBox.Bottom + relBelow.Top;
@@ -636,105 +636,105 @@ namespace DContextEngine.Finders
                                                 int n = irid2.BoundingBox.Bottom + relBelow.Bottom;
                                                 if (MatchValueToSearchArea((int)ivalue.BoundingBox.Left, (int)ivalue.BoundingBox.Top, (int)ivalue.BoundingBox.Right, (int)ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
-                                                    checked { ++relArr3[index12].MatchCount; }
-                                                    modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + index12.ToString());
+                                                    checked { ++relArr3[relationIndex].MatchCount; }
+                                                    modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
                                                 }
                                             }
                                         }
                                         else if ((double)ivalue.BoundingBox.Bottom < (double)irowAtPos.BoundingBox.Top)
                                         {
-                                            if (irowAbove == null || num2 == -1)
+                                            if (irowAbove == null || bestRowPattern == -1)
                                                 break;
                                             if (irowAbove.SheetIndex + 1 != irowAtPos.SheetIndex)
                                                 break;
-                                            relSel = relArr4[num2];
+                                            relSel = relArr4[bestRowPattern];
                                             int Value1 = irid2.BoundingBox.Right + relSel.Right + relBelow.Left;
                                             int Value2 = irid2.BoundingBox.Bottom - relSel.Bottom + relBelow.Top;
                                             int Value3 = irid2.BoundingBox.Right + relSel.Right + relBelow.Right;
                                             int n = irid2.BoundingBox.Bottom - relSel.Bottom + relBelow.Bottom;
                                             if (MatchValueToSearchArea((int)ivalue.BoundingBox.Left, (int)ivalue.BoundingBox.Top, (int)ivalue.BoundingBox.Right, (int)ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
-                                                checked { ++relArr3[index12].MatchCount; }
-                                                modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + index12.ToString());
+                                                checked { ++relArr3[relationIndex].MatchCount; }
+                                                modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
                                             }
                                         }
                                     }
                                     else if (ivalue.SheetIndex < irowAtPos.SheetIndex)
                                         break;
-                                    checked { num5 += -1; }
+                                    checked { alternativeIndex += -1; }
                                 }
                             }
-                            checked { ++index12; }
+                            checked { ++relationIndex; }
                         }
                     }
                     // Slide the three-row window down by one. irowBelow becomes null past the last
                     // row.
                     irowAbove = irowAtPos;
                     irowAtPos = irowBelow;
-                    irowBelow = pegr_td.Rows.Count <= index11 + 2 ? (IRow)null : pegr_td.Rows[index11 + 2];
-                    checked { ++index11; }
+                    irowBelow = pegr_td.Rows.Count <= rowIndex + 2 ? (IRow)null : pegr_td.Rows[rowIndex + 2];
+                    checked { ++rowIndex; }
                 }
-                int num7 = -1;
-                int num8 = -1;
-                int num9 = -1;
-                int num10 = -1;
-                int index13 = 0;
-                while (index13 <= irid.Alternatives.Count - 1)
+                int bestAbove = -1;
+                int bestBelow = -1;
+                int bestAboveMatches = -1;
+                int bestBelowMatches = -1;
+                int candidateIndex = 0;
+                while (candidateIndex <= irid.Alternatives.Count - 1)
                 {
-                    relAbove = relArr[index13];
-                    relBelow = relArr3[index13];
+                    relAbove = relArr[candidateIndex];
+                    relBelow = relArr3[candidateIndex];
                     if (relAbove.Valid && relAbove.MatchCount > 0)
                     {
-                        modDebug.log_debug2("AxSearchFieldInTable", "Above relation " + index13.ToString() + ": Match count " + relAbove.MatchCount.ToString());
+                        modDebug.log_debug2("AxSearchFieldInTable", "Above relation " + candidateIndex.ToString() + ": Match count " + relAbove.MatchCount.ToString());
                         // The relation matching the most rows wins. On a tie, one whose above and
                         // below rows agree replaces the earlier one.
-                        if (relAbove.MatchCount > num9)
+                        if (relAbove.MatchCount > bestAboveMatches)
                         {
-                            num7 = index13;
-                            num9 = relAbove.MatchCount;
+                            bestAbove = candidateIndex;
+                            bestAboveMatches = relAbove.MatchCount;
                         }
-                        else if (relAbove.MatchCount == num9 && relBelow.Valid && relAbove.RowIndex == relBelow.RowIndex)
+                        else if (relAbove.MatchCount == bestAboveMatches && relBelow.Valid && relAbove.RowIndex == relBelow.RowIndex)
                         {
-                            num7 = index13;
-                            num9 = relAbove.MatchCount;
+                            bestAbove = candidateIndex;
+                            bestAboveMatches = relAbove.MatchCount;
                         }
                     }
                     if (relBelow.Valid && relBelow.MatchCount > 0)
                     {
-                        modDebug.log_debug2("AxSearchFieldInTable", "Below relation " + index13.ToString() + ": Match count " + relBelow.MatchCount.ToString());
-                        if (relBelow.MatchCount > num10)
+                        modDebug.log_debug2("AxSearchFieldInTable", "Below relation " + candidateIndex.ToString() + ": Match count " + relBelow.MatchCount.ToString());
+                        if (relBelow.MatchCount > bestBelowMatches)
                         {
-                            num8 = index13;
-                            num10 = relBelow.MatchCount;
+                            bestBelow = candidateIndex;
+                            bestBelowMatches = relBelow.MatchCount;
                         }
-                        else if (relBelow.MatchCount == num10 && relAbove.Valid && relBelow.RowIndex == relAbove.RowIndex)
+                        else if (relBelow.MatchCount == bestBelowMatches && relAbove.Valid && relBelow.RowIndex == relAbove.RowIndex)
                         {
-                            num8 = index13;
-                            num10 = relBelow.MatchCount;
+                            bestBelow = candidateIndex;
+                            bestBelowMatches = relBelow.MatchCount;
                         }
                     }
-                    checked { ++index13; }
+                    checked { ++candidateIndex; }
                 }
-                if (num9 > num10)
+                if (bestAboveMatches > bestBelowMatches)
                 {
-                    relSel = relArr[num7];
-                    modDebug.log_debug2("AxSearchFieldInTable", "Selected above relation " + num7.ToString());
+                    relSel = relArr[bestAbove];
+                    modDebug.log_debug2("AxSearchFieldInTable", "Selected above relation " + bestAbove.ToString());
                 }
-                else if (num10 > num9)
+                else if (bestBelowMatches > bestAboveMatches)
                 {
-                    relSel = relArr3[num8];
-                    modDebug.log_debug2("AxSearchFieldInTable", "Selected below relation " + num8.ToString());
+                    relSel = relArr3[bestBelow];
+                    modDebug.log_debug2("AxSearchFieldInTable", "Selected below relation " + bestBelow.ToString());
                 }
-                else if (num7 > -1 && num8 > -1)
+                else if (bestAbove > -1 && bestBelow > -1)
                 {
-                    if (relArr3[num8].RowIndex == relArr[num7].RowIndex && num8 == num7)
+                    if (relArr3[bestBelow].RowIndex == relArr[bestAbove].RowIndex && bestBelow == bestAbove)
                     {
-                        relSel = relArr[num7];
-                        modDebug.log_debug2("AxSearchFieldInTable", "Selected inside relation " + num7.ToString());
+                        relSel = relArr[bestAbove];
+                        modDebug.log_debug2("AxSearchFieldInTable", "Selected inside relation " + bestAbove.ToString());
                     }
                     else
                     {
-                        modDebug.log_debug("AxSearchFieldInTable", "Equal matches for above relation " + num7.ToString() + " and below relation " + num8.ToString() + "! For safety reasons, no matching will be done");
+                        modDebug.log_debug("AxSearchFieldInTable", "Equal matches for above relation " + bestAbove.ToString() + " and below relation " + bestBelow.ToString() + "! For safety reasons, no matching will be done");
                         return bResult;
                     }
                 }
@@ -743,7 +743,7 @@ namespace DContextEngine.Finders
                 IValue ivalue2 = (IValue)null;
                 foreach (IRow row in pegr_td.Rows)
                 {
-                    bool flag = false;
+                    bool rowAssigned = false;
                     irid2 = (IField)row.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
                     if (irid2 != null)
                     {
@@ -762,7 +762,7 @@ namespace DContextEngine.Finders
                                     irid3 = (IField)row.Regions.get_Item((object)sf.TargetField);
                                     if (irid3 != null)
                                     {
-                                        flag = true;
+                                        rowAssigned = true;
                                         irid3.Value.AssignEx(ivalue1);
                                         irid3.SetSheetRef(ivalue1.SheetIndex, (ESheetSide)ivalue1.SheetSide);
                                         ivalue2 = ivalue1;
@@ -774,7 +774,7 @@ namespace DContextEngine.Finders
                         }
                         // With PositionSearchMode bit 1 set, a row without its own match inherits
                         // the last assigned value.
-                        if (!flag && (sf.PositionSearchMode & 1) == 1 && ivalue2 != null)
+                        if (!rowAssigned && (sf.PositionSearchMode & 1) == 1 && ivalue2 != null)
                         {
                             irid3 = (IField)row.Regions.get_Item((object)sf.TargetField);
                             ContextGlobals.AssignValues(irid3.Value, ivalue2);
