@@ -162,10 +162,10 @@ namespace DContextEngine.Finders
                 TGeomRelation[] relArr = new TGeomRelation[irid.Alternatives.Count];
                 TGeomRelation[] relArr3 = new TGeomRelation[irid.Alternatives.Count];
                 IValue ivalue = irid.Alternatives[0];
-                IRow irowP1 = (IRow)null;
-                IRow irowP2 = (IRow)null;
-                IRow irowN1 = (IRow)null;
-                IRow irowN2 = (IRow)null;
+                IRow irowP1 = null;
+                IRow irowP2 = null;
+                IRow irowN1 = null;
+                IRow irowN2 = null;
                 modDebug.log_debug2("AxSearchFieldInTable", "Init above row");
                 modDebug.log_debug2("AxSearchFieldInTable", "Value: 0" + modDebug.PrintIValue(ivalue));
                 int topRowIndex = 0;
@@ -174,7 +174,7 @@ namespace DContextEngine.Finders
                 // document order.
                 while (topRowIndex <= pegr_td.Rows.Count - 1)
                 {
-                    if ((double)ivalue.BoundingBox.Top <= (double)pegr_td.Rows[topRowIndex].BoundingBox.Bottom && ivalue.SheetIndex == pegr_td.Rows[topRowIndex].SheetIndex || ivalue.SheetIndex < pegr_td.Rows[topRowIndex].SheetIndex)
+                    if (ivalue.BoundingBox.Top <= pegr_td.Rows[topRowIndex].BoundingBox.Bottom && ivalue.SheetIndex == pegr_td.Rows[topRowIndex].SheetIndex || ivalue.SheetIndex < pegr_td.Rows[topRowIndex].SheetIndex)
                     {
                         irowP1 = pegr_td.Rows[topRowIndex];
                         modDebug.log_debug2("AxSearchFieldInTable", "Start above row: " + topRowIndex.ToString() + modDebug.PrintRowBBox(irowP1));
@@ -185,7 +185,7 @@ namespace DContextEngine.Finders
                         }
                         else
                         {
-                            irowP2 = (IRow)null;
+                            irowP2 = null;
                             break;
                         }
                     }
@@ -203,7 +203,7 @@ namespace DContextEngine.Finders
                 int bottomRowIndex = pegr_td.Rows.Count - 1;
                 while (bottomRowIndex >= 0)
                 {
-                    if ((double)ivalue.BoundingBox.Bottom >= (double)pegr_td.Rows[bottomRowIndex].BoundingBox.Top && ivalue.SheetIndex == pegr_td.Rows[bottomRowIndex].SheetIndex || ivalue.SheetIndex > pegr_td.Rows[bottomRowIndex].SheetIndex)
+                    if (ivalue.BoundingBox.Bottom >= pegr_td.Rows[bottomRowIndex].BoundingBox.Top && ivalue.SheetIndex == pegr_td.Rows[bottomRowIndex].SheetIndex || ivalue.SheetIndex > pegr_td.Rows[bottomRowIndex].SheetIndex)
                     {
                         irowN1 = pegr_td.Rows[bottomRowIndex];
                         modDebug.log_debug2("AxSearchFieldInTable", "Start below row: " + bottomRowIndex.ToString() + modDebug.PrintRowBBox(irowN1));
@@ -214,7 +214,7 @@ namespace DContextEngine.Finders
                         }
                         else
                         {
-                            irowN2 = (IRow)null;
+                            irowN2 = null;
                             break;
                         }
                     }
@@ -235,7 +235,7 @@ namespace DContextEngine.Finders
                     // related to its nearest row above.
                     while (irowP1 != null)
                     {
-                        if ((double)ivalue.BoundingBox.Top > (double)irowP1.BoundingBox.Bottom && ivalue.SheetIndex == irowP1.SheetIndex || ivalue.SheetIndex > irowP1.SheetIndex)
+                        if (ivalue.BoundingBox.Top > irowP1.BoundingBox.Bottom && ivalue.SheetIndex == irowP1.SheetIndex || ivalue.SheetIndex > irowP1.SheetIndex)
                         {
                             irowP1 = irowP2;
                             if (irowP1 != null)
@@ -248,14 +248,14 @@ namespace DContextEngine.Finders
                                 }
                                 else
                                 {
-                                    irowP2 = (IRow)null;
+                                    irowP2 = null;
                                 }
                             }
                             continue;
                         }
                         if (irowP2 != null)
                         {
-                            if ((double)ivalue.BoundingBox.Top <= (double)irowP2.BoundingBox.Bottom && ivalue.SheetIndex == irowP2.SheetIndex && Math.Abs((double)(ivalue.BoundingBox.Bottom - irowP2.BoundingBox.Bottom)) < Math.Abs((double)(ivalue.BoundingBox.Bottom - irowP1.BoundingBox.Bottom)))
+                            if (ivalue.BoundingBox.Top <= irowP2.BoundingBox.Bottom && ivalue.SheetIndex == irowP2.SheetIndex && Math.Abs((double)(ivalue.BoundingBox.Bottom - irowP2.BoundingBox.Bottom)) < Math.Abs((double)(ivalue.BoundingBox.Bottom - irowP1.BoundingBox.Bottom)))
                             {
                                 irowP1 = irowP2;
                                 if (irowP1 != null)
@@ -269,7 +269,7 @@ namespace DContextEngine.Finders
                                     }
                                     else
                                     {
-                                        irowP2 = (IRow)null;
+                                        irowP2 = null;
                                         continue;
                                     }
                                 }
@@ -301,7 +301,7 @@ namespace DContextEngine.Finders
                             // A relation is the offset of the value's edges from the row's
                             // net-amount field. Left and Right are both measured against that
                             // field's right edge, Top and Bottom against its bottom.
-                            irid2 = (IField)irowP1.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
+                            irid2 = (IField)irowP1.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                             relArr[aboveValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
                             relArr[aboveValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
                             relArr[aboveValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
@@ -319,7 +319,7 @@ namespace DContextEngine.Finders
                     // The mirror image for rows below, walked backwards through the alternatives.
                     while (irowN1 != null)
                     {
-                        if ((double)ivalue.BoundingBox.Bottom < (double)irowN1.BoundingBox.Top && ivalue.SheetIndex == irowN1.SheetIndex || ivalue.SheetIndex < irowN1.SheetIndex)
+                        if (ivalue.BoundingBox.Bottom < irowN1.BoundingBox.Top && ivalue.SheetIndex == irowN1.SheetIndex || ivalue.SheetIndex < irowN1.SheetIndex)
                         {
                             irowN1 = irowN2;
                             if (irowN1 != null)
@@ -332,14 +332,14 @@ namespace DContextEngine.Finders
                                 }
                                 else
                                 {
-                                    irowN2 = (IRow)null;
+                                    irowN2 = null;
                                 }
                             }
                             continue;
                         }
                         if (irowN2 != null)
                         {
-                            if ((double)ivalue.BoundingBox.Bottom >= (double)irowN1.BoundingBox.Top && ivalue.SheetIndex == irowN1.SheetIndex && Math.Abs((double)(ivalue.BoundingBox.Top - irowN2.BoundingBox.Top)) < Math.Abs((double)(ivalue.BoundingBox.Top - irowN1.BoundingBox.Top)))
+                            if (ivalue.BoundingBox.Bottom >= irowN1.BoundingBox.Top && ivalue.SheetIndex == irowN1.SheetIndex && Math.Abs((double)(ivalue.BoundingBox.Top - irowN2.BoundingBox.Top)) < Math.Abs((double)(ivalue.BoundingBox.Top - irowN1.BoundingBox.Top)))
                             {
                                 irowN1 = irowN2;
                                 if (irowN1 != null)
@@ -353,7 +353,7 @@ namespace DContextEngine.Finders
                                     }
                                     else
                                     {
-                                        irowN2 = (IRow)null;
+                                        irowN2 = null;
                                         continue;
                                     }
                                 }
@@ -380,7 +380,7 @@ namespace DContextEngine.Finders
                         }
                         else
                         {
-                            irid2 = (IField)irowN1.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
+                            irid2 = (IField)irowN1.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                             relArr3[belowValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
                             relArr3[belowValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
                             relArr3[belowValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
@@ -435,8 +435,8 @@ namespace DContextEngine.Finders
                         if (irow.SheetIndex == irow4.SheetIndex)
                         {
                             checked { ++rowPatternCount; }
-                            irid2 = (IField)irow.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
-                            irid3 = (IField)irow4.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
+                            irid2 = (IField)irow.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
+                            irid3 = (IField)irow4.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                             relArr4[pairIndex].Valid = false;
                             if (irid2 != null && irid3 != null)
                             {
@@ -462,8 +462,8 @@ namespace DContextEngine.Finders
                                 irow4 = pegr_td.Rows[scoredPairIndex + 1];
                                 if (irow.SheetIndex == irow4.SheetIndex)
                                 {
-                                    irid2 = (IField)irow.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
-                                    irid3 = (IField)irow4.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
+                                    irid2 = (IField)irow.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
+                                    irid3 = (IField)irow4.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                                     if (irid2 != null && irid3 != null)
                                     {
                                         int Value1 = irid2.BoundingBox.Right + relSel.Left;
@@ -473,7 +473,7 @@ namespace DContextEngine.Finders
                                         // Each pattern is scored by how many adjacent pairs it
                                         // reproduces, with 30% horizontal and 70% vertical
                                         // coverage.
-                                        if (MatchValueToSearchArea((int)irid3.BoundingBox.Left, (int)irid3.BoundingBox.Top, (int)irid3.BoundingBox.Right, (int)irid3.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
+                                        if (MatchValueToSearchArea(irid3.BoundingBox.Left, irid3.BoundingBox.Top, irid3.BoundingBox.Right, irid3.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             checked { ++relArr4[patternIndex].MatchCount; }
                                     }
                                 }
@@ -538,13 +538,13 @@ namespace DContextEngine.Finders
                     }
                     checked { ++laterValueIndex; }
                 }
-                IRow irowAbove = (IRow)null;
+                IRow irowAbove = null;
                 IRow irowAtPos = pegr_td.Rows[0];
-                IRow irowBelow = pegr_td.Rows.Count <= 1 ? (IRow)null : pegr_td.Rows[1];
+                IRow irowBelow = pegr_td.Rows.Count <= 1 ? null : pegr_td.Rows[1];
                 int rowIndex = 0;
                 while (rowIndex <= pegr_td.Rows.Count - 1)
                 {
-                    irid2 = (IField)irowAtPos.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
+                    irid2 = (IField)irowAtPos.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                     if (irid2 != null)
                     {
                         // Calc Above (Row - 1) to this Row, if Ralation is working, search a value inside Row
@@ -562,12 +562,12 @@ namespace DContextEngine.Finders
                                         // The value counts for this row only if it starts at or
                                         // above the row's bottom and not already within the
                                         // previous row.
-                                        if ((double)ivalue1.BoundingBox.Top <= (double)irowAtPos.BoundingBox.Bottom)
+                                        if (ivalue1.BoundingBox.Top <= irowAtPos.BoundingBox.Bottom)
                                         {
                                             bool outsideNeighbourRow = true;
                                             if (irowAbove != null)
                                             {
-                                                if ((double)ivalue1.BoundingBox.Top <= (double)irowAbove.BoundingBox.Bottom && ivalue1.SheetIndex == irowAbove.SheetIndex)
+                                                if (ivalue1.BoundingBox.Top <= irowAbove.BoundingBox.Bottom && ivalue1.SheetIndex == irowAbove.SheetIndex)
                                                 {
                                                     outsideNeighbourRow = false;
                                                 }
@@ -578,14 +578,14 @@ namespace DContextEngine.Finders
                                                 int Value2 = irid2.BoundingBox.Bottom + relAbove.Top;
                                                 int Value3 = irid2.BoundingBox.Right + relAbove.Right;
                                                 int n = irid2.BoundingBox.Bottom + relAbove.Bottom;
-                                                if (MatchValueToSearchArea((int)ivalue1.BoundingBox.Left, (int)ivalue1.BoundingBox.Top, (int)ivalue1.BoundingBox.Right, (int)ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
+                                                if (MatchValueToSearchArea(ivalue1.BoundingBox.Left, ivalue1.BoundingBox.Top, ivalue1.BoundingBox.Right, ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
                                                     checked { ++relArr[relationIndex].MatchCount; }
                                                     modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
                                                 }
                                             }
                                         }
-                                        else if ((double)ivalue1.BoundingBox.Top > (double)irowAtPos.BoundingBox.Bottom)
+                                        else if (ivalue1.BoundingBox.Top > irowAtPos.BoundingBox.Bottom)
                                         {
                                             if (irowBelow == null || bestRowPattern == -1)
                                                 break;
@@ -596,7 +596,7 @@ namespace DContextEngine.Finders
                                             int Value2 = irid2.BoundingBox.Bottom + relSel.Bottom + relAbove.Top;
                                             int Value3 = irid2.BoundingBox.Right + relSel.Right + relAbove.Right;
                                             int n = irid2.BoundingBox.Bottom + relSel.Bottom + relAbove.Bottom;
-                                            if (MatchValueToSearchArea((int)ivalue1.BoundingBox.Left, (int)ivalue1.BoundingBox.Top, (int)ivalue1.BoundingBox.Right, (int)ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
+                                            if (MatchValueToSearchArea(ivalue1.BoundingBox.Left, ivalue1.BoundingBox.Top, ivalue1.BoundingBox.Right, ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
                                                 checked { ++relArr[relationIndex].MatchCount; }
                                                 modDebug.log_debug2("AxSearchFieldInTable", "Virtual row " + irowAtPos.Index.ToString() + " + 1: Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
@@ -618,12 +618,12 @@ namespace DContextEngine.Finders
                                         // The mirror test for below relations. Virtual rows are
                                         // projected upwards towards a previous row on the prior
                                         // sheet.
-                                        if ((double)ivalue.BoundingBox.Bottom >= (double)irowAtPos.BoundingBox.Top)
+                                        if (ivalue.BoundingBox.Bottom >= irowAtPos.BoundingBox.Top)
                                         {
                                             bool outsideNeighbourRow = true;
                                             if (irowBelow != null)
                                             {
-                                                if ((double)ivalue.BoundingBox.Bottom >= (double)irowBelow.BoundingBox.Top && ivalue.SheetIndex == irowBelow.SheetIndex)
+                                                if (ivalue.BoundingBox.Bottom >= irowBelow.BoundingBox.Top && ivalue.SheetIndex == irowBelow.SheetIndex)
                                                 {
                                                     outsideNeighbourRow = false;
                                                 }
@@ -634,14 +634,14 @@ namespace DContextEngine.Finders
                                                 int Value2 = irid2.BoundingBox.Bottom + relBelow.Top;
                                                 int Value3 = irid2.BoundingBox.Right + relBelow.Right;
                                                 int n = irid2.BoundingBox.Bottom + relBelow.Bottom;
-                                                if (MatchValueToSearchArea((int)ivalue.BoundingBox.Left, (int)ivalue.BoundingBox.Top, (int)ivalue.BoundingBox.Right, (int)ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
+                                                if (MatchValueToSearchArea(ivalue.BoundingBox.Left, ivalue.BoundingBox.Top, ivalue.BoundingBox.Right, ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
                                                     checked { ++relArr3[relationIndex].MatchCount; }
                                                     modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
                                                 }
                                             }
                                         }
-                                        else if ((double)ivalue.BoundingBox.Bottom < (double)irowAtPos.BoundingBox.Top)
+                                        else if (ivalue.BoundingBox.Bottom < irowAtPos.BoundingBox.Top)
                                         {
                                             if (irowAbove == null || bestRowPattern == -1)
                                                 break;
@@ -652,7 +652,7 @@ namespace DContextEngine.Finders
                                             int Value2 = irid2.BoundingBox.Bottom - relSel.Bottom + relBelow.Top;
                                             int Value3 = irid2.BoundingBox.Right + relSel.Right + relBelow.Right;
                                             int n = irid2.BoundingBox.Bottom - relSel.Bottom + relBelow.Bottom;
-                                            if (MatchValueToSearchArea((int)ivalue.BoundingBox.Left, (int)ivalue.BoundingBox.Top, (int)ivalue.BoundingBox.Right, (int)ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
+                                            if (MatchValueToSearchArea(ivalue.BoundingBox.Left, ivalue.BoundingBox.Top, ivalue.BoundingBox.Right, ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
                                                 checked { ++relArr3[relationIndex].MatchCount; }
                                                 modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
@@ -671,7 +671,7 @@ namespace DContextEngine.Finders
                     // row.
                     irowAbove = irowAtPos;
                     irowAtPos = irowBelow;
-                    irowBelow = pegr_td.Rows.Count <= rowIndex + 2 ? (IRow)null : pegr_td.Rows[rowIndex + 2];
+                    irowBelow = pegr_td.Rows.Count <= rowIndex + 2 ? null : pegr_td.Rows[rowIndex + 2];
                     checked { ++rowIndex; }
                 }
                 int bestAbove = -1;
@@ -744,7 +744,7 @@ namespace DContextEngine.Finders
                 foreach (IRow row in pegr_td.Rows)
                 {
                     bool rowAssigned = false;
-                    irid2 = (IField)row.Regions.get_Item((object)ContextBase.gFieldMapping.PosTotalNetAmount);
+                    irid2 = (IField)row.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                     if (irid2 != null)
                     {
                         // Each row takes the first alternative on its sheet that fits the chosen
@@ -757,9 +757,9 @@ namespace DContextEngine.Finders
                                 int Value2 = irid2.BoundingBox.Bottom + relSel.Top;
                                 int Value3 = irid2.BoundingBox.Right + relSel.Right;
                                 int n = irid2.BoundingBox.Bottom + relSel.Bottom;
-                                if (MatchValueToSearchArea((int)ivalue1.BoundingBox.Left, (int)ivalue1.BoundingBox.Top, (int)ivalue1.BoundingBox.Right, (int)ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
+                                if (MatchValueToSearchArea(ivalue1.BoundingBox.Left, ivalue1.BoundingBox.Top, ivalue1.BoundingBox.Right, ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                 {
-                                    irid3 = (IField)row.Regions.get_Item((object)sf.TargetField);
+                                    irid3 = (IField)row.Regions.get_Item(sf.TargetField);
                                     if (irid3 != null)
                                     {
                                         rowAssigned = true;
@@ -776,7 +776,7 @@ namespace DContextEngine.Finders
                         // the last assigned value.
                         if (!rowAssigned && (sf.PositionSearchMode & 1) == 1 && ivalue2 != null)
                         {
-                            irid3 = (IField)row.Regions.get_Item((object)sf.TargetField);
+                            irid3 = (IField)row.Regions.get_Item(sf.TargetField);
                             ContextGlobals.AssignValues(irid3.Value, ivalue2);
                             irid3.SetSheetRef(ivalue2.SheetIndex, (ESheetSide)ivalue2.SheetSide);
                             modDebug.log_debug("AxSearchFieldInTable", "Carry Value '" + ivalue2.Text + "' over to row " + irid3.RowIndex.ToString());
