@@ -718,8 +718,7 @@ namespace DContextEngine.Finders
             for (int i = LastIndex0 - 1; i >= RowIndex0; i--)
             {
                 IRow r = Workingtable.Rows[i];
-                bool flag = flags[r.Index - RowIndex0];
-                if (!flag)
+                if (!flags[r.Index - RowIndex0])
                 {
                     modDebug.log_debug2("GenerateTable", "reject line " + i + ": " + Texts[r.Index - RowIndex0]);
                     Workingtable.Rows.Remove(i);
