@@ -19,7 +19,7 @@ public class ExtenderTests
         return e.OnFireDataScript(0, "OnComplete", EDataEventType.EventTypeDocument, null, ref result, ref parameters);
     }
 
-    // job 31: lifecycle
+    // Lifecycle
     [Fact]
     public void LifecycleClaimsEventsOnlyWhenSearchesAreConfiguredAndEndsWithDisconnect()
     {
@@ -36,7 +36,7 @@ public class ExtenderTests
         }
     }
 
-    // job 32: searches when a document completes
+    // Searches when a document completes
     [Fact]
     public void OnCompleteWritesRegexMatchIntoTheResult()
     {
@@ -67,7 +67,7 @@ public class ExtenderTests
         }
     }
 
-    // job 33: a script's generating constraint
+    // A script's generating constraint
     [Fact]
     public void ConstraintFillsTargetsFromTheMasterDataRowOfTheKey()
     {
@@ -114,7 +114,7 @@ public class ExtenderTests
         }
     }
 
-    // job 34: verifier events
+    // Verifier events
     [Fact]
     public void PrepareDbSearchHandsTheDialogTheTableAndInitialValues()
     {
@@ -141,7 +141,7 @@ public class ExtenderTests
         }
     }
 
-    // job 35: the ISF2Engine service for other components
+    // The ISF2Engine service for other components
     [Fact]
     public void EngineListsItsSearchesAndTheirConfiguration()
     {
@@ -166,7 +166,7 @@ public class ExtenderTests
         }
     }
 
-    // job 36: the search-field configuration model
+    // The search-field configuration model
     [Fact]
     public void FieldSettingsRoundTripThroughTheConfigurationNode()
     {
@@ -192,7 +192,7 @@ public class ExtenderTests
         Assert.NotNull(back.VerifySettings.DbDialogSettings);
     }
 
-    // job 37: master data attached for a column match
+    // Master data attached for a column match
     [Fact]
     public void ColumnMatchOnCompleteFillsTheTargetFromTheMasterDataRow()
     {
