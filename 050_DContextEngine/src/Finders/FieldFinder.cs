@@ -1357,9 +1357,8 @@ namespace DContextEngine.Finders
                 // fractions of page height (e.g. 0.0 to 0.3 for the top 30%).
                 if ((double)line.Top / (double)page.MaxHeight >= sf.VerticalSearchAreaStart && (double)line.Top / (double)page.MaxHeight <= sf.VerticalSearchAreaEnd)
                 {
-                    int i = 0;
-                    int num6 = line.fields.Count - 1;
-                    for (int i2 = i; i2 <= num6; i2++)
+                    int lastField = line.fields.Count - 1;
+                    for (int i2 = 0; i2 <= lastField; i2++)
                     {
                         field item = line.fields[i2];
                         string value = item.value;
@@ -1390,27 +1389,26 @@ namespace DContextEngine.Finders
         private int BestKeyOnly(CSearchField sf, VarArray<field> FoundKeys, IField tfield)
         {
             int result = 0;
-            double num3 = -100.0;
-            field item = (field)null;
+            double bestQuality = -100.0;
+            field item = null;
             string szV;
            int RowId;
             VarArray<field> vas = FoundKeys;
-            int num = 0;
-            int num2 = vas.Count - 1;
-            for (int i = num; i <= num2; i++)
+            int lastIndex = vas.Count - 1;
+            for (int i = 0; i <= lastIndex; i++)
             {
                 field field = vas[i];
-                if (field.CustomSearchQuality > num3)
+                if (field.CustomSearchQuality > bestQuality)
                 {
                     item = field;
-                    num3 = field.CustomSearchQuality;
+                    bestQuality = field.CustomSearchQuality;
                 }
             }
             szV = "";
             RowId = -1;
             // Quality starts at -100, so this holds only when at least one key had a quality of
             // zero or more.
-            if (num3 >= 0.0)
+            if (bestQuality >= 0.0)
             {
                 // With a lookup table and result column, the assigned text comes from the table
                 // row the key matched, not from the document text.
@@ -1507,11 +1505,10 @@ namespace DContextEngine.Finders
         private int ByRowIdKeyOnly(CSearchField sf, VarArray<field> FoundKeys, IField tfield)
         {
             int RowId = -1;
-            field item = (field)null;
+            field item = null;
             VarArray<field> vas = FoundKeys;
-            int num = 0;
-            int num2 = vas.Count - 1;
-            for (int i = num; i <= num2; i++)
+            int lastIndex = vas.Count - 1;
+            for (int i = 0; i <= lastIndex; i++)
             {
                 field field = vas[i];
                 if (RowId < 0 || field.CustomSearchRowId < RowId)
@@ -1519,7 +1516,7 @@ namespace DContextEngine.Finders
                     item = field;
                     RowId = field.CustomSearchRowId;
                 }
-                if (i < num2) continue;
+                if (i < lastIndex) continue;
                 string s;
                 if (sf.KeyMatchParams.Table.Length > 0 && sf.KeyMatchParams.ResultColumn.Length > 0)
                 {
@@ -1603,30 +1600,29 @@ namespace DContextEngine.Finders
 
         private int UniqueAndDefaultKeyOnly(CSearchField sf, VarArray<field> FoundKeys, IField tfield)
         {
-            bool flag = true;
-            field item = (field)null;
-            double num3 = 0.0;
+            bool isUnique = true;
+            field item = null;
+            double outputQuality = 0.0;
             string szOutput = "";
            int RowId = 0;
 
             VarArray<field> vas = FoundKeys;
-            int num = 0;
-            int num2 = vas.Count - 1;
-            for (int i = num; i <= num2; i++)
+            int lastIndex = vas.Count - 1;
+            for (int i = 0; i <= lastIndex; i++)
             {
                 field item2 = vas[i];
                 string szV;
 
                 if (sf.KeyMatchParams.Table.Length > 0 && sf.KeyMatchParams.ResultColumn.Length > 0)
                 {
-                    int int7 = item2.CustomSearchRowId;
+                    int keyRowId = item2.CustomSearchRowId;
                     if (sf.KeyMatchParams.bIgnoreLeadingZeros)
                     {
-                        szV = Training.DeleteLeadingZeros(CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, int7));
+                        szV = Training.DeleteLeadingZeros(CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, keyRowId));
                     }
                     else
                     {
-                        szV = CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, int7);
+                        szV = CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, keyRowId);
                     }
                 }
                 else
@@ -1658,7 +1654,7 @@ namespace DContextEngine.Finders
                     if (szOutput.Length == 0)
                     {
                         szOutput = szV;
-                        num3 = item2.CustomSearchQuality;
+                        outputQuality = item2.CustomSearchQuality;
                         item = item2;
                     }
                     else if ((sf.KeyMatchParams.bNoCase && szOutput.ToLower() != szV.ToLower()) || (!sf.KeyMatchParams.bNoCase && szOutput != szV))
@@ -1667,33 +1663,32 @@ namespace DContextEngine.Finders
                         // (quality 1.0) and the current one is not. Differing values of the same
                         // class abort the unique search and list the distinct values as
                         // alternatives instead.
-                        if (item2.CustomSearchQuality == 1.0 && num3 < 1.0)
+                        if (item2.CustomSearchQuality == 1.0 && outputQuality < 1.0)
                         {
                             szOutput = szV;
-                            num3 = item2.CustomSearchQuality;
+                            outputQuality = item2.CustomSearchQuality;
                             item = item2;
                         }
-                        else if ((num3 < 1.0 && item2.CustomSearchQuality < 1.0) || (num3 == 1.0 && item2.CustomSearchQuality == 1.0))
+                        else if ((outputQuality < 1.0 && item2.CustomSearchQuality < 1.0) || (outputQuality == 1.0 && item2.CustomSearchQuality == 1.0))
                         {
-                            flag = false;
+                            isUnique = false;
                             modDebug.log_debug("AxFindField", "Search mode 'Unique', but results are not equal, search aborted");
                             CDictionary<object, object> UniqueWords = new CDictionary<object, object>();
                             tfield.Alternatives.Clear();
-                            int num4 = 0;
-                            int num5 = FoundKeys.Count - 1;
-                            for (int j = num4; j <= num5; j++)
+                            int lastKey = FoundKeys.Count - 1;
+                            for (int j = 0; j <= lastKey; j++)
                             {
                                 item2 = FoundKeys[j];
                                 if (sf.KeyMatchParams.Table.Length > 0 && sf.KeyMatchParams.ResultColumn.Length > 0)
                                 {
-                                    int int7 = item2.CustomSearchRowId;
+                                    int keyRowId = item2.CustomSearchRowId;
                                     if (sf.KeyMatchParams.bIgnoreLeadingZeros)
                                     {
-                                        szV = Training.DeleteLeadingZeros(CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, int7));
+                                        szV = Training.DeleteLeadingZeros(CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, keyRowId));
                                     }
                                     else
                                     {
-                                        szV = CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, int7);
+                                        szV = CatDB4Context.Select(sf.KeyMatchParams.Table, sf.KeyMatchParams.ResultColumn, keyRowId);
                                     }
                                 }
                                 else
@@ -1739,7 +1734,7 @@ namespace DContextEngine.Finders
                     }
                 }
             }
-            if (flag && szOutput.Length > 0)
+            if (isUnique && szOutput.Length > 0)
             {
                 tfield.Value.Text = szOutput;
                 
@@ -1758,9 +1753,8 @@ namespace DContextEngine.Finders
             int result = 0;
             if (FoundKeys.Count > 0)
             {
-                int num2 = 0;
-                int num3 = FoundKeys.Count - 1;
-                for (int j = num2; j <= num3; j++)
+                int lastIndex = FoundKeys.Count - 1;
+                for (int j = 0; j <= lastIndex; j++)
                 {
                     field item = FoundKeys[j];
                     string szV;
@@ -1889,16 +1883,14 @@ namespace DContextEngine.Finders
 
         private void FindAdditionalKeys(VarArray<field> FoundKeys, CPage page, CSearchField sf, int newIdCurrent)
         {
-            int lidx = 0;
-            int num4 = page.Lines.Count - 1;
-            for (int l24 = lidx; l24 <= num4; l24++)
+            int lastLine = page.Lines.Count - 1;
+            for (int lineIndex = 0; lineIndex <= lastLine; lineIndex++)
             {
-                Line Line = page.Lines[l24];
+                Line Line = page.Lines[lineIndex];
                 VarArray<field> FoundFields = new VarArray<field>();
                 bool bKey = false;
-                int idx = 0;
-                int num6 = Line.fields.Count - 1;
-                for (int i2 = idx; i2 <= num6; i2++)
+                int lastField = Line.fields.Count - 1;
+                for (int i2 = 0; i2 <= lastField; i2++)
                 {
                     field fieldX = Line.fields[i2];
                     string value = fieldX.value;
@@ -1939,13 +1931,12 @@ namespace DContextEngine.Finders
                     Line newLine = Line.Clone();
                     newLine.fields = FoundFields;
                     string strBuf = "";
-                    int j = 0;
-                    int num10 = FoundFields.Count - 1;
-                    for (int i2 = j; i2 <= num10; i2++)
+                    int lastFoundField = FoundFields.Count - 1;
+                    for (int i2 = 0; i2 <= lastFoundField; i2++)
                     {
                         field fieldX1 = FoundFields[i2];
                         fieldX1.posL = i2;
-                        fieldX1.lIndex = l24;
+                        fieldX1.lIndex = lineIndex;
                         newLine.Top = Math.Min(newLine.Top, fieldX1.Top);
                         newLine.Bottom = Math.Max(newLine.Bottom, fieldX1.Bottom);
                         newLine.Left = Math.Min(newLine.Left, fieldX1.Left);
@@ -1953,7 +1944,7 @@ namespace DContextEngine.Finders
                         strBuf = strBuf + " (" + i2.ToString() + ") '" + fieldX1.value + "', ";
                     }
                     newLine.dbuf = strBuf;
-                    page.Lines[l24] = newLine;
+                    page.Lines[lineIndex] = newLine;
                 }
             }
         }
@@ -2231,7 +2222,7 @@ namespace DContextEngine.Finders
                         if (minCustomSearchQuality == 1000000.0)
                             minCustomSearchQuality = 1.0;
                         double qMax = -1.0;
-                        field fMax = (field)null;
+                        field fMax = null;
                         for (int i = cands.GetLowerBound(0); i <= cands.GetUpperBound(0); i++)
                         {
                             field cand = FoundValueCands4Keys[cands[i]];
@@ -2481,10 +2472,10 @@ namespace DContextEngine.Finders
                             }
                         case CSearchField.EDocSearchMode.All:
                             {
-                                int num = EnhancedText.PageCount - 1;
+                                int lastPage = EnhancedText.PageCount - 1;
                                 // All mode searches pages from last to first and stops at the
                                 // first hit, unless every key is wanted.
-                                for (int i = num; i >= 0; i--)
+                                for (int i = lastPage; i >= 0; i--)
                                 {
                                     CPage page = EnhancedText.GetPage(i);
                                     EnhancedText.InitSegmentMergeWidth(i);
@@ -2521,8 +2512,8 @@ namespace DContextEngine.Finders
                                 }
                                 else
                                 {
-                                    int num = EnhancedText.PageCount - 1;
-                                    for (int i = 0; i <= num; i++)
+                                    int lastPage = EnhancedText.PageCount - 1;
+                                    for (int i = 0; i <= lastPage; i++)
                                     {
                                         CPage page = EnhancedText.GetPage(i);
                                         EnhancedText.InitSegmentMergeWidth(i);
@@ -2547,14 +2538,14 @@ namespace DContextEngine.Finders
                     }
                     // Field weight is added for every search that gets this far, whether or not a
                     // value was found.
-                    bool flag = result == 1;
+                    bool found = result == 1;
                     if (SuperDoc != null)
                         if (FieldWeights.AreUsed)
                         {
                             SuperDoc.AddFieldWeight(FieldWeights.CustomSearch);
                             modDebug.log_debug("AxSearchField", "Field weight increased to: " + SuperDoc.GetFieldWeights());
                         }
-                    return flag;
+                    return found;
                 }
             }
             catch (Exception e)
