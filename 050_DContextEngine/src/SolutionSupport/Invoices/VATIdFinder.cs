@@ -557,41 +557,41 @@ namespace DContextEngine.SolutionSupport.Invoices
 			if (!long.TryParse(NumberStr, out number))
 				return false;
 			// The first two digits must be at least 54.
-			int num = int.Parse(NumberStr.Substring(0, 2));
-			if (num < 54)
+			int year = int.Parse(NumberStr.Substring(0, 2));
+			if (year < 54)
 				return false;
 			// Positions 2 and 3 are the month, possibly raised by 50, so 1 to 12 and 51 to 62 hold
 			// a month. The day limit depends on it, and February allows 29 when the first two
 			// digits are divisible by 4.
-			int cen = int.Parse(NumberStr.Substring(2, 2));
-			if (cen < 1)
+			int month = int.Parse(NumberStr.Substring(2, 2));
+			if (month < 1)
 				return false;
-			if (cen > 62)
+			if (month > 62)
 				return false;
-			int hund = num % 4;
+			int hund = year % 4;
 			int day = int.Parse(NumberStr.Substring(4, 2));
-			if ((cen == 2 || cen == 52) && hund > 0)
+			if ((month == 2 || month == 52) && hund > 0)
 			{
 				if (day < 1)
 					return false;
 				if (day > 28)
 					return false;
 			}
-			if ((cen == 2 || cen == 52) && hund == 0)
+			if ((month == 2 || month == 52) && hund == 0)
 			{
 				if (day < 1)
 					return false;
 				if (day > 29)
 					return false;
 			}
-			if ((new int[] { 4, 6, 9, 11, 54, 56, 59, 61 }).Contains(cen))
+			if ((new int[] { 4, 6, 9, 11, 54, 56, 59, 61 }).Contains(month))
 			{
 				if (day < 1)
 					return false;
 				if (day > 30)
 					return false;
 			}
-			if ((new int[] { 1, 3, 5, 7, 8, 10, 12, 51, 53, 55, 57, 58, 60, 62 }).Contains(cen))
+			if ((new int[] { 1, 3, 5, 7, 8, 10, 12, 51, 53, 55, 57, 58, 60, 62 }).Contains(month))
 			{
 				if (day < 1)
 					return false;
@@ -602,7 +602,7 @@ namespace DContextEngine.SolutionSupport.Invoices
 			int pos = int.Parse(NumberStr.Substring(8, 2));
 			// Both the sum of the five two-digit groups and the whole 10-digit value must be
 			// divisible by 11.
-			int sum = num + cen + day + hnd + pos;
+			int sum = year + month + day + hnd + pos;
 			sum %= 11;
 			if (sum != 0)
 				return false;
@@ -662,9 +662,9 @@ namespace DContextEngine.SolutionSupport.Invoices
 				NumberStr = NumberStr.Substring(0, 9);
 			if (NumberStr.Length != 9)
 				return false;
-			int num = int.Parse(NumberStr.Substring(0, 2));
+			int year = int.Parse(NumberStr.Substring(0, 2));
 			// For the 9-digit individual form, first-two-digit values from 54 to 79 are rejected.
-			if (num > 53 && num < 80)
+			if (year > 53 && year < 80)
 				return false;
 			int month = int.Parse(NumberStr.Substring(2, 2));
 			if (month == 0)
@@ -680,7 +680,7 @@ namespace DContextEngine.SolutionSupport.Invoices
 			{
 				if (day == 0)
 					return false;
-				int hund = num % 4;
+				int hund = year % 4;
 				if (hund > 0)
 				{
 					if (day > 28)
@@ -1601,32 +1601,32 @@ namespace DContextEngine.SolutionSupport.Invoices
 		{
 			// Positions 2 and 3 hold the month and positions 0 and 1 the day. February allows 29
 			// only when positions 4 and 5 are divisible by 4.
-			int num = int.Parse(NumberStr.Substring(2, 2));
-			if (num == 0)
+			int month = int.Parse(NumberStr.Substring(2, 2));
+			if (month == 0)
 				return false;
-			if (num > 12)
+			if (month > 12)
 				return false;
-			int num2 = int.Parse(NumberStr.Substring(0, 2));
-			if (num2 == 0)
+			int day = int.Parse(NumberStr.Substring(0, 2));
+			if (day == 0)
 				return false;
-			switch (num)
+			switch (month)
 			{
 				case 2:
 					int hund = int.Parse(NumberStr.Substring(4, 2)) % 4;
 					if (hund > 0)
 					{
-						if (num2 > 28)
+						if (day > 28)
 							return false;
 						return true;
 					}
-					if (num2 > 29)
+					if (day > 29)
 						return false;
 					return true;
 				case 4:
 				case 6:
 				case 9:
 				case 11:
-					if (num2 > 30)
+					if (day > 30)
 						return false;
 					return true;
 				case 1:
@@ -1636,7 +1636,7 @@ namespace DContextEngine.SolutionSupport.Invoices
 				case 8:
 				case 10:
 				case 12:
-					if (num2 > 31)
+					if (day > 31)
 						return false;
 					return true;
 				default:
