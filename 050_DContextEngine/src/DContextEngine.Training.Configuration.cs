@@ -3479,9 +3479,9 @@ namespace DContextEngine
                         NextTop = NextRow.BoundingBox.Top;
                 }
 
-                int num = FindTableRegionByGeometry(targetField, relField, Alignment, TrainedBox, SearchBox, SearchExp, NextTop, FrameWidth, QueriedCandidates, Ft);
+                int foundCount = FindTableRegionByGeometry(targetField, relField, Alignment, TrainedBox, SearchBox, SearchExp, NextTop, FrameWidth, QueriedCandidates, Ft);
 
-                TargetRowIndex += num;
+                TargetRowIndex += foundCount;
                 continue;
             }
             return (TargetRowIndex);
