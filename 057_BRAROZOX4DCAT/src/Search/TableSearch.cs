@@ -183,10 +183,10 @@ namespace BRAROZO.X4D.CAT.Search
 
             // Columns are appended in document order, and strategies are loaded afterwards, so
             // indices read from "index_name" match this list.
-            var i3 = oData.GetNamedSuccArr("ColumnConfig");
-            if(i3 != null)
+            var nodes = oData.GetNamedSuccArr("ColumnConfig");
+            if(nodes != null)
             {
-                foreach (var i in i3)
+                foreach (var i in nodes)
                 {
                     oData.SetToNode(i);
                     var oColumn = new ColumnConfig();
@@ -197,10 +197,10 @@ namespace BRAROZO.X4D.CAT.Search
                 }
             }
             AdditionalKeyColumns = new List<string>();
-            i3 = oData.GetNamedSuccArr("KeyColumn");
-            if (i3 != null)
+            nodes = oData.GetNamedSuccArr("KeyColumn");
+            if (nodes != null)
             {
-                foreach (var i in i3)
+                foreach (var i in nodes)
                 {
                     oData.SetToNode(i);
                     AdditionalKeyColumns.Add(oData.GetValStr());
@@ -208,10 +208,10 @@ namespace BRAROZO.X4D.CAT.Search
                 }
             }
             PrintColumns = new List<string>();
-            i3 = oData.GetNamedSuccArr("PrintColumn");
-            if (i3 != null)
+            nodes = oData.GetNamedSuccArr("PrintColumn");
+            if (nodes != null)
             {
-                foreach (var i in i3)
+                foreach (var i in nodes)
                 {
                     oData.SetToNode(i);
                     PrintColumns.Add(oData.GetValStr());
@@ -219,17 +219,17 @@ namespace BRAROZO.X4D.CAT.Search
                 }
             }
             Strategies = new List<Strategy>();
-            i3 = oData.GetNamedSuccArr("Strategy");
-            if (i3 != null)
+            nodes = oData.GetNamedSuccArr("Strategy");
+            if (nodes != null)
             {
-                foreach (var i in i3)
+                foreach (var i in nodes)
                 {
                     oData.SetToNode(i);
-                    var i2 = oData.GetNamedSuccArr("Column");
+                    var columnNodes = oData.GetNamedSuccArr("Column");
                     var oIdx = new List<int>();
-                    if (i2 != null)
+                    if (columnNodes != null)
                     {
-                        foreach (var j in i2)
+                        foreach (var j in columnNodes)
                         {
                             oData.SetToNode(j);
                             oIdx.Add(ColumnIdx(oData.GetValStr()));
