@@ -8,7 +8,7 @@ namespace Zendelor.CAT
       {
          if (_pFreeText != null)
          {
-            Module1.rm(_pFreeText, 1);
+            Module1.DeleteFreeTxt(_pFreeText, 1);
          }
 
          // Nulling after release keeps a second DeleteObjects call from freeing the native object

@@ -12,7 +12,7 @@ namespace Zendelor.CAT.Wrap
       {
          if (_pDbRowMatchIt != null)
          {
-            Module1.qp(_pDbRowMatchIt, 1);
+            Module1.DeleteRowMatchIt(_pDbRowMatchIt, 1);
          }
 
          // Cleared even when already null, so repeated disposal calls the release only once.

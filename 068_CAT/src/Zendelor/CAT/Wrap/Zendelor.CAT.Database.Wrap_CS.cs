@@ -13,15 +13,15 @@ namespace Zendelor.CAT.Wrap
 		/// </summary>
 		private unsafe static CatException CreateException(Str* sMsg, string sMethodName)
 		{
-			string newString = sMethodName + ": " + new string(Module1.yh(sMsg));
-			DebugString(Module1.adp(sMsg));
+			string newString = sMethodName + ": " + new string(Module1.StrToAnsi(sMsg));
+			DebugString(Module1.StrToAnsiForDebug(sMsg));
 			return new CatException(newString);
 		}
 
 		public static void SetMsgOutput([MarshalAs(UnmanagedType.U1)] bool bConsole)
 		{
 			// The flag is inverted: true selects the console and passes 0, while false passes 1.
-			Module1.ahd(Convert.ToUInt32(!bConsole));
+			Module1.SetNoConsole(Convert.ToUInt32(!bConsole));
 		}
 
 		public unsafe static void DebugString(sbyte* sMessage)
@@ -35,12 +35,12 @@ namespace Zendelor.CAT.Wrap
 
 		public unsafe static string CvtToString(Mem.Str* str)
 		{
-			return CvtToString(Module1.yf(str));
+			return CvtToString(Module1.MemStrToStr(str));
 		}
 
 		public unsafe static string CvtToString(Str* str)
 		{
-			return CvtToString(Module1.yh(str));
+			return CvtToString(Module1.StrToAnsi(str));
 		}
 
 		/// <summary>
