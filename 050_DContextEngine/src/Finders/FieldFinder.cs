@@ -136,7 +136,7 @@ namespace DContextEngine.Finders
                 IField irid2;
                 IField irid3;
                 IRow  irow;
-                IRow  irow4;
+                IRow  irowNext;
                 ITable pegr_td = (ITable)modBase.GetOutputRegion(Result, ContextBase.gFieldMapping.TableOfPositionData);
                 if (pegr_td.Rows.Count == 0)
                     return false;
@@ -159,8 +159,8 @@ namespace DContextEngine.Finders
                     throw new ApplicationException("Rows.Count = 0");
                 if (irid.Alternatives.Count == 0)
                     throw new ApplicationException("Alternatives.Count = 0");
-                TGeomRelation[] relArr = new TGeomRelation[irid.Alternatives.Count];
-                TGeomRelation[] relArr3 = new TGeomRelation[irid.Alternatives.Count];
+                TGeomRelation[] aboveRelations = new TGeomRelation[irid.Alternatives.Count];
+                TGeomRelation[] belowRelations = new TGeomRelation[irid.Alternatives.Count];
                 IValue ivalue = irid.Alternatives[0];
                 IRow irowP1 = null;
                 IRow irowP2 = null;
@@ -281,19 +281,19 @@ namespace DContextEngine.Finders
                     }
                     if (irowP1 == null)
                     {
-                        relArr[aboveValueIndex].Valid = false;
+                        aboveRelations[aboveValueIndex].Valid = false;
                     }
                     else
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Selected above row: " + irowP1.Index.ToString() + modDebug.PrintRowBBox(irowP1));
-                        relArr[aboveValueIndex].Valid = true;
-                        relArr[aboveValueIndex].RowIndex = irowP1.Index;
-                        relArr[aboveValueIndex].MatchCount = 0;
+                        aboveRelations[aboveValueIndex].Valid = true;
+                        aboveRelations[aboveValueIndex].RowIndex = irowP1.Index;
+                        aboveRelations[aboveValueIndex].MatchCount = 0;
                         // A row on another sheet gives no usable geometric offset. The relation
                         // stays valid but is flagged so later steps skip it.
                         if (irowP1.SheetIndex != ivalue.SheetIndex)
                         {
-                            relArr[aboveValueIndex].IsOnNextPage = true;
+                            aboveRelations[aboveValueIndex].IsOnNextPage = true;
                             modDebug.log_debug2("AxSearchFieldInTable", "-> row on next page");
                         }
                         else
@@ -302,10 +302,10 @@ namespace DContextEngine.Finders
                             // net-amount field. Left and Right are both measured against that
                             // field's right edge, Top and Bottom against its bottom.
                             irid2 = (IField)irowP1.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
-                            relArr[aboveValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
-                            relArr[aboveValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
-                            relArr[aboveValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
-                            relArr[aboveValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
+                            aboveRelations[aboveValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
+                            aboveRelations[aboveValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
+                            aboveRelations[aboveValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
+                            aboveRelations[aboveValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
                         }
                     }
                     checked { ++aboveValueIndex; }
@@ -365,26 +365,26 @@ namespace DContextEngine.Finders
                     }
                     if (irowN1 == null)
                     {
-                        relArr3[belowValueIndex].Valid = false;
+                        belowRelations[belowValueIndex].Valid = false;
                     }
                     else
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Selected below row: " + irowN1.Index.ToString() + modDebug.PrintRowBBox(irowN1));
-                        relArr3[belowValueIndex].Valid = true;
-                        relArr3[belowValueIndex].RowIndex = irowN1.Index;
-                        relArr3[belowValueIndex].MatchCount = 0;
+                        belowRelations[belowValueIndex].Valid = true;
+                        belowRelations[belowValueIndex].RowIndex = irowN1.Index;
+                        belowRelations[belowValueIndex].MatchCount = 0;
                         if (irowN1.SheetIndex != ivalue.SheetIndex)
                         {
-                            relArr3[belowValueIndex].IsOnNextPage = true;
+                            belowRelations[belowValueIndex].IsOnNextPage = true;
                             modDebug.log_debug2("AxSearchFieldInTable", "-> row on next page");
                         }
                         else
                         {
                             irid2 = (IField)irowN1.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
-                            relArr3[belowValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
-                            relArr3[belowValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
-                            relArr3[belowValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
-                            relArr3[belowValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
+                            belowRelations[belowValueIndex].Left = ivalue.BoundingBox.Left - irid2.Value.BoundingBox.Right;
+                            belowRelations[belowValueIndex].Top = ivalue.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
+                            belowRelations[belowValueIndex].Right = ivalue.BoundingBox.Right - irid2.Value.BoundingBox.Right;
+                            belowRelations[belowValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
                         }
                     }
                     checked { belowValueIndex += -1; }
@@ -396,15 +396,15 @@ namespace DContextEngine.Finders
                     // A value whose above and below rows are the same lies inside that row. With
                     // PositionSearchMode bit 2 set, only such values are kept, and the search
                     // stops when there are none.
-                    if (relArr[insideValueIndex].Valid && relArr3[insideValueIndex].Valid && relArr[insideValueIndex].RowIndex == relArr3[insideValueIndex].RowIndex)
+                    if (aboveRelations[insideValueIndex].Valid && belowRelations[insideValueIndex].Valid && aboveRelations[insideValueIndex].RowIndex == belowRelations[insideValueIndex].RowIndex)
                     {
                         checked { ++valuesInsideRow; }
                     }
                     else if ((sf.PositionSearchMode & 2) == 2)
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "PositionSearchMode 2: Relations " + insideValueIndex.ToString() + " outside rows => deleted");
-                        relArr[insideValueIndex].Valid = false;
-                        relArr3[insideValueIndex].Valid = false;
+                        aboveRelations[insideValueIndex].Valid = false;
+                        belowRelations[insideValueIndex].Valid = false;
                     }
                     checked { ++insideValueIndex; }
                 }
@@ -414,37 +414,37 @@ namespace DContextEngine.Finders
                 int bestRowPattern = -1;
                 int bestRowPatternMatches = 0;
                 int rowPatternCount = 0;
-                TGeomRelation[] relArr4;
+                TGeomRelation[] rowPatterns;
                 TGeomRelation relAbove;
                 TGeomRelation relBelow;
                 TGeomRelation relSel;
                 if (pegr_td.Rows.Count < 2)
                 {
-                    relArr4 = new TGeomRelation[0];
+                    rowPatterns = new TGeomRelation[0];
                 }
                 else
                 {
                     // A row pattern is the offset between the net-amount fields of two consecutive
                     // rows on the same sheet. There is one slot per adjacent pair.
-                    relArr4 = new TGeomRelation[pegr_td.Rows.Count - 1];
+                    rowPatterns = new TGeomRelation[pegr_td.Rows.Count - 1];
                     int pairIndex = 0;
                     while (pairIndex <= pegr_td.Rows.Count - 2)
                     {
                         irow = pegr_td.Rows[pairIndex];
-                        irow4 = pegr_td.Rows[pairIndex + 1];
-                        if (irow.SheetIndex == irow4.SheetIndex)
+                        irowNext = pegr_td.Rows[pairIndex + 1];
+                        if (irow.SheetIndex == irowNext.SheetIndex)
                         {
                             checked { ++rowPatternCount; }
                             irid2 = (IField)irow.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
-                            irid3 = (IField)irow4.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
-                            relArr4[pairIndex].Valid = false;
+                            irid3 = (IField)irowNext.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
+                            rowPatterns[pairIndex].Valid = false;
                             if (irid2 != null && irid3 != null)
                             {
-                                relArr4[pairIndex].Left = irid3.BoundingBox.Left - irid2.Value.BoundingBox.Right;
-                                relArr4[pairIndex].Top = irid3.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
-                                relArr4[pairIndex].Right = irid3.BoundingBox.Right - irid2.Value.BoundingBox.Right;
-                                relArr4[pairIndex].Bottom = irid3.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
-                                relArr4[pairIndex].Valid = true;
+                                rowPatterns[pairIndex].Left = irid3.BoundingBox.Left - irid2.Value.BoundingBox.Right;
+                                rowPatterns[pairIndex].Top = irid3.BoundingBox.Top - irid2.Value.BoundingBox.Bottom;
+                                rowPatterns[pairIndex].Right = irid3.BoundingBox.Right - irid2.Value.BoundingBox.Right;
+                                rowPatterns[pairIndex].Bottom = irid3.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
+                                rowPatterns[pairIndex].Valid = true;
                             }
                         }
                         checked { ++pairIndex; }
@@ -452,18 +452,18 @@ namespace DContextEngine.Finders
                     int patternIndex = 0;
                     while (patternIndex <= pegr_td.Rows.Count - 2)
                     {
-                        relSel = relArr4[patternIndex];
+                        relSel = rowPatterns[patternIndex];
                         if (relSel.Valid)
                         {
                             int scoredPairIndex = 0;
                             while (scoredPairIndex <= pegr_td.Rows.Count - 2)
                             {
                                 irow = pegr_td.Rows[scoredPairIndex];
-                                irow4 = pegr_td.Rows[scoredPairIndex + 1];
-                                if (irow.SheetIndex == irow4.SheetIndex)
+                                irowNext = pegr_td.Rows[scoredPairIndex + 1];
+                                if (irow.SheetIndex == irowNext.SheetIndex)
                                 {
                                     irid2 = (IField)irow.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
-                                    irid3 = (IField)irow4.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
+                                    irid3 = (IField)irowNext.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                                     if (irid2 != null && irid3 != null)
                                     {
                                         int Value1 = irid2.BoundingBox.Right + relSel.Left;
@@ -474,23 +474,23 @@ namespace DContextEngine.Finders
                                         // reproduces, with 30% horizontal and 70% vertical
                                         // coverage.
                                         if (MatchValueToSearchArea(irid3.BoundingBox.Left, irid3.BoundingBox.Top, irid3.BoundingBox.Right, irid3.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
-                                            checked { ++relArr4[patternIndex].MatchCount; }
+                                            checked { ++rowPatterns[patternIndex].MatchCount; }
                                     }
                                 }
                                 checked { ++scoredPairIndex; }
                             }
                         }
-                        if (!relArr4[patternIndex].Valid)
+                        if (!rowPatterns[patternIndex].Valid)
                         {
                             modDebug.log_debug2("AxSearchFieldInTable", "Row pattern " + patternIndex.ToString() + ": - Page break -");
                         }
                         else
                         {
-                            modDebug.log_debug2("AxSearchFieldInTable", "Row pattern " + patternIndex.ToString() + ": Matched rows " + relArr4[patternIndex].MatchCount.ToString());
-                            if (relArr4[patternIndex].MatchCount > bestRowPatternMatches)
+                            modDebug.log_debug2("AxSearchFieldInTable", "Row pattern " + patternIndex.ToString() + ": Matched rows " + rowPatterns[patternIndex].MatchCount.ToString());
+                            if (rowPatterns[patternIndex].MatchCount > bestRowPatternMatches)
                             {
                                 bestRowPattern = patternIndex;
-                                bestRowPatternMatches = relArr4[patternIndex].MatchCount;
+                                bestRowPatternMatches = rowPatterns[patternIndex].MatchCount;
                             }
                         }
                         checked { ++patternIndex; }
@@ -519,19 +519,19 @@ namespace DContextEngine.Finders
                     int earlierValueIndex = 0;
                     while (earlierValueIndex <= laterValueIndex - 1)
                     {
-                        relAbove = relArr[laterValueIndex];
-                        relBelow = relArr3[laterValueIndex];
+                        relAbove = aboveRelations[laterValueIndex];
+                        relBelow = belowRelations[laterValueIndex];
                         // Relations nearly identical, at 80% rectangle coverage, to an earlier one
                         // are dropped so the same offset is not counted twice. The +10000 shift
                         // keeps all coordinates positive for the coverage helper.
-                        if (relAbove.Valid && !relAbove.IsOnNextPage && (relArr[earlierValueIndex].Valid && !relArr[earlierValueIndex].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relAbove.Left + 10000, relAbove.Top + 10000, relAbove.Right + 10000, relAbove.Bottom + 10000, relArr[earlierValueIndex].Left + 10000, relArr[earlierValueIndex].Top + 10000, relArr[earlierValueIndex].Right + 10000, relArr[earlierValueIndex].Bottom + 10000) >= 0.8)
+                        if (relAbove.Valid && !relAbove.IsOnNextPage && (aboveRelations[earlierValueIndex].Valid && !aboveRelations[earlierValueIndex].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relAbove.Left + 10000, relAbove.Top + 10000, relAbove.Right + 10000, relAbove.Bottom + 10000, aboveRelations[earlierValueIndex].Left + 10000, aboveRelations[earlierValueIndex].Top + 10000, aboveRelations[earlierValueIndex].Right + 10000, aboveRelations[earlierValueIndex].Bottom + 10000) >= 0.8)
                         {
-                            relArr[laterValueIndex].Valid = false;
+                            aboveRelations[laterValueIndex].Valid = false;
                             modDebug.log_debug2("AxSearchFieldInTable", "Eliminate above relation " + laterValueIndex.ToString() + " due to relation " + earlierValueIndex.ToString());
                         }
-                        if (relBelow.Valid && !relBelow.IsOnNextPage && (relArr3[earlierValueIndex].Valid && !relArr3[earlierValueIndex].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relBelow.Left + 10000, relBelow.Top + 10000, relBelow.Right + 10000, relBelow.Bottom + 10000, relArr3[earlierValueIndex].Left + 10000, relArr3[earlierValueIndex].Top + 10000, relArr3[earlierValueIndex].Right + 10000, relArr3[earlierValueIndex].Bottom + 10000) >= 0.8)
+                        if (relBelow.Valid && !relBelow.IsOnNextPage && (belowRelations[earlierValueIndex].Valid && !belowRelations[earlierValueIndex].IsOnNextPage) && (double)modBase.tGetRectPercentageCoverage(relBelow.Left + 10000, relBelow.Top + 10000, relBelow.Right + 10000, relBelow.Bottom + 10000, belowRelations[earlierValueIndex].Left + 10000, belowRelations[earlierValueIndex].Top + 10000, belowRelations[earlierValueIndex].Right + 10000, belowRelations[earlierValueIndex].Bottom + 10000) >= 0.8)
                         {
-                            relArr3[laterValueIndex].Valid = false;
+                            belowRelations[laterValueIndex].Valid = false;
                             modDebug.log_debug2("AxSearchFieldInTable", "Eliminate below relation " + laterValueIndex.ToString() + " due to relation " + earlierValueIndex.ToString());
                         }
                         checked { ++earlierValueIndex; }
@@ -551,8 +551,8 @@ namespace DContextEngine.Finders
                         int relationIndex = 0;
                         while (relationIndex <= irid.Alternatives.Count - 1)
                         {
-                            relAbove = relArr[relationIndex];
-                            relBelow = relArr3[relationIndex];
+                            relAbove = aboveRelations[relationIndex];
+                            relBelow = belowRelations[relationIndex];
                             if (relAbove.Valid && !relAbove.IsOnNextPage)
                             {
                                 foreach (IValue ivalue1 in irid.Alternatives)
@@ -580,7 +580,7 @@ namespace DContextEngine.Finders
                                                 int n = irid2.BoundingBox.Bottom + relAbove.Bottom;
                                                 if (MatchValueToSearchArea(ivalue1.BoundingBox.Left, ivalue1.BoundingBox.Top, ivalue1.BoundingBox.Right, ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
-                                                    checked { ++relArr[relationIndex].MatchCount; }
+                                                    checked { ++aboveRelations[relationIndex].MatchCount; }
                                                     modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
                                                 }
                                             }
@@ -591,14 +591,14 @@ namespace DContextEngine.Finders
                                                 break;
                                             if (irowBelow.SheetIndex != irowAtPos.SheetIndex + 1)
                                                 break;
-                                            relSel = relArr4[bestRowPattern];
+                                            relSel = rowPatterns[bestRowPattern];
                                             int Value1 = irid2.BoundingBox.Right + relSel.Right + relAbove.Left;
                                             int Value2 = irid2.BoundingBox.Bottom + relSel.Bottom + relAbove.Top;
                                             int Value3 = irid2.BoundingBox.Right + relSel.Right + relAbove.Right;
                                             int n = irid2.BoundingBox.Bottom + relSel.Bottom + relAbove.Bottom;
                                             if (MatchValueToSearchArea(ivalue1.BoundingBox.Left, ivalue1.BoundingBox.Top, ivalue1.BoundingBox.Right, ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
-                                                checked { ++relArr[relationIndex].MatchCount; }
+                                                checked { ++aboveRelations[relationIndex].MatchCount; }
                                                 modDebug.log_debug2("AxSearchFieldInTable", "Virtual row " + irowAtPos.Index.ToString() + " + 1: Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
                                             }
                                         }
@@ -636,7 +636,7 @@ namespace DContextEngine.Finders
                                                 int n = irid2.BoundingBox.Bottom + relBelow.Bottom;
                                                 if (MatchValueToSearchArea(ivalue.BoundingBox.Left, ivalue.BoundingBox.Top, ivalue.BoundingBox.Right, ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
-                                                    checked { ++relArr3[relationIndex].MatchCount; }
+                                                    checked { ++belowRelations[relationIndex].MatchCount; }
                                                     modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
                                                 }
                                             }
@@ -647,14 +647,14 @@ namespace DContextEngine.Finders
                                                 break;
                                             if (irowAbove.SheetIndex + 1 != irowAtPos.SheetIndex)
                                                 break;
-                                            relSel = relArr4[bestRowPattern];
+                                            relSel = rowPatterns[bestRowPattern];
                                             int Value1 = irid2.BoundingBox.Right + relSel.Right + relBelow.Left;
                                             int Value2 = irid2.BoundingBox.Bottom - relSel.Bottom + relBelow.Top;
                                             int Value3 = irid2.BoundingBox.Right + relSel.Right + relBelow.Right;
                                             int n = irid2.BoundingBox.Bottom - relSel.Bottom + relBelow.Bottom;
                                             if (MatchValueToSearchArea(ivalue.BoundingBox.Left, ivalue.BoundingBox.Top, ivalue.BoundingBox.Right, ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
-                                                checked { ++relArr3[relationIndex].MatchCount; }
+                                                checked { ++belowRelations[relationIndex].MatchCount; }
                                                 modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
                                             }
                                         }
@@ -681,8 +681,8 @@ namespace DContextEngine.Finders
                 int candidateIndex = 0;
                 while (candidateIndex <= irid.Alternatives.Count - 1)
                 {
-                    relAbove = relArr[candidateIndex];
-                    relBelow = relArr3[candidateIndex];
+                    relAbove = aboveRelations[candidateIndex];
+                    relBelow = belowRelations[candidateIndex];
                     if (relAbove.Valid && relAbove.MatchCount > 0)
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Above relation " + candidateIndex.ToString() + ": Match count " + relAbove.MatchCount.ToString());
@@ -717,19 +717,19 @@ namespace DContextEngine.Finders
                 }
                 if (bestAboveMatches > bestBelowMatches)
                 {
-                    relSel = relArr[bestAbove];
+                    relSel = aboveRelations[bestAbove];
                     modDebug.log_debug2("AxSearchFieldInTable", "Selected above relation " + bestAbove.ToString());
                 }
                 else if (bestBelowMatches > bestAboveMatches)
                 {
-                    relSel = relArr3[bestBelow];
+                    relSel = belowRelations[bestBelow];
                     modDebug.log_debug2("AxSearchFieldInTable", "Selected below relation " + bestBelow.ToString());
                 }
                 else if (bestAbove > -1 && bestBelow > -1)
                 {
-                    if (relArr3[bestBelow].RowIndex == relArr[bestAbove].RowIndex && bestBelow == bestAbove)
+                    if (belowRelations[bestBelow].RowIndex == aboveRelations[bestAbove].RowIndex && bestBelow == bestAbove)
                     {
-                        relSel = relArr[bestAbove];
+                        relSel = aboveRelations[bestAbove];
                         modDebug.log_debug2("AxSearchFieldInTable", "Selected inside relation " + bestAbove.ToString());
                     }
                     else
@@ -2076,7 +2076,7 @@ namespace DContextEngine.Finders
 
                     l = page.Lines[k];
 
-                    for (int i2 = 0, loopTo13 = checked(l.fields.Count - 1); i2 <= loopTo13; i2++)
+                    for (int i2 = 0, lastField = checked(l.fields.Count - 1); i2 <= lastField; i2++)
                     {
                         field fieldY = l.fields[i2];
                         
