@@ -785,7 +785,7 @@ namespace DContextEngine
                 // Without fingerprints the first existing training is reused and its expression is
                 // extended.
                 NextTrainingIndex = ExistingTrainings[0];
-                TrainingExp = (string)Externals.WomDB.GetUserParameterStr("CustomSearch", NextTrainingIndex, "REGEXP");
+                TrainingExp = Externals.WomDB.GetUserParameterStr("CustomSearch", NextTrainingIndex, "REGEXP");
                 return;
             }
 
@@ -813,7 +813,7 @@ namespace DContextEngine
             else
             {
                 NextTrainingIndex = Sorted[0];
-                TrainingExp = (string)Externals.WomDB.GetUserParameterStr("CustomSearch", NextTrainingIndex, "REGEXP");
+                TrainingExp = Externals.WomDB.GetUserParameterStr("CustomSearch", NextTrainingIndex, "REGEXP");
                 NextFingerprintIndex = (int)Externals.WomDB.GetUserParameter("CustomSearch", NextTrainingIndex, "FINGERPRINT_ID");
             }
         }
@@ -1356,7 +1356,7 @@ namespace DContextEngine
                     // The first existing row is reused regardless of how many match.
                     index = existingTrainings[0];
 
-                    TrainingExp = (string)Externals.WomDB.GetUserParameterStr("CustomSearch", index, "REGEXP");
+                    TrainingExp = Externals.WomDB.GetUserParameterStr("CustomSearch", index, "REGEXP");
                     dbFingerprintUserTableId = (int)Externals.WomDB.GetUserParameterInt("CustomSearch", index, "FINGERPRINT_ID");
                 }
 
@@ -3508,10 +3508,10 @@ namespace DContextEngine
                 if (Ft.Pages[0].Lines.Count == 0)
                     return 0;
 
-                string anchor = (string)Externals.WomDB.GetUserParameterStr("CustomSearch", TrainedID, "CRED_ID");
+                string anchor = Externals.WomDB.GetUserParameterStr("CustomSearch", TrainedID, "CRED_ID");
 
 
-                int mode = Convert.ToInt32((string)Externals.WomDB.GetUserParameterStr("CustomSearch", TrainedID, "MODE"));
+                int mode = Convert.ToInt32(Externals.WomDB.GetUserParameterStr("CustomSearch", TrainedID, "MODE"));
 
                 // Only modes 1 (single field) and -1 (table column) have geometric data.
                 if ((mode != 1) && (mode != -1))
