@@ -134,7 +134,7 @@ namespace DContextEngine.Finders
           else
           {
             if (!ResultRid.Regions.get_ItemExists(Value)) continue;
-            NewValue = ((Zendelor.DRID.Interop.IField)(object)ResultRid.Regions.get_Item(Value)).Value.Text;
+            NewValue = ((Zendelor.DRID.Interop.IField)ResultRid.Regions.get_Item(Value)).Value.Text;
           }
           SearchConf.SimpleLookup.Add(Column, NewValue);
         }

@@ -30,7 +30,7 @@ namespace DContextEngine.Finders
                     if (SuperDoc.GetFieldWeights() + FieldWeights.ComplexFinder > FieldWeights.Max)
                     {
                         modDebug.log_debug("GenerateDate", "Can't execute date search. Remaining field weight is " + (FieldWeights.Max - SuperDoc.GetFieldWeights()).ToString() + ", needed: " + FieldWeights.ComplexFinder);
-                        IField IDateField = (IField)(object)modBase.GetOutputRegion(Result, ContextBase.gFieldMapping.DocumentDate);
+                        IField IDateField = (IField)modBase.GetOutputRegion(Result, ContextBase.gFieldMapping.DocumentDate);
                         IDateField.Clear();
                         IDateField.Value.Text = "#L#";
                         return;
@@ -73,7 +73,7 @@ namespace DContextEngine.Finders
                     // alternative order.
                     DateCands.Sort(v);
 
-                    IField IDateField = (IField)(object)modBase.GetOutputRegion(Result, ContextBase.gFieldMapping.DocumentDate);
+                    IField IDateField = (IField)modBase.GetOutputRegion(Result, ContextBase.gFieldMapping.DocumentDate);
                     IDateField.Value.Text = DateCands[0].Value;
                     IDateField.Value.BoundingBox.Top = DateCands[0].Top;
                     IDateField.Value.BoundingBox.Bottom = DateCands[0].Bottom;

@@ -740,7 +740,7 @@ namespace DContextEngine.Finders
                 }
                 else
                     return bResult;
-                IValue ivalue2 = (IValue)null;
+                IValue ivalue2 = null;
                 foreach (IRow row in pegr_td.Rows)
                 {
                     bool rowAssigned = false;

@@ -301,7 +301,7 @@ namespace DContextEngine.Finders
 
             // This result only decides whether to continue. Candidates come from the external
             // search below.
-            object[] AllHeader = (object[])CatDB4Context.FullMatch("cxkTableHeader", "TableName", TableName, (object)0, 100);
+            object[] AllHeader = (object[])CatDB4Context.FullMatch("cxkTableHeader", "TableName", TableName, 0, 100);
             if (AllHeader == null) return ValueLocations;
             if (AllHeader.GetUpperBound(0) < 0) return ValueLocations;
 
@@ -573,7 +573,7 @@ namespace DContextEngine.Finders
             if (BRAROZO.X4D.Context.Internal.SearchField.IsSearched("CtxIntTableHeader"))
                 return FindHeaderPositionsWithExternalSearch(DocSD, PageNum);
 
-            object[] AllHeader = (object[])CatDB4Context.FullMatch("cxkTableHeader", "TableName", TableName, (object)0, 100);
+            object[] AllHeader = (object[])CatDB4Context.FullMatch("cxkTableHeader", "TableName", TableName, 0, 100);
             if (AllHeader == null) return ValueLocations;
             if (AllHeader.GetUpperBound(0) < 0) return ValueLocations;
 

@@ -284,7 +284,7 @@ namespace DContextEngine.Finders
 				if (foundIndex < 0) continue;
 				if (Candidate == null) continue;
 				IRow row = Targettable.Rows[rowIdx];
-				IField Field = (IField)(object)row.Regions.get_Item(ColumnName);
+				IField Field = (IField)row.Regions.get_Item(ColumnName);
 				Field.Value.Text = Candidate.Value;
 				Field.SetSheetRef(Candidate.Page, ESheetSide.SsLeft);
 				Field.BoundingBox.SetCoordinates(Candidate.BoundingBox.Left, Candidate.BoundingBox.Top, Candidate.BoundingBox.Right, Candidate.BoundingBox.Bottom);
@@ -302,7 +302,7 @@ namespace DContextEngine.Finders
 			for (int rowIdx = Targettable.Rows.Count - 1; rowIdx >= 0; rowIdx--)
 			{
 				IRow row = Targettable.Rows[rowIdx];
-				IField Field = (IField)(object)row.Regions.get_Item(ColumnName);
+				IField Field = (IField)row.Regions.get_Item(ColumnName);
 				while (fb >= rowIdx)
 				{
 					candIdx -= 1;

@@ -178,7 +178,7 @@ namespace BRAROZO.X4D.CAT.Extended
 				Pages pages = oFreeText._oPages;
 				// A null dataset is passed on as a null database, so the search runs without any
 				// table lookup.
-				DbBase dbBase = (oDataSet == null) ? (DbBase)null : oDataSet._oDbBase;
+				DbBase dbBase = (oDataSet == null) ? null : oDataSet._oDbBase;
 				foreach (BarcodeMatch match in Ftxt.SearchBarcodes(pages, dat, dbBase))
 				{
 					match.Page += oFreeText._iPageOffset;	// the document's page, as for text matches
