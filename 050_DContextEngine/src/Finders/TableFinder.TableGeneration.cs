@@ -916,16 +916,16 @@ namespace DContextEngine.Finders
 
             int precision = 0;
             // Counts decimals in the arithmetic tolerance. For example, 0.01 gives precision 2 and
-            // num 100. Zero or negative tolerance leaves precision 0.
-            double num = ContextGlobals.gArithmeticTolerance;
-            if (num > 0)
-                while (num < 1)
+            // scale 100. Zero or negative tolerance leaves precision 0.
+            double scale = ContextGlobals.gArithmeticTolerance;
+            if (scale > 0)
+                while (scale < 1)
                 {
                     precision++;
-                    num *= 10;
+                    scale *= 10;
                 }
-            num = 1;
-            for (int i = 0; i < precision; i++) num *= 10;
+            scale = 1;
+            for (int i = 0; i < precision; i++) scale *= 10;
 
             for (int i = 0; i < Candidates.Count; i++)
             {
