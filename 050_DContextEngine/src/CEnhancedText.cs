@@ -283,7 +283,7 @@ namespace DContextEngine
                     return retval + 1;
                 }
 
-                //SKILED_LEARNING: Do not merge fields with spaces even when they're close to each other on SegmentedText PEIS #19447
+                //SKILED_LEARNING: Do not merge fields with spaces even when they're close to each other on SegmentedText
                 if (this.SegmentedText)
                     if (f5.SplitPosition() == -1)
                         return 0;

@@ -93,7 +93,7 @@ namespace DContextEngine.Finders
             CSearch.Options.TrimLeft = cs;
           }
 
-          if (!String.IsNullOrEmpty(Ci.RegExp)) CSearch.Options.FilterRegex = Ci.RegExp;  //#1136
+          if (!String.IsNullOrEmpty(Ci.RegExp)) CSearch.Options.FilterRegex = Ci.RegExp;
 
           if (CatDB4Context.TableExists("cxkCharacterClasses"))
           {
@@ -126,7 +126,7 @@ namespace DContextEngine.Finders
           // otherwise it names a result field whose text is used. Entries naming missing fields
           // are skipped.
           string[] co = myBuffer.Split(new char[] { '≡' });
-          if (co.Count() < 2) continue;  //#586
+          if (co.Count() < 2) continue;
           string Column = co[0];
           string Value = co[1];
           string NewValue = "";
@@ -371,7 +371,7 @@ namespace DContextEngine.Finders
         string ColumnBuffer = Item.get_Attribute("ColumnName");
         string ClPrefix = Item.get_Attribute("ClassifierPrefix");
         // An empty prefix falls back to the global classifier prefix.
-        if (String.IsNullOrEmpty(ClPrefix)) ClPrefix = ContextGlobals.gClassifierPrefix;  //#1963
+        if (String.IsNullOrEmpty(ClPrefix)) ClPrefix = ContextGlobals.gClassifierPrefix;
         Conjunctions newConjunctions = new Conjunctions(ClPrefix);
         // Segment borders are ignored by default for non-table columns. Explicit attributes
         // override this.

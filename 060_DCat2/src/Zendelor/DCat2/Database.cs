@@ -872,7 +872,7 @@ namespace Zendelor.DCat2
 				}
 				else
 				{
-					// #121287: central day schedule problem of 2010-12-08
+					// Central day schedule problem of 2010-12-08
 					// this is an unusual case, located in a webservice context:
 					// for abouther 5 sec we get no return from file open (or even directory exitst?!?)
 					if (tries < 10)
