@@ -192,7 +192,7 @@ namespace DContextEngine.Finders
                     else
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Skip row: " + topRowIndex.ToString() + modDebug.PrintRowBBox(pegr_td.Rows[topRowIndex]));
-                        checked { ++topRowIndex; }
+                        topRowIndex++;
                     }
                 }
                 ivalue = irid.Alternatives[irid.Alternatives.Count - 1];
@@ -221,7 +221,7 @@ namespace DContextEngine.Finders
                     else
                     {
                         modDebug.log_debug2("AxSearchFieldInTable", "Skip row: " + bottomRowIndex.ToString() + modDebug.PrintRowBBox(pegr_td.Rows[bottomRowIndex]));
-                        checked { bottomRowIndex += -1; }
+                        bottomRowIndex--;
                     }
                 }
                 modDebug.log_debug2("AxSearchFieldInTable", "Calculate all above relations");
@@ -308,7 +308,7 @@ namespace DContextEngine.Finders
                             aboveRelations[aboveValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
                         }
                     }
-                    checked { ++aboveValueIndex; }
+                    aboveValueIndex++;
                 }
                 modDebug.log_debug2("AxSearchFieldInTable", "Calculate all below relations");
                 int belowValueIndex = irid.Alternatives.Count - 1;
@@ -387,7 +387,7 @@ namespace DContextEngine.Finders
                             belowRelations[belowValueIndex].Bottom = ivalue.BoundingBox.Bottom - irid2.Value.BoundingBox.Bottom;
                         }
                     }
-                    checked { belowValueIndex += -1; }
+                    belowValueIndex--;
                 }
                 int valuesInsideRow = 0;
                 int insideValueIndex = 0;
@@ -398,7 +398,7 @@ namespace DContextEngine.Finders
                     // stops when there are none.
                     if (aboveRelations[insideValueIndex].Valid && belowRelations[insideValueIndex].Valid && aboveRelations[insideValueIndex].RowIndex == belowRelations[insideValueIndex].RowIndex)
                     {
-                        checked { ++valuesInsideRow; }
+                        valuesInsideRow++;
                     }
                     else if ((sf.PositionSearchMode & 2) == 2)
                     {
@@ -406,7 +406,7 @@ namespace DContextEngine.Finders
                         aboveRelations[insideValueIndex].Valid = false;
                         belowRelations[insideValueIndex].Valid = false;
                     }
-                    checked { ++insideValueIndex; }
+                    insideValueIndex++;
                 }
                 modDebug.log_debug2("AxSearchFieldInTable", "Ratio of values inside row: " + Math.Round((double)valuesInsideRow / (double)pegr_td.Rows.Count, 2, MidpointRounding.AwayFromZero).ToString());
                 if ((sf.PositionSearchMode & 2) == 2 && valuesInsideRow == 0)
@@ -434,7 +434,7 @@ namespace DContextEngine.Finders
                         irowNext = pegr_td.Rows[pairIndex + 1];
                         if (irow.SheetIndex == irowNext.SheetIndex)
                         {
-                            checked { ++rowPatternCount; }
+                            rowPatternCount++;
                             irid2 = (IField)irow.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                             irid3 = (IField)irowNext.Regions.get_Item(ContextBase.gFieldMapping.PosTotalNetAmount);
                             rowPatterns[pairIndex].Valid = false;
@@ -447,7 +447,7 @@ namespace DContextEngine.Finders
                                 rowPatterns[pairIndex].Valid = true;
                             }
                         }
-                        checked { ++pairIndex; }
+                        pairIndex++;
                     }
                     int patternIndex = 0;
                     while (patternIndex <= pegr_td.Rows.Count - 2)
@@ -474,10 +474,10 @@ namespace DContextEngine.Finders
                                         // reproduces, with 30% horizontal and 70% vertical
                                         // coverage.
                                         if (MatchValueToSearchArea(irid3.BoundingBox.Left, irid3.BoundingBox.Top, irid3.BoundingBox.Right, irid3.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
-                                            checked { ++rowPatterns[patternIndex].MatchCount; }
+                                            rowPatterns[patternIndex].MatchCount++;
                                     }
                                 }
-                                checked { ++scoredPairIndex; }
+                                scoredPairIndex++;
                             }
                         }
                         if (!rowPatterns[patternIndex].Valid)
@@ -493,7 +493,7 @@ namespace DContextEngine.Finders
                                 bestRowPatternMatches = rowPatterns[patternIndex].MatchCount;
                             }
                         }
-                        checked { ++patternIndex; }
+                        patternIndex++;
                     }
                 }
                 modDebug.log_debug2("AxSearchFieldInTable", "Rows: " + pegr_td.Rows.Count.ToString() + ", Row pattern count: " + rowPatternCount.ToString());
@@ -534,9 +534,9 @@ namespace DContextEngine.Finders
                             belowRelations[laterValueIndex].Valid = false;
                             modDebug.log_debug2("AxSearchFieldInTable", "Eliminate below relation " + laterValueIndex.ToString() + " due to relation " + earlierValueIndex.ToString());
                         }
-                        checked { ++earlierValueIndex; }
+                        earlierValueIndex++;
                     }
-                    checked { ++laterValueIndex; }
+                    laterValueIndex++;
                 }
                 IRow irowAbove = null;
                 IRow irowAtPos = pegr_td.Rows[0];
@@ -580,7 +580,7 @@ namespace DContextEngine.Finders
                                                 int n = irid2.BoundingBox.Bottom + relAbove.Bottom;
                                                 if (MatchValueToSearchArea(ivalue1.BoundingBox.Left, ivalue1.BoundingBox.Top, ivalue1.BoundingBox.Right, ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
-                                                    checked { ++aboveRelations[relationIndex].MatchCount; }
+                                                    aboveRelations[relationIndex].MatchCount++;
                                                     modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
                                                 }
                                             }
@@ -598,7 +598,7 @@ namespace DContextEngine.Finders
                                             int n = irid2.BoundingBox.Bottom + relSel.Bottom + relAbove.Bottom;
                                             if (MatchValueToSearchArea(ivalue1.BoundingBox.Left, ivalue1.BoundingBox.Top, ivalue1.BoundingBox.Right, ivalue1.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
-                                                checked { ++aboveRelations[relationIndex].MatchCount; }
+                                                aboveRelations[relationIndex].MatchCount++;
                                                 modDebug.log_debug2("AxSearchFieldInTable", "Virtual row " + irowAtPos.Index.ToString() + " + 1: Matched Value " + ivalue1.Text + ", above relation " + relationIndex.ToString());
                                             }
                                         }
@@ -636,7 +636,7 @@ namespace DContextEngine.Finders
                                                 int n = irid2.BoundingBox.Bottom + relBelow.Bottom;
                                                 if (MatchValueToSearchArea(ivalue.BoundingBox.Left, ivalue.BoundingBox.Top, ivalue.BoundingBox.Right, ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                                 {
-                                                    checked { ++belowRelations[relationIndex].MatchCount; }
+                                                    belowRelations[relationIndex].MatchCount++;
                                                     modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
                                                 }
                                             }
@@ -654,17 +654,17 @@ namespace DContextEngine.Finders
                                             int n = irid2.BoundingBox.Bottom - relSel.Bottom + relBelow.Bottom;
                                             if (MatchValueToSearchArea(ivalue.BoundingBox.Left, ivalue.BoundingBox.Top, ivalue.BoundingBox.Right, ivalue.BoundingBox.Bottom, Value1, Value2, Value3, n, 0.3, 0.7))
                                             {
-                                                checked { ++belowRelations[relationIndex].MatchCount; }
+                                                belowRelations[relationIndex].MatchCount++;
                                                 modDebug.log_debug2("AxSearchFieldInTable", "Row " + irowAtPos.Index.ToString() + ": Matched Value " + ivalue.Text + ", below relation " + relationIndex.ToString());
                                             }
                                         }
                                     }
                                     else if (ivalue.SheetIndex < irowAtPos.SheetIndex)
                                         break;
-                                    checked { alternativeIndex += -1; }
+                                    alternativeIndex--;
                                 }
                             }
-                            checked { ++relationIndex; }
+                            relationIndex++;
                         }
                     }
                     // Slide the three-row window down by one. irowBelow becomes null past the last
@@ -672,7 +672,7 @@ namespace DContextEngine.Finders
                     irowAbove = irowAtPos;
                     irowAtPos = irowBelow;
                     irowBelow = pegr_td.Rows.Count <= rowIndex + 2 ? null : pegr_td.Rows[rowIndex + 2];
-                    checked { ++rowIndex; }
+                    rowIndex++;
                 }
                 int bestAbove = -1;
                 int bestBelow = -1;
@@ -713,7 +713,7 @@ namespace DContextEngine.Finders
                             bestBelowMatches = relBelow.MatchCount;
                         }
                     }
-                    checked { ++candidateIndex; }
+                    candidateIndex++;
                 }
                 if (bestAboveMatches > bestBelowMatches)
                 {
