@@ -24,18 +24,17 @@ public partial class OutputHub
   /// </summary>
   public static Msg.OutputFct GetOutputFct()
   {
-    Msg.OutputFct fRet = _fOutputFct;
-    return fRet;
+    return _fOutputFct;
   }
 
-  public static long TotalRam { get { long lRet = Module1.avg(); return lRet; } }
-  public static long CatHeapSize { get { long lRet = Module1.ave(); return lRet; } }
+  public static long TotalRam { get { return Module1.avg(); } }
+  public static long CatHeapSize { get { return Module1.ave(); } }
   /// <summary>
   /// Counts native handles still open; a nonzero value after teardown means some Hndl was never
   /// released.
   /// </summary>
-  public static int UnmanagedObjects { get { int iRet = Hndl.HandlesInUse; return iRet; } }
-  public static int UndisposedObjects { get { int iRet = Disposer.DisposersInUse; return iRet; } }
+  public static int UnmanagedObjects { get { return Hndl.HandlesInUse; } }
+  public static int UndisposedObjects { get { return Disposer.DisposersInUse; } }
 
   public static void CheckNonNull(object o)
   {
@@ -104,13 +103,11 @@ public partial class OutputHub
   /// </summary>
   public static bool IsValid(Hndl pHndl)
   {
-    bool bRet = pHndl != null && !pHndl.Disposed && !pHndl.IsInvalid;
-    return bRet;
+    return pHndl != null && !pHndl.Disposed && !pHndl.IsInvalid;
   }
   public static bool IsValid(Disposer pDisposer)
   {
-    bool bRet = pDisposer != null && !pDisposer.Disposed;
-    return bRet;
+    return pDisposer != null && !pDisposer.Disposed;
   }
 
   #region Version
@@ -121,12 +118,12 @@ public partial class OutputHub
     /// Fixed to false, so the reported build is always 32-bit; the pointer casts in Module1 assume
     /// 4-byte handles.
     /// </summary>
-    public static bool Size64 { get { bool bRet = false; return bRet; } }
+    public static bool Size64 { get { return false; } }
 
-    public static int Major { get { int iRet = (int)Module1.agn(); return iRet; } }
-    public static int Minor { get { int iRet = (int)Module1.agm(); return iRet; } }
-    public static int Revision { get { int iRet = (int)Module1.agl(); return iRet; } }
-    public static int Build { get { int iRet = (int)Module1.agk(); return iRet; } }
+    public static int Major { get { return (int)Module1.agn(); } }
+    public static int Minor { get { return (int)Module1.agm(); } }
+    public static int Revision { get { return (int)Module1.agl(); } }
+    public static int Build { get { return (int)Module1.agk(); } }
 
   } // End Version
 

@@ -81,14 +81,12 @@ public partial class Arr<T> : PointerHandle
   {
     get
     {
-      int iRet = Count ();
-      return iRet;
+      return Count ();
     }
   }
   unsafe int Count ()
   {
-    int iRet = (int)Module1.aae (Module1.aaj (Ref ()) / (uint)Arr<T>.ElementSize);
-    return iRet;
+    return (int)Module1.aae (Module1.aaj (Ref ()) / (uint)Arr<T>.ElementSize);
   }
 
   /// <summary>

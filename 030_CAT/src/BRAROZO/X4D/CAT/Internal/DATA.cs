@@ -59,15 +59,13 @@ namespace BRAROZO.X4D.CAT.Internal
     public override string ToString()
     {
       // Passes 128 to ToXMLString; what that value selects is decided by the overload it calls.
-      string txt = ToXMLString(128);
-      return txt;
+      return ToXMLString(128);
     }
     
     public bool SetToSucc(string sName)
     {
       
-      bool Result = SetToSucc(sName, 0);
-      return Result;
+      return SetToSucc(sName, 0);
     }
     
     public string GetChildValStr(string sName, string v)
@@ -357,8 +355,7 @@ namespace BRAROZO.X4D.CAT.Internal
     static public string ReadChildStr(Data pData, string sName, string val)
     {
       
-      string Result = pData.GetChildValStr(sName, val);
-      return Result;
+      return pData.GetChildValStr(sName, val);
     }
 
   } //class Data

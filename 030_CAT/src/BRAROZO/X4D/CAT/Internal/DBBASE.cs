@@ -136,15 +136,13 @@ namespace BRAROZO.X4D.CAT.Internal
       
       // The page values are reinterpreted as unsigned for the native call, so negative inputs
       // become very large values rather than raising an error.
-      int Result = (int)aux.FtxtRegion((uint)iPageBeg, (uint)iPageCnt);
-      return Result;
+      return (int)aux.FtxtRegion((uint)iPageBeg, (uint)iPageCnt);
     }
     
     static public int PageEnd(int iPageEnd, int iPageCnt)
     {
       
-      int Result = (int)aux.FtxtRegionEnd((uint)iPageEnd, (uint)iPageCnt);
-      return Result;
+      return (int)aux.FtxtRegionEnd((uint)iPageEnd, (uint)iPageCnt);
     }
     public void Load(System.IO.Stream pStream) 
     {
@@ -179,8 +177,7 @@ namespace BRAROZO.X4D.CAT.Internal
       get 
       {
         
-        int Result = Count();
-        return Result;
+        return Count();
       }
     }
 
@@ -274,13 +271,11 @@ namespace BRAROZO.X4D.CAT.Internal
     {
       // Passes 0 and -1 to the full ToString; -1 appears to stand for no upper bound, but that
       // depends on the overload it calls.
-      string txt = ToString(0, -1, 0);
-      return txt;
+      return ToString(0, -1, 0);
     }
     
     static public string RejectSymbol { get { 
-      string Result = GetReject();
-      return Result; 
+      return GetReject();
       } set {SetReject (value); }}
     
     static public bool CheckVerticalLines(Ftxt[] pFtxtArr, MatchInfoArr pMatchArr, int iMaxLines)
@@ -288,8 +283,7 @@ namespace BRAROZO.X4D.CAT.Internal
       
       // Passes -1 as the last argument; what that value selects is decided by the four-argument
       // overload.
-      bool Result = CheckVerticalLines(pFtxtArr, pMatchArr, iMaxLines, -1);
-      return Result;
+      return CheckVerticalLines(pFtxtArr, pMatchArr, iMaxLines, -1);
     }
 
   } //class Ftxt
@@ -389,8 +383,7 @@ namespace BRAROZO.X4D.CAT.Internal
     public CorrInfo[] Captures(int iGroup)
     {
       
-      var Result = Captures(iGroup, false);
-      return Result;
+      return Captures(iGroup, false);
     }
 
     public Rexp0_MatchDetails()
@@ -416,8 +409,7 @@ namespace BRAROZO.X4D.CAT.Internal
     {
       
       // Lets the iterator be used as a loop condition; it is true while Valid() holds.
-      bool Result = o.Valid();
-      return Result;
+      return o.Valid();
     }
     
     /// <summary>
@@ -428,8 +420,7 @@ namespace BRAROZO.X4D.CAT.Internal
     {
       
       o.Next();
-      Rexp0_It Result = o;
-      return Result;
+      return o;
     }
 
     public Rexp0_It()
