@@ -177,8 +177,7 @@ namespace DContextEngine
 			int t = Input.GetTop();
 			int w = Input.GetWidth();
 			int h = Input.GetHeight();
-			System.Drawing.Rectangle a = new System.Drawing.Rectangle(l, t, w, h);
-			return a;
+			return new System.Drawing.Rectangle(l, t, w, h);
 		}
 
 		public static System.Drawing.Rectangle Rectangle(IRect Input) {
@@ -186,8 +185,7 @@ namespace DContextEngine
 			int t = Input.Top;
 			int w = Input.Width();
 			int h = Input.Height();
-			System.Drawing.Rectangle a = new System.Drawing.Rectangle(l, t, w, h);
-			return a;
+			return new System.Drawing.Rectangle(l, t, w, h);
 		}
 
 	}

@@ -670,8 +670,7 @@ namespace DContextEngine
       {
         opts.IgnoreCase = NoCase;
         opts.Boundaries.WholeInput = true;
-        double d = cr.Deviation(value, RegExp, opts);
-        return d;
+        return cr.Deviation(value, RegExp, opts);
       }
       catch (Exception e)
       {

@@ -223,8 +223,7 @@ namespace DContextEngine.Finders
             Ft.SetRecoFromPrefix(RecoPrefix);
             NumberSearch Search = new NumberSearch();
             Search.SetConfiguration(Root.ToString());
-            CaptureCollection FoundAmounts = Search.Match(Ft.FreeText);
-            return FoundAmounts;
+            return Search.Match(Ft.FreeText);
         }//end Init();
 
         /// <summary>

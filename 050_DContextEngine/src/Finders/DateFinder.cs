@@ -120,8 +120,7 @@ namespace DContextEngine.Finders
 
         private static String FormatStandardDate(String DateCand)
         {
-            String result = RegBase.FormatDateFieldEx(Trim.Date(DateCand));
-            return result;
+            return RegBase.FormatDateFieldEx(Trim.Date(DateCand));
         }
 
         /// <summary>

@@ -276,8 +276,7 @@ namespace DContextEngine.Finders
             modDebug.log_debug("DateFinder.Init", "### call BRAROZO.X4D.CAT DateFinder with current configuration ###");
 
             DftFinder.SetConfiguration(cfgRoot.ToString());
-            BRAROZO.X4D.CAT.Extended.CaptureCollection Dates = DftFinder.Match(FT);
-            return Dates;
+            return DftFinder.Match(FT);
 
         }
 

@@ -51,8 +51,7 @@ namespace DContextEngine.Finders
 
         protected override RID PrepareResult()
         {
-            var ret = new RIDClass();
-            return ret;
+            return new RIDClass();
         }
 
         protected override void PrepareDatabase(DGraph Cfg)
@@ -67,8 +66,7 @@ namespace DContextEngine.Finders
         public RID ProcessPage(RID rid, DGraph cfg)
         {
             var Interp = this.Interp();
-            RID ret = ProcessRid(Interp, rid, cfg);
-            return ret;
+            return ProcessRid(Interp, rid, cfg);
         }
 
 
@@ -1282,8 +1280,7 @@ namespace DContextEngine.Finders
             if(Hyp0.Tax[0] == 0)
                 if(Hyp1.Tax[0] == 0)
                 {
-                    int ret = CompZeroTaxHyp(Hyp0, Hyp1, Line, Conn, ref ILog, ref ValProb, Trio, Sloppy);
-                    return ret;
+                    return CompZeroTaxHyp(Hyp0, Hyp1, Line, Conn, ref ILog, ref ValProb, Trio, Sloppy);
                 }
             if(Hyp0.Tax.Count == 1)
                 if(Hyp1.Tax.Count == 1)

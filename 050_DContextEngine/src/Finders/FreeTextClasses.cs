@@ -399,8 +399,7 @@ namespace DContextEngine.Finders {
         public int Strategy { get { return this._Strategy; } }
 
         public System.Drawing.Rectangle Rectangle(Box Input) {
-            System.Drawing.Rectangle r = new Rectangle(Input.GetLeft(), Input.GetTop(), Input.GetWidth(), Input.GetHeight());
-            return r;
+            return new Rectangle(Input.GetLeft(), Input.GetTop(), Input.GetWidth(), Input.GetHeight());
         }
 
         #region IRecoItem Members

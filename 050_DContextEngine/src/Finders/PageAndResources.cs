@@ -141,8 +141,7 @@ namespace DContextEngine.Finders
             // The calling assembly decides which embedded resources are found; the name must match
             // the full embedded path.
             Assembly a = Assembly.GetCallingAssembly();
-            Stream resourceStream = a.GetManifestResourceStream("DContextEngine.ContextFinder.Resources." + embeddedFileName);
-            return resourceStream;
+            return a.GetManifestResourceStream("DContextEngine.ContextFinder.Resources." + embeddedFileName);
         }
 
         private static string GetResourceString(string embeddedFileName)

@@ -575,8 +575,7 @@ namespace DContextEngine.Finders
                 double width = Math.Min(f1rect.Width, f2rect.Width);
                 // Guards against division by zero when a box has zero width.
                 if (width < 1) width = 1;
-                double ret = all.Width / width;
-                return ret;
+                return all.Width / width;
             }
             catch (Exception ex)
             {

@@ -139,8 +139,7 @@ namespace BRAROZO.X4D.CAT.FreeText
 			int iRecIdx = _oFreeText._oPages.RecoIndex(sRecId);
 			
 			// Get common line number
-			int iComm = _oFreeText._oPages.CommLineIdx(iRecIdx, PageIndex, LocalLineIndex, true);
-			return iComm;
+			return _oFreeText._oPages.CommLineIdx(iRecIdx, PageIndex, LocalLineIndex, true);
 		}
 
 		/// <summary>

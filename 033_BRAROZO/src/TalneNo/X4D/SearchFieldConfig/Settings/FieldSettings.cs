@@ -65,8 +65,7 @@ namespace TalneNo.X4D.SearchFieldConfig.Settings
             if (s != "1")
                 throw new Exception("Invalid field setting data format " + s);
 
-            FieldSettings fs = FieldSettings.LoadFromString(dnSub.GetValueString());
-            return fs;
+            return FieldSettings.LoadFromString(dnSub.GetValueString());
         }
 
         /// <summary>

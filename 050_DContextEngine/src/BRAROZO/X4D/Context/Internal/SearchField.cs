@@ -30,8 +30,7 @@ namespace BRAROZO.X4D.Context.Internal
     {
       get
       {
-        var F4DFinder = CoreApplication.ExtendedProperty["AE::SearchField2"] as ISF2Engine;
-        return F4DFinder;
+        return CoreApplication.ExtendedProperty["AE::SearchField2"] as ISF2Engine;
       }
     }
 
@@ -733,8 +732,7 @@ namespace BRAROZO.X4D.Context.Internal
       var tGraph = Template.CustomNode["XCONTEXT"];
       if (tGraph == null)
         return ContextGlobals.gClassifierPrefix;
-      var tNode = tGraph.Root.get_Attribute("ClassifierPrefix");
-      return tNode;
+      return tGraph.Root.get_Attribute("ClassifierPrefix");
     }
     #endregion //Helpers
   }

@@ -740,38 +740,32 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
 
                 if (cfg.GetType() == typeof(RexpSearch))
                 {
-                    string xml = (cfg as RexpSearch).GetConfiguration();
-                    return xml;
+                    return (cfg as RexpSearch).GetConfiguration();
                 }
 
                 if (cfg.GetType() == typeof(ColumnSearch))
                 {
-                    string xml = (cfg as ColumnSearch).GetConfiguration();
-                    return xml;
+                    return (cfg as ColumnSearch).GetConfiguration();
                 }
 
                 if (cfg.GetType() == typeof(TableSearch))
                 {
-                    string xml = (cfg as TableSearch).GetConfiguration();
-                    return xml;
+                    return (cfg as TableSearch).GetConfiguration();
                 }
 
                 if (cfg.GetType() == typeof(DateSearch))
                 {
-                    string xml = (cfg as DateSearch).GetConfiguration();
-                    return xml;
+                    return (cfg as DateSearch).GetConfiguration();
                 }
 
                 if (cfg.GetType() == typeof(NumberSearch))
                 {
-                    string xml = (cfg as NumberSearch).GetConfiguration();
-                    return xml;
+                    return (cfg as NumberSearch).GetConfiguration();
                 }
 
                 if (cfg.GetType() == typeof(BarcodeSearch))
                 {
-                    string xml = (cfg as BarcodeSearch).GetConfiguration();
-                    return xml;
+                    return (cfg as BarcodeSearch).GetConfiguration();
                 }
 
                 // A configuration object of any other type gives null instead of XML.
@@ -2498,8 +2492,7 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
             internal DataSet GetCATDB5()
             {
                 BRAROZO.X4D.CAT.DCat2.Database db = ctr.Utilities.CATDatabase as BRAROZO.X4D.CAT.DCat2.Database;
-                DataSet ds = db.DataSet;
-                return ds;
+                return db.DataSet;
             }
         }
 
