@@ -60,8 +60,7 @@ namespace DContextEngine.Finders
                 string vA = vR.get_Attribute("RuleIsBad");
                 if (string.IsNullOrEmpty(vA)) continue;
                 // bool.Parse throws on any attribute text other than true or false.
-                bool vB = bool.Parse(vA);
-                if (vB) BadRules.Add(vRuleName);
+                if (bool.Parse(vA)) BadRules.Add(vRuleName);
             }
         }
 

@@ -112,8 +112,7 @@ namespace DContextEngine.SolutionSupport.Invoices
             if (BuildInCheck(fields, DiscountRateUsableAsAmount)) return true;
 
             string locBusiness = null;
-            bool _CustomCheckReturn = CustomChecks(fields, Boxes, ref locBusiness, true);
-            if (_CustomCheckReturn)
+            if (CustomChecks(fields, Boxes, ref locBusiness, true))
                 if (!string.IsNullOrEmpty(locBusiness)) return true;
             return false;
         }
