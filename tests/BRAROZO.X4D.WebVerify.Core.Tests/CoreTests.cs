@@ -123,7 +123,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         Assert.Equal(new[] { 2, 5, 7 }, new[] { word.PageIndex, word.ListIndex, word.OriginalListIndex });
     }
 
-    [Fact] // job 7: the client event channel: an event fired on the server, fetched by its id; no id, no events
+    [Fact] // the client event channel: an event fired on the server, fetched by its id; no id, no events
     public void ClientEvents()
     {
         var p = new Program();
@@ -140,7 +140,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         return p;
     }
 
-    [Fact] // job 15: after connecting, the configuration carries the default menus and shortcuts
+    [Fact] // after connecting, the configuration carries the default menus and shortcuts
     public void MenusAfterConnect()
     {
         var p = Connect();
@@ -151,7 +151,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         Assert.True(p.IsDisconnected);
     }
 
-    [Fact] // job 16: help files come from the folder the global parameter .OnlineHelp-Path names, never from outside it
+    [Fact] // help files come from the folder the global parameter .OnlineHelp-Path names, never from outside it
     public void HelpFiles()
     {
         var p = Connect();
@@ -162,7 +162,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 13: the document classes of the profile's project a document can be given
+    [Fact] // the document classes of the profile's project a document can be given
     public void DocumentClasses()
     {
         var p = Connect();
@@ -170,7 +170,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 8: without a licence GetJob is refused and gives the job back, so the next GetJob is refused the same way
+    [Fact] // without a licence GetJob is refused and gives the job back, so the next GetJob is refused the same way
     public void GetJobWithoutLicenceIsRefusedEachTime()
     {
         var c = new Zendelor.DCore.Interop.ControllerClass();
@@ -226,7 +226,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         return p;
     }
 
-    [Fact] // job 14 (behind the licence check): hide a document with a comment, then restore it
+    [Fact] // behind the licence check: hide a document with a comment, then restore it
     public void UnitModeHideAndRestoreDocument()
     {
         Zendelor.DCore.Interop.SuperDoc doc, page;
@@ -240,7 +240,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 14 (behind the licence check): the comment a supervisor job keeps on its batch comes with the job's tree
+    [Fact] // behind the licence check: the comment a supervisor job keeps on its batch comes with the job's tree
     public void BatchCommentIsInTheDocumentTree()
     {
         Zendelor.DCore.Interop.SuperDoc doc, page;
@@ -261,7 +261,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         return p;
     }
 
-    [Fact] // job 9 (behind the licence check): the fields of the document, and a typed value going into its result
+    [Fact] // behind the licence check: the fields of the document, and a typed value going into its result
     public void VerifyFields()
     {
         BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
@@ -272,7 +272,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 11 (behind the licence check): a click on a word of the page puts it, with its box, into the current field
+    [Fact] // behind the licence check: a click on a word of the page puts it, with its box, into the current field
     public void PickTextFromImage()
     {
         BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
@@ -283,7 +283,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 11 (behind the licence check): a rectangle dragged with Shift over a word puts it into the current field, with no script hook
+    [Fact] // behind the licence check: a rectangle dragged with Shift over a word puts it into the current field, with no script hook
     public void PickTextFromImageByRectangle()
     {
         BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
@@ -292,7 +292,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 12 (behind the licence check): the project script's search dialog, rows found in the master data, a row picked
+    [Fact] // behind the licence check: the project script's search dialog, rows found in the master data, a row picked
     public void DatabaseLookup()
     {
         BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
@@ -312,7 +312,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 12 (behind the licence check): a Fuzzy column with the asterisk option finds the names that begin with the input, and all with none
+    [Fact] // behind the licence check: a Fuzzy column with the asterisk option finds the names that begin with the input, and all with none
     public void DatabaseLookupWithAsterisk()
     {
         BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
@@ -326,7 +326,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 14 (behind the licence check): merge the following documents into the first, up to a page that splits its document
+    [Fact] // behind the licence check: merge the following documents into the first, up to a page that splits its document
     public void UnitModeMergeDocumentsUntilPage()
     {
         Zendelor.DCore.Interop.SuperDoc doc, page, second = null, third = null;
@@ -343,7 +343,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 13 (behind the licence check): a document given another class gets that class's fields
+    [Fact] // behind the licence check: a document given another class gets that class's fields
     public void ReclassifyDocument()
     {
         BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
@@ -356,7 +356,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 9 (behind the licence check): the next field that breaks its rule, past the fields that keep theirs
+    [Fact] // behind the licence check: the next field that breaks its rule, past the fields that keep theirs
     public void NextErroneousField()
     {
         Zendelor.DCore.Interop.SuperDoc doc, page, empty = null;
@@ -386,7 +386,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 10 (behind the licence check): the page image as PNG, and a tile of it scaled to the asked size
+    [Fact] // behind the licence check: the page image as PNG, and a tile of it scaled to the asked size
     public void PageImageAndTile()
     {
         Zendelor.DCore.Interop.SuperDoc doc, page;
@@ -401,7 +401,7 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
-    [Fact] // job 10: a page image kept as TIFF turns by a quarter (width and height swap)
+    [Fact] // a page image kept as TIFF turns by a quarter (width and height swap)
     public void RotateStoredImage()
     {
         byte[] tiff;

@@ -3,7 +3,7 @@ using Xunit;
 using Zendelor.AddIn.DRID;
 using Zendelor.AddIn.LibDGraph2;
 
-// Job 9 of 019: the script-facing wrapper object model over the engine interop.
+// The script-facing wrapper object model over the engine interop.
 public class WrapperTests
 {
     [Fact]

@@ -5,7 +5,7 @@ using System.Text;
 using System.Xml;
 using Xunit;
 
-// Job 6: Multiplexer.exe as the worker process, one request a line on stdin, three lines back on stdout.
+// Multiplexer.exe as the worker process, one request a line on stdin, three lines back on stdout.
 public class WorkerProcessTests
 {
     static Process StartWorker(string environment)

@@ -8,7 +8,7 @@ using System.Text.RegularExpressions;
 using System.Xml;
 using Xunit;
 
-// Jobs 1-5 of the WebVerify survey, through WebVerifyStandalone.exe's HTTP listener and its Multiplexer.exe workers.
+// The WebVerify server through WebVerifyStandalone.exe's HTTP listener and its Multiplexer.exe workers.
 public class StandaloneServerTests : IClassFixture<ServerFixture>
 {
     readonly ServerFixture server;
@@ -17,7 +17,7 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
 
     static XmlDocument Xml(string text) { var d = new XmlDocument(); d.LoadXml(text); return d; }
 
-    [Fact] // job 1: the server runs and sends the root to the start page
+    [Fact] // the server runs and sends the root to the start page
     public void RootRedirectsToStart()
     {
         using (var r = server.Get(""))
@@ -28,7 +28,7 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
         }
     }
 
-    [Fact] // job 1: the root's query goes with the redirect, after the start page's path
+    [Fact] // the root's query goes with the redirect, after the start page's path
     public void RootWithQueryRedirectsToStartWithThatQuery()
     {
         using (var r = server.Get("?Lang=de-DE"))
@@ -38,7 +38,7 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
         }
     }
 
-    [Fact] // job 1: a port in use ends the program with exit code 1
+    [Fact] // a port in use ends the program with exit code 1
     public void PortInUseGivesExitCode1()
     {
         var output = new StringBuilder();
@@ -48,7 +48,7 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
         Assert.Equal(1, p.ExitCode);
     }
 
-    [Fact] // job 2: the shell page with the language and the profile list call injected
+    [Fact] // the shell page with the language and the profile list call injected
     public void StartPageIsInjected()
     {
         string page = server.GetText("start?Lang=de-DE");
@@ -59,7 +59,7 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
         Assert.Contains("StartProfile('Verify_Test', '')", server.GetText("profile_Verify_Test"));
     }
 
-    [Fact] // job 2: static files below the exe; a missing one gives the empty image
+    [Fact] // static files below the exe; a missing one gives the empty image
     public void StaticFiles()
     {
         using (var r = server.Get("static/css/main.css"))
@@ -83,7 +83,7 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
         Assert.Equal("Abort", ((XmlElement)strings.SelectSingleNode("/Root/I18N/Strings/String[@Key='Abort']")).GetAttribute("Value"));
     }
 
-    [Fact] // jobs 3 and 4: connect in a worker, forward the job list and the job, disconnect
+    [Fact] // connect in a worker, forward the job list and the job, disconnect
     public void SessionThroughWorker()
     {
         string jobId = server.AddJob("Batch 1");
@@ -107,14 +107,14 @@ public class StandaloneServerTests : IClassFixture<ServerFixture>
         }
     }
 
-    [Fact] // job 4: a request without a connection id gets the 500 branch at once
+    [Fact] // a request without a connection id gets the 500 branch at once
     public void NoConnectionIdIs500()
     {
         using (var r = server.Get("GetJobList"))
             Assert.Equal(500, (int)r.StatusCode);
     }
 
-    [Fact] // job 5: logininfo stores credentials and answers with an empty body
+    [Fact] // logininfo stores credentials and answers with an empty body
     public void LoginInfo()
     {
         Func<string, string> b64 = s => Uri.EscapeDataString(Convert.ToBase64String(Encoding.UTF8.GetBytes(s)));
