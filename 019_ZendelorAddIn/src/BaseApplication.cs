@@ -25,7 +25,7 @@ namespace Zendelor.AddIn
         ///               Das Objektfactory-Objekt
         ///           
         /// </summary>
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
         protected ObjectFactory m_ObjectFactory;
 #endif
 
@@ -54,7 +54,7 @@ namespace Zendelor.AddIn
             m_Controller = null;
             m_DCoreWrapper = null;
             // Created once per application; Connect and Disconnect do not replace it.
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
             m_ObjectFactory = new ObjectFactory();
 #endif
             // Starts with access to the previous handler state disallowed until

@@ -190,7 +190,7 @@ namespace Zendelor.AddIn
         /// <summary>
         /// Access point to the components that make up Zendelor
         /// </summary>
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
         public global::Zendelor.AddIn.ObjectFactory ObjectFactory
         {
             get

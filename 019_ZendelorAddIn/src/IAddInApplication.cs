@@ -24,7 +24,7 @@ namespace Zendelor.AddIn
         /// default outcome.
         /// </summary>
         Object PreviousHandlerResult { get; }
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
         ObjectFactory ObjectFactory { get; }
 #endif
     }

@@ -422,7 +422,7 @@ namespace Zendelor.AddIn
                 return temp_prop;
             }
         }
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
         public Zendelor.AddIn.ObjectFactory ObjectFactory
         {
             get

@@ -341,7 +341,7 @@ namespace Zendelor.AddIn
             }
         }
         
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
         public ObjectFactory ObjectFactory {
             get {
                 object[] objs = new object[0];

@@ -51,7 +51,7 @@ namespace Microsoft.VisualStudio.Tools.Applications.ProxyServices.Helper {
         
         [System.Diagnostics.CodeAnalysis.SuppressMessageAttribute("Microsoft.Maintainability", "CA1502:AvoidExcessiveComplexity", Justification="Generated code.")]
         private static object typeInfrastructureManager_ProxyResolve(object sender, ProxyResolveEventArgs e) {
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
             if ((e.ExpectedType.FullName == "Zendelor.AddIn.ObjectFactory")) {
                 // The proxy is bound to the remote adapter from the event arguments and to the
                 // shared map, so it can resolve further types it returns.
@@ -131,7 +131,7 @@ namespace Microsoft.VisualStudio.Tools.Applications.ProxyServices.Helper {
             // ObjectFactory is registered here as non-proxiable, but ProxyResolve builds it as an
             // adapter-backed proxy. Both entries refer to the same full name, so a change to one
             // should be checked against the other.
-#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine, not yet in the build
+#if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
             typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.ObjectFactory", typeof(NonProxiableType<AddIn.ObjectFactory>));
             typeInfrastructureManager.TypeToCanonicalNameMap.Add(typeof(AddIn.ObjectFactory), "DVSTAHostItems, Zendelor.AddIn.ObjectFactory");
 #endif
