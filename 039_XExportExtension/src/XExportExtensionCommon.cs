@@ -471,7 +471,7 @@ namespace XExportExtension
         {
             List<string> tobedeleted = new List<string>();
 
-            foreach (String fileName in (List<String>)m_tmpfiles)
+            foreach (String fileName in m_tmpfiles)
             {
                 try
                 {
@@ -489,7 +489,7 @@ namespace XExportExtension
                 {
                 }
             }
-            foreach (String fileName in (List<String>)tobedeleted)
+            foreach (String fileName in tobedeleted)
             {
                 m_tmpfiles.Remove(fileName);
             }

@@ -883,7 +883,7 @@ namespace XExportExtension
                     vRatio = 1f/(cloneImg.VerticalResolution/m_resultDPI);					
                     Zendelor.AddIn.DGraphics.Resize resize = new Zendelor.AddIn.DGraphics.Resize((int)(cloneImg.Width*hRatio),(int)(cloneImg.Height*vRatio));
                     Bitmap resizeimg = (Bitmap)resize.Apply(cloneImg).Clone();
-                    resizeimg.SetResolution((float)m_resultDPI,(float)m_resultDPI);						
+                    resizeimg.SetResolution(m_resultDPI,m_resultDPI);						
                     cloneImg.Dispose();
 
                     // Restores the depth class of the image passed in: 1bpp via threshold, 8bpp
@@ -1249,11 +1249,11 @@ namespace XExportExtension
                 XExportCallback cback = (XExportCallback)ThreadData[2];
                 if (type == 0)
                 {
-                    ((IXExportInterface)XCommon.xexControl).AddIPages(band,(ICallbackInterface)cback);
+                    ((IXExportInterface)XCommon.xexControl).AddIPages(band,cback);
                 }
                 else
                 {
-                    ((IXExportInterface)XCommon.xexControl).AddIPage(band,(ICallbackInterface)cback);
+                    ((IXExportInterface)XCommon.xexControl).AddIPage(band,cback);
                 }
             }
             catch (Exception x) 

@@ -114,7 +114,7 @@ namespace XExportExtension
             encParmFlash = new EncoderParameter(saveenc, (long)EncoderValue.Flush);
             encparmComp = new EncoderParameter(compenc, (long)EncoderValue.CompressionCCITT4);
             encparmCompLZW = new EncoderParameter(compenc, (long)EncoderValue.CompressionLZW);
-            encparmJPEGQual = new EncoderParameter(qualenc, (long)m_jpegqual);
+            encparmJPEGQual = new EncoderParameter(qualenc, m_jpegqual);
             encParms.Param[0] = encparmComp;
             encParamsJPG.Param[0] = encparmJPEGQual;
             NewTiffClass();
@@ -135,7 +135,7 @@ namespace XExportExtension
         {
             try
             {
-                Initialize((Zendelor.AddIn.DCore.Controller)new Zendelor.AddIn.DCore.Controller((Zendelor.DCore.Interop.Controller)Application), false);
+                Initialize(new Zendelor.AddIn.DCore.Controller((Zendelor.DCore.Interop.Controller)Application), false);
             }
             catch
             {
@@ -153,7 +153,7 @@ namespace XExportExtension
         {
             try
             {
-                Initialize((Zendelor.AddIn.DCore.Controller)new Zendelor.AddIn.DCore.Controller((Zendelor.DCore.Interop.Controller)Application), true);
+                Initialize(new Zendelor.AddIn.DCore.Controller((Zendelor.DCore.Interop.Controller)Application), true);
             }
             catch
             {
@@ -171,7 +171,7 @@ namespace XExportExtension
         {
             try
             {
-                Initialize((Zendelor.AddIn.DCore.Controller)Application, false);
+                Initialize(Application, false);
             }
             catch
             {
@@ -934,7 +934,7 @@ namespace XExportExtension
                             throw new ApplicationException("Illegal value " + value.ToString() + " for JPEGQuality");
                         }
                         encparmJPEGQual.Dispose();
-                        encparmJPEGQual = new EncoderParameter(qualenc, (long)m_jpegqual);
+                        encparmJPEGQual = new EncoderParameter(qualenc, m_jpegqual);
                         encParamsJPG.Param[0] = encparmJPEGQual;
                         ((TiffClass)otc).JPEGQuality = m_jpegqual;
                     }
@@ -1067,7 +1067,7 @@ namespace XExportExtension
                         else
                         {
                             XCommon.log_debug2(gCtr, "ManagePDFDocument", "Generating PDF/A document");
-                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Elements.SetString("/Producer", "EvvaTro " + (string)System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString());
+                            ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Elements.SetString("/Producer", "EvvaTro " + System.Reflection.Assembly.GetExecutingAssembly().GetName().Version.ToString());
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Info.Creator = "EvvaTro";
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.JPEGQuality = m_jpegqual;
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Options.UseJBIG2 = false;
@@ -1120,7 +1120,7 @@ namespace XExportExtension
                             newitem = new PdfDictionary((PdfSharp.Pdf.PdfDocument)m_odocument);
                             newitem.Elements.SetInteger("/N", 3);
                             newitem.Elements.SetName("/Filter", "/FlateDecode");
-                            ab = (byte[])global::XExportExtensionCOM.Properties.Resources.sRGB_IEC61966_2_1;
+                            ab = global::XExportExtensionCOM.Properties.Resources.sRGB_IEC61966_2_1;
                             FlateDecode f = new FlateDecode();
                             newitem.CreateStream(f.Encode(ab));
                             ((PdfSharp.Pdf.PdfDocument)m_odocument).Internals.AddObject(newitem);
@@ -1309,7 +1309,7 @@ namespace XExportExtension
         {
             try
             {
-                AddPage(Fullpath, (Zendelor.AddIn.DCore.SuperDoc)new Zendelor.AddIn.DCore.SuperDoc((Zendelor.DCore.Interop.SuperDoc)superdoc));
+                AddPage(Fullpath, new Zendelor.AddIn.DCore.SuperDoc((Zendelor.DCore.Interop.SuperDoc)superdoc));
             }
             catch
             {
@@ -1370,7 +1370,7 @@ namespace XExportExtension
                     parameters.Add(Fullpath);
                     parameters.Add(callback);
                     Thread t = new Thread(new ParameterizedThreadStart(AddPagesThread));
-                    t.Start((object)parameters);
+                    t.Start(parameters);
                     while (t.ThreadState == System.Threading.ThreadState.Unstarted)
                     {
                         Thread.Sleep(10);
@@ -1678,8 +1678,8 @@ namespace XExportExtension
                     // The scale factor is target DPI divided by source DPI. E.g. 300 dpi to 200
                     // gives 0.667, so 2480 px becomes 1653 px. The same factors scale the word
                     // boxes below.
-                    resizeHdpi = 1 / ((float)myimage.HorizontalResolution / (float)m_resultDPI);
-                    resizeVdpi = 1 / ((float)myimage.VerticalResolution / (float)m_resultDPI);
+                    resizeHdpi = 1 / ((float)myimage.HorizontalResolution / m_resultDPI);
+                    resizeVdpi = 1 / ((float)myimage.VerticalResolution / m_resultDPI);
                     Resize r = new Resize((int)(myimage.Width * resizeHdpi), (int)(myimage.Height * resizeVdpi));
                     // apply the filter getting a new image as output
                     Bitmap tmp = r.Apply(myimage);
@@ -1747,7 +1747,7 @@ namespace XExportExtension
                 // visible black test string instead of words.
                 if (dogdiplus2000 || gdebug == -1)
                 {
-                    img = XImage.FromGdiPlusImage((System.Drawing.Image)((Bitmap)myimage.Clone()));
+                    img = XImage.FromGdiPlusImage((Bitmap)myimage.Clone());
                     if (gdebug != -1)
                     {
 
@@ -1883,7 +1883,7 @@ namespace XExportExtension
                 }
                 else
                 {
-                    img = XImage.FromGdiPlusImage((System.Drawing.Image)((Bitmap)myimage.Clone()));
+                    img = XImage.FromGdiPlusImage((Bitmap)myimage.Clone());
                 }
                 // The image is drawn after the text so it covers the text.
                 gfx.DrawImage(img, 0, 0);
@@ -2015,7 +2015,7 @@ namespace XExportExtension
         {
             try
             {
-                AddPages(Fullpath, (Zendelor.AddIn.DCore.SuperDoc)new Zendelor.AddIn.DCore.SuperDoc((Zendelor.DCore.Interop.SuperDoc)superdoc));
+                AddPages(Fullpath, new Zendelor.AddIn.DCore.SuperDoc((Zendelor.DCore.Interop.SuperDoc)superdoc));
             }
             catch
             {
@@ -2057,7 +2057,7 @@ namespace XExportExtension
                     parameters.Add(Fullpath);
                     parameters.Add(callback);
                     Thread t = new Thread(new ParameterizedThreadStart(AddPagesThread));
-                    t.Start((object)parameters);
+                    t.Start(parameters);
                     while (t.ThreadState == System.Threading.ThreadState.Unstarted)
                     {
                         Thread.Sleep(10);

@@ -91,7 +91,7 @@ namespace XExportExtension
             encParmFlash = new EncoderParameter(saveenc, (long)System.Drawing.Imaging.EncoderValue.Flush);
             encparmComp = new EncoderParameter(compenc, (long)System.Drawing.Imaging.EncoderValue.CompressionCCITT4);
             encparmCompLZW = new EncoderParameter(compenc, (long)System.Drawing.Imaging.EncoderValue.CompressionLZW);
-            encparmJPEGQual = new EncoderParameter(qualenc, (long)m_jpegqual);
+            encparmJPEGQual = new EncoderParameter(qualenc, m_jpegqual);
             encParms.Param[0] = encparmComp;
             encParamsJPG.Param[0] = encparmJPEGQual;
             NewTiffClass();
@@ -111,7 +111,7 @@ namespace XExportExtension
         {
             try
             {
-                Initialize((Zendelor.AddIn.DCore.Controller)new Zendelor.AddIn.DCore.Controller((Controller)Application), false);
+                Initialize(new Zendelor.AddIn.DCore.Controller((Controller)Application), false);
             }
             catch
             {
@@ -128,7 +128,7 @@ namespace XExportExtension
         {
             try
             {
-                Initialize((Zendelor.AddIn.DCore.Controller)new Zendelor.AddIn.DCore.Controller((Controller)Application), true);
+                Initialize(new Zendelor.AddIn.DCore.Controller((Controller)Application), true);
             }
             catch
             {
@@ -301,7 +301,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (int)((IXExportInterface)XCommon.xexControl).ResultDPI;
+                    return ((IXExportInterface)XCommon.xexControl).ResultDPI;
                 }
                 else
                 {
@@ -355,7 +355,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (bool)((IXExportInterface)XCommon.xexControl).MakeSearchable;
+                    return ((IXExportInterface)XCommon.xexControl).MakeSearchable;
                 }
                 else
                 {
@@ -401,7 +401,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (bool)((IXExportInterface)XCommon.xexControl).DoRotation;
+                    return ((IXExportInterface)XCommon.xexControl).DoRotation;
                 }
                 else
                 {
@@ -448,7 +448,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (int)((IXExportInterface)XCommon.xexControl).DebugMask;
+                    return ((IXExportInterface)XCommon.xexControl).DebugMask;
                 }
                 else
                 {
@@ -541,7 +541,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (bool)((IXExportInterface)XCommon.xexControl).ExportAttachments;
+                    return ((IXExportInterface)XCommon.xexControl).ExportAttachments;
                 }
                 else
                 {
@@ -587,7 +587,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (bool)((IXExportInterface)XCommon.xexControl).IncludeRearPages;
+                    return ((IXExportInterface)XCommon.xexControl).IncludeRearPages;
                 }
                 else
                 {
@@ -633,7 +633,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (bool)((IXExportInterface)XCommon.xexControl).DisposeSheets;
+                    return ((IXExportInterface)XCommon.xexControl).DisposeSheets;
                 }
                 else
                 {
@@ -678,7 +678,7 @@ namespace XExportExtension
                 }
                 if (m_outofprocess == true)
                 {
-                    return (int)((IXExportInterface)XCommon.xexControl).JPEGQuality;
+                    return ((IXExportInterface)XCommon.xexControl).JPEGQuality;
                 }
                 else
                 {
@@ -717,7 +717,7 @@ namespace XExportExtension
                             throw (new ApplicationException("Illegal value " + value.ToString() + " for JPEGQuality"));
                         }
                         encparmJPEGQual.Dispose();
-                        encparmJPEGQual = new EncoderParameter(qualenc, (long)m_jpegqual);
+                        encparmJPEGQual = new EncoderParameter(qualenc, m_jpegqual);
                         encParamsJPG.Param[0] = encparmJPEGQual;
                         ((TiffClass)otc).JPEGQuality = m_jpegqual;
                     }
@@ -804,7 +804,7 @@ namespace XExportExtension
                 }
                 // The whole file is read into memory so the format can be detected from its bytes
                 // rather than from its extension.
-                using (BinaryReader br = new BinaryReader((Stream)File.Open(Filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
+                using (BinaryReader br = new BinaryReader(File.Open(Filename, FileMode.Open, FileAccess.Read, FileShare.ReadWrite)))
                 {
                     filebytes = new byte[((int)br.BaseStream.Length)];
                     br.Read(filebytes, 0, (int)br.BaseStream.Length);
@@ -842,7 +842,7 @@ namespace XExportExtension
                             case EImageType.Color:
                                 if (tempImg.PixelFormat != PixelFormat.Format24bppRgb)
                                 {
-                                    tempImg = (Bitmap)Image.Clone(tempImg, PixelFormat.Format24bppRgb);
+                                    tempImg = Image.Clone(tempImg, PixelFormat.Format24bppRgb);
                                 }
                                 break;
                             default:
@@ -876,7 +876,7 @@ namespace XExportExtension
                         case EImageType.Color:
                             if (tiffImage.PixelFormat != PixelFormat.Format24bppRgb)
                             {
-                                tiffImage = (Bitmap)Image.Clone(tiffImage, PixelFormat.Format24bppRgb);
+                                tiffImage = Image.Clone(tiffImage, PixelFormat.Format24bppRgb);
                             }
                             break;
                         default:
@@ -1302,7 +1302,7 @@ namespace XExportExtension
                     // The resized bitmap is stamped with the target DPI. Without this, the page
                     // size computed below would still use the source resolution and the page would
                     // come out at the wrong physical size.
-                    tempbitmap.SetResolution((float)m_resultDPI, (float)m_resultDPI);
+                    tempbitmap.SetResolution(m_resultDPI, m_resultDPI);
                     PageTiff.Dispose();
                     // This restores the original depth: 1bpp pages are thresholded again,
                     // grayscale pages are reduced back to 8-bit gray, and everything else stays
@@ -1484,11 +1484,11 @@ namespace XExportExtension
                             // step.
                             for (int n = 4; n <= 72; n += 2)
                             {
-                                myfont = new Font("Courier New", (float)n, System.Drawing.FontStyle.Regular);
+                                myfont = new Font("Courier New", n, System.Drawing.FontStyle.Regular);
                                 textsize = p_DrawingSurface.MeasureString(StringValue, myfont);
                                 if (textsize.Width >= ((xw - x) * 0.5))
                                 {
-                                    myfont = new Font("Courier New", (float)(n - 1), System.Drawing.FontStyle.Regular);
+                                    myfont = new Font("Courier New", n - 1, System.Drawing.FontStyle.Regular);
                                     break;
                                 }
                             }
@@ -1504,14 +1504,14 @@ namespace XExportExtension
                 {
                     m_brush_color = Color.FromArgb(255, Color.Black);
                     String StringValue = "Test String";
-                    RectangleF rect = new RectangleF((float)10, (float)50, (float)100, 0);
+                    RectangleF rect = new RectangleF(10, 50, 100, 0);
                     for (int n = 4; n <= 72; n += 2)
                     {
-                        myfont = new Font("Courier New", (float)n, System.Drawing.FontStyle.Bold);
+                        myfont = new Font("Courier New", n, System.Drawing.FontStyle.Bold);
                         textsize = p_DrawingSurface.MeasureString(StringValue, myfont);
                         if (textsize.Width >= (100))
                         {
-                            myfont = new Font("Courier New", (float)(n - 1), System.Drawing.FontStyle.Bold);
+                            myfont = new Font("Courier New", n - 1, System.Drawing.FontStyle.Bold);
                             break;
                         }
                     }
