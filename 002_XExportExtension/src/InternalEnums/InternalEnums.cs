@@ -6,9 +6,9 @@ namespace XExportExtension.InternalEnums
     /// </summary>
     enum EBookmarksMode : int
     {
-        IDRS_BOOKMARKS_MODE_USER_DEFINED = (int)2,
-        IDRS_BOOKMARKS_MODE_AUTOMATIC = (int)1,
-        IDRS_BOOKMARKS_MODE_DISABLED = (int)0,
+        IDRS_BOOKMARKS_MODE_USER_DEFINED = 2,
+        IDRS_BOOKMARKS_MODE_AUTOMATIC = 1,
+        IDRS_BOOKMARKS_MODE_DISABLED = 0,
     }
 
     /// <summary>
@@ -17,32 +17,32 @@ namespace XExportExtension.InternalEnums
     /// </summary>
     enum EColorMode : int
     {
-        GREYSCALE = (int)2,
-        BLACK_AND_WHITE = (int)1,
-        UNKNOWN = (int)0,
-        COLOR = (int)3,
+        GREYSCALE = 2,
+        BLACK_AND_WHITE = 1,
+        UNKNOWN = 0,
+        COLOR = 3,
     }
 
     enum EColumnMode : int
     {
-        COLUMN_USE_INSERT_COLUMN_BREAKS = (int)2,
-        COLUMN_USE = (int)1,
-        COLUMN_IGNORE = (int)0,
+        COLUMN_USE_INSERT_COLUMN_BREAKS = 2,
+        COLUMN_USE = 1,
+        COLUMN_IGNORE = 0,
     }
 
     enum ECompressionLevel : int
     {
-        LEVEL_III = (int)3,
-        LEVEL_II_b = (int)2,
-        LEVEL_II_a = (int)1,
-        LEVEL_I = (int)0,
+        LEVEL_III = 3,
+        LEVEL_II_b = 2,
+        LEVEL_II_a = 1,
+        LEVEL_I = 0,
     }
 
     enum ECsvSeparator : int
     {
-        CSV_SEPARATOR_TAB = (int)2,
-        CSV_SEPARATOR_SEMICOLON = (int)1,
-        CSV_SEPARATOR_COMMA = (int)0,
+        CSV_SEPARATOR_TAB = 2,
+        CSV_SEPARATOR_SEMICOLON = 1,
+        CSV_SEPARATOR_COMMA = 0,
     }
 
     /// <summary>
@@ -51,26 +51,26 @@ namespace XExportExtension.InternalEnums
     /// </summary>
     enum EDocumentSize : int
     {
-        DOCUMENT_SIZE_EXECUTIVE_LANDSCAPE = (int)19,
-        DOCUMENT_SIZE_TABLOID_LANDSCAPE = (int)18,
-        DOCUMENT_SIZE_LEGAL_LANDSCAPE = (int)17,
-        DOCUMENT_SIZE_LETTER_LANDSCAPE = (int)16,
-        DOCUMENT_SIZE_B5_LANDSCAPE = (int)15,
-        DOCUMENT_SIZE_B4_LANDSCAPE = (int)14,
-        DOCUMENT_SIZE_A6_LANDSCAPE = (int)13,
-        DOCUMENT_SIZE_A5_LANDSCAPE = (int)12,
-        DOCUMENT_SIZE_A4_LANDSCAPE = (int)11,
-        DOCUMENT_SIZE_A3_LANDSCAPE = (int)10,
-        DOCUMENT_SIZE_EXECUTIVE = (int)9,
-        DOCUMENT_SIZE_TABLOID = (int)8,
-        DOCUMENT_SIZE_LEGAL = (int)7,
-        DOCUMENT_SIZE_LETTER = (int)6,
-        DOCUMENT_SIZE_B5 = (int)5,
-        DOCUMENT_SIZE_B4 = (int)4,
-        DOCUMENT_SIZE_A6 = (int)3,
-        DOCUMENT_SIZE_A5 = (int)2,
-        DOCUMENT_SIZE_A4 = (int)1,
-        DOCUMENT_SIZE_A3 = (int)0,
+        DOCUMENT_SIZE_EXECUTIVE_LANDSCAPE = 19,
+        DOCUMENT_SIZE_TABLOID_LANDSCAPE = 18,
+        DOCUMENT_SIZE_LEGAL_LANDSCAPE = 17,
+        DOCUMENT_SIZE_LETTER_LANDSCAPE = 16,
+        DOCUMENT_SIZE_B5_LANDSCAPE = 15,
+        DOCUMENT_SIZE_B4_LANDSCAPE = 14,
+        DOCUMENT_SIZE_A6_LANDSCAPE = 13,
+        DOCUMENT_SIZE_A5_LANDSCAPE = 12,
+        DOCUMENT_SIZE_A4_LANDSCAPE = 11,
+        DOCUMENT_SIZE_A3_LANDSCAPE = 10,
+        DOCUMENT_SIZE_EXECUTIVE = 9,
+        DOCUMENT_SIZE_TABLOID = 8,
+        DOCUMENT_SIZE_LEGAL = 7,
+        DOCUMENT_SIZE_LETTER = 6,
+        DOCUMENT_SIZE_B5 = 5,
+        DOCUMENT_SIZE_B4 = 4,
+        DOCUMENT_SIZE_A6 = 3,
+        DOCUMENT_SIZE_A5 = 2,
+        DOCUMENT_SIZE_A4 = 1,
+        DOCUMENT_SIZE_A3 = 0,
     }
 
     /// <summary>
@@ -212,17 +212,17 @@ namespace XExportExtension.InternalEnums
 
     enum EPdfVersion : int
     {
-        PDF_1_7_8 = (int)10,
-        PDF_1_7_5 = (int)9,
-        PDF_1_7_3 = (int)8,
-        PDF_1_7_A2a = (int)7,
-        PDF_1_7_A2b = (int)6,
-        PDF_1_7 = (int)5,
-        PDF_1_6 = (int)4,
-        PDF_1_5 = (int)3,
-        PDF_1_4_A1a = (int)2,
-        PDF_1_4_A1b = (int)1,
-        PDF_1_4 = (int)0,
+        PDF_1_7_8 = 10,
+        PDF_1_7_5 = 9,
+        PDF_1_7_3 = 8,
+        PDF_1_7_A2a = 7,
+        PDF_1_7_A2b = 6,
+        PDF_1_7 = 5,
+        PDF_1_6 = 4,
+        PDF_1_5 = 3,
+        PDF_1_4_A1a = 2,
+        PDF_1_4_A1b = 1,
+        PDF_1_4 = 0,
     }
 
     /// <summary>
@@ -231,36 +231,36 @@ namespace XExportExtension.InternalEnums
     /// </summary>
     enum EQualityFactor : int
     {
-        MAXIMAL_QUALITY = (int)8,
-        VERY_HIGH_QUALITY = (int)7,
-        HIGH_QUALITY = (int)6,
-        FAVOR_QUALITY_OVER_SIZE = (int)5,
-        MEDIUM = (int)4,
-        FAVOR_SIZE_OVER_QUALITY = (int)3,
-        SMALL_SIZE = (int)2,
-        VERY_SMALL_SIZE = (int)1,
-        MINIMAL_SIZE = (int)0,
+        MAXIMAL_QUALITY = 8,
+        VERY_HIGH_QUALITY = 7,
+        HIGH_QUALITY = 6,
+        FAVOR_QUALITY_OVER_SIZE = 5,
+        MEDIUM = 4,
+        FAVOR_SIZE_OVER_QUALITY = 3,
+        SMALL_SIZE = 2,
+        VERY_SMALL_SIZE = 1,
+        MINIMAL_SIZE = 0,
     }
 
     enum ERetainColorMode : int
     {
-        RETAIN_COLOR_OF_TEXT_AND_BACKGROUND = (int)2,
-        RETAIN_COLOR_OF_TEXT = (int)1,
-        RETAIN_NO_COLOR = (int)0,
+        RETAIN_COLOR_OF_TEXT_AND_BACKGROUND = 2,
+        RETAIN_COLOR_OF_TEXT = 1,
+        RETAIN_NO_COLOR = 0,
     }
 
     enum ESegmentationMode : int
     {
-        DUALSTREAM = (int)2,
-        BWHITE_AND_COLOR = (int)1,
-        COLOR = (int)0,
+        DUALSTREAM = 2,
+        BWHITE_AND_COLOR = 1,
+        COLOR = 0,
     }
 
     enum ETextFormat : int
     {
-        UTF16 = (int)2,
-        UTF8 = (int)1,
-        ANSI = (int)0,
+        UTF16 = 2,
+        UTF8 = 1,
+        ANSI = 0,
     }
 
     enum EXpsType : int
