@@ -183,7 +183,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             {
                 // _userConfiguration must be non-null here. SaveUserPrivateCfg creates it before
                 // calling.
-                var buff = (byte[])_userConfiguration.SaveToBinaryBuffer();
+                var buff = _userConfiguration.SaveToBinaryBuffer();
                 _verifyController.Platform.DCoreController.Config.SetPrivateConfigData(getPrivateCfgName(), "DGraph", buff);
             }));
         }
@@ -401,7 +401,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 _userConfiguration = new DGraph();
             }
 
-            var node = (DNode)_userConfiguration.CreateDescendant(path);
+            var node = _userConfiguration.CreateDescendant(path);
             node.set_Attribute("Value", value);
 
             // Every setter persists the whole user graph at once. Setting two properties writes it
@@ -420,13 +420,13 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             // user cfg has highest priority
 
             if (_userConfiguration != null)
-                node = (DNode)_userConfiguration.GetDescendant(path);
+                node = _userConfiguration.GetDescendant(path);
 
             if (node == null && _baseConfiguration != null) // base CID config topic: VERIFY)
-                node = (DNode)_baseConfiguration.Root.GetDescendant(path);
+                node = _baseConfiguration.Root.GetDescendant(path);
 
             if (node == null && _globalConfiguration != null)
-                node = (DNode)_globalConfiguration.Root.GetDescendant(path);
+                node = _globalConfiguration.Root.GetDescendant(path);
 
             return node;
         }
@@ -457,7 +457,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 // global.
                 if ((_verifyController.Platform.DCoreController.Config.CID) != null)
                 {
-                    _baseConfiguration = _verifyController.Platform.DCoreController.Config.CID.BaseConfiguration.get_CustomNode("VERIFY") as DGraph;
+                    _baseConfiguration = _verifyController.Platform.DCoreController.Config.CID.BaseConfiguration.get_CustomNode("VERIFY");
                 }
                 
             }));
@@ -493,7 +493,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
 
             // The command passed here is the new function name, already converted from the old key
             // type by LoadShortcuts.
-            _verifyController.MenuController.AddShortcut(sKeyCode, sKeyName, sCommand, (int)0, bControl, bShift, bAlt);
+            _verifyController.MenuController.AddShortcut(sKeyCode, sKeyName, sCommand, 0, bControl, bShift, bAlt);
         }
 
         private static string getNodeStringValue(DNode node, String path)
@@ -502,7 +502,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
 
             if (node != null)
             {
-                DNode subnode = (DNode)node.GetDescendant(path);
+                DNode subnode = node.GetDescendant(path);
                 if (subnode != null && subnode.DataTypeEnum == EDatatypes.cfgString)
                 {
                     retVal = subnode.GetValueString();
@@ -543,7 +543,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 var node = GetDataNode("Functions/" + function);
                 if (node != null)
                 {
-                    var value = (DNode)node.GetDescendant("Enable");
+                    var value = node.GetDescendant("Enable");
                     if (value != null)
                     {
                         return (value.GetValueString() == "1");
@@ -582,7 +582,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
         {
             if (_globalConfiguration != null)
             {
-                var keys = ((DNode)(_globalConfiguration.Root).GetDescendant("Keys")).Children;
+                var keys = _globalConfiguration.Root.GetDescendant("Keys").Children;
                 foreach (DNode dnKey in keys)
                 {
                     // Only key entries whose type is an old name in oldToNewVerifyFunction become

@@ -65,7 +65,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller {
                 } else {
                     restorePage(superDoc);
 
-                    ((SuperDoc) superDoc.Parent).FinishProcessing();
+                    superDoc.Parent.FinishProcessing();
                     superDoc.Commit();
                 }
                 _verifyController.Platform.DCoreController.Validator.EvaluateAscendingTree(superDoc);
@@ -116,9 +116,9 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller {
 
                     // A split that begins on an attachment page would leave a document with no
                     // leading document page, so all its pages are turned into documents.
-                    if (((DocCollection) newDocument.Children).Count > 0 && ((DocCollection) newDocument.Children)[0].Kind == EDocKind.edkAttachment) {
-                        for (var i = 0; i < ((DocCollection) newDocument.Children).Count; i++) {
-                            ((DocCollection) newDocument.Children)[i].Kind = EDocKind.edkDocument;
+                    if (newDocument.Children.Count > 0 && newDocument.Children[0].Kind == EDocKind.edkAttachment) {
+                        for (var i = 0; i < newDocument.Children.Count; i++) {
+                            newDocument.Children[i].Kind = EDocKind.edkDocument;
                         }
                     }
 
@@ -205,7 +205,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller {
 
                     // The id of the source's last page is taken before the merge, because
                     // afterwards it marks the boundary after which the added pages begin.
-                    var previousId = sourceDoc.Children[((DocCollection) sourceDoc.Children).Count - 1].Id;
+                    var previousId = sourceDoc.Children[sourceDoc.Children.Count - 1].Id;
                     if (!asAttachment) {
                         //if the user doesn't want to add the to merge document(s) as attachment(s), mark all pages of the source document as document(s)
                         foreach (SuperDoc page in sourceDoc.Children) {
@@ -248,8 +248,8 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller {
             var pageIndex = page.Index;
             // Pages after pageId become attachments; the page itself and those before it keep
             // their kind. If pageId is the last page, nothing changes except the reset result.
-            for (var i = pageIndex + 1; i < ((DocCollection) dcDocument.Children).Count; i++) {
-                ((DocCollection)dcDocument.Children)[i].Kind = EDocKind.edkAttachment;
+            for (var i = pageIndex + 1; i < dcDocument.Children.Count; i++) {
+                dcDocument.Children[i].Kind = EDocKind.edkAttachment;
             }
 
             //reset the complete result to re-recognize it

@@ -399,11 +399,11 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             RID pageRID = null;
             if (frontPage)
             {
-                pageRID = ((Page)((Sheet)page.ClassData).FrontPage).Result;
+                pageRID = ((Sheet)page.ClassData).FrontPage.Result;
             }
             else
             {
-                pageRID = ((Page)((Sheet)page.ClassData).RearPage).Result;
+                pageRID = ((Sheet)page.ClassData).RearPage.Result;
             }
             if (pageTypes != null)
             {
@@ -435,11 +435,11 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                     }
                     if (frontPage)
                     {
-                        ((Page)((Sheet)page.ClassData).FrontPage).Result = pageRID;
+                        ((Sheet)page.ClassData).FrontPage.Result = pageRID;
                     }
                     else
                     {
-                        ((Page)((Sheet)page.ClassData).RearPage).Result = pageRID;
+                        ((Sheet)page.ClassData).RearPage.Result = pageRID;
                     }
                 }
             }
@@ -623,7 +623,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                     // The region is re-read because the field-exit script may have changed the
                     // current field. A lost-connection error is cleared only if the region is
                     // still the same one.
-                    if ((object)currRegion == this.CurrentDocument.CurrentField.Region && currRegion.ErrorState == EError.ERROR_LOST_CONNECTION)
+                    if (currRegion == this.CurrentDocument.CurrentField.Region && currRegion.ErrorState == EError.ERROR_LOST_CONNECTION)
                     {
                         currRegion.ErrorState = EError.ERROR_OK;
                         // Only states at or above incomplete are reset to acquired-pending, so

@@ -146,7 +146,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
             }
             object result = null;
             // At most 300 matching row ids are asked for.
-            verifyController.Platform.Invoke(() => { result = ((IDatabase)((_Utilities)((_Controller)verifyController.Platform.DCoreController).Utilities).CATDatabase).FullMatch(columns.TableName, namesList.ToArray(), valuesList.ToArray(), flags.ToArray(), 300); });
+            verifyController.Platform.Invoke(() => { result = ((IDatabase)verifyController.Platform.DCoreController.Utilities.CATDatabase).FullMatch(columns.TableName, namesList.ToArray(), valuesList.ToArray(), flags.ToArray(), 300); });
             
 
             if (result != null)
@@ -163,7 +163,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                                 foreach (DBColumn col in columns)
                                 {
                                     DBColumn newColumn = new DBColumn(col);
-                                    newColumn.Value = ((IDatabase)((_Utilities)((_Controller)verifyController.Platform.DCoreController).Utilities).CATDatabase).Select(columns.TableName, col.ColumnName, rowId);
+                                    newColumn.Value = ((IDatabase)verifyController.Platform.DCoreController.Utilities.CATDatabase).Select(columns.TableName, col.ColumnName, rowId);
                                     row.Columns.Add(newColumn);
                                 }
                             });
@@ -194,7 +194,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                 {
                     String currCATFkt = regionTemplate.ValidationScheme.CATFunction.Name;
                     ICATFunctionDefinitions catFunkDefinitions = null;
-                    verifyController.Platform.Invoke(() => { catFunkDefinitions = ((ICID)((_Config)((_Controller)verifyController.Platform.DCoreController).Config).CID).BaseConfiguration.CATFunctionDefinitions; });
+                    verifyController.Platform.Invoke(() => { catFunkDefinitions = verifyController.Platform.DCoreController.Config.CID.BaseConfiguration.CATFunctionDefinitions; });
                     foreach (ICATFunctionDefinition catFunk in catFunkDefinitions)
                     {
                         if (catFunk.Name == currCATFkt && catFunk.Type == ECATFunctionType.ECFT_MATCH)

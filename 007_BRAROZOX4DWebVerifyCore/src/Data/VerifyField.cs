@@ -816,7 +816,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                 
                 // Revalidation runs after the text and any box or sheet are written, so the
                 // validator sees the new value and its position.
-                VerifyDocument.VerifyController.Platform.DCoreController.Validator.RevalidateRegion((IRegion)field);
+                VerifyDocument.VerifyController.Platform.DCoreController.Validator.RevalidateRegion(field);
 
                 // Scripts are told about the change only when it did not come from a script. A
                 // script that sets a field's text therefore does not trigger its own change

@@ -113,7 +113,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
 
             for (int line = 0; line < lineCount; line++)
             {
-                object[] wordIDs = (object[])_pages.GetLine(0, 0, line);
+                object[] wordIDs = _pages.GetLine(0, 0, line);
 
                 foreach (int wordID in wordIDs)
                 {
@@ -718,7 +718,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                                                                                                          ? BRAROZO.X4D.WebVerify.Core.Common.ImageProcessing.RotationAngle.LeftViaCW
                                                                                                          : BRAROZO.X4D.WebVerify.Core.Common.ImageProcessing.RotationAngle.RightViaCW));
 
-                            DRID.RID rid = (DRID.RID)p.Result;
+                            DRID.RID rid = p.Result;
                             if (rid != null)
                             {
 
@@ -813,7 +813,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
 
                 if (_verifyController.ConfigurationController.IsAutoRotateImagesOn)
                 {
-                    Zendelor.DRID.Interop.RID rid = (Zendelor.DRID.Interop.RID)s.FrontPage.Result;
+                    Zendelor.DRID.Interop.RID rid = s.FrontPage.Result;
 
                     if (rid != null)
                     {

@@ -92,7 +92,7 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
 
             //einen Stub für diese Funktion schaffen sonst geht es nicht.
             IntPtr punk = System.Runtime.InteropServices.Marshal.GetIUnknownForObject(
-                (Zendelor.DCore.Interop.Document)Document);
+                Document);
             // The document is taken through its IUnknown and wrapped again, which gives a runtime
             // callable wrapper usable here; the comment above says the call fails without this.
             Zendelor.DCore.Interop.Document myDocument =

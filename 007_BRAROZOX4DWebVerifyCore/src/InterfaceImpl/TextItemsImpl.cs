@@ -160,15 +160,15 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
                 WordImpl myWord = _words[i];
 
                 DNode pWordSelectElement = dguteGraph.CreateChild(SERIALIZE_TAG_WORD, Missing.Value);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_TEXT, Missing.Value)).SetValueString(myWord.Text);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_X1, Missing.Value)).SetValueInt(myWord.BoundingBox.Left);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_Y1, Missing.Value)).SetValueInt(myWord.BoundingBox.Top);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_X2, Missing.Value)).SetValueInt(myWord.BoundingBox.Right);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_Y2, Missing.Value)).SetValueInt(myWord.BoundingBox.Bottom);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_PAGEINDEX, Missing.Value)).SetValueInt(myWord.PageIndex);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_LISTINDEX, Missing.Value)).SetValueInt(myWord.ListIndex);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_ORIGINALLISTINDEX, Missing.Value)).SetValueInt(myWord.OriginalListIndex);
-                ((IDNode)pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_DISPLAYTEXT, Missing.Value)).SetValueString(myWord.DisplayText);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_TEXT, Missing.Value).SetValueString(myWord.Text);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_X1, Missing.Value).SetValueInt(myWord.BoundingBox.Left);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_Y1, Missing.Value).SetValueInt(myWord.BoundingBox.Top);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_X2, Missing.Value).SetValueInt(myWord.BoundingBox.Right);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_Y2, Missing.Value).SetValueInt(myWord.BoundingBox.Bottom);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_PAGEINDEX, Missing.Value).SetValueInt(myWord.PageIndex);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_LISTINDEX, Missing.Value).SetValueInt(myWord.ListIndex);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_ORIGINALLISTINDEX, Missing.Value).SetValueInt(myWord.OriginalListIndex);
+                pWordSelectElement.CreateChild(SERIALIZE_TAG_WORD_DISPLAYTEXT, Missing.Value).SetValueString(myWord.DisplayText);
             }
             return dguteGraph.SaveToBinaryBuffer();
         }

@@ -48,7 +48,7 @@ namespace BRAROZO.X4D.WebVerify.Core.InterfaceImpl
             set
             {
                 Dictionary<string, string> args = new Dictionary<string, string>();
-                args["SuperDocId"] = ((SuperDoc)value).Id;
+                args["SuperDocId"] = value.Id;
                 _verifyController.EventController.FireClientEvent("SelectSuperDoc", args);
             }
         }

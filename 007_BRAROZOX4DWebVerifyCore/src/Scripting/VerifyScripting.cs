@@ -73,7 +73,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Scripting
             bool result = false;
             _verifyController.Platform.Invoke(() =>
             {
-                result = ((_Controller)_verifyController.Platform.DCoreController).ScriptManager.CompEventHandlerExists(eventName);
+                result = _verifyController.Platform.DCoreController.ScriptManager.CompEventHandlerExists(eventName);
             });
             return result;
         }
