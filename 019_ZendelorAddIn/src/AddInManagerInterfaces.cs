@@ -49,7 +49,7 @@ namespace Zendelor.AddIn
                 // The type is fixed only on the first assignment, and later assignments are
                 // ignored. This is why the constructor clears the field before assigning through
                 // this property.
-                if (((System.Type)(this.remoteType)) == null)
+                if (this.remoteType == null)
                 {
                     this.remoteType = value;
                     // This walks up the base types until it reaches the type with exactly this
@@ -101,7 +101,7 @@ namespace Zendelor.AddIn
             this.remoteType = null;
             // The assignment goes through the virtual property, so an override in a derived class
             // runs here, before that class's own constructor body.
-            this.RemoteObject = new RemoteObject(((System.AddIn.Contract.IContract)(remoteObjectContract)), typeInfrastructureManager);
+            this.RemoteObject = new RemoteObject(remoteObjectContract, typeInfrastructureManager);
             // The remote type is resolved last because it is read from the object created just
             // above. Every cached member lookup depends on it.
             this.RemoteType = this.RemoteObject.GetType();
@@ -174,7 +174,7 @@ namespace Zendelor.AddIn
                 // The method is resolved through the IEnumerable interface so that the non-generic
                 // GetEnumerator is found. A plain lookup by name with no parameters would return
                 // the public generic one.
-                this.__vstaCacheGetEnumerator0 = ((System.Type)(this.remoteType.GetInterface("System.Collections.IEnumerable"))).GetMethod("GetEnumerator", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, new System.Type[0], null);
+                this.__vstaCacheGetEnumerator0 = this.remoteType.GetInterface("System.Collections.IEnumerable").GetMethod("GetEnumerator", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, new System.Type[0], null);
             }
             // The returned enumerator is whatever the remote method yields; it is passed through
             // uncast beyond IEnumerator.
@@ -250,7 +250,7 @@ namespace Zendelor.AddIn
             {
                 // The setter is set once, like the list proxy, so the constructor nulls the field
                 // first.
-                if (((System.Type)(this.remoteType)) == null)
+                if (this.remoteType == null)
                 {
                     this.remoteType = value;
                     // If the runtime type is not the interface itself, the setter replaces it with
@@ -289,7 +289,7 @@ namespace Zendelor.AddIn
             // assembly-qualified name; the proxy only works through that contract.
             System.AddIn.Contract.Automation.IRemoteObjectContract remoteObjectContract = ((System.AddIn.Contract.Automation.IRemoteObjectContract)(contract.QueryContract(typeof(System.AddIn.Contract.Automation.IRemoteObjectContract).AssemblyQualifiedName)));
             this.remoteType = null;
-            this.RemoteObject = new RemoteObject(((System.AddIn.Contract.IContract)(remoteObjectContract)), typeInfrastructureManager);
+            this.RemoteObject = new RemoteObject(remoteObjectContract, typeInfrastructureManager);
             // This runs after RemoteObject is set, since the type is read from it.
             this.RemoteType = this.RemoteObject.GetType();
         }
@@ -413,7 +413,7 @@ namespace Zendelor.AddIn
             }
             set
             {
-                if (((System.Type)(this.remoteType)) == null)
+                if (this.remoteType == null)
                 {
                     this.remoteType = value;
                     // The runtime type must have ConstraintInfo by this exact full name in its
@@ -451,7 +451,7 @@ namespace Zendelor.AddIn
             // The field is cleared before the guarded setter below, which ignores any assignment
             // once a type is stored.
             this.remoteType = null;
-            this.RemoteObject = new RemoteObject(((System.AddIn.Contract.IContract)(remoteObjectContract)), typeInfrastructureManager);
+            this.RemoteObject = new RemoteObject(remoteObjectContract, typeInfrastructureManager);
             this.RemoteType = this.RemoteObject.GetType();
         }
         
@@ -573,7 +573,7 @@ namespace Zendelor.AddIn
             }
             set
             {
-                if (((System.Type)(this.remoteType)) == null)
+                if (this.remoteType == null)
                 {
                     this.remoteType = value;
                     // The type is kept as is when it already is the interface. Otherwise the
@@ -610,7 +610,7 @@ namespace Zendelor.AddIn
             }
             System.AddIn.Contract.Automation.IRemoteObjectContract remoteObjectContract = ((System.AddIn.Contract.Automation.IRemoteObjectContract)(contract.QueryContract(typeof(System.AddIn.Contract.Automation.IRemoteObjectContract).AssemblyQualifiedName)));
             this.remoteType = null;
-            this.RemoteObject = new RemoteObject(((System.AddIn.Contract.IContract)(remoteObjectContract)), typeInfrastructureManager);
+            this.RemoteObject = new RemoteObject(remoteObjectContract, typeInfrastructureManager);
             // The remote type is derived from the object created on the previous line, so the
             // order of these two assignments is fixed.
             this.RemoteType = this.RemoteObject.GetType();
@@ -717,7 +717,7 @@ namespace Zendelor.AddIn
             }
             set
             {
-                if (((System.Type)(this.remoteType)) == null)
+                if (this.remoteType == null)
                 {
                     this.remoteType = value;
                     // The walk stops at the base type whose full name matches ordinally. The
@@ -756,7 +756,7 @@ namespace Zendelor.AddIn
             // The field must be null here because the RemoteType setter assigns only when it finds
             // it empty.
             this.remoteType = null;
-            this.RemoteObject = new RemoteObject(((System.AddIn.Contract.IContract)(remoteObjectContract)), typeInfrastructureManager);
+            this.RemoteObject = new RemoteObject(remoteObjectContract, typeInfrastructureManager);
             this.RemoteType = this.RemoteObject.GetType();
         }
         
@@ -821,7 +821,7 @@ namespace Zendelor.AddIn
             {
                 // Going through the IEnumerable interface yields the non-generic GetEnumerator
                 // instead of the generic public one.
-                this.__vstaCacheGetEnumerator0 = ((System.Type)(this.remoteType.GetInterface("System.Collections.IEnumerable"))).GetMethod("GetEnumerator", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, new System.Type[0], null);
+                this.__vstaCacheGetEnumerator0 = this.remoteType.GetInterface("System.Collections.IEnumerable").GetMethod("GetEnumerator", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, new System.Type[0], null);
             }
             System.Collections.IEnumerator result = ((System.Collections.IEnumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, invokeAttr0)));
             return result;

@@ -138,7 +138,7 @@ namespace Zendelor.AddIn
             {
                 object[] __args_local = new object[0];
                 // Binds the non-public AppIntPtr property returning IntPtr.
-                if (((MemberInfo)(object)__vstaCacheApp7 == null)) { __vstaCacheApp7 = (MemberInfo)(object)this.remoteType.GetProperty("AppIntPtr", (System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), (System.Reflection.Binder)null, typeof(System.IntPtr), new Type[0], (System.Reflection.ParameterModifier[])null); }
+                if (((MemberInfo)(object)__vstaCacheApp7 == null)) { __vstaCacheApp7 = (MemberInfo)(object)this.remoteType.GetProperty("AppIntPtr", (System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(System.IntPtr), new Type[0], null); }
                 global::System.IntPtr __intptr_local = (global::System.IntPtr)((((PropertyInfo)(object)__vstaCacheApp7).GetValue(this, __args_local)));
                 // A zero pointer means no application is available; callers must handle null.
                 if (__intptr_local == IntPtr.Zero)
@@ -164,7 +164,7 @@ namespace Zendelor.AddIn
                 object[] __args_local = new object[0];
                 // Lookup requires the host property to be public, instance and exactly bool; a
                 // mismatch leaves the cache null and the GetValue call throws.
-                if (((MemberInfo)(object)__vstaCachePreviousHandlerCalled8 == null)) { __vstaCachePreviousHandlerCalled8 = (MemberInfo)(object)this.remoteType.GetProperty("PreviousHandlerCalled", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), (System.Reflection.Binder)null, typeof(bool), new Type[0], (System.Reflection.ParameterModifier[])null); }
+                if (((MemberInfo)(object)__vstaCachePreviousHandlerCalled8 == null)) { __vstaCachePreviousHandlerCalled8 = (MemberInfo)(object)this.remoteType.GetProperty("PreviousHandlerCalled", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), null, typeof(bool), new Type[0], null); }
                 bool __ret_local = (bool)((((PropertyInfo)(object)__vstaCachePreviousHandlerCalled8).GetValue(this, __args_local)));
                 return __ret_local;
             }
@@ -180,8 +180,8 @@ namespace Zendelor.AddIn
             {
                 object[] __args_local = new object[0];
                 // Declared type must be object exactly for the lookup to bind.
-                if (((MemberInfo)(object)__vstaCachePreviousHandlerResult9 == null)) { __vstaCachePreviousHandlerResult9 = (MemberInfo)(object)this.remoteType.GetProperty("PreviousHandlerResult", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), (System.Reflection.Binder)null, typeof(object), new Type[0], (System.Reflection.ParameterModifier[])null); }
-                object __ret_local = (object)((((PropertyInfo)(object)__vstaCachePreviousHandlerResult9).GetValue(this, __args_local)));
+                if (((MemberInfo)(object)__vstaCachePreviousHandlerResult9 == null)) { __vstaCachePreviousHandlerResult9 = (MemberInfo)(object)this.remoteType.GetProperty("PreviousHandlerResult", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), null, typeof(object), new Type[0], null); }
+                object __ret_local = (((PropertyInfo)(object)__vstaCachePreviousHandlerResult9).GetValue(this, __args_local));
                 return __ret_local;
             }
         }
@@ -196,7 +196,7 @@ namespace Zendelor.AddIn
             get
             {
                 object[] __args_local = new object[0];
-                if (((MemberInfo)(object)__vstaCacheObjectFactory10 == null)) { __vstaCacheObjectFactory10 = (MemberInfo)(object)this.remoteType.GetProperty("ObjectFactory", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), (System.Reflection.Binder)null, typeof(global::Zendelor.AddIn.ObjectFactory), new Type[0], (System.Reflection.ParameterModifier[])null); }
+                if (((MemberInfo)(object)__vstaCacheObjectFactory10 == null)) { __vstaCacheObjectFactory10 = (MemberInfo)(object)this.remoteType.GetProperty("ObjectFactory", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), null, typeof(global::Zendelor.AddIn.ObjectFactory), new Type[0], null); }
                 global::Zendelor.AddIn.ObjectFactory __ret_local = (global::Zendelor.AddIn.ObjectFactory)((((PropertyInfo)(object)__vstaCacheObjectFactory10).GetValue(this, __args_local)));
                 // The factory comes back without the application handle, so it is filled in on
                 // every read; this also runs App's COM round trip each time.
@@ -265,19 +265,19 @@ namespace Zendelor.AddIn
         {
             // Argument order must match the Type array passed to GetMethod below.
             object[] __args_local = new object[6];
-            __args_local[0] = (global::Zendelor.AddIn.EDataHandlerType)(HandlerType);
-            __args_local[1] = (String)(DocumentName);
-            __args_local[2] = (String)(ConstraintName);
-            __args_local[3] = (String)(MethodName);
-            __args_local[4] = (global::Zendelor.AddIn.EConstraintType)(ConstraintType);
-            __args_local[5] = (Int32)(Priority);
-            if (((MemberInfo)(object)__vstaCacheAddConstraintEntry3 == null)) { __vstaCacheAddConstraintEntry3 = (MemberInfo)(object)this.remoteType.GetMethod("AddConstraintEntry", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), (System.Reflection.Binder)null, new Type[] {
+            __args_local[0] = HandlerType;
+            __args_local[1] = DocumentName;
+            __args_local[2] = ConstraintName;
+            __args_local[3] = MethodName;
+            __args_local[4] = ConstraintType;
+            __args_local[5] = Priority;
+            if (((MemberInfo)(object)__vstaCacheAddConstraintEntry3 == null)) { __vstaCacheAddConstraintEntry3 = (MemberInfo)(object)this.remoteType.GetMethod("AddConstraintEntry", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), null, new Type[] {
                         typeof(global::Zendelor.AddIn.EDataHandlerType), 
                         typeof(String), 
                         typeof(String), 
                         typeof(String), 
                         typeof(global::Zendelor.AddIn.EConstraintType), 
-                        typeof(Int32)}, (System.Reflection.ParameterModifier[])null); }
+                        typeof(Int32)}, null); }
             // The returned ConstraintInfo is the handle AddFieldToConstraint expects; it is passed
             // back to the host unchanged.
             global::Zendelor.AddIn.AddInManager.ConstraintInfo __ret_local = (global::Zendelor.AddIn.AddInManager.ConstraintInfo)((((MethodInfo)(object)__vstaCacheAddConstraintEntry3).Invoke(this, __args_local)));
@@ -295,15 +295,15 @@ namespace Zendelor.AddIn
         public void AddConstraintNoExecutionEntry(global::Zendelor.AddIn.EDataHandlerType HandlerType, String DocumentName, String ConstraintName)
         {
             object[] __args_local = new object[3];
-            __args_local[0] = (global::Zendelor.AddIn.EDataHandlerType)(HandlerType);
-            __args_local[1] = (String)(DocumentName);
-            __args_local[2] = (String)(ConstraintName);
+            __args_local[0] = HandlerType;
+            __args_local[1] = DocumentName;
+            __args_local[2] = ConstraintName;
             // Overload is chosen by exact parameter types, so changing a signature here without
             // matching the host breaks the lookup.
-            if (((MemberInfo)(object)__vstaCacheAddConstraintNoExecutionEntry4 == null)) { __vstaCacheAddConstraintNoExecutionEntry4 = (MemberInfo)(object)this.remoteType.GetMethod("AddConstraintNoExecutionEntry", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), (System.Reflection.Binder)null, new Type[] {
+            if (((MemberInfo)(object)__vstaCacheAddConstraintNoExecutionEntry4 == null)) { __vstaCacheAddConstraintNoExecutionEntry4 = (MemberInfo)(object)this.remoteType.GetMethod("AddConstraintNoExecutionEntry", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), null, new Type[] {
                         typeof(global::Zendelor.AddIn.EDataHandlerType), 
                         typeof(String), 
-                        typeof(String)}, (System.Reflection.ParameterModifier[])null); }
+                        typeof(String)}, null); }
             ((MethodInfo)(object)__vstaCacheAddConstraintNoExecutionEntry4).Invoke(this, __args_local);
         }
 
@@ -320,17 +320,17 @@ namespace Zendelor.AddIn
         public global::Zendelor.AddIn.AddInManager.FieldInfo AddFieldToConstraint(global::Zendelor.AddIn.AddInManager.ConstraintInfo cInfo, String Name, Boolean MustBeValid, Boolean InOnly)
         {
             object[] __args_local = new object[4];
-            __args_local[0] = (global::Zendelor.AddIn.AddInManager.ConstraintInfo)(cInfo);
-            __args_local[1] = (String)(Name);
-            __args_local[2] = (Boolean)(MustBeValid);
-            __args_local[3] = (Boolean)(InOnly);
+            __args_local[0] = cInfo;
+            __args_local[1] = Name;
+            __args_local[2] = MustBeValid;
+            __args_local[3] = InOnly;
             // Binding is by name and these four exact types; the cInfo passed should be one
             // returned by AddConstraintEntry.
-            if (((MemberInfo)(object)__vstaCacheAddFieldToConstraint5 == null)) { __vstaCacheAddFieldToConstraint5 = (MemberInfo)(object)(this.remoteType.GetMethod("AddFieldToConstraint", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), (System.Reflection.Binder)null, new Type[] {
+            if (((MemberInfo)(object)__vstaCacheAddFieldToConstraint5 == null)) { __vstaCacheAddFieldToConstraint5 = (MemberInfo)(object)(this.remoteType.GetMethod("AddFieldToConstraint", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), null, new Type[] {
                         typeof(global::Zendelor.AddIn.AddInManager.ConstraintInfo), 
                         typeof(String), 
                         typeof(Boolean), 
-                        typeof(Boolean)}, (System.Reflection.ParameterModifier[])null)); }
+                        typeof(Boolean)}, null)); }
             global::Zendelor.AddIn.AddInManager.FieldInfo __ret_local = (global::Zendelor.AddIn.AddInManager.FieldInfo)((((MethodInfo)(object)__vstaCacheAddFieldToConstraint5).Invoke(this, __args_local)));
             return __ret_local;
         }
@@ -348,7 +348,7 @@ namespace Zendelor.AddIn
         {
             object[] __args_local = new object[0];
             // Seal takes no arguments, hence the empty Type array.
-            if (((MemberInfo)(object)__vstaCacheSeal6 == null)) { __vstaCacheSeal6 = (MemberInfo)(object)this.remoteType.GetMethod("Seal", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), (System.Reflection.Binder)null, new Type[0], (System.Reflection.ParameterModifier[])null); }
+            if (((MemberInfo)(object)__vstaCacheSeal6 == null)) { __vstaCacheSeal6 = (MemberInfo)(object)this.remoteType.GetMethod("Seal", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod), null, new Type[0], null); }
             ((MethodInfo)(object)__vstaCacheSeal6).Invoke(this, __args_local);
         }
         #endregion Methods

@@ -162,7 +162,7 @@ namespace Zendelor.AddIn
 		{
 			get
 			{
-				return (System.AddIn.Contract.IContract)((IProxy)this.RemoteObject).Contract; 
+				return ((IProxy)this.RemoteObject).Contract; 
 			}
 		}
 
@@ -187,7 +187,7 @@ namespace Zendelor.AddIn
 		{
 			// Argument 0 of initArgs must be the host's service provider contract; any other
 			// layout fails the cast.
-			IServiceProviderContract context = (IServiceProviderContract)((System.AddIn.Contract.Collections.IRemoteArgumentArrayContract)initArgs).GetItem(0).ContractValue;
+			IServiceProviderContract context = (IServiceProviderContract)initArgs.GetItem(0).ContractValue;
 			IHostItemProviderContract HIPContract = (IHostItemProviderContract)context.QueryService(null, typeof(IHostItemProviderContract).AssemblyQualifiedName);
 			// The host object is requested by this class's full name together with PrimaryCookie,
 			// so a derived class can select a different host item by overriding the cookie.
@@ -310,7 +310,7 @@ namespace Zendelor.AddIn
 				{
 					__vstaCachePreviousHandlerResult14 = remoteType.GetProperty("PreviousHandlerResult", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(object), new Type[0], null);
 				}
-				object retVal_6 = ((object)((System.Reflection.PropertyInfo)__vstaCachePreviousHandlerResult14).GetValue(this, args_6));
+				object retVal_6 = (((System.Reflection.PropertyInfo)__vstaCachePreviousHandlerResult14).GetValue(this, args_6));
 				return retVal_6;
 			}
 			

@@ -405,7 +405,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCachePreviousHandlerCalled13 = remoteType.GetProperty("PreviousHandlerCalled", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(bool), new System.Type[0], null);
                 }
-                object temp_prop = ((object)(((System.Reflection.PropertyInfo)(this.__vstaCachePreviousHandlerCalled13)).GetValue(this, invokeAttr)));
+                object temp_prop = (((System.Reflection.PropertyInfo)this.__vstaCachePreviousHandlerCalled13).GetValue(this, invokeAttr));
                 return ((bool)(temp_prop));
             }
         }
@@ -418,7 +418,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCachePreviousHandlerResult14 = remoteType.GetProperty("PreviousHandlerResult", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(object), new System.Type[0], null);
                 }
-                object temp_prop = ((object)(((System.Reflection.PropertyInfo)(this.__vstaCachePreviousHandlerResult14)).GetValue(this, invokeAttr)));
+                object temp_prop = (((System.Reflection.PropertyInfo)this.__vstaCachePreviousHandlerResult14).GetValue(this, invokeAttr));
                 return temp_prop;
             }
         }
@@ -621,7 +621,7 @@ namespace Zendelor.AddIn
                     this.__vstaCacheItem8 = remoteType.GetProperty("Item", (System.Reflection.BindingFlags.Public | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(object), new System.Type[1] {
                 typeof(string)}, null);
                 }
-                object cachedReturnValue = ((object)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, invokeAttr)));
+                object cachedReturnValue = (((System.Reflection.PropertyInfo)this.__vstaCacheItem8).GetValue(this, invokeAttr));
                 return cachedReturnValue;
             }
             set

@@ -226,7 +226,7 @@ namespace Zendelor.AddIn
         {
             // Slot 0 of the init arguments is expected to carry the host's service provider. The
             // item provider, and through it the host object, are reached from there.
-            IServiceProviderContract serviceProviderRemoteBase = ((IServiceProviderContract)(initArgs.GetItem(((int)(0))).ContractValue));
+            IServiceProviderContract serviceProviderRemoteBase = ((IServiceProviderContract)initArgs.GetItem(0).ContractValue);
             IHostItemProviderContract itemProvider = ((IHostItemProviderContract)(serviceProviderRemoteBase.QueryService(null, typeof(IHostItemProviderContract).AssemblyQualifiedName)));
             // The host object is found by its full type name together with PrimaryCookie, which a
             // subclass may override to choose a different host item.
@@ -336,7 +336,7 @@ namespace Zendelor.AddIn
                                 | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(object), new System.Type[0], null); }
                 // Returned as a plain object. The caller has to cast it to the type the previous
                 // handler produced.
-                object retValue = ((object)(((System.Reflection.PropertyInfo)(this.__vstaCachePreviousHandlerResult32)).GetValue(this, objs)));
+                object retValue = (((System.Reflection.PropertyInfo)this.__vstaCachePreviousHandlerResult32).GetValue(this, objs));
                 return retValue;
             }
         }

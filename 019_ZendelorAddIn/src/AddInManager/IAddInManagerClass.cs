@@ -200,7 +200,7 @@ namespace Zendelor.AddIn.AddInManager
 				// remote method taking a ref parameter.
 				this.__vstaCacheFireDataEvent3 = this.remoteType.GetMethod("FireDataEvent", BindingFlags.InvokeMethod | BindingFlags.Public | BindingFlags.Instance, null, new Type[] { typeof(EDataHandlerType), typeof(string), typeof(string), typeof(object[]).MakeByRefType(), typeof(bool), typeof(object) }, null);
 			}
-			object returnValue = (object)((MethodInfo)(this.__vstaCacheFireDataEvent3)).Invoke(this, args);
+			object returnValue = ((MethodInfo)this.__vstaCacheFireDataEvent3).Invoke(this, args);
 			// Copies the possibly replaced array back to the caller's ref argument; without this
 			// step the callee's changes would be lost.
 			Parameters = (object[])args[3];
@@ -278,7 +278,7 @@ namespace Zendelor.AddIn.AddInManager
 			{
 				this.__vstaCacheFireComponentEvent8 = this.remoteType.GetMethod("FireComponentEvent", BindingFlags.InvokeMethod | BindingFlags.Public | BindingFlags.Instance, null, new Type[] { typeof(EComponentHandlerType), typeof(string), typeof(int), typeof(object[]).MakeByRefType(), typeof(bool), typeof(object) }, null);
 			}
-			object returnValue = (object)((MethodInfo)(this.__vstaCacheFireComponentEvent8)).Invoke(this, args);
+			object returnValue = ((MethodInfo)this.__vstaCacheFireComponentEvent8).Invoke(this, args);
 			// Writes the callee's changes to the ref array back to the caller.
 			Parameters = (object[])args[3];
 			return returnValue;

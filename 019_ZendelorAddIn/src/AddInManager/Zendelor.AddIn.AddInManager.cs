@@ -77,7 +77,7 @@ namespace Zendelor.AddIn.AddInManager
 			this.remoteType = null;
 			// RemoteType is set after RemoteObject, because the runtime type of the RemoteObject
 			// wrapper is what the setter normalises.
-			this.RemoteObject = new RemoteObject((System.AddIn.Contract.IContract)remoteObject, typeInfrastructureManager);
+			this.RemoteObject = new RemoteObject(remoteObject, typeInfrastructureManager);
 			this.RemoteType = RemoteObject.GetType();
 		}
 		// Gets or sets the remote object. 
@@ -229,7 +229,7 @@ namespace Zendelor.AddIn.AddInManager
 			System.AddIn.Contract.Automation.IRemoteObjectContract remoteObject = ((System.AddIn.Contract.Automation.IRemoteObjectContract)(contract.QueryContract(typeof(System.AddIn.Contract.Automation.IRemoteObjectContract).AssemblyQualifiedName)));
 			// Reset so the RemoteType setter below accepts its first and only value.
 			this.remoteType = null;
-			this.RemoteObject = new RemoteObject((System.AddIn.Contract.IContract)remoteObject, typeInfrastructureManager);
+			this.RemoteObject = new RemoteObject(remoteObject, typeInfrastructureManager);
 			this.RemoteType = RemoteObject.GetType();
 		}
 		// Gets or sets the remote object. 
@@ -341,7 +341,7 @@ namespace Zendelor.AddIn.AddInManager
 			System.AddIn.Contract.Automation.IRemoteObjectContract remoteObject = ((System.AddIn.Contract.Automation.IRemoteObjectContract)(contract.QueryContract(typeof(System.AddIn.Contract.Automation.IRemoteObjectContract).AssemblyQualifiedName)));
 			// Reset so the RemoteType setter below accepts its first and only value.
 			this.remoteType = null;
-			this.RemoteObject = new RemoteObject((System.AddIn.Contract.IContract)remoteObject, typeInfrastructureManager);
+			this.RemoteObject = new RemoteObject(remoteObject, typeInfrastructureManager);
 			this.RemoteType = RemoteObject.GetType();
 		}
 		// Gets or sets the remote object. 
@@ -450,7 +450,7 @@ namespace Zendelor.AddIn.AddInManager
 			System.AddIn.Contract.Automation.IRemoteObjectContract remoteObject = ((System.AddIn.Contract.Automation.IRemoteObjectContract)(contract.QueryContract(typeof(System.AddIn.Contract.Automation.IRemoteObjectContract).AssemblyQualifiedName)));
 			// Reset so the RemoteType setter below accepts its first and only value.
 			this.remoteType = null;
-			this.RemoteObject = new RemoteObject((System.AddIn.Contract.IContract)remoteObject, typeInfrastructureManager);
+			this.RemoteObject = new RemoteObject(remoteObject, typeInfrastructureManager);
 			this.RemoteType = RemoteObject.GetType();
 		}
 		// Gets or sets the remote object. 

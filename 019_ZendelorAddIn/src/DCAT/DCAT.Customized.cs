@@ -61,7 +61,7 @@ namespace Zendelor.AddIn.DCAT
     public string[] Completions(string table, string column, string value, int maxnumber)
     {
       // The COM call returns a variant; Converter turns it into a managed string array.
-      string[] Completions = Converter.ConvertVariantToStringArray((object)m_InternalCOMObject.Completions(table, column, value, maxnumber));
+      string[] Completions = Converter.ConvertVariantToStringArray(m_InternalCOMObject.Completions(table, column, value, maxnumber));
       return Completions;
     }
     public bool CheckEntry(string table, string column, string value)
@@ -77,12 +77,12 @@ namespace Zendelor.AddIn.DCAT
     }
     public int[] MatchEntry(string table, string column, string value)
     {
-      int[] MatchEntry = Converter.ConvertVariantToIntArray((object)m_InternalCOMObject.MatchEntry(table, column, value));
+      int[] MatchEntry = Converter.ConvertVariantToIntArray(m_InternalCOMObject.MatchEntry(table, column, value));
       return MatchEntry;
     }
     public int[] MatchEntries(string table, string[] columns, string[] values)
     {
-      int[] MatchEntries = Converter.ConvertVariantToIntArray((object)m_InternalCOMObject.MatchEntries(table, columns, values));
+      int[] MatchEntries = Converter.ConvertVariantToIntArray(m_InternalCOMObject.MatchEntries(table, columns, values));
       return MatchEntries;
     }
     public string Select(string table, string column, int rawid)
@@ -105,7 +105,7 @@ namespace Zendelor.AddIn.DCAT
     public int[] FullMatch(string table, string[] columns, string[] values, EDBSearchMode[] flags, int maxnumber)
     {
       // The flags array is passed through unconverted, one search mode per column by position.
-      int[] FullMatch = Converter.ConvertVariantToIntArray((object)m_InternalCOMObject.FullMatch(table, columns, values, flags, maxnumber));
+      int[] FullMatch = Converter.ConvertVariantToIntArray(m_InternalCOMObject.FullMatch(table, columns, values, flags, maxnumber));
       return FullMatch;
     }
     /// <summary>

@@ -41,7 +41,7 @@ namespace Zendelor.AddIn.DCAT
     {
       // The list string is split on the COM side and the returned variant converted to a string
       // array.
-      string[] SplitList = Converter.ConvertVariantToStringArray((object)m_InternalCOMObject.SplitList(strlist));
+      string[] SplitList = Converter.ConvertVariantToStringArray(m_InternalCOMObject.SplitList(strlist));
       return SplitList;
     }
     public string MergeList(string[] array)

@@ -61,7 +61,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public Zendelor.AddIn.DCID.AnchorPoint Create(string Name, int IndexBefore = -1)
         {
-            Zendelor.DCID.Interop.IAnchorPoint anchorPoint = m_InternalCOMObject.Create((Name), (int)IndexBefore);
+            Zendelor.DCID.Interop.IAnchorPoint anchorPoint = m_InternalCOMObject.Create(Name, IndexBefore);
             if (anchorPoint == null)
                 return null;
             else
@@ -70,7 +70,7 @@ namespace Zendelor.AddIn.DCID
 
         public void Remove(int Index)
         {
-            m_InternalCOMObject.Remove((int)Index);
+            m_InternalCOMObject.Remove(Index);
         }
 
         /// <summary>
@@ -78,7 +78,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void Move(int Index, int NewIndex)
         {
-            m_InternalCOMObject.Move((int)Index, (int)NewIndex);
+            m_InternalCOMObject.Move(Index, NewIndex);
         }
     }
 

@@ -26,11 +26,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.ICATFunction)m_InternalCOMObject).Name;
+                return m_InternalCOMObject.Name;
             }
             set
             {
-                ((Zendelor.DCID.Interop.ICATFunction)m_InternalCOMObject).Name = value;
+                m_InternalCOMObject.Name = value;
             }
         }
 
@@ -42,10 +42,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICATFunction)m_InternalCOMObject).Parameters == null)
+                if (m_InternalCOMObject.Parameters == null)
                     return null;
                 else
-                    return new CATParameters(((Zendelor.DCID.Interop.ICATFunction)m_InternalCOMObject).Parameters);
+                    return new CATParameters(m_InternalCOMObject.Parameters);
             }
         }
 
@@ -55,12 +55,12 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void CreateParameter(bool IsPlaceholder, string Value)
         {
-            ((Zendelor.DCID.Interop.ICATFunction)m_InternalCOMObject).CreateParameter((IsPlaceholder), (Value));
+            m_InternalCOMObject.CreateParameter(IsPlaceholder, Value);
         }
 
         public void Clear()
         {
-            ((Zendelor.DCID.Interop.ICATFunction)m_InternalCOMObject).Clear();
+            m_InternalCOMObject.Clear();
         }
 
         /// <summary>
@@ -68,7 +68,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void Assign(Zendelor.AddIn.DCID.CATFunction pICATFunction)
         {
-            ((Zendelor.DCID.Interop.ICATFunction)m_InternalCOMObject).Assign((pICATFunction == null ? null : pICATFunction.m_InternalCOMObject));
+            m_InternalCOMObject.Assign((pICATFunction == null ? null : pICATFunction.m_InternalCOMObject));
         }
     }
 

@@ -64,7 +64,7 @@ namespace Zendelor.AddIn.DCID
 
         public void Remove(int Index)
         {
-            m_InternalCOMObject.Remove((int)Index);
+            m_InternalCOMObject.Remove(Index);
         }
 
         /// <summary>
@@ -72,7 +72,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void Move(int Index, int NewIndex)
         {
-            m_InternalCOMObject.Move((int)Index, (int)NewIndex);
+            m_InternalCOMObject.Move(Index, NewIndex);
         }
     }
 

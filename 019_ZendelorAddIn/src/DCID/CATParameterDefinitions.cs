@@ -51,7 +51,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public Zendelor.AddIn.DCID.CATParameterDefinition Create(string Name, ECATParameterType Type, string Description)
         {
-            Zendelor.DCID.Interop.ICATParameterDefinition definition = m_InternalCOMObject.Create((Name), (Zendelor.DCID.Interop.ECATParameterType)(ECATParameterType)Type, (Description));
+            Zendelor.DCID.Interop.ICATParameterDefinition definition = m_InternalCOMObject.Create(Name, (Zendelor.DCID.Interop.ECATParameterType)Type, Description);
             if (definition == null)
                 return null;
             else

@@ -39,10 +39,10 @@ namespace Zendelor.AddIn.DCID
                 // The component property is read twice, once for the null test and once to wrap,
                 // so each get returns a new wrapper around what the component returned on the
                 // second read.
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Control == null)
+                if (m_InternalCOMObject.Control == null)
                     return null;
                 else
-                    return new Control(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Control);
+                    return new Control(m_InternalCOMObject.Control);
             }
         }
 
@@ -50,10 +50,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).RegionTemplates == null)
+                if (m_InternalCOMObject.RegionTemplates == null)
                     return null;
                 else
-                    return new RegionTemplates(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).RegionTemplates);
+                    return new RegionTemplates(m_InternalCOMObject.RegionTemplates);
             }
         }
 
@@ -61,10 +61,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).DocumentTemplates == null)
+                if (m_InternalCOMObject.DocumentTemplates == null)
                     return null;
                 else
-                    return new DocumentTemplates(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).DocumentTemplates);
+                    return new DocumentTemplates(m_InternalCOMObject.DocumentTemplates);
             }
         }
 
@@ -72,10 +72,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Pages == null)
+                if (m_InternalCOMObject.Pages == null)
                     return null;
                 else
-                    return new Pages(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Pages);
+                    return new Pages(m_InternalCOMObject.Pages);
             }
         }
 
@@ -83,10 +83,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).PageTypes == null)
+                if (m_InternalCOMObject.PageTypes == null)
                     return null;
                 else
-                    return new PageTypes(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).PageTypes);
+                    return new PageTypes(m_InternalCOMObject.PageTypes);
             }
         }
 
@@ -94,10 +94,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Documents == null)
+                if (m_InternalCOMObject.Documents == null)
                     return null;
                 else
-                    return new Documents(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Documents);
+                    return new Documents(m_InternalCOMObject.Documents);
             }
         }
 
@@ -105,10 +105,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).BaseConfiguration == null)
+                if (m_InternalCOMObject.BaseConfiguration == null)
                     return null;
                 else
-                    return new BaseConfiguration(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).BaseConfiguration);
+                    return new BaseConfiguration(m_InternalCOMObject.BaseConfiguration);
             }
         }
 
@@ -116,10 +116,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).CustomDocLevels == null)
+                if (m_InternalCOMObject.CustomDocLevels == null)
                     return null;
                 else
-                    return new CustomDocLevels(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).CustomDocLevels);
+                    return new CustomDocLevels(m_InternalCOMObject.CustomDocLevels);
             }
         }
 
@@ -127,10 +127,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).PageTypeSets == null)
+                if (m_InternalCOMObject.PageTypeSets == null)
                     return null;
                 else
-                    return new PageTypeSets(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).PageTypeSets);
+                    return new PageTypeSets(m_InternalCOMObject.PageTypeSets);
             }
         }
 
@@ -142,19 +142,19 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).GlobalScript == null)
+                if (m_InternalCOMObject.GlobalScript == null)
                     return null;
                 else
-                    return new Script(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).GlobalScript);
+                    return new Script(m_InternalCOMObject.GlobalScript);
             }
             set
             {
                 // A null wrapper clears the component's script instead of throwing on
                 // value.m_InternalCOMObject.
                 if (value == null)
-                    ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).GlobalScript = null;
+                    m_InternalCOMObject.GlobalScript = null;
                 else
-                    ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).GlobalScript = value.m_InternalCOMObject;
+                    m_InternalCOMObject.GlobalScript = value.m_InternalCOMObject;
             }
         }
 
@@ -162,10 +162,10 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).ProcessInfos == null)
+                if (m_InternalCOMObject.ProcessInfos == null)
                     return null;
                 else
-                    return new ProcessInfos(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).ProcessInfos);
+                    return new ProcessInfos(m_InternalCOMObject.ProcessInfos);
             }
         }
 
@@ -173,16 +173,16 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                if (((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).GlobalScripts == null)
+                if (m_InternalCOMObject.GlobalScripts == null)
                     return null;
                 else
-                    return new GlobalScripts(((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).GlobalScripts);
+                    return new GlobalScripts(m_InternalCOMObject.GlobalScripts);
             }
         }
 
         public void Clear()
         {
-            ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Clear();
+            m_InternalCOMObject.Clear();
         }
 
         /// <summary>
@@ -191,7 +191,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public Zendelor.AddIn.LibDGraph2.EPersistFormat LoadFromFile(string FileName, Zendelor.AddIn.LibDGraph2.EPersistFormat eInputFormat)
         {
-            return (Zendelor.AddIn.LibDGraph2.EPersistFormat)((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).LoadFromFile((FileName), (Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eInputFormat);
+            return (Zendelor.AddIn.LibDGraph2.EPersistFormat)m_InternalCOMObject.LoadFromFile(FileName, (Zendelor.LibDGraph2.Interop.EPersistFormat)eInputFormat);
         }
 
         public Zendelor.AddIn.LibDGraph2.EPersistFormat LoadFromBuffer(byte[] blobBuffer, Zendelor.AddIn.LibDGraph2.EPersistFormat eInputFormat)
@@ -199,24 +199,24 @@ namespace Zendelor.AddIn.DCID
             // The interop signature takes the buffer by ref, so the local copy of the array
             // reference is passed, and a replacement array from the component is not seen by the
             // caller.
-            return (Zendelor.AddIn.LibDGraph2.EPersistFormat)((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).LoadFromBuffer(ref blobBuffer, (Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eInputFormat);
+            return (Zendelor.AddIn.LibDGraph2.EPersistFormat)m_InternalCOMObject.LoadFromBuffer(ref blobBuffer, (Zendelor.LibDGraph2.Interop.EPersistFormat)eInputFormat);
         }
 
         public void SaveToFile(string FileName, Zendelor.AddIn.LibDGraph2.EPersistFormat eFormat)
         {
-            ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).SaveToFile((FileName), (Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eFormat);
+            m_InternalCOMObject.SaveToFile(FileName, (Zendelor.LibDGraph2.Interop.EPersistFormat)eFormat);
         }
 
         public byte[] SaveToBuffer(Zendelor.AddIn.LibDGraph2.EPersistFormat eFormat)
         {
-            return ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).SaveToBuffer((Zendelor.LibDGraph2.Interop.EPersistFormat)(Zendelor.AddIn.LibDGraph2.EPersistFormat)eFormat);
+            return m_InternalCOMObject.SaveToBuffer((Zendelor.LibDGraph2.Interop.EPersistFormat)eFormat);
         }
 
         public Zendelor.AddIn.LibDGraph2.DGraph SaveToGraph()
         {
             // A null graph is returned as null rather than wrapped, matching the null rule of the
             // properties.
-            Zendelor.LibDGraph2.Interop.DGraph graph = ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).SaveToGraph();
+            Zendelor.LibDGraph2.Interop.DGraph graph = m_InternalCOMObject.SaveToGraph();
             if (graph == null)
                 return null;
             else
@@ -228,7 +228,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void LoadFromGraph(Zendelor.AddIn.LibDGraph2.DGraph pVal)
         {
-            ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).LoadFromGraph((pVal == null ? null : pVal.m_InternalCOMObject));
+            m_InternalCOMObject.LoadFromGraph((pVal == null ? null : pVal.m_InternalCOMObject));
         }
 
         /// <summary>
@@ -237,7 +237,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void Backup(string SrcFilePath, string DstFilePath, bool SrcIsSplitted)
         {
-            ((Zendelor.DCID.Interop.ICID)m_InternalCOMObject).Backup((SrcFilePath), (DstFilePath), (bool)SrcIsSplitted);
+            m_InternalCOMObject.Backup(SrcFilePath, DstFilePath, SrcIsSplitted);
         }
     }
 }

@@ -74,7 +74,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // Each read builds a fresh wrapper, so two reads are never reference-equal even when
             // they wrap the same COM object.
-            get { return (CATFunction) (m_InternalCOMObject.CATFunction == null ? null : new CATFunction(m_InternalCOMObject.CATFunction)); }
+            get { return (m_InternalCOMObject.CATFunction == null ? null : new CATFunction(m_InternalCOMObject.CATFunction)); }
             // Assigning null clears the underlying function instead of being rejected.
             set { m_InternalCOMObject.CATFunction = value == null ? null : value.m_InternalCOMObject; }
 		}
@@ -87,7 +87,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public Script Script
 		{
-            get { return ((Script)(m_InternalCOMObject.Script == null ? null : new Script(m_InternalCOMObject.Script))); }
+            get { return (m_InternalCOMObject.Script == null ? null : new Script(m_InternalCOMObject.Script)); }
             set { m_InternalCOMObject.Script = (value == null ? null : value.m_InternalCOMObject); }
 		}
 		

@@ -34,7 +34,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // The COM indexer is called twice, once for the null test and once for the wrapper, so
             // a change between the calls can give an unexpected result.
-            get { return (Constraint)(m_InternalCOMObject[Index] == null ? null : new Constraint(m_InternalCOMObject[Index])); }
+            get { return (m_InternalCOMObject[Index] == null ? null : new Constraint(m_InternalCOMObject[Index])); }
 		}
 		
 		/// <summary>
@@ -71,7 +71,7 @@ namespace Zendelor.AddIn.DCID
             // IndexBefore defaults to -1, which is passed through unchanged; a null result from
             // the COM side comes back as null rather than throwing.
             Zendelor.DCID.Interop.IConstraint created = m_InternalCOMObject.Create(Name, IndexBefore);
-            return (Constraint)(created == null ? null : new Constraint(created));
+            return (created == null ? null : new Constraint(created));
 		}
 		
 		/// <summary>

@@ -52,7 +52,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // A new Version wrapper is built on each read, and null is returned when the control
             // has no current version.
-            get { return (Version)(m_InternalCOMObject.CurrentVersion == null ? null : new Version(m_InternalCOMObject.CurrentVersion)); }
+            get { return (m_InternalCOMObject.CurrentVersion == null ? null : new Version(m_InternalCOMObject.CurrentVersion)); }
 		}
 		
 		/// <summary>
@@ -61,7 +61,7 @@ namespace Zendelor.AddIn.DCID
 		public History History
 		{
             // A new History wrapper is built on each read; null when the COM side has none.
-            get { return (History)(m_InternalCOMObject.History == null ? null : new History(m_InternalCOMObject.History)); }
+            get { return (m_InternalCOMObject.History == null ? null : new History(m_InternalCOMObject.History)); }
 		}
 		
 		/// <summary>

@@ -89,7 +89,7 @@ namespace Zendelor.AddIn.DCID
 		public Scripts Scripts
 		{
             // Null when the doc level has no scripts; otherwise a new wrapper on each read.
-            get { return (Scripts)(m_InternalCOMObject.Scripts == null ? null : new Scripts(m_InternalCOMObject.Scripts)); }
+            get { return (m_InternalCOMObject.Scripts == null ? null : new Scripts(m_InternalCOMObject.Scripts)); }
 		}
 		
 		/// <summary>
@@ -124,7 +124,7 @@ namespace Zendelor.AddIn.DCID
 			{
                 // get_CustomNode is called twice per read; a missing graph name returns null
                 // rather than throwing here.
-                get { return (Zendelor.AddIn.LibDGraph2.DGraph)(m_Owner.m_InternalCOMObject.get_CustomNode(Name) == null ? null : new Zendelor.AddIn.LibDGraph2.DGraph(m_Owner.m_InternalCOMObject.get_CustomNode(Name))); }
+                get { return (m_Owner.m_InternalCOMObject.get_CustomNode(Name) == null ? null : new Zendelor.AddIn.LibDGraph2.DGraph(m_Owner.m_InternalCOMObject.get_CustomNode(Name))); }
                 // Assigning null passes null to set_CustomNode, clearing the graph stored under
                 // that name.
                 set { m_Owner.m_InternalCOMObject.set_CustomNode(Name, value == null ? null : value.m_InternalCOMObject); }

@@ -34,7 +34,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // The COM indexer is called twice; null members come back as null instead of an empty
             // wrapper.
-            get { return (CustomDocLevel)(m_InternalCOMObject[Index] == null ? null : new CustomDocLevel(m_InternalCOMObject[Index])); }
+            get { return (m_InternalCOMObject[Index] == null ? null : new CustomDocLevel(m_InternalCOMObject[Index])); }
 		}
 		
 		/// <summary>
@@ -70,7 +70,7 @@ namespace Zendelor.AddIn.DCID
             // IndexBefore of -1 is the default forwarded to the COM side; null from Create comes
             // back as null.
             Zendelor.DCID.Interop.ICustomDocLevel created = m_InternalCOMObject.Create(Name, IndexBefore);
-            return ((CustomDocLevel)(created == null ? null : new CustomDocLevel(created)));
+            return (created == null ? null : new CustomDocLevel(created));
 		}
 		
 		/// <summary>

@@ -39,7 +39,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // Null when the COM side has no bounding box, for example before any region has been
             // found.
-            get { return (Rect)(m_InternalCOMObject.BoundingBox == null ? null : new Rect(m_InternalCOMObject.BoundingBox)); }
+            get { return (m_InternalCOMObject.BoundingBox == null ? null : new Rect(m_InternalCOMObject.BoundingBox)); }
 		}
 		
 		/// <summary>
@@ -49,7 +49,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // A new Rect wrapper on each read; changes to it do not write back through this
             // property, since there is no setter.
-            get { return (Rect)(m_InternalCOMObject.AnalyzeROI == null ? null : new Rect(m_InternalCOMObject.AnalyzeROI)); }
+            get { return (m_InternalCOMObject.AnalyzeROI == null ? null : new Rect(m_InternalCOMObject.AnalyzeROI)); }
 		}
 	}
 }

@@ -46,7 +46,7 @@ namespace Zendelor.AddIn.DCID
 		public MasterDataTables MasterDataTables
 		{
             // Null when the layout has no master data tables; a new wrapper on each read.
-            get { return (MasterDataTables)(m_InternalCOMObject.MasterDataTables == null ? null : new MasterDataTables(m_InternalCOMObject.MasterDataTables)); }
+            get { return (m_InternalCOMObject.MasterDataTables == null ? null : new MasterDataTables(m_InternalCOMObject.MasterDataTables)); }
 		}
 		
 		/// <summary>
@@ -54,7 +54,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public MatchParameters MatchParameters
 		{
-            get { return (MatchParameters)(m_InternalCOMObject.MatchParameters == null ? null : new MatchParameters(m_InternalCOMObject.MatchParameters)); }
+            get { return (m_InternalCOMObject.MatchParameters == null ? null : new MatchParameters(m_InternalCOMObject.MatchParameters)); }
 		}
 
         #region Nested Classes
@@ -73,7 +73,7 @@ namespace Zendelor.AddIn.DCID
 			public Zendelor.AddIn.LibDGraph2.DGraph this[string Name]
 			{
                 // get_CustomNode is called twice; an unknown name gives null.
-                get { return (Zendelor.AddIn.LibDGraph2.DGraph)(m_Owner.m_InternalCOMObject.get_CustomNode(Name) == null ? null : new Zendelor.AddIn.LibDGraph2.DGraph(m_Owner.m_InternalCOMObject.get_CustomNode(Name))); }
+                get { return (m_Owner.m_InternalCOMObject.get_CustomNode(Name) == null ? null : new Zendelor.AddIn.LibDGraph2.DGraph(m_Owner.m_InternalCOMObject.get_CustomNode(Name))); }
 			}
 		}
 

@@ -101,7 +101,7 @@ namespace Zendelor.AddIn.DCID
 					{
                         // The typed null cast picks the DGraph overload of set_CustomNode; passing
                         // null hands no graph to the engine for this name.
-                        m_Owner.m_InternalCOMObject.set_CustomNode(Name, (Zendelor.LibDGraph2.Interop.DGraph)null);
+                        m_Owner.m_InternalCOMObject.set_CustomNode(Name, null);
 					}
 					else
 					{

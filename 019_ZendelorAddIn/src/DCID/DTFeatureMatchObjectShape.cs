@@ -145,7 +145,7 @@ namespace Zendelor.AddIn.DCID
 					{
                         // The typed null cast selects the DGraph overload so the engine receives
                         // null for this name.
-                        m_Owner.m_InternalCOMObject.set_CustomNode(Name, (Zendelor.LibDGraph2.Interop.DGraph)null);
+                        m_Owner.m_InternalCOMObject.set_CustomNode(Name, null);
 					}
 					else
 					{

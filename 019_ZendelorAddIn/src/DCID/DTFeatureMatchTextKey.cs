@@ -242,7 +242,7 @@ namespace Zendelor.AddIn.DCID
 					if (value == null)
 					{
                         // The typed null cast selects the DGraph overload of set_CustomNode.
-                        m_Owner.m_InternalCOMObject.set_CustomNode(Name, (Zendelor.LibDGraph2.Interop.DGraph)null);
+                        m_Owner.m_InternalCOMObject.set_CustomNode(Name, null);
 					}
 					else
 					{

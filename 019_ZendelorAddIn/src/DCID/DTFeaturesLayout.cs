@@ -69,7 +69,7 @@ namespace Zendelor.AddIn.DCID
 			{
 				// The direct cast throws InvalidCastException if the engine value is not a byte
 				// array, and gives null when the engine value is null.
-				return (byte[])(m_InternalCOMObject.FingerPrint);
+				return m_InternalCOMObject.FingerPrint;
 			} 
 			set
 			{

@@ -34,7 +34,7 @@ namespace Zendelor.AddIn.DCID
 		public DataEvent this[int Index]
 		{
             // A null member from the COM indexer is returned as null rather than wrapped.
-            get { return (DataEvent)(m_InternalCOMObject[Index] == null ? null : new DataEvent(m_InternalCOMObject[Index])); }
+            get { return (m_InternalCOMObject[Index] == null ? null : new DataEvent(m_InternalCOMObject[Index])); }
 		}
 		
 		/// <summary>
@@ -70,7 +70,7 @@ namespace Zendelor.AddIn.DCID
         {
             // Null from the COM Create is passed on as null.
             Zendelor.DCID.Interop.IDataEvent created = m_InternalCOMObject.Create(Name, IndexBefore);
-            return ((DataEvent)(created == null ? null : new DataEvent(created)));
+            return (created == null ? null : new DataEvent(created));
 		}
 		
 		/// <summary>

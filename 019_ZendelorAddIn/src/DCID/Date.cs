@@ -37,7 +37,7 @@ namespace Zendelor.AddIn.DCID
 		{
 			// Valid only after IDataCaptureControl.Execute has run; other execution paths report
 			// their regions elsewhere, as the summary says.
-			get { return (Rect)(m_InternalCOMObject.BoundingBox == null ? null : new Rect(m_InternalCOMObject.BoundingBox)); }
+			get { return (m_InternalCOMObject.BoundingBox == null ? null : new Rect(m_InternalCOMObject.BoundingBox)); }
 		}
 		
 		/// <summary>
@@ -48,7 +48,7 @@ namespace Zendelor.AddIn.DCID
 		public Rect AnalyzeROI
 		{
 			// Read-only here, so the search region cannot be changed through this wrapper.
-			get { return (Rect)(m_InternalCOMObject.AnalyzeROI == null ? null : new Rect(m_InternalCOMObject.AnalyzeROI)); }
+			get { return (m_InternalCOMObject.AnalyzeROI == null ? null : new Rect(m_InternalCOMObject.AnalyzeROI)); }
 		}
 	
 		/// <summary>

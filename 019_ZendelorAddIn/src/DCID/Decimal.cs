@@ -37,7 +37,7 @@ namespace Zendelor.AddIn.DCID
 		public Rect BoundingBox
 		{
             // Null when nothing has been found.
-            get { return (Rect)(m_InternalCOMObject.BoundingBox == null ? null : new Rect(m_InternalCOMObject.BoundingBox)); }
+            get { return (m_InternalCOMObject.BoundingBox == null ? null : new Rect(m_InternalCOMObject.BoundingBox)); }
 		}
 		
 		/// <summary>
@@ -45,7 +45,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public Rect AnalyzeROI
 		{
-            get { return (Rect)(m_InternalCOMObject.AnalyzeROI == null ? null : new Rect(m_InternalCOMObject.AnalyzeROI)); }
+            get { return (m_InternalCOMObject.AnalyzeROI == null ? null : new Rect(m_InternalCOMObject.AnalyzeROI)); }
 		}
 		
 		/// <summary>

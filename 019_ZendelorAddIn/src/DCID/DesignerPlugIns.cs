@@ -33,7 +33,7 @@ namespace Zendelor.AddIn.DCID
 		public DesignerPlugIn this[int Index]
 		{
             // Null members come back as null; the COM indexer is called twice.
-            get { return (DesignerPlugIn)(m_InternalCOMObject[Index] == null ? null : new DesignerPlugIn(m_InternalCOMObject[Index])); }
+            get { return (m_InternalCOMObject[Index] == null ? null : new DesignerPlugIn(m_InternalCOMObject[Index])); }
 		}
 		
 		/// <summary>
@@ -67,7 +67,7 @@ namespace Zendelor.AddIn.DCID
         {
             // Unlike the other Create methods there is no name argument; set Name on the result.
             Zendelor.DCID.Interop.IDesignerPlugIn created = m_InternalCOMObject.Create(IndexBefore);
-            return (DesignerPlugIn)(created == null ? null : new DesignerPlugIn(created));
+            return (created == null ? null : new DesignerPlugIn(created));
 		}
 		
 		/// <summary>

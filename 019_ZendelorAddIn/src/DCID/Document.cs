@@ -68,7 +68,7 @@ namespace Zendelor.AddIn.DCID
 		public Regions Regions
 		{
 			// A new Regions wrapper on each read; null when the document has none.
-			get { return (Regions)(m_InternalCOMObject.Regions== null ? null : new Regions(m_InternalCOMObject.Regions)); }
+			get { return (m_InternalCOMObject.Regions== null ? null : new Regions(m_InternalCOMObject.Regions)); }
 		}
 		
 		/// <summary>
@@ -76,7 +76,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public VerifyDocument VerifyParameter
 		{
-            get { return (VerifyDocument)(m_InternalCOMObject.VerifyParameter == null ? null : new VerifyDocument(m_InternalCOMObject.VerifyParameter)); }
+            get { return (m_InternalCOMObject.VerifyParameter == null ? null : new VerifyDocument(m_InternalCOMObject.VerifyParameter)); }
 		}
 		
 		/// <summary>
@@ -84,7 +84,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public DocumentTemplate Template
 		{
-			get { return (DocumentTemplate)(m_InternalCOMObject.Template == null ? null : new DocumentTemplate(m_InternalCOMObject.Template)); }
+			get { return (m_InternalCOMObject.Template == null ? null : new DocumentTemplate(m_InternalCOMObject.Template)); }
 		}
 		
 		/// <summary>
@@ -92,7 +92,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public DocumentParts Parts
 		{
-			get { return (DocumentParts)(m_InternalCOMObject.Parts == null ? null : new DocumentParts(m_InternalCOMObject.Parts)); }
+			get { return (m_InternalCOMObject.Parts == null ? null : new DocumentParts(m_InternalCOMObject.Parts)); }
 		}	
 		
 		/// <summary>
@@ -111,7 +111,7 @@ namespace Zendelor.AddIn.DCID
 		public Constraints Constraints
 		{
 			// A new Constraints wrapper on each read; the collection itself is live.
-			get { return (Constraints)(m_InternalCOMObject.Constraints == null ? null : new Constraints(m_InternalCOMObject.Constraints)); }
+			get { return (m_InternalCOMObject.Constraints == null ? null : new Constraints(m_InternalCOMObject.Constraints)); }
 		}
 		
 		/// <summary>
@@ -120,7 +120,7 @@ namespace Zendelor.AddIn.DCID
 		public Pages Pages
 		{
 			// Null when the document has no pages; otherwise a fresh wrapper.
-			get { return (Pages)(m_InternalCOMObject.Pages == null ? null : new Pages(m_InternalCOMObject.Pages)); }
+			get { return (m_InternalCOMObject.Pages == null ? null : new Pages(m_InternalCOMObject.Pages)); }
 		}
 		
 		/// <summary>
@@ -128,7 +128,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public Scripts Scripts
 		{
-			get { return (Scripts)(m_InternalCOMObject.Scripts == null ? null : new Scripts(m_InternalCOMObject.Scripts)); }
+			get { return (m_InternalCOMObject.Scripts == null ? null : new Scripts(m_InternalCOMObject.Scripts)); }
 		}
 		/// <summary>
 		/// Sets or gets whether all constraints will be overriden, even if
@@ -153,7 +153,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // A new wrapper on each read; the parameters are shared with the preprocessing module
             // through the COM object.
-            get { return (DocumentParameters)(m_InternalCOMObject.DocumentParameters == null ? null : new DocumentParameters(m_InternalCOMObject.DocumentParameters)); }
+            get { return (m_InternalCOMObject.DocumentParameters == null ? null : new DocumentParameters(m_InternalCOMObject.DocumentParameters)); }
 		}
 		
 		/// <summary>
@@ -161,7 +161,7 @@ namespace Zendelor.AddIn.DCID
 		/// </summary>
 		public DocumentInfos DocumentInfos
 		{
-            get { return (DocumentInfos)(m_InternalCOMObject.DocumentInfos == null ? null : new DocumentInfos(m_InternalCOMObject.DocumentInfos)); }
+            get { return (m_InternalCOMObject.DocumentInfos == null ? null : new DocumentInfos(m_InternalCOMObject.DocumentInfos)); }
 		}
 		
 		/// <summary>
@@ -343,7 +343,7 @@ namespace Zendelor.AddIn.DCID
 			public Zendelor.AddIn.LibDGraph2.DGraph this[string Name]
 			{
                 // get_CustomNode is called twice for one read.
-                get { return (Zendelor.AddIn.LibDGraph2.DGraph)(m_Owner.m_InternalCOMObject.get_CustomNode(Name) == null ? null : new Zendelor.AddIn.LibDGraph2.DGraph(m_Owner.m_InternalCOMObject.get_CustomNode(Name))); }
+                get { return (m_Owner.m_InternalCOMObject.get_CustomNode(Name) == null ? null : new Zendelor.AddIn.LibDGraph2.DGraph(m_Owner.m_InternalCOMObject.get_CustomNode(Name))); }
                 // Stores the graph's COM object, so later changes made through the same DGraph
                 // wrapper reach the document.
                 set { m_Owner.m_InternalCOMObject.set_CustomNode(Name, value == null ? null : value.m_InternalCOMObject); }

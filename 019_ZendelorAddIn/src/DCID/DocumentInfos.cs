@@ -36,7 +36,7 @@ namespace Zendelor.AddIn.DCID
 		{
             // get_Item is called twice; test ItemExists first if a missing name might throw on the
             // COM side.
-            get { return (DocumentInfo)(m_InternalCOMObject.get_Item(Name)== null ? null : new DocumentInfo(m_InternalCOMObject.get_Item(Name))); }
+            get { return (m_InternalCOMObject.get_Item(Name)== null ? null : new DocumentInfo(m_InternalCOMObject.get_Item(Name))); }
 		}
 		
 		/// <summary>
@@ -82,7 +82,7 @@ namespace Zendelor.AddIn.DCID
             // Null from the COM Create is passed on as null; duplicate names are left to the COM
             // side.
             Zendelor.DCID.Interop.IDocumentInfo created = m_InternalCOMObject.Create(Name);
-            return ((DocumentInfo)(created == null ? null : new DocumentInfo(created)));
+            return (created == null ? null : new DocumentInfo(created));
 		}
 		
 		/// <summary>

@@ -28,11 +28,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Left;
+                return m_InternalCOMObject.Left;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Left = (value);
+                m_InternalCOMObject.Left = value;
             }
         }
 
@@ -40,11 +40,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Top;
+                return m_InternalCOMObject.Top;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Top = (value);
+                m_InternalCOMObject.Top = value;
             }
         }
 
@@ -52,11 +52,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Right;
+                return m_InternalCOMObject.Right;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Right = (value);
+                m_InternalCOMObject.Right = value;
             }
         }
 
@@ -64,11 +64,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Bottom;
+                return m_InternalCOMObject.Bottom;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Bottom = (value);
+                m_InternalCOMObject.Bottom = value;
             }
         }
 
@@ -76,7 +76,7 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).IsEmpty;
+                return m_InternalCOMObject.IsEmpty;
             }
         }
 
@@ -86,7 +86,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void SetCoordinates(int lLeft, int lTop, int lRight, int lBottom)
         {
-            ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).SetCoordinates((lLeft), (lTop), (lRight), (lBottom));
+            m_InternalCOMObject.SetCoordinates(lLeft, lTop, lRight, lBottom);
         }
 
         /// <summary>
@@ -96,7 +96,7 @@ namespace Zendelor.AddIn.DCID
         public void GetCoordinates(ref int pLeft, out int pTop, out int pRight, out int pBottom)
         {
             int plLeft = 0, plTop = 0, plRight = 0, plBottom = 0;
-            ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).GetCoordinates(ref plLeft, ref plTop, ref plRight, ref plBottom);
+            m_InternalCOMObject.GetCoordinates(ref plLeft, ref plTop, ref plRight, ref plBottom);
             // Copies the results out so the out parameters are always assigned when the call
             // returns.
             pLeft = plLeft;pTop = plTop;pRight = plRight;pBottom = plBottom;
@@ -108,12 +108,12 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public int Width()
         {
-            return ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Width();
+            return m_InternalCOMObject.Width();
         }
 
         public int Height()
         {
-            return ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Height();
+            return m_InternalCOMObject.Height();
         }
 
         /// <summary>
@@ -122,7 +122,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public Zendelor.AddIn.DCID.Rect Copy()
         {
-            Zendelor.DCID.Interop.Rect copy = ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Copy();
+            Zendelor.DCID.Interop.Rect copy = m_InternalCOMObject.Copy();
             if (copy == null)
                 return null;
             else
@@ -134,12 +134,12 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void Assign(Zendelor.AddIn.DCID.Rect pIRect)
         {
-            ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Assign((pIRect == null ? null : pIRect.m_InternalCOMObject));
+            m_InternalCOMObject.Assign((pIRect == null ? null : pIRect.m_InternalCOMObject));
         }
 
         public void Clear()
         {
-            ((Zendelor.DCID.Interop.IRect)m_InternalCOMObject).Clear();
+            m_InternalCOMObject.Clear();
         }
     }
 

@@ -32,7 +32,7 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Name;
+                return m_InternalCOMObject.Name;
             }
         }
 
@@ -40,11 +40,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Tag;
+                return m_InternalCOMObject.Tag;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Tag = (value);
+                m_InternalCOMObject.Tag = value;
             }
         }
 
@@ -52,11 +52,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Language;
+                return m_InternalCOMObject.Language;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Language = (value);
+                m_InternalCOMObject.Language = value;
             }
         }
 
@@ -64,11 +64,11 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Text;
+                return m_InternalCOMObject.Text;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Text = (value);
+                m_InternalCOMObject.Text = value;
             }
         }
 
@@ -79,22 +79,22 @@ namespace Zendelor.AddIn.DCID
         {
             get
             {
-                return ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Encrypted;
+                return m_InternalCOMObject.Encrypted;
             }
             set
             {
-                ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Encrypted = (value);
+                m_InternalCOMObject.Encrypted = value;
             }
         }
 
         public void Rename(string NewName)
         {
-            ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Rename((NewName));
+            m_InternalCOMObject.Rename(NewName);
         }
 
         public void Clear()
         {
-            ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Clear();
+            m_InternalCOMObject.Clear();
         }
 
         /// <summary>
@@ -102,7 +102,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public void Assign(Zendelor.AddIn.DCID.Script pIScript)
         {
-            ((Zendelor.DCID.Interop.IScript)m_InternalCOMObject).Assign((pIScript == null ? null : pIScript.m_InternalCOMObject));
+            m_InternalCOMObject.Assign((pIScript == null ? null : pIScript.m_InternalCOMObject));
         }
     }
 

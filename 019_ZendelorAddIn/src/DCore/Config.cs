@@ -57,7 +57,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-                return (((_Config)m_InternalCOMObject).CID == null) ? null : new global::Zendelor.AddIn.DCID.CID(((_Config)m_InternalCOMObject).CID);
+                return (m_InternalCOMObject.CID == null) ? null : new global::Zendelor.AddIn.DCID.CID(m_InternalCOMObject.CID);
             }
 
         }
@@ -66,7 +66,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Config)m_InternalCOMObject).DocLevelCount;
+				return m_InternalCOMObject.DocLevelCount;
             }
         }
 
@@ -74,7 +74,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-                return (((_Config)m_InternalCOMObject).DocLevelInfo == null) ? null : new global::Zendelor.AddIn.LibDGraph2.DNode(((_Config)m_InternalCOMObject).DocLevelInfo);
+                return (m_InternalCOMObject.DocLevelInfo == null) ? null : new global::Zendelor.AddIn.LibDGraph2.DNode(m_InternalCOMObject.DocLevelInfo);
             }
 
         }
@@ -83,7 +83,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Config)m_InternalCOMObject).ClientDbExists;
+				return m_InternalCOMObject.ClientDbExists;
             }
         }
 
@@ -91,7 +91,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Config)m_InternalCOMObject).ClientId;
+				return m_InternalCOMObject.ClientId;
             }
         }
 
@@ -99,7 +99,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Config)m_InternalCOMObject).ClientName;
+				return m_InternalCOMObject.ClientName;
             }
         }
 
@@ -107,7 +107,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Config)m_InternalCOMObject).InstanceId;
+				return m_InternalCOMObject.InstanceId;
             }
         }
 
@@ -115,7 +115,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Config)m_InternalCOMObject).ConnectionHandle;
+				return m_InternalCOMObject.ConnectionHandle;
             }
         }
         // enh:22409 - provides an abstraction layer for the isFeatureSupported method
@@ -226,8 +226,8 @@ namespace Zendelor.AddIn.DCore
             
             // Names not listed above are passed to the engine, but only when it reports the core
             // 340 feature set; older engines cannot answer the query.
-            if (((_Config)m_InternalCOMObject).SupportsFeature(Zendelor.DCore.Interop.ECoreFeature.eSupportsCore340))
-              return ((_Config)m_InternalCOMObject).IsFeatureSupported(FeatureName);
+            if (m_InternalCOMObject.SupportsFeature(Zendelor.DCore.Interop.ECoreFeature.eSupportsCore340))
+              return m_InternalCOMObject.IsFeatureSupported(FeatureName);
 
             // Callers must expect this exception on older engines; the private check in Validator
             // turns it into false.
@@ -237,93 +237,93 @@ namespace Zendelor.AddIn.DCore
         {
             // The value is normalised to a type the engine accepts before it crosses the COM
             // boundary.
-            return ((_Config)m_InternalCOMObject).SetUserParameter(TableName, RowId, ParameterName, Converter.EnsureAllowedObjectType(Value));
+            return m_InternalCOMObject.SetUserParameter(TableName, RowId, ParameterName, Converter.EnsureAllowedObjectType(Value));
         }
         public void DeleteUserParameterTableRow(string TableName, int RowId)
         {
-            ((_Config)m_InternalCOMObject).DeleteUserParameterTableRow(TableName, RowId);
+            m_InternalCOMObject.DeleteUserParameterTableRow(TableName, RowId);
         }
         public int AddUserParameterTableRow(string TableName, RowElements Parameters)
         {
             // The managed row is converted to the engine's representation before the call; the
             // engine returns the new row id.
-            return ((_Config)m_InternalCOMObject).AddUserParameterTableRow(TableName, RowElements.GetDCoreRepresentation(Parameters));
+            return m_InternalCOMObject.AddUserParameterTableRow(TableName, RowElements.GetDCoreRepresentation(Parameters));
         }
         public string DocPropertyType(int DocLevel, string PropertyName)
         {
             // The engine reports a VB variant type code, which is mapped to a .NET type, and its
             // full name is returned as a string.
-            return Converter.ConvertVBVarTypeToType(((_Config)m_InternalCOMObject).DocPropertyType(DocLevel, PropertyName)).FullName;
+            return Converter.ConvertVBVarTypeToType(m_InternalCOMObject.DocPropertyType(DocLevel, PropertyName)).FullName;
         }
         public int DocPropertyMaxSize(int DocLevel, string PropertyName)
         {
-            return((_Config)m_InternalCOMObject).DocPropertyMaxSize(DocLevel, PropertyName);
+            return m_InternalCOMObject.DocPropertyMaxSize(DocLevel, PropertyName);
         }
         public RowElements GetUserParameters(string TableName, int RowId, string[] Parameters)
         {
             // The engine returns a variant array whose entries line up with the requested
             // parameter names, in the same order.
-            return RowElements.CreateFromDCoreRepresentation(Parameters, (object[])((_Config)m_InternalCOMObject).GetUserParameters(TableName, RowId ,Parameters));
+            return RowElements.CreateFromDCoreRepresentation(Parameters, (object[])m_InternalCOMObject.GetUserParameters(TableName, RowId ,Parameters));
         }
         public void SetUserParameters(string TableName, int RowId, RowElements Parameters)
         {
-            ((_Config)m_InternalCOMObject).SetUserParameters(TableName, RowId, RowElements.GetDCoreRepresentation(Parameters));
+            m_InternalCOMObject.SetUserParameters(TableName, RowId, RowElements.GetDCoreRepresentation(Parameters));
         }
         public object GetGlobalParameter(string ParameterName)
         {
-            return((_Config)m_InternalCOMObject).GetGlobalParameter(ParameterName);
+            return m_InternalCOMObject.GetGlobalParameter(ParameterName);
         }
         public void SetGlobalParameter(string ParameterName, object Value)
         {
-            ((_Config)m_InternalCOMObject).SetGlobalParameter(ParameterName, Converter.EnsureAllowedObjectType(Value));
+            m_InternalCOMObject.SetGlobalParameter(ParameterName, Converter.EnsureAllowedObjectType(Value));
         }
         public bool SupportsFeature(ECoreFeature RequestedFeature)
         {
-            return ((_Config)m_InternalCOMObject).SupportsFeature((Zendelor.DCore.Interop.ECoreFeature)RequestedFeature);
+            return m_InternalCOMObject.SupportsFeature((Zendelor.DCore.Interop.ECoreFeature)RequestedFeature);
         }
         public string GetComponentRoleDisplayName()
         {
-            return ((_Config)m_InternalCOMObject).GetComponentRoleDisplayName();
+            return m_InternalCOMObject.GetComponentRoleDisplayName();
         }
         public QueueInfoListItem GetQueueInfo()
         {
-            return QueueInfoListItem.CreateQueueInfoListItemFromDCoreRepresentation(((_Config)m_InternalCOMObject).GetQueueInfo());
+            return QueueInfoListItem.CreateQueueInfoListItemFromDCoreRepresentation(m_InternalCOMObject.GetQueueInfo());
         }
         public QueueInfoList GetQueueList()
         {
-            return new QueueInfoList(((_Config)m_InternalCOMObject).GetQueueList());
+            return new QueueInfoList(m_InternalCOMObject.GetQueueList());
         }
         public ClientList GetClientList()
         {
-            return new ClientList(((_Config)m_InternalCOMObject).GetClientList());
+            return new ClientList(m_InternalCOMObject.GetClientList());
         }
         public string GetClientNameById(int ClientId)
         {
-            return ((_Config)m_InternalCOMObject).GetClientNameById(ClientId);
+            return m_InternalCOMObject.GetClientNameById(ClientId);
         }
         public int GetClientIdByName(string ClientName)
         {
-            return ((_Config)m_InternalCOMObject).GetClientIdByName(ClientName);
+            return m_InternalCOMObject.GetClientIdByName(ClientName);
         }
         public bool DocPropertyExists(int DocLevel, string PropertyName)
         {
-            return ((_Config)m_InternalCOMObject).DocPropertyExists(DocLevel, PropertyName);
+            return m_InternalCOMObject.DocPropertyExists(DocLevel, PropertyName);
         }
         public object GetClientParameter(int ClientId, string ParameterName)
         {
-            return ((_Config)m_InternalCOMObject).GetClientParameter(ClientId, ParameterName);
+            return m_InternalCOMObject.GetClientParameter(ClientId, ParameterName);
         }
         public void SetClientParameter(int ClientId, string ParameterName, object Value)
         {
-            ((_Config)m_InternalCOMObject).SetClientParameter(ClientId, ParameterName, Converter.EnsureAllowedObjectType(Value));
+            m_InternalCOMObject.SetClientParameter(ClientId, ParameterName, Converter.EnsureAllowedObjectType(Value));
         }
         public string[] GetUserParameterTableList()
         {
-            return Converter.ConvertVariantToStringArray(((_Config)m_InternalCOMObject).GetUserParameterTableList());
+            return Converter.ConvertVariantToStringArray(m_InternalCOMObject.GetUserParameterTableList());
         }
         public TableLayout GetUserParameterTableLayout(string TableName)
         {
-            return new TableLayout(((_Config)m_InternalCOMObject).GetUserParameterTableLayout(TableName));
+            return new TableLayout(m_InternalCOMObject.GetUserParameterTableLayout(TableName));
         }
         /// <summary>
         /// Filter and Sort may be left out; MaxRows -1 is forwarded unchanged and its meaning is
@@ -331,11 +331,11 @@ namespace Zendelor.AddIn.DCore
         /// </summary>
         public int[] GetUserParameterRowList(string TableName, [System.Runtime.InteropServices.Optional] FilterList Filter, [System.Runtime.InteropServices.Optional] SortList Sort, int MaxRows = -1)
         {
-            return Converter.ConvertVariantToIntArray(((_Config)m_InternalCOMObject).GetUserParameterRowList(TableName, FilterList.GetDCoreRepresentation(Filter), SortList.GetDCoreRepresentation(Sort), MaxRows));
+            return Converter.ConvertVariantToIntArray(m_InternalCOMObject.GetUserParameterRowList(TableName, FilterList.GetDCoreRepresentation(Filter), SortList.GetDCoreRepresentation(Sort), MaxRows));
         }
         public object GetUserParameter(string TableName, int RowId, string ParameterName)
         {
-            return((_Config)m_InternalCOMObject).GetUserParameter(TableName, RowId, ParameterName);
+            return m_InternalCOMObject.GetUserParameter(TableName, RowId, ParameterName);
         }
 
       #endregion

@@ -52,7 +52,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_DocCollection)m_InternalCOMObject).Count;
+				return m_InternalCOMObject.Count;
             }
         }
 
@@ -71,7 +71,7 @@ namespace Zendelor.AddIn.DCore
         {
             // Enumeration is delegated to the COM enumerator and wrapped so that items come back
             // as managed wrappers.
-            return new DocCollectionEnumerator(((_DocCollection)m_InternalCOMObject).GetEnumerator());
+            return new DocCollectionEnumerator(m_InternalCOMObject.GetEnumerator());
         }
 
         /// <summary>
@@ -80,7 +80,7 @@ namespace Zendelor.AddIn.DCore
         /// </summary>
         public void Move(int Index, int NewIndex = -1)
         {
-            ((_DocCollection)m_InternalCOMObject).Move(Index, NewIndex);
+            m_InternalCOMObject.Move(Index, NewIndex);
         }
     }
 }

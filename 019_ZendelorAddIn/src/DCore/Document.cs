@@ -59,7 +59,7 @@ namespace Zendelor.AddIn.DCore
             {
 				// Each read goes to the COM object; nothing is cached in this wrapper, so values
 				// reflect the engine's current state.
-				return ((_Document)m_InternalCOMObject).Id;
+				return m_InternalCOMObject.Id;
             }
         }
 
@@ -67,11 +67,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return (Zendelor.AddIn.DCore.EDocState)((_Document)m_InternalCOMObject).State;
+				return (Zendelor.AddIn.DCore.EDocState)m_InternalCOMObject.State;
             }
             set
             {
-				((_Document)m_InternalCOMObject).State = (Zendelor.DCore.Interop.EDocState)value;
+				m_InternalCOMObject.State = (Zendelor.DCore.Interop.EDocState)value;
             }
         }
 
@@ -79,11 +79,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return (int)((_Document)m_InternalCOMObject).ErrorState;
+				return (int)m_InternalCOMObject.ErrorState;
             }
             set
             {
-				((_Document)m_InternalCOMObject).ErrorState = (Zendelor.DCore.Interop.EErrorState)value;
+				m_InternalCOMObject.ErrorState = (Zendelor.DCore.Interop.EErrorState)value;
             }
         }
 
@@ -91,11 +91,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Document)m_InternalCOMObject).ErrorDescription;
+				return m_InternalCOMObject.ErrorDescription;
             }
             set
             {
-				((_Document)m_InternalCOMObject).ErrorDescription = value;
+				m_InternalCOMObject.ErrorDescription = value;
             }
         }
 
@@ -106,7 +106,7 @@ namespace Zendelor.AddIn.DCore
                 // The COM Result is read twice, once for the null test and once for the wrap, and
                 // a new RID wrapper is built on every read, so two reads never return the same
                 // instance.
-                return (((_Document)m_InternalCOMObject).Result == null) ? null : new global::Zendelor.AddIn.DRID.RID(((_Document)m_InternalCOMObject).Result);
+                return (m_InternalCOMObject.Result == null) ? null : new global::Zendelor.AddIn.DRID.RID(m_InternalCOMObject.Result);
             }
 
             set
@@ -114,9 +114,9 @@ namespace Zendelor.AddIn.DCore
                 // Null is passed through so a caller can clear the result; otherwise the
                 // underlying COM object of the RID is handed over, not the wrapper.
                 if (value == null)
-                   ((_Document)m_InternalCOMObject).Result = null;
+                   m_InternalCOMObject.Result = null;
                 else
-                   ((_Document)m_InternalCOMObject).Result = value.m_InternalDerivedCOMObject;
+                   m_InternalCOMObject.Result = value.m_InternalDerivedCOMObject;
             }
         }
 
@@ -124,7 +124,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-                return (((_Document)m_InternalCOMObject).SuperDoc == null) ? null : new global::Zendelor.AddIn.DCore.SuperDoc(((_Document)m_InternalCOMObject).SuperDoc);
+                return (m_InternalCOMObject.SuperDoc == null) ? null : new global::Zendelor.AddIn.DCore.SuperDoc(m_InternalCOMObject.SuperDoc);
             }
 
         }
@@ -137,7 +137,7 @@ namespace Zendelor.AddIn.DCore
         /// </summary>
         public void ReportFieldEdit(Field Field, int KeyCount, bool ChangedByUser, int EditTime, int IdleTime)
         {
-            ((_Document)m_InternalCOMObject).ReportFieldEdit(Field == null ? null : Field.m_InternalDerivedCOMObject, KeyCount, ChangedByUser, EditTime, IdleTime);
+            m_InternalCOMObject.ReportFieldEdit(Field == null ? null : Field.m_InternalDerivedCOMObject, KeyCount, ChangedByUser, EditTime, IdleTime);
         }
     }
 }

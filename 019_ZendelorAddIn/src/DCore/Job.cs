@@ -53,7 +53,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Job)m_InternalCOMObject).Id;
+				return m_InternalCOMObject.Id;
             }
         }
 
@@ -65,11 +65,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Job)m_InternalCOMObject).Command;
+				return m_InternalCOMObject.Command;
             }
             set
             {
-				((_Job)m_InternalCOMObject).Command = value;
+				m_InternalCOMObject.Command = value;
             }
         }
 
@@ -77,11 +77,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Job)m_InternalCOMObject).Result;
+				return m_InternalCOMObject.Result;
             }
             set
             {
-				((_Job)m_InternalCOMObject).Result = value;
+				m_InternalCOMObject.Result = value;
             }
         }
 
@@ -91,7 +91,7 @@ namespace Zendelor.AddIn.DCore
             {
                 // A new SuperDoc wrapper is created on every read, so reference equality between
                 // two reads never holds.
-                return (((_Job)m_InternalCOMObject).SuperDoc == null) ? null : new global::Zendelor.AddIn.DCore.SuperDoc(((_Job)m_InternalCOMObject).SuperDoc);
+                return (m_InternalCOMObject.SuperDoc == null) ? null : new global::Zendelor.AddIn.DCore.SuperDoc(m_InternalCOMObject.SuperDoc);
             }
 
         }

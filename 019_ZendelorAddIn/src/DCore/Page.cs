@@ -66,11 +66,11 @@ namespace Zendelor.AddIn.DCore
             {
                 get
                 {
-                    return((byte[])((_Page)m_Owner.m_InternalCOMObject).get_Image((Zendelor.DCore.Interop.EImageTag)ImageTag));
+                    return((byte[])m_Owner.m_InternalCOMObject.get_Image((Zendelor.DCore.Interop.EImageTag)ImageTag));
                 }
                 set
                 {
-                    ((_Page)m_Owner.m_InternalCOMObject).set_Image((Zendelor.DCore.Interop.EImageTag)ImageTag, value);
+                    m_Owner.m_InternalCOMObject.set_Image((Zendelor.DCore.Interop.EImageTag)ImageTag, value);
                 }
             }
         }
@@ -89,7 +89,7 @@ namespace Zendelor.AddIn.DCore
             {
                 get
                 {
-                    return ((_Page)m_Owner.m_InternalCOMObject).get_ImageType((Zendelor.DCore.Interop.EImageTag)ImageTag);
+                    return m_Owner.m_InternalCOMObject.get_ImageType((Zendelor.DCore.Interop.EImageTag)ImageTag);
                 }
             }
         }
@@ -100,7 +100,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Page)m_InternalCOMObject).Id;
+				return m_InternalCOMObject.Id;
             }
         }
 
@@ -108,7 +108,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-                return (((_Page)m_InternalCOMObject).Sheet == null) ? null : new global::Zendelor.AddIn.DCore.Sheet(((_Page)m_InternalCOMObject).Sheet);
+                return (m_InternalCOMObject.Sheet == null) ? null : new global::Zendelor.AddIn.DCore.Sheet(m_InternalCOMObject.Sheet);
             }
             
         }
@@ -121,15 +121,15 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-                return (((_Page)m_InternalCOMObject).Result == null) ? null : new global::Zendelor.AddIn.DRID.RID(((_Page)m_InternalCOMObject).Result);
+                return (m_InternalCOMObject.Result == null) ? null : new global::Zendelor.AddIn.DRID.RID(m_InternalCOMObject.Result);
             }
 
             set
             {
                 if (value == null)
-                   ((_Page)m_InternalCOMObject).Result = null;
+                   m_InternalCOMObject.Result = null;
                 else
-                   ((_Page)m_InternalCOMObject).Result = value.m_InternalDerivedCOMObject;
+                   m_InternalCOMObject.Result = value.m_InternalDerivedCOMObject;
             }
         }
 
@@ -150,7 +150,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return (Zendelor.AddIn.DRID.ESheetSide)((_Page)m_InternalCOMObject).SheetSide;
+				return (Zendelor.AddIn.DRID.ESheetSide)m_InternalCOMObject.SheetSide;
             }
         }
     }

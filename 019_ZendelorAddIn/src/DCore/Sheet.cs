@@ -54,7 +54,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Sheet)m_InternalCOMObject).Id;
+				return m_InternalCOMObject.Id;
             }
         }
 
@@ -64,7 +64,7 @@ namespace Zendelor.AddIn.DCore
             {
                 // Each read wraps the current COM SuperDoc anew and yields null when the engine
                 // reports none.
-                return (((_Sheet)m_InternalCOMObject).SuperDoc == null) ? null : new global::Zendelor.AddIn.DCore.SuperDoc(((_Sheet)m_InternalCOMObject).SuperDoc);
+                return (m_InternalCOMObject.SuperDoc == null) ? null : new global::Zendelor.AddIn.DCore.SuperDoc(m_InternalCOMObject.SuperDoc);
             }
 
         }
@@ -73,11 +73,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return (Zendelor.AddIn.DCore.EDocState)((_Sheet)m_InternalCOMObject).State;
+				return (Zendelor.AddIn.DCore.EDocState)m_InternalCOMObject.State;
             }
             set
             {
-				((_Sheet)m_InternalCOMObject).State = (Zendelor.DCore.Interop.EDocState)value;
+				m_InternalCOMObject.State = (Zendelor.DCore.Interop.EDocState)value;
             }
         }
 
@@ -85,11 +85,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return (int)((_Sheet)m_InternalCOMObject).ErrorState;
+				return (int)m_InternalCOMObject.ErrorState;
             }
             set
             {
-				((_Sheet)m_InternalCOMObject).ErrorState = (Zendelor.DCore.Interop.EErrorState)value;
+				m_InternalCOMObject.ErrorState = (Zendelor.DCore.Interop.EErrorState)value;
             }
         }
 
@@ -97,11 +97,11 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Sheet)m_InternalCOMObject).ErrorDescription;
+				return m_InternalCOMObject.ErrorDescription;
             }
             set
             {
-				((_Sheet)m_InternalCOMObject).ErrorDescription = value;
+				m_InternalCOMObject.ErrorDescription = value;
             }
         }
 
@@ -111,7 +111,7 @@ namespace Zendelor.AddIn.DCore
             {
                 // Either page can be absent on the engine side; null is returned then instead of a
                 // wrapper around null.
-                return (((_Sheet)m_InternalCOMObject).FrontPage == null) ? null : new global::Zendelor.AddIn.DCore.Page(((_Sheet)m_InternalCOMObject).FrontPage);
+                return (m_InternalCOMObject.FrontPage == null) ? null : new global::Zendelor.AddIn.DCore.Page(m_InternalCOMObject.FrontPage);
             }
 
         }
@@ -120,7 +120,7 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-                return (((_Sheet)m_InternalCOMObject).RearPage == null) ? null : new global::Zendelor.AddIn.DCore.Page(((_Sheet)m_InternalCOMObject).RearPage);
+                return (m_InternalCOMObject.RearPage == null) ? null : new global::Zendelor.AddIn.DCore.Page(m_InternalCOMObject.RearPage);
             }
 
         }

@@ -31,7 +31,7 @@ namespace Zendelor.AddIn.DCore
             // The controller is kept so the validator can later reach the configuration for
             // feature checks.
             m_Controller = controller;
-            m_InternalCOMObject = ((_Controller)controller.m_InternalCOMObject).Validator;
+            m_InternalCOMObject = controller.m_InternalCOMObject.Validator;
         }
 
         /// <summary>
@@ -55,13 +55,13 @@ namespace Zendelor.AddIn.DCore
         {
             get
             {
-				return ((_Validator)m_InternalCOMObject).FieldsChanged;
+				return m_InternalCOMObject.FieldsChanged;
             }
         }
 
             public void SetResult(global::Zendelor.AddIn.DRID.RID Result)
             {
-                ((_Validator)m_InternalCOMObject).SetResult(Result == null ? null : Result.m_InternalDerivedCOMObject);
+                m_InternalCOMObject.SetResult(Result == null ? null : Result.m_InternalDerivedCOMObject);
             }
 
             /// <summary>
@@ -69,37 +69,37 @@ namespace Zendelor.AddIn.DCore
             /// </summary>
             public global::Zendelor.AddIn.DRID.EState EvaluateResult([System.Runtime.InteropServices.Optional] bool CompleteEvaluation)
             {
-                return (global::Zendelor.AddIn.DRID.EState)System.Convert.ToInt32(((_Validator)m_InternalCOMObject).EvaluateResult(CompleteEvaluation));
+                return (global::Zendelor.AddIn.DRID.EState)System.Convert.ToInt32(m_InternalCOMObject.EvaluateResult(CompleteEvaluation));
             }
 
             public bool EvaluateRegion(global::Zendelor.AddIn.DRID.Region Region, [System.Runtime.InteropServices.Optional] bool CompleteEvaluation)
             {
-                return ((_Validator)m_InternalCOMObject).EvaluateRegion(Region == null ? null : Region.m_InternalCOMObject, CompleteEvaluation);
+                return m_InternalCOMObject.EvaluateRegion(Region == null ? null : Region.m_InternalCOMObject, CompleteEvaluation);
             }
 
             public bool RevalidateRegion(global::Zendelor.AddIn.DRID.Region Region)
             {
-                return ((_Validator)m_InternalCOMObject).RevalidateRegion(Region == null ? null : Region.m_InternalCOMObject);
+                return m_InternalCOMObject.RevalidateRegion(Region == null ? null : Region.m_InternalCOMObject);
             }
 
             public void PromoteDocState(global::Zendelor.AddIn.DCore.SuperDoc SuperDoc, EDocState MaxState, EErrorState ErrorState, string ErrorDescription)
             {
-                ((_Validator)m_InternalCOMObject).PromoteDocState(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject, (Zendelor.DCore.Interop.EDocState)MaxState, (Zendelor.DCore.Interop.EErrorState)ErrorState, ErrorDescription);
+                m_InternalCOMObject.PromoteDocState(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject, (Zendelor.DCore.Interop.EDocState)MaxState, (Zendelor.DCore.Interop.EErrorState)ErrorState, ErrorDescription);
             }
 
             public EDocState EvaluateDocTree(global::Zendelor.AddIn.DCore.SuperDoc SuperDoc)
             {
-                return (EDocState)System.Convert.ToInt32(((_Validator)m_InternalCOMObject).EvaluateDocTree(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject));
+                return (EDocState)System.Convert.ToInt32(m_InternalCOMObject.EvaluateDocTree(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject));
             }
 
             public bool EvaluateAscendingTree(global::Zendelor.AddIn.DCore.SuperDoc SuperDoc)
             {
-                return ((_Validator)m_InternalCOMObject).EvaluateAscendingTree(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject);
+                return m_InternalCOMObject.EvaluateAscendingTree(SuperDoc == null ? null : SuperDoc.m_InternalCOMObject);
             }
 
             public bool RevalidateRegions(RevalidateRegionList Regions)
             {
-                return ((_Validator)m_InternalCOMObject).RevalidateRegions(RevalidateRegionList.GetDCoreRepresentation(Regions));
+                return m_InternalCOMObject.RevalidateRegions(RevalidateRegionList.GetDCoreRepresentation(Regions));
             }
 
             #region enh:23801 - Notify Table Structure Changed
@@ -112,7 +112,7 @@ namespace Zendelor.AddIn.DCore
                     throw new System.NotSupportedException(@"""NotifyTableContentDeleted"" is not supported by the current DCore runtime. Please update at least to version 4.1. with update 48.");
                 }
 
-                return ((_Validator)m_InternalCOMObject).NotifyTableContentDeleted(Table == null ? null : Table.m_InternalDerivedCOMObject);
+                return m_InternalCOMObject.NotifyTableContentDeleted(Table == null ? null : Table.m_InternalDerivedCOMObject);
             }
 
             public bool NotifyTableRowAdded(global::Zendelor.AddIn.DRID.Table Table)
@@ -122,7 +122,7 @@ namespace Zendelor.AddIn.DCore
                     throw new System.NotSupportedException(@"""NotifyTableRowAdded"" is not supported by the current DCore runtime. Please update at least to version 4.1. with update 48.");
                 }
 
-                return ((_Validator)m_InternalCOMObject).NotifyTableRowAdded(Table == null ? null : Table.m_InternalDerivedCOMObject);
+                return m_InternalCOMObject.NotifyTableRowAdded(Table == null ? null : Table.m_InternalDerivedCOMObject);
             }
 
             public bool NotifyTableRowDeleted(global::Zendelor.AddIn.DRID.Table Table)
@@ -132,7 +132,7 @@ namespace Zendelor.AddIn.DCore
                     throw new System.NotSupportedException(@"""NotifyTableRowDeleted"" is not supported by the current DCore runtime. Please update at least to version 4.1. with update 48.");
                 }
 
-                return ((_Validator)m_InternalCOMObject).NotifyTableRowDeleted(Table == null ? null : Table.m_InternalDerivedCOMObject);
+                return m_InternalCOMObject.NotifyTableRowDeleted(Table == null ? null : Table.m_InternalDerivedCOMObject);
             }
 
             /// <summary>

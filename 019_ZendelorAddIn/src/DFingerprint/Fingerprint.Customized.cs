@@ -49,14 +49,14 @@ namespace Zendelor.AddIn.DFingerprint
         {
 			// The variant returned by COM is cast straight to a byte array, so any other type
 			// throws InvalidCastException.
-			byte[] ConvertToBuffer = (byte[])(object)m_InternalCOMObject.ConvertToBuffer();
+			byte[] ConvertToBuffer = (byte[])m_InternalCOMObject.ConvertToBuffer();
 			return ConvertToBuffer;
 		}
 		
 		public void CreateFromBuffer(byte[] FingerprintBuffer)
         {
 			// The byte array is boxed so COM receives it as a variant.
-			m_InternalCOMObject.CreateFromBuffer((object)FingerprintBuffer);
+			m_InternalCOMObject.CreateFromBuffer(FingerprintBuffer);
 		}
 	}
 }

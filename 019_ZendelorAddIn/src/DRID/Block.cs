@@ -14,7 +14,7 @@ namespace Zendelor.AddIn.DRID
 
         [System.CLSCompliant(false)]
         public Block(Zendelor.DRID.Interop.IBlock value)
-            : base((Zendelor.DRID.Interop.IRegion)value)
+            : base(value)
         {
             this.m_InternalDerivedCOMObject = value;
         }

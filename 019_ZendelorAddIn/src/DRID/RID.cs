@@ -14,7 +14,7 @@ namespace Zendelor.AddIn.DRID
 
         [System.CLSCompliant(false)]
         public RID(Zendelor.DRID.Interop.RID value)
-            : base((Zendelor.DRID.Interop.IRegion)value)
+            : base(value)
         {
             this.m_InternalDerivedCOMObject = value;
         }
@@ -24,7 +24,7 @@ namespace Zendelor.AddIn.DRID
         /// </summary>
         [System.CLSCompliant(false)]
         public RID(Zendelor.DRID.Interop.RIDClass value)
-            : base((Zendelor.DRID.Interop.IRegion)value)
+            : base(value)
         {
             this.m_InternalDerivedCOMObject = value;
         }

@@ -55,7 +55,7 @@ namespace Zendelor.AddIn.DRID
                 // side stores null rather than skipping the write.
                 if (value == null)
                 {
-                    this.m_InternalCOMObject.Front = (Zendelor.DRID.Interop.RID)null;
+                    this.m_InternalCOMObject.Front = null;
                     return;
                 }
                 // The derived RID reference is stored, not the base IRegion one.
@@ -77,7 +77,7 @@ namespace Zendelor.AddIn.DRID
             {
                 if (value == null)
                 {
-                    this.m_InternalCOMObject.Back = (Zendelor.DRID.Interop.RID)null;
+                    this.m_InternalCOMObject.Back = null;
                     return;
                 }
                 this.m_InternalCOMObject.Back = value.m_InternalDerivedCOMObject;
@@ -91,7 +91,7 @@ namespace Zendelor.AddIn.DRID
         {
             get
             {
-                return (int)this.m_InternalCOMObject.State;
+                return this.m_InternalCOMObject.State;
             }
             set
             {

@@ -124,7 +124,7 @@ namespace Zendelor.AddIn.DRID
         /// <exclude />
         [CLSCompliant(false)]
         public Table(Zendelor.DRID.Interop.ITable value)
-            : base((Zendelor.DRID.Interop.IRegion)value)
+            : base(value)
         {
             // The base Region holds the same object through the IRegion cast, so the base and
             // derived fields always refer to one COM object.

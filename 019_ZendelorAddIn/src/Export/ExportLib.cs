@@ -50,10 +50,10 @@ namespace Zendelor.AddIn.Export
             {
                 // A null native object gives null rather than a wrapper around null, so a script
                 // can test the result before using it.
-                if (((Zendelor.Export.Interop._Image)m_InternalCOMObject).Info == null)
+                if (m_InternalCOMObject.Info == null)
                     return null;
 
-                return new Zendelor.AddIn.Export.InfoFunctions(((Zendelor.Export.Interop._Image)m_InternalCOMObject).Info);
+                return new Zendelor.AddIn.Export.InfoFunctions(m_InternalCOMObject.Info);
             }
         }
 
@@ -65,10 +65,10 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                if (((Zendelor.Export.Interop._Image)m_InternalCOMObject).Printer == null)
+                if (m_InternalCOMObject.Printer == null)
                     return null;
 
-                return new Zendelor.AddIn.Export.PrinterFunctions(((Zendelor.Export.Interop._Image)m_InternalCOMObject).Printer);
+                return new Zendelor.AddIn.Export.PrinterFunctions(m_InternalCOMObject.Printer);
             }
         }
 
@@ -80,10 +80,10 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                if (((Zendelor.Export.Interop._Image)m_InternalCOMObject).PDF == null)
+                if (m_InternalCOMObject.PDF == null)
                     return null;
 
-                return new Zendelor.AddIn.Export.PDFProperties(((Zendelor.Export.Interop._Image)m_InternalCOMObject).PDF);
+                return new Zendelor.AddIn.Export.PDFProperties(m_InternalCOMObject.PDF);
             }
         }
 
@@ -95,10 +95,10 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                if (((Zendelor.Export.Interop._Image)m_InternalCOMObject).Bitmap == null)
+                if (m_InternalCOMObject.Bitmap == null)
                     return null;
 
-                return new Zendelor.AddIn.Export.BitmapFunctions(((Zendelor.Export.Interop._Image)m_InternalCOMObject).Bitmap);
+                return new Zendelor.AddIn.Export.BitmapFunctions(m_InternalCOMObject.Bitmap);
             }
         }
 
@@ -110,10 +110,10 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                if (((Zendelor.Export.Interop._Image)m_InternalCOMObject).File == null)
+                if (m_InternalCOMObject.File == null)
                     return null;
 
-                return new Zendelor.AddIn.Export.FileFunctions(((Zendelor.Export.Interop._Image)m_InternalCOMObject).File);
+                return new Zendelor.AddIn.Export.FileFunctions(m_InternalCOMObject.File);
             }
         }
     }
@@ -155,11 +155,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).Size;
+                return m_InternalCOMObject.Size;
             }
             set
             {
-                ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).Size = value;
+                m_InternalCOMObject.Size = value;
             }
         }
 
@@ -171,11 +171,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).XResolution;
+                return m_InternalCOMObject.XResolution;
             }
             set
             {
-                ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).XResolution = value;
+                m_InternalCOMObject.XResolution = value;
             }
         }
 
@@ -183,11 +183,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).YResolution;
+                return m_InternalCOMObject.YResolution;
             }
             set
             {
-                ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).YResolution = value;
+                m_InternalCOMObject.YResolution = value;
             }
         }
 
@@ -195,11 +195,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).Width;
+                return m_InternalCOMObject.Width;
             }
             set
             {
-                ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).Width = value;
+                m_InternalCOMObject.Width = value;
             }
         }
 
@@ -207,11 +207,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).Height;
+                return m_InternalCOMObject.Height;
             }
             set
             {
-                ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).Height = value;
+                m_InternalCOMObject.Height = value;
             }
         }
         #region Functions
@@ -222,7 +222,7 @@ namespace Zendelor.AddIn.Export
         /// </summary>
         public short Rotate(int iDegree)
         {
-            return ((Zendelor.Export.Interop._BitmapFunctions)m_InternalCOMObject).Rotate(iDegree);
+            return m_InternalCOMObject.Rotate(iDegree);
         }
         #endregion
     }
@@ -267,20 +267,20 @@ namespace Zendelor.AddIn.Export
         /// given, lPage is 0 and lPages is -1, while iBitsPerPixel and bLoadAppend take their type
         /// defaults, 0 and false.
         /// </summary>
-        public short LoadFromArray(byte[] vBuffer, [Optional] short iBitsPerPixel, [Optional, DefaultParameterValue((Int32)0)] Int32 lPage, [Optional, DefaultParameterValue(-1)] Int32 lPages, [Optional] bool bLoadAppend)
+        public short LoadFromArray(byte[] vBuffer, [Optional] short iBitsPerPixel, [Optional, DefaultParameterValue(0)] Int32 lPage, [Optional, DefaultParameterValue(-1)] Int32 lPages, [Optional] bool bLoadAppend)
         {
             // The short result is the native status code, passed back unchanged; failures are not
             // turned into exceptions here.
-            return ((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).LoadFromArray((object)vBuffer, iBitsPerPixel, lPage, lPages, bLoadAppend);
+            return m_InternalCOMObject.LoadFromArray(vBuffer, iBitsPerPixel, lPage, lPages, bLoadAppend);
         }
 
         /// <summary>
         /// Uses the same optional defaults as LoadFromArray: lPage 0, lPages -1, bits per pixel 0
         /// and append false.
         /// </summary>
-        public short LoadFromFile(string sFileName, [Optional] short iBitsPerPixel, [Optional, DefaultParameterValue((Int32)0)] Int32 lPage, [Optional, DefaultParameterValue(-1)] Int32 lPages, [Optional] bool bLoadAppend)
+        public short LoadFromFile(string sFileName, [Optional] short iBitsPerPixel, [Optional, DefaultParameterValue(0)] Int32 lPage, [Optional, DefaultParameterValue(-1)] Int32 lPages, [Optional] bool bLoadAppend)
         {
-            return ((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).LoadFromFile(sFileName, iBitsPerPixel, lPage, lPages, bLoadAppend);
+            return m_InternalCOMObject.LoadFromFile(sFileName, iBitsPerPixel, lPage, lPages, bLoadAppend);
         }
 
         /// <summary>
@@ -288,58 +288,58 @@ namespace Zendelor.AddIn.Export
         /// </summary>
         public short SaveAsPDFFile(string sFileName, [Optional] bool bLowMemUsage, [Optional] bool bUseDPI)
         {
-            return ((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsPDFFile(sFileName, bLowMemUsage, bUseDPI);
+            return m_InternalCOMObject.SaveAsPDFFile(sFileName, bLowMemUsage, bUseDPI);
         }
 
         public byte[] SaveAsPDFArray([Optional] bool bLowMemUsage, [Optional] bool bUseDPI)
         {
             // The native result comes back as an object and is cast to byte[] through object, so a
             // result of another type throws InvalidCastException here instead of returning null.
-            return (byte[])(object)((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsPDFArray(bLowMemUsage, bUseDPI);
+            return (byte[])m_InternalCOMObject.SaveAsPDFArray(bLowMemUsage, bUseDPI);
         }
 
         public short SaveAsGroup4TiffFile(string sFileName)
         {
-            return ((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsGroup4TiffFile(sFileName);
+            return m_InternalCOMObject.SaveAsGroup4TiffFile(sFileName);
         }
 
         public byte[] SaveAsGroup4TiffArray()
         {
             // Cast to byte[] in the same way as SaveAsPDFArray.
-            return (byte[])(object)((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsGroup4TiffArray();
+            return (byte[])m_InternalCOMObject.SaveAsGroup4TiffArray();
         }
 
         public short SaveAsJPEGTiffFile(string sFileName)
         {
-            return ((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsJPEGTiffFile(sFileName);
+            return m_InternalCOMObject.SaveAsJPEGTiffFile(sFileName);
         }
 
         public byte[] SaveAsJPEGTiffArray()
         {
             // Cast to byte[] in the same way as SaveAsPDFArray.
-            return (byte[])(object)((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsJPEGTiffArray();
+            return (byte[])m_InternalCOMObject.SaveAsJPEGTiffArray();
         }
 
         public short SaveAsJPEGFile(string sFileName)
         {
-            return ((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsJPEGFile(sFileName);
+            return m_InternalCOMObject.SaveAsJPEGFile(sFileName);
         }
 
         public byte[] SaveAsJPEGArray()
         {
             // Cast to byte[] in the same way as SaveAsPDFArray.
-            return (byte[])(object)((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsJPEGArray();
+            return (byte[])m_InternalCOMObject.SaveAsJPEGArray();
         }
 
         public short SaveAsTIFFFile(string sFileName)
         {
-            return ((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsTIFFFile(sFileName);
+            return m_InternalCOMObject.SaveAsTIFFFile(sFileName);
         }
 
         public byte[] SaveAsTIFFArray()
         {
             // Cast to byte[] in the same way as SaveAsPDFArray.
-            return (byte[])(object)((Zendelor.Export.Interop._FileFunctions)m_InternalCOMObject).SaveAsTIFFArray();
+            return (byte[])m_InternalCOMObject.SaveAsTIFFArray();
         }
         #endregion
     }
@@ -381,11 +381,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._InfoFunctions)m_InternalCOMObject).InfoBits;
+                return m_InternalCOMObject.InfoBits;
             }
             set
             {
-                ((Zendelor.Export.Interop._InfoFunctions)m_InternalCOMObject).InfoBits = value;
+                m_InternalCOMObject.InfoBits = value;
             }
         }
 
@@ -393,11 +393,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._InfoFunctions)m_InternalCOMObject).InfoFormat;
+                return m_InternalCOMObject.InfoFormat;
             }
             set
             {
-                ((Zendelor.Export.Interop._InfoFunctions)m_InternalCOMObject).InfoFormat = value;
+                m_InternalCOMObject.InfoFormat = value;
             }
         }
     }
@@ -438,11 +438,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._PDFProperties)m_InternalCOMObject).XResolution;
+                return m_InternalCOMObject.XResolution;
             }
             set
             {
-                ((Zendelor.Export.Interop._PDFProperties)m_InternalCOMObject).XResolution = value;
+                m_InternalCOMObject.XResolution = value;
             }
         }
 
@@ -450,11 +450,11 @@ namespace Zendelor.AddIn.Export
         {
             get
             {
-                return ((Zendelor.Export.Interop._PDFProperties)m_InternalCOMObject).YResolution;
+                return m_InternalCOMObject.YResolution;
             }
             set
             {
-                ((Zendelor.Export.Interop._PDFProperties)m_InternalCOMObject).YResolution = value;
+                m_InternalCOMObject.YResolution = value;
             }
         }
     }
@@ -495,7 +495,7 @@ namespace Zendelor.AddIn.Export
 
         public void PrintImage(float fLeft, float fTop, float fWidth, float fHeight)
         {
-            ((Zendelor.Export.Interop._PrinterFunctions)m_InternalCOMObject).PrintImage(fLeft, fTop, fWidth, fHeight);
+            m_InternalCOMObject.PrintImage(fLeft, fTop, fWidth, fHeight);
         }
 
         /// <summary>
@@ -504,7 +504,7 @@ namespace Zendelor.AddIn.Export
         /// </summary>
         public short Render(Int32 hDC, float fLeft, float fTop, float fWidth, float fHeight)
         {
-            return ((Zendelor.Export.Interop._PrinterFunctions)m_InternalCOMObject).Render(hDC, fLeft, fTop, fWidth, fHeight);
+            return m_InternalCOMObject.Render(hDC, fLeft, fTop, fWidth, fHeight);
         }
 
         /// <summary>
@@ -513,7 +513,7 @@ namespace Zendelor.AddIn.Export
         /// </summary>
         public Int32 PrintStart()
         {
-            return ((Zendelor.Export.Interop._PrinterFunctions)m_InternalCOMObject).PrintStart();
+            return m_InternalCOMObject.PrintStart();
         }
 
         /// <summary>
@@ -521,7 +521,7 @@ namespace Zendelor.AddIn.Export
         /// </summary>
         public void PrintEnd(Int32 hDC)
         {
-            ((Zendelor.Export.Interop._PrinterFunctions)m_InternalCOMObject).PrintEnd(hDC);
+            m_InternalCOMObject.PrintEnd(hDC);
         }
         #endregion
     }

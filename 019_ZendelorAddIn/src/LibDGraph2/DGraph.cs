@@ -43,10 +43,10 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                if (((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).Children == null)
+                if (m_InternalCOMObject.Children == null)
                     return null;
 
-                return new Zendelor.AddIn.LibDGraph2.DNodeCollection(((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).Children);
+                return new Zendelor.AddIn.LibDGraph2.DNodeCollection(m_InternalCOMObject.Children);
             }
         }
 
@@ -54,7 +54,7 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LastError;
+                return m_InternalCOMObject.LastError;
             }
         }
 
@@ -66,10 +66,10 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                if (((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).Root == null)
+                if (m_InternalCOMObject.Root == null)
                     return null;
 
-                return new Zendelor.AddIn.LibDGraph2.DNode(((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).Root);
+                return new Zendelor.AddIn.LibDGraph2.DNode(m_InternalCOMObject.Root);
             }
         }
 
@@ -77,11 +77,11 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SchemaNeeded;
+                return m_InternalCOMObject.SchemaNeeded;
             }
             set
             {
-                ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SchemaNeeded = value;
+                m_InternalCOMObject.SchemaNeeded = value;
             }
         }
 
@@ -89,11 +89,11 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).Type;
+                return m_InternalCOMObject.Type;
             }
             set
             {
-                ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).Type = value;
+                m_InternalCOMObject.Type = value;
             }
         }
 
@@ -101,11 +101,11 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).WriteFormattedXML;
+                return m_InternalCOMObject.WriteFormattedXML;
             }
             set
             {
-                ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).WriteFormattedXML = value;
+                m_InternalCOMObject.WriteFormattedXML = value;
             }
         }
 
@@ -113,11 +113,11 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).WriteTypes;
+                return m_InternalCOMObject.WriteTypes;
             }
             set
             {
-                ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).WriteTypes = value;
+                m_InternalCOMObject.WriteTypes = value;
             }
         }
 
@@ -125,11 +125,11 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).XmlSchema;
+                return m_InternalCOMObject.XmlSchema;
             }
             set
             {
-                ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).XmlSchema = value;
+                m_InternalCOMObject.XmlSchema = value;
             }
         }
 
@@ -137,11 +137,11 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).XMLHeaderUsage;
+                return m_InternalCOMObject.XMLHeaderUsage;
             }
             set
             {
-                ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).XMLHeaderUsage = value;
+                m_InternalCOMObject.XMLHeaderUsage = value;
             }
         }
 
@@ -149,23 +149,23 @@ namespace Zendelor.AddIn.LibDGraph2
         {
             get
             {
-                return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).DGraphVersion;
+                return m_InternalCOMObject.DGraphVersion;
             }
         }
 
         public void SaveToDumpedZippedBinaryBufferFile(String sDumpedZipFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToDumpedZippedBinaryBufferFile(sDumpedZipFileName);
+            m_InternalCOMObject.SaveToDumpedZippedBinaryBufferFile(sDumpedZipFileName);
         }
 
         public void SaveToDumpedZippedXMLBufferFile(String sDumpedZipFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToDumpedZippedXMLBufferFile(sDumpedZipFileName);
+            m_InternalCOMObject.SaveToDumpedZippedXMLBufferFile(sDumpedZipFileName);
         }
 
         public void Clear()
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).Clear();
+            m_InternalCOMObject.Clear();
         }
 
         /// <summary>
@@ -174,7 +174,7 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public Zendelor.AddIn.LibDGraph2.DGraph CloneGraph()
         {
-            Zendelor.LibDGraph2.Interop.DGraph returnValue = ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).CloneGraph();
+            Zendelor.LibDGraph2.Interop.DGraph returnValue = m_InternalCOMObject.CloneGraph();
 
             if (returnValue == null)
                 return null;
@@ -188,7 +188,7 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public void CopySubGraph(Zendelor.AddIn.LibDGraph2.DNode pCopy, Zendelor.AddIn.LibDGraph2.DNode pFather)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).CopySubGraph(pCopy == null ? null : pCopy.m_InternalCOMObject, pFather == null ? null : pFather.m_InternalCOMObject);
+            m_InternalCOMObject.CopySubGraph(pCopy == null ? null : pCopy.m_InternalCOMObject, pFather == null ? null : pFather.m_InternalCOMObject);
         }
 
         /// <summary>
@@ -196,7 +196,7 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public Zendelor.AddIn.LibDGraph2.DNode CreateChild(String sType, [Optional] Boolean realloc_existing)
         {
-            Zendelor.LibDGraph2.Interop.DNode returnValue = ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).CreateChild(sType, realloc_existing);
+            Zendelor.LibDGraph2.Interop.DNode returnValue = m_InternalCOMObject.CreateChild(sType, realloc_existing);
 
             if (returnValue == null)
                 return null;
@@ -206,7 +206,7 @@ namespace Zendelor.AddIn.LibDGraph2
 
         public Zendelor.AddIn.LibDGraph2.DNode CreateDescendant(String sPath)
         {
-            Zendelor.LibDGraph2.Interop.DNode returnValue = ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).CreateDescendant(sPath);
+            Zendelor.LibDGraph2.Interop.DNode returnValue = m_InternalCOMObject.CreateDescendant(sPath);
 
             if (returnValue == null)
                 return null;
@@ -219,12 +219,12 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public void DeleteGroupOfNodes(Zendelor.AddIn.LibDGraph2.DNodeCollection pNodeColl, [Optional] Boolean compress)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).DeleteGroupOfNodes(pNodeColl == null ? null : pNodeColl.m_InternalCOMObject, compress);
+            m_InternalCOMObject.DeleteGroupOfNodes(pNodeColl == null ? null : pNodeColl.m_InternalCOMObject, compress);
         }
 
         public Zendelor.AddIn.LibDGraph2.DNodeCollection GetChildrenOfType(String sType)
         {
-            Zendelor.LibDGraph2.Interop.DNodeCollection returnValue = ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).GetChildrenOfType(sType);
+            Zendelor.LibDGraph2.Interop.DNodeCollection returnValue = m_InternalCOMObject.GetChildrenOfType(sType);
 
             if (returnValue == null)
                 return null;
@@ -234,7 +234,7 @@ namespace Zendelor.AddIn.LibDGraph2
 
         public Zendelor.AddIn.LibDGraph2.DNode GetDescendant(String sNodePath)
         {
-            Zendelor.LibDGraph2.Interop.DNode returnValue = ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).GetDescendant(sNodePath);
+            Zendelor.LibDGraph2.Interop.DNode returnValue = m_InternalCOMObject.GetDescendant(sNodePath);
 
             if (returnValue == null)
                 return null;
@@ -244,7 +244,7 @@ namespace Zendelor.AddIn.LibDGraph2
 
         public Zendelor.AddIn.LibDGraph2.DNodeCollection GetDescendants(String sPath)
         {
-            Zendelor.LibDGraph2.Interop.DNodeCollection returnValue = ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).GetDescendants(sPath);
+            Zendelor.LibDGraph2.Interop.DNodeCollection returnValue = m_InternalCOMObject.GetDescendants(sPath);
 
             if (returnValue == null)
                 return null;
@@ -254,7 +254,7 @@ namespace Zendelor.AddIn.LibDGraph2
 
         public Boolean HasChildren()
         {
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).HasChildren();
+            return m_InternalCOMObject.HasChildren();
         }
 
         /// <summary>
@@ -263,12 +263,12 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public void LoadFromBinaryBuffer([In] [MarshalAs(UnmanagedType.SafeArray, SafeArraySubType = VarEnum.VT_UI1)] Byte[] blobBuffer)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromBinaryBuffer(ref blobBuffer);
+            m_InternalCOMObject.LoadFromBinaryBuffer(ref blobBuffer);
         }
 
         public void LoadFromBinaryFile(String sBinaryFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromBinaryFile(sBinaryFileName);
+            m_InternalCOMObject.LoadFromBinaryFile(sBinaryFileName);
         }
 
         /// <summary>
@@ -277,7 +277,7 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public Zendelor.LibDGraph2.Interop.EPersistFormat LoadFromBuffer([In] [MarshalAs(UnmanagedType.SafeArray, SafeArraySubType = VarEnum.VT_UI1)] Byte[] blobBuffer)
         {
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromBuffer(ref blobBuffer);
+            return m_InternalCOMObject.LoadFromBuffer(ref blobBuffer);
         }
 
         /// <summary>
@@ -285,39 +285,39 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public Zendelor.LibDGraph2.Interop.EPersistFormat LoadFromFile(String sFileName)
         {
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromFile(sFileName);
+            return m_InternalCOMObject.LoadFromFile(sFileName);
         }
 
         public void LoadFromXMLFile(String sXmlFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromXMLFile(sXmlFileName);
+            m_InternalCOMObject.LoadFromXMLFile(sXmlFileName);
         }
 
         public void LoadFromXMLBuffer([In] [MarshalAs(UnmanagedType.SafeArray, SafeArraySubType = VarEnum.VT_UI1)] Byte[] blobBuffer)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromXMLBuffer(ref blobBuffer);
+            m_InternalCOMObject.LoadFromXMLBuffer(ref blobBuffer);
         }
 
         public void LoadFromZippedBinaryBuffer([In] [MarshalAs(UnmanagedType.SafeArray, SafeArraySubType = VarEnum.VT_UI1)] Byte[] blobBuffer)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromZippedBinaryBuffer(ref blobBuffer);
+            m_InternalCOMObject.LoadFromZippedBinaryBuffer(ref blobBuffer);
         }
 
         public String LoadFromZippedBinaryFile(String sZipArchiveFileName)
         {
 
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromZippedBinaryFile(sZipArchiveFileName);
+            return m_InternalCOMObject.LoadFromZippedBinaryFile(sZipArchiveFileName);
         }
 
         public void LoadFromZippedXMLBuffer([In] [MarshalAs(UnmanagedType.SafeArray, SafeArraySubType = VarEnum.VT_UI1)] Byte[] blobBuffer)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromZippedXMLBuffer(ref blobBuffer);
+            m_InternalCOMObject.LoadFromZippedXMLBuffer(ref blobBuffer);
         }
 
         public String LoadFromZippedXMLFile(String sZipArchiveFileName)
         {
 
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromZippedXMLFile(sZipArchiveFileName);
+            return m_InternalCOMObject.LoadFromZippedXMLFile(sZipArchiveFileName);
         }
 
         /// <summary>
@@ -325,12 +325,12 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public void MergeDescendants(Zendelor.AddIn.LibDGraph2.DGraph pGraph)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).MergeDescendants(pGraph == null ? null : pGraph.m_InternalCOMObject);
+            m_InternalCOMObject.MergeDescendants(pGraph == null ? null : pGraph.m_InternalCOMObject);
         }
 
         public void RemoveDescendant(String sPath)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).RemoveDescendant(sPath);
+            m_InternalCOMObject.RemoveDescendant(sPath);
         }
 
         /// <summary>
@@ -339,18 +339,18 @@ namespace Zendelor.AddIn.LibDGraph2
         public Int32 RemoveDescendants(String sPath, [Optional] Boolean compress)
         {
 
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).RemoveDescendants(sPath, compress);
+            return m_InternalCOMObject.RemoveDescendants(sPath, compress);
         }
 
         public Byte[] SaveToBinaryBuffer()
         {
 
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToBinaryBuffer();
+            return m_InternalCOMObject.SaveToBinaryBuffer();
         }
 
         public void SaveToBinaryFile(String sBinaryFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToBinaryFile(sBinaryFileName);
+            m_InternalCOMObject.SaveToBinaryFile(sBinaryFileName);
         }
 
         /// <summary>
@@ -359,7 +359,7 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public Byte[] SaveToBuffer(Zendelor.AddIn.LibDGraph2.EPersistFormat TargetFormat)
         {
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToBuffer((Zendelor.LibDGraph2.Interop.EPersistFormat)TargetFormat);
+            return m_InternalCOMObject.SaveToBuffer((Zendelor.LibDGraph2.Interop.EPersistFormat)TargetFormat);
         }
 
         /// <summary>
@@ -367,40 +367,40 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public void SaveToFile(Zendelor.AddIn.LibDGraph2.EPersistFormat TargetFormat, String sFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToFile((Zendelor.LibDGraph2.Interop.EPersistFormat)TargetFormat, sFileName);
+            m_InternalCOMObject.SaveToFile((Zendelor.LibDGraph2.Interop.EPersistFormat)TargetFormat, sFileName);
         }
 
         public void SaveToXMLFile(String sXmlFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToXMLFile(sXmlFileName);
+            m_InternalCOMObject.SaveToXMLFile(sXmlFileName);
         }
 
         public Byte[] SaveToXMLBuffer()
         {
 
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToXMLBuffer();
+            return m_InternalCOMObject.SaveToXMLBuffer();
         }
 
         public Byte[] SaveToZippedBinaryBuffer()
         {
 
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToZippedBinaryBuffer();
+            return m_InternalCOMObject.SaveToZippedBinaryBuffer();
         }
 
         public void SaveToZippedBinaryFile(String sZipArchiveFileName, String sBinaryFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToZippedBinaryFile(sZipArchiveFileName, sBinaryFileName);
+            m_InternalCOMObject.SaveToZippedBinaryFile(sZipArchiveFileName, sBinaryFileName);
         }
 
         public Byte[] SaveToZippedXMLBuffer()
         {
 
-            return ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToZippedXMLBuffer();
+            return m_InternalCOMObject.SaveToZippedXMLBuffer();
         }
 
         public void SaveToZippedXMLFile(String sZipArchiveFileName, String sXmlFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).SaveToZippedXMLFile(sZipArchiveFileName, sXmlFileName);
+            m_InternalCOMObject.SaveToZippedXMLFile(sZipArchiveFileName, sXmlFileName);
         }
 
         /// <summary>
@@ -408,17 +408,17 @@ namespace Zendelor.AddIn.LibDGraph2
         /// </summary>
         public void TransferNode(Zendelor.AddIn.LibDGraph2.DNode pMove, Zendelor.AddIn.LibDGraph2.DNode pFather, Int32 pIndex)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).TransferNode(pMove == null ? null : pMove.m_InternalCOMObject, pFather == null ? null : pFather.m_InternalCOMObject, pIndex);
+            m_InternalCOMObject.TransferNode(pMove == null ? null : pMove.m_InternalCOMObject, pFather == null ? null : pFather.m_InternalCOMObject, pIndex);
         }
 
         public void LoadFromDumpedZippedBinaryBufferFile(String sDumpedZipFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromDumpedZippedBinaryBufferFile(sDumpedZipFileName);
+            m_InternalCOMObject.LoadFromDumpedZippedBinaryBufferFile(sDumpedZipFileName);
         }
 
         public void LoadFromDumpedZippedXMLBufferFile(String sDumpedZipFileName)
         {
-            ((Zendelor.LibDGraph2.Interop.IDGraph)m_InternalCOMObject).LoadFromDumpedZippedXMLBufferFile(sDumpedZipFileName);
+            m_InternalCOMObject.LoadFromDumpedZippedXMLBufferFile(sDumpedZipFileName);
         }
     }
 }

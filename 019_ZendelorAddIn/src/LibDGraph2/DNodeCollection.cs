@@ -38,7 +38,7 @@ namespace Zendelor.AddIn.LibDGraph2
             {
                 // A new DNode is built on each access, so repeated indexing returns distinct
                 // wrappers of the same node.
-                return new DNode((Zendelor.LibDGraph2.Interop.DNode)(m_InternalCOMObject[Index]));
+                return new DNode(m_InternalCOMObject[Index]);
             }
         }
 

@@ -378,17 +378,17 @@ namespace Zendelor.AddIn.Verify
         {
             // The COM result is cast to bool, so the interop method must return a
             // boolean-compatible value or the cast throws.
-            return (bool)m_InternalCOMObject.LoadJob(JobId);
+            return m_InternalCOMObject.LoadJob(JobId);
         }
 
         public bool CommitJob(int ResultId)
         {
-            return (bool)m_InternalCOMObject.CommitJob(ResultId);
+            return m_InternalCOMObject.CommitJob(ResultId);
         }
 
         public bool CancelJob()
         {
-            return (bool)m_InternalCOMObject.CancelJob();
+            return m_InternalCOMObject.CancelJob();
         }
 
         //***********************************************
@@ -418,7 +418,7 @@ namespace Zendelor.AddIn.Verify
         {
             // The key shift and key code are cast by numeric value into the interop enums; the
             // returned entry id is what later entry calls take as nID.
-            return (int)m_InternalCOMObject.AddMenuEntry(EntryName, FunctionName, MenuIndex, SubMenuIndex, (Zendelor.Verify.Interop.EKeyShift)KeyShift, (Zendelor.Verify.Interop.EKeyCode)KeyCode, Override);
+            return m_InternalCOMObject.AddMenuEntry(EntryName, FunctionName, MenuIndex, SubMenuIndex, (Zendelor.Verify.Interop.EKeyShift)KeyShift, (Zendelor.Verify.Interop.EKeyCode)KeyCode, Override);
         }
 
         public void RemoveMenuEntry(int MenuIndex, int nID)
@@ -470,7 +470,7 @@ namespace Zendelor.AddIn.Verify
 
         public int AddSubMenuEntry(string EntryName, string FunctionName, int MenuIndex, int ParentPos, int SubMenuIndex, EKeyShift KeyShift, EKeyCode KeyCode, bool Override)
         {
-            return (int)m_InternalCOMObject.AddSubMenuEntry(EntryName, FunctionName, MenuIndex, ParentPos, SubMenuIndex, (Zendelor.Verify.Interop.EKeyShift)KeyShift, (Zendelor.Verify.Interop.EKeyCode)KeyCode, Override);
+            return m_InternalCOMObject.AddSubMenuEntry(EntryName, FunctionName, MenuIndex, ParentPos, SubMenuIndex, (Zendelor.Verify.Interop.EKeyShift)KeyShift, (Zendelor.Verify.Interop.EKeyCode)KeyCode, Override);
         }
 
         public void Rebuild()
@@ -499,7 +499,7 @@ namespace Zendelor.AddIn.Verify
         /// </summary>
         public string ShowMessageBox(string text, string caption)
         {
-            return this.m_InternalCOMObject.ShowMessageBox(caption, text, new string[] { "OK" }, (Zendelor.Verify.Interop.EMessageBoxOptions)0);
+            return this.m_InternalCOMObject.ShowMessageBox(caption, text, new string[] { "OK" }, 0);
         }
 
         public string ShowMessageBox(string text, string caption, EMessageBoxOptions options)
