@@ -127,7 +127,7 @@ namespace Zendelor.AddIn
                     m_Documents = new Dictionary<string, DocumentInfo>();
 
 
-                    foreach (Zendelor.DCID.Interop.IDocument currentDocument in ((Zendelor.DCID.Interop.ICID)this.m_Controller.Config.CID).Documents)
+                    foreach (Zendelor.DCID.Interop.IDocument currentDocument in this.m_Controller.Config.CID.Documents)
                     {
                         DocumentInfo countDocInfo = new DocumentInfo(EDataHandlerType.Document, currentDocument.Name);
                         DocumentInfo infoDoc = null;

@@ -160,8 +160,8 @@ namespace Zendelor.AddIn
             get
             {
                 System.IntPtr returnValue = System.IntPtr.Zero;
-                if (((global::Zendelor.DCore.Interop._Controller)this.m_DCoreWrapper.m_InternalCOMObject).Component != null)
-                    returnValue = System.Runtime.InteropServices.Marshal.GetIUnknownForObject(((global::Zendelor.DCore.Interop._Controller)this.m_DCoreWrapper.m_InternalCOMObject).Component);
+                if (this.m_DCoreWrapper.m_InternalCOMObject.Component != null)
+                    returnValue = System.Runtime.InteropServices.Marshal.GetIUnknownForObject(this.m_DCoreWrapper.m_InternalCOMObject.Component);
 
                 return returnValue;
             }

@@ -42,7 +42,7 @@ namespace Zendelor.AddIn
 
             // The context engine is read from the controller's extended property "AE::Context".
             // When the property is null, null is returned instead of a wrapper.
-            object ctxEngineObj = ((global::Zendelor.DCore.Interop._Controller)App.m_InternalCOMObject).get_ExtendedProperty("AE::Context");
+            object ctxEngineObj = App.m_InternalCOMObject.get_ExtendedProperty("AE::Context");
 
             if (ctxEngineObj != null)
             {
@@ -59,7 +59,7 @@ namespace Zendelor.AddIn
         {
             DContext.Context returnValue = null;
 
-            object ctxEngineObj = ((global::Zendelor.DCore.Interop._Controller)App.m_InternalCOMObject).get_ExtendedProperty("AE::Context");
+            object ctxEngineObj = App.m_InternalCOMObject.get_ExtendedProperty("AE::Context");
             
             if (ctxEngineObj != null)
             {
@@ -78,7 +78,7 @@ namespace Zendelor.AddIn
 
             // Throws NullReferenceException when App is null, as with the parameterless
             // constructor.
-            object ctxEngineObj = ((global::Zendelor.DCore.Interop._Controller)App.m_InternalCOMObject).get_ExtendedProperty("AE::Context");
+            object ctxEngineObj = App.m_InternalCOMObject.get_ExtendedProperty("AE::Context");
 
             if (ctxEngineObj != null)
             {

@@ -32,7 +32,7 @@ namespace Zendelor.AddIn.DRID
           // each access is a separate COM call; a null item yields null rather than a wrapper
           // around null.
           if (
-            (object)(m_InternalCOMObject[Index]) == null)
+            m_InternalCOMObject[Index] == null)
             return null;
           return new Sheet(m_InternalCOMObject[Index]);
         }
@@ -63,7 +63,7 @@ namespace Zendelor.AddIn.DRID
         // A null result from the engine is returned as null instead of a wrapper.
         DInterop.ISheet tempNoRename = m_InternalCOMObject.Create(IndexBefore);
         if (
-          (object)(tempNoRename) == null)
+          tempNoRename == null)
           return null;
         return new Sheet(tempNoRename);
       }
@@ -94,7 +94,7 @@ namespace Zendelor.AddIn.DRID
 
       [CLSCompliant(false)]
       public Table(DInterop.ITable value)
-        : base((DInterop.IRegion)(value))
+        : base(value)
       {
         m_InternalDerivedCOMObject = value;
       }
@@ -127,7 +127,7 @@ namespace Zendelor.AddIn.DRID
       {
         get {
           if (
-            (object)(m_InternalDerivedCOMObject.Columns) == null)
+            m_InternalDerivedCOMObject.Columns == null)
             return null;
           return new Columns(m_InternalDerivedCOMObject.Columns);
         }
@@ -137,7 +137,7 @@ namespace Zendelor.AddIn.DRID
       {
         get {
           if (
-            (object)(m_InternalDerivedCOMObject.Rows) == null)
+            m_InternalDerivedCOMObject.Rows == null)
             return null;
           return new Rows(m_InternalDerivedCOMObject.Rows);
         }
@@ -148,11 +148,11 @@ namespace Zendelor.AddIn.DRID
       public void AssignLayout(Table Table)
       {
         // A null Table is passed to the engine as null rather than throwing here.
-        m_InternalDerivedCOMObject.AssignLayout(((Table)Table == null)? null: ((Table)Table).m_InternalDerivedCOMObject);
+        m_InternalDerivedCOMObject.AssignLayout((Table == null)? null: Table.m_InternalDerivedCOMObject);
       }
       public System.Int32 Assign(Table Table)
       {
-        return m_InternalDerivedCOMObject.Assign(((Table)Table == null)? null: ((Table)Table).m_InternalDerivedCOMObject);
+        return m_InternalDerivedCOMObject.Assign((Table == null)? null: Table.m_InternalDerivedCOMObject);
       }
       
       public void ResetShadowStates(System.Int32 Cookie)
@@ -168,7 +168,7 @@ namespace Zendelor.AddIn.DRID
 
       public System.Int32 AssignEx(Zendelor.AddIn.DRID.Table Table)
       {
-        return m_InternalDerivedCOMObject.AssignEx(((Zendelor.AddIn.DRID.Table)Table == null)? null: ((Zendelor.AddIn.DRID.Table)Table).m_InternalDerivedCOMObject);
+        return m_InternalDerivedCOMObject.AssignEx((Table == null)? null: Table.m_InternalDerivedCOMObject);
       }
     }
   }
@@ -207,7 +207,7 @@ namespace Zendelor.AddIn.DRID
       {
         get {
           if (
-            (object)(m_InternalCOMObject.BoundingBox) == null)
+            m_InternalCOMObject.BoundingBox == null)
             return null;
           return new Rect(m_InternalCOMObject.BoundingBox);
         }
@@ -240,7 +240,7 @@ namespace Zendelor.AddIn.DRID
       public void Assign(Value pVal)
       {
         // A null argument is forwarded as null so the engine decides how to handle it.
-        m_InternalCOMObject.Assign(((Value)pVal == null)? null: ((Value)pVal).m_InternalCOMObject);
+        m_InternalCOMObject.Assign((pVal == null)? null: pVal.m_InternalCOMObject);
       }
       public void Clear()
       {
@@ -254,7 +254,7 @@ namespace Zendelor.AddIn.DRID
 
       public void AssignEx(Zendelor.AddIn.DRID.Value Field)
       {
-        m_InternalCOMObject.AssignEx(((Zendelor.AddIn.DRID.Value)Field == null)? null: ((Zendelor.AddIn.DRID.Value)Field).m_InternalCOMObject);
+        m_InternalCOMObject.AssignEx((Field == null)? null: Field.m_InternalCOMObject);
       }
     }
   }
@@ -278,7 +278,7 @@ namespace Zendelor.AddIn.DRID
           // Reads the engine item twice, once for the null test and once to wrap it, so each is a
           // COM call.
           if (
-            (object)(m_InternalCOMObject[Index]) == null)
+            m_InternalCOMObject[Index] == null)
             return null;
           return new Value(m_InternalCOMObject[Index]);
         }
@@ -308,7 +308,7 @@ namespace Zendelor.AddIn.DRID
       {
         DInterop.IValue tempNoRename = m_InternalCOMObject.Create(IndexBefore);
         if (
-          (object)(tempNoRename) == null)
+          tempNoRename == null)
           return null;
         return new Value(tempNoRename);
       }

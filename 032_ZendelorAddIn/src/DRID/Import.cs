@@ -203,7 +203,7 @@ namespace Zendelor.AddIn.Import
           // Each read makes a new wrapper and reads the engine property twice; a null engine
           // object gives null.
           if (
-            (object)(m_InternalCOMObject.GlobalVariables) == null)
+            m_InternalCOMObject.GlobalVariables == null)
             return null;
           return new GlobalVariables(m_InternalCOMObject.GlobalVariables);
         }
@@ -225,7 +225,7 @@ namespace Zendelor.AddIn.Import
       {
         get {
           if (
-            (object)(m_InternalCOMObject.Extensions) == null)
+            m_InternalCOMObject.Extensions == null)
             return null;
           return new Extensions(m_InternalCOMObject.Extensions);
         }
@@ -235,7 +235,7 @@ namespace Zendelor.AddIn.Import
       {
         get {
           if (
-            (object)(m_InternalCOMObject.Signal) == null)
+            m_InternalCOMObject.Signal == null)
             return null;
           return new Signal(m_InternalCOMObject.Signal);
         }
@@ -272,7 +272,7 @@ namespace Zendelor.AddIn.Import
       {
         Zendelor.DCore.Interop.SuperDoc tempNoRename = m_InternalCOMObject.CreateBatch();
         if (
-          (object)(tempNoRename) == null)
+          tempNoRename == null)
           return null;
         return new Zendelor.AddIn.DCore.SuperDoc(tempNoRename);
       }
@@ -298,14 +298,14 @@ namespace Zendelor.AddIn.Import
       public System.Boolean AssignBLOB(Zendelor.AddIn.DCore.SuperDoc doc, System.String PropName, System.String path, System.Int32 DataType, [Optional] System.Int16 Index)
       {
         // A null doc is passed as null; Index defaults to 0 when omitted.
-        return m_InternalCOMObject.AssignBLOB(((Zendelor.AddIn.DCore.SuperDoc)doc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)doc).m_InternalCOMObject, PropName, path, DataType, Index);
+        return m_InternalCOMObject.AssignBLOB((doc == null)? null: doc.m_InternalCOMObject, PropName, path, DataType, Index);
       }
       
       public List GetCustomList(System.String Name, System.Boolean bGlobal)
       {
         Zendelor.Import.Interop.List tempNoRename = m_InternalCOMObject.GetCustomList(Name, bGlobal);
         if (
-          (object)(tempNoRename) == null)
+          tempNoRename == null)
           return null;
         return new List(tempNoRename);
       }
@@ -314,7 +314,7 @@ namespace Zendelor.AddIn.Import
       {
         Zendelor.Import.Interop.Image tempNoRename = m_InternalCOMObject.CreateImageControl();
         if (
-          (object)(tempNoRename) == null)
+          tempNoRename == null)
           return null;
         return new Image(tempNoRename);
       }
@@ -340,7 +340,7 @@ namespace Zendelor.AddIn.Import
       /// Numeric parameters left out arrive as -1, string ones as null, all forwarded unchanged to
       /// the engine.
       /// </summary>
-      public System.Int32 AddItem([Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 Action, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 State, [Optional] System.String sParam1, [Optional] System.String sParam2, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 lParam1, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 lParam2, [Optional] System.String Description, System.Int32 ClientId = -1)
+      public System.Int32 AddItem([Optional] [DefaultParameterValue(-1)] System.Int32 Action, [Optional] [DefaultParameterValue(-1)] System.Int32 State, [Optional] System.String sParam1, [Optional] System.String sParam2, [Optional] [DefaultParameterValue(-1)] System.Int32 lParam1, [Optional] [DefaultParameterValue(-1)] System.Int32 lParam2, [Optional] System.String Description, System.Int32 ClientId = -1)
       {
         return m_InternalCOMObject.AddItem(Action, State, sParam1, sParam2, lParam1, lParam2, Description, ClientId);
       }
@@ -349,7 +349,7 @@ namespace Zendelor.AddIn.Import
       /// Same defaults as AddItem, but State comes before Action here, matching the engine call
       /// order.
       /// </summary>
-      public void SetValues(System.Int32 RowId, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 State, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 Action, [Optional] System.String sParam1, [Optional] System.String sParam2, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 lParam1, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 lParam2, [Optional] System.String Description, System.Int32 ClientId = -1)
+      public void SetValues(System.Int32 RowId, [Optional] [DefaultParameterValue(-1)] System.Int32 State, [Optional] [DefaultParameterValue(-1)] System.Int32 Action, [Optional] System.String sParam1, [Optional] System.String sParam2, [Optional] [DefaultParameterValue(-1)] System.Int32 lParam1, [Optional] [DefaultParameterValue(-1)] System.Int32 lParam2, [Optional] System.String Description, System.Int32 ClientId = -1)
       {
         m_InternalCOMObject.SetValues(RowId, State, Action, sParam1, sParam2, lParam1, lParam2, Description, ClientId);
       }
@@ -506,15 +506,15 @@ namespace Zendelor.AddIn.Import
       /// </summary>
       public void ImportPages(System.String Fullpath, XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, System.Boolean append)
       {
-        m_InternalCOMObject.ImportPages(Fullpath, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
+        m_InternalCOMObject.ImportPages(Fullpath, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, (superdoc == null)? null: superdoc.m_InternalCOMObject, append);
       }
       public void ImportPages(System.IO.Stream stream, XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, System.Boolean append)
       {
-        m_InternalCOMObject.ImportPages(stream, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
+        m_InternalCOMObject.ImportPages(stream, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, (superdoc == null)? null: superdoc.m_InternalCOMObject, append);
       }
       public void ImportPages(System.Byte[] buffer, XFileTypes FileTypes, Zendelor.AddIn.DCore.SuperDoc superdoc, System.Boolean append)
       {
-        m_InternalCOMObject.ImportPages(buffer, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, ((Zendelor.AddIn.DCore.SuperDoc)superdoc == null)? null: ((Zendelor.AddIn.DCore.SuperDoc)superdoc).m_InternalCOMObject, append);
+        m_InternalCOMObject.ImportPages(buffer, (BRAROZO.X4D.Import.XImportExtension.XFileTypes)FileTypes, (superdoc == null)? null: superdoc.m_InternalCOMObject, append);
       }
 
       /// <summary>
@@ -593,7 +593,7 @@ namespace Zendelor.AddIn.Import
       {
         get {
           if (
-            (object)(m_InternalCOMObject.Info) == null)
+            m_InternalCOMObject.Info == null)
             return null;
           return new InfoFunctions(m_InternalCOMObject.Info);
         }
@@ -627,7 +627,7 @@ namespace Zendelor.AddIn.Import
       {
         get {
           if (
-            (object)(m_InternalCOMObject.Bitmap) == null)
+            m_InternalCOMObject.Bitmap == null)
             return null;
           return new BitmapFunctions(m_InternalCOMObject.Bitmap);
         }
@@ -637,7 +637,7 @@ namespace Zendelor.AddIn.Import
       {
         get {
           if (
-            (object)(m_InternalCOMObject.File) == null)
+            m_InternalCOMObject.File == null)
             return null;
           return new FileFunctions(m_InternalCOMObject.File);
         }
@@ -735,12 +735,12 @@ namespace Zendelor.AddIn.Import
       /// lPage defaults to 0 and lPages to -1; the bit depth and append flag default to 0 and
       /// false.
       /// </summary>
-      public System.Int16 LoadFromArray(System.Byte[] vBuffer, [Optional] System.Int16 iBitsPerPixel, [Optional] [DefaultParameterValue((System.Int32 )(0))] System.Int32 lPage, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 lPages, [Optional] System.Boolean bLoadAppend)
+      public System.Int16 LoadFromArray(System.Byte[] vBuffer, [Optional] System.Int16 iBitsPerPixel, [Optional] [DefaultParameterValue(0)] System.Int32 lPage, [Optional] [DefaultParameterValue(-1)] System.Int32 lPages, [Optional] System.Boolean bLoadAppend)
       {
         return m_InternalCOMObject.LoadFromArray(vBuffer, iBitsPerPixel, lPage, lPages, bLoadAppend);
       }
       
-      public System.Int16 LoadFromFile(System.String sFileName, [Optional] System.Int16 iBitsPerPixel, [Optional] [DefaultParameterValue((System.Int32 )(0))] System.Int32 lPage, [Optional] [DefaultParameterValue((System.Int32 )(-1))] System.Int32 lPages, [Optional] System.Boolean bLoadAppend)
+      public System.Int16 LoadFromFile(System.String sFileName, [Optional] System.Int16 iBitsPerPixel, [Optional] [DefaultParameterValue(0)] System.Int32 lPage, [Optional] [DefaultParameterValue(-1)] System.Int32 lPages, [Optional] System.Boolean bLoadAppend)
       {
         return m_InternalCOMObject.LoadFromFile(sFileName, iBitsPerPixel, lPage, lPages, bLoadAppend);
       }
