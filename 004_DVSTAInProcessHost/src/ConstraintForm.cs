@@ -108,9 +108,9 @@ namespace DVSTAInProcessHost
 			// A document template handler looks up the template by its own name. Any other handler
 			// type looks up a document by name and uses that document's template.
 			if ( this.m_nodeData.HandlerType == EDataHandlerType.DocumentTemplateHandler )
-				template = ((ICID)this.m_Host.m_CID).DocumentTemplates[this.m_nodeData.ElemName];
+				template = this.m_Host.m_CID.DocumentTemplates[this.m_nodeData.ElemName];
 			else
-				template = ((ICID)this.m_Host.m_CID).Documents[this.m_nodeData.ElemName].Template;
+				template = this.m_Host.m_CID.Documents[this.m_nodeData.ElemName].Template;
 
 			foreach ( IRegionTemplateLink link in template.Regions )
 			{

@@ -295,7 +295,7 @@ namespace DVSTAInProcessHost
 							
 							// move EditPoint after "public"
 							TextPoint 	startPoint = codeFunction.GetStartPoint( vsCMPart.vsCMPartHeader );
-							EditPoint	editPoint = (EditPoint)startPoint.CreateEditPoint();
+							EditPoint	editPoint = startPoint.CreateEditPoint();
 							// AddFunction emits a header starting with "public "; skipping exactly
 							// that length places the edit point where "override " belongs. Any
 							// other generated prefix would put the keyword in the wrong place.
@@ -350,7 +350,7 @@ namespace DVSTAInProcessHost
 							
 							// move EditPoint after "Public"
 							TextPoint 	startPoint = codeFunction.GetStartPoint( vsCMPart.vsCMPartHeader );
-							EditPoint	editPoint = (EditPoint)startPoint.CreateEditPoint();
+							EditPoint	editPoint = startPoint.CreateEditPoint();
 							// Same offset trick as for C#, relying on the generated header
 							// starting with "Public ".
 							editPoint.CharRight( "Public ".Length );
@@ -1250,8 +1250,8 @@ namespace DVSTAInProcessHost
 			// 
 			// _UpdateProgressBar
 			// 
-			this._UpdateProgressBar.Anchor = ((System.Windows.Forms.AnchorStyles)((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
-			            | System.Windows.Forms.AnchorStyles.Right));
+			this._UpdateProgressBar.Anchor = ((System.Windows.Forms.AnchorStyles.Bottom | System.Windows.Forms.AnchorStyles.Left) 
+			            | System.Windows.Forms.AnchorStyles.Right);
 			this._UpdateProgressBar.Location = new System.Drawing.Point(17, 124);
 			this._UpdateProgressBar.Name = "_UpdateProgressBar";
 			this._UpdateProgressBar.Size = new System.Drawing.Size(118, 14);
