@@ -367,7 +367,7 @@ internal class XpsPage : IDisposable {
             }
             if (cm.idRangeOffs[i] == 0) {
                 // Without a range offset the glyph is the character plus idDelta, modulo 65536.
-                return ((int)(value + cm.idDelta[i]) & 0xFFFF);
+                return ((value + cm.idDelta[i]) & 0xFFFF);
             }
             // idRangeOffset is a byte offset from its own slot in the idRangeOffset array.
             // Dividing by 2 and subtracting the segments left from i turns it into an index into
@@ -376,7 +376,7 @@ internal class XpsPage : IDisposable {
             if (cm.glyphIdArray[index] == 0) {
                 return 0;
             }
-            return ((int)(cm.glyphIdArray[index] + cm.idDelta[i]) & 0xFFFF);
+            return ((cm.glyphIdArray[index] + cm.idDelta[i]) & 0xFFFF);
         } catch {
             throw;
         }

@@ -161,7 +161,7 @@ namespace XExportExtensionBG {
             encparmCompLZW = new System.Drawing.Imaging.EncoderParameter(compenc, (long)System.Drawing.Imaging.EncoderValue.CompressionLZW);
             // This captures the quality at construction time (75). The JPEGQuality setter rebuilds
             // the parameter whenever the value changes.
-            encparmJPEGQual = new System.Drawing.Imaging.EncoderParameter(qualenc, (long)m_jpegqual);
+            encparmJPEGQual = new System.Drawing.Imaging.EncoderParameter(qualenc, m_jpegqual);
 
             // TIFF parameters are fixed to CCITT4. DoXAdd uses them only for 1bpp images, which
             // that codec requires.
@@ -261,7 +261,7 @@ namespace XExportExtensionBG {
                     // The old parameter is disposed before the slot is refilled, so encParamsJPG
                     // never keeps a reference to a disposed parameter after this block completes.
                     encparmJPEGQual.Dispose();
-                    encparmJPEGQual = new System.Drawing.Imaging.EncoderParameter(qualenc, (long)m_jpegqual);
+                    encparmJPEGQual = new System.Drawing.Imaging.EncoderParameter(qualenc, m_jpegqual);
                     encParamsJPG.Param[0] = encparmJPEGQual;
                     ((PdfSharp.TiffClass)otc).JPEGQuality = m_jpegqual;
                 }
@@ -1760,7 +1760,7 @@ namespace XExportExtensionBG {
                 // A debug mask of -1 forces the branch but draws a visible black "Test String"
                 // instead of the recognised text.
                 if (dosearch || gdebug == -1) {
-                    ximg = PdfSharp.Drawing.XImage.FromGdiPlusImage((System.Drawing.Image)((System.Drawing.Bitmap)img1.Clone()));
+                    ximg = PdfSharp.Drawing.XImage.FromGdiPlusImage((System.Drawing.Bitmap)img1.Clone());
                     if (gdebug != -1) {
                         // Converts box coordinates from image pixels to points (72 / DPI). Box
                         // coordinates are first scaled by the same resample factors as the image.
@@ -1789,7 +1789,7 @@ namespace XExportExtensionBG {
                             // whose width reaches the box width. If nothing reaches it, fnt stays
                             // at 72. If even size 4 is too wide, the result is 3.
                             for (int fsize = 4; fsize <= 72; fsize += 2) {
-                                fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", (double)fsize, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
+                                fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
                                 tstrsz = xgfx.MeasureString(value, fnt);
                                 if (tstrsz.Width >= ((right - left) * xd)) {
                                     fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize - 1, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
@@ -1812,7 +1812,7 @@ namespace XExportExtensionBG {
                             opt = new PdfSharp.Drawing.XPdfFontOptions(PdfSharp.Pdf.PdfFontEncoding.Unicode, PdfSharp.Pdf.PdfFontEmbedding.Default);
                         }
                         for (int fsize = 4; fsize <= 72; fsize += 2) {
-                            fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", (double)fsize, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
+                            fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
                             tstrsz = xgfx.MeasureString(value, fnt);
                             if (tstrsz.Width >= 100) {
                                 fnt = new PdfSharp.Drawing.XFont("Arial Unicode MS", fsize - 1, PdfSharp.Drawing.XFontStyleEx.Regular, opt);
@@ -1823,7 +1823,7 @@ namespace XExportExtensionBG {
 
                     }
                 } else {
-                    ximg = PdfSharp.Drawing.XImage.FromGdiPlusImage((System.Drawing.Image)((System.Drawing.Bitmap)img1.Clone()));
+                    ximg = PdfSharp.Drawing.XImage.FromGdiPlusImage((System.Drawing.Bitmap)img1.Clone());
                 }
                 // The image is drawn after the text, so the white text layer is covered by the
                 // image while staying selectable and searchable.
@@ -2043,7 +2043,7 @@ namespace XExportExtensionBG {
 
                             System.Drawing.RectangleF rct1 = new System.Drawing.RectangleF((float)(left * xd), (float)(top * yd + 10), (float)((right - left) * xd), 0);
                             for (int fsize = 4; fsize <= 72; fsize += 2) {
-                                fnt = new System.Drawing.Font("Arial Unicode MS", (float)fsize, System.Drawing.FontStyle.Regular);
+                                fnt = new System.Drawing.Font("Arial Unicode MS", fsize, System.Drawing.FontStyle.Regular);
                                 tstrsz = xgfx.MeasureString(value, fnt);
                                 // XPS sizing compares the text against half the box width in
                                 // pixels, not the converted width as in the PDF path.
@@ -2060,7 +2060,7 @@ namespace XExportExtensionBG {
                         value = "Test String";
                         System.Drawing.RectangleF rct1 = new System.Drawing.RectangleF(10, 50, 100, 0);
                         for (int fsize = 4; fsize <= 72; fsize += 2) {
-                            fnt = new System.Drawing.Font("Arial Unicode MS", (float)fsize, System.Drawing.FontStyle.Bold);
+                            fnt = new System.Drawing.Font("Arial Unicode MS", fsize, System.Drawing.FontStyle.Bold);
                             tstrsz = xgfx.MeasureString(value, fnt);
                             if (tstrsz.Width >= 100) {
                                 fnt = new System.Drawing.Font("Arial Unicode MS", fsize - 1, System.Drawing.FontStyle.Bold);
