@@ -159,10 +159,10 @@ namespace Zendelor.BlankPageDetection
             if (_blankPagePar.method == DetectionMethod.DetectWhitePage)
             {
                 // Count the dark pixels of the whole input image
-                darkPixel = (Decimal)DraneLio.CountThresholdedPixel(_inputImage, _blankPagePar.luminanceThreshold);
+                darkPixel = DraneLio.CountThresholdedPixel(_inputImage, _blankPagePar.luminanceThreshold);
 
                 // Get the ratio relative to the image size
-                darkPixel = darkPixel / ((Decimal)(_inputImage.Width * _inputImage.Height));
+                darkPixel = darkPixel / (_inputImage.Width * _inputImage.Height);
 
                 // Multiply by 100 to get a number between 100.0 and 0.0 (relative scale in per cent)
                 // as the threshold value is already normalized to 100
@@ -179,10 +179,10 @@ namespace Zendelor.BlankPageDetection
                     compareMask = DraneLio.BitmapTo1BitBitmap(rescaledMask);                    
                     rescaledMask.Dispose();
                 }
-                darkPixel = (Decimal)DraneLio.CountMaskedThresholdedPixel(_inputImage, compareMask, _blankPagePar.luminanceThreshold);
+                darkPixel = DraneLio.CountMaskedThresholdedPixel(_inputImage, compareMask, _blankPagePar.luminanceThreshold);
 
                 // Get the ratio relative to the image size
-                darkPixel = darkPixel / ((Decimal)(_inputImage.Width * _inputImage.Height));
+                darkPixel = darkPixel / (_inputImage.Width * _inputImage.Height);
 
                 // Multiply by 100 to get a number between 100.0 and 0.0 (relative scale in per cent)
                 // as the threshold value is already normalized to 100

@@ -447,7 +447,7 @@ namespace Zendelor.BlankPageDetection
 			_viewer = new DraneLioViewer();
 			_viewer.Location = new Point(0, this.ToolStripMain.Height + this.panel1.Size.Height);
 			_viewer.Size = new Size(this.ClientRectangle.Width - this.ToolStripPaint.Width, this.ClientRectangle.Height - this.ToolStripMain.Height - this.StatusStrip.Size.Height - this.panel1.Size.Height);
-			_viewer.Anchor = (System.Windows.Forms.AnchorStyles) (AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right);
+			_viewer.Anchor = AnchorStyles.Top | AnchorStyles.Bottom | AnchorStyles.Left | AnchorStyles.Right;
 			_viewer.BackColor = SystemColors.ButtonShadow;
 
 			this.Controls.Add(_viewer);
@@ -1399,8 +1399,8 @@ namespace Zendelor.BlankPageDetection
 				int allPixel = this._detectionParameterView.CurrentPixelCount(DetectionMethod.CountAllPixel);
 				int ignoreMaskedPixel = this._detectionParameterView.CurrentPixelCount(DetectionMethod.IgnoreMaskedPixel);
 				decimal maxPixel = this._detectionParameterView.Width * this._detectionParameterView.Height;
-				decimal allPixelP = ((decimal) allPixel / (decimal)maxPixel) * 100;
-				decimal ignoreMaskedPixelP = ((decimal) ignoreMaskedPixel / (decimal) maxPixel) * 100;
+				decimal allPixelP = (allPixel / maxPixel) * 100;
+				decimal ignoreMaskedPixelP = (ignoreMaskedPixel / maxPixel) * 100;
 
                 this.TSSLCountAllPixel.Text = allPixel.ToString() + " (" + allPixelP.ToString("0.00") + "%)";
                 this.TSSLIngnoreMaskedPixel.Text = ignoreMaskedPixel.ToString() + " (" + ignoreMaskedPixelP.ToString("0.00") + "%)";

@@ -280,17 +280,17 @@ namespace Zendelor.BlankPageDetection
 
 								if (msk_data[doc_stride] == 0)
 								{
-									this._viewDataArray[doc_stride] = unmaskedPixelLUT[(int)this._documentDataArray[doc_stride]];
+									this._viewDataArray[doc_stride] = unmaskedPixelLUT[this._documentDataArray[doc_stride]];
 									if ((y < overlap_h) && (x < overlap_w))
-										maskedPixelHist[(int)luminance]++;
+										maskedPixelHist[luminance]++;
 								}
 								else
 								{
 									this._maskDataArray[doc_stride] = 1;
-									this._viewDataArray[doc_stride] = maskedPixelLUT[(int)this._documentDataArray[doc_stride]];
+									this._viewDataArray[doc_stride] = maskedPixelLUT[this._documentDataArray[doc_stride]];
 								}
 								if ((y < overlap_h) && (x < overlap_w))
-									unmaskedPixelHist[(int)luminance]++;
+									unmaskedPixelHist[luminance]++;
 
 								++doc_stride;
 							}
@@ -346,15 +346,15 @@ namespace Zendelor.BlankPageDetection
 								this._documentDataArray[thisIndex] = *(docCol++);
 								if (msk_data[thisIndex] == 0)
 								{
-									this._viewDataArray[thisIndex] = unmaskedPixelLUT[(int)this._documentDataArray[thisIndex]];
-									maskedPixelHist[(int)this._documentDataArray[thisIndex]]++;
+									this._viewDataArray[thisIndex] = unmaskedPixelLUT[this._documentDataArray[thisIndex]];
+									maskedPixelHist[this._documentDataArray[thisIndex]]++;
 								}
 								else
 								{
 									this._maskDataArray[thisIndex] = 1;
-									this._viewDataArray[thisIndex] = maskedPixelLUT[(int)this._documentDataArray[thisIndex]];
+									this._viewDataArray[thisIndex] = maskedPixelLUT[this._documentDataArray[thisIndex]];
 								}
-								unmaskedPixelHist[(int)this._documentDataArray[thisIndex]]++;
+								unmaskedPixelHist[this._documentDataArray[thisIndex]]++;
 								thisIndex++;
 							}
 							docRow += this._stride;
@@ -369,10 +369,10 @@ namespace Zendelor.BlankPageDetection
 							for (int x = 0; x < this._width; ++x)
 							{
 								this._documentDataArray[thisIndex] = *(docCol++);
-								this._viewDataArray[thisIndex] = unmaskedPixelLUT[(int)this._documentDataArray[thisIndex]];
+								this._viewDataArray[thisIndex] = unmaskedPixelLUT[this._documentDataArray[thisIndex]];
 								byte luminance = this._documentDataArray[thisIndex];
-								maskedPixelHist[(int)luminance]++;
-								unmaskedPixelHist[(int)luminance]++;
+								maskedPixelHist[luminance]++;
+								unmaskedPixelHist[luminance]++;
 								++thisIndex;
 							}
 							docRow += this._stride;
@@ -526,7 +526,7 @@ namespace Zendelor.BlankPageDetection
 				int thisIndex = this.rowIndexLUT[y];
 				for (int x = 0; x < this._width; ++x)
 				{
-					this._viewDataArray[thisIndex] = unmaskedPixelLUT[(int)this._documentDataArray[thisIndex]];
+					this._viewDataArray[thisIndex] = unmaskedPixelLUT[this._documentDataArray[thisIndex]];
 					this._maskDataArray[thisIndex] = 0;
 					thisIndex++;
 				}
@@ -550,8 +550,8 @@ namespace Zendelor.BlankPageDetection
 					for (int dx = r.Left; dx < r.Right; ++dx)
 					{
 						if (this._viewDataArray[docIndex] < 128)
-							maskedPixelHist[(int)this._documentDataArray[docIndex]]--;
-						this._viewDataArray[docIndex] = this.maskedPixelLUT[(int)this._documentDataArray[docIndex]];
+							maskedPixelHist[this._documentDataArray[docIndex]]--;
+						this._viewDataArray[docIndex] = this.maskedPixelLUT[this._documentDataArray[docIndex]];
 						this._maskDataArray[docIndex] = 1;
 						docIndex++;
 					}
@@ -565,8 +565,8 @@ namespace Zendelor.BlankPageDetection
 					for (int dx = r.Left; dx < r.Right; ++dx)
 					{
 						if (this._viewDataArray[docIndex] > 127)
-							maskedPixelHist[(int)this._documentDataArray[docIndex]]++;
-						this._viewDataArray[docIndex] = this.unmaskedPixelLUT[(int)this._documentDataArray[docIndex]];
+							maskedPixelHist[this._documentDataArray[docIndex]]++;
+						this._viewDataArray[docIndex] = this.unmaskedPixelLUT[this._documentDataArray[docIndex]];
 						this._maskDataArray[docIndex] = 0;
 						docIndex++;
 					}
@@ -674,9 +674,9 @@ namespace Zendelor.BlankPageDetection
 				for (int i = 0; i < (2 * w + 1); i++)
 				{
 					if (this._viewDataArray[indexByte] < 128)
-						maskedPixelHist[(int)this._documentDataArray[indexByte]] -= 1;
+						maskedPixelHist[this._documentDataArray[indexByte]] -= 1;
 
-					this._viewDataArray[indexByte] = maskedPixelLUT[(int)this._documentDataArray[indexByte]];
+					this._viewDataArray[indexByte] = maskedPixelLUT[this._documentDataArray[indexByte]];
 					this._maskDataArray[indexByte] = 1;
 					indexByte += this._stride;
 				}
@@ -698,9 +698,9 @@ namespace Zendelor.BlankPageDetection
 				for (int i = 0; i < (2 * w + 1); i++)
 				{
 					if (this._viewDataArray[indexByte] < 128)
-						maskedPixelHist[(int)this._documentDataArray[indexByte]] -= 1;
+						maskedPixelHist[this._documentDataArray[indexByte]] -= 1;
 
-					this._viewDataArray[indexByte] = maskedPixelLUT[(int)this._documentDataArray[indexByte]];
+					this._viewDataArray[indexByte] = maskedPixelLUT[this._documentDataArray[indexByte]];
 					this._maskDataArray[indexByte] = 1;
 					indexByte++;
 				}
@@ -726,8 +726,8 @@ namespace Zendelor.BlankPageDetection
 				for (int i = 0; i < (2 * w + 1); i++)
 				{
 					if (this._viewDataArray[indexByte] > 127)
-						maskedPixelHist[(int)this._documentDataArray[indexByte]] += 1;
-					this._viewDataArray[indexByte] = unmaskedPixelLUT[(int)this._documentDataArray[indexByte]];
+						maskedPixelHist[this._documentDataArray[indexByte]] += 1;
+					this._viewDataArray[indexByte] = unmaskedPixelLUT[this._documentDataArray[indexByte]];
 					this._maskDataArray[indexByte] = 0;
 					indexByte += this._stride;
 				}
@@ -749,8 +749,8 @@ namespace Zendelor.BlankPageDetection
 				for (int i = 0; i < (2 * w + 1); i++)
 				{
 					if (this._viewDataArray[indexByte] > 127)
-						maskedPixelHist[(int)this._documentDataArray[indexByte]] += 1;
-					this._viewDataArray[indexByte] = unmaskedPixelLUT[(int)this._documentDataArray[indexByte]];
+						maskedPixelHist[this._documentDataArray[indexByte]] += 1;
+					this._viewDataArray[indexByte] = unmaskedPixelLUT[this._documentDataArray[indexByte]];
 					this._maskDataArray[indexByte] = 0;
 					indexByte++;
 				}

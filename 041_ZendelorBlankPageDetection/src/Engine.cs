@@ -138,11 +138,11 @@ namespace Zendelor.BlankPageDetection
 
             if (_detectionParameter.Method == DetectionMethod.CountAllPixel)
             {
-                averageBlack = (decimal)DraneLio.CountThresholdedPixel(inputBitmap, _detectionParameter.LuminanceThreshold);
+                averageBlack = DraneLio.CountThresholdedPixel(inputBitmap, _detectionParameter.LuminanceThreshold);
                 myDebug("DetectReverseSide", "Counted Pixel (all): " + averageBlack.ToString());
                 // Converts the count to a percentage of all pixels. Example: 62,000 dark of
                 // 2480*3508 = 8,699,840 gives about 0.71 %.
-                averageBlack = (averageBlack / (decimal)(inputBitmap.Width * inputBitmap.Height)) * 100.0M;                                    
+                averageBlack = (averageBlack / (inputBitmap.Width * inputBitmap.Height)) * 100.0M;                                    
             }
             else if (_bitmapMask != null)
             {
@@ -202,11 +202,11 @@ namespace Zendelor.BlankPageDetection
                     deleteMaskConverted = true;
                 }
 
-                averageBlack = (decimal)DraneLio.CountMaskedThresholdedPixel(inputBitmap, maskBitmap, _detectionParameter.LuminanceThreshold);
+                averageBlack = DraneLio.CountMaskedThresholdedPixel(inputBitmap, maskBitmap, _detectionParameter.LuminanceThreshold);
                 Trace.WriteLine("Counted Pixel (masked): " + averageBlack.ToString());
                 // The divisor is the full page area, not the unmasked area, so masking lowers the
                 // percentage.
-                averageBlack = (averageBlack / (decimal)(inputBitmap.Width * inputBitmap.Height)) * 100.0M;
+                averageBlack = (averageBlack / (inputBitmap.Width * inputBitmap.Height)) * 100.0M;
                 // Disposes only bitmaps created during this call.
                 if (deleteMaskConverted || deleteMask)
                 {
