@@ -386,7 +386,7 @@ namespace Zendelor.Imaging
 								{
 									*(pData++) = (byte)((*pInsData++ << shiftRight) | (*pInsData >> shiftLeft));
 								}
-								*(pData) = (byte)(*pData & ((byte)(rootTest)) | (byte)(*pInsData++ << shiftRight) | (byte)(*pInsData >> shiftLeft));
+								*(pData) = (byte)(*pData & rootTest | (byte)(*pInsData++ << shiftRight) | (byte)(*pInsData >> shiftLeft));
 								pByte += picStride;
 								pInsertByte += insertStride;
 							}
