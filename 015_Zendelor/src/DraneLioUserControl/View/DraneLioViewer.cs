@@ -1485,11 +1485,11 @@ namespace Zendelor.DraneLioUserControl.View
                 }
                 else if ((_canvasSize.Width * _zoom < _viewRectWidth) && (_canvasSize.Height * _zoom >= _viewRectHeight))
                 { // if the image is wider, but shorter than the viewport
-                    displayPageArea = new System.Drawing.RectangleF(leftTopPosition, new System.Drawing.SizeF((float)_canvasSize.Width, _viewRectHeight / _zoom));
+                    displayPageArea = new System.Drawing.RectangleF(leftTopPosition, new System.Drawing.SizeF(_canvasSize.Width, _viewRectHeight / _zoom));
                 }
                 else if ((_canvasSize.Width * _zoom > _viewRectWidth) && (_canvasSize.Height * _zoom <= _viewRectHeight))
                 { // if the image is shorter, but wider than the viewport
-                    displayPageArea = new System.Drawing.RectangleF(leftTopPosition, new System.Drawing.SizeF(_viewRectWidth / _zoom, (float)_canvasSize.Height));
+                    displayPageArea = new System.Drawing.RectangleF(leftTopPosition, new System.Drawing.SizeF(_viewRectWidth / _zoom, _canvasSize.Height));
                 }
                 else
                 { // if the image is longer AND wider than the viewport
@@ -1751,7 +1751,7 @@ namespace Zendelor.DraneLioUserControl.View
                         // Paint the image with GDI Api
                         IntPtr targetHDC = graphics.GetHdc();
                         GDI32.SetStretchBltMode(targetHDC, (uint)GDI32.StrechBltMode.COLORONCOLOR);
-                        GDI32.BitBlt(targetHDC, (int)destRect.Left, (int)destRect.Top, (int)destRect.Width, (int)destRect.Height, _sourceHDC, 0, 0, GDI32.TernaryRasterOperations.SRCCOPY);
+                        GDI32.BitBlt(targetHDC, destRect.Left, destRect.Top, destRect.Width, destRect.Height, _sourceHDC, 0, 0, GDI32.TernaryRasterOperations.SRCCOPY);
                         graphics.ReleaseHdc(targetHDC);
                     }
                     else
@@ -1767,7 +1767,7 @@ namespace Zendelor.DraneLioUserControl.View
                         Matrix transformMatrix = new Matrix();
                         // Translate is appended and Scale prepended, so points are scaled first
                         // and then moved to the view centre.
-                        transformMatrix.Translate((float)this._viewRectWidth / 2f, (float)this._viewRectHeight / 2f, MatrixOrder.Append);
+                        transformMatrix.Translate(this._viewRectWidth / 2f, this._viewRectHeight / 2f, MatrixOrder.Append);
                         transformMatrix.Scale(_zoom, _zoom);
 
                         // Low quality is used while the user is interacting; refreshTimer sets
