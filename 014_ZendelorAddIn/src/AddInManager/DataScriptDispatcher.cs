@@ -265,8 +265,7 @@ namespace Zendelor.AddIn.AddInManager
                 if (m == null)
                     throw new Exception(hndl.GetType().Name + " has no method " + EventName);
 
-                object ret = m.Invoke(hndl, Parameters);
-                return ret;
+                return m.Invoke(hndl, Parameters);
             }
             else throw new Exception("No handler class for event (" + HandlerType.ToString() + ", " + EventName + ", " + Identifier + ") found");
         }
@@ -337,8 +336,7 @@ namespace Zendelor.AddIn.AddInManager
                     throw new Exception(hndl.GetType().Name + " has no method " + EventName);
 
                 // Unlike the shorter overload, nothing is written back after the handler runs.
-                object ret = m.Invoke(hndl, ConvertParameterListIntPtr(EventName, Parameters, ParameterTypes));
-                return ret;
+                return m.Invoke(hndl, ConvertParameterListIntPtr(EventName, Parameters, ParameterTypes));
             }
 
             throw new Exception("No handler class for event (" + HandlerType.ToString() + ", " + EventName + ", " + Identifier + ") found");
@@ -627,8 +625,7 @@ namespace Zendelor.AddIn.AddInManager
                 if (m == null)
                     throw new Exception(hndl.GetType().Name + " has no method " + EventName);
 
-                object ret = m.Invoke(hndl, Parameters);
-                return ret;
+                return m.Invoke(hndl, Parameters);
             }
 
             throw new Exception("No handler class for event (" + HandlerType.ToString() + ", " + EventName + ", " + Identifier + ") found");

@@ -55,46 +55,38 @@ namespace Zendelor.AddIn.DCAT
     }
     public int Init(string sourcefile)
     {
-      int Init = m_InternalCOMObject.Init(sourcefile);
-      return Init;
+      return m_InternalCOMObject.Init(sourcefile);
     }
     public string[] Completions(string table, string column, string value, int maxnumber)
     {
       // The COM call returns a variant; Converter turns it into a managed string array.
-      string[] Completions = Converter.ConvertVariantToStringArray(m_InternalCOMObject.Completions(table, column, value, maxnumber));
-      return Completions;
+      return Converter.ConvertVariantToStringArray(m_InternalCOMObject.Completions(table, column, value, maxnumber));
     }
     public bool CheckEntry(string table, string column, string value)
     {
       // The COM side returns an integer flag, which Converter maps to a bool.
-      bool CheckEntry = Converter.ConvertCATIntToBoolean(m_InternalCOMObject.CheckEntry(table, column, value));
-      return CheckEntry;
+      return Converter.ConvertCATIntToBoolean(m_InternalCOMObject.CheckEntry(table, column, value));
     }
     public bool CheckEntries(string table, string[] columns, string[] values)
     {
-      bool CheckEntries = Converter.ConvertCATIntToBoolean(m_InternalCOMObject.CheckEntries(table, columns, values));
-      return CheckEntries;
+      return Converter.ConvertCATIntToBoolean(m_InternalCOMObject.CheckEntries(table, columns, values));
     }
     public int[] MatchEntry(string table, string column, string value)
     {
-      int[] MatchEntry = Converter.ConvertVariantToIntArray(m_InternalCOMObject.MatchEntry(table, column, value));
-      return MatchEntry;
+      return Converter.ConvertVariantToIntArray(m_InternalCOMObject.MatchEntry(table, column, value));
     }
     public int[] MatchEntries(string table, string[] columns, string[] values)
     {
-      int[] MatchEntries = Converter.ConvertVariantToIntArray(m_InternalCOMObject.MatchEntries(table, columns, values));
-      return MatchEntries;
+      return Converter.ConvertVariantToIntArray(m_InternalCOMObject.MatchEntries(table, columns, values));
     }
     public string Select(string table, string column, int rawid)
     {
-      string Select = m_InternalCOMObject.Select(table, column, rawid);
-      return Select;
+      return m_InternalCOMObject.Select(table, column, rawid);
     }
     public int Apply(string fct, string[] parameters)
     {
       // Parameters are converted to an object array before the call, as the COM method expects.
-      int Apply = m_InternalCOMObject.Apply(fct, Converter.ConvertStringArrayToObjectArray(parameters));
-      return Apply;
+      return m_InternalCOMObject.Apply(fct, Converter.ConvertStringArrayToObjectArray(parameters));
     }
     public void Bind(Interpreter Interp)
     {
@@ -105,8 +97,7 @@ namespace Zendelor.AddIn.DCAT
     public int[] FullMatch(string table, string[] columns, string[] values, EDBSearchMode[] flags, int maxnumber)
     {
       // The flags array is passed through unconverted, one search mode per column by position.
-      int[] FullMatch = Converter.ConvertVariantToIntArray(m_InternalCOMObject.FullMatch(table, columns, values, flags, maxnumber));
-      return FullMatch;
+      return Converter.ConvertVariantToIntArray(m_InternalCOMObject.FullMatch(table, columns, values, flags, maxnumber));
     }
     /// <summary>
     /// Forwarded as is; this wrapper keeps its reference after the call.
@@ -117,8 +108,7 @@ namespace Zendelor.AddIn.DCAT
     }
     public bool CheckSlowFullMatch(string table, string[] columns, string[] values, EDBSearchMode[] flags, int maxnumber)
     {
-      bool CheckSlowFullMatch = Converter.ConvertCATIntToBoolean(m_InternalCOMObject.CheckSlowFullMatch(table, columns, values, flags, maxnumber));
-      return CheckSlowFullMatch;
+      return Converter.ConvertCATIntToBoolean(m_InternalCOMObject.CheckSlowFullMatch(table, columns, values, flags, maxnumber));
     }
   }
 }

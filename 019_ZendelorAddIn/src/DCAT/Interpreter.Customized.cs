@@ -30,8 +30,7 @@ namespace Zendelor.AddIn.DCAT
     }
     public int Eval(string script)
     {
-      int Eval = m_InternalCOMObject.Eval(script);
-      return Eval;
+      return m_InternalCOMObject.Eval(script);
     }
     public void Clear()
     {
@@ -41,35 +40,29 @@ namespace Zendelor.AddIn.DCAT
     {
       // The list string is split on the COM side and the returned variant converted to a string
       // array.
-      string[] SplitList = Converter.ConvertVariantToStringArray(m_InternalCOMObject.SplitList(strlist));
-      return SplitList;
+      return Converter.ConvertVariantToStringArray(m_InternalCOMObject.SplitList(strlist));
     }
     public string MergeList(string[] array)
     {
       // The managed array is converted to an object array before the COM call.
-      string MergeList = m_InternalCOMObject.MergeList(Converter.ConvertStringArrayToObjectArray(array));
-      return MergeList;
+      return m_InternalCOMObject.MergeList(Converter.ConvertStringArrayToObjectArray(array));
     }
     public int Apply(string fct, string[] parameters)
     {
       // Same parameter conversion as in MergeList.
-      int Apply = m_InternalCOMObject.Apply(fct, Converter.ConvertStringArrayToObjectArray(parameters));
-      return Apply;
+      return m_InternalCOMObject.Apply(fct, Converter.ConvertStringArrayToObjectArray(parameters));
     }
     public string Append(string oldlist, String element)
     {
-      string Append = m_InternalCOMObject.Append(oldlist, element);
-      return Append;
+      return m_InternalCOMObject.Append(oldlist, element);
     }
     public string Index(string strlist, int n)
     {
-      string Index = m_InternalCOMObject.Index(strlist, n);
-      return Index;
+      return m_InternalCOMObject.Index(strlist, n);
     }
     public int Length(string strlist)
     {
-      int Length = m_InternalCOMObject.Length(strlist);
-      return Length;
+      return m_InternalCOMObject.Length(strlist);
     }
     /// <summary>
     /// Passed through as an int, not a bool.

@@ -24,26 +24,22 @@ namespace Zendelor.AddIn.DCAT
     public bool Match(string regexp, string teststr)
     {
       // The integer result from COM is mapped to a bool by Converter.
-      bool Match = Converter.ConvertCATIntToBoolean(m_InternalCOMObject.Match(regexp, teststr));
-      return Match;
+      return Converter.ConvertCATIntToBoolean(m_InternalCOMObject.Match(regexp, teststr));
     }
     public int FirstError(string regexp, string teststr)
     {
-      int FirstError = m_InternalCOMObject.FirstError(regexp, teststr);
-      return FirstError;
+      return m_InternalCOMObject.FirstError(regexp, teststr);
     }
     public bool Find(string regexp, string teststr)
     {
       // Same integer-to-bool mapping as Match.
-      bool Find = Converter.ConvertCATIntToBoolean(m_InternalCOMObject.Find(regexp, teststr));
-      return Find;
+      return Converter.ConvertCATIntToBoolean(m_InternalCOMObject.Find(regexp, teststr));
     }
     public int Levenshtein(string regexp, string teststr, Zendelor.AddIn.DCAT.ELevenshteinFlag flags)
     {
       // The managed enum is cast to int for the COM call, so its values must line up with the COM
       // side.
-      int Levenshtein = m_InternalCOMObject.Levenshtein(regexp, teststr, (int)flags);
-      return Levenshtein;
+      return m_InternalCOMObject.Levenshtein(regexp, teststr, (int)flags);
     }
   }
 }

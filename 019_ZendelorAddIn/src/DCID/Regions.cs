@@ -57,8 +57,7 @@ namespace Zendelor.AddIn.DCID
       {
         get
         {
-          var temp = m_Owner.m_InternalCOMObject.get_ItemExists(Name);
-          return temp;
+          return m_Owner.m_InternalCOMObject.get_ItemExists(Name);
         }
       }
     }

@@ -56,8 +56,7 @@ namespace Zendelor.AddIn.DCID
       {
         get
         {
-          var temp = m_Owner.m_InternalCOMObject.get_ItemExists(Name);
-          return temp;
+          return m_Owner.m_InternalCOMObject.get_ItemExists(Name);
         }
       }
     }

@@ -32,8 +32,7 @@ namespace Zendelor.AddIn.DFingerprint
 		public object LoadFromFile(String FileName)
 		{
 			// The COM return value is passed back untyped and unchanged.
-			object LoadFromFile = m_InternalCOMObject.LoadFromFile(FileName);
-			return LoadFromFile;
+			return m_InternalCOMObject.LoadFromFile(FileName);
 		}
 		
 		/// <summary>
@@ -49,8 +48,7 @@ namespace Zendelor.AddIn.DFingerprint
         {
 			// The variant returned by COM is cast straight to a byte array, so any other type
 			// throws InvalidCastException.
-			byte[] ConvertToBuffer = (byte[])m_InternalCOMObject.ConvertToBuffer();
-			return ConvertToBuffer;
+			return (byte[])m_InternalCOMObject.ConvertToBuffer();
 		}
 		
 		public void CreateFromBuffer(byte[] FingerprintBuffer)

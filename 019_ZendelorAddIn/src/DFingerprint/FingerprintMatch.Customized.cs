@@ -34,16 +34,14 @@ namespace Zendelor.AddIn.DFingerprint
         {
 			// A new COM fingerprint object is created on every call and is not tied to this
 			// matcher.
-			Fingerprint CreateFingerprint = new Fingerprint(new Zendelor.DFingerprint.Interop.FingerprintClass());
-			return CreateFingerprint;
+			return new Fingerprint(new Zendelor.DFingerprint.Interop.FingerprintClass());
 		}
 		
 		public Fingerprints CreateFingerprintCollection()
         {
 			// Also a fresh COM collection each time, independent of the one set with
 			// SetFingerprintCollection.
-			Fingerprints CreateFingerprintCollection = new Fingerprints(new Zendelor.DFingerprint.Interop.FingerprintsClass());
-			return CreateFingerprintCollection;
+			return new Fingerprints(new Zendelor.DFingerprint.Interop.FingerprintsClass());
 		}
 
 		/// <summary>
@@ -131,8 +129,7 @@ namespace Zendelor.AddIn.DFingerprint
 		public int MatchInCollection(Fingerprint Fingerprint, Fingerprints Fingerprints)
         {
 			// Returns the raw integer from COM without conversion.
-			int MatchInCollection = m_InternalCOMObject.MatchInCollection((Fingerprint == null) ? (null) : (Fingerprint.m_InternalCOMObject), (Fingerprints == null) ? (null) : (Fingerprints.m_InternalCOMObject));
-			return MatchInCollection;
+			return m_InternalCOMObject.MatchInCollection((Fingerprint == null) ? (null) : (Fingerprint.m_InternalCOMObject), (Fingerprints == null) ? (null) : (Fingerprints.m_InternalCOMObject));
 		}
 	}
 }

@@ -53,8 +53,7 @@ namespace Zendelor.AddIn.DFingerprint
 		public IEnumerator GetEnumerator()
         {
 			// The COM enumerator is wrapped so iteration yields FingerprintMatchResult wrappers.
-			FingerprintMatchResultsEnumerator GetEnumerator = new FingerprintMatchResultsEnumerator(m_InternalCOMObject.GetEnumerator());
-			return GetEnumerator;
+			return new FingerprintMatchResultsEnumerator(m_InternalCOMObject.GetEnumerator());
 		}
 		
 		public void Clear()

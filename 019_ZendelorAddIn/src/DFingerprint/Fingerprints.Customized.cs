@@ -56,8 +56,7 @@ namespace Zendelor.AddIn.DFingerprint
 		public IEnumerator GetEnumerator()
         {
 			// The COM enumerator is wrapped so that iteration yields Fingerprint wrappers.
-			FingerprintsEnumerator GetEnumerator = new FingerprintsEnumerator(m_InternalCOMObject.GetEnumerator());
-			return GetEnumerator;
+			return new FingerprintsEnumerator(m_InternalCOMObject.GetEnumerator());
 		}
 		
 		public void Clear()
