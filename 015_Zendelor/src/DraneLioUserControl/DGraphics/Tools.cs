@@ -432,8 +432,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
             System.IO.Stream outputStream = new MemoryStream();
             inputBmp.Save(outputStream, destFormat);
             outputStream.Position = 0;
-            Bitmap destBmp = new Bitmap(outputStream);
-            return destBmp;
+            return new Bitmap(outputStream);
         }
 
         /// <summary>
@@ -452,16 +451,14 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
         /// Bitmap.Clone keeps the source pixel format and throws if rect reaches outside the image.
         /// </summary>
         public static Bitmap Cut2(Image image, RectangleF rect) {
-            Bitmap dest = ((Bitmap)image).Clone(rect, ((Bitmap)image).PixelFormat);
-            return dest;
+            return ((Bitmap)image).Clone(rect, ((Bitmap)image).PixelFormat);
         }
 
         /// <summary>
         /// Like Cut2, but the copy is always converted to 32bpp RGB.
         /// </summary>
         public static Bitmap Cut3(Image image, RectangleF rect) {
-            Bitmap dest = ((Bitmap)image).Clone(rect, PixelFormat.Format32bppRgb);
-            return dest;
+            return ((Bitmap)image).Clone(rect, PixelFormat.Format32bppRgb);
         }
 
         public static void DrawBitmapInPosition(Bitmap mainBitmap, Bitmap bitmapToDraw, Point position) {

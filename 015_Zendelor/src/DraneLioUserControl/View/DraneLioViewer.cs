@@ -2502,8 +2502,7 @@ namespace Zendelor.DraneLioUserControl.View
             }
             int width = p2.X - p1.X;
             int height = p2.Y - p1.Y;
-            Rectangle p = new Rectangle(p1, new Size(width, height));
-            return p;
+            return new Rectangle(p1, new Size(width, height));
         }
 
         private void myDebug(string msg)
