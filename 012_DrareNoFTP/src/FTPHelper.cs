@@ -393,8 +393,7 @@ namespace DrareNo.FTP
                 Logger.TraceException(exception);
                 try
                 {
-                    var privateKeyFile = FromPuttyPrivateKey(keyPath, password);
-                    return privateKeyFile;
+                    return FromPuttyPrivateKey(keyPath, password);
                 }
                 catch (Exception e)
                 {

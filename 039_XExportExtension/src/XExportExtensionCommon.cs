@@ -145,8 +145,7 @@ namespace XExportExtension
         Stream GetResourceStream(string embeddedFileName)
         {
             Assembly assembly = Assembly.GetCallingAssembly();
-            Stream resStream = assembly.GetManifestResourceStream("XExportExtension.Resources." + embeddedFileName );
-            return resStream;
+            return assembly.GetManifestResourceStream("XExportExtension.Resources." + embeddedFileName );
         }
 
         internal byte[] GetBytesFromResource(string embeddedFileName)

@@ -63,8 +63,7 @@ namespace Zendelor.Imaging
 			// the bitmap's whole lifetime.
 			Stream tempStream = new MemoryStream();
 			inputBmp.Save(tempStream, destFormat);
-			Bitmap outputBmp = new Bitmap(tempStream);
-			return outputBmp;
+			return new Bitmap(tempStream);
 		}
 		#endregion BitmapToImageFormat
 
