@@ -48,8 +48,7 @@ namespace XExportExtension
             get
             {
                 // The native flag is treated as true only when it equals exactly 1.
-                bool R = get_IsAppendToExistingFile(_the_object) == 1;
-                return R;
+                return get_IsAppendToExistingFile(_the_object) == 1;
             }
         }
         #endregion

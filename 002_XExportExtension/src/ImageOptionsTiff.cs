@@ -40,8 +40,7 @@ namespace XExportExtension
         { 
             get 
             {
-                bool R = get_IsAppendToExistingFile((IDRS.CImageOptionsTiff*) _the_object) == 1;
-                return R;
+                return get_IsAppendToExistingFile((IDRS.CImageOptionsTiff*) _the_object) == 1;
             }
             set 
             {

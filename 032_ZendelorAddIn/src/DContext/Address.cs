@@ -27,8 +27,7 @@ namespace Zendelor.AddIn.DContext
             // them.
             Zendelor.DRID.Interop.RID outputResult = m_InternalCOMObject.DoSearch(InputResult.m_InternalDerivedCOMObject, FromPage, ToPage, SuperDoc.m_InternalCOMObject);
             // Every call wraps the engine's result in a new add-in RID object.
-            RID returnValue = new RID(outputResult);
-            return returnValue;
+            return new RID(outputResult);
         }
         #endregion
 

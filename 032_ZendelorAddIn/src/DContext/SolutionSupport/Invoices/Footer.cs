@@ -25,8 +25,7 @@ namespace Zendelor.AddIn.DContext.SolutionSupport.Invoices
         {
             // The configuration graph steers the search; only its inner COM object is passed on.
             Zendelor.DRID.Interop.RID outputResult = m_InternalCOMObject.DoSearch(InputResult.m_InternalDerivedCOMObject, CfgInp.m_InternalCOMObject, SuperDoc.m_InternalCOMObject);
-            RID returnValue = new RID(outputResult);
-            return returnValue;
+            return new RID(outputResult);
         }
         #endregion
     }
