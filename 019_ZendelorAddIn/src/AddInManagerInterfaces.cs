@@ -141,8 +141,7 @@ namespace Zendelor.AddIn
                 }
                 // Any exception thrown by the remote getter arrives wrapped in
                 // TargetInvocationException, as reflection invocation always does.
-                Zendelor.AddIn.AddInManager.ConstraintInfo result = ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, paramArray)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, paramArray)));
             }
         }
         
@@ -161,8 +160,7 @@ namespace Zendelor.AddIn
                     // field differs from the int indexer's for the same reason.
                     this.__vstaCacheItem8 = this.remoteType.GetProperty("Item", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(Zendelor.AddIn.AddInManager.ConstraintInfo), types, null);
                 }
-                Zendelor.AddIn.AddInManager.ConstraintInfo result = ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, paramArray)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, paramArray)));
             }
         }
         
@@ -178,8 +176,7 @@ namespace Zendelor.AddIn
             }
             // The returned enumerator is whatever the remote method yields; it is passed through
             // uncast beyond IEnumerator.
-            System.Collections.IEnumerator result = ((System.Collections.IEnumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, invokeAttr0)));
-            return result;
+            return ((System.Collections.IEnumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, invokeAttr0)));
         }
         
         public System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.ConstraintInfo> GetEnumerator()
@@ -192,8 +189,7 @@ namespace Zendelor.AddIn
                 // below.
                 this.__vstaCacheGetEnumerator5 = this.remoteType.GetMethod("GetEnumerator", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, new System.Type[0], null);
             }
-            System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.ConstraintInfo> result = ((System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.ConstraintInfo>)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, invokeAttr0)));
-            return result;
+            return ((System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.ConstraintInfo>)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, invokeAttr0)));
         }
         
         /// <summary>
@@ -213,8 +209,7 @@ namespace Zendelor.AddIn
             }
             // The unboxing cast to bool throws if the invocation returns null instead of a
             // boolean.
-            bool result = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists6)).Invoke(this, paramArray)));
-            return result;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists6)).Invoke(this, paramArray)));
         }
     }
     
@@ -319,8 +314,7 @@ namespace Zendelor.AddIn
                     // named "Fields" with this return type matches.
                     this.__vstaCacheFields0 = this.remoteType.GetProperty("Fields", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(Zendelor.AddIn.AddInManager.FieldInfoList), new System.Type[0], null);
                 }
-                Zendelor.AddIn.AddInManager.FieldInfoList result = ((Zendelor.AddIn.AddInManager.FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields0)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields0)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -333,8 +327,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCacheMethodName1 = this.remoteType.GetProperty("MethodName", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(string), new System.Type[0], null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName1)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName1)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -347,8 +340,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCacheName2 = this.remoteType.GetProperty("Name", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(string), new System.Type[0], null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -363,8 +355,7 @@ namespace Zendelor.AddIn
                 }
                 // Unboxing to the enum requires the boxed value to be of that enum type; a null
                 // result throws.
-                EConstraintType result = ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType3)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType3)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -378,8 +369,7 @@ namespace Zendelor.AddIn
                     this.__vstaCachePriority4 = this.remoteType.GetProperty("Priority", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(int), new System.Type[0], null);
                 }
                 // Unboxing to int throws if the remote getter returns null.
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority4)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority4)).GetValue(this, invokeAttr0)));
             }
         }
     }
@@ -480,8 +470,7 @@ namespace Zendelor.AddIn
                     // reuses another's PropertyInfo.
                     this.__vstaCacheType6 = this.remoteType.GetProperty("Type", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(EConstraintType), new System.Type[0], null);
                 }
-                EConstraintType result = ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType6)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType6)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -494,8 +483,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCacheName7 = this.remoteType.GetProperty("Name", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(string), new System.Type[0], null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName7)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName7)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -510,8 +498,7 @@ namespace Zendelor.AddIn
                 }
                 // The priority comes back boxed and is unboxed here; a null return throws
                 // NullReferenceException.
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority8)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority8)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -524,8 +511,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCacheMethodName9 = this.remoteType.GetProperty("MethodName", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(string), new System.Type[0], null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName9)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName9)).GetValue(this, invokeAttr0)));
             }
         }
         
@@ -540,8 +526,7 @@ namespace Zendelor.AddIn
                     // cast to the concrete FieldInfoList proxy type.
                     this.__vstaCacheFields10 = this.remoteType.GetProperty("Fields", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(Zendelor.AddIn.AddInManager.FieldInfoList), new System.Type[0], null);
                 }
-                Zendelor.AddIn.AddInManager.FieldInfoList result = ((Zendelor.AddIn.AddInManager.FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields10)).GetValue(this, invokeAttr0)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields10)).GetValue(this, invokeAttr0)));
             }
         }
     }
@@ -645,8 +630,7 @@ namespace Zendelor.AddIn
                     // positional indexer among the "Item" properties.
                     this.__vstaCacheItem1 = this.remoteType.GetProperty("Item", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(Zendelor.AddIn.AddInManager.FieldInfo), types, null);
                 }
-                Zendelor.AddIn.AddInManager.FieldInfo result = ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, paramArray)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, paramArray)));
             }
         }
         
@@ -664,8 +648,7 @@ namespace Zendelor.AddIn
                     // The string parameter type selects the indexer that looks a field up by name.
                     this.__vstaCacheItem2 = this.remoteType.GetProperty("Item", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(Zendelor.AddIn.AddInManager.FieldInfo), types, null);
                 }
-                Zendelor.AddIn.AddInManager.FieldInfo result = ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, paramArray)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, paramArray)));
             }
         }
         
@@ -683,8 +666,7 @@ namespace Zendelor.AddIn
                 this.__vstaCacheExists0 = this.remoteType.GetMethod("Exists", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, types, null);
             }
             // A null result from the remote call makes this unboxing cast throw.
-            bool result = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, paramArray)));
-            return result;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, paramArray)));
         }
     }
     
@@ -789,8 +771,7 @@ namespace Zendelor.AddIn
                     // because two properties named "Item" exist.
                     this.__vstaCacheItem7 = this.remoteType.GetProperty("Item", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(Zendelor.AddIn.AddInManager.FieldInfo), types, null);
                 }
-                Zendelor.AddIn.AddInManager.FieldInfo result = ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, paramArray)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, paramArray)));
             }
         }
         
@@ -809,8 +790,7 @@ namespace Zendelor.AddIn
                     // overload's PropertyInfo.
                     this.__vstaCacheItem8 = this.remoteType.GetProperty("Item", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty, null, typeof(Zendelor.AddIn.AddInManager.FieldInfo), types, null);
                 }
-                Zendelor.AddIn.AddInManager.FieldInfo result = ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, paramArray)));
-                return result;
+                return ((Zendelor.AddIn.AddInManager.FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, paramArray)));
             }
         }
         
@@ -823,8 +803,7 @@ namespace Zendelor.AddIn
                 // instead of the generic public one.
                 this.__vstaCacheGetEnumerator0 = this.remoteType.GetInterface("System.Collections.IEnumerable").GetMethod("GetEnumerator", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, new System.Type[0], null);
             }
-            System.Collections.IEnumerator result = ((System.Collections.IEnumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, invokeAttr0)));
-            return result;
+            return ((System.Collections.IEnumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, invokeAttr0)));
         }
         
         public System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.FieldInfo> GetEnumerator()
@@ -836,8 +815,7 @@ namespace Zendelor.AddIn
                 // the generic enumerator of FieldInfo.
                 this.__vstaCacheGetEnumerator5 = this.remoteType.GetMethod("GetEnumerator", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod, null, new System.Type[0], null);
             }
-            System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.FieldInfo> result = ((System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.FieldInfo>)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, invokeAttr0)));
-            return result;
+            return ((System.Collections.Generic.IEnumerator<Zendelor.AddIn.AddInManager.FieldInfo>)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, invokeAttr0)));
         }
         
         public bool Exists(string FieldName)
@@ -853,8 +831,7 @@ namespace Zendelor.AddIn
             }
             // Any failure inside the remote Exists reaches the caller as
             // TargetInvocationException. A null return throws on unboxing.
-            bool result = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists6)).Invoke(this, paramArray)));
-            return result;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists6)).Invoke(this, paramArray)));
         }
     }
     

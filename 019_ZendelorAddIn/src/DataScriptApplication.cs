@@ -165,8 +165,7 @@ namespace Zendelor.AddIn
                 // Lookup requires the host property to be public, instance and exactly bool; a
                 // mismatch leaves the cache null and the GetValue call throws.
                 if (((MemberInfo)(object)__vstaCachePreviousHandlerCalled8 == null)) { __vstaCachePreviousHandlerCalled8 = (MemberInfo)(object)this.remoteType.GetProperty("PreviousHandlerCalled", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), null, typeof(bool), new Type[0], null); }
-                bool __ret_local = (bool)((((PropertyInfo)(object)__vstaCachePreviousHandlerCalled8).GetValue(this, __args_local)));
-                return __ret_local;
+                return (bool)((((PropertyInfo)(object)__vstaCachePreviousHandlerCalled8).GetValue(this, __args_local)));
             }
         }
 
@@ -181,8 +180,7 @@ namespace Zendelor.AddIn
                 object[] __args_local = new object[0];
                 // Declared type must be object exactly for the lookup to bind.
                 if (((MemberInfo)(object)__vstaCachePreviousHandlerResult9 == null)) { __vstaCachePreviousHandlerResult9 = (MemberInfo)(object)this.remoteType.GetProperty("PreviousHandlerResult", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty), null, typeof(object), new Type[0], null); }
-                object __ret_local = (((PropertyInfo)(object)__vstaCachePreviousHandlerResult9).GetValue(this, __args_local));
-                return __ret_local;
+                return (((PropertyInfo)(object)__vstaCachePreviousHandlerResult9).GetValue(this, __args_local));
             }
         }
 

@@ -294,8 +294,7 @@ namespace Zendelor.AddIn
 				{
 					__vstaCachePreviousHandlerCalled13 = remoteType.GetProperty("PreviousHandlerCalled", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(bool), new Type[0], null);
 				}
-				bool retVal_5 = ((bool)((System.Reflection.PropertyInfo)__vstaCachePreviousHandlerCalled13).GetValue(this, args_5));
-				return retVal_5;
+				return ((bool)((System.Reflection.PropertyInfo)__vstaCachePreviousHandlerCalled13).GetValue(this, args_5));
 			}
 			
 		}
@@ -310,8 +309,7 @@ namespace Zendelor.AddIn
 				{
 					__vstaCachePreviousHandlerResult14 = remoteType.GetProperty("PreviousHandlerResult", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(object), new Type[0], null);
 				}
-				object retVal_6 = (((System.Reflection.PropertyInfo)__vstaCachePreviousHandlerResult14).GetValue(this, args_6));
-				return retVal_6;
+				return (((System.Reflection.PropertyInfo)__vstaCachePreviousHandlerResult14).GetValue(this, args_6));
 			}
 			
 		}

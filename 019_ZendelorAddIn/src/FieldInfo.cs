@@ -90,8 +90,7 @@ namespace Zendelor.AddIn {
                 }
                 // Unboxing to bool fails if the remote getter yields null or a value of another
                 // type.
-                bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly1)).GetValue(this, args)));
-                return result;
+                return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly1)).GetValue(this, args)));
             }
         }
 
@@ -101,8 +100,7 @@ namespace Zendelor.AddIn {
                 if ((this.__vstaCacheMustBeValid2 == null)) {
                     this.__vstaCacheMustBeValid2 = this.remoteType.GetProperty("MustBeValid", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(bool), new System.Type[0], null);
                 }
-                bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid2)).GetValue(this, args)));
-                return result;
+                return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid2)).GetValue(this, args)));
             }
         }
 
@@ -112,8 +110,7 @@ namespace Zendelor.AddIn {
                 if ((this.__vstaCacheName3 == null)) {
                     this.__vstaCacheName3 = this.remoteType.GetProperty("Name", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(string), new System.Type[0], null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName3)).GetValue(this, args)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName3)).GetValue(this, args)));
             }
         }
     }

@@ -103,8 +103,7 @@ namespace Zendelor.AddIn {
                 }
                 // The getter is invoked on this proxy rather than on RemoteObject, so the lookup
                 // relies on remoteType being a type this proxy satisfies.
-                bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly0)).GetValue(this, args)));
-                return result;
+                return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly0)).GetValue(this, args)));
             }
         }
         
@@ -114,8 +113,7 @@ namespace Zendelor.AddIn {
                 if ((this.__vstaCacheMustBeValid1 == null)) {
                     this.__vstaCacheMustBeValid1 = this.remoteType.GetProperty("MustBeValid", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(bool), new System.Type[0], null);
                 }
-                bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid1)).GetValue(this, args)));
-                return result;
+                return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid1)).GetValue(this, args)));
             }
         }
         
@@ -128,8 +126,7 @@ namespace Zendelor.AddIn {
                 if ((this.__vstaCacheName2 == null)) {
                     this.__vstaCacheName2 = this.remoteType.GetProperty("Name", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(string), new System.Type[0], null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, args)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, args)));
             }
         }
     }

@@ -418,8 +418,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCachePreviousHandlerResult14 = remoteType.GetProperty("PreviousHandlerResult", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(object), new System.Type[0], null);
                 }
-                object temp_prop = (((System.Reflection.PropertyInfo)this.__vstaCachePreviousHandlerResult14).GetValue(this, invokeAttr));
-                return temp_prop;
+                return (((System.Reflection.PropertyInfo)this.__vstaCachePreviousHandlerResult14).GetValue(this, invokeAttr));
             }
         }
 #if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
@@ -621,8 +620,7 @@ namespace Zendelor.AddIn
                     this.__vstaCacheItem8 = remoteType.GetProperty("Item", (System.Reflection.BindingFlags.Public | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(object), new System.Type[1] {
                 typeof(string)}, null);
                 }
-                object cachedReturnValue = (((System.Reflection.PropertyInfo)this.__vstaCacheItem8).GetValue(this, invokeAttr));
-                return cachedReturnValue;
+                return (((System.Reflection.PropertyInfo)this.__vstaCacheItem8).GetValue(this, invokeAttr));
             }
             set
             {
@@ -650,8 +648,7 @@ namespace Zendelor.AddIn
                     this.__vstaCacheCount9 = remoteType.GetProperty("Count", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(int), new System.Type[0], null);
                 }
                 // The cast unboxes the result directly, so the remote property must return an int.
-                int cachedReturnValue = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheCount9)).GetValue(this, invokeAttr)));
-                return cachedReturnValue;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheCount9)).GetValue(this, invokeAttr)));
             }
         }
         public string[] Keys
@@ -663,8 +660,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCacheKeys10 = remoteType.GetProperty("Keys", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(string[]), new System.Type[0], null);
                 }
-                string[] cachedReturnValue = ((string[])(((System.Reflection.PropertyInfo)(this.__vstaCacheKeys10)).GetValue(this, invokeAttr)));
-                return cachedReturnValue;
+                return ((string[])(((System.Reflection.PropertyInfo)(this.__vstaCacheKeys10)).GetValue(this, invokeAttr)));
             }
         }
         public object[] Values
@@ -676,8 +672,7 @@ namespace Zendelor.AddIn
                 {
                     this.__vstaCacheValues11 = remoteType.GetProperty("Values", System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty, null, typeof(object[]), new System.Type[0], null);
                 }
-                object[] cachedReturnValue = ((object[])(((System.Reflection.PropertyInfo)(this.__vstaCacheValues11)).GetValue(this, invokeAttr)));
-                return cachedReturnValue;
+                return ((object[])(((System.Reflection.PropertyInfo)(this.__vstaCacheValues11)).GetValue(this, invokeAttr)));
             }
         }
         public EFieldEntryType GetEntryType(string Key)
@@ -689,8 +684,7 @@ namespace Zendelor.AddIn
                 this.__vstaCacheGetEntryType0 = remoteType.GetMethod("GetEntryType", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance)), null, new System.Type[1] {
                 typeof(string)}, null);
             }
-            EFieldEntryType cachedReturnValue = ((EFieldEntryType)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEntryType0)).Invoke(this, invokeAttr)));
-            return cachedReturnValue;
+            return ((EFieldEntryType)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEntryType0)).Invoke(this, invokeAttr)));
         }
         public System.IntPtr GetFieldIntPtr(string Key)
         {
@@ -701,8 +695,7 @@ namespace Zendelor.AddIn
                 this.__vstaCacheGetFieldIntPtr1 = remoteType.GetMethod("GetFieldIntPtr", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance)), null, new System.Type[1] {
                 typeof(string)}, null);
             }
-            IntPtr cachedReturnValue = ((System.IntPtr)(((System.Reflection.MethodInfo)(this.__vstaCacheGetFieldIntPtr1)).Invoke(this, invokeAttr)));
-            return cachedReturnValue;
+            return ((System.IntPtr)(((System.Reflection.MethodInfo)(this.__vstaCacheGetFieldIntPtr1)).Invoke(this, invokeAttr)));
         }
         /// <summary>
         /// Despite the name, the result is an int array and not an IntPtr array. The cast requires
@@ -718,8 +711,7 @@ namespace Zendelor.AddIn
                 typeof(string)}, null);
             }
             // The value is cast, not converted, so any other runtime array type fails here.
-            int[] cachedReturnValue = ((int[])(((System.Reflection.MethodInfo)(this.__vstaCacheGetFieldArrayIntPtr2)).Invoke(this, invokeAttr)));
-            return cachedReturnValue;
+            return ((int[])(((System.Reflection.MethodInfo)(this.__vstaCacheGetFieldArrayIntPtr2)).Invoke(this, invokeAttr)));
         }
         public bool ContainsKey(string Key)
         {
@@ -730,8 +722,7 @@ namespace Zendelor.AddIn
                 this.__vstaCacheContainsKey5 = remoteType.GetMethod("ContainsKey", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance)), null, new System.Type[1] {
                 typeof(string)}, null);
             }
-            bool cachedReturnValue = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheContainsKey5)).Invoke(this, invokeAttr)));
-            return cachedReturnValue;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheContainsKey5)).Invoke(this, invokeAttr)));
         }
         /// <summary>
         /// The lookup binds to the overload taking object, so any value type passed in arrives
@@ -746,8 +737,7 @@ namespace Zendelor.AddIn
                 this.__vstaCacheContainsValue6 = remoteType.GetMethod("ContainsValue", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance)), null, new System.Type[1] {
                 typeof(object)}, null);
             }
-            bool cachedReturnValue = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheContainsValue6)).Invoke(this, invokeAttr)));
-            return cachedReturnValue;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheContainsValue6)).Invoke(this, invokeAttr)));
         }
     }
     /// <summary>
@@ -847,8 +837,7 @@ namespace Zendelor.AddIn
                     this.__vstaCacheItem1 = remoteType.GetProperty("Item", (System.Reflection.BindingFlags.Public | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(Zendelor.AddIn.AddInManager.ConstraintInfo), new System.Type[1] {
                 typeof(int)}, null);
                 }
-                Zendelor.AddIn.AddInManager.ConstraintInfo cachedReturnValue = ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, invokeAttr)));
-                return cachedReturnValue;
+                return ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, invokeAttr)));
             }
         }
         public Zendelor.AddIn.AddInManager.ConstraintInfo this[string index]
@@ -862,8 +851,7 @@ namespace Zendelor.AddIn
                     this.__vstaCacheItem2 = remoteType.GetProperty("Item", (System.Reflection.BindingFlags.Public | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(Zendelor.AddIn.AddInManager.ConstraintInfo), new System.Type[1] {
                 typeof(string)}, null);
                 }
-                Zendelor.AddIn.AddInManager.ConstraintInfo cachedReturnValue = ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, invokeAttr)));
-                return cachedReturnValue;
+                return ((Zendelor.AddIn.AddInManager.ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, invokeAttr)));
             }
         }
         /// <summary>
@@ -879,8 +867,7 @@ namespace Zendelor.AddIn
                 this.__vstaCacheExists0 = remoteType.GetMethod("Exists", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.Instance)), null, new System.Type[1] {
                 typeof(string)}, null);
             }
-            bool cachedReturnValue = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, invokeAttr)));
-            return cachedReturnValue;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, invokeAttr)));
         }
     }
 

@@ -68,8 +68,7 @@ namespace Zendelor.AddIn
             }
             // The cast requires the remote method to return a DBDialogConfig or null. Any other
             // type throws InvalidCastException.
-            Zendelor.AddIn.Verify.DBDialogConfig retVal = ((Zendelor.AddIn.Verify.DBDialogConfig)(((System.Reflection.MethodInfo)(this.__vstaCacheCreateNewDBDialogConfig)).Invoke(this, objs)));
-            return retVal;
+            return ((Zendelor.AddIn.Verify.DBDialogConfig)(((System.Reflection.MethodInfo)(this.__vstaCacheCreateNewDBDialogConfig)).Invoke(this, objs)));
         }
 
 
@@ -324,8 +323,7 @@ namespace Zendelor.AddIn
                                 | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(bool), new System.Type[0], null); }
                 // The value is read from the host through reflection on every access, so it always
                 // reflects the current host state rather than a value cached on the proxy.
-                bool retValue = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCachePreviousHandlerCalled31)).GetValue(this, objs)));
-                return retValue;
+                return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCachePreviousHandlerCalled31)).GetValue(this, objs)));
             }
         }
         
@@ -336,8 +334,7 @@ namespace Zendelor.AddIn
                                 | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(object), new System.Type[0], null); }
                 // Returned as a plain object. The caller has to cast it to the type the previous
                 // handler produced.
-                object retValue = (((System.Reflection.PropertyInfo)this.__vstaCachePreviousHandlerResult32).GetValue(this, objs));
-                return retValue;
+                return (((System.Reflection.PropertyInfo)this.__vstaCachePreviousHandlerResult32).GetValue(this, objs));
             }
         }
         

@@ -120,8 +120,7 @@ namespace Zendelor.AddIn.AddInManager
                 }
                 // Exceptions raised by the remote getter arrive wrapped in
                 // TargetInvocationException, because the call goes through reflection.
-                ConstraintInfo result = ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, parameters)));
-                return result;
+                return ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, parameters)));
             }
         }
         
@@ -141,8 +140,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(ConstraintInfo), new System.Type[] {
                                 typeof(string)}, null);
                 }
-                ConstraintInfo result = ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, parameters)));
-                return result;
+                return ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, parameters)));
             }
         }
         
@@ -161,8 +159,7 @@ namespace Zendelor.AddIn.AddInManager
             }
             // The result is unboxed directly, so a null return from the invoked member throws
             // instead of reading as false.
-            bool result = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, parameters)));
-            return result;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, parameters)));
         }
     }
     
@@ -272,8 +269,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(ConstraintInfo), new System.Type[] {
                                 typeof(int)}, null);
                 }
-                ConstraintInfo result = ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, parameters)));
-                return result;
+                return ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, parameters)));
             }
         }
         
@@ -292,8 +288,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(ConstraintInfo), new System.Type[] {
                                 typeof(string)}, null);
                 }
-                ConstraintInfo result = ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, parameters)));
-                return result;
+                return ((ConstraintInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, parameters)));
             }
         }
 
@@ -312,8 +307,7 @@ namespace Zendelor.AddIn.AddInManager
                                 | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.InvokeMethod)), null, new System.Type[] {
                             }, null);
             }
-            IEnumerator result = ((IEnumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, parameters)));
-            return result;
+            return ((IEnumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, parameters)));
         }
         
         /// <summary>
@@ -332,8 +326,7 @@ namespace Zendelor.AddIn.AddInManager
             }
             // Unboxing and casting happen together, so an enumerator of another element type fails
             // here with InvalidCastException.
-            IEnumerator<ConstraintInfo> result = ((IEnumerator<ConstraintInfo>)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, parameters)));
-            return result;
+            return ((IEnumerator<ConstraintInfo>)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, parameters)));
         }
 
         /// <summary>
@@ -350,8 +343,7 @@ namespace Zendelor.AddIn.AddInManager
                             typeof(string)}, null);
             }
             // A null result from the remote member throws on unboxing to bool.
-            bool result = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists6)).Invoke(this, parameters)));
-            return result;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists6)).Invoke(this, parameters)));
         }
     }
     
@@ -462,8 +454,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(FieldInfoList), new System.Type[] {
                                 }, null);
                 }
-                FieldInfoList result = ((FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields0)).GetValue(this, parameters)));
-                return result;
+                return ((FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields0)).GetValue(this, parameters)));
             }
         }
         
@@ -479,8 +470,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(string), new System.Type[] {
                                 }, null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName1)).GetValue(this, parameters)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName1)).GetValue(this, parameters)));
             }
         }
         
@@ -496,8 +486,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(string), new System.Type[] {
                                 }, null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, parameters)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, parameters)));
             }
         }
         
@@ -514,8 +503,7 @@ namespace Zendelor.AddIn.AddInManager
                                 }, null);
                 }
                 // The returned value is unboxed directly to the enum. A null result throws.
-                EConstraintType result = ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType3)).GetValue(this, parameters)));
-                return result;
+                return ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType3)).GetValue(this, parameters)));
             }
         }
         
@@ -535,8 +523,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(int), new System.Type[] {
                                 }, null);
                 }
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority4)).GetValue(this, parameters)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority4)).GetValue(this, parameters)));
             }
         }
     }
@@ -644,8 +631,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(EConstraintType), new System.Type[] {
                                 }, null);
                 }
-                EConstraintType result = ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType6)).GetValue(this, parameters)));
-                return result;
+                return ((EConstraintType)(((System.Reflection.PropertyInfo)(this.__vstaCacheType6)).GetValue(this, parameters)));
             }
         }
         
@@ -661,8 +647,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(string), new System.Type[] {
                                 }, null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName7)).GetValue(this, parameters)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName7)).GetValue(this, parameters)));
             }
         }
         
@@ -681,8 +666,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(int), new System.Type[] {
                                 }, null);
                 }
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority8)).GetValue(this, parameters)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCachePriority8)).GetValue(this, parameters)));
             }
         }
         
@@ -698,8 +682,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(string), new System.Type[] {
                                 }, null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName9)).GetValue(this, parameters)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheMethodName9)).GetValue(this, parameters)));
             }
         }
         
@@ -719,8 +702,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(FieldInfoList), new System.Type[] {
                                 }, null);
                 }
-                FieldInfoList result = ((FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields10)).GetValue(this, parameters)));
-                return result;
+                return ((FieldInfoList)(((System.Reflection.PropertyInfo)(this.__vstaCacheFields10)).GetValue(this, parameters)));
             }
         }
     }
@@ -824,8 +806,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(FieldInfo), new System.Type[] {
                                 typeof(int)}, null);
                 }
-                FieldInfo result = ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, parameters)));
-                return result;
+                return ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem1)).GetValue(this, parameters)));
             }
         }
         
@@ -844,8 +825,7 @@ namespace Zendelor.AddIn.AddInManager
                                     | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.GetProperty)), null, typeof(FieldInfo), new System.Type[] {
                                 typeof(string)}, null);
                 }
-                FieldInfo result = ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, parameters)));
-                return result;
+                return ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem2)).GetValue(this, parameters)));
             }
         }
         
@@ -863,8 +843,7 @@ namespace Zendelor.AddIn.AddInManager
                             typeof(string)}, null);
             }
             // The result is unboxed to bool, so a null return throws.
-            bool result = ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, parameters)));
-            return result;
+            return ((bool)(((System.Reflection.MethodInfo)(this.__vstaCacheExists0)).Invoke(this, parameters)));
         }
     }
 }

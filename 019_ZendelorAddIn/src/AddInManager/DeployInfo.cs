@@ -111,8 +111,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheAddInType2 == null)) {
 					this.__vstaCacheAddInType2 = this.remoteType.GetProperty("AddInType", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(Zendelor.AddIn.AddInManager.EAddInType), new System.Type[0], null);
 				}
-				Zendelor.AddIn.AddInManager.EAddInType __retVal = ((Zendelor.AddIn.AddInManager.EAddInType)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInType2)).GetValue(this, args)));
-				return __retVal;
+				return ((Zendelor.AddIn.AddInManager.EAddInType)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInType2)).GetValue(this, args)));
 			}
 		}
 		
@@ -122,8 +121,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheAddInName3 == null)) {
 					this.__vstaCacheAddInName3 = this.remoteType.GetProperty("AddInName", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInName3)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInName3)).GetValue(this, args)));
 			}
 		}
 		
@@ -133,8 +131,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheAssemblySourcePath4 == null)) {
 					this.__vstaCacheAssemblySourcePath4 = this.remoteType.GetProperty("AssemblySourcePath", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySourcePath4)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySourcePath4)).GetValue(this, args)));
 			}
 		}
 		
@@ -144,8 +141,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheAssemblyDeployPath5 == null)) {
 					this.__vstaCacheAssemblyDeployPath5 = this.remoteType.GetProperty("AssemblyDeployPath", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyDeployPath5)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyDeployPath5)).GetValue(this, args)));
 			}
 		}
 		
@@ -155,8 +151,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheAssemblySize6 == null)) {
 					this.__vstaCacheAssemblySize6 = this.remoteType.GetProperty("AssemblySize", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.Int64), new System.Type[0], null);
 				}
-				System.Int64 __retVal = ((System.Int64)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySize6)).GetValue(this, args)));
-				return __retVal;
+				return ((System.Int64)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySize6)).GetValue(this, args)));
 			}
 		}
 		
@@ -166,8 +161,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheAssemblyTimeStamp7 == null)) {
 					this.__vstaCacheAssemblyTimeStamp7 = this.remoteType.GetProperty("AssemblyTimeStamp", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.DateTime), new System.Type[0], null);
 				}
-				System.DateTime __retVal = ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyTimeStamp7)).GetValue(this, args)));
-				return __retVal;
+				return ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyTimeStamp7)).GetValue(this, args)));
 			}
 		}
 		
@@ -177,8 +171,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheExternalFiles8 == null)) {
 					this.__vstaCacheExternalFiles8 = this.remoteType.GetProperty("ExternalFiles", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(Zendelor.AddIn.AddInManager.IExternalFileInfo[]), new System.Type[0], null);
 				}
-				Zendelor.AddIn.AddInManager.IExternalFileInfo[] __retVal = ((Zendelor.AddIn.AddInManager.IExternalFileInfo[])(((System.Reflection.PropertyInfo)(this.__vstaCacheExternalFiles8)).GetValue(this, args)));
-				return __retVal;
+				return ((Zendelor.AddIn.AddInManager.IExternalFileInfo[])(((System.Reflection.PropertyInfo)(this.__vstaCacheExternalFiles8)).GetValue(this, args)));
 			}
 		}
 		
@@ -195,8 +188,7 @@ namespace Zendelor.AddIn.AddInManager {
 			}
 			// The boxed result is unboxed to bool, so the remote method must return exactly a
 			// Boolean.
-			System.Boolean __retVal = ((System.Boolean)(((System.Reflection.MethodInfo)(this.__vstaCacheIsSameFileList0)).Invoke(this, args)));
-			return __retVal;
+			return ((System.Boolean)(((System.Reflection.MethodInfo)(this.__vstaCacheIsSameFileList0)).Invoke(this, args)));
 		}
 		
 		/// <summary>
@@ -208,8 +200,7 @@ namespace Zendelor.AddIn.AddInManager {
 			if ((this.__vstaCacheGetSizeOfFileList1 == null)) {
 				this.__vstaCacheGetSizeOfFileList1 = this.remoteType.GetMethod("GetSizeOfFileList", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, new System.Type[0], null);
 			}
-			System.Int64 __retVal = ((System.Int64)(((System.Reflection.MethodInfo)(this.__vstaCacheGetSizeOfFileList1)).Invoke(this, args)));
-			return __retVal;
+			return ((System.Int64)(((System.Reflection.MethodInfo)(this.__vstaCacheGetSizeOfFileList1)).Invoke(this, args)));
 		}
 	}
 }

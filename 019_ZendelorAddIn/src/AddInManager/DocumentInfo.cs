@@ -90,8 +90,7 @@ namespace Zendelor.AddIn.AddInManager
 					// class and does not match the one in IDocumentInfoClass.
 					this.__vstaCacheName6 = this.remoteType.GetProperty("Name", BindingFlags.GetProperty | BindingFlags.Public | BindingFlags.Instance, null, typeof(string), new Type[] { }, null);
 				}
-				string returnValue = (string)((PropertyInfo)(this.__vstaCacheName6)).GetValue(this, args);
-				return returnValue;
+				return (string)((PropertyInfo)(this.__vstaCacheName6)).GetValue(this, args);
 			}
 		}
 
@@ -106,8 +105,7 @@ namespace Zendelor.AddIn.AddInManager
 				{
 					this.__vstaCacheConstraints7 = this.remoteType.GetProperty("Constraints", BindingFlags.GetProperty | BindingFlags.Public | BindingFlags.Instance, null, typeof(ConstraintInfoList), new Type[] { }, null);
 				}
-				ConstraintInfoList returnValue = (ConstraintInfoList)((PropertyInfo)(this.__vstaCacheConstraints7)).GetValue(this, args);
-				return returnValue;
+				return (ConstraintInfoList)((PropertyInfo)(this.__vstaCacheConstraints7)).GetValue(this, args);
 			}
 		}
 	}

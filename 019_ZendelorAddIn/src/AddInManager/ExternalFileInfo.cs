@@ -96,8 +96,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheName1 == null)) {
 					this.__vstaCacheName1 = this.remoteType.GetProperty("Name", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheName1)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheName1)).GetValue(this, args)));
 			}
 		}
 		
@@ -107,8 +106,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheSourcePath2 == null)) {
 					this.__vstaCacheSourcePath2 = this.remoteType.GetProperty("SourcePath", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheSourcePath2)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheSourcePath2)).GetValue(this, args)));
 			}
 		}
 		
@@ -118,8 +116,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheDeployPath3 == null)) {
 					this.__vstaCacheDeployPath3 = this.remoteType.GetProperty("DeployPath", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheDeployPath3)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheDeployPath3)).GetValue(this, args)));
 			}
 		}
 		
@@ -133,8 +130,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheFileSize4 == null)) {
 					this.__vstaCacheFileSize4 = this.remoteType.GetProperty("FileSize", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.Int64), new System.Type[0], null);
 				}
-				System.Int64 __retVal = ((System.Int64)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileSize4)).GetValue(this, args)));
-				return __retVal;
+				return ((System.Int64)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileSize4)).GetValue(this, args)));
 			}
 		}
 		
@@ -148,8 +144,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheFileTimeStamp5 == null)) {
 					this.__vstaCacheFileTimeStamp5 = this.remoteType.GetProperty("FileTimeStamp", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.DateTime), new System.Type[0], null);
 				}
-				System.DateTime __retVal = ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileTimeStamp5)).GetValue(this, args)));
-				return __retVal;
+				return ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileTimeStamp5)).GetValue(this, args)));
 			}
 		}
 		
@@ -164,8 +159,7 @@ namespace Zendelor.AddIn.AddInManager {
 				this.__vstaCacheIsSameFile0 = this.remoteType.GetMethod("IsSameFile", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, new System.Type[] {
 							typeof(Zendelor.AddIn.AddInManager.IExternalFileInfo)}, null);
 			}
-			System.Boolean __retVal = ((System.Boolean)(((System.Reflection.MethodInfo)(this.__vstaCacheIsSameFile0)).Invoke(this, args)));
-			return __retVal;
+			return ((System.Boolean)(((System.Reflection.MethodInfo)(this.__vstaCacheIsSameFile0)).Invoke(this, args)));
 		}
 	}
 	/// <summary>
@@ -257,8 +251,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheName1 == null)) {
 					this.__vstaCacheName1 = this.remoteType.GetProperty("Name", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheName1)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheName1)).GetValue(this, args)));
 			}
 		}
 		
@@ -268,8 +261,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheSourcePath2 == null)) {
 					this.__vstaCacheSourcePath2 = this.remoteType.GetProperty("SourcePath", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheSourcePath2)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheSourcePath2)).GetValue(this, args)));
 			}
 		}
 		
@@ -279,8 +271,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheDeployPath3 == null)) {
 					this.__vstaCacheDeployPath3 = this.remoteType.GetProperty("DeployPath", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.String), new System.Type[0], null);
 				}
-				System.String __retVal = ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheDeployPath3)).GetValue(this, args)));
-				return __retVal;
+				return ((System.String)(((System.Reflection.PropertyInfo)(this.__vstaCacheDeployPath3)).GetValue(this, args)));
 			}
 		}
 		
@@ -290,8 +281,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheFileSize4 == null)) {
 					this.__vstaCacheFileSize4 = this.remoteType.GetProperty("FileSize", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.Int64), new System.Type[0], null);
 				}
-				System.Int64 __retVal = ((System.Int64)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileSize4)).GetValue(this, args)));
-				return __retVal;
+				return ((System.Int64)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileSize4)).GetValue(this, args)));
 			}
 		}
 		
@@ -301,8 +291,7 @@ namespace Zendelor.AddIn.AddInManager {
 				if ((this.__vstaCacheFileTimeStamp5 == null)) {
 					this.__vstaCacheFileTimeStamp5 = this.remoteType.GetProperty("FileTimeStamp", (System.Reflection.BindingFlags.GetProperty | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, typeof(System.DateTime), new System.Type[0], null);
 				}
-				System.DateTime __retVal = ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileTimeStamp5)).GetValue(this, args)));
-				return __retVal;
+				return ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheFileTimeStamp5)).GetValue(this, args)));
 			}
 		}
 		
@@ -316,8 +305,7 @@ namespace Zendelor.AddIn.AddInManager {
 				this.__vstaCacheIsSameFile0 = this.remoteType.GetMethod("IsSameFile", (System.Reflection.BindingFlags.InvokeMethod | (System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.Public)), null, new System.Type[] {
 							typeof(Zendelor.AddIn.AddInManager.IExternalFileInfo)}, null);
 			}
-			System.Boolean __retVal = ((System.Boolean)(((System.Reflection.MethodInfo)(this.__vstaCacheIsSameFile0)).Invoke(this, args)));
-			return __retVal;
+			return ((System.Boolean)(((System.Reflection.MethodInfo)(this.__vstaCacheIsSameFile0)).Invoke(this, args)));
 		}
 	}
 }

@@ -127,8 +127,7 @@ namespace Zendelor.AddIn.AddInManager
 					// search.
 					this.__vstaCacheVersion13 = this.remoteType.GetProperty("Version", BindingFlags.GetProperty | BindingFlags.Public | BindingFlags.Instance, null, typeof(string), new Type[] { }, null);
 				}
-				string returnValue = (string)((PropertyInfo)(this.__vstaCacheVersion13)).GetValue(this, args);
-				return returnValue;
+				return (string)((PropertyInfo)(this.__vstaCacheVersion13)).GetValue(this, args);
 			}
 		}
 
@@ -143,8 +142,7 @@ namespace Zendelor.AddIn.AddInManager
 				{
 					this.__vstaCacheStorageManager14 = this.remoteType.GetProperty("StorageManager", BindingFlags.GetProperty | BindingFlags.Public | BindingFlags.Instance, null, typeof(IStorageManager), new Type[] { }, null);
 				}
-				IStorageManager returnValue = (IStorageManager)((PropertyInfo)(this.__vstaCacheStorageManager14)).GetValue(this, args);
-				return returnValue;
+				return (IStorageManager)((PropertyInfo)(this.__vstaCacheStorageManager14)).GetValue(this, args);
 			}
 		}
 
@@ -183,8 +181,7 @@ namespace Zendelor.AddIn.AddInManager
 			{
 				this.__vstaCacheExistsDataEvent2 = this.remoteType.GetMethod("ExistsDataEvent", BindingFlags.InvokeMethod | BindingFlags.Public | BindingFlags.Instance, null, new Type[] { typeof(EDataHandlerType), typeof(string), typeof(string) }, null);
 			}
-			bool returnValue = (bool)((MethodInfo)(this.__vstaCacheExistsDataEvent2)).Invoke(this, args);
-			return returnValue;
+			return (bool)((MethodInfo)(this.__vstaCacheExistsDataEvent2)).Invoke(this, args);
 		}
 
 		private MemberInfo __vstaCacheFireDataEvent3;
@@ -218,8 +215,7 @@ namespace Zendelor.AddIn.AddInManager
 			}
 			// The cast fails if the remote call returns an object that is not a
 			// ConstraintInfoList; a null return passes through unchanged.
-			ConstraintInfoList returnValue = (ConstraintInfoList)((MethodInfo)(this.__vstaCacheGetConstraints4)).Invoke(this, args);
-			return returnValue;
+			return (ConstraintInfoList)((MethodInfo)(this.__vstaCacheGetConstraints4)).Invoke(this, args);
 		}
 
 		private MemberInfo __vstaCacheExistsConstraint5;
@@ -231,8 +227,7 @@ namespace Zendelor.AddIn.AddInManager
 			{
 				this.__vstaCacheExistsConstraint5 = this.remoteType.GetMethod("ExistsConstraint", BindingFlags.InvokeMethod | BindingFlags.Public | BindingFlags.Instance, null, new Type[] { typeof(string), typeof(string) }, null);
 			}
-			bool returnValue = (bool)((MethodInfo)(this.__vstaCacheExistsConstraint5)).Invoke(this, args);
-			return returnValue;
+			return (bool)((MethodInfo)(this.__vstaCacheExistsConstraint5)).Invoke(this, args);
 		}
 
 		private MemberInfo __vstaCacheFireConstraint6;
@@ -263,8 +258,7 @@ namespace Zendelor.AddIn.AddInManager
 				this.__vstaCacheExistsComponentEvent7 = this.remoteType.GetMethod("ExistsComponentEvent", BindingFlags.InvokeMethod | BindingFlags.Public | BindingFlags.Instance, null, new Type[] { typeof(EComponentHandlerType), typeof(string), typeof(int) }, null);
 			}
 			// Unboxing a bool, so the remote method must return a value, never null.
-			bool returnValue = (bool)((MethodInfo)(this.__vstaCacheExistsComponentEvent7)).Invoke(this, args);
-			return returnValue;
+			return (bool)((MethodInfo)(this.__vstaCacheExistsComponentEvent7)).Invoke(this, args);
 		}
 
 		private MemberInfo __vstaCacheFireComponentEvent8;

@@ -91,8 +91,7 @@ namespace Zendelor.AddIn.AddInManager
 					// returns null and the cast below throws.
 					this.__vstaCacheConstraints0 = this.remoteType.GetProperty("Constraints", BindingFlags.GetProperty | BindingFlags.Public | BindingFlags.Instance, null, typeof(ConstraintInfoList), new Type[] { }, null);
 				}
-				ConstraintInfoList returnValue = (ConstraintInfoList)((PropertyInfo)(this.__vstaCacheConstraints0)).GetValue(this, args);
-				return returnValue;
+				return (ConstraintInfoList)((PropertyInfo)(this.__vstaCacheConstraints0)).GetValue(this, args);
 			}
 		}
 
@@ -107,8 +106,7 @@ namespace Zendelor.AddIn.AddInManager
 				{
 					this.__vstaCacheName1 = this.remoteType.GetProperty("Name", BindingFlags.GetProperty | BindingFlags.Public | BindingFlags.Instance, null, typeof(string), new Type[] { }, null);
 				}
-				string returnValue = (string)((PropertyInfo)(this.__vstaCacheName1)).GetValue(this, args);
-				return returnValue;
+				return (string)((PropertyInfo)(this.__vstaCacheName1)).GetValue(this, args);
 			}
 		}
 	}

@@ -100,8 +100,7 @@ namespace Zendelor.AddIn.AddInManager
 				{
 					this.__vstaCacheName0 = this.remoteType.GetProperty("Name", BindingFlags.GetProperty | BindingFlags.Public | BindingFlags.Instance, null, typeof(string), new Type[] { }, null);
 				}
-				string returnValue = (string)((PropertyInfo)(this.__vstaCacheName0)).GetValue(this, args);
-				return returnValue;
+				return (string)((PropertyInfo)(this.__vstaCacheName0)).GetValue(this, args);
 			}
 		}
 	}

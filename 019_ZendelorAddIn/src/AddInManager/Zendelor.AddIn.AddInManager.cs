@@ -113,8 +113,7 @@ namespace Zendelor.AddIn.AddInManager
 				// Reflection calls the getter on this proxy instance. An exception thrown inside
 				// arrives wrapped in TargetInvocationException, and an out-of-range index or
 				// unknown name shows up that way.
-				FieldInfo result = ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, invokeParams)));
-				return result;
+				return ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem7)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheItem8;
@@ -129,8 +128,7 @@ namespace Zendelor.AddIn.AddInManager
 					this.__vstaCacheItem8 = this.remoteType.GetProperty("Item", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(FieldInfo), new Type[] {
 								typeof(string)}, null);
 				}
-				FieldInfo result = ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, invokeParams)));
-				return result;
+				return ((FieldInfo)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem8)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheGetEnumerator0;
@@ -142,8 +140,7 @@ namespace Zendelor.AddIn.AddInManager
 				// binds to the interface method and not to the generic public GetEnumerator.
 				this.__vstaCacheGetEnumerator0 = this.remoteType.GetInterface("System.Collections.IEnumerable").GetMethod("GetEnumerator", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod | System.Reflection.BindingFlags.Instance), null, new Type[0], null);
 			}
-			System.Collections.IEnumerator result = ((System.Collections.IEnumerator)(((MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, invokeParams)));
-			return result;
+			return ((System.Collections.IEnumerator)(((MethodInfo)(this.__vstaCacheGetEnumerator0)).Invoke(this, invokeParams)));
 		}
 		private MemberInfo __vstaCacheGetEnumerator5;
 		public System.Collections.Generic.IEnumerator<FieldInfo> GetEnumerator()
@@ -154,8 +151,7 @@ namespace Zendelor.AddIn.AddInManager
 				// generic overload declared on the normalised type.
 				this.__vstaCacheGetEnumerator5 = this.remoteType.GetMethod("GetEnumerator", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod | System.Reflection.BindingFlags.Instance), null, new Type[0], null);
 			}
-			System.Collections.Generic.IEnumerator<FieldInfo> result = ((System.Collections.Generic.IEnumerator<FieldInfo>)(((MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, invokeParams)));
-			return result;
+			return ((System.Collections.Generic.IEnumerator<FieldInfo>)(((MethodInfo)(this.__vstaCacheGetEnumerator5)).Invoke(this, invokeParams)));
 		}
 		private MemberInfo __vstaCacheExists6;
 		public bool Exists(string FieldName)
@@ -168,8 +164,7 @@ namespace Zendelor.AddIn.AddInManager
 			}
 			// Unboxes straight to bool. A null result from the invoked member would throw
 			// NullReferenceException here.
-			bool result = ((bool)(((MethodInfo)(this.__vstaCacheExists6)).Invoke(this, invokeParams)));
-			return result;
+			return ((bool)(((MethodInfo)(this.__vstaCacheExists6)).Invoke(this, invokeParams)));
 		}
 	}
 	/// <summary>
@@ -255,8 +250,7 @@ namespace Zendelor.AddIn.AddInManager
 					// null and the getter throw.
 					this.__vstaCacheInOnly0 = this.remoteType.GetProperty("InOnly", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(bool), new Type[0], null);
 				}
-				bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly0)).GetValue(this, invokeParams)));
-				return result;
+				return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly0)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheMustBeValid1;
@@ -267,8 +261,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheMustBeValid1 == null)) {
 					this.__vstaCacheMustBeValid1 = this.remoteType.GetProperty("MustBeValid", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(bool), new Type[0], null);
 				}
-				bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid1)).GetValue(this, invokeParams)));
-				return result;
+				return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid1)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheName2;
@@ -279,8 +272,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheName2 == null)) {
 					this.__vstaCacheName2 = this.remoteType.GetProperty("Name", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(string), new Type[0], null);
 				}
-				string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, invokeParams)));
-				return result;
+				return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName2)).GetValue(this, invokeParams)));
 			}
 		}
 	}
@@ -364,8 +356,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheInOnly1 == null)) {
 					this.__vstaCacheInOnly1 = this.remoteType.GetProperty("InOnly", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(bool), new Type[0], null);
 				}
-				bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly1)).GetValue(this, invokeParams)));
-				return result;
+				return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheInOnly1)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheMustBeValid2;
@@ -376,8 +367,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheMustBeValid2 == null)) {
 					this.__vstaCacheMustBeValid2 = this.remoteType.GetProperty("MustBeValid", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(bool), new Type[0], null);
 				}
-				bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid2)).GetValue(this, invokeParams)));
-				return result;
+				return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheMustBeValid2)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheName3;
@@ -388,8 +378,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheName3 == null)) {
 					this.__vstaCacheName3 = this.remoteType.GetProperty("Name", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(string), new Type[0], null);
 				}
-				string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName3)).GetValue(this, invokeParams)));
-				return result;
+				return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheName3)).GetValue(this, invokeParams)));
 			}
 		}
 	}
@@ -475,8 +464,7 @@ namespace Zendelor.AddIn.AddInManager
 				}
 				// The boxed value is cast to EAddInType, so the remote property must return that
 				// same enum type.
-				EAddInType result = ((EAddInType)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInType2)).GetValue(this, invokeParams)));
-				return result;
+				return ((EAddInType)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInType2)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheAddInName3;
@@ -487,8 +475,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheAddInName3 == null)) {
 					this.__vstaCacheAddInName3 = this.remoteType.GetProperty("AddInName", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(string), new Type[0], null);
 				}
-				string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInName3)).GetValue(this, invokeParams)));
-				return result;
+				return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheAddInName3)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheAssemblySourcePath4;
@@ -499,8 +486,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheAssemblySourcePath4 == null)) {
 					this.__vstaCacheAssemblySourcePath4 = this.remoteType.GetProperty("AssemblySourcePath", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(string), new Type[0], null);
 				}
-				string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySourcePath4)).GetValue(this, invokeParams)));
-				return result;
+				return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySourcePath4)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheAssemblyDeployPath5;
@@ -511,8 +497,7 @@ namespace Zendelor.AddIn.AddInManager
 				if ((this.__vstaCacheAssemblyDeployPath5 == null)) {
 					this.__vstaCacheAssemblyDeployPath5 = this.remoteType.GetProperty("AssemblyDeployPath", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(string), new Type[0], null);
 				}
-				string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyDeployPath5)).GetValue(this, invokeParams)));
-				return result;
+				return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyDeployPath5)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheExternalFiles6;
@@ -525,8 +510,7 @@ namespace Zendelor.AddIn.AddInManager
 					// nothing here copies or checks it.
 					this.__vstaCacheExternalFiles6 = this.remoteType.GetProperty("ExternalFiles", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty | System.Reflection.BindingFlags.Instance), null, typeof(Zendelor.AddIn.AddInManager.IExternalFileInfo[]), new Type[0], null);
 				}
-				Zendelor.AddIn.AddInManager.IExternalFileInfo[] result = ((Zendelor.AddIn.AddInManager.IExternalFileInfo[])(((System.Reflection.PropertyInfo)(this.__vstaCacheExternalFiles6)).GetValue(this, invokeParams)));
-				return result;
+				return ((Zendelor.AddIn.AddInManager.IExternalFileInfo[])(((System.Reflection.PropertyInfo)(this.__vstaCacheExternalFiles6)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheAssemblySize7;
@@ -539,8 +523,7 @@ namespace Zendelor.AddIn.AddInManager
 				}
 				// Unboxed as long. A remote property of any other numeric type would cause
 				// InvalidCastException here.
-				long result = ((long)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySize7)).GetValue(this, invokeParams)));
-				return result;
+				return ((long)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblySize7)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheAssemblyTimeStamp8;
@@ -553,8 +536,7 @@ namespace Zendelor.AddIn.AddInManager
 				}
 				// The DateTime is passed through unchanged. Nothing here converts its Kind or time
 				// zone.
-				System.DateTime result = ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyTimeStamp8)).GetValue(this, invokeParams)));
-				return result;
+				return ((System.DateTime)(((System.Reflection.PropertyInfo)(this.__vstaCacheAssemblyTimeStamp8)).GetValue(this, invokeParams)));
 			}
 		}
 		private MemberInfo __vstaCacheIsSameFileList0;
@@ -568,8 +550,7 @@ namespace Zendelor.AddIn.AddInManager
 				this.__vstaCacheIsSameFileList0 = this.remoteType.GetMethod("IsSameFileList", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod | System.Reflection.BindingFlags.Instance), null, new Type[] {
 							typeof(IDeployInfo)}, null);
 			}
-			bool result = ((bool)(((MethodInfo)(this.__vstaCacheIsSameFileList0)).Invoke(this, invokeParams)));
-			return result;
+			return ((bool)(((MethodInfo)(this.__vstaCacheIsSameFileList0)).Invoke(this, invokeParams)));
 		}
 		private MemberInfo __vstaCacheGetSizeOfFileList1;
 		public long GetSizeOfFileList()
@@ -579,8 +560,7 @@ namespace Zendelor.AddIn.AddInManager
 				// Bound as a parameterless method returning a long that is unboxed directly.
 				this.__vstaCacheGetSizeOfFileList1 = this.remoteType.GetMethod("GetSizeOfFileList", (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.InvokeMethod | System.Reflection.BindingFlags.Instance), null, new Type[0], null);
 			}
-			long result = ((long)(((MethodInfo)(this.__vstaCacheGetSizeOfFileList1)).Invoke(this, invokeParams)));
-			return result;
+			return ((long)(((MethodInfo)(this.__vstaCacheGetSizeOfFileList1)).Invoke(this, invokeParams)));
 		}
 	}
 }

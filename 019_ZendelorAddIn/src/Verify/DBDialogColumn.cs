@@ -67,8 +67,7 @@ namespace Zendelor.AddIn.Verify
                 // lookup.
                 if (this.__vstaCacheDBColumn0 == null) { this.__vstaCacheDBColumn0 = this.remoteType.GetProperty("DBColumn", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(string), new Type[0], null); }
                 // An empty index array is passed because the property takes no indexer arguments.
-                string retobj = (string)((PropertyInfo)this.__vstaCacheDBColumn0).GetValue(this, obj_array);
-                return retobj;
+                return (string)((PropertyInfo)this.__vstaCacheDBColumn0).GetValue(this, obj_array);
             }
             set
             {
@@ -84,8 +83,7 @@ namespace Zendelor.AddIn.Verify
             {
                 object[] obj_array = new object[0];
                 if (this.__vstaCacheDisplayName1 == null) { this.__vstaCacheDisplayName1 = this.remoteType.GetProperty("DisplayName", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(string), new Type[0], null); }
-                string retobj = (string)((PropertyInfo)this.__vstaCacheDisplayName1).GetValue(this, obj_array);
-                return retobj;
+                return (string)((PropertyInfo)this.__vstaCacheDisplayName1).GetValue(this, obj_array);
             }
             set
             {
@@ -101,8 +99,7 @@ namespace Zendelor.AddIn.Verify
             {
                 object[] obj_array = new object[0];
                 if (this.__vstaCacheStartValue2 == null) { this.__vstaCacheStartValue2 = this.remoteType.GetProperty("StartValue", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(string), new Type[0], null); }
-                string retobj = (string)((PropertyInfo)this.__vstaCacheStartValue2).GetValue(this, obj_array);
-                return retobj;
+                return (string)((PropertyInfo)this.__vstaCacheStartValue2).GetValue(this, obj_array);
             }
             set
             {
@@ -119,8 +116,7 @@ namespace Zendelor.AddIn.Verify
                 object[] obj_array = new object[0];
                 if (this.__vstaCacheDBSearchMode3 == null) { this.__vstaCacheDBSearchMode3 = this.remoteType.GetProperty("DBSearchMode", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(Zendelor.AddIn.DCAT.EDBSearchMode), new Type[0], null); }
                 // The boxed value from the host is unboxed straight to the enum type.
-                Zendelor.AddIn.DCAT.EDBSearchMode retobj = (Zendelor.AddIn.DCAT.EDBSearchMode)((PropertyInfo)this.__vstaCacheDBSearchMode3).GetValue(this, obj_array);
-                return retobj;
+                return (Zendelor.AddIn.DCAT.EDBSearchMode)((PropertyInfo)this.__vstaCacheDBSearchMode3).GetValue(this, obj_array);
             }
             set
             {
@@ -137,8 +133,7 @@ namespace Zendelor.AddIn.Verify
                 object[] obj_array = new object[0];
                 if (this.__vstaCacheAsterixBeforeSearchText4 == null) { this.__vstaCacheAsterixBeforeSearchText4 = this.remoteType.GetProperty("AsterixBeforeSearchText", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(bool), new Type[0], null); }
                 // Unboxing to bool throws if the host returns null.
-                bool retobj = (bool)((PropertyInfo)this.__vstaCacheAsterixBeforeSearchText4).GetValue(this, obj_array);
-                return retobj;
+                return (bool)((PropertyInfo)this.__vstaCacheAsterixBeforeSearchText4).GetValue(this, obj_array);
             }
             set
             {
@@ -154,8 +149,7 @@ namespace Zendelor.AddIn.Verify
             {
                 object[] obj_array = new object[0];
                 if (this.__vstaCacheAsterixAfterSearchText5 == null) { this.__vstaCacheAsterixAfterSearchText5 = this.remoteType.GetProperty("AsterixAfterSearchText", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(bool), new Type[0], null); }
-                bool retobj = (bool)((PropertyInfo)this.__vstaCacheAsterixAfterSearchText5).GetValue(this, obj_array);
-                return retobj;
+                return (bool)((PropertyInfo)this.__vstaCacheAsterixAfterSearchText5).GetValue(this, obj_array);
             }
             set
             {
@@ -175,8 +169,7 @@ namespace Zendelor.AddIn.Verify
                 object[] obj_array = new object[0];
                 if (this.__vstaCacheColumnWidth6 == null) { this.__vstaCacheColumnWidth6 = this.remoteType.GetProperty("ColumnWidth", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(int), new Type[0], null); }
                 // Unboxing to int throws if the host returns null.
-                int retobj = (int)((PropertyInfo)this.__vstaCacheColumnWidth6).GetValue(this, obj_array);
-                return retobj;
+                return (int)((PropertyInfo)this.__vstaCacheColumnWidth6).GetValue(this, obj_array);
             }
             set
             {
@@ -195,8 +188,7 @@ namespace Zendelor.AddIn.Verify
             {
                 object[] obj_array = new object[0];
                 if (this.__vstaCacheColumnVisible7 == null) { this.__vstaCacheColumnVisible7 = this.remoteType.GetProperty("ColumnVisible", BindingFlags.GetProperty | BindingFlags.Instance | BindingFlags.Public, null, typeof(bool), new Type[0], null); }
-                bool retobj = (bool)((PropertyInfo)this.__vstaCacheColumnVisible7).GetValue(this, obj_array);
-                return retobj;
+                return (bool)((PropertyInfo)this.__vstaCacheColumnVisible7).GetValue(this, obj_array);
             }
             set
             {

@@ -95,8 +95,7 @@ namespace Zendelor.AddIn.Verify {
                     this.__vstaCacheItem3 = this.remoteType.GetProperty("Item", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(Zendelor.AddIn.Verify.DBDialogColumn), new System.Type[] {
                                 typeof(int)}, null);
                 }
-                Zendelor.AddIn.Verify.DBDialogColumn result = ((Zendelor.AddIn.Verify.DBDialogColumn)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem3)).GetValue(this, args)));
-                return result;
+                return ((Zendelor.AddIn.Verify.DBDialogColumn)(((System.Reflection.PropertyInfo)(this.__vstaCacheItem3)).GetValue(this, args)));
             }
         }
 
@@ -106,8 +105,7 @@ namespace Zendelor.AddIn.Verify {
                 if ((this.__vstaCacheCount4 == null)) {
                     this.__vstaCacheCount4 = this.remoteType.GetProperty("Count", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(int), new System.Type[0], null);
                 }
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheCount4)).GetValue(this, args)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheCount4)).GetValue(this, args)));
             }
         }
 
@@ -145,8 +143,7 @@ namespace Zendelor.AddIn.Verify {
             }
             // The unbox fails if the remote GetEnumerator returns any type other than this exact
             // List enumerator.
-            System.Collections.Generic.List<Zendelor.AddIn.Verify.DBDialogColumn>.Enumerator result = ((System.Collections.Generic.List<Zendelor.AddIn.Verify.DBDialogColumn>.Enumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator2)).Invoke(this, args)));
-            return result;
+            return ((System.Collections.Generic.List<Zendelor.AddIn.Verify.DBDialogColumn>.Enumerator)(((System.Reflection.MethodInfo)(this.__vstaCacheGetEnumerator2)).Invoke(this, args)));
         }
     }
 }

@@ -94,8 +94,7 @@ namespace Zendelor.AddIn.Verify {
                 if ((this.__vstaCacheTableName2 == null)) {
                     this.__vstaCacheTableName2 = this.remoteType.GetProperty("TableName", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(string), new System.Type[0], null);
                 }
-                string result = ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheTableName2)).GetValue(this, args)));
-                return result;
+                return ((string)(((System.Reflection.PropertyInfo)(this.__vstaCacheTableName2)).GetValue(this, args)));
             }
             set {
                 object[] args = new object[0];
@@ -119,8 +118,7 @@ namespace Zendelor.AddIn.Verify {
                 if ((this.__vstaCacheColumns3 == null)) {
                     this.__vstaCacheColumns3 = this.remoteType.GetProperty("Columns", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(Zendelor.AddIn.Verify.DBDialogColumnList), new System.Type[0], null);
                 }
-                Zendelor.AddIn.Verify.DBDialogColumnList result = ((Zendelor.AddIn.Verify.DBDialogColumnList)(((System.Reflection.PropertyInfo)(this.__vstaCacheColumns3)).GetValue(this, args)));
-                return result;
+                return ((Zendelor.AddIn.Verify.DBDialogColumnList)(((System.Reflection.PropertyInfo)(this.__vstaCacheColumns3)).GetValue(this, args)));
             }
         }
 
@@ -132,8 +130,7 @@ namespace Zendelor.AddIn.Verify {
                 }
                 // The int cast unboxes the remote result, so a non-int return throws
                 // InvalidCastException.
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheSortBy4)).GetValue(this, args)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheSortBy4)).GetValue(this, args)));
             }
             set {
                 object[] args = new object[0];
@@ -150,8 +147,7 @@ namespace Zendelor.AddIn.Verify {
                 if ((this.__vstaCacheStartFocus5 == null)) {
                     this.__vstaCacheStartFocus5 = this.remoteType.GetProperty("StartFocus", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(int), new System.Type[0], null);
                 }
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheStartFocus5)).GetValue(this, args)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheStartFocus5)).GetValue(this, args)));
             }
             set {
                 object[] args = new object[0];
@@ -171,8 +167,7 @@ namespace Zendelor.AddIn.Verify {
                 if ((this.__vstaCacheMaxDBReturnItems6 == null)) {
                     this.__vstaCacheMaxDBReturnItems6 = this.remoteType.GetProperty("MaxDBReturnItems", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(int), new System.Type[0], null);
                 }
-                int result = ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheMaxDBReturnItems6)).GetValue(this, args)));
-                return result;
+                return ((int)(((System.Reflection.PropertyInfo)(this.__vstaCacheMaxDBReturnItems6)).GetValue(this, args)));
             }
             set {
                 object[] args = new object[0];
@@ -189,8 +184,7 @@ namespace Zendelor.AddIn.Verify {
                 if ((this.__vstaCacheAutostart7 == null)) {
                     this.__vstaCacheAutostart7 = this.remoteType.GetProperty("Autostart", (System.Reflection.BindingFlags.Instance | (System.Reflection.BindingFlags.Public | System.Reflection.BindingFlags.GetProperty)), null, typeof(bool), new System.Type[0], null);
                 }
-                bool result = ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheAutostart7)).GetValue(this, args)));
-                return result;
+                return ((bool)(((System.Reflection.PropertyInfo)(this.__vstaCacheAutostart7)).GetValue(this, args)));
             }
             set {
                 object[] args = new object[0];
@@ -233,8 +227,7 @@ namespace Zendelor.AddIn.Verify {
             }
             // Any exception thrown by the remote method reaches the caller wrapped in
             // TargetInvocationException.
-            Zendelor.AddIn.Verify.DBDialogColumn result = ((Zendelor.AddIn.Verify.DBDialogColumn)(((System.Reflection.MethodInfo)(this.__vstaCacheAddNewColumn0)).Invoke(this, args)));
-            return result;
+            return ((Zendelor.AddIn.Verify.DBDialogColumn)(((System.Reflection.MethodInfo)(this.__vstaCacheAddNewColumn0)).Invoke(this, args)));
         }
     }
 }
