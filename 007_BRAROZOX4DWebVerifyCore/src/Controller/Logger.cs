@@ -17,7 +17,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
     {
         public enum Severity { DEBUG = 1, INFO = 2, PROBLEM = 3 }
 
-        private StreamWriter w = null;
+        private StreamWriter writer = null;
         private string logfile;
         #region singleton
 
@@ -87,16 +87,16 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
             catch (Exception ) { }
 
             outpath += @"log." + DateTime.Now.ToString("yyyy-MM-ddTHH.mm.ss-");
-            int num = 0;
+            int fileNumber = 0;
 
-            bool l;
+            bool retry;
             // If opening or writing fails, the writer is dropped; the loop searches again for
             // the next free file name only if the file was created, else it stops.
             do
             {
                 // Picks the first unused three-digit suffix for this second, e.g.
                 // log.2024-01-05T10.20.30-000.txt, then -001 if that exists.
-                for (; File.Exists(logfile = outpath + string.Format("{0:000}", num) + ".txt"); num++)
+                for (; File.Exists(logfile = outpath + string.Format("{0:000}", fileNumber) + ".txt"); fileNumber++)
                     ;
 
                 try
@@ -105,15 +105,15 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
 
                     // include WV.exe's build date (YYYYMMDDD.HH:MM:SS) in the log
                     this.Log("Compiled: " + new DateTime(2000, 1, 1).AddDays(Assembly.GetExecutingAssembly().GetName().Version.Build).AddHours(1).AddSeconds(Assembly.GetExecutingAssembly().GetName().Version.Revision * 2).ToString(), Severity.INFO);
-                    l = false;
+                    retry = false;
                 }
                 catch (Exception)
                 {
-                    w = null;
-                    l = File.Exists(logfile);
+                    writer = null;
+                    retry = File.Exists(logfile);
                 }
             }
-            while (l);
+            while (retry);
         }
 
         public static Logger Instance
@@ -185,13 +185,13 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 {
                     // The writer opens lazily in append mode and is reopened after Dispose, so
                     // logging after disposal still works.
-                    if (w == null)
-                        w = new StreamWriter(logfile, true);
+                    if (writer == null)
+                        writer = new StreamWriter(logfile, true);
 
-                    w.WriteLine(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
+                    writer.WriteLine(DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss")
                       + " " + severity + " | "
                       + msg);
-                    w.Flush();
+                    writer.Flush();
                 }
             }
         }
@@ -221,10 +221,10 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
         }
 
         public void Dispose() {
-          var v = w;
-          w = null;
-          if (v != null)
-              v.Close();
+          var openWriter = writer;
+          writer = null;
+          if (openWriter != null)
+              openWriter.Close();
         }
 
         public interface TimeMeasurement : IDisposable { void Stop(); }
