@@ -89,12 +89,12 @@ namespace DrareNo.FTP
 				
 			if (label.Equals("port", StringComparison.InvariantCultureIgnoreCase))
 			{
-				int num = 0;
-				if (value == null || !int.TryParse(value, out num) || num != _port)
+				int port = 0;
+				if (value == null || !int.TryParse(value, out port) || port != _port)
 				{
 					Connected = Logged = false;
 				}
-				_port = num;
+				_port = port;
 				return true;
 			}
 

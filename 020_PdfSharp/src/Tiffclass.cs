@@ -709,8 +709,8 @@ namespace PdfSharp
 				// pointer at 3n, so no source byte is overwritten before it is read. Afterwards
 				// only the first 3 × width × height bytes hold pixel data, and the strip writes
 				// below rely on that.
-				int num = (int)(imagewidth * loaded_img_length);
-				while (num-- > 0)
+				int pixelsLeft = (int)(imagewidth * loaded_img_length);
+				while (pixelsLeft-- > 0)
 				{
 					*dest++ = *pch++;
 					*dest++ = *pch++;

@@ -23,7 +23,7 @@ namespace XExportExtension
 		/// <summary>
 		/// Values in file order, one per signed 16-bit FWord.
 		/// </summary>
-		short[] array;
+		short[] values;
 
 		/// <summary>
 		/// Construct <see cref="ControlValueTable"/>.
@@ -46,12 +46,12 @@ namespace XExportExtension
 				// An odd trailing byte is not read, and a zero length gives an empty array.
 				int count = DirectoryEntry.Length / 2;
 
-				array = new short[count];
+				values = new short[count];
 				for (int idx = 0; idx < count; idx++)
 				{
 					// Read never seeks. It reads from the font image's current position, so that
 					// position must already be at the start of this table.
-					array[idx] = fontImage.ReadFWord();
+					values[idx] = fontImage.ReadFWord();
 				}
 			}
 			catch

@@ -456,8 +456,8 @@ namespace Zendelor.AddIn.AddInManager
                 {
                     // The host passes pointers as boxed Int64 values (they do not fit in 32 bits in a
                     // 64-bit process).
-                    long num = Convert.ToInt64(o);
-                    IntPtr ptr = (IntPtr)num;
+                    long pointerValue = Convert.ToInt64(o);
+                    IntPtr ptr = (IntPtr)pointerValue;
 
                     // A zero pointer becomes a null argument and is not released.
                     if (ptr == System.IntPtr.Zero)
