@@ -1009,9 +1009,9 @@ namespace Zendelor.DraneLioUserControl.View
             if (_alwaysFitImageToView && this._xPage != null)
             {
                 /// Calculate the minimum zoom value to fit the image in the current view               
-                float zoomVert = (float)this.Size.Width / (float)_xPage.Width;
-                float zoomHor = (float)this.Size.Height / (float)_xPage.Height;
-                minZoom = zoomVert < zoomHor ? zoomVert : zoomHor;
+                float zoomHor = (float)this.Size.Width / (float)_xPage.Width;
+                float zoomVert = (float)this.Size.Height / (float)_xPage.Height;
+                minZoom = zoomHor < zoomVert ? zoomHor : zoomVert;
 
                 if (_showShadow || _scalingDownFactor != 0)
                 {
@@ -1081,9 +1081,9 @@ namespace Zendelor.DraneLioUserControl.View
                     break;
                 case ImageViewMode.WindowFit:
                     /// Calculate the minimum zoom value to fit the image in the current view		
-                    float zoomVert = (float)this.Size.Width / (float)image.Width;
-                    float zoomHor = (float)this.Size.Height / (float)image.Height;
-                    _zoom = zoomVert < zoomHor ? zoomVert : zoomHor;
+                    float zoomHor = (float)this.Size.Width / (float)image.Width;
+                    float zoomVert = (float)this.Size.Height / (float)image.Height;
+                    _zoom = zoomHor < zoomVert ? zoomHor : zoomVert;
 
                     if (_showShadow || _scalingDownFactor != 0)
                     {
