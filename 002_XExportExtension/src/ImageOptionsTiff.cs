@@ -11,10 +11,10 @@ namespace XExportExtension
         /// </summary>
         public enum EIDRS_IMAGE_FILE_FORMAT_TIFF : int
         {
-            IDRS_FAX_G4 = (int)3,
-            IDRS_TIFF_JPEG = (int)2,
-            IDRS_PACKBITS = (int)1,
-            IDRS_CCITT4 = (int)0,
+            IDRS_FAX_G4 = 3,
+            IDRS_TIFF_JPEG = 2,
+            IDRS_PACKBITS = 1,
+            IDRS_CCITT4 = 0,
         }
         
         #region wrapper methods
