@@ -61,11 +61,11 @@ namespace Zendelor.AddIn.DRID
       public Sheet Create(System.Int32 IndexBefore = -1)
       {
         // A null result from the engine is returned as null instead of a wrapper.
-        DInterop.ISheet tempNoRename = m_InternalCOMObject.Create(IndexBefore);
+        DInterop.ISheet created = m_InternalCOMObject.Create(IndexBefore);
         if (
-          tempNoRename == null)
+          created == null)
           return null;
-        return new Sheet(tempNoRename);
+        return new Sheet(created);
       }
 
       public void Remove(System.Int32 Index)
@@ -306,11 +306,11 @@ namespace Zendelor.AddIn.DRID
       /// </summary>
       public Value Create(System.Int32 IndexBefore = -1)
       {
-        DInterop.IValue tempNoRename = m_InternalCOMObject.Create(IndexBefore);
+        DInterop.IValue created = m_InternalCOMObject.Create(IndexBefore);
         if (
-          tempNoRename == null)
+          created == null)
           return null;
-        return new Value(tempNoRename);
+        return new Value(created);
       }
 
       public void Remove(System.Int32 Index)

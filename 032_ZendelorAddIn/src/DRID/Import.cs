@@ -270,11 +270,11 @@ namespace Zendelor.AddIn.Import
       
       public Zendelor.AddIn.DCore.SuperDoc CreateBatch()
       {
-        Zendelor.DCore.Interop.SuperDoc tempNoRename = m_InternalCOMObject.CreateBatch();
+        Zendelor.DCore.Interop.SuperDoc batch = m_InternalCOMObject.CreateBatch();
         if (
-          tempNoRename == null)
+          batch == null)
           return null;
-        return new Zendelor.AddIn.DCore.SuperDoc(tempNoRename);
+        return new Zendelor.AddIn.DCore.SuperDoc(batch);
       }
       
       /// <summary>
@@ -303,20 +303,20 @@ namespace Zendelor.AddIn.Import
       
       public List GetCustomList(System.String Name, System.Boolean bGlobal)
       {
-        Zendelor.Import.Interop.List tempNoRename = m_InternalCOMObject.GetCustomList(Name, bGlobal);
+        Zendelor.Import.Interop.List customList = m_InternalCOMObject.GetCustomList(Name, bGlobal);
         if (
-          tempNoRename == null)
+          customList == null)
           return null;
-        return new List(tempNoRename);
+        return new List(customList);
       }
       
       public Image CreateImageControl()
       {
-        Zendelor.Import.Interop.Image tempNoRename = m_InternalCOMObject.CreateImageControl();
+        Zendelor.Import.Interop.Image created = m_InternalCOMObject.CreateImageControl();
         if (
-          tempNoRename == null)
+          created == null)
           return null;
-        return new Image(tempNoRename);
+        return new Image(created);
       }
     }
   }
