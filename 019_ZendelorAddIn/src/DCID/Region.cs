@@ -25,9 +25,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp;
-        temp = m_InternalCOMObject.Name;
-        return temp;
+        return m_InternalCOMObject.Name;
       }
     }
 
@@ -35,9 +33,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.Tag;
-        return temp;
+        return m_InternalCOMObject.Tag;
       }
       set { m_InternalCOMObject.Tag = value; }
     }
@@ -93,9 +89,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.ERegionType temp;
-        temp = (Zendelor.AddIn.DCID.ERegionType)m_InternalCOMObject.RegionType;
-        return temp;
+        return (Zendelor.AddIn.DCID.ERegionType)m_InternalCOMObject.RegionType;
       }
     }
     /// <summary>
@@ -132,9 +126,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.RegionParameter temp = null;
-        temp = new RegionParameter(m_InternalCOMObject.RegionParameter);
-        return temp;
+        return new RegionParameter(m_InternalCOMObject.RegionParameter);
       }
     }
     public Zendelor.AddIn.DCID.RegionTemplate Template
@@ -174,18 +166,14 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.ReferenceExists;
-        return temp;
+        return m_InternalCOMObject.ReferenceExists;
       }
     }
     public System.Int32 ImageIndex
     {
       get
       {
-        System.Int32 temp;
-        temp = m_InternalCOMObject.ImageIndex;
-        return temp;
+        return m_InternalCOMObject.ImageIndex;
       }
       set { m_InternalCOMObject.ImageIndex = value; }
     }
@@ -193,9 +181,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.OverrideValidationScheme;
-        return temp;
+        return m_InternalCOMObject.OverrideValidationScheme;
       }
       set { m_InternalCOMObject.OverrideValidationScheme = value; }
     }
@@ -203,9 +189,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.OverrideCheckScheme;
-        return temp;
+        return m_InternalCOMObject.OverrideCheckScheme;
       }
       set { m_InternalCOMObject.OverrideCheckScheme = value; }
     }
@@ -213,9 +197,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.AlternativeRegion;
-        return temp;
+        return m_InternalCOMObject.AlternativeRegion;
       }
       set { m_InternalCOMObject.AlternativeRegion = value; }
     }
@@ -238,9 +220,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String[] temp;
-        temp = Converter.ConvertVariantToStringArray(m_InternalCOMObject.InputFormats);
-        return temp;
+        return Converter.ConvertVariantToStringArray(m_InternalCOMObject.InputFormats);
       }
       set { m_InternalCOMObject.InputFormats = value; }
     }
@@ -248,9 +228,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.OverrideSemantics;
-        return temp;
+        return m_InternalCOMObject.OverrideSemantics;
       }
       set { m_InternalCOMObject.OverrideSemantics = value; }
     }
@@ -258,9 +236,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.RecoActive;
-        return temp;
+        return m_InternalCOMObject.RecoActive;
       }
       set { m_InternalCOMObject.RecoActive = value; }
     }
@@ -268,9 +244,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.EPageAffinityMode temp;
-        temp = (Zendelor.AddIn.DCID.EPageAffinityMode)m_InternalCOMObject.PageAffinity;
-        return temp;
+        return (Zendelor.AddIn.DCID.EPageAffinityMode)m_InternalCOMObject.PageAffinity;
       }
       set { m_InternalCOMObject.PageAffinity = (Zendelor.DCID.Interop.EPageAffinityMode)value; }
     }
@@ -278,9 +252,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Int32 temp;
-        temp = m_InternalCOMObject.RotationDegree;
-        return temp;
+        return m_InternalCOMObject.RotationDegree;
       }
       set { m_InternalCOMObject.RotationDegree = value; }
     }

@@ -24,9 +24,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp;
-        temp = m_InternalCOMObject.Name;
-        return temp;
+        return m_InternalCOMObject.Name;
       }
     }
 
@@ -34,9 +32,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.Tag;
-        return temp;
+        return m_InternalCOMObject.Tag;
       }
       set { m_InternalCOMObject.Tag = value; }
     }
@@ -87,9 +83,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.ERegionType temp;
-        temp = (Zendelor.AddIn.DCID.ERegionType)m_InternalCOMObject.RegionType;
-        return temp;
+        return (Zendelor.AddIn.DCID.ERegionType)m_InternalCOMObject.RegionType;
       }
     }
     public Zendelor.AddIn.DCID.ValidationScheme ValidationScheme
@@ -121,18 +115,14 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.RegionParameterTemplate temp = null;
-        temp = new RegionParameterTemplate(m_InternalCOMObject.RegionParameter);
-        return temp;
+        return new RegionParameterTemplate(m_InternalCOMObject.RegionParameter);
       }
     }
     public System.Boolean NoROI
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.NoROI;
-        return temp;
+        return m_InternalCOMObject.NoROI;
       }
       set { m_InternalCOMObject.NoROI = value; }
     }
@@ -166,9 +156,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String[] temp;
-        temp = Converter.ConvertVariantToStringArray(m_InternalCOMObject.InputFormats);
-        return temp;
+        return Converter.ConvertVariantToStringArray(m_InternalCOMObject.InputFormats);
       }
       set { m_InternalCOMObject.InputFormats = value; }
     }
@@ -190,9 +178,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.RecoActive;
-        return temp;
+        return m_InternalCOMObject.RecoActive;
       }
       set { m_InternalCOMObject.RecoActive = value; }
     }
@@ -200,9 +186,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.IsTableColumn;
-        return temp;
+        return m_InternalCOMObject.IsTableColumn;
       }
       set { m_InternalCOMObject.IsTableColumn = value; }
     }
@@ -210,9 +194,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.EPageAffinityMode temp;
-        temp = (Zendelor.AddIn.DCID.EPageAffinityMode)m_InternalCOMObject.PageAffinity;
-        return temp;
+        return (Zendelor.AddIn.DCID.EPageAffinityMode)m_InternalCOMObject.PageAffinity;
       }
       set { m_InternalCOMObject.PageAffinity = (Zendelor.DCID.Interop.EPageAffinityMode)value; }
     }
@@ -220,9 +202,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.ERegionKind temp;
-        temp = (Zendelor.AddIn.DCID.ERegionKind)m_InternalCOMObject.RegionKind;
-        return temp;
+        return (Zendelor.AddIn.DCID.ERegionKind)m_InternalCOMObject.RegionKind;
       }
       set { m_InternalCOMObject.RegionKind = (Zendelor.DCID.Interop.ERegionKind)value; }
     }

@@ -22,9 +22,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.Tag;
-        return temp;
+        return m_InternalCOMObject.Tag;
       }
       set { m_InternalCOMObject.Tag = value; }
     }
@@ -36,9 +34,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Int32 temp;
-        temp = m_InternalCOMObject.MinOccurrences;
-        return temp;
+        return m_InternalCOMObject.MinOccurrences;
       }
       set { m_InternalCOMObject.MinOccurrences = value; }
     }
@@ -46,9 +42,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Int32 temp;
-        temp = m_InternalCOMObject.MaxOccurrences;
-        return temp;
+        return m_InternalCOMObject.MaxOccurrences;
       }
       set { m_InternalCOMObject.MaxOccurrences = value; }
     }
@@ -70,9 +64,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.IsDocumentRegion;
-        return temp;
+        return m_InternalCOMObject.IsDocumentRegion;
       }
       set { m_InternalCOMObject.IsDocumentRegion = value; }
     }

@@ -37,9 +37,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Int32 temp = new Int32();
-        temp = m_InternalCOMObject.Count;
-        return temp;
+        return m_InternalCOMObject.Count;
       }
     }
 

@@ -50,9 +50,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.ECIDScriptEncryptionMode temp;
-        temp = (Zendelor.AddIn.DCID.ECIDScriptEncryptionMode)m_InternalCOMObject.EncryptionMode;
-        return temp;
+        return (Zendelor.AddIn.DCID.ECIDScriptEncryptionMode)m_InternalCOMObject.EncryptionMode;
       }
       set { m_InternalCOMObject.EncryptionMode = (Zendelor.DCID.Interop.ECIDScriptEncryptionMode)value; }
     }

@@ -22,9 +22,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp;
-        temp = m_InternalCOMObject.Name;
-        return temp;
+        return m_InternalCOMObject.Name;
       }
     }
 
@@ -35,9 +33,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.RegularExpression;
-        return temp;
+        return m_InternalCOMObject.RegularExpression;
       }
       set { m_InternalCOMObject.RegularExpression = value; }
     }
@@ -45,9 +41,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.Description;
-        return temp;
+        return m_InternalCOMObject.Description;
       }
       set { m_InternalCOMObject.Description = value; }
     }
@@ -58,18 +52,14 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        Zendelor.AddIn.DCID.EStringFormat temp;
-        temp = (Zendelor.AddIn.DCID.EStringFormat)m_InternalCOMObject.Type;
-        return temp;
+        return (Zendelor.AddIn.DCID.EStringFormat)m_InternalCOMObject.Type;
       }
     }
     public System.String Tag
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.Tag;
-        return temp;
+        return m_InternalCOMObject.Tag;
       }
       set { m_InternalCOMObject.Tag = value; }
     }
@@ -77,9 +67,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.DisplayName;
-        return temp;
+        return m_InternalCOMObject.DisplayName;
       }
       set { m_InternalCOMObject.DisplayName = value; }
     }

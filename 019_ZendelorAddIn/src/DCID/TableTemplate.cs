@@ -25,9 +25,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String[] temp;
-        temp = Converter.ConvertVariantToStringArray(m_InternalCOMObject.Columns);
-        return temp;
+        return Converter.ConvertVariantToStringArray(m_InternalCOMObject.Columns);
       }
       set { m_InternalCOMObject.Columns = value; }
     }

@@ -22,9 +22,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.AllowEmpty;
-        return temp;
+        return m_InternalCOMObject.AllowEmpty;
       }
       set { m_InternalCOMObject.AllowEmpty = value; }
     }
@@ -32,9 +30,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.AllowRejects;
-        return temp;
+        return m_InternalCOMObject.AllowRejects;
       }
       set { m_InternalCOMObject.AllowRejects = value; }
     }
@@ -46,9 +42,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.UseBuiltinRule;
-        return temp;
+        return m_InternalCOMObject.UseBuiltinRule;
       }
       set { m_InternalCOMObject.UseBuiltinRule = value; }
     }
@@ -82,9 +76,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.String temp = null;
-        temp = m_InternalCOMObject.Format;
-        return temp;
+        return m_InternalCOMObject.Format;
       }
       set { m_InternalCOMObject.Format = value; }
     }
@@ -92,9 +84,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Int32 temp;
-        temp = m_InternalCOMObject.DBLeadingZeros;
-        return temp;
+        return m_InternalCOMObject.DBLeadingZeros;
       }
       set { m_InternalCOMObject.DBLeadingZeros = value; }
     }
@@ -102,9 +92,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Boolean temp;
-        temp = m_InternalCOMObject.DBIgnoreCase;
-        return temp;
+        return m_InternalCOMObject.DBIgnoreCase;
       }
       set { m_InternalCOMObject.DBIgnoreCase = value; }
     }
@@ -112,9 +100,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Int32 temp;
-        temp = m_InternalCOMObject.MinLength;
-        return temp;
+        return m_InternalCOMObject.MinLength;
       }
       set { m_InternalCOMObject.MinLength = value; }
     }
@@ -122,9 +108,7 @@ namespace Zendelor.AddIn.DCID
     {
       get
       {
-        System.Int32 temp;
-        temp = m_InternalCOMObject.MaxLength;
-        return temp;
+        return m_InternalCOMObject.MaxLength;
       }
       set { m_InternalCOMObject.MaxLength = value; }
     }
