@@ -159,9 +159,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public LibDGraph2.EPersistFormat LoadFromFile(string FileName, LibDGraph2.EPersistFormat eInputFormat)
         {
-            LibDGraph2.EPersistFormat returnValue;
-            returnValue = m_InternalCOMObject.LoadFromFile(FileName, eInputFormat);
-            return returnValue;
+            return m_InternalCOMObject.LoadFromFile(FileName, eInputFormat);
         }
 
         /// <summary>
@@ -170,9 +168,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public LibDGraph2.EPersistFormat LoadFromBuffer(byte[] blobBuffer, LibDGraph2.EPersistFormat eInputFormat)
         {
-            LibDGraph2.EPersistFormat returnValue;
-            returnValue = m_InternalCOMObject.LoadFromBuffer(ref blobBuffer, eInputFormat);
-            return returnValue;
+            return m_InternalCOMObject.LoadFromBuffer(ref blobBuffer, eInputFormat);
         }
 
         public void SaveToFile(string FileName, LibDGraph2.EPersistFormat eFormat)
@@ -186,9 +182,7 @@ namespace Zendelor.AddIn.DCID
         /// </summary>
         public byte[] SaveToBuffer(LibDGraph2.EPersistFormat eFormat)
         {
-            byte[] returnValue;
-            returnValue = m_InternalCOMObject.SaveToBuffer(eFormat);
-            return returnValue;
+            return m_InternalCOMObject.SaveToBuffer(eFormat);
         }
 
         /// <summary>

@@ -29,9 +29,7 @@ namespace Zendelor.AddIn.DFingerprint
         /// </summary>
         public object LoadFromFile(string sFileName)
         {
-            object returnValue;
-            returnValue = m_InternalCOMObject.LoadFromFile(sFileName);
-            return returnValue;
+            return m_InternalCOMObject.LoadFromFile(sFileName);
         }
 
         public void SaveToFile(string sFileName)
@@ -44,9 +42,7 @@ namespace Zendelor.AddIn.DFingerprint
         /// </summary>
         public object ConvertToBuffer()
         {
-            object returnValue;
-            returnValue = m_InternalCOMObject.ConvertToBuffer();
-            return returnValue;
+            return m_InternalCOMObject.ConvertToBuffer();
         }
 
         public void CreateFromBuffer(object vtFingerprint)
