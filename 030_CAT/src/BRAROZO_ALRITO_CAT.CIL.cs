@@ -3,7 +3,7 @@ internal partial class Module1
     internal static unsafe BRAROZO.ALRITO.CAT.Internal.IntRange[] GetIntRanges(TextEngine.OffsetResult* oRes)
     {
       BRAROZO.ALRITO.CAT.Internal.IntRange[] oRangeArr = null;
-      BRAROZO.ALRITO.CAT.Internal.IntRange[] lRangeArr = new BRAROZO.ALRITO.CAT.Internal.IntRange[(int) aae(aky(oRes))];
+      BRAROZO.ALRITO.CAT.Internal.IntRange[] lRangeArr = new BRAROZO.ALRITO.CAT.Internal.IntRange[(int) NarrowSize(aky(oRes))];
       // Both branches return the array, so a zero count yields an empty array, never null.
       if (aky(oRes) != 0U)
       {

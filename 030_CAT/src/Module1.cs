@@ -113,7 +113,7 @@ internal partial class Module1
   /// </summary>
   internal static unsafe string[] ReadStringArray(TextEngine.ea* oRes)
   {
-    int count = (int)aae(alh(oRes));
+    int count = (int)NarrowSize(alh(oRes));
     string[] result = new string[count];
     for (int i = 0; i < count; i++)
       result[i] = Util.Cvt(agj(aya(oRes, (uint)i)));

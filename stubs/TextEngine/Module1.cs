@@ -1,5 +1,5 @@
-// Stand-in for the native functions of the text engine that the managed half of the CAT wrapper (030_CAT) calls by
-// their linker names, plus the engine's memory and version queries.
+// Stand-in for the native functions of the text engine that the managed half of the CAT wrapper (030_CAT) calls (named
+// by what they do), plus the engine's memory and version queries.
 using System;
 using System.IO;
 using System.Runtime.InteropServices;
@@ -10,10 +10,10 @@ public static unsafe class Module1
 	/// <summary>Whether engine output also goes to the debugger (OutputDebugString).</summary>
 	public static bool OutputToDebugger = true;
 
-	public static void avs(uint bOutputDebugString) { OutputToDebugger = bOutputDebugString != 0; }
+	public static void SetOutputDebugString(uint bOutputDebugString) { OutputToDebugger = bOutputDebugString != 0; }
 
 	/// <summary>Installed physical memory in bytes (from /proc/meminfo, else the run time's view).</summary>
-	public static long avg()
+	public static long TotalRam()
 	{
 		if (File.Exists("/proc/meminfo"))
 			foreach (string line in File.ReadAllLines("/proc/meminfo"))
@@ -23,28 +23,28 @@ public static unsafe class Module1
 	}
 
 	/// <summary>Bytes the engine's heap holds; the stand-in's objects live on the managed heap.</summary>
-	public static long ave() { return GC.GetTotalMemory(false); }
+	public static long CatHeapSize() { return GC.GetTotalMemory(false); }
 
 	private static Version V { get { return typeof(Module1).Assembly.GetName().Version; } }
-	public static uint agn() { return (uint)V.Major; }
-	public static uint agm() { return (uint)V.Minor; }
-	public static uint agl() { return (uint)V.Revision; }
-	public static uint agk() { return (uint)V.Build; }
+	public static uint VersionMajor() { return (uint)V.Major; }
+	public static uint VersionMinor() { return (uint)V.Minor; }
+	public static uint VersionRevision() { return (uint)V.Revision; }
+	public static uint VersionBuild() { return (uint)V.Build; }
 
-	public static void aak(Box* o, int x0, int y0, int x1, int y1) { o->X0 = x0; o->Y0 = y0; o->X1 = x1; o->Y1 = y1; }
-	public static int aao(Box* o) { return o->X0; }
-	public static int aan(Box* o) { return o->Y0; }
-	public static int aam(Box* o) { return o->X1; }
-	public static int aal(Box* o) { return o->Y1; }
+	public static void SetBox(Box* o, int x0, int y0, int x1, int y1) { o->X0 = x0; o->Y0 = y0; o->X1 = x1; o->Y1 = y1; }
+	public static int BoxX0(Box* o) { return o->X0; }
+	public static int BoxY0(Box* o) { return o->Y0; }
+	public static int BoxX1(Box* o) { return o->X1; }
+	public static int BoxY1(Box* o) { return o->Y1; }
 
 	/// <summary>Narrows a size to 32 bits.</summary>
-	public static uint aae(ulong u) { return checked((uint)u); }
+	public static uint NarrowSize(ulong u) { return checked((uint)u); }
 
 	/// <summary>Byte size of a text buffer.</summary>
-	public static uint aaj(TextBuffer* p) { return (uint)((byte[])Heap.Get(p)).Length; }
+	public static uint TextBufferSize(TextBuffer* p) { return (uint)((byte[])Heap.Get(p)).Length; }
 
 	/// <summary>Resizes a text buffer in place, new bytes set to the fill value.</summary>
-	public static void aai(TextBuffer* p, uint uSize, uint uFill)
+	public static void ResizeTextBuffer(TextBuffer* p, uint uSize, uint uFill)
 	{
 		IntPtr* slot = (IntPtr*)p;
 		byte[] old = (byte[])Heap.Get(p);
@@ -55,7 +55,7 @@ public static unsafe class Module1
 	}
 
 	/// <summary>The chars of a UTF-16 text block.</summary>
-	public static char* ava(Str.Utf16* p) { return (char*)p; }
+	public static char* Utf16Chars(Str.Utf16* p) { return (char*)p; }
 
 	public static void OutputDebugStringW(char* s)
 	{

@@ -16,7 +16,7 @@ public partial class OutputHub
 
   public static void ResetOutputFct(bool bOutputDebugString)
   {
-    Module1.avs((uint)(bOutputDebugString ? 1 : 0));
+    Module1.SetOutputDebugString((uint)(bOutputDebugString ? 1 : 0));
   }
   /// <summary>
   /// Returns only the stored field; nothing in this class ever assigns it, so the result stays null
@@ -27,8 +27,8 @@ public partial class OutputHub
     return _fOutputFct;
   }
 
-  public static long TotalRam { get { return Module1.avg(); } }
-  public static long CatHeapSize { get { return Module1.ave(); } }
+  public static long TotalRam { get { return Module1.TotalRam(); } }
+  public static long CatHeapSize { get { return Module1.CatHeapSize(); } }
   /// <summary>
   /// Counts native handles still open; a nonzero value after teardown means some Hndl was never
   /// released.
@@ -120,10 +120,10 @@ public partial class OutputHub
     /// </summary>
     public static bool Size64 { get { return false; } }
 
-    public static int Major { get { return (int)Module1.agn(); } }
-    public static int Minor { get { return (int)Module1.agm(); } }
-    public static int Revision { get { return (int)Module1.agl(); } }
-    public static int Build { get { return (int)Module1.agk(); } }
+    public static int Major { get { return (int)Module1.VersionMajor(); } }
+    public static int Minor { get { return (int)Module1.VersionMinor(); } }
+    public static int Revision { get { return (int)Module1.VersionRevision(); } }
+    public static int Build { get { return (int)Module1.VersionBuild(); } }
 
   } // End Version
 

@@ -15,9 +15,9 @@ public class Util
   /// </summary>
   static unsafe ApplicationException CreateException(TextEngine.Str.Utf16* pMsg, string sMethodName)
   {
-    Module1.OutputDebugStringW (Module1.ava (pMsg));
+    Module1.OutputDebugStringW (Module1.Utf16Chars (pMsg));
     unsafe {
-      string sTxt = new string((char*)Module1.ava (pMsg));
+      string sTxt = new string((char*)Module1.Utf16Chars (pMsg));
       return new ApplicationException(sMethodName + ": " + sTxt);
     }
   }
@@ -39,16 +39,16 @@ public class Util
     TextEngine.Box* oBox,
     BRAROZO.X4D.CAT.Internal.Box pBox)
   {
-    Module1.aak (oBox, pBox.X0, pBox.Y0, pBox.X1, pBox.Y1);
+    Module1.SetBox (oBox, pBox.X0, pBox.Y0, pBox.X1, pBox.Y1);
   }
   public unsafe static void Cvt (
     BRAROZO.X4D.CAT.Internal.Box pBox,
     TextEngine.Box* oBox)
   {
-    pBox.X0 = Module1.aao (oBox);
-    pBox.Y0 = Module1.aan (oBox);
-    pBox.X1 = Module1.aam (oBox);
-    pBox.Y1 = Module1.aal (oBox);
+    pBox.X0 = Module1.BoxX0 (oBox);
+    pBox.Y0 = Module1.BoxY0 (oBox);
+    pBox.X1 = Module1.BoxX1 (oBox);
+    pBox.Y1 = Module1.BoxY1 (oBox);
   }
 
   public static T[] ToArr<T> (T o)
@@ -86,7 +86,7 @@ public partial class Arr<T> : PointerHandle
   }
   unsafe int Count ()
   {
-    return (int)Module1.aae (Module1.aaj (Ref ()) / (uint)Arr<T>.ElementSize);
+    return (int)Module1.NarrowSize (Module1.TextBufferSize (Ref ()) / (uint)Arr<T>.ElementSize);
   }
 
   /// <summary>
@@ -95,7 +95,7 @@ public partial class Arr<T> : PointerHandle
   /// </summary>
   public unsafe void Resize (int iSize)
   {
-    Module1.aai (Ref (), Module1.aae ((ulong)iSize * (ulong)ElementSize), 0u);
+    Module1.ResizeTextBuffer (Ref (), Module1.NarrowSize ((ulong)iSize * (ulong)ElementSize), 0u);
   }
 
   /// <summary>
