@@ -6,6 +6,9 @@ using BRAROZO.X4D.CAT.RegularExpressions;
 using Xunit;
 using FT = BRAROZO.X4D.CAT.FreeText;
 
+// Mono's loader can fail to load xunit.assert when several test threads load it at once, so these tests run one at a time.
+[assembly: CollectionBehavior(DisableTestParallelization = true)]
+
 namespace BRAROZO.X4D.CAT.Tests
 {
 	public class CatTests
