@@ -624,10 +624,10 @@ Public Class CFieldMapping_AccPay
             'If property is supported by _ContextFieldMapping set the property
             '(at BRAROZOPlusAddIn 77875 CompanyCode is a readonly property, because it has to be set by the GuideuserConfigurator)
             Dim objType As Type = _ContextFieldMapping.GetType
-            ' The setter mirrors the getter: it writes to the context when that type has the
+            ' The setter mirrors the getter: it writes to the context when that type has a writable
             ' property, and it writes to the base class in every case.
             Dim objPropertyInfo As PropertyInfo = objType.GetProperty("CompanyCode")
-            If Not IsNothing(objPropertyInfo) Then
+            If Not IsNothing(objPropertyInfo) AndAlso objPropertyInfo.CanWrite Then
                 objPropertyInfo.SetValue(_ContextFieldMapping, value, Nothing)
             End If
 
