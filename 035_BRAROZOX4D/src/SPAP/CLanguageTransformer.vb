@@ -436,14 +436,13 @@ Namespace SPAP
                     Dim lPattern1() As String = Split(Value, mLangDelimiter)
 
 
-                    ' Exactly four U+E000 fields are accepted. Any other count throws, whereas the
+                    ' Exactly three U+E000 fields are accepted. Any other count throws, whereas the
                     ' six-argument overload returns False instead.
-                    If UBound(lPattern1) = 3 Then
+                    If UBound(lPattern1) = 2 Then
                         ' ID 0 loads a complete pattern and runs Prepare. Any other ID replaces
                         ' only the parameters and reuses the pattern and segment table from the
                         ' earlier Prepare, so the instance must already hold that ID or this
-                        ' throws. The second field is ignored in that branch, and the fourth field
-                        ' in both.
+                        ' throws. The second field is ignored in that branch.
                         If CInt(lPattern1(0)) = 0 Then
                             ' Laden der Parameter und von pCurrentResult
                             pCurrentID = CInt(lPattern1(0))
