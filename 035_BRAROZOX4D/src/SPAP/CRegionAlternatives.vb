@@ -354,14 +354,13 @@ Namespace SPAP
 
                                     Dim dicBb() As Integer = Dictionary(val.Text)
                                     ' With bChooseLast, a repeated text replaces the stored box
-                                    ' only when its sheet index and sheet side are both at least
-                                    ' the stored ones and its top is strictly greater. Top is
-                                    ' compared across sheets, so a repeat on sheet 2 at top 50
-                                    ' does not replace one on sheet 1 at top 400, and equal tops
-                                    ' keep the earlier entry. Without bChooseLast the first
-                                    ' occurrence in alternative order is kept.
-                                    If aBb(4) >= dicBb(4) And aBb(5) >= dicBb(5) Then
-                                        If aBb(0) > dicBb(0) Then
+                                    ' when it lies later, ordered by sheet index, then sheet
+                                    ' side, then top. A repeat on sheet 2 at top 50 replaces one
+                                    ' on sheet 1 at top 400, and equal positions keep the earlier
+                                    ' entry. Without bChooseLast the first occurrence in
+                                    ' alternative order is kept.
+                                    If aBb(4) > dicBb(4) Or (aBb(4) = dicBb(4) And aBb(5) >= dicBb(5)) Then
+                                        If aBb(4) > dicBb(4) Or aBb(5) > dicBb(5) Or aBb(0) > dicBb(0) Then
                                             'in Dictionary eintragen (weil er weiter unten ist und den ersten matche mit unten überschreibt 
                                             Dictionary(val.Text) = aBb
                                         End If
