@@ -88,6 +88,8 @@ Namespace SPAP
             ' Clear the DGRAPH Class
             Try
                 MyLib = DXBooster.ObjectFactory.CreateDGraph()
+                RowsRoot = Nothing
+                index = 0
                 XConfigProxy.ClearAll()
             Catch ex As Exception
                 If IsNothing(ex.InnerException) Then
@@ -351,6 +353,7 @@ Namespace SPAP
                 ' graph loses its rows even if it is still used elsewhere.
                 Call ClearXConfig()
                 XConfigProxy.ClearAll()
+                RowsRoot = Nothing
                 MyLib = NewXConfigDgraph
                 If Not IsNothing(NewXConfigDgraph) Then
                     ' An empty graph gets the VERSION and ROWS nodes here so it can pass the check
