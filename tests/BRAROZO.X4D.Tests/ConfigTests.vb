@@ -13,4 +13,24 @@ Public Class ConfigTests
         Assert.True(AccPay.GetConfigValueBoolean("Context:TestFlag", False))
     End Sub
 
+    <Fact>
+    Public Sub AProjectFileThatCannotBeReadLeavesNoProjectLoaded()
+        BehindTheCheck.App()
+        ' a project object makes its language manager the one every message uses: the package's own is put back
+        Dim LanguageManager = CLanguageTransformer.gLanguageManager
+        Try
+            Dim Project As New CXConfigProject
+            Dim Msg As String = ""
+            Dim File As String = IO.Path.Combine(Host.Root, "Jalnevo_4_8_22.zip")
+            DXBooster.ObjectFactory.CreateCID().SaveToFile(File, Zendelor.AddIn.LibDGraph2.EPersistFormat.ePFCraz)
+            Assert.True(Project.LoadProject(File, Msg, False))
+            Assert.True(Project.IsProjectLoaded())
+            ' a file that is not there: no project is loaded, so none is saved in its name
+            Assert.False(Project.LoadProject(File & ".missing", Msg, False))
+            Assert.False(Project.IsProjectLoaded())
+        Finally
+            CLanguageTransformer.gLanguageManager = LanguageManager
+        End Try
+    End Sub
+
 End Class

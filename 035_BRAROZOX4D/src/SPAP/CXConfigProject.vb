@@ -159,9 +159,12 @@ Friend Class CXConfigProject
             If Not m_app.Config Is Nothing Then
                 m_Cid = m_app.Config.CID
                 If Not m_Cid Is Nothing Then
-                    ' A client database with id 0 is refused before CidLoaded is set, while m_Cid
-                    ' already holds the controller's CID.
+                    ' A client database with id 0 is refused and any earlier load is cleared, while
+                    ' m_Cid already holds the controller's CID.
                     If m_app.Config.ClientDbExists = True AndAlso m_app.Config.ClientId = 0 Then
+                        ClearXConfig()
+                        CidLoaded = False
+                        m_LastProjectVersion = ""
                         Return False
                     End If
 
@@ -190,10 +193,6 @@ Friend Class CXConfigProject
                         LogMessage("LoadProject", "Project is again the same version, do nothing " & Filename, False, ELogMsgCategory.crMsgDebug)
                         Return True
                     End If
-
-                    ' Stored before the graphs are built. If a later step throws, a repeat call
-                    ' with the same key still returns True at once.
-                    m_LastProjectVersion = Filename
 
                     'NEW
                     CustomDGraph = m_Cid.BaseConfiguration.CustomNode(gSPCore.CID_ConfigNode)
@@ -243,6 +242,10 @@ Friend Class CXConfigProject
                         m_XLanguageManager.LoadProxys(IsoCode, m_XLanguage, True)
                     End If
 
+                    ' Stored only after the graphs and texts are loaded. If a step throws, a
+                    ' repeat call with the same key loads again.
+                    m_LastProjectVersion = Filename
+
                     Return True
                 End If
             End If
@@ -265,11 +268,12 @@ Friend Class CXConfigProject
 
             m_Cid = Nothing
             ' m_Cid is replaced before loading. If LoadFromFile throws, m_Cid is the new empty
-            ' CID, while CidLoaded and CurrentFilename keep their previous values.
+            ' CID and CidLoaded is cleared, while CurrentFilename keeps its previous value.
             m_Cid = DXBooster.ObjectFactory.CreateCID()
             Try
                 m_Cid.LoadFromFile(Filename, EPersistFormat.ePFUnspecified)
             Catch ex As Exception
+                CidLoaded = False
                 msg = "Project could not be loaded"
                 ' With FSLoad the file name is left out of the message.
                 If Not FSLoad Then msg = "Project " & Filename & " could not be loaded"
@@ -429,10 +433,10 @@ Friend Class CXConfigProject
 
                 ' Verzeichnis, in das die "automatischen Backups" der Config-Dateien gehen sollen
                 path = filespace
-                ' The comparison ignores case. For "c:\Jalnevo\", Len - 7 drops "Jalnevo\", so the
+                ' The comparison ignores case. For "c:\Jalnevo\", Len - 8 drops "Jalnevo\", so the
                 ' backup folder goes beside the Jalnevo folder instead of inside it.
-                If UCase(Right(path, 8)) = "\JALNEVO\" Then
-                    path = Left(path, Len(path) - 7) & "\SPAPConfigEditor\"
+                If UCase(Right(path, 9)) = "\JALNEVO\" Then
+                    path = Left(path, Len(path) - 8) & "\SPAPConfigEditor\"
                     ' "c:\" & "\SPAPConfigEditor\"
                 Else
                     ' Any other folder gets the backup folder inside it.
