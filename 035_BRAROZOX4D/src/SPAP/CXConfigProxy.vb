@@ -50,7 +50,7 @@ Friend Class CXConfigProxy
     ''' <param name="Key">Der zu setzende Key (einmalig)</param>
     ''' <param name="KeyType">KeyType</param>
     ''' <param name="InValue">Same Structure, just a string value as used in ReturnKeyValue</param>
-    ''' <returns>nothing</returns>
+    ''' <returns><c>True</c>, wenn hinzugefügt, <c>False</c>, wenn der Key schon vorhanden ist</returns>
     ''' <remarks>Im Gegensatz zu ReturnKeyValue kann die Funktion nicht auf "assignment of Node in If" optimiert werden,
     ''' da mit "Add" ein Node hinzugefügt wird, und nicht explizit zugewiesen wird</remarks>
     Public Function SetKeyValue(ByVal Key As String, ByVal KeyType As String, ByVal InValue As String) As Boolean
@@ -60,7 +60,7 @@ Friend Class CXConfigProxy
             Return False
         Else
             Items.Add(Key, New CXConfigProxyItem(Key, KeyType, InValue))
-            Return False
+            Return True
         End If
     End Function
     Public Sub New()
