@@ -177,7 +177,7 @@ Friend Class CXLanguageDGraph
         End If
         ' When the list is too short it is replaced, and the caller's variable then refers to the
         ' new array.
-        If UBound(Liste) < m_TransferListItems Then
+        If UBound(Liste) < m_TransferListItems - 1 Then
             ReDim Liste(m_TransferListItems - 1)
         End If
         ' Past the last row this returns False and does not advance the cursor, so repeated calls
@@ -219,6 +219,8 @@ Friend Class CXLanguageDGraph
         ' Empties the rows of the graph held so far before switching to the new one.
         ClearXLanguage()
         MyLib = NewXConfigDgraph
+        RowsRoot = Nothing
+        index = 0
         ' A new graph with no children gets the base structure first, so an empty configuration
         ' passes the structure check.
         If (Not NewXConfigDgraph Is Nothing) AndAlso (MyLib.HasChildren = False) Then CheckBase()
@@ -289,6 +291,7 @@ Friend Class CXLanguageDGraph
 
         If Not RowsRoot Is Nothing Then
             For Each RowNode In RowsRoot.Children
+                retvalue = InDefaultValueExValue
                 Dim ClientFound As Boolean = False
                 If Client = "" Then
                     ClientFound = True
