@@ -133,6 +133,7 @@ Friend Class CXLanguageManager
                 End If
             End If
         Next iCnt
+        Return True
     End Function
     Public Function ErrorPattern(ByVal Index As Integer, ByVal Comment As String) As CLanguageTransformer
         ' An index of 0 or less yields a transformer with ID 0 that carries the given text
