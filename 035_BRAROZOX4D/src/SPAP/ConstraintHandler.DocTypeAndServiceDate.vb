@@ -138,7 +138,7 @@ Partial Friend Class ConstraintHandler
         ' Bestellbezug angegeben
         If OrigionalDocType <> AccPayGlobals.Globals.SPAP.Config.gl_Invoice_RMB And _
              OrigionalDocType <> AccPayGlobals.Globals.SPAP.Config.gl_Invoice_GMB And _
-             OrderNumber = "" Then
+             Trim(OrderNumber) = "" Then
 
             If AccPayGlobals.Globals.SPAP.Config.EnabledFields.OrderNumber.isEnabled Then
                 gRegionMessages.Region_State_Set(regOrderNumber, EState.Filled, EError.NoError, Nothing)
@@ -146,7 +146,7 @@ Partial Friend Class ConstraintHandler
             Return Nothing
 
 
-        ElseIf OrderNumber = "" Then 'Belegart erfordert Bestellbezug, aber Bestellnummer nicht ausgefüllt
+        ElseIf Trim(OrderNumber) = "" Then 'Belegart erfordert Bestellbezug, aber Bestellnummer nicht ausgefüllt
 
             If Not HasOrderPositions Then
                 errTxt = gBooster.GetErrorPattern(9, "Bestellbezug fehlt", "")
