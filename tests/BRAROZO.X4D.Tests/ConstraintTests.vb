@@ -96,4 +96,20 @@ Public Class ConstraintTests
         Assert.Equal(1, Second.Regions(M.PosNumber).ToField().SheetIndex)
     End Sub
 
+    <Fact>
+    Public Sub ATaxAmountOnALineWithoutNetAmountLeavesTheRateEmpty()
+        BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Group = AccPayGlobals.Globals.SPAP.Config.EnabledFields.GroupPosTax
+        ' a project with line taxes (this one has none enabled)
+        Group.IsEnabled = True : M.PosTaxAmount = "PosTaxAmount" : M.PosTaxRate = "PosTaxRate"
+        Try
+            Dim Rid = NewRid(M.PosTotalNetAmount, "0.00", M.PosTaxAmount, "19.00", M.PosTaxRate, "", M.CreditorCountry, "DE")
+            Call New ConstraintHandler().FieldConstrain_SetPosTaxRateOrPosTaxAmount(Rid, New RegionsDictionary(Fields(Rid)))
+            Assert.Equal("", Rid.Regions(M.PosTaxRate).ToField().Value.Text)
+        Finally
+            Group.IsEnabled = False : M.PosTaxAmount = "" : M.PosTaxRate = ""
+        End Try
+    End Sub
+
 End Class

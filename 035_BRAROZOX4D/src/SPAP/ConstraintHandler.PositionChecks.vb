@@ -155,7 +155,7 @@ Partial Friend Class ConstraintHandler
 
 
             '--- Positionsbestellposition durchlaufen und aufgrund bestimmter Faktoren auf Richtigkeit prüfen
-            For Each entry As DRID.Field In PositionArrayItem
+            For Each entry As DRID.Field In If(PositionArrayItem, New DRID.Field() {})
                 ' Items are only checked for presence, never against the database. An empty item
                 ' is accepted when no order number is obligatory. A filled item is accepted when
                 ' one is obligatory or when gl_ErlaubeLeereBestPos is set.
@@ -581,7 +581,7 @@ Partial Friend Class ConstraintHandler
             End If
             ' The two blocks exclude each other: this one needs a tax amount, the next one needs
             ' none. If both values are zero or both are filled, nothing changes.
-            If PosTaxRate = Decimal.Zero AndAlso PosTotalTaxAmount <> Decimal.Zero Then
+            If PosTaxRate = Decimal.Zero AndAlso PosTotalTaxAmount <> Decimal.Zero AndAlso PosTotalNetAmount <> Decimal.Zero Then
                 ' The field is not overwritten while the user is editing it.
                 If Utils.Verify.GetCurrentRegionName(False) = gFieldMapping.PosTaxRate Then
                     Exit Function
