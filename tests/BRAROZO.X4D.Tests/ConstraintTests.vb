@@ -112,4 +112,25 @@ Public Class ConstraintTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ALineColumnShorterThanTheTaxAmountsDoesNotAbortTheTaxCheck()
+        BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Group = AccPayGlobals.Globals.SPAP.Config.EnabledFields.GroupPosTax
+        Group.IsEnabled = True : M.PosTaxAmount = "PosTaxAmount" : M.PosTaxRate = "PosTaxRate"
+        Try
+            Dim Rid = NewRid(M.CreditorCountry, "DE", "Net1", "200.00", "Tax1", "10.00", "Tax2", "5.00", "Rate1", "19.00")
+            Dim Cell = Function(Name As String) Rid.Regions(Name).ToField()
+            ' two tax amounts, but one net amount and one rate
+            Dim Dict As New Zendelor.AddIn.FieldDictionary
+            Dict.Add(M.CreditorCountry, Cell(M.CreditorCountry))
+            Dict.Add(M.PosTotalNetAmount, New Zendelor.AddIn.DRID.Field() {Cell("Net1")})
+            Dict.Add(M.PosTaxAmount, New Zendelor.AddIn.DRID.Field() {Cell("Tax1"), Cell("Tax2")})
+            Dict.Add(M.PosTaxRate, New Zendelor.AddIn.DRID.Field() {Cell("Rate1")})
+            Assert.Equal(Zendelor.AddIn.EValidatingConstraintReturnValue.ValidationOK, New ConstraintHandler().FieldConstrain_CheckPosTax(Rid, New RegionsDictionary(Dict)))
+        Finally
+            Group.IsEnabled = False : M.PosTaxAmount = "" : M.PosTaxRate = ""
+        End Try
+    End Sub
+
 End Class

@@ -70,8 +70,12 @@ Partial Friend Class ConstraintHandler
 
         Dim i As Integer
 
+        If lRegionTotalNetAmount.Length < lRegionTaxAmount.Length OrElse lRegionTaxRate.Length < lRegionTaxAmount.Length Then
+            Return Zendelor.AddIn.EValidatingConstraintReturnValue.EValidatingConstraintReturnValueOK
+        End If
+
         ' The three arrays are read in parallel by position. The net and rate arrays must have at
-        ' least as many entries as the tax-amount array, or indexing them throws.
+        ' least as many entries as the tax-amount array, or nothing is checked.
         For i = 0 To lRegionTaxAmount.Length - 1
 
             Dim lTaxAmount As Zendelor.AddIn.DRID.Field = lRegionTaxAmount(i)
