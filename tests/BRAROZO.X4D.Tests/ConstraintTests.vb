@@ -133,4 +133,31 @@ Public Class ConstraintTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ARecognisedReferenceDateGivesTheNetPaymentDate()
+        BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Config = AccPayGlobals.Globals.SPAP.Config
+        ' a project with payment terms (this one has none enabled)
+        Config.EnabledFields.GroupPaymentTarget.IsEnabled = True
+        M.PaymentTarget1Amount = "Valuta1Betrag" : M.PaymentTarget1Date = "Valuta1Datum" : M.PaymentTarget1Percent = "Valuta1Prozent" : M.PaymentTarget1Days = "Valuta1Tage"
+        M.PaymentTarget2Amount = "Valuta2Betrag" : M.PaymentTarget2Date = "Valuta2Datum" : M.PaymentTarget2Percent = "Valuta2Prozent" : M.PaymentTarget2Days = "Valuta2Tage"
+        M.PaymentTargetNetDate = "ValutaNettoDatum" : M.PaymentTargetNetDays = "ValutaNettoTage"
+        Try
+            Dim ReferenceDate = If(Config.gl_XValuta_ScanDateAsReference, M.ScanDate, M.DocumentDate)
+            Dim Rid = NewRid(M.GrossAmount, "119.00", ReferenceDate, "01.02.2026", M.PaymentTarget1Amount, "", M.PaymentTarget1Date, "", M.PaymentTarget1Percent, "", M.PaymentTarget1Days, "",
+                             M.PaymentTarget2Amount, "", M.PaymentTarget2Date, "", M.PaymentTarget2Percent, "", M.PaymentTarget2Days, "",
+                             M.PaymentTargetNetDate, "", M.PaymentTargetNetDays, "30")
+            ' read from the document, not yet validated
+            Rid.Regions(ReferenceDate).ToField().State = Zendelor.AddIn.DRID.EState.riExtracted
+            Call New ConstraintHandler().FieldConstrain_CheckPaymentConditions(Rid, New RegionsDictionary(Fields(Rid)))
+            Assert.NotEqual("", Rid.Regions(M.PaymentTargetNetDate).ToField().Value.Text)
+        Finally
+            Config.EnabledFields.GroupPaymentTarget.IsEnabled = False
+            M.PaymentTarget1Amount = "" : M.PaymentTarget1Date = "" : M.PaymentTarget1Percent = "" : M.PaymentTarget1Days = ""
+            M.PaymentTarget2Amount = "" : M.PaymentTarget2Date = "" : M.PaymentTarget2Percent = "" : M.PaymentTarget2Days = ""
+            M.PaymentTargetNetDate = "" : M.PaymentTargetNetDays = ""
+        End Try
+    End Sub
+
 End Class

@@ -114,9 +114,9 @@ Partial Friend Class ConstraintHandler
             If Not Region_GetRegionAndValue("FieldConstrain_CheckPaymentConditions", Regions, gFieldMapping.PaymentTarget2Date, RegionDiscountTargetDate2, sDues2Date, sDummy) Then all_fine = True
             If Not Region_GetRegionAndValue("FieldConstrain_CheckPaymentConditions", Regions, gFieldMapping.PaymentTargetNetDate, RegionDiscountTargetDateNet, sDuesNetDate, sDummy) Then all_fine = True
 
-            ' Only a reference date whose state is above eState_Erkannt allows the checks below.
+            ' Only a reference date whose state is at least eState_Erkannt allows the checks below.
             ' Otherwise the method returns before any field is cleaned, calculated or flagged.
-            If RegionDate.State <= Zendelor.AddIn.DRID.EState.eState_Erkannt Then Return Zendelor.AddIn.EGeneratingConstraintReturnValue.Succeeded
+            If RegionDate.State < Zendelor.AddIn.DRID.EState.eState_Erkannt Then Return Zendelor.AddIn.EGeneratingConstraintReturnValue.Succeeded
 
             ' Constraint state is cleared on every payment field before recalculation. The checks
             ' below then set it again only where a rule fails.
