@@ -989,7 +989,7 @@ Namespace SPAP
 
     ''' <summary>
     ''' When table search is not on, nothing runs and the function ends without a Return. It then
-    ''' yields the zero value of EGeneratingConstraintReturnValue instead of ECR_Completed.
+    ''' yields the zero value of EGeneratingConstraintReturnValue, which is ECR_Completed.
     ''' </summary>
     Public Function FieldConstrain_FindRelatedOrderpositions(ByVal Result As RID, ByVal Fields As FieldDictionary) As EGeneratingConstraintReturnValue
 
@@ -1578,8 +1578,8 @@ Namespace SPAP
                             ' other value gives False.
                             Case 4 : add = CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE"
                             Case 5 : subs = CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE"
-                            Case 6 : If truefalseorder <> -1 Then
-                                    If CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE" Then truefalseorder = fieldindex - 1
+                            Case 6 : If truefalseorder = -1 Then
+                                    If CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE" Then truefalseorder = columnindex
                                 End If
                             Case 7 : region = CType(segments(fieldindex)(columnindex), String)
                         End Select
