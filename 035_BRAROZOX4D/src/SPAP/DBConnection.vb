@@ -70,8 +70,8 @@ Public Class DBConnection
                 ' a Normal ADO ConnectionString would look like this:
                 ' "Provider= either the OLEDB Provider for ODBC Drivers (MSDASQL) or any OLEDB-Provider for your DBMS;Server=xxx;UID=xxx;PWD=xxx;Database==xxx;ODBC Connect/OLEDB- DSN=dsn=Sybase300;"
                 sConnection = String.Format("Provider=Sqloledb;" & _
-                    "Server={0}" & IIf(App.Config.Option_GetConfig("AccPaySupSQLServerPort", 0) <> 0, ",", ";") & _
-                    "{1};" & _
+                    "Server={2}" & IIf(App.Config.Option_GetConfig("AccPaySupSQLServerPort", 0) <> 0, ",", IIf(App.Config.Option_GetConfig("AccPaySupSQLServerDBInstance", 1) <> "", "\", ";")) & _
+                    "{0};{1};" & _
                     "Data Source={2};" & _
                         "Database={3};" & _
                         "UID={4};" & _
@@ -101,7 +101,7 @@ Public Class DBConnection
                 _connTimer = Nothing
             Else
                 'Create a timer to check the connecction idle time 
-                _connTimer = New System.Threading.Timer(New TimerCallback(AddressOf ConnExpire), Nothing, 0, Timeout.Infinite)
+                _connTimer = New System.Threading.Timer(New TimerCallback(AddressOf ConnExpire), Nothing, expirationTime, expirationTime)
 
                 SetTime()
             End If
