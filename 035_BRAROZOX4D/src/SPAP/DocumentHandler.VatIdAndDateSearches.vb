@@ -185,7 +185,7 @@ Partial Friend Class DocumentHandler
                     If taxreg And Globals.SPAP.Config.gl_Tax_VatRegNo_Search AndAlso Not gSPCore.IsRegionDesigned(gFieldMapping.CreditorSalesTaxId, Result) Then
 
                         rid_Field_Object = Result.Regions(gFieldMapping.CreditorSalesTaxId).ToField
-                        If rid_Field_Object.Value.Text = "" Or rid_Field_Object.Alternatives.Count = 0 Then
+                        If rid_Field_Object.Value.Text = "" And rid_Field_Object.Alternatives.Count = 0 Then
                             ' workaround remove Vat ID belonging to our own company
 
                             '## MODELID 502120
