@@ -64,7 +64,7 @@ Namespace SPAP
                 ' The search receives the position table through POSTABLENAME and POSVALUENAME, so
                 ' after rows are removed it is run again against the reduced table.
                 Dim FooterResult As RID = footerSearch.DoSearch(Result, SearchParams, SuperDoc)
-                If Globals.SPAP.Config.EnabledFields.GroupPosSinglePrice.IsEnabled Then
+                If FooterResult IsNot Nothing AndAlso Globals.SPAP.Config.EnabledFields.GroupPosSinglePrice.IsEnabled Then
                     If RemoveFooterLinesFromTable(Result, FooterResult) = True Then
                         FooterResult = footerSearch.DoSearch(Result, SearchParams, SuperDoc)
                     End If
@@ -119,12 +119,12 @@ Namespace SPAP
                             End If
                         Else
                             ' Spezialfall, dass nur zweite von den 4 Neben-Kosten-Zeilen von Footer vorhanden.
-                            If FooterResult.Regions.ItemExists("NEBENKOSTEN2") Then
+                            If FooterResult.Regions.ItemExists("NEBENKOSTEN2") AndAlso Result.Regions.ItemExists(gFieldMapping.ExtraCharges1) Then
                                 ' Reached when NEBENKOSTEN1 was not copied. NEBENKOSTEN2, and 3
                                 ' and 4 if present, are added onto the text already in
-                                ' ExtraCharges1. For example, 5.00 + 2.50 + 1.25 gives "8.75". If
-                                ' either of the first two texts fails to parse, the field is left
-                                ' as it was.
+                                ' ExtraCharges1. For example, 5.00 + 2.50 + 1.25 gives "8.75". An
+                                ' empty ExtraCharges1 counts as 0; if either of the first two texts
+                                ' otherwise fails to parse, the field is left as it was.
                                 Dim Value1 As String = Result.Regions.Item(gFieldMapping.ExtraCharges1).ToField.Value.Text
                                 Dim Value2 As String = FooterResult.Regions.Item("NEBENKOSTEN2").ToField.Value.Text
                                 Dim strValue3 As String = String.Empty
@@ -142,7 +142,7 @@ Namespace SPAP
 
                                 Dim decValue1 As Decimal
                                 Dim decValue2 As Decimal
-                                If Decimal.TryParse(Value1, NumberStyles.Float, NumberFormatInfo.InvariantInfo, decValue1) = True AndAlso Decimal.TryParse(Value2, NumberStyles.Float, NumberFormatInfo.InvariantInfo, decValue2) = True Then
+                                If (String.IsNullOrEmpty(Value1) OrElse Decimal.TryParse(Value1, NumberStyles.Float, NumberFormatInfo.InvariantInfo, decValue1) = True) AndAlso Decimal.TryParse(Value2, NumberStyles.Float, NumberFormatInfo.InvariantInfo, decValue2) = True Then
                                     decValue1 = decValue1 + decValue2 + decValue3 + decValue4
                                     Result.Regions.Item(gFieldMapping.ExtraCharges1).ToField.Value.Text = Math.Round(decValue1, 2).ToString(NumberFormatInfo.InvariantInfo)
                                 End If
@@ -179,10 +179,13 @@ Namespace SPAP
                 Result.Regions.Item(targetRegion).ToField.Value.AssignEx(footerResult.Regions.Item(footerRegion).ToField.Value)
                 ' The side is set as unknown, whatever side the footer region had.
                 DirectCast(Result.Regions.Item(targetRegion).ToField, Zendelor.AddIn.DRID.Region).SetSheetRef(footerResult.Regions.Item(footerRegion).ToField.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.SIDE_UNKNOWN)
-                ' The text must parse as an invariant decimal, otherwise Convert.ToDecimal throws,
-                ' and an empty text throws too. Math.Round rounds half to even, so "1234.567"
+                ' A text that does not parse as an invariant decimal, an empty text included, is
+                ' kept as copied. Math.Round rounds half to even, so "1234.567"
                 ' becomes "1234.57" and "0.125" becomes "0.12".
-                Result.Regions.Item(targetRegion).ToField.Value.Text = Math.Round(Convert.ToDecimal(Result.Regions.Item(targetRegion).ToField.Value.Text, NumberFormatInfo.InvariantInfo), 2).ToString(NumberFormatInfo.InvariantInfo)
+                Dim decText As Decimal
+                If Decimal.TryParse(Result.Regions.Item(targetRegion).ToField.Value.Text, NumberStyles.Number, NumberFormatInfo.InvariantInfo, decText) Then
+                    Result.Regions.Item(targetRegion).ToField.Value.Text = Math.Round(decText, 2).ToString(NumberFormatInfo.InvariantInfo)
+                End If
 
                 Return True
             End If
