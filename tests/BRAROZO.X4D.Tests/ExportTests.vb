@@ -89,4 +89,62 @@ Public Class ExportTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheSapFormGoesOnWithoutTheArchiveIdFieldMapped()
+        Dim App = BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Top = App.CreateSuperDoc()
+        Top.CreateChild().CreateChild()
+        Dim Job = Host.LoadJob("Server", Top)
+        Dim Was = M.ArchivId
+        AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = True
+        Try
+            ' the project maps no archive id field and does not export disabled fields
+            M.ArchivId = ""
+            Dim Names As New List(Of String)
+            For Each P In GetType(CFieldMapping_AccPay).GetProperties().Where(Function(x) x.PropertyType Is GetType(String) AndAlso x.CanRead AndAlso x.GetIndexParameters().Length = 0)
+                Dim Name = CStr(P.GetValue(M))
+                If Name <> M.TableOfPositionData Then Names.AddRange({Name, If(Name = M.LockIndicator, "N", "")})
+            Next
+            Dim ResultIn = NewRid(Names.ToArray())
+            ResultIn.Regions.Create(M.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.riTable)
+            Dim ResultOut = NewRid()
+            Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
+            Assert.False(ResultOut.Regions.ItemExists("ARCHIVID"))
+            Assert.Equal("F", ResultOut.Regions("DOCLOCK").ToField().Value.Text)
+        Finally
+            M.ArchivId = Was
+            AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheSapFormGoesOnWithAnEmptyBirthDate()
+        Dim App = BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        ' a batch whose birth date property is empty
+        Dim Top = App.CreateSuperDoc()
+        Top.UserProperty("BirthDate") = ""
+        Top.CreateChild().CreateChild()
+        Dim Job = Host.LoadJob("Server", Top)
+        AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = True
+        Try
+            Assert.Equal("", CStr(Job.CurrentJob.SuperDoc.UserProperty("BirthDate")))
+            Dim Names As New List(Of String)
+            For Each P In GetType(CFieldMapping_AccPay).GetProperties().Where(Function(x) x.PropertyType Is GetType(String) AndAlso x.CanRead AndAlso x.GetIndexParameters().Length = 0)
+                Dim Name = CStr(P.GetValue(M))
+                If Name <> M.TableOfPositionData Then Names.AddRange({Name, ""})
+            Next
+            Dim ResultIn = NewRid(Names.ToArray())
+            ResultIn.Regions.Create(M.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.riTable)
+            Dim ResultOut = NewRid()
+            Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
+            Assert.NotEqual("", ResultOut.Regions(M.DocId).ToField().Value.Text)
+        Finally
+            AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
 End Class

@@ -128,8 +128,8 @@ Partial Friend Class DocumentHandler
         ' this routine vbs will only see the exported values!
         ' also the whole routine, and DCCS-server-Query will need the changes for Redirection.dox 
         Dim rField As Field = ResultOut.Regions.Create(gFieldMapping.DocId, Zendelor.AddIn.DRID.ERegionType.rtField).ToField
-        Dim dateStr As Date = CDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate"))
-        If IsNothing(dateStr) = True Then dateStr = Now
+        Dim dateStr As Date = Now
+        If IsDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate")) Then dateStr = CDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate"))
         ' The fractional part of an OLE Automation date is the time of day as a share of 24 hours,
         ' so 06:00 gives 0.25. Under Option Strict Off it becomes text with the current culture's
         ' decimal separator.
@@ -145,10 +145,12 @@ Partial Friend Class DocumentHandler
         ' ArchivId must be set after DocId, because its reset if - if not set in script
         Dim ArchivId As String = gSPCore.LoadDocModelProperty(SuperDoc, "ArchivID", "")
         ' The stored ArchivID only fills an ARCHIVID that came out of the copy empty. A value from
-        ' the recognized field wins. This relies on the ARCHIVID region created by the copy above.
+        ' the recognized field wins. Nothing is filled when the copy above did not create ARCHIVID.
         If ArchivId Is Nothing Then ArchivId = ""
-        Dim fld As Field = ResultOut.Regions("ARCHIVID").ToField
-        If fld.Value.Text = "" Then fld.Value.Text = ArchivId
+        If ResultOut.Regions.ItemExists("ARCHIVID") Then
+            Dim fld As Field = ResultOut.Regions("ARCHIVID").ToField
+            If fld.Value.Text = "" Then fld.Value.Text = ArchivId
+        End If
 
 
         ' EXPDATETIME is always written and confirmed, whatever the field configuration.
