@@ -147,4 +147,30 @@ Public Class ExportTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheSapFormWritesAnAmountWithoutDecimalsWithTwo()
+        Dim App = BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Top = App.CreateSuperDoc()
+        Top.CreateChild().CreateChild()
+        Dim Job = Host.LoadJob("Server", Top)
+        AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = True
+        Try
+            ' the invoice's result with every field the mapping names, and a gross amount without decimals
+            Dim Names As New List(Of String)
+            For Each P In GetType(CFieldMapping_AccPay).GetProperties().Where(Function(x) x.PropertyType Is GetType(String) AndAlso x.CanRead AndAlso x.GetIndexParameters().Length = 0)
+                Dim Name = CStr(P.GetValue(M))
+                If Name <> M.TableOfPositionData Then Names.AddRange({Name, If(Name = M.GrossAmount, "120", "")})
+            Next
+            Dim ResultIn = NewRid(Names.ToArray())
+            ResultIn.Regions.Create(M.TableOfPositionData, Zendelor.AddIn.DRID.ERegionType.riTable)
+            Dim ResultOut = NewRid()
+            Assert.True(New DocumentHandler().OnExport_Invoices(Job.CurrentJob.SuperDoc.Children(0).Children(0), ResultIn, ResultOut))
+            Assert.Equal("120.00", ResultOut.Regions("GROSSAMOUNT").ToField().Value.Text)
+        Finally
+            AccPayGlobals.Globals.SPAP.Config.gl_ExportFuerSAPUploadUmformatieren = False
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
 End Class

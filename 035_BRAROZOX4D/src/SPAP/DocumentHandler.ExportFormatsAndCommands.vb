@@ -76,7 +76,7 @@ Partial Class DocumentHandler
                 End Select
             End If
             If Len(DecVal) < 2 Then
-                DecVal = DecVal & "0"
+                DecVal = Left(DecVal & "00", 2)
             End If
             Value = sign & IntVal
             ' The limit counts the sign with the integer digits, so "-123456789" (10 characters)
