@@ -507,7 +507,8 @@ Partial Friend Class DocumentHandler
                 If Result.Regions.ItemExists(gFieldMapping.TableOfPositionData) Then
                     tab3 = Result.Regions(gFieldMapping.TableOfPositionData).ToTable
                     For Each cur_row In tab3.Rows
-                        If gSPCore.Result_GetRegion(Result, gFieldMapping.PosOrderNumber, f2) = True Then
+                        If cur_row.Regions.ItemExists(gFieldMapping.PosOrderNumber) Then
+                            f2 = cur_row.Regions(gFieldMapping.PosOrderNumber).ToField
                             If f2.Value.Text <> "" Then
                                 bool_Orderno = True
                                 Exit For
