@@ -264,14 +264,15 @@ Friend Class FrmSupport
                         DataGridLog.Rows.Clear()
                         mLogPosition = 0
                     End If
-                    Do
+                    Do While mLogPosition < intSupport.Log.Count
                         AddDataIntoGrid(DataGridLog, intSupport.Log.GetEvent(mLogPosition))
                         mLogPosition += 1
-                    Loop While mLogPosition < intSupport.Log.Count
+                    Loop
                 End If
                 mAddingData = False
             End If
         Catch ex As Exception
+            mAddingData = False
             If IsNothing(ex.InnerException) Then
                 Throw New ApplicationException(ex.Message, ex)
             Else
