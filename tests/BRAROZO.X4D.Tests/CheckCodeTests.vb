@@ -18,4 +18,11 @@ Public Class CheckCodeTests
         Assert.False(CCheckCodes.CheckCountrySpecificCode("73282932000074", "CH"))
     End Sub
 
+    <Fact>
+    Public Sub AKidWhoseModulus11RemainderIsZeroEndsInZero()
+        BehindTheCheck.App()
+        Assert.True(CCheckCodes.CheckCountrySpecificCode("1234560", "NO"))
+        Assert.False(CCheckCodes.CheckCountrySpecificCode("1234561", "NO"))
+    End Sub
+
 End Class

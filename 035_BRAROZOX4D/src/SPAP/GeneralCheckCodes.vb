@@ -81,7 +81,7 @@ Namespace SPAP
 			'CheckCode originayl from https://www.ird.govt.nz/software-vendors/technical/checkdigit.html
 			'Enables check of the 8 or 9 digit format NZ gst numbers.
 
-			Dim CheckFormat As New System.Text.RegularExpressions.Regex("([0-9]{8,9})")
+			Dim CheckFormat As New System.Text.RegularExpressions.Regex("^([0-9]{8,9})$")
 			If CheckFormat.IsMatch(GSTNumber) Then
 
 				If GSTNumber.Length = 8 OrElse GSTNumber.Length = 9 Then
@@ -246,8 +246,9 @@ Namespace SPAP
 				End If
 			Next
 
-			' A remainder of 0 gives 11, which no single digit equals.
+			' A remainder of 0 gives check digit 0.
 			Dim KontrollZiffer As Integer = 11 - (Quersumme Mod 11)
+			If KontrollZiffer = 11 Then KontrollZiffer = 0
 			If KontrollZiffer = 10 Then
 				If sValue.Substring(Len - 1, 1) = "-" Then
 					Return True
