@@ -32,4 +32,21 @@ Public Class PageTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub APageWithoutRecognitionResultIsPassedOver()
+        Dim App = BehindTheCheck.App()
+        ' a batch with one invoice of one sheet that the recognition left without a result
+        Dim Top = App.CreateSuperDoc()
+        Top.CreateChild().CreateChild().CreateChild()
+        Dim Job = Host.LoadJob("Server", Top)
+        Try
+            AccPayGlobals.Globals.SPAP.PageHandler = New PageHandler ' a new batch
+            Dim Page = Job.CurrentJob.SuperDoc.Children(0).Children(0).Children(0).ClassData.ToSheet().FrontPage
+            Assert.Null(Page.Result)
+            Assert.False(AccPayGlobals.Globals.SPAP.OnPageExtracted(Page, 0, 1)) ' the page type stays
+        Finally
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
 End Class

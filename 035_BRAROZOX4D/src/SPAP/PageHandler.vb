@@ -218,7 +218,11 @@ Namespace SPAP
 
                 'Fill references 
                 Result = m_Page.Result
-                Regions = m_Page.Result.Regions
+                If Not IsNothing(Result) Then
+                    Regions = Result.Regions
+                Else
+                    Regions = Nothing
+                End If
 
 
                 ' AndAlso binds tighter than OrElse in the ElseIf. With the barcode field enabled
@@ -944,7 +948,7 @@ ContainsBarcode2Split_Exit:
                 For j = LBound(AttachmentBarcodesArr) To UBound(AttachmentBarcodesArr)
                     For i = LBound(BarcodeArr) To UBound(BarcodeArr)
                         'Check for attachment barcode
-                        If InStr(BarcodeArr(i), AttachmentBarcodesArr(j)) = 1 Then
+                        If AttachmentBarcodesArr(j) <> "" AndAlso InStr(BarcodeArr(i), AttachmentBarcodesArr(j)) = 1 Then
                             log_debug("ContainsAttachmentBarcode", "Found matching attachment barcode " & BarcodeArr(i))
                             ContainsAttachmentBarcode = True
                             GoTo ContainsAttachmentBarcode_Exit
