@@ -350,11 +350,16 @@ Namespace SPAP
             If Not Globals.SPAP.Config.EnabledFields.IsEnabled(Region.Name) Then Return True
             If Globals.SPAP.VisitedRegions.HasApprove(Region.Name) Then Return True
             If ((InStr(CoreApplication.ComponentRole, "Verify") > 0) Or (InStr(CoreApplication.ComponentRole, "Supervisor") > 0)) And Not Globals.SPAP.VisitedRegions.HasApprove("ZZZZZZ") Then
-                If CVerifyCorePointer.GetComponent AndAlso CVerifyCorePointer.GetActiveControl AndAlso (CVerifyCorePointer.ActiveControl.Region.Name <> Region.Name) Then
-                    If Globals.SPAP.VisitedRegions.HasApprove(Region.Name) Then Return True
-                Else
-                    If Globals.SPAP.VisitedRegions.HasApprove(Region.Name) Then Return True Else Return False
-                End If
+                Try
+                    If CVerifyCorePointer.GetComponent AndAlso CVerifyCorePointer.GetActiveControl Then
+                        If (CVerifyCorePointer.ActiveControl.Region.Name <> Region.Name) AndAlso Globals.SPAP.VisitedRegions.HasApprove(Region.Name) Then Return True
+                    Else
+                        If Globals.SPAP.VisitedRegions.HasApprove(Region.Name) Then Return True Else Return False
+                    End If
+                Finally
+                    CVerifyCorePointer.ReleaseActiveControl()
+                    CVerifyCorePointer.ReleaseComponent()
+                End Try
             End If
 
             Dim funcoutcome As Boolean
