@@ -390,7 +390,7 @@ Friend Class SPAPFastMatcher
                         ' -1 marks a value that was not read. The Adjust and Check methods below
                         ' treat negative values as unusable.
                         If currentField.State >= EState.JustRegistered And currentField.Value.Text <> "" Then
-                            Loc_BestPos.Preiseinheit = CInt(currentField.Value.Text)
+                            Loc_BestPos.Preiseinheit = CInt(tDblVal(currentField.Value.Text))
                         Else
                             Loc_BestPos.Preiseinheit = -1
                         End If
@@ -509,9 +509,9 @@ Friend Class SPAPFastMatcher
                                     'Position does not exist
                                     Loc_Message = Nothing
                                     ' Try to find some wrong filters
-                                    Dim Loc_SearchString As String = Loc_Pos.Split(New String() {" "}, StringSplitOptions.RemoveEmptyEntries)(0)
+                                    Dim Loc_SearchString As String = Loc_Pos.Split(New String() {"_"}, StringSplitOptions.RemoveEmptyEntries)(0)
                                     For Each Loc_DB_Position In Loc_PosDBIndexCheckDoubleDB
-                                        If Loc_DB_Position.Key.Contains(Loc_SearchString) Then
+                                        If Loc_DB_Position.Key.Split(New String() {"_"}, StringSplitOptions.None)(0) = Loc_SearchString Then
                                             Loc_Message = gBooster.GetErrorPattern(413, "Position does not match filtering criteria", "")
                                             Exit For
                                         End If
@@ -600,6 +600,7 @@ Friend Class SPAPFastMatcher
                                             CheckQuantityAgainstDB(Result, Loc_BestPos, Loc_ResultPosDictionary.Item(Loc_PosText))
                                             Loc_AlternativeIndexPosDictionary.Remove(Loc_MatchResultPosIndex)
                                             Loc_ResultPosDictionary.Remove(Loc_PosText)
+                                            Exit For
                                         End If
                                     End If
                                 End If
@@ -999,7 +1000,10 @@ Friend Class SPAPFastMatcher
         'nur die Menge muss übereinstimmen
         tPerfStart("FastMatch - CheckPricingUnitAgainstDB")
         ' -1 means the pricing unit was not read from the document, so nothing is reported.
-        If posData.Preiseinheit < 0 Then Exit Sub
+        If posData.Preiseinheit < 0 Then
+            tPerfStop("FastMatch - CheckPricingUnitAgainstDB")
+            Exit Sub
+        End If
 
         If posData.Preiseinheit = dbData.Preiseinheit Then
 
@@ -1017,10 +1021,12 @@ Friend Class SPAPFastMatcher
             If Not Utils.Document.IsValidPricingUnit(posData.Preiseinheit) Then
                 Loc_Message = gBooster.GetErrorPattern(57, "PE ungültig", "")
                 gRegionMessages.Region_State_Set(currentField, EState.JustRegistered, EError.TDoc, Loc_Message)
+                tPerfStop("FastMatch - CheckPricingUnitAgainstDB")
                 Exit Sub
             ElseIf Not Utils.Document.IsValidPricingUnit(dbData.Preiseinheit) Then
                 Loc_Message = gBooster.GetErrorPattern(58, "PE in DB ungültig: |1~S", CStr(dbData.Preiseinheit))
                 gRegionMessages.Region_State_Set(currentField, EState.JustRegistered, EError.TDoc, Loc_Message)
+                tPerfStop("FastMatch - CheckPricingUnitAgainstDB")
                 Exit Sub
             Else
                 Loc_Message = gBooster.GetErrorPattern(59, "PE weicht von Bestelldaten ab: |1~S", CStr(dbData.Preiseinheit))
@@ -1043,7 +1049,10 @@ Friend Class SPAPFastMatcher
         'nur die menge muss übereinstimmen
         tPerfStart("FastMatch - CheckQuantityAgainstDB")
         ' -1 means the quantity was not read from the document, so nothing is reported.
-        If posData.Menge < 0 Then Exit Sub
+        If posData.Menge < 0 Then
+            tPerfStop("FastMatch - CheckQuantityAgainstDB")
+            Exit Sub
+        End If
 
         ' Exact comparison. Any difference sets error 318 with the DB quantity on the row's
         ' quantity field.
@@ -1180,6 +1189,7 @@ Friend Class SPAPFastMatcher
                 If Loc_DiffPUs = 0 And Loc_PU = Loc_DB_PU Then 'es sind dieselben preisheiten!
                     'Das kann ja nicht sein da der preis unterschiedlich ist denn sonst hätte es den pos nicht gegeben
                     AdjustQuantityAndPricingUnitDB = True
+                    tPerfStop("FastMatch - AdjustQuantityAndPricingUnitDB")
                     Exit Function
                 End If
 
