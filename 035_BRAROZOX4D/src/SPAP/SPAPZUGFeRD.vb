@@ -441,8 +441,10 @@ Friend Class SPAPZUGFeRD
                             If zfXML.selectChildElement("DateTimeString") Then
                                 ' The service date is written in the form yyyy-MM-dd, the same as
                                 ' the other dates.
-                                Dim zdate As DateTime = CType(GetDate(zfXML), DateTime)
-                                Result.Regions(gFieldMapping.ServiceDate).ToField().Value.Text = zdate.ToString("yyyy-MM-dd")
+                                Dim zdate As DateTime? = GetDate(zfXML)
+                                If zdate.HasValue Then
+                                    Result.Regions(gFieldMapping.ServiceDate).ToField().Value.Text = zdate.Value.ToString("yyyy-MM-dd")
+                                End If
                             End If
                         End If
                     End If
@@ -474,8 +476,10 @@ Friend Class SPAPZUGFeRD
                     If zfXML.selectChildElement("DueDateDateTime") Then
                         If gFieldMapping.DueDate <> "" AndAlso Globals.SPAP.Config.EnabledFields.DueDate.isEnabled AndAlso Result.Regions.ItemExists(gFieldMapping.DueDate) Then
                             If zfXML.selectChildElement("DateTimeString") Then
-                                Dim zdate As DateTime = CType(GetDate(zfXML), DateTime)
-                                Result.Regions(gFieldMapping.DueDate).ToField().Value.Text = zdate.ToString("yyyy-MM-dd")
+                                Dim zdate As DateTime? = GetDate(zfXML)
+                                If zdate.HasValue Then
+                                    Result.Regions(gFieldMapping.DueDate).ToField().Value.Text = zdate.Value.ToString("yyyy-MM-dd")
+                                End If
                             End If
                         End If
                     End If
