@@ -167,17 +167,15 @@ REPEAT_ONCE:
                                         l_one_SplitTag = True
                                     Else
                                         l_one_SplitTag = False
-                                        ' This jump leaves only the current batch. The outer loop
-                                        ' goes on with the next batch.
-                                        GoTo END_SECOND_CHECK
+                                        ' This jump ends the check for all batches.
+                                        GoTo IS_ONE_SINGLEDOC
                                     End If
                                 End If
                             Else
                                 l_one_SplitTag = False
-                                GoTo END_SECOND_CHECK
+                                GoTo IS_ONE_SINGLEDOC
                             End If
                         Next
-END_SECOND_CHECK:
                     Next
 
 IS_ONE_SINGLEDOC:
@@ -312,7 +310,7 @@ IS_ONE_SINGLEDOC:
                 For Each D As Zendelor.AddIn.DCore.SuperDoc In batch.Children
                     ' Documents without a recognition result are skipped, so one unclassified
                     ' document does not stop the others.
-                    If D.ClassData.ToDocument.Result Is Nothing Then
+                    If D.ClassData Is Nothing OrElse D.ClassData.ToDocument.Result Is Nothing Then
                         Continue For
                     End If
                     Dim d_rid As Zendelor.AddIn.DRID.RID = D.ClassData.ToDocument.Result
