@@ -41,4 +41,29 @@ Public Class MasterDataTests
         Assert.False(B.IsPairOfRegionsMatchedViaTableMatch(NewRid(M.CreditorId, "4711", M.CompanyCode, "2000"), M.CreditorId, M.CompanyCode, "CREDITOR", "ID", "COMPANYCODE"))
     End Sub
 
+    <Fact>
+    Public Sub ACreditorWhoseCompanyCodeStandsInNoneOfItsRowsIsNotFound()
+        BehindTheCheck.App()
+        Dim D = AccPayGlobals.gDatabaseMapping.CreditorData
+        Dim File As String = Path.Combine(Host.Root, "creditors-of-two-company-codes.xml")
+        IO.File.WriteAllText(File, "<Database><Table Name=""" & D.Name & """>" &
+            "<Row><Col Name=""" & D.ColumnId & """>4711</Col><Col Name=""" & D.ColumnCompanyCode & """>1000</Col></Row>" &
+            "<Row><Col Name=""" & D.ColumnId & """>4711</Col><Col Name=""" & D.ColumnCompanyCode & """>2000</Col></Row></Table></Database>")
+        Dim Db = DXBooster.ObjectFactory.CreateNewDatabase()
+        Db.Init(File)
+        AccPayGlobals.gCatDB = Db
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Cfg = AccPayGlobals.Globals.SPAP.Config
+        Dim Was = {Cfg.gl_FilterOnCompanyCode, Cfg.gl_Databaseless}
+        Try
+            Cfg.gl_FilterOnCompanyCode = True
+            Cfg.gl_Databaseless = False
+            Assert.Equal(1, Utils.Creditor.LookupCreditorRowId(NewRid(M.CreditorId, "4711", M.CompanyCode, "2000"), AccPayGlobals.gBooster))
+            Assert.Equal(-1, Utils.Creditor.LookupCreditorRowId(NewRid(M.CreditorId, "4711", M.CompanyCode, "3000"), AccPayGlobals.gBooster))
+        Finally
+            Cfg.gl_FilterOnCompanyCode = Was(0)
+            Cfg.gl_Databaseless = Was(1)
+        End Try
+    End Sub
+
 End Class

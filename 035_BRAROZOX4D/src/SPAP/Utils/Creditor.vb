@@ -93,6 +93,7 @@ Friend Class Creditor
             If Len(CompanyCode) And position >= 0 Then
                 Return position
             End If
+            Return -1
         Else
             If CreditorId = "" Then
                 msg = XBooster.GetErrorPattern(1, "Bitte Lieferant auswählen")
