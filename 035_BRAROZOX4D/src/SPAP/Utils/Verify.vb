@@ -19,7 +19,7 @@ Namespace SPAP.Utils
             IsCurrentRegionInZombiState = True
             Try
                 'Get X3D VerifyCore objects
-                CVerifyCorePointer.GetComponent()
+                If Not DoNotGetComponent Then CVerifyCorePointer.GetComponent()
                 'Get CurrentRegion from CoreData
                 If Not IsNothing(CVerifyCorePointer.VerifyCore) Then
                     If Not CVerifyCorePointer.VerifyCore.CurrentRegion Is Nothing Then
