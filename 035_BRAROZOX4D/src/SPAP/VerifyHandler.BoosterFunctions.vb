@@ -160,6 +160,7 @@ Partial Class VerifyHandler
 
             VerInt_ShowBoostInformation(TheMsg)
             CVerifyCorePointer.ImageView.Update()
+            CVerifyCorePointer.ReleaseActiveControl()
 
         End If
 
@@ -318,12 +319,11 @@ Partial Class VerifyHandler
                 CVerifyCorePointer.ImageView.Update()
             End If
 
-            gBooster.ShowXBoostInformation = True      'Debug-Meldungen Anschalten
-
         Catch exc As Exception
             'Nothing we can do
         Finally
             CVerifyCorePointer.ReleaseActiveControl()
+            gBooster.ShowXBoostInformation = True      'Debug-Meldungen Anschalten
         End Try
     End Sub
 
@@ -380,12 +380,11 @@ Partial Class VerifyHandler
                 End If
             End If
 
-            gBooster.ShowXBoostInformation = True      'Debug-Meldungen Anschalten
-
         Catch exc As Exception
             'Nothing we can do
         Finally
             CVerifyCorePointer.ReleaseActiveControl()
+            gBooster.ShowXBoostInformation = True      'Debug-Meldungen Anschalten
         End Try
     End Sub
     ''' <summary>
@@ -440,12 +439,11 @@ Partial Class VerifyHandler
                 End If
             End If
 
-            gBooster.ShowXBoostInformation = True      'Debug-Meldungen Anschalten
-
         Catch exc As Exception
             'Nothing we can do
         Finally
             CVerifyCorePointer.ReleaseActiveControl()
+            gBooster.ShowXBoostInformation = True      'Debug-Meldungen Anschalten
         End Try
     End Sub
     ''' <summary>
@@ -488,13 +486,12 @@ Partial Class VerifyHandler
                 CVerifyCorePointer.ImageView.Update()
             End If
 
-            'Debug-Meldungen Anschalten
-            gBooster.ShowXBoostInformation = True
-
         Catch exc As Exception
             'Nothing we can do
         Finally
             CVerifyCorePointer.ReleaseActiveControl()
+            'Debug-Meldungen Anschalten
+            gBooster.ShowXBoostInformation = True
         End Try
     End Sub
 
