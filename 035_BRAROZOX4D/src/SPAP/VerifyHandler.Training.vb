@@ -515,6 +515,7 @@ Namespace SPAP
 
             Dim sPlugin = ""
 
+            If CVerifyCorePointer.VerifyCore.CurrentRegion Is Nothing Then Exit Sub
             Dim Region As Field = CVerifyCorePointer.VerifyCore.CurrentRegion.ToField()
             If Region Is Nothing Then Exit Sub
 
