@@ -97,7 +97,7 @@ Partial Class VerifyHandler
                         Dim sSearchPattern As String = "*" & arr(i)
                         Dim CreditorIds() As Integer = gBooster.FullMatch(gDatabaseMapping.CreditorData.Name, gDatabaseMapping.CreditorData.ColumnId, sSearchPattern, 11, 100)
                         ' The name of the first matching creditor record is added after " # ".
-                        arr(i) = arr(i) & " # " & gCatDB.Select(gDatabaseMapping.CreditorData.Name, gDatabaseMapping.CreditorData.ColumnName, CreditorIds(0))
+                        If UBound(CreditorIds) >= 0 Then arr(i) = arr(i) & " # " & gCatDB.Select(gDatabaseMapping.CreditorData.Name, gDatabaseMapping.CreditorData.ColumnName, CreditorIds(0))
                     End If
                 End If
                 i += 1
