@@ -30,6 +30,24 @@ Public Class VerifyTests
         End Function
     End Class
 
+    ''' <summary>A part of the verifier (the verifier itself, its navigator, edit view or a control) that gives the answers set
+    ''' in Answers by member name, else nothing (True to a yes-or-no call), and notes the names of the members called.</summary>
+    Private NotInheritable Class Part
+        Inherits RealProxy
+        Friend ReadOnly Answers As New Dictionary(Of String, Object)
+        Friend ReadOnly Calls As New List(Of String)
+        Sub New(ByVal Face As Type)
+            MyBase.New(Face)
+        End Sub
+        Public Overrides Function Invoke(ByVal msg As IMessage) As IMessage
+            Dim c = DirectCast(msg, IMethodCallMessage)
+            Calls.Add(c.MethodName)
+            Dim r As Object = Nothing
+            If Not Answers.TryGetValue(c.MethodName, r) AndAlso DirectCast(c.MethodBase, Reflection.MethodInfo).ReturnType Is GetType(Boolean) Then r = True
+            Return New ReturnMessage(r, Nothing, 0, c.LogicalCallContext, c)
+        End Function
+    End Class
+
     <Fact>
     Public Sub TheVerifierShowsOnlyTheHeadersOfTheLayoutInUse()
         Dim SPAP = Package()
@@ -76,6 +94,87 @@ Public Class VerifyTests
             Cfg.gl_Databaseless = Was(0)
             Cfg.gl_PrepareDBSearch_Copy_CreditorId = Was(1)
             DXBooster.ObjectFactory = Factory
+            AccPayGlobals.CoreApplication = Host.App()
+            modBooster.App = Host.App()
+            BRAROZO.ALRITO.SPAP.CVerifyCorePointer.ReleaseComponent()
+        End Try
+    End Sub
+
+    ''' <summary>The verifier as the menu commands use it, on the given document (a document of a batch, with its result).</summary>
+    Private Shared Function VerifierOn(ByVal Document As Zendelor.DCore.Interop.DocumentClass) As Part
+        Dim Verifier As New Part(GetType(Zendelor.Verify.Interop.IVerifyCore))
+        Verifier.Answers("get_Version") = "4.0.0.0"
+        Verifier.Answers("get_CurrentDocument") = Document
+        AccPayGlobals.CoreApplication = Host.Component("Verify", Verifier.GetTransparentProxy())
+        modBooster.App = AccPayGlobals.CoreApplication
+        Return Verifier
+    End Function
+
+    <Fact>
+    Public Sub TheSecondWaitQueueGetsTheDocumentsTheVerifierPutsThere()
+        Dim SPAP = Package()
+        Dim SuperDoc As New Zendelor.DCore.Interop.SuperDocClass With {.Level = 1}
+        Dim Document As Zendelor.DCore.Interop.DocumentClass = SuperDoc.ClassData
+        Document.Result = New Zendelor.DRID.Interop.RIDClass With {.Name = "Invoice"}
+        Dim Cfg = SPAP.Config
+        Dim Was = {Cfg.gl_Env_Wait1, Cfg.gl_Env_Wait2}
+        Try
+            Dim Navigator As New Part(GetType(Zendelor.Verify.Interop.INavigator))
+            VerifierOn(Document).Answers("get_Navigator") = Navigator.GetTransparentProxy()
+            Cfg.gl_Env_Wait1 = "Verify2"
+            Cfg.gl_Env_Wait2 = "Verify3"
+            ' Workflow > wait 2, as the verifier's menu calls it
+            SPAP.Verify_Menu("WorkflowWait2")
+            Assert.True(CBool(SuperDoc.get_UserProperty("SplitOut")))
+            Assert.Equal("QVerify3", CStr(SuperDoc.get_UserProperty("WFParam3")))
+            Assert.Equal("KeepTogetherInQVerify3", CStr(SuperDoc.get_UserProperty("SplitTag")))
+            Assert.Equal({"NextDocument"}, Navigator.Calls)
+        Finally
+            Cfg.gl_Env_Wait1 = Was(0)
+            Cfg.gl_Env_Wait2 = Was(1)
+            AccPayGlobals.CoreApplication = Host.App()
+            modBooster.App = Host.App()
+            BRAROZO.ALRITO.SPAP.CVerifyCorePointer.ReleaseComponent()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub TheOnlyPositionRowIsNotPutIntoTheExtraChargesHalfway()
+        Dim SPAP = Package()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim SuperDoc As New Zendelor.DCore.Interop.SuperDocClass With {.Level = 1}
+        Dim Document As Zendelor.DCore.Interop.DocumentClass = SuperDoc.ClassData
+        Dim Rid As New Zendelor.DRID.Interop.RIDClass With {.Name = "Invoice"}
+        Document.Result = Rid
+        Dim Amounts As New Dictionary(Of String, Zendelor.DRID.Interop.IField)
+        For Each Name In {M.ValueOfGoods, M.ExtraCharges1}
+            Amounts(Name) = DirectCast(Rid.Regions.Create(Name, Zendelor.DRID.Interop.ERegionType.riField), Zendelor.DRID.Interop.IField)
+        Next
+        Amounts(M.ValueOfGoods).Value.Text = "100.00"
+        Amounts(M.ExtraCharges1).Value.Text = "5.00"
+        ' the position table with one row, whose net amount the user turns into extra charges
+        Dim Positions = DirectCast(Rid.Regions.Create(M.TableOfPositionData, Zendelor.DRID.Interop.ERegionType.riTable), Zendelor.DRID.Interop.ITable)
+        Positions.Columns.Create(M.PosTotalNetAmount, Zendelor.DRID.Interop.ERegionType.riField)
+        Dim NetAmount = DirectCast(Positions.Rows.Create().Regions(M.PosTotalNetAmount), Zendelor.DRID.Interop.IField)
+        NetAmount.Value.Text = "20.00"
+        For Each Fld In {Amounts(M.ValueOfGoods), Amounts(M.ExtraCharges1), NetAmount}
+            Fld.State = Zendelor.DRID.Interop.EState.riApproved
+        Next
+        Try
+            Dim Verifier = VerifierOn(Document)
+            Dim EditView As New Part(GetType(Zendelor.Verify.Interop.IEditView))
+            EditView.Answers("get_ActiveControl") = New Part(GetType(Zendelor.Verify.Interop.IControl)).GetTransparentProxy()
+            Verifier.Answers("get_EditView") = EditView.GetTransparentProxy()
+            Verifier.Answers("get_CurrentRegion") = NetAmount
+            Verifier.Answers("ShowMessageBox") = "OK"
+            ' Functions > row into extra charges, as the verifier's menu calls it
+            SPAP.Verify_Menu("FunctionRowInExtraCharge")
+            Assert.Equal(1, Positions.Rows.Count)
+            Assert.Equal("100.00", Amounts(M.ValueOfGoods).Value.Text)
+            Assert.Equal("5.00", Amounts(M.ExtraCharges1).Value.Text)
+            ' the user is told that the row could not be turned into extra charges
+            Assert.Contains("ShowMessageBox", Verifier.Calls)
+        Finally
             AccPayGlobals.CoreApplication = Host.App()
             modBooster.App = Host.App()
             BRAROZO.ALRITO.SPAP.CVerifyCorePointer.ReleaseComponent()

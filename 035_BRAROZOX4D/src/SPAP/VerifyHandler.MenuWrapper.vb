@@ -337,8 +337,8 @@ Partial Class VerifyHandler
                 'Workflow > Make command wait 1
                 VerInt_OnMarkDocSplitOut(SuperDoc, Result, "Q" & Globals.SPAP.Config.gl_Env_Wait1)
             Case "WorkflowWait2"
-                'Workflow > Make command wait 1
-                VerInt_OnMarkDocSplitOut(SuperDoc, Result, "Q" & Globals.SPAP.Config.gl_Env_Wait1)
+                'Workflow > Make command wait 2
+                VerInt_OnMarkDocSplitOut(SuperDoc, Result, "Q" & Globals.SPAP.Config.gl_Env_Wait2)
             Case "WorkflowSupervisor"
                 'Workflow > Make command supervisor
                 VerInt_OnMarkDocSplitOut(SuperDoc, Result, "QSupervisor")
@@ -455,7 +455,7 @@ Partial Class VerifyHandler
     ''' <summary>
     ''' Moves the net amount of the active position row into extra charges 1, takes it off the value
     ''' of goods, deletes the row, revalidates and puts the focus on a neighbouring row. Any
-    ''' exception inside is swallowed, and ReleaseActiveControl always runs in Finally, so every
+    ''' exception inside is shown as an error, and ReleaseActiveControl always runs in Finally, so every
     ''' early Exit Sub still releases the control.
     ''' </summary>
     Private Sub VerInt_FunctionRowInExtraCharge(ByVal SuperDoc As SuperDoc, ByVal Result As RID)
@@ -521,13 +521,6 @@ Partial Class VerifyHandler
                     Dim ichActValueOfGoods As Decimal = AccPayGlobals.CoreApplication.Utilities.VariantFromAmount(ValueOfGoodsField.Value.Text)
                     Dim ichActVNetAmount As Decimal = AccPayGlobals.CoreApplication.Utilities.VariantFromAmount(PosNetAmountField.Value.Text)
 
-                    'add
-                    ichActExtraCharge = Math.Round(ichActExtraCharge + ichActVNetAmount, 2)
-                    ExtraChargeField.Value.Text = AccPayGlobals.CoreApplication.Utilities.AmountFromVariant(ichActExtraCharge)
-                    'sub
-                    ichActValueOfGoods = Math.Round(ichActValueOfGoods - ichActVNetAmount, 2)
-                    ValueOfGoodsField.Value.Text = AccPayGlobals.CoreApplication.Utilities.AmountFromVariant(ichActValueOfGoods)
-
                     'Get summary field
                     Dim CurRegion As Region = ActiveField
                     ' The focus target is taken before the row is removed, because the row indices
@@ -538,6 +531,13 @@ Partial Class VerifyHandler
                     Else
                         CurRegion = PosTable.Rows(ActiveField.RowIndex - 1).Regions(ActiveField.Name)
                     End If
+
+                    'add
+                    ichActExtraCharge = Math.Round(ichActExtraCharge + ichActVNetAmount, 2)
+                    ExtraChargeField.Value.Text = AccPayGlobals.CoreApplication.Utilities.AmountFromVariant(ichActExtraCharge)
+                    'sub
+                    ichActValueOfGoods = Math.Round(ichActValueOfGoods - ichActVNetAmount, 2)
+                    ValueOfGoodsField.Value.Text = AccPayGlobals.CoreApplication.Utilities.AmountFromVariant(ichActValueOfGoods)
 
                     'Delete row
                     PosTable.Rows.Remove(ActiveField.RowIndex)
@@ -567,7 +567,7 @@ Partial Class VerifyHandler
             End If
 
         Catch ex As Exception
-
+            ShowMessageBoxError(Utils.Config.GetErrorPattern(0, ex.Message))
         Finally
             'Release
             CVerifyCorePointer.ReleaseActiveControl()
