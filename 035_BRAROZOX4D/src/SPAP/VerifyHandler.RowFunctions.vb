@@ -405,8 +405,8 @@ Partial Friend Class VerifyHandler
 
     Const Angle As Double = 0.2
 
-    ' The loop starts at row 1, so row 0 is never filled or cleared.
-    For i As Integer = 1 To PosTable.Rows.Count - 1
+    ' The loop covers every row, starting at row 0.
+    For i As Integer = 0 To PosTable.Rows.Count - 1
       Dim RefField As Field = PosTable.Rows(i).Regions(AccPayGlobals.gFieldMapping.PosTotalNetAmount).ToField
       Dim TargetField As Field = PosTable.Rows(i).Regions(CurrentField.Name).ToField
 
@@ -428,8 +428,8 @@ Partial Friend Class VerifyHandler
         End If
         TargetField.Value.BoundingBox.Assign(PeekField.Value.BoundingBox)
       Else
-        ' When nothing is found the cell is cleared, so every row from 1 on loses its old value
-        ' either way.
+        ' When nothing is found the cell is cleared, so every row loses its old value either
+        ' way.
         TargetField.Value.Clear()
       End If
       ' The sheet reference follows the row's net total on both branches.
