@@ -101,8 +101,8 @@ Namespace SPAP
                     End If
                     If Not pActiveRegion Is Nothing Then
 
-                        If pActiveRegion.Parent.Name <> gFieldMapping.TableOfPositionData Then
-                            If pActiveRegion.RowIndex > 1 Then
+                        If pActiveRegion.Parent.Name = gFieldMapping.TableOfPositionData Then
+                            If pActiveRegion.RowIndex > 0 Then
                                 ShowMessageBoxError(Utils.Config.GetErrorPattern(309, "Funktion nur in der ersten Positionszeile möglich!", ""))
                                 CVerifyCorePointer.EditView.Update()
                                 Exit Sub
@@ -269,6 +269,8 @@ Namespace SPAP
                 End If
 
             Catch vException As Exception
+                ShowMessageBoxError(Utils.Config.GetErrorPattern(0, vException.Message, ""))
+                CoreApplication.Validator.RevalidateRegion(pTargetPosTable.ToRegion)
             Finally : CVerifyCorePointer.ReleaseActiveControl()
             End Try
 
@@ -429,10 +431,11 @@ Namespace SPAP
                 End If
 
             Catch vException As Exception
-                ' doing nothing
+                ' the error is shown to the user
+                ShowMessageBoxError(Utils.Config.GetErrorPattern(0, vException.Message, ""))
                 Exit Sub
             Finally
-                ' This runs on every path, including each Exit Sub and a swallowed exception.
+                ' This runs on every path, including each Exit Sub and a caught exception.
                 CVerifyCorePointer.ReleaseActiveControl()
             End Try
 
