@@ -214,7 +214,7 @@ Namespace SPAP
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                     Case gFieldMapping.Discount
-                                        Gross = TotalNetAmount - NetAmount1 - NetAmount2 - ExtraCharge - ExtraCharge2 - ExtraCharge3
+                                        Gross = TotalNetAmount - NetAmount1 - NetAmount2 + ExtraCharge + ExtraCharge2 + ExtraCharge3
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                 End Select
@@ -416,11 +416,12 @@ Namespace SPAP
                 End If
 
             Catch e As Exception
+                ShowMessageBoxError(Utils.Config.GetErrorPattern(0, e.Message, ""))
             Finally
                 CVerifyCorePointer.ReleaseActiveControl()
             End Try
 
-            ' Reached after normal completion and after a swallowed exception. An early Return or
+            ' Reached after normal completion and after a reported exception. An early Return or
             ' Exit Sub inside the Try skips it.
             CVerifyCorePointer.ImageView.Update()
         End Sub
@@ -459,6 +460,7 @@ Namespace SPAP
                 End If
 
             Catch e As Exception
+                ShowMessageBoxError(Utils.Config.GetErrorPattern(0, e.Message, ""))
             Finally
                 CVerifyCorePointer.ReleaseActiveControl()
             End Try
