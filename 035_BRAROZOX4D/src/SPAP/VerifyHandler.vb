@@ -312,9 +312,9 @@ Namespace SPAP
             If (CVerifyCorePointer.GetComponent(oDoc, oDCoreSD, oRid) = True) Then
                 ' LastUser is written only when a user name is known and the document, RID and
                 ' region exist.
-                If Len(gBooster.CurrentUserName) = 0 Then Exit Sub
-                If oDoc Is Nothing Then Exit Sub
-                If oRid Is Nothing Then Exit Sub
+                If Len(gBooster.CurrentUserName) = 0 Then CVerifyCorePointer.ReleaseComponent() : Exit Sub
+                If oDoc Is Nothing Then CVerifyCorePointer.ReleaseComponent() : Exit Sub
+                If oRid Is Nothing Then CVerifyCorePointer.ReleaseComponent() : Exit Sub
                 If oRid.Regions.ItemExists("LastUser") Then
                     oRid.Regions("LastUser").ToField.Value.Text = gBooster.CurrentUserName
                 End If
@@ -566,8 +566,7 @@ Namespace SPAP
                     If Len(Trim(Field.Value.Text)) > 0 Then
                         If InStr(Field.Value.Text, ",") = 0 And InStr(Field.Value.Text, ".") = 0 And MyIsNumeric(Field.Value.Text) = True Then
                             ' CDec throws on text outside the Decimal range. The exception is
-                            ' swallowed below, and result keeps its default value instead of
-                            ' RET_OK.
+                            ' passed on to the caller below as an ApplicationException.
                             Field.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDbl(CDec(Field.Value.Text)))
                             CoreApplication.Validator.RevalidateRegion(Field.ToRegion)
                         End If
@@ -597,6 +596,7 @@ Namespace SPAP
 
                 result = EReturnValue.RET_OK
             Catch ex As Exception
+                Throw New ApplicationException(ex.Message, ex)
             End Try
 
             Return result
