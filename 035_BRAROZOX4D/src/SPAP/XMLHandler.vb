@@ -126,14 +126,14 @@ Friend Class XMLHandler
 	''' <param name="filenameWithPath">A string with the file name and path.</param>
 	Public Function loadXMLFile(ByVal filenameWithPath As String) As Boolean
 		Try
-			' The document is replaced before loading. If Load throws, the handler holds this new
-			' empty document, while the path and namespace dictionary still hold the previous
-			' values.
-			document = New XmlDocument()
+			' The file is loaded into a separate document first. If Load throws, the handler keeps
+			' the previous document, path and namespace dictionary.
+			Dim loadedDocument As New XmlDocument()
 			' With no resolver, external resources referenced by the file, such as a DTD or
 			' external entities, are not fetched during Load.
-			document.XmlResolver = Nothing
-			document.Load(filenameWithPath)
+			loadedDocument.XmlResolver = Nothing
+			loadedDocument.Load(filenameWithPath)
+			document = loadedDocument
 			_currentFilePath = filenameWithPath
 			' Must run before getElementAttributes, which reads the attributes of selectedElement.
 			' The namespace dictionary is thus filled from the root element only.
@@ -168,9 +168,10 @@ Friend Class XMLHandler
 	''' <param name="xmlStream">A string with the XML stream.</param>
 	Public Function loadXMLStream(ByVal xmlStream As String) As Boolean
 		Try
-			document = New XmlDocument()
-			document.XmlResolver = Nothing
-			document.LoadXml(xmlStream)
+			Dim loadedDocument As New XmlDocument()
+			loadedDocument.XmlResolver = Nothing
+			loadedDocument.LoadXml(xmlStream)
+			document = loadedDocument
 			' Text input has no file of origin, so the path is cleared.
 			_currentFilePath = ""
 			selectRootElement()
@@ -201,10 +202,11 @@ Friend Class XMLHandler
 	''' <param name="byteContent"></param>
 	Public Function loadXMLStream(ByVal byteContent As Byte()) As Boolean
 		Try
-			document = New XmlDocument()
-			document.XmlResolver = Nothing
+			Dim loadedDocument As New XmlDocument()
+			loadedDocument.XmlResolver = Nothing
 			' Load reads the encoding from a byte-order mark or the XML declaration in the bytes.
-			document.Load(New MemoryStream(byteContent))
+			loadedDocument.Load(New MemoryStream(byteContent))
+			document = loadedDocument
 			_currentFilePath = ""
 			selectRootElement()
 
@@ -328,12 +330,19 @@ Friend Class XMLHandler
 				End If
 
 				If writeDocType Then
-					' Written before document.Save so it precedes the root element, as XML
+					' Written before the document content so it precedes the root element, as XML
 					' requires.
 					xmlWriter.WriteDocType(docTypeName, docTypePubId, docTypeSysId, docTypeSubset)
 				End If
 
-				document.Save(xmlWriter)
+				If writeDeclaration Then
+					' The declaration has already been written, so the document's own one is skipped.
+					For Each childNode As XmlNode In document.ChildNodes
+						If childNode.NodeType <> XmlNodeType.XmlDeclaration Then childNode.WriteTo(xmlWriter)
+					Next
+				Else
+					document.Save(xmlWriter)
+				End If
 				xmlWriter.Close()
 			End Using
 
@@ -452,7 +461,13 @@ Friend Class XMLHandler
 					xmlWriter.WriteDocType(docTypeName, docTypePubId, docTypeSysId, docTypeSubset)
 				End If
 
-				document.Save(xmlWriter)
+				If writeDeclaration Then
+					For Each childNode As XmlNode In document.ChildNodes
+						If childNode.NodeType <> XmlNodeType.XmlDeclaration Then childNode.WriteTo(xmlWriter)
+					Next
+				Else
+					document.Save(xmlWriter)
+				End If
 				xmlWriter.Close()
 			End Using
 
@@ -642,12 +657,8 @@ Friend Class XMLHandler
 
 	Private Function internalSelectChildElement(ByVal elementName As String, ByVal attributes() As KeyValuePair(Of String, String)) As Boolean
 		Try
-			' If the current element itself carries elementName (as local or qualified name), this
-			' returns True without descending, and any attribute filter is not checked.
-			' selectChildElement("a") on an element named "a" therefore leaves the selection where
-			' it is, and remove or comment then acts on the current element itself.
-			If selectedElement.LocalName = elementName Or selectedElement.Name = elementName Then Return True
-
+			' Only the children of the current element are searched; the current element itself
+			' is never matched, even when it carries elementName.
 			If selectedElement.HasChildNodes Then
 				For Each ChildNode As XmlNode In selectedElement.ChildNodes
 					If ChildNode.NodeType = XmlNodeType.Element Then
@@ -1324,7 +1335,7 @@ Friend Class XMLHandler
 			selectedElement.Attributes(attributeName).Value = value
 
 			'Globale Namespaces mit aktualisieren
-			If selectedElement.Name = document.DocumentElement.Name AndAlso attributeName.StartsWith("xmlns") Then
+			If selectedElement Is document.DocumentElement AndAlso attributeName.StartsWith("xmlns") Then
 				If attributeName.Contains(":") Then
 					If _documentNamespaces.ContainsKey(attributeName.Split(":"c)(1)) Then
 						_documentNamespaces(attributeName.Split(":"c)(1)) = value
@@ -1364,7 +1375,7 @@ Friend Class XMLHandler
 			selectedElement.Attributes(localName, namespaceURI).Value = value
 
 			'Globale Namespaces mit aktualisieren
-			If selectedElement.Name = document.DocumentElement.Name Then
+			If selectedElement Is document.DocumentElement Then
 				If _documentNamespaces.ContainsKey(prefix) Then
 					_documentNamespaces(prefix) = namespaceURI
 				Else
@@ -1389,7 +1400,7 @@ Friend Class XMLHandler
 				selectedElement.Attributes.Remove(selectedElement.Attributes(attributeName))
 
 				'Globale Namespaces mit aktualisieren
-				If selectedElement.Name = document.DocumentElement.Name AndAlso attributeName.StartsWith("xmlns") Then
+				If selectedElement Is document.DocumentElement AndAlso attributeName.StartsWith("xmlns") Then
 					If attributeName.Contains(":") Then
 						If _documentNamespaces.ContainsKey(attributeName.Split(":"c)(1)) Then
 							_documentNamespaces.Remove(attributeName.Split(":"c)(1))
@@ -1417,7 +1428,7 @@ Friend Class XMLHandler
 			selectedElement.Attributes.RemoveAll()
 
 			' On the root all xmlns declarations are gone, so the dictionary starts empty.
-			If selectedElement.Name = document.DocumentElement.Name Then _documentNamespaces = New Dictionary(Of String, String) 'Reset DocumentNamespaces
+			If selectedElement Is document.DocumentElement Then _documentNamespaces = New Dictionary(Of String, String) 'Reset DocumentNamespaces
 
 			Return True
 		Catch ex As Exception
