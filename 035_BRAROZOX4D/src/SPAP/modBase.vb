@@ -54,7 +54,7 @@ Friend Module modBase
     Public Function GetRejectChar() As String
         ' The reject char is placed inside regex character classes in the patterns below, so regex
         ' metacharacters are escaped with a backslash first.
-        If "?.-+*|{}[]()^".IndexOf(gRejectChar) >= 0 Then
+        If Not String.IsNullOrEmpty(gRejectChar) AndAlso "?.-+*|{}[]()^".IndexOf(gRejectChar) >= 0 Then
             Return "\" & gRejectChar
         Else
             Return gRejectChar
