@@ -134,4 +134,25 @@ Public Class BoosterRuleTests
         Assert.Equal("Bitte zuerst Lieferant bestimmen!", Msg)
     End Sub
 
+    <Fact>
+    Public Sub AFormulaRunsFromLeftToRightOverFieldsAndDecimalCommas()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.NetAmount1, "100.00", "Mehrwertsteuer1", "19.00")
+        Dim Value As Double
+        Dim Msg As String = ""
+        ' the gross amount less a discount and a fee; the net amount shared out twice
+        Assert.True(B.Calculate(Rid, "119-10-4", Value, Msg))
+        Assert.Equal(105.0, Value)
+        Assert.True(B.Calculate(Rid, "100/4/5", Value, Msg))
+        Assert.Equal(5.0, Value)
+        ' a decimal comma inside brackets
+        Assert.True(B.Calculate(Rid, "(12,5)*2", Value, Msg))
+        Assert.Equal(25.0, Value)
+        ' the gross amount of two fields, one named as in the German field mapping, with the modulo sign "M" in its name
+        Assert.True(B.Calculate(Rid, "@" & M.NetAmount1 & "@+@Mehrwertsteuer1@", Value, Msg))
+        Assert.Equal(119.0, Value)
+    End Sub
+
 End Class

@@ -318,14 +318,14 @@ Class CCalculate
                         MathString = Mid(s, 2, Len(s) - 2) 'Die äußersten Klammern können weg
                         ta = SplitMathStr(MathString) 'neu berechnen
                     Else
-                        If Not FindOperator(MathString, PosFirstBracket, PosFirstOperator, Operatorchar) Then
+                        If Not FindOperator(MathString, PosFirstBracket, PosFirstOperator, Operatorchar) Or (Len(MathString) > 2 And Left(MathString, 1) = "@" And Right(MathString, 1) = "@") Then
                             m_Knoten = False
                             ' Requiring a length over 2 keeps "@" and "@@" from being
                             ' placeholders; "@Betrag@" yields "Betrag".
                             If Len(MathString) > 2 And Left(MathString, 1) = "@" And Right(MathString, 1) = "@" Then
                                 m_Platzhalter = Mid(MathString, 2, Len(MathString) - 2)
                             Else
-                                m_Wert = ConvertFixDotAmount2Double(MathString)
+                                m_Wert = Calculate(MathString)
                             End If
                             Return CalculateValue()
                         End If
@@ -440,6 +440,7 @@ Class CCalculate
             Dim sChar As String = ""            'sChar = aktuelles Zeichen
             Dim insUnderstring As String = ""   'ist die zu bewertende String(Linke Seite der Rechnung am Anfang)
             Dim pos As Integer = 0 'pos zählt die Anzahl der Bestandteile der MathSrt
+            Dim atpos As Integer = 0
             For i As Integer = 1 To Len(MathStr)
                 sChar = Mid(MathStr, i, 1) 'Nimmt das einzelene Zeichen für die Auswertung
                 ' "(" is counted before the character is collected and ")" after it. A bracketed
@@ -449,6 +450,7 @@ Class CCalculate
                     anzfirstbracket = anzfirstbracket + 1 'zählt die Anzahl der Anfangsklammern
                 End If
                 If anzatmark = 0 And sChar = "@" Then
+                    atpos = i
                     anzatmark = anzatmark + 1  'für die Platzhalter bei der Auswertung an einer Region "@Betrag@" 
                 End If
                 If anzfirstbracket > 0 Or anzatmark > 0 Then 'unter anzfirstbracket > 0 Or anzatmark > 0 werden geöffneten Klammern oder @-Zeichen gesammelt
@@ -468,7 +470,7 @@ Class CCalculate
                 If sChar = ")" Then
                     anzfirstbracket = anzfirstbracket - 1
                 End If
-                If anzatmark = 1 And sChar = "@" Then
+                If anzatmark = 1 And sChar = "@" And i <> atpos Then
                     anzatmark = anzatmark - 1
                 End If
             Next i
@@ -488,7 +490,11 @@ Class CCalculate
                     Select Case strtt
                         'suche nach dem Operator + - , denn so ergibt sich der Aufbau =Left+Right 
                         Case "+", "-"
-                            If pl = 0 Then
+                            If i = 1 OrElse Trim(CType(ta.GetValue(i - 1), String)) <> "" Then
+                                If pl > 0 Then
+                                    strleft = strleft & strore & strright
+                                    strright = ""
+                                End If
                                 pl = i
                                 strore = strtt
                             End If
@@ -500,9 +506,9 @@ Class CCalculate
                         strright = strright & strtt
                     End If
                     Select Case i
-                        Case 0
-                            sAll = strtt
-                        Case 1
+                        Case Is < UBound(ta) - 1
+                            sAll = sAll & strtt
+                        Case UBound(ta) - 1
                             sLeft = strtt
                         Case Else
                             sRight = sRight & strtt
@@ -510,11 +516,11 @@ Class CCalculate
                 Next
             End If
 
-            ' Operands and operators alternate in ta. If the first "+" or "-" is not the first
-            ' operator and there are more than three entries, the split is made there. So "2*3+4"
+            ' Operands and operators alternate in ta. If there is a "+" or "-" and there are more
+            ' than three entries, the split is made at the last one. So "2*3+4"
             ' becomes ["2*3","+","4"] and the product is evaluated as one side. Otherwise the
-            ' split is at the first operator, so "2*3*4" becomes ["2","*","3*4"].
-            If pl > 1 And UBound(ta) > 2 Then
+            ' split is at the last operator, so "2*3*4" becomes ["2*3","*","4"].
+            If pl > 0 And UBound(ta) > 2 Then
                 ReDim ta(2)
                 ta(0) = strleft
                 ta(1) = strore
