@@ -181,4 +181,26 @@ Public Class VerifyTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheOnlyUserTableOfAProjectIsFoundInstalled()
+        BehindTheCheck.App()
+        ' a project of its own whose configuration holds one user table, the table search's CustomSearch
+        Dim Root As String = IO.Path.Combine(IO.Path.GetTempPath(), "x4d-tests-" & Guid.NewGuid().ToString("N"))
+        Using cp As Microsoft.Win32.RegistryKey = Microsoft.Win32.Registry.LocalMachine.CreateSubKey("Software\Zendelor\Jalnevo\DCore\Profiles\Verify\X4DOneTable\ConnectorProfile")
+            cp.SetValue("Root", Root)
+            cp.SetValue("Queue", "X4DOneTable")
+        End Using
+        IO.Directory.CreateDirectory(IO.Path.Combine(Root, "Config", "UserTables"))
+        IO.File.WriteAllText(IO.Path.Combine(Root, "Config", "UserTables", "CustomSearch.xml"), "<UserTable><Column Name=""CLIENT_ID"" VarType=""3""/><Column Name=""CRED_ID""/></UserTable>")
+        Dim Core As New Zendelor.DCore.Interop.ControllerClass()
+        Core.Attach("Verify\X4DOneTable", Nothing)
+        Core.Connect()
+        Try
+            modBooster.App = New Zendelor.AddIn.DCore.Controller(Core)
+            Assert.True(modUserTables.IsUserTableInstalled("CustomSearch"))
+        Finally
+            modBooster.App = Host.App()
+        End Try
+    End Sub
+
 End Class

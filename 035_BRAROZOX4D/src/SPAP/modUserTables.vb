@@ -7,7 +7,7 @@ Module modUserTables
             Dim sTable As String
             Result = False
             aUserTables = App.Config.GetUserParameterTableList()
-            If UBound(aUserTables) > 0 Then
+            If UBound(aUserTables) >= 0 Then
                 For Each sTable In aUserTables
                     ' Both sides are upper-cased so the match ignores case, e.g. "Vendors" matches
                     ' "VENDORS".
