@@ -31,7 +31,14 @@ Namespace SPConfig
 		#Region "Equality"
 
 		Public Overrides Function Equals(ByVal obj As Object) As Boolean
-			Return Equals(CType(obj, Language))
+			Return Equals(TryCast(obj, Language))
+		End Function
+
+		Public Overrides Function GetHashCode() As Integer
+			If _countryCode Is Nothing Then
+				Return 0
+			End If
+			Return _countryCode.GetHashCode()
 		End Function
 
 		Public Overloads Function Equals(ByVal obj As Language) As Boolean
