@@ -27,6 +27,8 @@ Public Class LoadSaveParameters
 
         If Not Me.Contains(CountryCode) Then
             Add(x)
+        Else
+            x = Me(CountryCode)
         End If
 
         Return x
