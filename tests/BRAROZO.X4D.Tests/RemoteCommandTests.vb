@@ -48,4 +48,23 @@ Public Class RemoteCommandTests
         Assert.Contains("Empty xmlCustomData", Reply)
     End Sub
 
+    <Fact>
+    Public Sub DeletingAllDactylogramsRemovesMoreThanAHundred()
+        Dim App = BehindTheCheck.App()
+        Dim Tables As String = IO.Path.Combine(Host.Root, "Config", "UserTables")
+        IO.Directory.CreateDirectory(Tables)
+        IO.File.WriteAllText(IO.Path.Combine(Tables, "Dactylogram.xml"), "<UserTable><Column Name=""CLIENT_ID"" VarType=""3""/><Column Name=""CRED_ID""/></UserTable>")
+        For i As Integer = 1 To 101
+            Dim Row As New Zendelor.AddIn.DCore.RowElements
+            Row.AddNewItem("CLIENT_ID", App.Config.ClientId)
+            Row.AddNewItem("CRED_ID", CStr(i))
+            App.Config.AddUserParameterTableRow("Dactylogram", Row)
+        Next
+        Dim Rid = NewRid(SPCore.SPCore.FieldMapping.Dactylogram, "")
+        Dim Doc = App.CreateSuperDoc().CreateChild().CreateChild()
+        Doc.ClassData.ToDocument().Result = Rid
+        Assert.True(AccPayGlobals.gSPCore.DeleteDactylograms(Doc, Rid, False, False))
+        Assert.Empty(App.Config.GetUserParameterRowList("Dactylogram"))
+    End Sub
+
 End Class

@@ -341,7 +341,7 @@ Friend Class CDeepDactylogram
                 End If
             Else
                 Filter.AddNewItem("CLIENT_ID", EFilterOperator.Equal, App.Config.ClientId)
-                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, 100)
+                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, -1)
                 If Not IsNothing(IndexArray) AndAlso IndexArray.Length > 0 Then
                     For Index As Integer = UBound(IndexArray) To LBound(IndexArray) Step -1
                         App.Config.DeleteUserParameterTableRow(m_DaktylogrammTable, CInt(IndexArray.GetValue(Index)))
