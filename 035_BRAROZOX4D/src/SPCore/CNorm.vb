@@ -196,6 +196,10 @@ Friend Class CNorm
                 Return ""
             End If
 
+            If m_MaxLength > 0 AndAlso Len(s) > m_MaxLength Then
+                Return ""
+            End If
+
             Return s
         Catch ex As Exception
             If IsNothing(ex.InnerException) Then
@@ -241,7 +245,7 @@ Friend Class CNorm
 
     ''' <summary>
     ''' True only when pre-formatting leaves something, so empty input, or a result shorter than
-    ''' MinLength, fails.
+    ''' MinLength or longer than MaxLength, fails.
     ''' </summary>
     Public Function CandidateCheckFunc(ByVal Value As String) As Boolean
         Try
