@@ -67,4 +67,15 @@ Public Class RemoteCommandTests
         Assert.Empty(App.Config.GetUserParameterRowList("Dactylogram"))
     End Sub
 
+    <Fact>
+    Public Sub ATrainingCommandsErrorReplyKeepsAnAmpersandOfItsMessage()
+        Dim App = BehindTheCheck.App()
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Reply = New DocumentHandler().OnExecuteCommand("IS_TRAINED", "<XML><PARAMS><CREDITORID>4711</CREDITORID><FIELDNAME>R&amp;D</FIELDNAME></PARAMS></XML>", Batch(App, NewRid(M.CreditorId, "")))
+        Dim Xml As New Xml.XmlDocument
+        Xml.LoadXml(Reply)
+        Assert.Equal("-2", Xml.SelectSingleNode("XML/PARAMS/ERRORCODE").InnerText)
+        Assert.Equal("Field R&D is missing in the result", Xml.SelectSingleNode("XML/PARAMS/ERRORSTRING").InnerText)
+    End Sub
+
 End Class

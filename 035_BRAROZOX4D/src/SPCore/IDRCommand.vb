@@ -351,7 +351,7 @@ Friend Class IDRCommandException : Inherits System.Exception
         Dim memoryStream As New MemoryStream
         Dim bytesCharsUTF8() As Char
 
-        str = "<XML><PARAMS><ERRORCODE>" + Me.errorCode.ToString + "</ERRORCODE><ERRORSTRING>" + Me.errorMessage + "</ERRORSTRING></PARAMS></XML>"
+        str = "<XML><PARAMS><ERRORCODE>" + Me.errorCode.ToString + "</ERRORCODE><ERRORSTRING>" + System.Security.SecurityElement.Escape(Me.errorMessage) + "</ERRORSTRING></PARAMS></XML>"
 
         xmlDoc = New XmlDocument
         xmlDoc.LoadXml(str)
