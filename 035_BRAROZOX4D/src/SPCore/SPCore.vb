@@ -641,7 +641,7 @@ Public Class SPCore
         If FieldMapping.Dactylogram = "" Then Exit Sub
         Dim lVerify As Verify.VerifyCore = App.Component.ToVerify
         Dim Result As RID = Nothing
-        If Not lVerify.CurrentDocument Is Nothing Then Result = lVerify.CurrentDocument.Result
+        If Not lVerify Is Nothing AndAlso Not lVerify.CurrentDocument Is Nothing Then Result = lVerify.CurrentDocument.Result
         If Not lVerify Is Nothing And Not Result Is Nothing Then
             If lVerify.EditView.ItemExists(FieldMapping.Dactylogram) Then lVerify.EditView.Item(FieldMapping.Dactylogram).ReadOnly = False
             If lVerify.EditView.ItemExists(FieldMapping.DactylogramSafeguard) Then lVerify.EditView.Item(FieldMapping.DactylogramSafeguard).ReadOnly = False
