@@ -183,10 +183,10 @@ Namespace SPCore
         If ReplaceChars <> "" Then
           Dim arrReplaceDelimitedStr() As String = Split(ReplaceChars, "|")
           For i As Integer = LBound(arrReplaceDelimitedStr) To UBound(arrReplaceDelimitedStr)
-            Dim arrReplaceChars() As String = Split(ReplaceChars, "~")
+            Dim arrReplaceChars() As String = Split(arrReplaceDelimitedStr(i), "~")
             If UBound(arrReplaceChars) = 1 Then
               If InStr(strInput, arrReplaceChars(0)) > 0 Then
-                Replace(strInput, arrReplaceChars(0), arrReplaceChars(1))
+                strInput = Replace(strInput, arrReplaceChars(0), arrReplaceChars(1))
               End If
             End If
           Next
