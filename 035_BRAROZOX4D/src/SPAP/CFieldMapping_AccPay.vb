@@ -39,7 +39,7 @@ Public Class CFieldMapping_AccPay
     ''' </summary>
     Private _ContextFieldMapping As DContext.CFieldMapping
 
-    Private _AchrivId As String = ""
+    Private _ArchivId As String = ""
     Private _Addressee As String = ""
     Private _Barcode As String = ""
     Private _Client As String = ""
@@ -835,10 +835,10 @@ Public Class CFieldMapping_AccPay
 
     Public Property ArchivId() As String
         Get
-            Return _AchrivId
+            Return _ArchivId
         End Get
         Set(ByVal value As String)
-            _AchrivId = value
+            _ArchivId = value
         End Set
     End Property
     Public Property DocId() As String
