@@ -440,7 +440,6 @@ Namespace SPAP
                                        ByVal KeyType As String, _
                                        ByRef InDefaultExValue As String) As Boolean
             Try
-                Dim DefaultValue As String = InDefaultExValue
                 CheckBase()
                 If Not IsNothing(RowsRoot) Then
                     Return XConfigProxy.ReturnKeyValue(Key, KeyType, InDefaultExValue)
