@@ -215,15 +215,15 @@ Friend Class CXLanguageDGraph
         If RowsRoot Is Nothing Then Return 0
         Return RowsRoot.Children.Count
     End Function
-    Public Function SetNewRoot(ByVal NewXConfigDgraph As LibDGraph2.DGraph, ByRef msg As String) As Boolean
+    Public Function SetNewRoot(ByVal NewXLanguageDgraph As LibDGraph2.DGraph, ByRef msg As String) As Boolean
         ' Empties the rows of the graph held so far before switching to the new one.
         ClearXLanguage()
-        MyLib = NewXConfigDgraph
+        MyLib = NewXLanguageDgraph
         RowsRoot = Nothing
         index = 0
         ' A new graph with no children gets the base structure first, so an empty configuration
         ' passes the structure check.
-        If (Not NewXConfigDgraph Is Nothing) AndAlso (MyLib.HasChildren = False) Then CheckBase()
+        If (Not NewXLanguageDgraph Is Nothing) AndAlso (MyLib.HasChildren = False) Then CheckBase()
         Return CheckStrukturAndGetRows(msg)
     End Function
     Public Sub ClearXLanguage()
