@@ -323,7 +323,6 @@ Friend Class CXLanguageDGraph
                 End If
             Next
         End If
-        retvalue = ""
         Return rc
     End Function
     Private Function UpdateKey(ByVal Liste() As String) As Boolean
