@@ -345,7 +345,7 @@ Namespace SPAP
         End Function
         ''' <summary>
         ''' Returns the result of the structure check; when the new graph is Nothing this is False
-        ''' and msg is set.
+        ''' and msg is left as it was.
         ''' </summary>
         Public Function SetNewRoot(ByVal NewXConfigDgraph As DGraph, ByRef msg As String) As Boolean
             Try
