@@ -544,22 +544,22 @@ Partial Class VerifyHandler
                 ' shows this figure before the total from False.
                 Dim _DupCount As Integer = gSPCore.DactylogramCount(_RegistredXS4D, _RIDResult, True, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros)
 
-                Dim vz1 As CLanguageTransformer = GetErrorPattern(200, "Daktylogram")
-                Dim vz2 As CLanguageTransformer
+                Dim caption As CLanguageTransformer = GetErrorPattern(200, "Daktylogram")
+                Dim question As CLanguageTransformer
 
 
                 ' With existing fingerprints the question also shows how many there are, for
                 ' example "3" for |1~S|.
                 If _DupCount = 0 Then
 
-                    vz2 = GetErrorPattern(199, "Wollen Sie den Kreditor via Daktylogram lernen?")
+                    question = GetErrorPattern(199, "Wollen Sie den Kreditor via Daktylogram lernen?")
                 Else
 
-                    vz2 = GetErrorPattern(210, "Wollen Sie den Kreditor via Daktylogram lernen? Es liegen bereits |1~S| Daktylogramme vor!", CStr(_DupCount))
+                    question = GetErrorPattern(210, "Wollen Sie den Kreditor via Daktylogram lernen? Es liegen bereits |1~S| Daktylogramme vor!", CStr(_DupCount))
                 End If
 
 
-                Dim _Value = CVerifyGUI.MsgBox(CVerifyCorePointer.VerifyCore, vz2.Text, vz1.Text, {(GetErrorPattern(404, "Ja").Text), (GetErrorPattern(405, "Nein").Text)}, CVerifyGUI.EVerifyMessageBoxOptions.Question)
+                Dim _Value = CVerifyGUI.MsgBox(CVerifyCorePointer.VerifyCore, question.Text, caption.Text, {(GetErrorPattern(404, "Ja").Text), (GetErrorPattern(405, "Nein").Text)}, CVerifyGUI.EVerifyMessageBoxOptions.Question)
                 Dim _Buttret As MsgBoxResult
                 ' Only the localized "Ja" text counts as Yes. Any other return, including a closed
                 ' box, is treated as No.
@@ -585,15 +585,15 @@ Partial Class VerifyHandler
             Else
 
 
-                Dim vz1 As CLanguageTransformer = GetErrorPattern(219, "Lieferanten ID ist ungültig.")
-                Dim vz2 As CLanguageTransformer = GetErrorPattern(203, "Eingabe reicht nicht aus: |1~S")
-                Dim vz3 As CLanguageTransformer = GetErrorPattern(204, "Absicherung hat keine Boundingbox")
-                Dim vz4 As CLanguageTransformer = GetErrorPattern(205, "Daktylogramm wurde gelernt")
-                Dim vz5 As CLanguageTransformer = GetErrorPattern(206, "Gesichertes Daktylogramm wurde gelernt")
+                Dim msgIdInvalid As CLanguageTransformer = GetErrorPattern(219, "Lieferanten ID ist ungültig.")
+                Dim msgInsufficient As CLanguageTransformer = GetErrorPattern(203, "Eingabe reicht nicht aus: |1~S")
+                Dim msgNoBoundingBox As CLanguageTransformer = GetErrorPattern(204, "Absicherung hat keine Boundingbox")
+                Dim msgTrained As CLanguageTransformer = GetErrorPattern(205, "Daktylogramm wurde gelernt")
+                Dim msgSafeguardTrained As CLanguageTransformer = GetErrorPattern(206, "Gesichertes Daktylogramm wurde gelernt")
 
                 Dim moreInfo As String = Nothing
                 ' moreInfo, when filled, replaces the standard success or failure message.
-                If gSPCore.AddDactylogram(_RegistredXS4D, _RIDResult, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, vz1.Text, vz2.Text, vz3.Text, vz4.Text, vz5.Text, moreInfo) Then
+                If gSPCore.AddDactylogram(_RegistredXS4D, _RIDResult, Globals.SPAP.Config.gl_Creditor_Accept_Leading_Zeros, msgIdInvalid.Text, msgInsufficient.Text, msgNoBoundingBox.Text, msgTrained.Text, msgSafeguardTrained.Text, moreInfo) Then
                     SetReadOnly(gFieldMapping.Dactylogram, True)
                     SetReadOnly(gFieldMapping.DactylogramSafeguard, True)
                     ' On success the flag goes back to True, so the next call asks first again. On
