@@ -319,7 +319,7 @@ Friend Class SPAPFastMatcher
 
                         ' DB rows with zero quantity or zero price are never matched and are not
                         ' counted as existing positions.
-                        If Not CBool(Loc_BestPos.Menge = 0) And Not CBool(Loc_BestPos.Einzelpreis = 0) Then
+                        If Not Loc_BestPos.Menge = 0 And Not Loc_BestPos.Einzelpreis = 0 Then
 
                             ' The key is the order item followed by "_" and each filter value,
                             ' e.g. "10_A_B". The document side builds its key the same way, and a
