@@ -337,7 +337,7 @@ Class CCalculate
                 ' Three elements give left operand, operator and right operand. Each side is
                 ' parsed by its own child node, which may split further.
                 If UBound(ta) = 2 Then
-                    m_Operation = CType(ta.GetValue(1), String)
+                    m_Operation = ta(1)
                     m_Left = New CCalculate
                     m_right = New CCalculate
                     Dim Left As Double = m_Left.Calculate(ta.GetValue(0))
@@ -486,11 +486,11 @@ Class CCalculate
             Dim sRight As String = ""
             If UBound(ta) > 0 Then
                 For i As Integer = LBound(ta) To UBound(ta)
-                    Dim strtt As String = Trim(CType(ta.GetValue(i), String))
+                    Dim strtt As String = Trim(ta(i))
                     Select Case strtt
                         'suche nach dem Operator + - , denn so ergibt sich der Aufbau =Left+Right 
                         Case "+", "-"
-                            If i = 1 OrElse Trim(CType(ta.GetValue(i - 1), String)) <> "" Then
+                            If i = 1 OrElse Trim(ta(i - 1)) <> "" Then
                                 If pl > 0 Then
                                     strleft = strleft & strore & strright
                                     strright = ""
