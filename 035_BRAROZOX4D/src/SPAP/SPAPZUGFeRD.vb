@@ -102,7 +102,7 @@ Friend Class SPAPZUGFeRD
                         ' 0001-01-01.
                         Dim zdate As DateTime? = GetDate(zfXML)
                         If zdate.HasValue Then
-                            Result.Regions(gFieldMapping.DocumentDate).ToField().Value.Text = CType(zdate, DateTime).ToString("yyyy-MM-dd")
+                            Result.Regions(gFieldMapping.DocumentDate).ToField().Value.Text = zdate.Value.ToString("yyyy-MM-dd")
                         End If
                         zfXML.selectParentElement()
                     End If
