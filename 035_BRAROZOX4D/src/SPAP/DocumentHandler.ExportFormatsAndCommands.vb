@@ -138,7 +138,7 @@ Partial Class DocumentHandler
                 End Select
             End If
             If Len(DecVal) < 2 Then
-                DecVal = DecVal & "0"
+                DecVal = Left(DecVal & "00", 2)
             End If
             Value = sign & IntVal
             If Len(Value) > 10 Then Err.Raise(8, "Export", "Quantity number too long", Nothing, Nothing)
