@@ -137,8 +137,8 @@ Partial Friend Class DocumentHandler
                                 '## MODELID 502106
                                 Dim matchTaxId() As Integer
                                 ' remove invalid vats
-                                For ControlLoopVariablevatIdList As Int32 = VatIdList.Count - 1 To 0 Step -1
-                                    Dim vatId As SimpleMatch = VatIdList.Item(ControlLoopVariablevatIdList)
+                                For vatIdIndex As Int32 = VatIdList.Count - 1 To 0 Step -1
+                                    Dim vatId As SimpleMatch = VatIdList.Item(vatIdIndex)
                                     '## MODELID 502108
                                     If Globals.SPAP.Config.EnabledFields.CompanyCode.isEnabled _
                                        AndAlso Globals.SPAP.Config.gl_FilterOnCompanyCode _
@@ -162,7 +162,7 @@ Partial Friend Class DocumentHandler
                                         ' a reference, so this also shrinks a list passed in by
                                         ' the caller. Iterating backwards keeps RemoveAt from
                                         ' shifting the entries still to be visited.
-                                        VatIdList.RemoveAt(ControlLoopVariablevatIdList)
+                                        VatIdList.RemoveAt(vatIdIndex)
                                     End If
 
                                 Next
@@ -193,8 +193,8 @@ Partial Friend Class DocumentHandler
 
                             ' Because of the reverse loop, alternatives are created in reverse
                             ' list order.
-                            For ControlLoopVariablevatIdList As Int32 = VatIdList.Count - 1 To 0 Step -1
-                                Dim vatId As SimpleMatch = VatIdList.Item(ControlLoopVariablevatIdList)
+                            For vatIdIndex As Int32 = VatIdList.Count - 1 To 0 Step -1
+                                Dim vatId As SimpleMatch = VatIdList.Item(vatIdIndex)
 
                                 '## MODELID 502128
                                 If Globals.SPAP.Config.EnabledFields.CompanyCode.isEnabled _
