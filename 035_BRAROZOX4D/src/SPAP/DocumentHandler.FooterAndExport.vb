@@ -175,10 +175,10 @@ Namespace SPAP
             ' and the dependent copies in the caller are skipped.
             If footerRegion = "" Or targetRegion = "" Then Return False
             If Result.Regions.ItemExists(targetRegion) = True AndAlso footerResult.Regions.ItemExists(footerRegion) = True Then
-                DirectCast(Result.Regions.Item(targetRegion).ToField, Zendelor.AddIn.DRID.Region).BoundingBox.Assign(DirectCast(footerResult.Regions.Item(footerRegion).ToField, Zendelor.AddIn.DRID.Region).BoundingBox)
+                Result.Regions.Item(targetRegion).ToField.BoundingBox.Assign(footerResult.Regions.Item(footerRegion).ToField.BoundingBox)
                 Result.Regions.Item(targetRegion).ToField.Value.AssignEx(footerResult.Regions.Item(footerRegion).ToField.Value)
                 ' The side is set as unknown, whatever side the footer region had.
-                DirectCast(Result.Regions.Item(targetRegion).ToField, Zendelor.AddIn.DRID.Region).SetSheetRef(footerResult.Regions.Item(footerRegion).ToField.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.SIDE_UNKNOWN)
+                Result.Regions.Item(targetRegion).ToField.SetSheetRef(footerResult.Regions.Item(footerRegion).ToField.SheetIndex, Zendelor.AddIn.DRID.ESheetSide.SIDE_UNKNOWN)
                 ' A text that does not parse as an invariant decimal, an empty text included, is
                 ' kept as copied. Math.Round rounds half to even, so "1234.567"
                 ' becomes "1234.57" and "0.125" becomes "0.12".
