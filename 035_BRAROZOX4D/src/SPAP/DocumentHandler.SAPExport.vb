@@ -128,15 +128,15 @@ Partial Friend Class DocumentHandler
         ' this routine vbs will only see the exported values!
         ' also the whole routine, and DCCS-server-Query will need the changes for Redirection.dox 
         Dim rField As Field = ResultOut.Regions.Create(gFieldMapping.DocId, Zendelor.AddIn.DRID.ERegionType.rtField).ToField
-        Dim dateStr As Date = Now
-        If IsDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate")) Then dateStr = CDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate"))
+        Dim birthDate As Date = Now
+        If IsDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate")) Then birthDate = CDate(CoreApplication.CurrentJob.SuperDoc.UserProperty("BirthDate"))
         ' The fractional part of an OLE Automation date is the time of day as a share of 24 hours,
         ' so 06:00 gives 0.25. Under Option Strict Off it becomes text with the current culture's
         ' decimal separator.
-        Dim retval As String = Now.ToOADate - Fix(Now.ToOADate)
+        Dim dayFraction As String = Now.ToOADate - Fix(Now.ToOADate)
         ' The DocId has the form <DocID>-<birth date text>-<day fraction>. It is written to
         ' ExpDocId just below, so a format change reaches both places.
-        rField.Value.Text = DocID & "-" & CoreApplication.Utilities.DateFromVariant(dateStr) & "-" & retval
+        rField.Value.Text = DocID & "-" & CoreApplication.Utilities.DateFromVariant(birthDate) & "-" & dayFraction
         rField.State = EState.stConfirmed
 
         ' Write the fitting block  also for the document in the intranetdirectory, else have to write it again
@@ -366,7 +366,7 @@ Partial Friend Class DocumentHandler
         Dim strMonth As String = Nothing
         Dim strYear As String = Nothing
 
-        If CType(Field, Zendelor.AddIn.DRID.Region).ToField.Value.Text = "" Then Exit Sub
+        If Field.Value.Text = "" Then Exit Sub
         CoreApplication.Utilities.SplitDate(Field.Value.Text, strYear, strMonth, strDay)
 
         Dim d As String
