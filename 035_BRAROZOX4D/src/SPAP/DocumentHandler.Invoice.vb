@@ -648,15 +648,15 @@ Partial Friend Class DocumentHandler
                     ' A single placeholder row is created only when the table has no rows. Its
                     ' total net is the value of goods.
                     If tab3.Rows.Count = 0 Then
-                        Dim test As Zendelor.AddIn.DRID.Row
-                        test = tab3.Rows.Create(-1)
+                        Dim placeholderRow As Zendelor.AddIn.DRID.Row
+                        placeholderRow = tab3.Rows.Create(-1)
 
-                        If test.Regions.ItemExists(gFieldMapping.PosQuantityUnit) Then
-                            test.Regions(gFieldMapping.PosQuantityUnit).ToField.Value.Text = Globals.SPAP.Config.gl_Default_PosQuantityUnit
+                        If placeholderRow.Regions.ItemExists(gFieldMapping.PosQuantityUnit) Then
+                            placeholderRow.Regions(gFieldMapping.PosQuantityUnit).ToField.Value.Text = Globals.SPAP.Config.gl_Default_PosQuantityUnit
                         End If
 
-                        If test.Regions.ItemExists(gFieldMapping.PosTotalNetAmount) Then
-                            f1 = test.Regions(gFieldMapping.PosTotalNetAmount).ToField()
+                        If placeholderRow.Regions.ItemExists(gFieldMapping.PosTotalNetAmount) Then
+                            f1 = placeholderRow.Regions(gFieldMapping.PosTotalNetAmount).ToField()
                             If gSPCore.Result_GetRegion(Result, gFieldMapping.ValueOfGoods, f2) Then
                                 f1.Value.Text = f2.Value.Text
                                 f1.BoundingBox.Assign(f2.BoundingBox)
@@ -669,11 +669,11 @@ Partial Friend Class DocumentHandler
                         ' single price equal to the value of goods, so 1 × price matches the total
                         ' net.
                         If bool_Orderno = False Then
-                            If test.Regions.ItemExists(gFieldMapping.PosQuantity) Then
-                                test.Regions(gFieldMapping.PosQuantity).ToField.Value.Text = "1"
+                            If placeholderRow.Regions.ItemExists(gFieldMapping.PosQuantity) Then
+                                placeholderRow.Regions(gFieldMapping.PosQuantity).ToField.Value.Text = "1"
                             End If
-                            If test.Regions.ItemExists(gFieldMapping.PosSinglePrice) Then
-                                f1 = test.Regions(gFieldMapping.PosSinglePrice).ToField()
+                            If placeholderRow.Regions.ItemExists(gFieldMapping.PosSinglePrice) Then
+                                f1 = placeholderRow.Regions(gFieldMapping.PosSinglePrice).ToField()
                                 If gSPCore.Result_GetRegion(Result, gFieldMapping.ValueOfGoods, f2) Then
                                     f1.Value.Text = f2.Value.Text
                                     f1.BoundingBox.Assign(f2.BoundingBox)
