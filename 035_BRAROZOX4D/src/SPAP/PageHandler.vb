@@ -709,27 +709,27 @@ Namespace SPAP
             Dim s As String
             Dim DistinctList As List(Of String)
             Dim Alternative As Value
-            Dim sBarcodeVoThatValue As String ' Hold the old Barcode Value
+            Dim sBarcodeValue As String ' Hold the old Barcode Value
 
             Try
                 DistinctList = New List(Of String)
 
-                sBarcodeVoThatValue = oBarcodeRegio.Value.Text
+                sBarcodeValue = oBarcodeRegio.Value.Text
                 ' Alternatives are cleared before the empty check, so an empty value leaves none.
                 oBarcodeRegio.Alternatives.Clear()
-                If sBarcodeVoThatValue = "" Then Exit Sub
+                If sBarcodeValue = "" Then Exit Sub
 
                 bFrontEnd = False
                 ' Front-end format: entries of the form "NAME value" joined by ";", of which the
                 ' second space-separated token is kept. Otherwise values are split on the
                 ' private-use character U+E000.
-                If InStr(sBarcodeVoThatValue, ";") > 0 Then
+                If InStr(sBarcodeValue, ";") > 0 Then
                     'Front end barcode values with preceiding source location fused by ;
-                    BarcodeArr = Split(sBarcodeVoThatValue, ";")
+                    BarcodeArr = Split(sBarcodeValue, ";")
                     bFrontEnd = True
                 Else
                     'Server(indexserver) barcode values with preceiding access character
-                    BarcodeArr = Split(sBarcodeVoThatValue, ChrW(&HE000))
+                    BarcodeArr = Split(sBarcodeValue, ChrW(&HE000))
                 End If
 
 
@@ -769,7 +769,7 @@ Namespace SPAP
         End Sub
 
         Friend Function ContainsBarcode2Split(ByVal oBarcodeRegio As Field, ByRef bFixDiv As Boolean) As Boolean
-            Dim sBarcodeVoThatValue As String ' Hold the old Barcode Value
+            Dim sBarcodeValue As String ' Hold the old Barcode Value
             Dim BarcodeArr() As String
             Dim bFoundPageDivider As Boolean
             Dim bFrontEnd As Boolean
@@ -779,15 +779,15 @@ Namespace SPAP
 
             Try
                 bFoundPageDivider = False
-                sBarcodeVoThatValue = oBarcodeRegio.Value.Text
+                sBarcodeValue = oBarcodeRegio.Value.Text
                 ' bFixDiv is reset only after this check, so an empty value keeps the caller's
                 ' value. DetectDocSplitter passes a fresh local that is False.
-                If sBarcodeVoThatValue = "" Then GoTo ContainsBarcode2Split_Exit
+                If sBarcodeValue = "" Then GoTo ContainsBarcode2Split_Exit
 
                 bFrontEnd = False
-                If InStr(sBarcodeVoThatValue, ";") > 0 Then
+                If InStr(sBarcodeValue, ";") > 0 Then
                     'Front end barcode values with preceiding source location fused by ;
-                    BarcodeArr = Split(sBarcodeVoThatValue, ";")
+                    BarcodeArr = Split(sBarcodeValue, ";")
                     bFrontEnd = True
 
                     For i = LBound(BarcodeArr) To UBound(BarcodeArr)
@@ -801,7 +801,7 @@ Namespace SPAP
                     Next
                 Else
                     'Server(indexserver) barcode values with preceiding access character
-                    BarcodeArr = Split(sBarcodeVoThatValue, ChrW(&HE000))
+                    BarcodeArr = Split(sBarcodeValue, ChrW(&HE000))
                 End If
 
                 bFixDiv = False
@@ -904,22 +904,22 @@ ContainsBarcode2Split_Exit:
 
         Private Function ContainsAttachmentBarcode(ByVal oBarcodeRegio As Field) As Boolean
             ' Will return true if the Barcodeoregio contains one of the attachment values separate by space
-            Dim sBarcodeVoThatValue As String ' Hold the old Barcode Value
+            Dim sBarcodeValue As String ' Hold the old Barcode Value
             Dim BarcodeArr() As String
             Dim i As Integer
             Dim j As Integer
 
             Try
                 ContainsAttachmentBarcode = False
-                sBarcodeVoThatValue = oBarcodeRegio.Value.Text
-                If sBarcodeVoThatValue = "" Then
+                sBarcodeValue = oBarcodeRegio.Value.Text
+                If sBarcodeValue = "" Then
                     ContainsAttachmentBarcode = False
                     GoTo ContainsAttachmentBarcode_Exit
                 End If
 
-                If InStr(sBarcodeVoThatValue, ";") > 0 Then
+                If InStr(sBarcodeValue, ";") > 0 Then
                     'Front end barcode values with preceiding source location fused by ;
-                    BarcodeArr = Split(sBarcodeVoThatValue, ";")
+                    BarcodeArr = Split(sBarcodeValue, ";")
                     For i = LBound(BarcodeArr) To UBound(BarcodeArr)
                         If InStr(BarcodeArr(i), " ") > 0 Then
                             ' BufString = BARCODE1 = 99
@@ -928,7 +928,7 @@ ContainsBarcode2Split_Exit:
                     Next
                 Else
                     'Server(indexserver) barcode values with preceiding access character
-                    BarcodeArr = Split(sBarcodeVoThatValue, ChrW(&HE000))
+                    BarcodeArr = Split(sBarcodeValue, ChrW(&HE000))
                 End If
 
                 Dim AttachmentBarcodesArr() As String
