@@ -49,4 +49,24 @@ Public Class PageTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub APageWithoutRecognitionResultIsPassedOverWithStaticAttachments()
+        Dim App = BehindTheCheck.App()
+        ' a batch with one invoice of one sheet that the recognition left without a result
+        Dim Top = App.CreateSuperDoc()
+        Top.CreateChild().CreateChild().CreateChild().UserProperty("Type") = "Sheet"
+        Dim Cfg = AccPayGlobals.Globals.SPAP.Config
+        Dim Was = Cfg.gl_StaticAttachments
+        Cfg.gl_StaticAttachments = True
+        Dim Job = Host.LoadJob("Server", Top)
+        Try
+            AccPayGlobals.Globals.SPAP.PageHandler = New PageHandler ' a new batch
+            Dim Page = Job.CurrentJob.SuperDoc.Children(0).Children(0).Children(0).ClassData.ToSheet().FrontPage
+            Assert.False(AccPayGlobals.Globals.SPAP.OnPageExtracted(Page, 0, 1)) ' the page type stays
+        Finally
+            Cfg.gl_StaticAttachments = Was
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
 End Class

@@ -161,7 +161,7 @@ Namespace SPAP
 
                 PostEvent()
                 If Not ReturnValue Then
-                    If SPAP.Config.gl_StaticAttachments Then
+                    If SPAP.Config.gl_StaticAttachments AndAlso Not IsNothing(Page.Result) Then
                         ' We have set to set Attachments in the RC by ourself
                         log_debug("OnPageExtracted", "sheet index " & Page.Sheet.SuperDoc.Index & " kind is " & Page.Sheet.SuperDoc.Kind)
                         log_debug("OnPageExtracted", "    type " & Page.Sheet.SuperDoc.UserProperty("Type").ToString() & " pagetype is " & Page.Result.Name)
