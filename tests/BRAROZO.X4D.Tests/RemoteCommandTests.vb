@@ -78,4 +78,23 @@ Public Class RemoteCommandTests
         Assert.Equal("Field R&D is missing in the result", Xml.SelectSingleNode("XML/PARAMS/ERRORSTRING").InnerText)
     End Sub
 
+    <Fact>
+    Public Sub RemovingACreditorsDactylogramsRemovesMoreThanAHundred()
+        Dim App = BehindTheCheck.App()
+        Dim Tables As String = IO.Path.Combine(Host.Root, "Config", "UserTables")
+        IO.Directory.CreateDirectory(Tables)
+        IO.File.WriteAllText(IO.Path.Combine(Tables, "Dactylogram.xml"), "<UserTable><Column Name=""CLIENT_ID"" VarType=""3""/><Column Name=""CRED_ID""/></UserTable>")
+        For i As Integer = 0 To 101
+            Dim Row As New Zendelor.AddIn.DCore.RowElements
+            Row.AddNewItem("CLIENT_ID", App.Config.ClientId)
+            Row.AddNewItem("CRED_ID", If(i = 0, "0815", "4711"))
+            App.Config.AddUserParameterTableRow("Dactylogram", Row)
+        Next
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Reply = New DocumentHandler().OnExecuteCommand("REMOVE_DACTYLOGRAMS", "<XML><PARAMS><CREDITORID>4711</CREDITORID></PARAMS></XML>", Batch(App, NewRid(M.CreditorId, "", SPCore.SPCore.FieldMapping.Dactylogram, "")))
+        Assert.Contains("<ERRORCODE>0</ERRORCODE>", Reply)
+        ' only the other creditor's fingerprint is left
+        Assert.Single(App.Config.GetUserParameterRowList("Dactylogram"))
+    End Sub
+
 End Class

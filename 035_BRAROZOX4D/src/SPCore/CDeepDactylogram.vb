@@ -325,7 +325,7 @@ Friend Class CDeepDactylogram
             If OnlyCurrentCreditor Then
                 Filter.AddNewItem("CLIENT_ID", EFilterOperator.Equal, App.Config.ClientId)
                 Filter.AddNewItem("CRED_ID", EFilterOperator.Equal, CreditorID)
-                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, 100)
+                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, -1)
                 If Not IsNothing(IndexArray) AndAlso IndexArray.Length > 0 Then
                     ' Rows are deleted from the last index back. If deleting a row renumbers the
                     ' rows after it, the indices still to be deleted stay valid.
