@@ -97,4 +97,23 @@ Public Class RemoteCommandTests
         Assert.Single(App.Config.GetUserParameterRowList("Dactylogram"))
     End Sub
 
+    <Fact>
+    Public Sub DactylogramCountCountsMoreThanAHundred()
+        Dim App = BehindTheCheck.App()
+        Dim Tables As String = IO.Path.Combine(Host.Root, "Config", "UserTables")
+        IO.Directory.CreateDirectory(Tables)
+        IO.File.WriteAllText(IO.Path.Combine(Tables, "Dactylogram.xml"), "<UserTable><Column Name=""CLIENT_ID"" VarType=""3""/><Column Name=""CRED_ID""/></UserTable>")
+        For i As Integer = 1 To 101
+            Dim Row As New Zendelor.AddIn.DCore.RowElements
+            Row.AddNewItem("CLIENT_ID", App.Config.ClientId)
+            Row.AddNewItem("CRED_ID", "4711")
+            App.Config.AddUserParameterTableRow("Dactylogram", Row)
+        Next
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Reply = New DocumentHandler().OnExecuteCommand("GET_DACTYLOGRAM_COUNT", "<XML><PARAMS><CREDITORID>4711</CREDITORID></PARAMS></XML>", Batch(App, NewRid(M.CreditorId, "", SPCore.SPCore.FieldMapping.Dactylogram, "")))
+        Dim Xml As New Xml.XmlDocument
+        Xml.LoadXml(Reply)
+        Assert.Equal("101", Xml.SelectSingleNode("XML/PARAMS/DACTYLOGRAM_COUNT").InnerText)
+    End Sub
+
 End Class

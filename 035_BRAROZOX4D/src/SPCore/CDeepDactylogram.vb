@@ -283,7 +283,7 @@ Friend Class CDeepDactylogram
             If OnlyCurrentCreditor Then
                 Filter.AddNewItem("CLIENT_ID", EFilterOperator.Equal, App.Config.ClientId)
                 Filter.AddNewItem("CRED_ID", EFilterOperator.Equal, CreditorID)
-                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, 100)
+                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, -1)
                 If IsNothing(IndexArray) OrElse IndexArray.Length = 0 Then
                     LogMessage("Verify_CountDactylograms",
                     "Counted 0 Dactylograms for " & CreditorID)
@@ -296,7 +296,7 @@ Friend Class CDeepDactylogram
                 'Alle Dactylogramme für Client
             Else
                 Filter.AddNewItem("CLIENT_ID", EFilterOperator.Equal, App.Config.ClientId)
-                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, 100)
+                Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, -1)
                 If IsNothing(IndexArray) OrElse IndexArray.Length = 0 Then
                     LogMessage("Verify_CountDactylograms",
                         "Counted 0 Dactylograms for " & CreditorID)
