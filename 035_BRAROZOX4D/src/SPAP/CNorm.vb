@@ -162,9 +162,10 @@ Namespace SPAP
                     If AttractorString <> "" Then FRes_CStr = AttractorString
                 End If
 
-                ' The empty string means the value is rejected. With MinLength 0 nothing is
-                ' rejected here.
+                ' The empty string means the value is rejected. With MinLength 0 and no MaxLength
+                ' nothing is rejected here.
                 If Len(FRes_CStr) < m_MinLength Then FRes_CStr = ""
+                If m_MaxLength > 0 AndAlso Len(FRes_CStr) > m_MaxLength Then FRes_CStr = ""
 
                 Return FRes_CStr
             Catch exc As Exception
