@@ -155,4 +155,19 @@ Public Class BoosterRuleTests
         Assert.Equal(119.0, Value)
     End Sub
 
+    <Fact>
+    Public Sub APeekedPieceInsideAnExcludedRegionIsDropped()
+        BehindTheCheck.App()
+        Dim Rid = DXBooster.ObjectFactory.CreateRID()
+        ' the peek found one piece of text, and it lies inside a field of the row
+        Dim Peeked = Rid.Regions.Create("Peeked", Zendelor.AddIn.DRID.ERegionType.riField).ToField()
+        Dim Piece = Peeked.Alternatives.Create(-1)
+        Piece.Text = "4711"
+        Piece.BoundingBox.SetCoordinates(100, 200, 180, 220)
+        Dim Excluded = Rid.Regions.Create("NegativList", Zendelor.AddIn.DRID.ERegionType.riField).ToField()
+        Excluded.Alternatives.Create(-1).BoundingBox.SetCoordinates(90, 195, 200, 225)
+        FilterRegions(Peeked, Zendelor.AddIn.DCID.ERegionType.EField, " ", False, True, Excluded)
+        Assert.Equal(0, Peeked.Alternatives.Count)
+    End Sub
+
 End Class
