@@ -24,9 +24,9 @@ Module modPeek
         Try
             Dim oRid As Zendelor.AddIn.DRID.RID = ObjectFactory.CreateRID
 
-            Dim oRecPeekWindow As Zendelor.AddIn.DRID.Field = oRid.Regions.Create("Rec", CType(Zendelor.AddIn.DRID.ERegionType.RT_RECTANGLE, DRID.ERegionType)).ToField
+            Dim oRecPeekWindow As Zendelor.AddIn.DRID.Field = oRid.Regions.Create("Rec", Zendelor.AddIn.DRID.ERegionType.RT_RECTANGLE).ToField
 
-            Dim oRectPeek As Zendelor.AddIn.DRID.Rect = CType(oRecPeekWindow, Zendelor.AddIn.DRID.Region).BoundingBox
+            Dim oRectPeek As Zendelor.AddIn.DRID.Rect = oRecPeekWindow.BoundingBox
 
             oRectPeek.Top = y1
             oRectPeek.Bottom = y2
@@ -34,7 +34,7 @@ Module modPeek
             oRectPeek.Right = x2
 
             oRectPeek = Nothing
-            oField = ContextEngine.PeekArea(SuperDoc, SheetIndex, CType(oRecPeekWindow, Zendelor.AddIn.DRID.Region).BoundingBox, 1, ft, Zendelor.AddIn.DContext.EPEEKAREAFLAG.PA_PEEK_MULTIPLE_REGIONS)
+            oField = ContextEngine.PeekArea(SuperDoc, SheetIndex, oRecPeekWindow.BoundingBox, 1, ft, Zendelor.AddIn.DContext.EPEEKAREAFLAG.PA_PEEK_MULTIPLE_REGIONS)
             If (Not IsNothing(oField)) Then
                 If (bOnlyConnectedSegments = True) Or (ConcatAlternatviesToStrings = True) Or (Not RegionNegativListInAlternatives Is Nothing) Then
                     FilterRegions(App, ObjectFactory, oField, ft, separator, bOnlyConnectedSegments, ConcatAlternatviesToStrings, RegionNegativListInAlternatives)
@@ -68,10 +68,10 @@ Module modPeek
             Dim index = 0
             Dim isInRow = False
             Dim lastRight As Integer = 0
-            Dim left As Integer = CType(oField, Zendelor.AddIn.DRID.Region).BoundingBox.Left
-            Dim right As Integer = CType(oField, Zendelor.AddIn.DRID.Region).BoundingBox.Right
-            Dim top As Integer = CType(oField, Zendelor.AddIn.DRID.Region).BoundingBox.Top
-            Dim bottom As Integer = CType(oField, Zendelor.AddIn.DRID.Region).BoundingBox.Bottom
+            Dim left As Integer = oField.BoundingBox.Left
+            Dim right As Integer = oField.BoundingBox.Right
+            Dim top As Integer = oField.BoundingBox.Top
+            Dim bottom As Integer = oField.BoundingBox.Bottom
             Dim col_left As New Dictionary(Of Integer, CDic3Item)
 
             Dim ooRID As Zendelor.AddIn.DRID.RID = ObjectFactory.CreateRID
@@ -122,7 +122,7 @@ Module modPeek
             If linkedlist.Count = 0 Then
                 oField.Value.Text = ""
                 oField.Alternatives.Clear()
-                CType(oField, Zendelor.AddIn.DRID.Region).BoundingBox.Clear()
+                oField.BoundingBox.Clear()
                 Return
             End If
             Dim str As String = oRec.Value
@@ -224,7 +224,7 @@ Module modPeek
             End If
 
             If bOnlyConnectedSegments = True Then
-                CType(oField, Zendelor.AddIn.DRID.Region).BoundingBox.SetCoordinates(left_c, top_c, right_c, bottom_c)
+                oField.BoundingBox.SetCoordinates(left_c, top_c, right_c, bottom_c)
             End If
 
             If ft = Zendelor.AddIn.DCID.ERegionType.RT_DATE Then  'datum
