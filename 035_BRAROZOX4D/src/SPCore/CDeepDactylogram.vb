@@ -330,7 +330,7 @@ Friend Class CDeepDactylogram
                     ' Rows are deleted from the last index back. If deleting a row renumbers the
                     ' rows after it, the indices still to be deleted stay valid.
                     For Index As Integer = UBound(IndexArray) To LBound(IndexArray) Step -1
-                        App.Config.DeleteUserParameterTableRow(m_DaktylogrammTable, CInt(IndexArray.GetValue(Index)))
+                        App.Config.DeleteUserParameterTableRow(m_DaktylogrammTable, IndexArray(Index))
                     Next Index
                     LogMessage("Verify_DeleteDactylograms",
                         UBound(IndexArray) + 1 & " Dactylograms deleted for " & CreditorID)
@@ -344,7 +344,7 @@ Friend Class CDeepDactylogram
                 Dim IndexArray() As Integer = App.Config.GetUserParameterRowList(m_DaktylogrammTable, Filter, Nothing, -1)
                 If Not IsNothing(IndexArray) AndAlso IndexArray.Length > 0 Then
                     For Index As Integer = UBound(IndexArray) To LBound(IndexArray) Step -1
-                        App.Config.DeleteUserParameterTableRow(m_DaktylogrammTable, CInt(IndexArray.GetValue(Index)))
+                        App.Config.DeleteUserParameterTableRow(m_DaktylogrammTable, IndexArray(Index))
                     Next Index
                     LogMessage("Verify_DeleteDactylograms",
                         UBound(IndexArray) + 1 & " Dactylograms deleted")
