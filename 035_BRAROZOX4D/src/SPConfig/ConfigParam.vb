@@ -53,11 +53,10 @@ Namespace SPConfig
         End Sub
 
         ''' <summary>
-        ''' obj must be a ConfigParam or Nothing. Any other type makes the CType cast throw instead
-        ''' of returning False.
+        ''' An argument that is not a ConfigParam becomes Nothing in the cast and compares unequal.
         ''' </summary>
         Public Overrides Function Equals(ByVal obj As Object) As Boolean
-            Return Equals(CType(obj, ConfigParam))
+            Return Equals(TryCast(obj, ConfigParam))
         End Function
 
         ''' <summary>
