@@ -23,8 +23,7 @@ Public Class Translation
     End Sub
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        ' An argument of another type makes CType throw instead of returning False.
-        Return Me.Equals(CType(obj, Translation))
+        Return Me.Equals(TryCast(obj, Translation))
     End Function
 
     Public Overloads Function Equals(obj As Translation) As Boolean
