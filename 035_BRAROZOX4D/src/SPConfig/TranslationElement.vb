@@ -24,7 +24,7 @@ Public Class TranslationElement
     End Sub
 
     Public Overrides Function Equals(obj As Object) As Boolean
-        Return Me.Equals(CType(obj, TranslationElement))
+        Return Me.Equals(TryCast(obj, TranslationElement))
     End Function
 
     Public Overloads Function Equals(obj As TranslationElement) As Boolean
