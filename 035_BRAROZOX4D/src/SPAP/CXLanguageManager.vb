@@ -101,7 +101,7 @@ Friend Class CXLanguageManager
         End If
         ' Without a matching language column, nothing is loaded.
         If MyLanguageIndex <= 0 Then Exit Function
-        Dim Pattern, PatternID, TypeHead, Comment As String
+        Dim PatternID, TypeHead, Comment As String
         LanguageContainer.ResetIndex()
         For iCnt = 1 To LanguageContainer.Count()
             ReDim Liste(LanguageContainer.MaxItemsInList - 1)
@@ -165,8 +165,6 @@ Friend Class CXLanguageManager
         LErrorPattern = New CXLanguageProxy()
     End Sub
     Public Function PatternStore2DocProperty(ByVal SuperDoc As DCore.SuperDoc, ByVal Result As DRID.RID, ByVal PropertyName As String, ByVal Key As String, ByVal Message As CLanguageTransformer) As Boolean
-        Dim PatternList As New Dictionary(Of String, CLanguageTransformer)
-        Dim htMsg As New CLanguageTransformer()
         ' Only level-1 documents hold the property; any other level returns False without writing.
         If SuperDoc.Level <> 1 Then Exit Function
         ' A Nothing message clears the stored property instead of writing a value.
@@ -182,7 +180,6 @@ Friend Class CXLanguageManager
         If Result Is Nothing Then Return True
         If Result.Regions Is Nothing Then Return True
         Dim Region, SRegion As DRID.Region, Table As DRID.Table, Row As DRID.Row
-        Dim IsHdr As Boolean
 
         For Each Region In Result.Regions
             If Region.RegionType = DRID.ERegionType.RT_TEXTREGION Then
@@ -192,7 +189,6 @@ Friend Class CXLanguageManager
                 ' updated.
                 eUpdateRegion(Region)
                 Table = Region.ToTable()
-                IsHdr = False
                 For Each Row In Table.Rows
                     For Each SRegion In Row.Regions
                         If SRegion.RegionType = DRID.ERegionType.RT_TEXTREGION Then
