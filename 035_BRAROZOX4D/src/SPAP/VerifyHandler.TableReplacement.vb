@@ -26,7 +26,7 @@ Namespace SPAP
             Dim pTargetPosTable As DRID.Table = Nothing
             Dim pTargetCreditorIdField As DRID.Field = Nothing
             Dim pTargetOrderNoField As DRID.Field = Nothing
-            Dim pSroucePosOrderNumberField As Field = Nothing
+            Dim pSourcePosOrderNumberField As Field = Nothing
 
             If Not gSPCore.Result_GetRegion(Result, gFieldMapping.TableOfPositionData, pTargetPosTable) Then
                 Exit Sub
@@ -66,15 +66,15 @@ Namespace SPAP
             End If
 
             For Each RowIterator In pTargetPosTable.Rows
-                If Not gSPCore.Row_GetRegion(RowIterator, gFieldMapping.PosOrderNumber, pSroucePosOrderNumberField) Then Continue For
+                If Not gSPCore.Row_GetRegion(RowIterator, gFieldMapping.PosOrderNumber, pSourcePosOrderNumberField) Then Continue For
 
-                If Len(pSroucePosOrderNumberField.Value.Text) > 0 And pSroucePosOrderNumberField.State >= EState.FoundInDB Then
+                If Len(pSourcePosOrderNumberField.Value.Text) > 0 And pSourcePosOrderNumberField.State >= EState.FoundInDB Then
                     ' Keys are the order-number text, so the same number in the header and in
                     ' several rows is looked up only once. The check also keeps Add from throwing
                     ' on a duplicate key.
-                    If Not pFieldDictionary.ContainsKey(pSroucePosOrderNumberField.Value.Text) Then
-                        pField = pQueryRID.Regions.Create(pSroucePosOrderNumberField.Value.Text, DRID.ERegionType.RT_FIELD).ToField
-                        pField.AssignEx(pSroucePosOrderNumberField)
+                    If Not pFieldDictionary.ContainsKey(pSourcePosOrderNumberField.Value.Text) Then
+                        pField = pQueryRID.Regions.Create(pSourcePosOrderNumberField.Value.Text, DRID.ERegionType.RT_FIELD).ToField
+                        pField.AssignEx(pSourcePosOrderNumberField)
                         pFieldDictionary.Add(pField.Value.Text, pField)
                     End If
                 End If
@@ -139,7 +139,7 @@ Namespace SPAP
                                 End If
 
                                 If UBound(idx) >= 0 Then
-                                    Dim vPlaceHolderValue As Double
+                                    Dim vQuantity As Double
                                     Dim vSinglePrice As Double
                                     Dim vPricingUnit As Double
 
@@ -164,7 +164,7 @@ Namespace SPAP
 
                                         If gSPCore.Row_GetRegion(RowIterator, gFieldMapping.PosQuantity, pFoundField) Then
                                             pFoundField.Value.Text = gCatDB.Select(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnQuantity, iLoopIndex)
-                                            vPlaceHolderValue = CoreApplication.Utilities.VariantFromDecimal(pFoundField.Value.Text)
+                                            vQuantity = CoreApplication.Utilities.VariantFromDecimal(pFoundField.Value.Text)
                                         End If
                                         If gSPCore.Row_GetRegion(RowIterator, gFieldMapping.PosQuantityUnit, pFoundField) Then
                                             pFoundField.Value.Text = gCatDB.Select(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnQuantityUnit, iLoopIndex)
@@ -214,7 +214,7 @@ Namespace SPAP
                                                 ' 100 * 25 = 2.50, while a pricing unit of 0 gives
                                                 ' 250.
                                                 If vPricingUnit = 0 Then vPricingUnit = 1.0#
-                                                Dim total As Double = vPlaceHolderValue / vPricingUnit * vSinglePrice
+                                                Dim total As Double = vQuantity / vPricingUnit * vSinglePrice
                                                 ' Passing through Decimal cuts the double to at most
                                                 ' 15 significant digits before it is formatted as an
                                                 ' amount.
