@@ -41,9 +41,9 @@ Namespace SPAP
                         iField = Nothing
                     End If
                     If Not iField Is Nothing Then
-                        Dim Position As String = ""
-                        Dim TotalNetAmountStr As String = ""
-                        Dim TotalNetAmount As Double = Decimal.Zero
+                        Dim OrderNumber As String = ""
+                        Dim ValueOfGoodsStr As String = ""
+                        Dim ValueOfGoods As Double = Decimal.Zero
                         Dim TotalNetAmount1Str As String = ""
                         Dim TotalNetAmount1 As Double = Decimal.Zero
                         Dim SinglePrice1Str As String = ""
@@ -93,7 +93,7 @@ Namespace SPAP
                         Dim GrossAmountStr As String = ""
                         Dim GrossAmount As Double = Decimal.Zero
                         Dim i As Integer = 0
-                        Dim CreditorId As Field = Nothing
+                        Dim OrderNumberField As Field = Nothing
                         Dim RNValueOfGoods As Field = Nothing
                         Dim RNGrossAmount As Field = Nothing
                         Dim RNNetAmount1 As Field = Nothing
@@ -109,17 +109,17 @@ Namespace SPAP
                                 ' The header order number is used only when it has at least six
                                 ' characters after trimming. Otherwise the position table rows are
                                 ' tried instead.
-                                If Not gSPCore.Result_GetRegion(oRID, gFieldMapping.OrderNumber, CreditorId) Then Return
-                                Position = Trim(CreditorId.Value.Text)
-                                If Len(Position) >= 6 Then
+                                If Not gSPCore.Result_GetRegion(oRID, gFieldMapping.OrderNumber, OrderNumberField) Then Return
+                                OrderNumber = Trim(OrderNumberField.Value.Text)
+                                If Len(OrderNumber) >= 6 Then
                                     ' Only the first matching database row is used for the
                                     ' creditor.
-                                    Dim Lines() As Integer = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnOrderNumber, Position, 1, 10)
+                                    Dim Lines() As Integer = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnOrderNumber, OrderNumber, 1, 10)
 
                                     If UBound(Lines) >= 0 Then
                                         ' AssignEx with the order number region comes first, and
                                         ' the creditor text is set after it.
-                                        iField.AssignEx(CreditorId)
+                                        iField.AssignEx(OrderNumberField)
                                         iField.Value.Text = gCatDB.Select(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnCreditorId, Lines(0))
                                     End If
                                 Else
@@ -128,9 +128,9 @@ Namespace SPAP
                                     ' number has a match wins. If no row matches, the field is
                                     ' left unchanged but still revalidated.
                                     For i = 0 To TablePositionData.Rows.Count - 1
-                                        Position = Trim(gSPCore.Result_GetTableCell(oRID, gFieldMapping.TableOfPositionData, i, gDatabaseMapping.PositionData.ColumnOrderNumber).Value.Text)
-                                        If Len(Position) >= 6 Then
-                                            Dim Lines() As Integer = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnOrderNumber, Position, 1, 10)
+                                        OrderNumber = Trim(gSPCore.Result_GetTableCell(oRID, gFieldMapping.TableOfPositionData, i, gDatabaseMapping.PositionData.ColumnOrderNumber).Value.Text)
+                                        If Len(OrderNumber) >= 6 Then
+                                            Dim Lines() As Integer = gBooster.FullMatch(gDatabaseMapping.PositionData.Name, gDatabaseMapping.PositionData.ColumnOrderNumber, OrderNumber, 1, 10)
 
                                             If UBound(Lines) >= 0 Then
                                                 iField.AssignEx(gSPCore.Result_GetTableCell(oRID, gFieldMapping.TableOfPositionData, i, gDatabaseMapping.PositionData.ColumnOrderNumber))
@@ -146,12 +146,12 @@ Namespace SPAP
                                 If Not gSPCore.Result_GetRegion(oRID, gFieldMapping.TableOfPositionData, TablePositionData) Then Return
                                 If Not gSPCore.Result_GetRegion(oRID, gFieldMapping.ValueOfGoods, RNValueOfGoods) Then Return
 
-                                TotalNetAmount = Decimal.Zero
+                                ValueOfGoods = Decimal.Zero
                                 For i = 0 To TablePositionData.Rows.Count - 1
 
                                     TotalNetAmount1Str = Trim(gSPCore.Result_GetTableCell(oRID, gFieldMapping.TableOfPositionData, i, gFieldMapping.PosTotalNetAmount).Value.Text)
                                     If gSPCore.GetVariantFromNumRegionContent(Zendelor.AddIn.DCID.ERegionType.ERegionType_Amount, TotalNetAmount1Str, TotalNetAmount1) Then
-                                        TotalNetAmount += TotalNetAmount1
+                                        ValueOfGoods += TotalNetAmount1
                                     Else
                                         Dim ReturnCode As Integer
                                         Dim ErrCaption As String
@@ -173,7 +173,7 @@ Namespace SPAP
 
                                 ' The sum is rounded to two decimals before formatting. Example:
                                 ' rows 10.50 and 2.25 give 12.75.
-                                iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(TotalNetAmount, 2)))
+                                iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(ValueOfGoods, 2)))
 
                             ' Extra charges and net amounts are solved from NetAmount1 +
                             ' NetAmount2 + Discount = ValueOfGoods + ExtraCharges1 + ExtraCharges2
@@ -183,7 +183,7 @@ Namespace SPAP
                                 ' Every header value is read before the Select, including the one
                                 ' being calculated. The first check that returns False ends the
                                 ' sub and leaves the field unchanged.
-                                If Not VerInt_Calculate_CheckValue(oRID, iField, gFieldMapping.ValueOfGoods, TotalNetAmountStr, TotalNetAmount, Zendelor.AddIn.DCID.ERegionType.ERegionType_Amount) Then Return
+                                If Not VerInt_Calculate_CheckValue(oRID, iField, gFieldMapping.ValueOfGoods, ValueOfGoodsStr, ValueOfGoods, Zendelor.AddIn.DCID.ERegionType.ERegionType_Amount) Then Return
                                 If Not VerInt_Calculate_CheckValue(oRID, iField, gFieldMapping.ExtraCharges1, ExtraChargeStr, ExtraCharge, Zendelor.AddIn.DCID.ERegionType.ERegionType_Amount) Then Return
                                 If Not VerInt_Calculate_CheckValue(oRID, iField, gFieldMapping.ExtraCharges2, ExtraCharge2Str, ExtraCharge2, Zendelor.AddIn.DCID.ERegionType.ERegionType_Amount) Then Return
                                 If Not VerInt_Calculate_CheckValue(oRID, iField, gFieldMapping.ExtraCharges3, ExtraCharge3Str, ExtraCharge3, Zendelor.AddIn.DCID.ERegionType.ERegionType_Amount) Then Return
@@ -194,27 +194,27 @@ Namespace SPAP
                                 Select Case iField.Name
 
                                     Case gFieldMapping.ExtraCharges1
-                                        Gross = NetAmount1 + NetAmount2 + Discount - TotalNetAmount - ExtraCharge2 - ExtraCharge3
+                                        Gross = NetAmount1 + NetAmount2 + Discount - ValueOfGoods - ExtraCharge2 - ExtraCharge3
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                     Case gFieldMapping.ExtraCharges2
-                                        Gross = NetAmount1 + NetAmount2 + Discount - TotalNetAmount - ExtraCharge - ExtraCharge3
+                                        Gross = NetAmount1 + NetAmount2 + Discount - ValueOfGoods - ExtraCharge - ExtraCharge3
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                     Case gFieldMapping.ExtraCharges3
-                                        Gross = NetAmount1 + NetAmount2 + Discount - TotalNetAmount - ExtraCharge - ExtraCharge2
+                                        Gross = NetAmount1 + NetAmount2 + Discount - ValueOfGoods - ExtraCharge - ExtraCharge2
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                     Case gFieldMapping.NetAmount1
-                                        Gross = TotalNetAmount - NetAmount2 - Discount + ExtraCharge + ExtraCharge2 + ExtraCharge3
+                                        Gross = ValueOfGoods - NetAmount2 - Discount + ExtraCharge + ExtraCharge2 + ExtraCharge3
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                     Case gFieldMapping.NetAmount2
-                                        Gross = TotalNetAmount - NetAmount1 - Discount + ExtraCharge + ExtraCharge2 + ExtraCharge3
+                                        Gross = ValueOfGoods - NetAmount1 - Discount + ExtraCharge + ExtraCharge2 + ExtraCharge3
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                     Case gFieldMapping.Discount
-                                        Gross = TotalNetAmount - NetAmount1 - NetAmount2 + ExtraCharge + ExtraCharge2 + ExtraCharge3
+                                        Gross = ValueOfGoods - NetAmount1 - NetAmount2 + ExtraCharge + ExtraCharge2 + ExtraCharge3
                                         iField.Value.Text = CoreApplication.Utilities.AmountFromVariant(CDec(Math.Round(Gross, 2)))
 
                                 End Select
