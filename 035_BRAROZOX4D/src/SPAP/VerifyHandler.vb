@@ -561,7 +561,7 @@ Namespace SPAP
             Dim oRegTemp As RegionTemplate
             Dim result As EReturnValue
             Try
-                oRegTemp = CoreApplication.Config.CID.RegionTemplates(CType(Field, Zendelor.AddIn.DRID.Region).Name)
+                oRegTemp = CoreApplication.Config.CID.RegionTemplates(Field.Name)
                 If oRegTemp.RegionType = Zendelor.AddIn.DRID.ERegionType.regTypeFloat Then
                     If Len(Trim(Field.Value.Text)) > 0 Then
                         If InStr(Field.Value.Text, ",") = 0 And InStr(Field.Value.Text, ".") = 0 And MyIsNumeric(Field.Value.Text) = True Then
@@ -572,9 +572,9 @@ Namespace SPAP
                         End If
                     End If
                 End If
-                If CType(Field, Zendelor.AddIn.DRID.Region).Name = gTraining.referenceField Then
+                If Field.Name = gTraining.referenceField Then
                     'Trainings Variable neu bestimmen
-                    If CInt(CType(Field, Zendelor.AddIn.DRID.Region).State) > CInt(ERegionState.rgStateUnvalidated) Then
+                    If CInt(Field.State) > CInt(ERegionState.rgStateUnvalidated) Then
                         ' BeforeTrainingId holds the value captured when the field was activated.
                         If BeforeTrainingId <> Field.Value.Text Then
                             Globals.SPAP.CurrentDocState.TrainingExists_Asked = False
