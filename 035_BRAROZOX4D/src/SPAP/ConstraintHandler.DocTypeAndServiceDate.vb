@@ -116,7 +116,7 @@ Partial Friend Class ConstraintHandler
                     If AccPayGlobals.Globals.SPAP.Config.TableSearchMode. _
                             GetMode() <> SPAPTableSarchMode.Mode.TS_On _
                         And AccPayGlobals.Globals.SPAP.Config.gl_IfNoTableSearch_OrderNumberMustBeEmpty _
-                        And Len(OrderNumber) > 0 Then
+                        And Len(Trim(OrderNumber)) > 0 Then
                         errTxt = gBooster.GetErrorPattern(8, "Bestellnummer muss leer sein, wenn keine Tabellensuche", "")
                         gRegionMessages.Region_State_Set(regOrderNumber, EState.Unconfirmed, EError.WrongValue, errTxt)
                     End If
