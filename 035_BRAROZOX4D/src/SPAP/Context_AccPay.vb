@@ -1524,18 +1524,18 @@ Namespace SPAP
 
     ''' <summary>
     ''' Builds a database search dialog from a jagged configuration array. Segment 0 holds the table
-    ''' name. Segments 1 to 7 are parallel per-column lists: column name, display name, search mode,
-    ''' add flag, subs flag, sort flag and region.
+    ''' name. Segments 1 to 7 are parallel per-column lists: column name, start value, search mode,
+    ''' asterisk-before flag, asterisk-after flag, sort flag and display name.
     ''' </summary>
     Public Function Verify_OnPrepareDBSearch(ByVal drField As Zendelor.AddIn.DRID.Field) As DBDialogConfig
         Try
             Dim columnName As String = ""
+            Dim startValue As String = ""
             Dim displayName As String = ""
-            Dim region As String = ""
             Dim mode As Integer = 0
-            Dim add As Boolean = False
-            Dim subs As Boolean = False
-            Dim truefalseorder As Integer = -1
+            Dim asterixBefore As Boolean = False
+            Dim asterixAfter As Boolean = False
+            Dim sortColumn As Integer = -1
             'can be called from VBScript
             Dim configuration() As Object = _verifyHandler.Verify_OnPrepareDBSearch(drField)
 
@@ -1572,23 +1572,23 @@ Namespace SPAP
                     For fieldindex As Integer = 1 To segments.Length - 1
                         Select Case fieldindex
                             Case 1 : columnName = CType(segments(fieldindex)(columnindex), String)
-                            Case 2 : displayName = CType(segments(fieldindex)(columnindex), String)
+                            Case 2 : startValue = CType(segments(fieldindex)(columnindex), String)
                             Case 3 : mode = CType(segments(fieldindex)(columnindex), Integer)
                             ' Flags accept a Boolean True or the string "true" in any case. Any
                             ' other value gives False.
-                            Case 4 : add = CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE"
-                            Case 5 : subs = CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE"
-                            Case 6 : If truefalseorder = -1 Then
-                                    If CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE" Then truefalseorder = columnindex
+                            Case 4 : asterixBefore = CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE"
+                            Case 5 : asterixAfter = CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE"
+                            Case 6 : If sortColumn = -1 Then
+                                    If CType(segments(fieldindex)(columnindex), String).ToUpper = "TRUE" Then sortColumn = columnindex
                                 End If
-                            Case 7 : region = CType(segments(fieldindex)(columnindex), String)
+                            Case 7 : displayName = CType(segments(fieldindex)(columnindex), String)
                         End Select
                     Next
                     ' The mode is converted to Integer first and then to DCAT.EDBSearchMode.
-                    dialogConfig.AddNewColumn(columnName, region, displayName, CType(mode, DCAT.EDBSearchMode), add, subs, 100, True)
+                    dialogConfig.AddNewColumn(columnName, displayName, startValue, CType(mode, DCAT.EDBSearchMode), asterixBefore, asterixAfter, 100, True)
                 Next
 
-                dialogConfig.SortBy = IIf(truefalseorder <> -1, truefalseorder, 0)
+                dialogConfig.SortBy = IIf(sortColumn <> -1, sortColumn, 0)
                 Return dialogConfig
             End If
         Catch ex As Exception
