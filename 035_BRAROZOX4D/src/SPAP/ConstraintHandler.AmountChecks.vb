@@ -13,7 +13,6 @@ Partial Friend Class ConstraintHandler
     Friend Function FieldConstrain_CheckPosTax(ByVal Result As Zendelor.AddIn.DRID.RID, ByVal Regions As RegionsDictionary) As Zendelor.AddIn.EValidatingConstraintReturnValue
 
 
-        'BRAROZO-1208
         'Term: PosTaxAmount; PosTaxRate; PosTotalNetAmount
 
         If AccPayGlobals.Globals.SPAP.Config.EnabledFields.GroupPosTax.IsEnabled = False Then
