@@ -112,7 +112,7 @@ Partial Friend Class ConstraintHandler
                     gRegionMessages.Region_State_Set(tblPositionData, EState.Confirmed, EError.MissingValue, errTxt)
                 Else
                     gRegionMessages.Region_State_Set(tblPositionData, EState.Filled, EError.NoError, Nothing)  '2014-10-29
-                    'ZD367 Tabellensuche Aus und kC TableSearch
+                    'Tabellensuche Aus und kC TableSearch
                     If AccPayGlobals.Globals.SPAP.Config.TableSearchMode. _
                             GetMode() <> SPAPTableSarchMode.Mode.TS_On _
                         And AccPayGlobals.Globals.SPAP.Config.gl_IfNoTableSearch_OrderNumberMustBeEmpty _
