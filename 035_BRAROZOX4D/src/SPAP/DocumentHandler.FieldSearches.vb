@@ -277,7 +277,6 @@ Partial Class DocumentHandler
                         SearchResultKeys = App.Utilities.ExecuteSearch(SuperDoc, Globals.SPAP.Config.gl_SF2Conf_OrderNoMode0Key)
                         SearchResultValues = App.Utilities.ExecuteSearch(SuperDoc, Globals.SPAP.Config.gl_SF2Conf_OrderNoMode0Value, Globals.SPAP.Config.gl_OrderNumberRegExp)
                         If SearchResultKeys IsNot Nothing And SearchResultValues IsNot Nothing Then
-                            '(#62747)
                             SearchResult = gSPCore.MatchValuesToKeys(SearchResultKeys, SearchResultValues, Globals.SPAP.Config.gl_OrderNumberRegExp, SPCore.SPCore.EKVS_ResultMode.SelectBest, 2, 10000.0F, _
                                                                      SPCore.SPCore.EKVS_Position.RightCenter Or SPCore.SPCore.EKVS_Position.LowerLeft Or SPCore.SPCore.EKVS_Position.LowerMiddle Or SPCore.SPCore.EKVS_Position.LowerRight, _
                                                                      SPCore.SPCore.EKVS_Position.RightCenter Or SPCore.SPCore.EKVS_Position.LowerLeft Or SPCore.SPCore.EKVS_Position.LowerMiddle Or SPCore.SPCore.EKVS_Position.LowerRight, _
