@@ -1797,7 +1797,7 @@ namespace Zendelor.DraneLioUserControl.View
                         // the old pixels keep being drawn.
                         if (_cachedBitmap == null || _recalculateImage == true)
                         {
-                            //Make sure, that a freshly calculated bitmap will be properly drawn (fix for OSAW-VC-330
+                            //Make sure, that a freshly calculated bitmap will be properly drawn
                             _recalculateImage = false;
                             if (_cachedBitmap != null)
                             {
