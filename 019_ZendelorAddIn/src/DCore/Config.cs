@@ -118,7 +118,7 @@ namespace Zendelor.AddIn.DCore
 				return m_InternalCOMObject.ConnectionHandle;
             }
         }
-        // enh:22409 - provides an abstraction layer for the isFeatureSupported method
+        // Provides an abstraction layer for the isFeatureSupported method
         public bool IsFeatureSupported(string FeatureName)
         {
             #region feature enhancements

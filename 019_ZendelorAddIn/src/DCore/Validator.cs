@@ -102,7 +102,7 @@ namespace Zendelor.AddIn.DCore
                 return m_InternalCOMObject.RevalidateRegions(RevalidateRegionList.GetDCoreRepresentation(Regions));
             }
 
-            #region enh:23801 - Notify Table Structure Changed
+            #region Notify Table Structure Changed
             public bool NotifyTableContentDeleted(global::Zendelor.AddIn.DRID.Table Table)
             {
                 // Each table notification checks the feature first, so older runtimes raise
@@ -154,7 +154,7 @@ namespace Zendelor.AddIn.DCore
                 }
                 return false;
             }
-            #endregion enh:23801 - Notify Table Structure Changed
+            #endregion Notify Table Structure Changed
 
             #endregion
         }
