@@ -186,7 +186,6 @@ namespace IPSxDesigner
             if (project == null)
                 return;
 
-            // BEGIN JALNEVO - BUG 11523 
             #region UI
             // Creates a UI for the g_currentProject output settings : DrareNo settings
             //      Only JalneVo BRAROZO Connect settings are supported at the moment
@@ -215,7 +214,6 @@ namespace IPSxDesigner
                 Helper.SetVisibility(lbrowsecontrol != null, lblJalneVo, ctlJalneVo);
             } 
             #endregion
-            // END JALNEVO - BUG 11523
 
             project.BatchCounterValue = -1;
             // Both counters are set to -1 before being read back, so the values captured below
@@ -235,7 +233,6 @@ namespace IPSxDesigner
             ManagedProject managedProject = ManagedProjectServiceFacade.ManagedProject;
             if (managedProject != null)
             {
-                // BEGIN JALNEVO - BUG 11523 
                 #region UI
                 // Hides the trigger UI elements in JalneVo
                 if (SystemVariables.AssemblyName == "IPSxForJalnevo")
@@ -243,7 +240,6 @@ namespace IPSxDesigner
                     lblActivities.Visibility = ActivityList.Visibility = Visibility.Collapsed;
                 } 
                 #endregion
-                // END JALNEVO - BUG 11523
                 foreach (var activity in managedProject.Activities)
                 {
                     // Capture activities get a change handler so that switching the capture to
