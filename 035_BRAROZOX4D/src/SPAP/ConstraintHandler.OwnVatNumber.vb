@@ -438,7 +438,6 @@ Partial Class ConstraintHandler
   ''' <returns>True if a Country could be found via the VendorID, False else</returns>
   ''' <remarks>Same function in ManualValidation</remarks>
   Private Function DetermVendorCountry(ByVal Result As Zendelor.AddIn.DRID.RID, ByRef VendorCountryCode As String) As Boolean
-    ' 01-02-18 SPAP-463
     VendorCountryCode = Globals.SPAP.Config.gl_Batch_Default_Country
     ' The out value is pre-set to the batch default country even when False is returned. Callers
     ' must check the return value before relying on the country.
@@ -446,7 +445,7 @@ Partial Class ConstraintHandler
     ' determine vendor country
     If (Result.Regions.ItemExists(gFieldMapping.CreditorId)) Then
       Dim regionCreditorId As Zendelor.AddIn.DRID.Field = Result.Regions.Item(gFieldMapping.CreditorId).ToField
-      ' SPAP-693: vendorID can also be 0, especially for Invoices and Creditnotes.
+      ' vendorID can also be 0, especially for Invoices and Creditnotes.
       ' Advance Payment usually uses specific dedicated creditors for this,
       ' But in case a Materialnumber implements a field CreditorId the content could be a 0.
       ' So the very first condition thest that the 0 identified for the creditor is not treated as a failure.

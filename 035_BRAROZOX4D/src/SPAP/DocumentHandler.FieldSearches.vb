@@ -302,7 +302,6 @@ Partial Class DocumentHandler
                                         End If
                                     End If
                                     gSPCore.ApplySearchResultToField(SearchResult, Result, gFieldMapping.OrderNumber, True)
-                                    ' 28.05.2015 - 56255
                                     Dim imageHeight As Integer = 0
                                     ' The height comes from the first sheet only, and only when
                                     ' the first child is not deleted. Otherwise imageHeight stays

@@ -583,7 +583,7 @@ Namespace SPAP
 
                 'If Part of DocMgmt V5  and not more used because we classify now min pagetypen. This results also in more detection of barcodes
                 ' i.e. invoicedate detection for first pages !
-                ' ACPROD-3204 Verify and Fallbackmode is possible without Barcodes (particularly in VarBarcode Scripts !)
+                ' Verify and Fallbackmode is possible without Barcodes (particularly in VarBarcode Scripts !)
                 If Result.Name = SPAP.FingerprintMapping.VideoCoding_BasePageType Or
                  Result.Name = SPAP.FingerprintMapping.VideoCoding_PageType Or
                  Result.Name = SPAP.FingerprintMapping.VideoCoding_Barcode_BasePageType Or Result.Name = SPAP.FingerprintMapping.VideoCoding_Barcode_PageType Or

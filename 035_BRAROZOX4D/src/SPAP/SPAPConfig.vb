@@ -222,7 +222,7 @@ Namespace SPAP
         Public gl_ShowCreditorSpecificaOnlyInSupervisor As Boolean = False
         Public gl_ShowSubmenuOnlyInSupervisor As Boolean = False
 
-        'V3.2.0 FR 20064
+        'V3.2.0
         Public gl_ShowAltListAutomaticIfEmpty As Boolean = True
 
         'Override the menubooster user account to check is a registered region has been turned on in ADM.

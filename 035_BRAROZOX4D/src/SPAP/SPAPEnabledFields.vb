@@ -254,7 +254,7 @@ Friend Class SPAPEnabledFields
         GroupHeader.IsEnabled = ReadGroup(configReader, enableGroupHeader, GroupHeader)
         ' DocumentDate is forced on whatever its own parameter says. With the header group off,
         ' ServiceDate is off, so nothing is forced.
-        If [ServiceDate].isEnabled Then [DocumentDate].UpdateState(_enabledFields, True) ' Bug 11582: Activation of Servicedate enables DocumentDate without a parameter
+        If [ServiceDate].isEnabled Then [DocumentDate].UpdateState(_enabledFields, True) ' Activation of Servicedate enables DocumentDate without a parameter
 
         '------------------------------------------------------------------------
         ' Creditor
@@ -280,7 +280,7 @@ Friend Class SPAPEnabledFields
         GroupCreditor.IsEnabled = ReadGroup(configReader, enableGroupCreditor, GroupCreditor)
         ' The header is marked enabled when creditor fields are on, even if every header field
         ' itself is off.
-        If enableGroupCreditor AndAlso Not GroupHeader.IsEnabled And GroupCreditor.IsEnabled Then GroupHeader.IsEnabled = True 'Mark 5180 'Bug 12472
+        If enableGroupCreditor AndAlso Not GroupHeader.IsEnabled And GroupCreditor.IsEnabled Then GroupHeader.IsEnabled = True
 
         ' The safeguard stays as read when CreditorId is off. It is dropped only when CreditorId
         ' is on and Dactylogram is off.

@@ -48,7 +48,6 @@ Friend Class SPAPTableSarchMode
         ' Requires EnabledFields.ReadConfig to have run. Only TS_On is downgraded when line items
         ' are off; other modes pass unchanged.
         If Not AccPayGlobals.Globals.SPAP.Config.EnabledFields.TableOfPositionData.isEnabled And tableSearchMode = Mode.TS_On Then
-            'Mark 4504
             tableSearchMode = Mode.TS_OffImproveFooter
         End If
         Return tableSearchMode
@@ -57,12 +56,12 @@ Friend Class SPAPTableSarchMode
     Public Sub ReadConfig_CreditorLevel(ByVal Result As Zendelor.AddIn.DRID.RID)
         ' Leaves the creditor level untouched, initially TS_NotSet, so the batch or project level
         ' decides.
-        If AccPayGlobals.Globals.SPAP.Config.gl_Databaseless Or Not AccPayGlobals.Globals.SPAP.Config.EnabledFields.CreditorId.isEnabled Then Exit Sub    'Mark 7721
+        If AccPayGlobals.Globals.SPAP.Config.gl_Databaseless Or Not AccPayGlobals.Globals.SPAP.Config.EnabledFields.CreditorId.isEnabled Then Exit Sub
         Dim cid As Zendelor.AddIn.DCID.CID = CoreApplication.Config.CID
         ' Without the creditor table-search master table there is no per-creditor value to look
         ' up.
-        If Not App.Config.CID.BaseConfiguration.DBLayout.MasterDataTables.ItemExists(gDatabaseMapping.CreditorTableSearch.Name) Then Exit Sub     ' alter BMC-500
-        Dim TableSearchValue As String = Utils.Creditor.LookupCreditorTableSearchValue(Result, gBooster)             ' alter BMC-500
+        If Not App.Config.CID.BaseConfiguration.DBLayout.MasterDataTables.ItemExists(gDatabaseMapping.CreditorTableSearch.Name) Then Exit Sub
+        Dim TableSearchValue As String = Utils.Creditor.LookupCreditorTableSearchValue(Result, gBooster)
         _CreditorLevel = GetEnumFromString(TableSearchValue)
     End Sub
 

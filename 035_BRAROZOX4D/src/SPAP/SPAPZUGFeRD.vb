@@ -176,7 +176,6 @@ Friend Class SPAPZUGFeRD
             If zfXML.selectChildElement("SpecifiedSupplyChainTradeTransaction") Then
                 If zfXML.selectChildElement("ApplicableSupplyChainTradeAgreement") Then
                     If zfXML.selectChildElement("BuyerTradeParty") Then
-                        ' CI-873
                         Dim zfXmlName As String = ""
                         Dim zfXmlAddresseeLine1 As String = ""
                         Dim zfXmlAddresseeLine2 As String = ""
@@ -261,7 +260,6 @@ Friend Class SPAPZUGFeRD
                 End If
             End If
         End If
-        ' <- CI-1571
     End Sub
 
     ''' <summary>
@@ -272,7 +270,6 @@ Friend Class SPAPZUGFeRD
     Private Shared Sub ReadCreditor(ByVal zfXML As XMLHandler, ByVal Result As RID)
         zfXML.selectRootElement()
         If zfXML.selectChildElement("SpecifiedSupplyChainTradeTransaction") Then
-            ' CI-939 ->
             If zfXML.selectChildElement("ApplicableSupplyChainTradeAgreement") Then
                 If zfXML.selectChildElement("SellerTradeParty") Then
                     ' CreditorNumber / CreditorSalesTaxId / CreditorTaxId
@@ -497,7 +494,6 @@ Friend Class SPAPZUGFeRD
         zfXML.selectRootElement()
         If zfXML.selectChildElement("SpecifiedSupplyChainTradeTransaction") Then
             If zfXML.selectChildElement("ApplicableSupplyChainTradeSettlement") Then
-                ' CI-1832 ->
                 ' Steuersatzgruppen ermitteln
                 Dim taxRateGroups As New Dictionary(Of String, KeyValuePair(Of String, String))
 
@@ -650,7 +646,6 @@ Friend Class SPAPZUGFeRD
                             End If
                         End If
                     End If
-                    ' <- CI-1832
                 End If
             End If
         End If

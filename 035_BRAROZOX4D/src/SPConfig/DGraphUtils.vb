@@ -51,7 +51,7 @@ Namespace SPConfig
 			Return elem
 		End Function
 
-		'Fix to columns layout of sub-graphs (bug # 9503)
+		'Fix to columns layout of sub-graphs
 		Public Shared Function GetSubGraph(ByVal subNode As DNode) As DGraph
 			'Assumes one level of child, transforms the graph to have the child as root
 			'and returns the result
