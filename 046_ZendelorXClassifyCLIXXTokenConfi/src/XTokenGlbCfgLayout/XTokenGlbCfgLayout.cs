@@ -4,17 +4,17 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgLayout {
     [System.Serializable()]
     public class XTokenGlbCfgLayout : Zendelor.XClassify.CLIX.Config.XToken.IXTokenConfigurationBase {
         
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types
         [System.Xml.Serialization.XmlElementAttribute(ElementName="StartPage", IsNullable=false, Form=System.Xml.Schema.XmlSchemaForm.Qualified, DataType="int", Namespace="http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd")]
         public int __StartPage;
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types
         [System.Xml.Serialization.XmlIgnoreAttribute()]
         public bool __StartPageSpecified;
         
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types
         [System.Xml.Serialization.XmlElementAttribute(ElementName="PageBound", IsNullable=false, Form=System.Xml.Schema.XmlSchemaForm.Qualified, DataType="int", Namespace="http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd")]
         public int __PageBound;
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types
         [System.Xml.Serialization.XmlIgnoreAttribute()]
         public bool __PageBoundSpecified;
         
@@ -22,7 +22,7 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgLayout {
         /// Mode has no Specified flag. A null Mode is left out of the XML, and any other value is
         /// written.
         /// </summary>
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced)] // Advanced Default not allowed for no null types
         [System.Xml.Serialization.XmlElementAttribute(ElementName="Mode", IsNullable=false, Form=System.Xml.Schema.XmlSchemaForm.Qualified, DataType="string", Namespace="http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgLayout.xsd")]
         public string __Mode;
 

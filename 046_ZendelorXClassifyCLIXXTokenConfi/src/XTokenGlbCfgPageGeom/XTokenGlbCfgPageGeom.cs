@@ -9,21 +9,21 @@ namespace Zendelor.XClassify.CLIX.XTokenConfig.XTokenGlbCfgPageGeom
         /// The serializer binds to the public backing fields, not to the properties, so a renamed
         /// field changes the XML element or breaks binding.
         /// </summary>
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types
         System.Xml.Serialization.XmlElementAttribute(ElementName="StartPage", IsNullable=false, Form=System.Xml.Schema.XmlSchemaForm.Qualified, DataType="int", Namespace="http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd")]
         public int __StartPage;
         /// <summary>
         /// Following the XmlSerializer "Specified" convention, StartPage is written only while this
         /// is true, and reading the element sets it.
         /// </summary>
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types
         System.Xml.Serialization.XmlIgnoreAttribute()]
         public bool __StartPageSpecified;
         
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types
         System.Xml.Serialization.XmlElementAttribute(ElementName="PageBound", IsNullable=false, Form=System.Xml.Schema.XmlSchemaForm.Qualified, DataType="int", Namespace="http://schema.zendelor.de/XClassify/CLIX/XTokenGlbCfgPageGeom.xsd")]
         public int __PageBound;
-        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types (see ZES230910)
+        [System.ComponentModel.EditorBrowsableAttribute(System.ComponentModel.EditorBrowsableState.Advanced), // Advanced Default not allowed for no null types
         System.Xml.Serialization.XmlIgnoreAttribute()]
         public bool __PageBoundSpecified;
 
