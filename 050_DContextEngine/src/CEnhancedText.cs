@@ -626,8 +626,8 @@ namespace DContextEngine
                                 //that even a small deviation yields 2 lines int the same band
                                 //we'll forgive a small difference in the vertiucal axis
                                 //or small deviations in height
-                                //PESI23935 : forgive differences in bottom
-                                //PESI24250 ; allow more deviations in the bottom for big lable fonts
+                                //forgive differences in bottom
+                                //allow more deviations in the bottom for big lable fonts
                                 if (!((Math.Abs(T2 - f.Bottom) <= averageHeight) && (Math.Abs(T1 - f.Bottom) <= averageLineHeight)) || (l == null))
                                 {
                                     if (l != null)

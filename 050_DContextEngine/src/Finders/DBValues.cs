@@ -345,7 +345,7 @@ namespace DContextEngine.Finders
     /// Reads the CAT table, value column, key conjunctions and filter columns of a region template.
     /// It returns false when any required node is missing.
     /// </summary>
-    internal static bool GetCATConfig(string RegionName, out string TableName, out string ValueColumn, List<Conjunctions> KeyColumns, List<string> CheckColumns)  //#586, #1012
+    internal static bool GetCATConfig(string RegionName, out string TableName, out string ValueColumn, List<Conjunctions> KeyColumns, List<string> CheckColumns)
     {
       TableName = null;
       ValueColumn = null;
