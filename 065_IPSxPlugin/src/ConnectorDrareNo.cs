@@ -204,7 +204,7 @@ namespace IPSxPlugin
 
                 _trace = Path.GetTempFileName();
 
-                // Deactivate Mfiles (FIX #35700 - more dll have possibility to show GUI)
+                // Deactivate Mfiles (more dll have possibility to show GUI)
                 if (SystemVariables.IsService || SystemVariables.IsServer)
                 {
                     _output.SetParameter("interactive", "false");
@@ -944,13 +944,13 @@ namespace IPSxPlugin
 
                 if (f.Descriptor.IsMultiValues && settings.Target.Equals("drareno.therefore.dll", StringComparison.InvariantCultureIgnoreCase))
                 {
-                    // Therefore - Bug #51
+                    // Therefore
                     return f.ValueAsString.Replace(";", ",");
                 }
 
                 if (f.Descriptor.IsMultiLines && !string.IsNullOrEmpty(_multilinesSeparator))
                 {
-                    // Bug #51 - Result is same char when a replace != to an empty to "\n"
+                    // Result is same char when a replace != to an empty to "\n"
                     return f.ValueAsString.Replace(";", _multilinesSeparator);
                 }
 
@@ -1148,7 +1148,7 @@ namespace IPSxPlugin
                                 else
                                 {
                                     ErrorMessage error = _output.GetLastError();
-                                    message = settings.GetErrorMessage(error); // Open a multi versions document fail == error #61033 Re-open #35700 (more dll have possibility to show GUI)
+                                    message = settings.GetErrorMessage(error); // Open a multi versions document fail == error #61033 (more dll have possibility to show GUI)
                                 }
                             }
                         }
@@ -1379,7 +1379,7 @@ namespace IPSxPlugin
                         if (middle != null && middle.Name != _docName)
                         {
                             // Attached image mode (Attachment DLL) has start documents reset in next plugins
-                            // Bug #49119: this problem is fixed checking if doc/pag raised in same attachment
+                            // This problem is fixed checking if doc/pag raised in same attachment
                             if (!pageBuildIn ||
                                 !target.Equals("DrareNo.BRAROZOJalnevo.dll", StringComparison.InvariantCultureIgnoreCase))
                             {
