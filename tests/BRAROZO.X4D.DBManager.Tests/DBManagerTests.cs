@@ -128,7 +128,7 @@ public class DBManagerTests
         return oAll.ToArray();
     }
 
-    // Job 2: a one-shot -build compiles the client's tables and writes the client parameters.
+    // A one-shot -build compiles the client's tables and writes the client parameters.
     [Fact]
     public void BuildCompilesTheClientsTablesAndWritesItsParameters()
     {
@@ -188,7 +188,7 @@ public class DBManagerTests
         Assert.Equal("\u00e4", oDoc.Root.GetChild("A").Value);
     }
 
-    // Job 1: the headless loop updates the polling client and ends when DCore asks it to disconnect.
+    // The headless loop updates the polling client and ends when DCore asks it to disconnect.
     [Fact]
     public void HeadlessLoopUpdatesPollingClientsUntilDisconnectRequested()
     {
@@ -206,7 +206,7 @@ public class DBManagerTests
         Assert.Contains("Listening on private queue", Log(sRoot));
     }
 
-    // Job 3: commands on the "Commands" queue get their replies; Terminate ends the loop.
+    // Commands on the "Commands" queue get their replies; Terminate ends the loop.
     [Fact]
     public void QueueCommandsGetTheirReplies()
     {
@@ -255,7 +255,7 @@ public class DBManagerTests
         oCtr.Detach();
     }
 
-    // Job 4: the window connects with the WOM profile and lists the clients.
+    // The window connects with the WOM profile and lists the clients.
     [Fact]
     public void WindowConnectsAndListsTheClients()
     {
@@ -272,7 +272,7 @@ public class DBManagerTests
         }
     }
 
-    // Job 5: a UNC path on a share of this machine resolves to the share's folder.
+    // A UNC path on a share of this machine resolves to the share's folder.
     [Fact]
     public void UncPathOfALocalShareResolvesToItsFolder()
     {

@@ -9,7 +9,7 @@ public class Form1Tests
 {
     static T Field<T>(object o, string name) => (T)o.GetType().GetField(name, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(o);
 
-    // job 14: started with a TIFF on the command line, the viewer opens it with its free text (.dft beside it)
+    // Started with a TIFF on the command line, the viewer opens it with its free text (.dft beside it)
     [Fact]
     public void OpensTheTiffWithItsFreeTextFromTheCommandLine()
     {

@@ -6,7 +6,7 @@ using Xunit;
 
 public class BackgroundWorkerTests
 {
-    // job 12: a queued item is cancelled while both workers are taking their held items; the others run in order
+    // A queued item is cancelled while both workers are taking their held items; the others run in order
     [Fact]
     public void CancelWhileBothWorkersAreBusyRunsTheOthersInOrder()
     {

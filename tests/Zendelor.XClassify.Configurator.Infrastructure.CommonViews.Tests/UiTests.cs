@@ -28,7 +28,7 @@ public class UiTests
         return root;
     }
 
-    // job 7: the class name is proposed from the folder name and checked
+    // The class name is proposed from the folder name and checked
     [Fact]
     public void ClassNameDialogProposesAndChecksTheName()
     {
@@ -52,7 +52,7 @@ public class UiTests
         Directory.Delete(Path.GetDirectoryName(root), true);
     }
 
-    // job 8: one class per folder, invalid proposals unchecked, and the chosen folders listed
+    // One class per folder, invalid proposals unchecked, and the chosen folders listed
     [Fact]
     public void ClassNamesDialogMapsFoldersToClasses()
     {
@@ -74,7 +74,7 @@ public class UiTests
         Directory.Delete(Path.GetDirectoryName(root), true);
     }
 
-    // job 9: the rules editor colours its keywords
+    // The rules editor colours its keywords
     [Fact]
     public void RulesEditorColoursKeywords()
     {
@@ -102,7 +102,7 @@ public class UiTests
         }
     }
 
-    // job 10: a short class list becomes menu entries, a long one a combo box; a click reports the class's tag
+    // A short class list becomes menu entries, a long one a combo box; a click reports the class's tag
     [Fact]
     public void TargetClassMenuReportsTheChosenClass()
     {
@@ -169,7 +169,7 @@ public class UiTests
         mgr.Dispose();   // the work item ends after the form
     }
 
-    // job 11: a click in the list of an inactive group activates the group and then reports the item
+    // A click in the list of an inactive group activates the group and then reports the item
     [Fact]
     public void ListContainerActivatesItsGroupAndReportsTheItem()
     {
@@ -206,7 +206,7 @@ public class UiTests
         }
     }
 
-    // job 12: the background pool runs queued work in order, and queued work can be cancelled
+    // The background pool runs queued work in order, and queued work can be cancelled
     [Fact]
     public void BackgroundWorkerRunsQueuedWorkAndCancels()
     {
@@ -237,7 +237,7 @@ public class UiTests
         Assert.False(Zendelor.XClassify.Configurator.Infrastructure.Interface.Guard.DirectoryCanBeDeleted(Environment.CurrentDirectory + Path.DirectorySeparatorChar));
     }
 
-    // job 12: a failing command goes to the exception policy and the commands behind it still run
+    // A failing command goes to the exception policy and the commands behind it still run
     [Fact]
     public void CommandQueueRunsTheCommandsBehindAFailingOne()
     {

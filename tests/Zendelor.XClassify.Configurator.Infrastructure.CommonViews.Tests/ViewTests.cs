@@ -24,7 +24,7 @@ public class PageListener
 
 public class ViewTests
 {
-    // job 1: the factory's view shows a document's pages with its free text, and page changes reach subscribers
+    // The factory's view shows a document's pages with its free text, and page changes reach subscribers
     [Fact]
     public void DocumentImageViewShowsPagesAndPublishesThePageSelected()
     {
@@ -43,7 +43,7 @@ public class ViewTests
         }
     }
 
-    // job 1: a manual rotation right after loading, before a page is shown, does nothing
+    // A manual rotation right after loading, before a page is shown, does nothing
     [Fact]
     public void DocumentViewerRotatesNothingBeforeAPageIsShown()
     {
@@ -55,7 +55,7 @@ public class ViewTests
         }
     }
 
-    // job 3: the context menu's copy-word action copies the word of the current context to the clipboard
+    // The context menu's copy-word action copies the word of the current context to the clipboard
     [Fact]
     public void ContextMenuCopiesTheWordToTheClipboard()
     {
@@ -73,7 +73,7 @@ public class ViewTests
         }
     }
 
-    // job 4: the thumbnail strip shows a collection's pages and follows the page selected in the image view
+    // The thumbnail strip shows a collection's pages and follows the page selected in the image view
     [Fact]
     public void ThumbnailsFollowThePageSelected()
     {
@@ -96,7 +96,7 @@ public class ViewTests
         }
     }
 
-    // job 5: two fingerprint pages side by side
+    // Two fingerprint pages side by side
     [Fact]
     public void DualPageViewShowsTwoPages()
     {
@@ -113,7 +113,7 @@ public class ViewTests
         }
     }
 
-    // job 6: the match-result view charts the stored result of the document
+    // The match-result view charts the stored result of the document
     [Fact]
     public void MatchResultViewChartsTheDocumentsResult()
     {
@@ -128,7 +128,7 @@ public class ViewTests
         }
     }
 
-    // job 6: a view that showed a result is emptied when the next document has none
+    // A view that showed a result is emptied when the next document has none
     [Fact]
     public void MatchResultViewEmptiesTheChartForADocumentWithoutResult()
     {
@@ -143,7 +143,7 @@ public class ViewTests
         }
     }
 
-    // job 6: each classifier brings at most two new classes; a class's rows share the summed confidence
+    // Each classifier brings at most two new classes; a class's rows share the summed confidence
     [Fact]
     public void MatchResultItemsTakeTwoNewClassesPerClassifierAndSumTheirConfidence()
     {
@@ -159,7 +159,7 @@ public class ViewTests
         Assert.Equal(0.75, items[1].Order, 6);
     }
 
-    // job 6: a document without a stored result leaves the chart empty
+    // A document without a stored result leaves the chart empty
     [Fact]
     public void MatchResultViewIsEmptyWithoutAStoredResult()
     {
