@@ -335,14 +335,7 @@ Friend Class XMLHandler
 					xmlWriter.WriteDocType(docTypeName, docTypePubId, docTypeSysId, docTypeSubset)
 				End If
 
-				If writeDeclaration Then
-					' The declaration has already been written, so the document's own one is skipped.
-					For Each childNode As XmlNode In document.ChildNodes
-						If childNode.NodeType <> XmlNodeType.XmlDeclaration Then childNode.WriteTo(xmlWriter)
-					Next
-				Else
-					document.Save(xmlWriter)
-				End If
+				writeDocumentContent(xmlWriter, writeDeclaration)
 				xmlWriter.Close()
 			End Using
 
@@ -461,13 +454,7 @@ Friend Class XMLHandler
 					xmlWriter.WriteDocType(docTypeName, docTypePubId, docTypeSysId, docTypeSubset)
 				End If
 
-				If writeDeclaration Then
-					For Each childNode As XmlNode In document.ChildNodes
-						If childNode.NodeType <> XmlNodeType.XmlDeclaration Then childNode.WriteTo(xmlWriter)
-					Next
-				Else
-					document.Save(xmlWriter)
-				End If
+				writeDocumentContent(xmlWriter, writeDeclaration)
 				xmlWriter.Close()
 			End Using
 
@@ -483,6 +470,20 @@ Friend Class XMLHandler
 			Return False
 		End Try
 	End Function
+
+	''' <summary>
+	''' Writes the document's content to xmlWriter. When the declaration has already been written,
+	''' the document's own one is skipped.
+	''' </summary>
+	Private Sub writeDocumentContent(ByVal xmlWriter As XmlWriter, ByVal writeDeclaration As Boolean)
+		If writeDeclaration Then
+			For Each childNode As XmlNode In document.ChildNodes
+				If childNode.NodeType <> XmlNodeType.XmlDeclaration Then childNode.WriteTo(xmlWriter)
+			Next
+		Else
+			document.Save(xmlWriter)
+		End If
+	End Sub
 
 	''' <summary>
 	''' Returns a string with the XML content.
