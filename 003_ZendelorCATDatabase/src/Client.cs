@@ -772,6 +772,22 @@ namespace Zendelor.CAT.Database
 
 		#region Client Query Interface
 
+		// admits only what a server's exception reply holds: exceptions and their Data dictionary
+		private sealed class ExceptionBinder : System.Runtime.Serialization.SerializationBinder
+		{
+			public override Type BindToType(string sAssemblyName, string sTypeName)
+			{
+				Type oType = Type.GetType(sTypeName + ", " + sAssemblyName);
+
+				if (oType != null && (typeof(Exception).IsAssignableFrom(oType) || oType.FullName.StartsWith("System.Collections.ListDictionaryInternal")))
+				{
+					return oType;
+				}
+
+				throw new System.Runtime.Serialization.SerializationException("type not allowed in a server exception: " + sTypeName);
+			}
+		}
+
 		private static void CheckErrorCode(BinaryReader oBinaryReader)
 		{
 			int iErrorCode = (int)oBinaryReader.ReadByte();
@@ -798,10 +814,12 @@ namespace Zendelor.CAT.Database
 					throw new CatException("Exception on server:" + sMsg);
 				case EErrorCode.ECatException:
 					BinaryFormatter oCatFormatter = new BinaryFormatter();
+					oCatFormatter.Binder = new ExceptionBinder();
 					CatException oCatException = oCatFormatter.Deserialize(oBinaryReader.BaseStream) as CatException;
 					throw new CatException("CatException on server:", oCatException);
 				case EErrorCode.EException:
 					BinaryFormatter oExFormatter = new BinaryFormatter();
+					oExFormatter.Binder = new ExceptionBinder();
 					Exception oServerException = oExFormatter.Deserialize(oBinaryReader.BaseStream) as Exception;
 					throw new CatException("Unexpected exception on server:", oServerException);
 				default:

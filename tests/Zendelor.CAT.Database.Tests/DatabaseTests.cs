@@ -95,6 +95,46 @@ namespace Zendelor.CAT.Database.Tests
             }
         }
 
+        // a dictionary server that answers the state query with error code iCode and the serialized oReply
+        private static void ServerStateWithReply(byte iCode, object oReply)
+        {
+            var listener = new System.Net.Sockets.TcpListener(System.Net.IPAddress.Loopback, 0);
+            listener.Start();
+            var server = System.Threading.Tasks.Task.Run(() =>
+            {
+                using (var s = listener.AcceptTcpClient())
+                {
+                    var ns = s.GetStream();
+                    new BinaryReader(ns).ReadBytes(8);   // ESigCommand, Magic, EState
+                    ns.WriteByte(iCode);
+                    new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(ns, oReply);
+                }
+            });
+            try
+            {
+                using (var client = new Client((System.Net.IPEndPoint)listener.LocalEndpoint, false))
+                    client.GetServerState();
+            }
+            finally { server.Wait(5000); listener.Stop(); }
+        }
+
+        [Fact]
+        public void AServerExceptionReplyStillReadsAndAnotherTypeIsRefused()
+        {
+            var thrown = new CatException("no table", new InvalidOperationException("inner"));
+            thrown.Data["table"] = "Customers";
+            try { throw thrown; } catch (CatException) { }
+            var e = Assert.Throws<CatException>(() => ServerStateWithReply(2, thrown));
+            Assert.Equal("no table", e.InnerException.Message);
+            Assert.Equal("Customers", e.InnerException.Data["table"]);
+            Assert.IsType<InvalidOperationException>(e.InnerException.InnerException);
+            e = Assert.Throws<CatException>(() => ServerStateWithReply(3, new ArgumentException("bad")));
+            Assert.IsType<ArgumentException>(e.InnerException);
+
+            Assert.Throws<System.Runtime.Serialization.SerializationException>(() => ServerStateWithReply(2, new System.Collections.Generic.List<string> { "x" }));
+            Assert.Throws<System.Runtime.Serialization.SerializationException>(() => ServerStateWithReply(3, new System.Collections.Generic.List<string> { "x" }));
+        }
+
         [Fact]
         public void DataManagerBuildsAndMirrorsADumpFromCsv()
         {
