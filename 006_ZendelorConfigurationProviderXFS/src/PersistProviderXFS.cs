@@ -225,6 +225,7 @@ namespace Zendelor.Configuration.ProviderXFS
                 //read the header
 
                 BinaryFormatter bf = new BinaryFormatter();
+                bf.Binder = new CatalogBinder();
 
 
                 msg = "type Object";
@@ -552,5 +553,22 @@ namespace Zendelor.Configuration.ProviderXFS
         public int Length;
         public int StorageLength;
         public int StoragePosition;
+    }
+
+    /// <summary>
+    /// Admits only the types that WriteHeader and WriteItem store in a catalog, and the older Header.
+    /// </summary>
+    sealed class CatalogBinder : SerializationBinder
+    {
+        static readonly Type[] _types = { typeof(Ss.Header), typeof(Ss.ObjectHeader), typeof(Ss.CompressionMode), typeof(Ss.PreferredStorageStrategy),
+            typeof(Header), typeof(Cs.ObjectHeader), typeof(Cs.CompressionSettings), typeof(Cs.PreferredStorageStrategy), typeof(DataItem) };
+
+        public override Type BindToType(string assemblyName, string typeName) {
+            foreach (Type t in _types) {
+                if (t.FullName == typeName)
+                    return t;
+            }
+            throw new SerializationException("Type " + typeName + " is not allowed in an object catalog");
+        }
     }
 }

@@ -94,6 +94,28 @@ public class PersistProviderXFSTests : IDisposable
     }
 
     [Fact]
+    public void CatalogOfTheOlderHeaderStillReadsAndAnotherTypeIsRefused()
+    {
+        string obj = Path.Combine(_root, "old");
+        Directory.CreateDirectory(obj);
+        object h = Activator.CreateInstance(typeof(PersistProviderXFS).Assembly.GetType("Zendelor.Configuration.ProviderXFS.Header"));
+        h.GetType().GetField("providerFormat").SetValue(h, 1);
+        h.GetType().GetField("projectHeader").SetValue(h, new ObjectHeader { customFormat = 7, compressionSettings = CompressionSettings.GZip });
+        using (var f = File.Create(Path.Combine(obj, "root.xcc")))
+            new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(f, h);
+        var p = CreateProvider();
+        p.SetRepositoryRoot(_root);
+        p.OpenObject(obj);
+        Assert.Equal(7, p.GetHeader().customFormat);
+        Assert.Equal(CompressionSettings.GZip, p.GetHeader().compressionSettings);
+        p.CloseObject();
+
+        using (var f = File.Create(Path.Combine(obj, "root.xcc")))
+            new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter().Serialize(f, new System.Collections.Generic.List<string> { "x" });
+        Assert.Throws<System.Runtime.Serialization.SerializationException>(() => p.OpenObject(obj));
+    }
+
+    [Fact]
     public void ItemBeforeHeaderIsRefused()
     {
         var p = CreateProvider();
