@@ -812,6 +812,22 @@ namespace Zendelor.Configuration.XClassify
 		// object i/o
 		//
 
+		// admits only the types the program stores as items: root::version (also the older TestImpl.Version),
+		// root::guid and data::slist; strings need no type
+		private sealed class ItemBinder : System.Runtime.Serialization.SerializationBinder
+		{
+			private static readonly Type[] _types = { typeof(Version), typeof(TestImpl.Version), typeof(Guid), typeof(List<string>) };
+
+			public override Type BindToType(string assemblyName, string typeName)
+			{
+				foreach (Type t in _types) {
+					if (t.FullName == typeName || t == Type.GetType(typeName, false))   // the latter for List<string> of an older runtime
+						return t;
+				}
+				throw new System.Runtime.Serialization.SerializationException("Type " + typeName + " is not allowed in a stored item");
+			}
+		}
+
 		// read serialized item
 		public object GetItemDataAsObject(object objectId, string itemId)
 		{
@@ -829,10 +845,12 @@ namespace Zendelor.Configuration.XClassify
 			MemoryStream ms = new MemoryStream(data);
 			if (pHeader.compressionSettings == CompressionSettings.uncompressed) {
 				System.Runtime.Serialization.Formatters.Binary.BinaryFormatter bf = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+				bf.Binder = new ItemBinder();
 				return bf.Deserialize(ms);
 			} else if (pHeader.compressionSettings == CompressionSettings.GZip) {
 				System.IO.Compression.GZipStream gzip = new System.IO.Compression.GZipStream(ms, System.IO.Compression.CompressionMode.Decompress, true);
 				System.Runtime.Serialization.Formatters.Binary.BinaryFormatter bf = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+				bf.Binder = new ItemBinder();
 				return bf.Deserialize(gzip);
 			} else {
 				throw new InvalidDataException("Unknown compressionSettings=" + pHeader.compressionSettings);

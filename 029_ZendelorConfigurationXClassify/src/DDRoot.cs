@@ -177,8 +177,9 @@ namespace Zendelor.Configuration.XClassify
 
 			// Load the Version object
 			object dataObj = persistenceManager.GetItemDataAsObject(projectId, "root::version");
-			// Null when the stored item is missing or of another type. The legacy type below is
-			// tried next, and if that also fails _version stays null.
+			// Null when the stored item is missing or of another stored type (a type CManager does not
+			// admit throws). The legacy type below is tried next, and if that also fails _version
+			// stays null.
 			_version = dataObj as Version;
 			if (_version == null)
 			{

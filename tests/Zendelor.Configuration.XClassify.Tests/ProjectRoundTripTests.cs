@@ -85,6 +85,30 @@ public class ProjectRoundTripTests : IDisposable
     }
 
     [Fact]
+    public void StoredItemTypesReadBackAndAnotherTypeIsRefused()
+    {
+        IStorageManager sm = new CManager();
+        sm.OpenStorage("XFS");
+        sm.SetRepositoryRoot(_root);
+        object id = sm.CreateProject(Path.Combine(_root, "obj"));
+        sm.WriteHeader(id, new ObjectHeader());
+        Guid guid = Guid.NewGuid();
+        sm.WriteItem(id, "root::version", (object)new Zendelor.Configuration.XClassify.Version { Major = 2, Description = "d" });
+        sm.WriteItem(id, "root::old", (object)new Zendelor.Configuration.TestImpl.Version { Minor = 3 });
+        sm.WriteItem(id, "root::guid", (object)guid);
+        sm.WriteItem(id, "data::slist", (object)new System.Collections.Generic.List<string> { "a.tif", "b.tif" });
+        sm.WriteItem(id, "other", (object)new System.Collections.Hashtable { { "k", "v" } });
+        sm.CloseProject(id);
+        id = sm.OpenProject(Path.Combine(_root, "obj"));
+        Assert.Equal("d", ((Zendelor.Configuration.XClassify.Version)sm.GetItemDataAsObject(id, "root::version")).Description);
+        Assert.Equal(3, ((Zendelor.Configuration.TestImpl.Version)sm.GetItemDataAsObject(id, "root::old")).Minor);
+        Assert.Equal(guid, sm.GetItemDataAsObject(id, "root::guid"));
+        Assert.Equal(new[] { "a.tif", "b.tif" }, (System.Collections.Generic.List<string>)sm.GetItemDataAsObject(id, "data::slist"));
+        Assert.Throws<System.Runtime.Serialization.SerializationException>(() => sm.GetItemDataAsObject(id, "other"));
+        sm.CloseProject(id);
+    }
+
+    [Fact]
     public void TrainedUniverseSurvivesSaveAndLoad()
     {
         string data = Path.Combine(_root, "train", "Invoice");
