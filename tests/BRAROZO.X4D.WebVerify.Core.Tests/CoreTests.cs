@@ -162,6 +162,15 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
+    [Fact] // a request that comes after the disconnect is still answered, not left waiting on the platform thread
+    public void RequestAfterDisconnectIsAnswered()
+    {
+        var p = Connect();
+        p.InvokeMethod("Disconnect");
+        var request = System.Threading.Tasks.Task.Run(() => p.InvokeMethod("GetDocumentList"));
+        Assert.True(request.ContinueWith(t => { }).Wait(10000));
+    }
+
     [Fact] // the document classes of the profile's project a document can be given
     public void DocumentClasses()
     {

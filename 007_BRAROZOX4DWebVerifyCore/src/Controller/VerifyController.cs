@@ -802,7 +802,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                         platform = new PlatformClass();
                         _connid = platform.Connect(profile, CurrentResponse, Component, listener, verify);
 
-                        while (!platform.IsDisconnected) {
+                        while (true) {
                             DispatcherAction task = null;
 
                             // Wait for the next task to appear in the queue:
@@ -846,7 +846,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 // COM interop, and all COM calls happen on this one thread.
                 thr.SetApartmentState(System.Threading.ApartmentState.STA);
                 // As a background thread it does not keep the process alive, since the dispatch
-                // loop only exits once IsDisconnected is set.
+                // loop serves Invoke calls for as long as the process runs, also after a disconnect.
                 thr.IsBackground = true;    // It never quits on its own.
                 thr.Start();
 
@@ -982,8 +982,8 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
 
             /// <summary>
             /// IsDisconnecting is set before the platform call and IsDisconnected after it, even
-            /// when the call throws. Setting IsDisconnected ends the dispatch loop in GetPlatform
-            /// once that thread next wakes.
+            /// when the call throws. The dispatch loop in GetPlatform keeps running, so Invoke calls
+            /// made after this still run and return.
             /// </summary>
             public void Disconnect()
             {
