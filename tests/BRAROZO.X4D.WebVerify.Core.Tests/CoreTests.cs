@@ -292,6 +292,16 @@ public class CoreTests : IClassFixture<CoreFixture>
         p.InvokeMethod("Disconnect");
     }
 
+    [Fact] // behind the licence check: the exit script of an incomplete document lets the user leave it
+    public void ExitScriptLetsUserLeaveIncompleteDocument()
+    {
+        BRAROZO.X4D.WebVerify.Core.Controller.VerifyController vc;
+        var p = OpenRecognisedDocument(out vc);
+        vc.Platform.DCoreController.ScriptManager.SetCompEventHandler("OnLeaveIncompleteDoc", a => Zendelor.Verify.Interop.EReturnValue.evrvLeaveDocument);
+        Assert.Equal("Silent", Attr(Xml(p.InvokeMethod("PrepareExitDocument")), "/Root/Action", "ExitMode"));
+        p.InvokeMethod("Disconnect");
+    }
+
     [Fact] // behind the licence check: a rectangle dragged with Shift over a word puts it into the current field, with no script hook
     public void PickTextFromImageByRectangle()
     {

@@ -285,10 +285,10 @@ namespace BRAROZO.X4D.WebVerify.Core.Data
                     if (retVal != null)
                     {
                         EReturnValue res2 = (EReturnValue)retVal;
-                        // evrvLeaveDocument is answered with Cancel here.
+                        // evrvLeaveDocument lets the user leave the document without a prompt.
                         if (res2 == EReturnValue.evrvLeaveDocument)
                         {
-                            xmlExitMode.SetAttribute("ExitMode", "Cancel");
+                            xmlExitMode.SetAttribute("ExitMode", "Silent");
                             return;
                         }
                         else if (res2 == EReturnValue.evrvResultFinal)
