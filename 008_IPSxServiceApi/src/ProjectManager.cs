@@ -3236,6 +3236,7 @@ namespace IPSxServiceApi
                         _managedProjects.Parent = null;
 
                     managedProjects.Parent = this;
+                    _managedProjects = managedProjects;
                 }
                 finally
                 {
