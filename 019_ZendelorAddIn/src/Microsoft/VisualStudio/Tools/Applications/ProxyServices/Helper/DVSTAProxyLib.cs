@@ -128,11 +128,11 @@ namespace Microsoft.VisualStudio.Tools.Applications.ProxyServices.Helper {
             typeInfrastructureManager.TypeToCanonicalNameMap.Add(typeof(AddIn.Verify.EPrepareFieldCompletionReturnValue), "DVSTAHostItems, Zendelor.AddIn.Verify.EPrepareFieldCompletionReturnValue");
             typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.Verify.EPeekTextReturnValue", typeof(NonProxiableType<Verify.EPeekTextReturnValue>));
             typeInfrastructureManager.TypeToCanonicalNameMap.Add(typeof(AddIn.Verify.EPeekTextReturnValue), "DVSTAHostItems, Zendelor.AddIn.Verify.EPeekTextReturnValue");
-            // ObjectFactory is registered here as non-proxiable, but ProxyResolve builds it as an
+            // ObjectFactory is registered here under its own type, as ProxyResolve builds it as an
             // adapter-backed proxy. Both entries refer to the same full name, so a change to one
             // should be checked against the other.
 #if DCONTEXTENGINE // Zendelor.AddIn.ObjectFactory (032) needs 050_DContextEngine
-            typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.ObjectFactory", typeof(NonProxiableType<AddIn.ObjectFactory>));
+            typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.ObjectFactory", typeof(global::Zendelor.AddIn.ObjectFactory));
             typeInfrastructureManager.TypeToCanonicalNameMap.Add(typeof(AddIn.ObjectFactory), "DVSTAHostItems, Zendelor.AddIn.ObjectFactory");
 #endif
             typeInfrastructureManager.CanonicalNameToTypeMap.Add("DVSTAHostItems, Zendelor.AddIn.FieldDictionaryIntPtr", typeof(global::Zendelor.AddIn.FieldDictionaryIntPtr));
