@@ -180,7 +180,7 @@ namespace BRAROZO.X4D.FSController
             }
         }
 
-        EResult Cut(SuperDoc dcBatch)
+        EResult Cut(ref SuperDoc dcBatch)
         {
             try
             {
@@ -205,7 +205,7 @@ namespace BRAROZO.X4D.FSController
                     BatchName = Convert.ToString(Convert.ToString(dcBatch["BatchId"]));
                 logDebug(BatchName ?? "", "Cut");
 
-                switch (cutBatch(dcBatch, BatchName, ref SourceBatchDeleted))
+                switch (cutBatch(ref dcBatch, BatchName, ref SourceBatchDeleted))
                 {
                     case EResult.eOK:
                         if (SourceBatchDeleted)
@@ -233,7 +233,7 @@ namespace BRAROZO.X4D.FSController
             }
         }
 
-        EResult cutBatch(SuperDoc dcBatch, string BatchName, ref bool SourceBatchDeleted)
+        EResult cutBatch(ref SuperDoc dcBatch, string BatchName, ref bool SourceBatchDeleted)
         {
             EResult eResult = EResult.eFailed;
             try
@@ -344,7 +344,8 @@ namespace BRAROZO.X4D.FSController
                     Sourcename = Sourcename.Substring(11);
                 }
                 // The batch is disposed before its file is loaded and rewritten through a separate
-                // graph. It is fetched again by path after the source graph has been saved.
+                // graph. It is fetched again by path after the source graph has been saved, or
+                // unchanged when no part matched the tag.
                 dcBatch.Dispose();
 
                 dgSource = (DGraph)Activator.CreateInstance(typeof(DGraphClass));
@@ -603,6 +604,10 @@ namespace BRAROZO.X4D.FSController
                         SourceBatchDeleted = false;
                     }
 
+                }
+                else
+                {
+                    dcBatch = mController.GetSuperDoc(lvlBatch, Sourcename, false);
                 }
                 return true;
             }
@@ -1396,7 +1401,7 @@ namespace BRAROZO.X4D.FSController
                                     skipverify = GetSourceAttribut(dcBatch, "FS_SourceQueue");
 
                                     ResetValue = string.Empty;
-                                    Status = processJob(mWorkflowGraph.GetDescendant("WFTABLE"), dcBatch, skipverify, ref QNext, ref JobCommand, ref ResetValue);
+                                    Status = processJob(mWorkflowGraph.GetDescendant("WFTABLE"), ref dcBatch, skipverify, ref QNext, ref JobCommand, ref ResetValue);
 
                                     if (Status == EPROCESSJOB.eSendToTrash || Status == EPROCESSJOB.eIsDeleted)
                                     {
@@ -2020,7 +2025,7 @@ namespace BRAROZO.X4D.FSController
         /// DEFAULTRULE. A rule whose single action is "continue" is treated as no match. If no rule
         /// matches, the batch goes to the default supervisor.
         /// </summary>
-        EPROCESSJOB processJob(DNode WFTable, SuperDoc dcBatch, string Queue, ref string TargetQueue, ref int JobCommand, ref string ResetProp)
+        EPROCESSJOB processJob(DNode WFTable, ref SuperDoc dcBatch, string Queue, ref string TargetQueue, ref int JobCommand, ref string ResetProp)
         {
             EPROCESSJOB eRet = EPROCESSJOB.eProcessError;
             ResetProp = string.Empty;
@@ -2038,7 +2043,7 @@ namespace BRAROZO.X4D.FSController
                     {
                         if (scanForCut(dcBatch))
                         {
-                            switch (Cut(dcBatch))
+                            switch (Cut(ref dcBatch))
                             {
                                 case EResult.eNothingToDo:
                                     break;
