@@ -1,3 +1,4 @@
+using System.Reflection;
 using System.Windows;
 using BRAROZO.X4D.Design2;
 using BRAROZO.X4D.Design2.Utilities;
@@ -33,5 +34,25 @@ public class AnchorPointsTests
 		Assert.Equal(20, p.Offset_y);
 		Assert.Equal(1.0, p.ScalingFactor_x, 2);
 		Assert.Equal(1.0, p.ScalingFactor_y, 2);
+	}
+
+	// A corner mark whose two lines span the square x, y, size x size.
+	static ConnectedLines Mark(int x, int y, int size)
+	{
+		ConnectedLines mark = new ConnectedLines();
+		mark.HorizontalLine.X = x; mark.HorizontalLine.Y = y; mark.HorizontalLine.Width = size; mark.HorizontalLine.Height = 4;
+		mark.VerticalLine.X = x; mark.VerticalLine.Y = y; mark.VerticalLine.Width = 4; mark.VerticalLine.Height = size;
+		return mark;
+	}
+
+	[Fact]
+	public void MarkOverlappingTwoLaterMarksRemovesAllThree()
+	{
+		ConnectedLines alone = Mark(500, 500, 20);
+		AnchorPointList list = new AnchorPointList { Mark(0, 0, 100), Mark(90, 0, 20), Mark(0, 90, 20), alone };
+		object[] args = { list };
+		typeof(AnchorPoints).GetMethod("FindRelevantAnchorPoints_Delete_Overlapping_AnchorPoints", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, args);
+
+		Assert.Equal(new[] { alone }, (AnchorPointList)args[0]);
 	}
 }

@@ -134,12 +134,10 @@ namespace BRAROZO.X4D.Design2.Utilities
                         }
                         if (GeometryAndMath.IntersectsWith(rect1, rect2))
                         {
-                            // Both partners of the overlap are flagged. The break ends the inner
-                            // scan at the first overlap found for mark i, so later overlaps of i
-                            // are found only when those later marks take their own turn as i.
+                            // Both partners of the overlap are flagged. The scan goes on, so every
+                            // later mark that overlaps mark i is flagged too.
                             isOverlapping[i] = 1;
                             isOverlapping[j] = 1;
-                            break;
                         }
                     }
                 }
