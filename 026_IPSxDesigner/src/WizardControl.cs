@@ -262,20 +262,20 @@ namespace IPSxDesigner
 
             if (type.Equals("OutputNaming",StringComparison.InvariantCultureIgnoreCase) && wizardObject is OutputType) {
                 Initialize(WizardFlow.addOutputTypeNaming, null);
-                Naming = OutputType.Filename.Clone() as StringExpression;
                 OutputType = wizardObject as OutputType;
+                Naming = OutputType.Filename.Clone() as StringExpression;
             }
             else if (type.Equals("BatchNaming", StringComparison.InvariantCultureIgnoreCase) && wizardObject is BatchDefinition)
             {
                 Initialize(WizardFlow.addBatchNaming, null);
-                Naming = BatchDefinition.IndexingType.Naming.Clone() as StringExpression;
                 BatchDefinition = wizardObject as BatchDefinition;
+                Naming = BatchDefinition.IndexingType.Naming.Clone() as StringExpression;
             }
             else if (type.Equals("DocumentNaming", StringComparison.InvariantCultureIgnoreCase) && wizardObject is DocumentDefinition)
             {
                 Initialize(WizardFlow.addDocumentNaming, null);
-                Naming = DocumentDefinition.IndexingType.Naming.Clone() as StringExpression;
                 DocumentDefinition = wizardObject as DocumentDefinition;
+                Naming = DocumentDefinition.IndexingType.Naming.Clone() as StringExpression;
             }
             else if (type.Equals("PageTypeCondition", StringComparison.InvariantCultureIgnoreCase))
             {
