@@ -147,7 +147,7 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                     kind = RegionDescriptor.RegionKind.Scalar;
 
                 RegionDescriptor.RegionType type = RegionDescriptor.RegionType.Regular;
-                // Tables keep the Regular type; only value regions get a date or amount type.
+                // Tables keep the Regular type; only value regions get a date, amount or decimal type.
                 if (kind != RegionDescriptor.RegionKind.Table)
                 {
                     switch (rtl.RegionType)
@@ -158,10 +158,8 @@ namespace BRAROZO.X4D.DCore.Extensions.SearchField2
                         case ERegionType.RR_TIME:
                             type = RegionDescriptor.RegionType.Date;
                             break;
-                        // Numeric regions are treated as amounts, like currency, so no region is
-                        // typed Decimal here.
                         case ERegionType.RR_NUMERIC:
-                            type = RegionDescriptor.RegionType.Amount;
+                            type = RegionDescriptor.RegionType.Decimal;
                             break;
                     }
                 }
