@@ -33,4 +33,15 @@ Public Class ConfigTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheSupportConfigurationWithAnItemSerializes()
+        Dim Config As New CSupportConfig
+        Config.Add("Context:TestCountry", "DE", "AT", "String", "String", "", "", True)
+        Dim Stream As New IO.MemoryStream
+        Dim Formatter As New Runtime.Serialization.Formatters.Binary.BinaryFormatter
+        Formatter.Serialize(Stream, Config)
+        Stream.Position = 0
+        Assert.Equal("AT", DirectCast(Formatter.Deserialize(Stream), CSupportConfig).SelectItems()(0).ConfigValue)
+    End Sub
+
 End Class

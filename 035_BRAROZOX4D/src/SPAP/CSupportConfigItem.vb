@@ -7,7 +7,7 @@ Namespace SPAP
     ''' them or checks them against StoredType or RequestType. String fields stay Nothing until set.
     ''' CSupportConfig.Add sets all nine.
     ''' </summary>
-    <CLSCompliant(True)> Friend Class CSupportConfigItem
+    <Serializable(), CLSCompliant(True)> Friend Class CSupportConfigItem
         Private m_Key As String
         Private m_DefaultValue As String
         Private m_ConfigValue As String
