@@ -24,7 +24,7 @@ Friend NotInheritable Class Host
             File.WriteAllText(Path.Combine(Root, "Config", "Config.xml"),
                 "<Config><DocLevels Count=""4"">" &
                 "<Level Index=""0""><Property Name=""FFreeText"" VarType=""8209""/><Property Name=""FDocText"" VarType=""8209""/></Level>" &
-                "<Level Index=""1""><Property Name=""SplitOut"" VarType=""11""/><Property Name=""SplitTag""/><Property Name=""WFParam3""/></Level><Level Index=""2""/>" &
+                "<Level Index=""1""><Property Name=""SplitOut"" VarType=""11""/><Property Name=""SplitTag""/><Property Name=""WFParam3""/><Property Name=""SPMsg""/></Level><Level Index=""2""/>" &
                 "<Level Index=""3""><Property Name=""VerifyComment"" MaxSize=""255""/></Level></DocLevels></Config>")
             m_Core = New Zendelor.DCore.Interop.ControllerClass()
             m_Core.Attach("Server\X4DTest", Nothing)

@@ -203,4 +203,27 @@ Public Class VerifyTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub TheWorkflowMessageStoredOnADocumentIsLoadedBack()
+        Dim App = BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim Top = App.CreateSuperDoc()
+        Top.CreateChild().CreateChild()
+        Dim Job = Host.LoadJob("Server", Top)
+        Try
+            Dim Doc = Job.CurrentJob.SuperDoc.Children(0).Children(0)
+            Dim Rid = NewRid()
+            ' the reason a document was split out, as the verifier stores it
+            Assert.True(B.PatternStore2DocProperty(Doc, Rid, "SPMsg", "SplitOutReason", B.GetErrorPattern(0, "Bitte Bestellnummer klären")))
+            Dim Loaded As CLanguageTransformer = Nothing
+            Dim Applied As String = ""
+            Assert.True(B.PatternLoadFromDocProperty(Doc, Rid, "SPMsg", "SplitOutReason", Loaded, Applied))
+            Assert.NotNull(Loaded)
+            Assert.Equal("Bitte Bestellnummer klären", Loaded.Text)
+            Assert.Equal("Bitte Bestellnummer klären", Applied)
+        Finally
+            Host.CommitJob(Job)
+        End Try
+    End Sub
+
 End Class

@@ -169,7 +169,7 @@ Namespace SPAP
             Return m_XConfig.PatternStore2DocProperty(SuperDoc, Result, PropertyName, Key, Message)
         End Function
 
-        Friend Function PatternLoadFromDocProperty(ByVal SuperDoc As SuperDoc, ByVal Result As RID, ByVal PropertyName As String, ByVal Key As String, ByVal Msg As CLanguageTransformer, ByVal AppliedMsg As String) As Boolean
+        Friend Function PatternLoadFromDocProperty(ByVal SuperDoc As SuperDoc, ByVal Result As RID, ByVal PropertyName As String, ByVal Key As String, ByRef Msg As CLanguageTransformer, ByRef AppliedMsg As String) As Boolean
             Return m_XConfig.PatternLoadFromDocProperty(SuperDoc, Result, PropertyName, Key, Msg, AppliedMsg)
         End Function
 

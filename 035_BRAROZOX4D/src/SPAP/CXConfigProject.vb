@@ -689,7 +689,7 @@ Friend Class CXConfigProject
         End Try
     End Function
 
-    Public Function PatternLoadFromDocProperty(ByVal SuperDoc As SuperDoc, ByVal Result As RID, ByVal PropertyName As String, ByVal Key As String, ByVal Msg As CLanguageTransformer, ByVal AppliedMsg As String) As Boolean
+    Public Function PatternLoadFromDocProperty(ByVal SuperDoc As SuperDoc, ByVal Result As RID, ByVal PropertyName As String, ByVal Key As String, ByRef Msg As CLanguageTransformer, ByRef AppliedMsg As String) As Boolean
         Try
             Return m_XLanguageManager.PatternLoadFromDocProperty(SuperDoc, Result, PropertyName, Key, Msg, AppliedMsg)
         Catch ex As Exception

@@ -217,7 +217,7 @@ Friend Class CXLanguageManager
             Transformer.UpdateRegion(Region)
         End If
     End Function
-    Public Function PatternLoadFromDocProperty(ByVal SuperDoc As DCore.SuperDoc, ByVal Result As DRID.RID, ByVal PropertyName As String, ByVal Key As String, ByVal Msg As CLanguageTransformer, ByRef AppliedMsg As String) As Boolean
+    Public Function PatternLoadFromDocProperty(ByVal SuperDoc As DCore.SuperDoc, ByVal Result As DRID.RID, ByVal PropertyName As String, ByVal Key As String, ByRef Msg As CLanguageTransformer, ByRef AppliedMsg As String) As Boolean
         Dim Transform As New CLanguageTransformer
         Dim Timestamp As String
         Dim LoadedMsg As String
