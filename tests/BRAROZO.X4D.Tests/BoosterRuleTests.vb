@@ -170,4 +170,34 @@ Public Class BoosterRuleTests
         Assert.Equal(0, Peeked.Alternatives.Count)
     End Sub
 
+    <Fact>
+    Public Sub APeekedSinglePieceInConnectedModeGetsItsOwnBox()
+        BehindTheCheck.App()
+        Dim Rid = DXBooster.ObjectFactory.CreateRID()
+        ' the peek over a wide window found one piece of text
+        Dim Peeked = Rid.Regions.Create("Peeked", Zendelor.AddIn.DRID.ERegionType.riField).ToField()
+        Peeked.BoundingBox.SetCoordinates(0, 150, 1000, 250)
+        Dim Piece = Peeked.Alternatives.Create(-1)
+        Piece.Text = "4711"
+        Piece.BoundingBox.SetCoordinates(100, 200, 180, 220)
+        FilterRegions(Peeked, Zendelor.AddIn.DCID.ERegionType.EField, " ", True, False)
+        Assert.Equal({100, 200, 180, 220}, {Peeked.BoundingBox.Left, Peeked.BoundingBox.Top, Peeked.BoundingBox.Right, Peeked.BoundingBox.Bottom})
+        Assert.Equal("4711", Peeked.Value.Text)
+    End Sub
+
+    <Fact>
+    Public Sub ASinglePieceThatTheCorePeekFindsInConnectedModeGetsItsOwnBox()
+        Dim App = BehindTheCheck.App()
+        Dim Rid = DXBooster.ObjectFactory.CreateRID()
+        ' the peek over a wide window found one piece of text
+        Dim Peeked = Rid.Regions.Create("Peeked", Zendelor.AddIn.DRID.ERegionType.riField).ToField()
+        Peeked.BoundingBox.SetCoordinates(0, 150, 1000, 250)
+        Dim Piece = Peeked.Alternatives.Create(-1)
+        Piece.Text = "4711"
+        Piece.BoundingBox.SetCoordinates(100, 200, 180, 220)
+        SPCore.modPeek.FilterRegions(App, DXBooster.ObjectFactory, Peeked, Zendelor.AddIn.DCID.ERegionType.EField, " ", True, False)
+        Assert.Equal({100, 200, 180, 220}, {Peeked.BoundingBox.Left, Peeked.BoundingBox.Top, Peeked.BoundingBox.Right, Peeked.BoundingBox.Bottom})
+        Assert.Equal("4711", Peeked.Value.Text)
+    End Sub
+
 End Class

@@ -58,9 +58,9 @@ Friend Module modPeek
     ''' </summary>
     Public Sub FilterRegions(ByVal oField As Rid.Field, ByVal ft As Cid.ERegionType, ByVal separator As String, ByVal bOnlyConnectedSegments As Boolean, ByVal ConcatAlternativesToStrings As Boolean, Optional ByVal RegionNegativListInAlternatives As Rid.Field = Nothing)
         Try
-            ' A field with no alternative, or with one and no excluded regions, is returned
-            ' unchanged. No exclusion, joining or formatting applies to it.
-            If (oField.Alternatives.Count = 0 OrElse (oField.Alternatives.Count <= 1 AndAlso RegionNegativListInAlternatives Is Nothing)) Then Exit Sub
+            ' A field with no alternative is returned unchanged. No exclusion, joining or
+            ' formatting applies to it.
+            If (oField.Alternatives.Count = 0) Then Exit Sub
             Dim iLastSelectedIndexOfMainValue As Integer = 0
             Dim bBreak As Boolean = False
             Dim iLastRightOfMainValue As Integer = 0

@@ -64,7 +64,7 @@ Module modPeek
         ' Description: Entfernt die unerwünschte Recs
         '-
         Try
-            If oField.Alternatives.Count = 0 OrElse (oField.Alternatives.Count <= 1 AndAlso RegionNegativListInAlternatives Is Nothing) Then Return
+            If oField.Alternatives.Count = 0 Then Return
             Dim index = 0
             Dim isInRow = False
             Dim lastRight As Integer = 0
