@@ -1771,10 +1771,10 @@ namespace XExportExtension
                             if (XCommon.ProcessSem != null)
                             {
                                 ((IXExportInterface)XCommon.xexControl).Close();
+                                XCommon.ProcessSem.Release();
+                                XCommon.ProcessSem.Close();
+                                XCommon.ProcessSem = null;
                             }
-                            XCommon.ProcessSem.Release();
-                            XCommon.ProcessSem.Close();
-                            XCommon.ProcessSem = null;
                             XCommon.xexControl = null;
                         }
                     }

@@ -204,4 +204,16 @@ public class WriterTests : IDisposable
         w.Close();
         Assert.Equal(new[] { 600, 800, 1000 }, Batch.Widths(file));
     }
+
+    [Fact]
+    public void Xps_writer_disposes_a_helper_connection_whose_semaphore_is_already_released()
+    {
+        // the domain-unload handler releases the helper's semaphore but keeps the connection
+        var w = new XExportExtension.XXpsWriter();
+        object common = typeof(XExportExtension.XXpsWriter).GetField("XCommon", System.Reflection.BindingFlags.Instance | System.Reflection.BindingFlags.NonPublic).GetValue(w);
+        System.Reflection.FieldInfo control = common.GetType().GetField("xexControl");
+        control.SetValue(common, new object());
+        w.Dispose();
+        Assert.Null(control.GetValue(common));
+    }
 }
