@@ -432,10 +432,14 @@ namespace Infragistics.Win.UltraWinToolbars
 			set
 			{
 				// The stored value is always upper-cased with the current culture. A new value
-				// that differs only in case leaves it unchanged. The cached size is not reset
-				// here.
+				// that differs only in case leaves it unchanged. A changed value drops the cached
+				// size and rectangle, so the tip is measured again for its new text.
 				if (String.Compare(this.value, value, true, System.Globalization.CultureInfo.CurrentCulture) != 0)
+				{
 					this.value = value.ToUpper(System.Globalization.CultureInfo.CurrentCulture);
+					this.size = Size.Empty;
+					this.ResetCachedRect();
+				}
 			}
 		}
 	}
