@@ -206,6 +206,25 @@ public class UiTests
         }
     }
 
+    // Switching to another group and back keeps the highlight of the active appearance the lists share
+    [Fact]
+    public void ListContainerKeepsTheSharedActiveAppearanceAcrossGroupChanges()
+    {
+        using (var form = new Form())
+        {
+            var bar = new UltraExplorerBar();
+            form.Controls.Add(bar);
+            var active = new Appearance { BackColor = Color.Yellow };
+            var lists = new[] { "Invoices", "Letters" }.Select(name =>
+                new ListViewContainer(null, bar, bar.Groups.Add(name, name), new ContextMenuStrip(), bar.Groups[0], new UltraListView(), active, new Appearance(), name, null)).ToList();
+            bar.ActiveGroup = bar.Groups[0];
+            bar.ActiveGroup = bar.Groups[1];
+            bar.ActiveGroup = bar.Groups[0];
+            Assert.Equal(Color.Yellow, lists[0].ItemSettings.ActiveAppearance.BackColor);
+            Assert.Same(active, lists[0].ItemSettings.ActiveAppearance);
+        }
+    }
+
     // The background pool runs queued work in order, and queued work can be cancelled
     [Fact]
     public void BackgroundWorkerRunsQueuedWorkAndCancels()

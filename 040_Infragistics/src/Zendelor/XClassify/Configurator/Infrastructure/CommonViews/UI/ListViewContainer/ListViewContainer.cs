@@ -294,9 +294,9 @@ namespace Zendelor.XClassify.Configurator.Infrastructure.CommonViews.UI.ListView
             else
             {
                 mylog("_xbar_ActiveGroupChanged: deactivated");
-                ItemSettings.ActiveAppearance.BackColor = this.ItemSettings.Appearance.BackColor;
                 SelectedItems.Clear();
                 ItemSettings.ActiveAppearance = _lvItemsInactiveAppearance;
+                ItemSettings.ActiveAppearance.BackColor = this.ItemSettings.Appearance.BackColor;
                 _lastFiredItemActivated = null;
             }
         }
