@@ -136,6 +136,34 @@ namespace BRAROZO.X4D.Import.Common.Tests
             }
         }
 
+        static byte FirstByte(Bitmap b)
+        {
+            BitmapData d = b.LockBits(new Rectangle(0, 0, b.Width, b.Height), ImageLockMode.ReadOnly, b.PixelFormat);
+            try { return System.Runtime.InteropServices.Marshal.ReadByte(d.Scan0); } finally { b.UnlockBits(d); }
+        }
+
+        [Fact]
+        public void Filters_ReadAPalettedImageByItsColoursNotItsIndices()
+        {
+            // a white 8 bpp page whose palette puts white at index 0
+            using (Bitmap white = new Bitmap(16, 16, PixelFormat.Format8bppIndexed))
+            {
+                ColorPalette palette = white.Palette;
+                palette.Entries[0] = Color.White;
+                white.Palette = palette;
+                white.SetResolution(200, 200);
+                BitmapData d = white.LockBits(new Rectangle(0, 0, 16, 16), ImageLockMode.WriteOnly, PixelFormat.Format8bppIndexed);
+                System.Runtime.InteropServices.Marshal.Copy(new byte[d.Stride * 16], 0, d.Scan0, d.Stride * 16);
+                white.UnlockBits(d);
+                foreach (string filter in new[] { "GrayscaleRMY", "Sauvola", "SISThreshold" })
+                {
+                    object f = Activator.CreateInstance(typeof(XFileImporter).Assembly.GetType("BRAROZO.X4D.Import.XImportExtension." + filter), true);
+                    using (Bitmap result = (Bitmap)f.GetType().GetMethod("Apply").Invoke(f, new object[] { white }))
+                        Assert.Equal(255, FirstByte(result));   // grey 255, or eight white 1 bpp pixels
+                }
+            }
+        }
+
         [Fact]
         public void ScriptResultSpellings_JoinOnTheSameResult()
         {

@@ -41,14 +41,15 @@ namespace BRAROZO.X4D.Import.XImportExtension
     /////
     ///// <returns>Returns processed image.</returns>
     /////
-    ///// <remarks><para>Color images are converted to 24 bpp before processing, 8 bpp images are cloned.
+    ///// <remarks><para>Color images are converted to 24 bpp before processing, 8 bpp grayscale images are cloned.
     ///// The result of filtering is always 8 bpp grayscale image.</para>
     ///// </remarks>
 
     public Bitmap Apply(Bitmap srcImg)
     {
-      // 8bpp indexed input is returned as an unchanged clone, even if its palette is not gray.
-      if (srcImg.PixelFormat == System.Drawing.Imaging.PixelFormat.Format8bppIndexed)
+      // 8bpp indexed input whose indices are its gray levels is returned as an unchanged clone;
+      // one with any other palette is converted like a color image.
+      if (Image.IsGrayscale(srcImg))
       {
         return (Bitmap)srcImg.Clone();
       }

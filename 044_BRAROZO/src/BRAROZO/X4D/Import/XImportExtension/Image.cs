@@ -34,6 +34,20 @@ namespace BRAROZO.X4D.Import.XImportExtension
             return image;
         }
 
+        /// <summary>
+        /// True for an 8 bpp image whose palette gives each index its own grey level, so its indices are its grey values.
+        /// </summary>
+        public static bool IsGrayscale(Bitmap image)
+        {
+            if (image.PixelFormat != PixelFormat.Format8bppIndexed)
+                return false;
+            Color[] entries = image.Palette.Entries;
+            for (int i = 0; i < entries.Length; i++)
+                if (entries[i].R != i || entries[i].G != i || entries[i].B != i)
+                    return false;
+            return true;
+        }
+
         public static Bitmap CreateBinaryImage(int width, int height)
         {
             Bitmap image = new Bitmap(width, height, PixelFormat.Format1bppIndexed);
@@ -55,7 +69,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
         {
             if (srcImg.PixelFormat == PixelFormat.Format1bppIndexed) return (Bitmap)srcImg.Clone();
             float hr = srcImg.HorizontalResolution, vr = srcImg.VerticalResolution;
-            bool converted = srcImg.PixelFormat != PixelFormat.Format8bppIndexed;
+            bool converted = !Image.IsGrayscale(srcImg);
             if (converted) srcImg = new GrayscaleRMY().Apply(srcImg);
             int width = srcImg.Width, height = srcImg.Height;
             BitmapData src = srcImg.LockBits(new Rectangle(0, 0, width, height), ImageLockMode.ReadOnly, PixelFormat.Format8bppIndexed);

@@ -68,7 +68,7 @@ namespace BRAROZO.X4D.Import.XImportExtension
             // Marks that srcImg now refers to a grayscale copy created here, which this method
             // must dispose. The caller's bitmap is never disposed.
             bool converted = false;
-            if (srcImg.PixelFormat != PixelFormat.Format8bppIndexed)
+            if (!Image.IsGrayscale(srcImg))
             {
                 converted = true; 
                 IFilter grayscaleFilter = new GrayscaleRMY();  //use RMY
