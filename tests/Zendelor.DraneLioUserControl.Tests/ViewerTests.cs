@@ -198,6 +198,15 @@ public class ViewerTests : IDisposable
         Assert.InRange((int)c.B, 100, 160);
     }
 
+    [Fact] // index -1 names the global lists: deleting one removes it and touches no page
+    public void DeletesGlobalAnnotationList()
+    {
+        _viewer.LoadDocument(Page());
+        _viewer.AddAnnotationList(-1, new AnnotationList("marks"));
+        _viewer.DeleteAnnotationList("marks", -1);
+        Assert.False(_viewer.IsAnnotationListExists("marks", -1));
+    }
+
     [Fact]
     public void RotatesCurrentPageByQuarterTurn()
     {

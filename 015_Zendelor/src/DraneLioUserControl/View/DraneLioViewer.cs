@@ -323,8 +323,7 @@ namespace Zendelor.DraneLioUserControl.View
         /// <param name="pageIndex"></param>
         public void DeleteAnnotationList(string name, int pageIndex)
         {
-            // For index -1 the global list is removed and disposed, and execution then continues
-            // to the page lookup with index -1.
+            // For index -1 the global list is removed and disposed; no page is touched.
             if (pageIndex == -1)
             {
                 AnnotationList list;
@@ -332,6 +331,7 @@ namespace Zendelor.DraneLioUserControl.View
                 {
                     _annotationsCustomList.Remove(name);
                     list.Dispose();
+                    return;
                 }
                 else
                     throw new Exception("Annotation list \"" + name + "\" not found in global list");
