@@ -955,7 +955,7 @@ namespace BRAROZO.X4D.WebVerify.Multiplexer
 
         public void Close()
         {
-            foreach (InnerProcess p in this._processes.Values)
+            foreach (InnerProcess p in this._processes.Values.ToList())
             {
                 try
                 {
