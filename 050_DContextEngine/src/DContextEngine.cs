@@ -303,9 +303,8 @@ namespace DContextEngine
 				}
 			}		
 			// Rounds half to even through Decimal, e.g. 250 / 20 = 12.5 gives 12. With no counted
-			// segment FieldCount is zero, the double division yields NaN, and the cast to Decimal
-			// throws.
-			LineHeight = (int)(Math.Round((Decimal)((double)SumLineHeight / (double)FieldCount)));
+			// segment the height is 0, as for a page without lines.
+			LineHeight = FieldCount == 0 ? 0 : (int)(Math.Round((Decimal)((double)SumLineHeight / (double)FieldCount)));
 			modDebug.DumpFields(Results, LineHeight);
 			return Results;
 		}

@@ -1,4 +1,7 @@
 using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.Reflection;
 using Microsoft.VisualBasic;
 using Xunit;
 using DContextEngine;
@@ -32,5 +35,32 @@ public class ContextTests
         right.AssignRight(f, "1234");
         Assert.Equal(120, left.Right);
         Assert.Equal(120, right.Left);
+    }
+
+    [Fact]
+    public void APageWithoutVisibleTextGivesAnEmptyPage()
+    {
+        // one line whose only segment the recognition read as a blank
+        var reco = new BRAROZO.X4D.CAT.FreeTextBuilder.RecoResult { RecoName = "text" };
+        var page = new BRAROZO.X4D.CAT.FreeTextBuilder.Page { ResolutionX = 300, ResolutionY = 300, Width = 2480, Height = 3508, RawLines = new List<Rectangle> { new Rectangle(100, 100, 18, 30) } };
+        var blank = new BRAROZO.X4D.CAT.FreeTextBuilder.FuzzyString { RawLineIndex = 0 };
+        blank.Add(new BRAROZO.X4D.CAT.FreeTextBuilder.FuzzyChar { Value = " ", BoundingBox = new Rectangle(100, 100, 18, 30) });
+        reco.Add(blank);
+        page.Add(reco);
+        var ft = new BRAROZO.X4D.CAT.FreeText.FreeText();
+        ft.ReadFromBuffer(new BRAROZO.X4D.CAT.FreeTextBuilder.AbstractFreeText { page }.WriteToBuffer());
+
+        // the page as the field finder prepares it
+        const BindingFlags Any = BindingFlags.Public | BindingFlags.NonPublic | BindingFlags.Instance;
+        Assembly a = typeof(Context).Assembly;
+        object text = Activator.CreateInstance(a.GetType("DContextEngine.CRecoText"), true);
+        object cft = Activator.CreateInstance(typeof(DContextEngine.Finders.CFreeText), Any, null, new object[] { ft }, null);
+        text.GetType().GetMethod("Reset", Any, null, new[] { cft.GetType(), typeof(string) }, null).Invoke(text, new object[] { cft, null });
+        Type enhanced = a.GetType("DContextEngine.CEnhancedText");
+        object et = Activator.CreateInstance(enhanced, Any, null, new[] { text }, null);
+        object cpage = enhanced.GetMethod("GetPage", Any).Invoke(et, new object[] { 0 });
+        object lines = cpage.GetType().GetField("Lines", Any).GetValue(cpage);
+        Assert.Equal(0, lines.GetType().GetProperty("Count").GetValue(lines));   // the blank is no line
+        Assert.Equal(0.0, cpage.GetType().GetField("AverageLineHeight").GetValue(cpage));
     }
 }
