@@ -1829,7 +1829,7 @@ namespace DContextEngine.Finders
             return 0;
         }
 
-        private void GetTrainingDataIfAvailable(CSearchField sf, SuperDoc SuperDoc, out int searchBBLeft, out int searchBBTop, out int searchBBRight, out int searchBBBottom)
+        private void GetTrainingDataIfAvailable(ref CSearchField sf, SuperDoc SuperDoc, out int searchBBLeft, out int searchBBTop, out int searchBBRight, out int searchBBBottom)
         {
 
             searchBBTop = -1;
@@ -2171,7 +2171,7 @@ namespace DContextEngine.Finders
                     }
 
                     int trainBBLeft, trainBBTop, trainBBRight, trainBBBottom;
-                    GetTrainingDataIfAvailable(sf, SuperDoc, out trainBBLeft, out trainBBTop, out trainBBRight, out trainBBBottom);
+                    GetTrainingDataIfAvailable(ref sf, SuperDoc, out trainBBLeft, out trainBBTop, out trainBBRight, out trainBBBottom);
 
                     // Make a copy of this page
                     CPage tpage = page.Clone();
