@@ -652,9 +652,9 @@ namespace DContextEngine.Finders
 
                     if (SearchStr.Length == BankCodeMinLen - 1)
                     {
-                        Regex FullBankCode = new Regex(SearchStr);
+                        Regex FullBankCode = new Regex(R.ToString());
 
-                        if (FullBankCode.Matches(R.ToString()).Count != 1)
+                        if (FullBankCode.Matches(SearchStr).Count != 1)
                             continue;
                     }
 
