@@ -5,6 +5,7 @@ using System.Drawing;
 using System.Linq;
 using System.Reflection;
 using System.Runtime.Serialization;
+using System.Text.RegularExpressions;
 using Xunit;
 using DContextEngine.Finders;
 using Zendelor.LibDGraph2.Interop;
@@ -83,5 +84,18 @@ public class FinderTests
         DGraph cfg = new DGraphClass();
         cfg.Root.CreateDescendant("TABLES/BANK/TAB_NAME").SetValueString("Stamm_Bank");
         Assert.Null(typeof(Creditor).GetMethod("CheckMasterColumn", Any).Invoke(creditor, new object[] { cfg, "Stamm_Bank", "TABLES/BANK/COL_COUNTRYCODE" }));
+    }
+
+    [Fact]
+    public void ACityReadWithOneErrorIsFound()
+    {
+        // the city of the master data against the text after the zip code, as the address finder searches it
+        Type fuzzy = Engine.GetType("DContextEngine.Finders.FuzzyRegex");
+        object re = Activator.CreateInstance(fuzzy, "Berlin", RegexOptions.IgnoreCase | RegexOptions.Compiled);
+        MethodInfo match = fuzzy.GetMethod("Match", BindingFlags.Public | BindingFlags.Instance | BindingFlags.DeclaredOnly, null, new[] { typeof(string) }, null);
+        var m = (Match)match.Invoke(re, new object[] { "Berl1n" });
+        Assert.True(m.Success);
+        Assert.Equal("Berl1n", m.Value);
+        Assert.False(((Match)match.Invoke(re, new object[] { "Hamburg" })).Success);
     }
 }

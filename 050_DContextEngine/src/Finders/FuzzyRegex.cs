@@ -57,13 +57,13 @@ namespace DContextEngine.Finders
 
             string Found = myMatch.Groups[2].Value;
 
-            // A deviation below 2 is accepted directly, even if the strict regex fails on the
-            // found text.
+            // A deviation below 2 is accepted directly: where the strict regex fails on the found
+            // text, the match is the found text itself.
             bool veryAccurate = myMatch.Groups[2].Deviation < 2;
 
             Match tmpMatch = base.Match(Found);
 
-            if (veryAccurate) { ft.Dispose(); return tmpMatch; }
+            if (veryAccurate) { ft.Dispose(); return tmpMatch.Success ? tmpMatch : Regex.Match(Found, Regex.Escape(Found)); }
 
             // Otherwise the strict match length must be more than five times the total deviation.
             // Integer division truncates, e.g. 11 over 2 gives 5, which is rejected.
