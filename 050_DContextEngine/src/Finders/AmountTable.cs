@@ -136,8 +136,10 @@ namespace DContextEngine.Finders
             AmountTable copyTable = new AmountTable();
             foreach (int line in this.Keys)
                 copyTable.Add(line, this[line].Clone());
-            // Recomputes bounds from the copied lines; refline is not copied and stays -1.
+            // Recomputes bounds from the copied lines and keeps the good-line count (or the
+            // rejection mark); refline is not copied and stays -1.
             copyTable.Init();
+            copyTable.goodlines = goodlines;
             return copyTable;
         }
 		
