@@ -161,4 +161,12 @@ public class ArithmeticTests
             }
             finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
     }
+
+    [Fact]
+    public void ASingleValueIsStrictlyLessOrGreaterThanNoEqualElement()
+    {
+        var items = new double[] { 4.0, 5.0, 6.0 };
+        Assert.Equal(new[] { false, false, true }, DContextEngine.Finders.RuleHelpers.Less(5.0, items));      // 5 < {4,5,6}
+        Assert.Equal(new[] { true, false, false }, DContextEngine.Finders.RuleHelpers.Greater(5.0, items));   // 5 > {4,5,6}
+    }
 }

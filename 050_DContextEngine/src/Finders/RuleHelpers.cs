@@ -107,7 +107,7 @@ namespace DContextEngine.Finders
         /// </summary>
         public static bool[] Less(object Single, System.Array MultiArr)
         {
-            return GreaterEqual(MultiArr, Single);
+            return Greater(MultiArr, Single);
         }
         /// <summary>
         /// Case x[] < y[] 
@@ -428,7 +428,7 @@ namespace DContextEngine.Finders
         /// </summary>
         public static bool[] Greater(object Single, System.Array MultiArr)
         {
-            return LessEqual(MultiArr, Single);
+            return Less(MultiArr, Single);
         }
         /// <summary>
         /// Case x[] > y[]
