@@ -169,4 +169,12 @@ public class ArithmeticTests
         Assert.Equal(new[] { false, false, true }, DContextEngine.Finders.RuleHelpers.Less(5.0, items));      // 5 < {4,5,6}
         Assert.Equal(new[] { true, false, false }, DContextEngine.Finders.RuleHelpers.Greater(5.0, items));   // 5 > {4,5,6}
     }
+
+    [Fact]
+    public void ASingleValueIsLessOrGreaterEqualToAnEqualElement()
+    {
+        var items = new double[] { 4.0, 5.0, 6.0 };
+        Assert.Equal(new[] { false, true, true }, DContextEngine.Finders.RuleHelpers.LessEqual(5.0, items));      // 5 <= {4,5,6}
+        Assert.Equal(new[] { true, true, false }, DContextEngine.Finders.RuleHelpers.GreaterEqual(5.0, items));   // 5 >= {4,5,6}
+    }
 }

@@ -177,7 +177,7 @@ namespace DContextEngine.Finders
         /// </summary>
         public static bool[] LessEqual(object Single, System.Array MultiArr)
         {
-            return Greater(MultiArr, Single);
+            return GreaterEqual(MultiArr, Single);
         }
         /// <summary>
         /// Case x[] <= y[]
@@ -363,7 +363,7 @@ namespace DContextEngine.Finders
         /// </summary>
         public static bool[] GreaterEqual(object Single, System.Array MultiArr)
         {
-            return Less(MultiArr, Single);
+            return LessEqual(MultiArr, Single);
         }
         /// <summary>
         /// Case x[] >= y[]
