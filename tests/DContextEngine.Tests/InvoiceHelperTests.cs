@@ -99,4 +99,11 @@ public class InvoiceHelperTests
             Assert.Equal(new[] { "DE136695976@0" }, finder.DoSearch(doc).Select(i => i.Value.Replace(" ", "") + "@" + i.Page).ToArray());
         }
     }
+
+    [Fact]
+    public void IBANFinderFindsAPolishIBAN()
+    {
+        var found = new IBANFinder().DoSearch(Text("Konto PL61 1090 1014 0000 0712 1981 2874"));
+        Assert.Equal(new[] { "PL61109010140000071219812874" }, found.Select(i => i.Value).ToArray());
+    }
 }
