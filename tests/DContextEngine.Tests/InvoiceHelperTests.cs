@@ -106,4 +106,11 @@ public class InvoiceHelperTests
         var found = new IBANFinder().DoSearch(Text("Konto PL61 1090 1014 0000 0712 1981 2874"));
         Assert.Equal(new[] { "PL61109010140000071219812874" }, found.Select(i => i.Value).ToArray());
     }
+
+    [Fact]
+    public void IBANFinderFindsAKuwaitiIBAN()
+    {
+        var found = new IBANFinder().DoSearch(Text("Account KW81 CBKU 0000 0000 0000 1234 5601 01"));
+        Assert.Equal(new[] { "KW81CBKU0000000000001234560101" }, found.Select(i => i.Value).ToArray());
+    }
 }
