@@ -371,6 +371,17 @@ namespace BRAROZO.X4D.CAT.Tests
 		}
 
 		[Fact]
+		public void DateSearchWithOnlyAMinimumTimeSpanKeepsLaterDates()
+		{
+			using (var ft = new FT.FreeText())
+			{
+				ft.InitWithString("Rechnung vom 01.03.2024, Lieferung 01.12.2023");
+				var dates = new Extended.DateSearch { ReferenceDate = "2024-01-01", TimeSpanMinimum = -10 }.Match(ft);
+				Assert.Equal(new[] { "2024-03-01" }, dates.Select(c => c.Result).ToArray());
+			}
+		}
+
+		[Fact]
 		public void DateSearchConfigurationBufferKeepsItsMonthNames()
 		{
 			var date = new Extended.DateSearch();

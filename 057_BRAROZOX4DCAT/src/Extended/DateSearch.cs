@@ -222,7 +222,7 @@ namespace BRAROZO.X4D.CAT.Extended
 		/// <summary>
 		/// This number (in days) denotes the maximum distance between a date found and the reference date.
 		/// Only dates before this distance in the future of reference date will be found.
-		/// Setting to <see langword="0"/>, assumed the same date as the reference date, that is, today.
+		/// Setting to <see langword="0"/> sets no maximum: later dates are not limited.
 		/// By default, assumes <see langword="0"/>, meaning that search is unlimited.
 		/// </summary>
 		public int TimeSpanMaximum
@@ -781,9 +781,9 @@ namespace BRAROZO.X4D.CAT.Extended
 			
 			oData.CreateChildInt("YearShift", _iYearShift);
 			
-			// Min and max are written only when at least one is non-zero, and both are turned into
+			// Min and max are written only when at least one is non-zero, and are turned into
 			// absolute "yyyy-MM-dd" bounds against the reference date, so a minimum of -30 gives a
-			// MinDate 30 days before it.
+			// MinDate 30 days before it; a maximum of zero stays unlimited and writes no MaxDate.
 			if ((_iMinDate != 0) || (_iMaxDate != 0))
 			{
 				DateTime dtNow;
@@ -796,9 +796,12 @@ namespace BRAROZO.X4D.CAT.Extended
 				DateTime dtMin = dtNow + new TimeSpan(_iMinDate, 0, 0, 0);
 				string sMinDate = string.Format("{0,4:#0000}-{1,2:#00}-{2,2:#00}", dtMin.Year, dtMin.Month, dtMin.Day);
 				oData.CreateChildStr("MinDate", sMinDate);
-				DateTime dtMax = dtNow + new TimeSpan(_iMaxDate, 0, 0, 0);
-				string sMaxDate = string.Format("{0,4:#0000}-{1,2:#00}-{2,2:#00}", dtMax.Year, dtMax.Month, dtMax.Day);
-				oData.CreateChildStr("MaxDate", sMaxDate);
+				if (_iMaxDate != 0) // zero means no maximum
+				{
+					DateTime dtMax = dtNow + new TimeSpan(_iMaxDate, 0, 0, 0);
+					string sMaxDate = string.Format("{0,4:#0000}-{1,2:#00}-{2,2:#00}", dtMax.Year, dtMax.Month, dtMax.Day);
+					oData.CreateChildStr("MaxDate", sMaxDate);
+				}
 			}
 			if (Test(_eDateOrdering, DateOrdering.YMD))
 				oData.CreateChildStr("DateOrdering", "YMD");
