@@ -359,8 +359,9 @@ public class Regex : Hndl
 				if(m._oMatchInfo.Dist < iDeviation)
 					iDeviation = m._oMatchInfo.Dist;
 
-		// Dist is in hundredths, so 250 gives 2; no match keeps int.MaxValue, and a negative
-		// result also maps to int.MaxValue.
+		// Dist is in hundredths, so 250 gives 2; no match keeps int.MaxValue and so gives
+		// int.MaxValue / 100, which SortNLIST can still scale by 100 without overflow; a
+		// negative result maps to int.MaxValue.
 		return (iDeviation >= 0) ? iDeviation / 100 : int.MaxValue;
 	}
 
