@@ -844,6 +844,7 @@ namespace IPSxServiceApi
 		{
 			List<IndexingType> list = new List<IndexingType>();
 			GetIndexingTypes(Pages, ref list);
+			TypesContext.SetIndexingTypes(ItemType.Page, list);
 			list = new List<IndexingType>();
 			foreach (BatchDefinition batch in Batches)
 			{

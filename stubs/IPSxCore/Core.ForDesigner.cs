@@ -763,6 +763,7 @@ namespace IPSxCore
     {
         public static IndexingTypeCollection BatchTypes { get; set; } = new IndexingTypeCollection();
         public static IndexingTypeCollection DocumentTypes { get; set; } = new IndexingTypeCollection();
+        public static IndexingTypeCollection PageTypes { get; set; } = new IndexingTypeCollection();
     }
     public static partial class UndoManager
     {

@@ -71,11 +71,12 @@ namespace IPSxCore
 
     public partial class TypesContext
     {
-        /// <summary>The batch or document types of the loaded project, as the field-entry panel and the naming dialogs list them.</summary>
+        /// <summary>The batch, document or page types of the loaded project; the field-entry panel and the naming dialogs list the batch and document ones.</summary>
         public static void SetIndexingTypes(int itemType, List<IndexingType> types)
         {
             if (itemType == ItemType.Batch) BatchTypes = types;
             else if (itemType == ItemType.Document) DocumentTypes = types;
+            else if (itemType == ItemType.Page) PageTypes = types;
         }
     }
 

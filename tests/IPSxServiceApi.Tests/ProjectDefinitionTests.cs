@@ -127,6 +127,17 @@ public class ProjectDefinitionTests : IDisposable
     }
 
     [Fact]
+    public void LoadedProjectRegistersItsPageTypes()
+    {
+        string file = ProjectFile("Pages");
+        NewProject().SaveAs(file);
+        var p = new Project(file, true);
+
+        Assert.Equal(new[] { "Front" }, TypesContext.PageTypes.Select(t => (string)t.Name));
+        Assert.Same(p.Pages[0].IndexingType, TypesContext.PageTypes.Single());
+    }
+
+    [Fact]
     public void CancelledEditRestoresTheSavedDefinition()
     {
         string file = ProjectFile("Orders");
