@@ -206,10 +206,11 @@ namespace Zendelor.DCore.Interop
         {
             return LoadTable(TableName).Elements("Column").Select(c => (object)new object[] { (string)c.Attribute("Name"), c.Attribute("VarType") == null ? 8 : (int)c.Attribute("VarType") }).ToArray();
         }
-        /// <summary>Row ids matching the filter (entries {column, operator, value}), sorted (entries {column, "asc"/"desc"}).</summary>
+        /// <summary>Row ids matching the filter (entries {column, operator, value}), sorted (entries {column, "asc"/"desc"});
+        /// null when no row matches. A missing (Type.Missing) filter or MaxRows reads as none given.</summary>
         public object GetUserParameterRowList(string TableName, object Filter = null, object Sort = null, object MaxRows = null)
         {
-            IEnumerable<XElement> rows = LoadTable(TableName).Elements("Row").Where(r => Filters.MatchRow(r, Filter));
+            IEnumerable<XElement> rows = LoadTable(TableName).Elements("Row").Where(r => Filters.MatchRow(r, Filter is System.Reflection.Missing ? null : Filter));
             var sort = Sort as object[];
             if (sort != null && sort.Length > 0)
             {
@@ -226,9 +227,10 @@ namespace Zendelor.DCore.Interop
                 rows = o;
             }
             var ids = rows.Select(r => (int)r.Attribute("Id"));
-            int max = MaxRows == null ? -1 : Convert.ToInt32(MaxRows);
+            int max = MaxRows == null || MaxRows is System.Reflection.Missing ? -1 : Convert.ToInt32(MaxRows);
             if (max > 0) ids = ids.Take(max);
-            return ids.ToArray();
+            int[] found = ids.ToArray();
+            return found.Length == 0 ? null : found;
         }
         public object GetUserParameter(string TableName, int RowId, string ParameterName) { return Filters.Cell(Row(LoadTable(TableName), RowId), ParameterName); }
         public object GetUserParameters(string TableName, int RowId, object Parameters)
