@@ -1,10 +1,13 @@
 using System;
 using System.Collections.Generic;
 using System.Drawing;
+using System.IO;
 using System.Reflection;
 using Microsoft.VisualBasic;
 using Xunit;
 using DContextEngine;
+using DContextEngine.Finders;
+using Zendelor.DCore.Interop;
 using Zendelor.DRID.Interop;
 
 public class ContextTests
@@ -62,5 +65,40 @@ public class ContextTests
         object lines = cpage.GetType().GetField("Lines", Any).GetValue(cpage);
         Assert.Equal(0, lines.GetType().GetProperty("Count").GetValue(lines));   // the blank is no line
         Assert.Equal(0.0, cpage.GetType().GetField("AverageLineHeight").GetValue(cpage));
+    }
+
+    [Fact]
+    public void TheFieldSearchUsesTheTrainedValuePatternAndCase()
+    {
+        using (var h = new Host())
+        {
+            // the client's trainings: order number of creditor 4711 trained as ABC, either case
+            Directory.CreateDirectory(Path.Combine(h.Root, "Config", "UserTables"));
+            File.WriteAllText(Path.Combine(h.Root, "Config", "UserTables", "CustomSearch.xml"), "<UserTable><Column Name=\"CLIENT_ID\" VarType=\"3\"/><Column Name=\"CRED_ID\"/><Column Name=\"FIELD\"/><Column Name=\"MODE\" VarType=\"3\"/><Column Name=\"REGEXP\"/><Column Name=\"NOCASE\"/></UserTable>");
+            h.Controller.Config.AddUserParameterTableRow("CustomSearch", new object[] { new object[] { "CLIENT_ID", h.Controller.Config.ClientId }, new object[] { "CRED_ID", "4711" },
+                new object[] { "FIELD", "OrderNo" }, new object[] { "MODE", 0 }, new object[] { "REGEXP", "^abc$" }, new object[] { "NOCASE", "1" } });
+            h.StartSearchFields();
+            Assert.Throws<ApplicationException>(() => new Context().Connect(h.Controller));   // no licence; Connect has reset the training before
+
+            // the configured search: digits after "Order", case kept
+            var sf = new CSearchField { TargetField = "OrderNo" };
+            sf.KeyMatchParams.RegExp = "^Order$";
+            sf.KeyMatchParams.MergeLength = 1;
+            sf.ValueMatchParams.MergeLength = 1;
+            sf.ValueMatchParams.RegExp = "^[0-9]+$";
+            sf.ValueMatchParams.bNoCase = false;
+            RID rid = new RIDClass { Name = "Invoice" };
+            rid.Sheets.Create();
+            ((IField)rid.Regions.Create("CreditorId", ERegionType.riField)).Value.Text = "4711";
+            var orderNo = (IField)rid.Regions.Create("OrderNo", ERegionType.riField);
+            SuperDoc doc = new SuperDocClass { Id = Guid.NewGuid().ToString("N"), Level = 0 };   // one page
+            doc.set_UserProperty("FFreeText", Host.FreeText(100, "Order ABC"));
+
+            // what Reset and ExtractSearchField do after their licence checks
+            typeof(Context).Assembly.GetType("DContextEngine.RegBase").GetMethod("Reset", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null);
+            typeof(Context).Assembly.GetType("DContextEngine.ContextEnvironment").GetMethod("Init", BindingFlags.NonPublic | BindingFlags.Static, null, new[] { typeof(RID), typeof(SuperDoc) }, null).Invoke(null, new object[] { rid, doc });
+            Assert.True(new FieldFinder(doc).SearchField(doc, rid, sf, null, true));
+            Assert.Equal("ABC", orderNo.Value.Text);
+        }
     }
 }
