@@ -91,6 +91,24 @@ Public Class BoosterRuleTests
     End Sub
 
     <Fact>
+    Public Sub APipedRulePadsAPartToItsFillLength()
+        BehindTheCheck.App()
+        Dim B = AccPayGlobals.gBooster
+        Dim M = AccPayGlobals.gFieldMapping
+        Dim Rid = NewRid(M.CreditorId, "4717", M.CreditorIBAN, "DE89370400440532013000")
+        Dim Msg As String = ""
+        B.GetClearingFieldInformation(Rid, Rid.Regions(M.CreditorIBAN))
+        ' the bank code, subexpression 1, filled with "0" to 10 characters; then "/" and the account number in the format "KTO ^", filled to 4
+        Assert.True(B.SetPipedXBoostField("5", "1", "DE[0-9]{2}([0-9]{8})([0-9]{10})", "~1(10,0)|@/|~2~KTO ^(4,0)", "", "", M.CreditorIBAN, "", M.CreditorIBAN, Msg))
+        Try
+            Assert.Equal(1, B.int_ExecuteBooster(Nothing, Rid, M.CreditorId, False))
+            Assert.Equal("0037040044/KTO 0532013000", Rid.Regions(M.CreditorIBAN).ToField().Value.Text)
+        Finally
+            B.DeleteXBoostFields(Msg)
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub APipedRuleWithABadExpressionLogsWhyItFailed()
         BehindTheCheck.App()
         Dim B = AccPayGlobals.gBooster

@@ -575,6 +575,8 @@ Module modRE
                             If InStr(sFormatExp, ",") > 0 Then
                                 iFillLength = CInt(Left(sFormatExp, InStr(sFormatExp, ",") - 1))
                                 sFillText = Mid(sFormatExp, InStr(sFormatExp, ",") + 1, Len(sFormatExp))
+                                ' The fill spec is cut from the part, so it reaches neither the group number nor the template.
+                                sPart = Left(sPart, InStr(sPart, "(") - 1) & Mid(sPart, InStr(sPart, ")") + 1)
                             End If
                         End If
                         ' The part starts with "~", so Instruction supplies the regex and the part
@@ -668,6 +670,8 @@ Module modRE
                             If InStr(sFormatExp, ",") > 0 Then
                                 iFillLength = CInt(Left(sFormatExp, InStr(sFormatExp, ",") - 1))
                                 sFillText = Mid(sFormatExp, InStr(sFormatExp, ",") + 1, Len(sFormatExp))
+                                ' The fill spec is cut from the part, so it reaches neither the group number nor the template.
+                                sPart = Left(sPart, InStr(sPart, "(") - 1) & Mid(sPart, InStr(sPart, ")") + 1)
                             End If
                         End If
                         ' Success is not tracked here; a failed part still appends "@".

@@ -553,6 +553,8 @@ Module modRE
                             If InStr(sAutoAddon, ",") > 0 Then
                                 iNumOfZerosToAdd = CInt(Left(sAutoAddon, InStr(sAutoAddon, ",") - 1))
                                 sCharToAdd = Mid(sAutoAddon, InStr(sAutoAddon, ",") + 1, Len(sAutoAddon))
+                                ' The fill spec is cut from the part, so it reaches neither the group number nor the template.
+                                sReOp = Left(sReOp, InStr(sReOp, "(") - 1) & Mid(sReOp, InStr(sReOp, ")") + 1)
                             End If
                         End If
 
@@ -663,6 +665,8 @@ Module modRE
                             If InStr(sAutoAddon, ",") > 0 Then
                                 iNumOfZerosToAdd = CInt(Left(sAutoAddon, InStr(sAutoAddon, ",") - 1))
                                 sCharToAdd = Mid(sAutoAddon, InStr(sAutoAddon, ",") + 1, Len(sAutoAddon))
+                                ' The fill spec is cut from the part, so it reaches neither the group number nor the template.
+                                sReOp = Left(sReOp, InStr(sReOp, "(") - 1) & Mid(sReOp, InStr(sReOp, ")") + 1)
                             End If
                         End If
 
