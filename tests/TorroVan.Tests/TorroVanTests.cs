@@ -87,6 +87,17 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void ExternalTableListValuesEntries_Copied_ThenChanged_LeaveTheSourceAlone()
+        {
+            var entries = new MExternalTableListValuesEntriesData();
+            entries.Entries.Add(new MExternalTableListValueEntryData { Code = new MCode("FR"), Label = "France" });
+
+            new MExternalTableListValuesEntriesData(entries).Entries[0].Label = "Frankreich";
+
+            Assert.Equal("France", entries.Entries[0].Label);
+        }
+
+        [Fact]
         public void Login_OfAnUnknownUser_IsAUserError()
         {
             UserException e = Assert.Throws<UserException>(() => Open("nobody"));

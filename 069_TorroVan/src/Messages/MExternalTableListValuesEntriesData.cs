@@ -27,9 +27,10 @@ namespace TorroVan.Messages
 
 		public MExternalTableListValuesEntriesData(MExternalTableListValuesEntriesData toCopy)
 		{
-			// Only the list is new; the entry objects are shared with the source, so changing an
-			// entry also changes the source.
-			Entries = new List<MExternalTableListValueEntryData>(toCopy.Entries);
+			// Each entry is copied too, so changing an entry of the copy leaves the source alone.
+			Entries = new List<MExternalTableListValueEntryData>();
+			foreach (MExternalTableListValueEntryData entry in toCopy.Entries)
+				Entries.Add(entry != null ? (MExternalTableListValueEntryData)Activator.CreateInstance(entry.GetType(), new object[] { entry }) : null);
 		}
 
 		// initialize
