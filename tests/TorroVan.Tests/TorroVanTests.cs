@@ -98,6 +98,17 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void ReportFullInfoList_Copied_ThenChanged_LeavesTheSourceAlone()
+        {
+            var reports = new MReportFullInfoList();
+            reports.ReportList.Add(new MReportFullInfo { FileName = "a.pdf" });
+
+            new MReportFullInfoList(reports).ReportList[0].FileName = "b.pdf";
+
+            Assert.Equal("a.pdf", reports.ReportList[0].FileName);
+        }
+
+        [Fact]
         public void Login_OfAnUnknownUser_IsAUserError()
         {
             UserException e = Assert.Throws<UserException>(() => Open("nobody"));

@@ -22,8 +22,10 @@ namespace TorroVan.Messages
 
 		public MReportFullInfoList(MReportFullInfoList toCopy)
 		{
-			// The list is new, but it holds the same report instances as the source.
-			this.ReportList = new List<MReportFullInfo>(toCopy.ReportList);
+			// The list is new, and it holds copies of the source's reports.
+			this.ReportList = new List<MReportFullInfo>();
+			foreach (MReportFullInfo entry in toCopy.ReportList)
+				this.ReportList.Add(entry != null ? (MReportFullInfo)Activator.CreateInstance(entry.GetType(), new object[] { entry }) : null);
 		}
 
 		public virtual void Initialize()
