@@ -382,6 +382,25 @@ namespace BRAROZO.X4D.CAT.Tests
 		}
 
 		[Fact]
+		public void MostRecentDateIsMarkedBestUnderACultureOfAnotherCalendar()
+		{
+			var culture = System.Threading.Thread.CurrentThread.CurrentCulture;
+			System.Threading.Thread.CurrentThread.CurrentCulture = new System.Globalization.CultureInfo("ar-SA");   // Um Al Qura calendar
+			try
+			{
+				using (var ft = new FT.FreeText())
+				{
+					ft.InitWithString("Rechnung vom 01.03.2024, Lieferung 01.12.2023");
+					var cfg = new Search.Configuration();
+					cfg.SimpleSearchList.Add(new Search.DateSearch { BestSelection = Search.DateSearch.SelectionMode.MostRecent });
+					var best = Search.Engine.DoSimpleSearches(cfg, ft, null).CaptureStacks.SelectMany(x => x.Captures).Where(c => c.Best);
+					Assert.Equal(new[] { "2024-03-01" }, best.Select(c => c.Result).ToArray());
+				}
+			}
+			finally { System.Threading.Thread.CurrentThread.CurrentCulture = culture; }
+		}
+
+		[Fact]
 		public void DateSearchConfigurationBufferKeepsItsMonthNames()
 		{
 			var date = new Extended.DateSearch();

@@ -841,12 +841,11 @@ namespace BRAROZO.X4D.CAT.Search
 				return;
 			}
 			Capture oBest = _oEntries[0];
-			// Each result must parse as a date under the current culture, or parsing throws and
-			// nothing is marked.
-			DateTime dtBest = DateTime.Parse (oBest._sResult);
+			// Each result is read in the search's "yyyy-MM-dd" form, whatever the current culture.
+			DateTime dtBest = DateTime.Parse (oBest._sResult, System.Globalization.CultureInfo.InvariantCulture);
 			for (int i = 1 ; i < _oEntries.Count ; i++)
 			{
-				DateTime dtCur = DateTime.Parse (_oEntries[i]._sResult);
+				DateTime dtCur = DateTime.Parse (_oEntries[i]._sResult, System.Globalization.CultureInfo.InvariantCulture);
 				// Strict comparison: on equal dates the earliest entry in the list stays marked.
 				if (eMode == ESelection.MostRecent ? dtCur > dtBest : dtCur < dtBest)
 				{
