@@ -146,4 +146,18 @@ public class Design2Tests
 		Assert.False(rule.Validate("1a", CultureInfo.InvariantCulture).IsValid);
 		Assert.False(rule.Validate("", CultureInfo.InvariantCulture).IsValid);
 	}
+
+	[Fact]
+	public void CopiedZoneKeepsItsOwnParameters()
+	{
+		SingleZone zone = Box("Yes", "Y", new Int32Rect(10, 10, 20, 20));
+		SingleZone copy = zone.Copy();
+		copy.Parameters.Offset_x = 7;
+		Assert.Equal(0, zone.Parameters.Offset_x);
+
+		GroupZone group = Group();
+		GroupZone groupCopy = group.Copy();
+		groupCopy.Parameters.Offset_x = 7;
+		Assert.Equal(0, group.Parameters.Offset_x);
+	}
 }

@@ -308,7 +308,7 @@ namespace BRAROZO.X4D.Design2.OMR
                 outputGroupZone._BoundingBox = this._BoundingBox;
                 outputGroupZone._BoundingBoxInReferenceImage = this._BoundingBoxInReferenceImage;
                 outputGroupZone._ResultOutputFormat = this._ResultOutputFormat;
-                outputGroupZone._Parameters = this._Parameters;
+                outputGroupZone._Parameters = this._Parameters?.Copy();
                 // The single zone list gets its own copy, so editing the copy does not move the
                 // original's single zones.
                 outputGroupZone._SingleZoneList = this._SingleZoneList.Copy();

@@ -404,7 +404,7 @@ namespace BRAROZO.X4D.Design2.OMR
         result._BoundingBoxInReferenceImage = _BoundingBoxInReferenceImage;
         result._BoundingBoxRelativeToGroupZone = _BoundingBoxRelativeToGroupZone;
         result._GroupZoneBoundingBox = _GroupZoneBoundingBox;
-        result._Parameters = _Parameters;
+        result._Parameters = _Parameters?.Copy();
         result._CheckBoxValue = _CheckBoxValue;
         result._GroupZoneName = _GroupZoneName;
         result._Name = _Name;
