@@ -157,6 +157,7 @@ namespace IPSxServiceApi
 			var currentDirectory = System.IO.Path.GetDirectoryName(FilePath);
 			var targetDirectory = System.IO.Path.Combine(systemDirectory, name);
 			//sets the new project directory
+			var projectMoved = Directory.Exists(currentDirectory);
 			if (Directory.Exists(currentDirectory))
 			{
 				try
@@ -177,9 +178,18 @@ namespace IPSxServiceApi
 			if (!string.IsNullOrEmpty(current) && Directory.Exists(current))
 			{
 				var target = System.IO.Path.Combine(SystemVariables.CacheRootDirectory, name);
-				// A failure here is not caught. The project directory has already moved by then,
-				// so an exception leaves the two directories under different names.
-				Directory.Move(current, target);
+				// The project directory has already moved by then, so a failure here moves it back
+				// before the exception goes on, leaving both directories and the settings unchanged.
+				try
+				{
+					Directory.Move(current, target);
+				}
+				catch
+				{
+					if (projectMoved)
+						Directory.Move(targetDirectory, currentDirectory);
+					throw;
+				}
 				if(isCurrent)
 					Storage.UpdatePaths(target);
 			}

@@ -176,6 +176,29 @@ public class ProjectDefinitionTests : IDisposable
     }
 
     [Fact]
+    public void RenameWhoseCacheFolderCannotMoveLeavesTheProjectWhereItWas()
+    {
+        string name = "Renamed-" + Guid.NewGuid().ToString("N");
+        string file = Path.Combine(SystemVariables.GetProjectDir(), "Old-" + Guid.NewGuid().ToString("N"), "project.ipsx");
+        NewProject().SaveAs(file);
+        var p = new Project(file, true);
+        object cacheRoot = SystemVariables.CacheRootDirectory;
+        SystemVariables.CacheRootDirectory = Path.Combine(Tmp, "cache-" + Guid.NewGuid().ToString("N"));
+        try
+        {
+            p.Cache = Path.Combine(Directory.CreateDirectory(Path.Combine(SystemVariables.CacheRootDirectory, "Old")).FullName, "cache.xml");
+            File.WriteAllText(Path.Combine(Directory.CreateDirectory(Path.Combine(SystemVariables.CacheRootDirectory, name)).FullName, "taken.txt"), "");   // the cache name is taken
+
+            Assert.ThrowsAny<IOException>(() => p.Rename(name, false));
+
+            Assert.Equal(file, p.FilePath);
+            Assert.True(File.Exists(file));
+            Assert.False(Directory.Exists(Path.Combine(SystemVariables.GetProjectDir(), name)));
+        }
+        finally { SystemVariables.CacheRootDirectory = cacheRoot; FileIO.TryDelete(Path.Combine(SystemVariables.GetProjectDir(), name)); }
+    }
+
+    [Fact]
     public void ProjectFilesOfANewerVersionOrBrokenAreRefused()
     {
         string newer = ProjectFile("Newer");
