@@ -316,6 +316,7 @@ namespace DrareNo.FTP
                     throw new ICException(ErrorCode.ApplicationFailure, "Unexpected error", "sFTP client is null");
                 }
 
+                _hostKeyFingerprint = null;
                 if (!string.IsNullOrEmpty(hostKeyFingerprint))
                 {
                     _hostKeyFingerprint = new byte[fingerPrintLength];

@@ -86,6 +86,23 @@ public class OutputApiTests : IDisposable
     }
 
     [Fact]
+    public void An_sftp_connection_without_a_fingerprint_after_one_with_a_fingerprint_is_not_checked_against_it()
+    {
+        using (var server = new SftpServer(dir, served))
+        {
+            string sftp = "protocol=\"2\" authmode=\"1\" server=\"127.0.0.1\" port=\"" + server.Port + "\" username=\"" + Environment.UserName
+                + "\" password=\"" + Crypto.Encrypt("") + "\" keyPath=\"" + server.KeyFile + "\" disableStrictHostKeyVerification=\"0\"";
+            Output pinned = Connector(sftp + " hostKeyFingerprint=\"" + string.Join(":", new string[16].Select(x => "00")) + "\"");
+            Assert.False(pinned.AddObject("Invoice", "inv", Files));
+            pinned.Terminate();
+            Output output = Connector(sftp);
+            Assert.True(output.AddObject("Invoice", "inv", Files), output.GetLastError()?.ToString());
+            output.Terminate();
+        }
+        Assert.Equal("second", File.ReadAllText(Path.Combine(served, "upload", "B_42", "b.txt")));
+    }
+
+    [Fact]
     public void A_taken_folder_is_renamed_and_a_taken_file_refused_by_the_rule()
     {
         using (var server = new FtpServer(served))
