@@ -415,6 +415,7 @@ namespace Zendelor.DraneLioUserControl.View
 
                 _sourceHDC = IntPtr.Zero;
                 initialSelectedObject = IntPtr.Zero;
+                _hBitmap = IntPtr.Zero;
             }
             else
             {
