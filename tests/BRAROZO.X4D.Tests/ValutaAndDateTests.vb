@@ -72,4 +72,17 @@ Public Class ValutaAndDateTests
         End Try
     End Sub
 
+    <Fact>
+    Public Sub ABoxAboveTheAnchorThatSpansItJoinsTheAnchorsGroup()
+        Dim V As New BRAROZO.ALRITO.SPAP.CValuta()
+        Dim Near = Function(Name As String, A As BRAROZO.ALRITO.SPAP.CDic3Item, B As BRAROZO.ALRITO.SPAP.CDic3Item) CBool(GetType(BRAROZO.ALRITO.SPAP.CValuta).GetMethod(Name, BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(V, New Object() {A, B, 24}))
+        Dim Anchor As New BRAROZO.ALRITO.SPAP.CDic3Item() With {.Left = 100, .Right = 150, .Top = 100, .Bottom = 112}
+        ' wider than the anchor on both sides, 5 px above it, and on the anchor's own line
+        Assert.True(Near("IsInYDistance", Anchor, New BRAROZO.ALRITO.SPAP.CDic3Item() With {.Left = 50, .Right = 200, .Top = 80, .Bottom = 95}))
+        Assert.True(Near("IsInXDistance", Anchor, New BRAROZO.ALRITO.SPAP.CDic3Item() With {.Left = 50, .Right = 200, .Top = 100, .Bottom = 112}))
+        ' a narrower box above it joins as before; a spanning box too far above stays out
+        Assert.True(Near("IsInYDistance", Anchor, New BRAROZO.ALRITO.SPAP.CDic3Item() With {.Left = 120, .Right = 130, .Top = 80, .Bottom = 95}))
+        Assert.False(Near("IsInYDistance", Anchor, New BRAROZO.ALRITO.SPAP.CDic3Item() With {.Left = 50, .Right = 200, .Top = 40, .Bottom = 60}))
+    End Sub
+
 End Class

@@ -1532,9 +1532,9 @@ Found_SERIENGRUPPEN:
           Return True
         ElseIf BBAnker.Left <= BB.Right And BB.Right <= BBAnker.Right Then
           Return True
-        ElseIf BB.Right <= BBAnker.Right And BBAnker.Right <= BB.Left Then
+        ElseIf BB.Left <= BBAnker.Right And BBAnker.Right <= BB.Right Then
           Return True
-        ElseIf BB.Right <= BBAnker.Left And BBAnker.Left <= BB.Left Then
+        ElseIf BB.Left <= BBAnker.Left And BBAnker.Left <= BB.Right Then
           Return True
 
         ElseIf BBAnker.Left >= BB.Right Then
@@ -1586,9 +1586,9 @@ Found_SERIENGRUPPEN:
           Return True
         ElseIf BBAnker.Left <= BB.Right And BB.Right <= BBAnker.Right Then
           Return True
-        ElseIf BB.Right <= BBAnker.Right And BBAnker.Right <= BB.Left Then
+        ElseIf BB.Left <= BBAnker.Right And BBAnker.Right <= BB.Right Then
           Return True
-        ElseIf BB.Right <= BBAnker.Left And BBAnker.Left <= BB.Left Then
+        ElseIf BB.Left <= BBAnker.Left And BBAnker.Left <= BB.Right Then
           Return True
         ElseIf BBAnker.Left >= BB.Right Then
           If BBDistance(BBAnker.Left, BB.Right) <= MaxDist Then
