@@ -25,4 +25,15 @@ Public Class CheckCodeTests
         Assert.False(CCheckCodes.CheckCountrySpecificCode("1234561", "NO"))
     End Sub
 
+    <Fact>
+    Public Sub AFullCodeLineGivesItsReferenceInDigits()
+        ' a scanned code line whose reference holds the lookalike letters l, O and I that the code line pattern accepts
+        Dim Line = "0100003949753>l2OOOOOOOOOO2344789432I6899+ 010001628>"
+        For Each M In {GetType(AccPayGlobals).Assembly.GetType("BRAROZO.X4D.SPAP.modRE"), GetType(AccPayGlobals).Assembly.GetType("BRAROZO.X4D.SPCore.modRE")}
+            Dim Args = New Object() {Line, ""}
+            Assert.True(CBool(M.GetMethod("ESR_FormatESRReferenz", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Args)))
+            Assert.Equal("120000000000234478943216899", Args(1))
+        Next
+    End Sub
+
 End Class

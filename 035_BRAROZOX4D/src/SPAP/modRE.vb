@@ -872,6 +872,7 @@ Module modRE
                 If CountOccurenceOfChars(sESRReferenzin, ">+") = 3 Then
                     'Vollständige Codezeile: Referenz steht zwischen ">" und "+"
                     sTemp = Filter_DustChars(sESRReferenzin, " .,:;'")
+                    sTemp = Filter_ReplaceChars(sTemp, "IiloOQC", "1110000")
                     sTemp = Replace(sTemp, "+", ">")
                     aTeile = Split(sTemp, ">")
                     sESRReferenzout = aTeile(1)

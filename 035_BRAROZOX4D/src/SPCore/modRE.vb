@@ -898,6 +898,7 @@ Module modRE
 
                 If modBooster.CountOccurenceOfChars(sESRReferenzin, ">+") = 3 Then
                     sEin = modBooster.Filter_DustChars(sESRReferenzin, " .,:;'")
+                    sEin = modBooster.Filter_ReplaceChars(sEin, "IiloOQC", "1110000") 'Zulaessige Ersatzmassnahmen
                     sEin = Replace(sEin, "+", ">")
                     ' "+" is turned into ">", so the reference is the text between the first two
                     ' markers. "0100003949753>120000000000234478943216899+ 010001628>" gives the
