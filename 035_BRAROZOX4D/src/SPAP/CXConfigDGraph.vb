@@ -177,8 +177,8 @@ Namespace SPAP
         End Sub
         Public Function LoadFile(ByVal FileName As String, ByRef msg As String) As Boolean
             ' The new graph replaces the old one before loading, so after a failed load the old
-            ' content is gone and an empty graph remains. Files are always read with
-            ' LoadFromXMLFile, whatever format was used to save them.
+            ' content is gone and an empty graph remains. LoadFromFile reads the format the file
+            ' holds, XML or the binary that SaveAsFile writes without XMLFormat.
             Try
                 ' Create an Dgraph Object
                 MyLib = DXBooster.ObjectFactory.CreateDGraph()
@@ -187,7 +187,7 @@ Namespace SPAP
                 LoadFile = True
                 ' Load errors are reported through msg and a False result, not as exceptions.
                 Try
-                    MyLib.LoadFromXMLFile(FileName)
+                    MyLib.LoadFromFile(FileName)
                 Catch ex As Exception
                     msg = "Could not load file " & FileName
                     LoadFile = False

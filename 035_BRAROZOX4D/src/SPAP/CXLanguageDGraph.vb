@@ -120,13 +120,13 @@ Friend Class CXLanguageDGraph
     End Sub
     Public Function LoadFile(ByVal FileName As String, ByRef msg As String) As Boolean
         ' The old graph is dropped and the row cursor rewound before loading, so a failed load
-        ' never leaves a half-read cursor. Only XML files are read here.
+        ' never leaves a half-read cursor. XML and binary files are read here.
         MyLib = DXBooster.ObjectFactory.CreateDGraph()
         RowsRoot = Nothing
         index = 0
         Dim rc As Boolean = True
         Try
-            MyLib.LoadFromXMLFile(FileName)
+            MyLib.LoadFromFile(FileName)
         Catch ex As Exception
             msg = "Could not load file " & FileName
             rc = False
