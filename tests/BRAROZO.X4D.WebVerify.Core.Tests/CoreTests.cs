@@ -171,6 +171,18 @@ public class CoreTests : IClassFixture<CoreFixture>
         Assert.True(request.ContinueWith(t => { }).Wait(10000));
     }
 
+    [Fact] // after the disconnect the connection's watcher stops: no ConnectionClosed event follows it
+    public void NoConnectionClosedAfterDisconnect()
+    {
+        var p = Connect();
+        p.InvokeMethod("Disconnect");
+        var vc = (BRAROZO.X4D.WebVerify.Core.Controller.VerifyController)typeof(Program)
+            .GetField("VerifyController", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(p);
+        int id = vc.EventController.FireAndForgetClientEvent("NoOp", null);
+        System.Threading.Thread.Sleep(6500);   // past the watcher's 5 s poll
+        Assert.Null(vc.EventController.PopEvent(id + 1));
+    }
+
     [Fact] // the document classes of the profile's project a document can be given
     public void DocumentClasses()
     {

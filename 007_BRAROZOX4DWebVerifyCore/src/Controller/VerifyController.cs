@@ -941,14 +941,14 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 // A background watcher polls every 5 seconds for a disconnect requested by the
                 // platform. On a request it notifies the client with a ConnectionClosed event and
                 // disconnects. Exceptions inside the loop are swallowed so the watcher keeps
-                // polling.
+                // polling until this connection disconnects; a new connection starts its own.
                 Thread thr = new Thread(new ThreadStart(()=> {
-                    while (true)
+                    while (!IsDisconnecting)
                     { 
                         System.Threading.Thread.Sleep(5000);
                         try
                         {
-                            if (_ctrl.DisconnectRequested)
+                            if (!IsDisconnecting && _ctrl.DisconnectRequested)
                             {
                                 var dict = new Dictionary<string, string>();
                                 verify.EventController.FireAndForgetClientEvent("ConnectionClosed", dict);
