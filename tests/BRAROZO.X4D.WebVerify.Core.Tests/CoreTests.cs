@@ -183,6 +183,20 @@ public class CoreTests : IClassFixture<CoreFixture>
         Assert.Null(vc.EventController.PopEvent(id + 1));
     }
 
+    [Fact] // a disconnect from another thread (the watcher's) ends the platform thread, and a later request is still answered
+    public void DisconnectFromAnotherThreadEndsThePlatformThread()
+    {
+        var p = Connect();
+        var vc = (BRAROZO.X4D.WebVerify.Core.Controller.VerifyController)typeof(Program)
+            .GetField("VerifyController", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(p);
+        var thread = (System.Threading.Thread)vc.Platform.GetType()
+            .GetField("mythread", System.Reflection.BindingFlags.NonPublic | System.Reflection.BindingFlags.Instance).GetValue(vc.Platform);
+        vc.Platform.Disconnect();
+        Assert.True(thread.Join(5000));
+        var request = System.Threading.Tasks.Task.Run(() => p.InvokeMethod("GetDocumentList"));
+        Assert.True(request.ContinueWith(t => { }).Wait(10000));
+    }
+
     [Fact] // the document classes of the profile's project a document can be given
     public void DocumentClasses()
     {

@@ -751,12 +751,19 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 var task = new DispatcherAction(a);
 
                 // Pulse wakes the platform thread if it is blocked in Monitor.Wait on the queue.
-                // The task is enqueued before the pulse, so the woken thread finds it.
+                // The task is enqueued before the pulse, so the woken thread finds it. After the
+                // disconnect the platform thread ends, so the task runs here instead.
+                bool inPlace;
                 lock (_tasks) {
-                    _tasks.Enqueue(task);
+                    inPlace = IsDisconnected;
+                    if (!inPlace) _tasks.Enqueue(task);
 
                     // Pulse means we added an item to the list; wake up a waiting thread.
                     Monitor.Pulse(_tasks);
+                }
+                if (inPlace) {
+                    try { a.Invoke(); } catch (Exception exc) { task.Exception = exc; }
+                    task.IsFinished = true;
                 }
                 // Wait for completion of the posted job!
                 lock (task) {
@@ -810,6 +817,9 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                                 if (platform._tasks.Count > 0) {
                                     task = platform._tasks.Dequeue();
                                 }
+                                else if (platform.IsDisconnected) {
+                                    break;  // queue drained after the disconnect: the thread ends
+                                }
                                 else {
                                     // Monitor.Wait releases the lock while waiting and reacquires
                                     // it when woken. The loop then rechecks the queue on its next
@@ -845,9 +855,10 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                 // The thread is set to STA before it starts because the platform is driven through
                 // COM interop, and all COM calls happen on this one thread.
                 thr.SetApartmentState(System.Threading.ApartmentState.STA);
-                // As a background thread it does not keep the process alive, since the dispatch
-                // loop serves Invoke calls for as long as the process runs, also after a disconnect.
-                thr.IsBackground = true;    // It never quits on its own.
+                // As a background thread it does not keep the process alive. The dispatch loop serves
+                // Invoke calls until the disconnect and ends once the queue is then empty; later
+                // Invoke calls run on the caller's thread.
+                thr.IsBackground = true;
                 thr.Start();
 
                 // The connection handle is set to a non-negative value only after Connect succeeds
@@ -982,8 +993,8 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
 
             /// <summary>
             /// IsDisconnecting is set before the platform call and IsDisconnected after it, even
-            /// when the call throws. The dispatch loop in GetPlatform keeps running, so Invoke calls
-            /// made after this still run and return.
+            /// when the call throws. The pulse wakes the dispatch loop in GetPlatform, which then ends
+            /// once its queue is empty; Invoke calls made after this run on the caller's thread.
             /// </summary>
             public void Disconnect()
             {
@@ -997,6 +1008,7 @@ namespace BRAROZO.X4D.WebVerify.Core.Controller
                     Logger.Instance.LogException(ex);
                 }
                 IsDisconnected = true;
+                lock (_tasks) { Monitor.Pulse(_tasks); }
             }
 
             public void ForcefullyDisconnect() {
