@@ -1566,6 +1566,7 @@ namespace XExportExtension
                             }
                             catch
                             {
+                                throw;
                             }
                             if ((int)useimage < (int)EImageToUse.RScanImage)
                             {

@@ -1178,6 +1178,7 @@ namespace XExportExtension
                     }
                     catch
                     {
+                        throw;
                     }
 
                     // The prefix tells DoAdd which side's recognition result to overlay: "F" for
