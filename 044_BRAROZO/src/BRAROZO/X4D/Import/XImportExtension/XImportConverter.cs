@@ -372,10 +372,11 @@ namespace BRAROZO.X4D.Import.XImportExtension
         catch (Exception ex)
         {
           string exm = ex.Message;
-          // The fallback runs only for this exact exception message. It re-encodes all pages
-          // through GDI+ as LZW TIFF and keeps that in-memory decoder, returning early without
+          // The fallback runs only for a pixel format the decoder does not support (the imaging
+          // component's error 0x88982F80, in whatever language the message is). It re-encodes all
+          // pages through GDI+ as LZW TIFF and keeps that in-memory decoder, returning early without
           // splitting into files.
-          if (ex.Message == "Pixel format not supported.")
+          if (ex is NotSupportedException && ex.InnerException != null && ex.InnerException.HResult == unchecked((int)0x88982F80))
           {
             try
             {
