@@ -87,6 +87,27 @@ namespace TorroVan.Tests
             Assert.Equal(new AuthorityListFSM().GetNextState("Active", "desactivate"), info.State.Value);
         }
 
+        private static MIndexModelCreateData IndexModel(string code, string field)
+        {
+            MIndexModelFieldGroupInfo group = new MIndexModelFieldGroupInfo { Code = new MCode("G") };
+            group.Fields.Add(new MIndexModelFieldInfo { Code = new MCode(field) });
+            MIndexModelCreateData model = new MIndexModelCreateData { Code = new MCode(code) };
+            model.Groups.Add(group);
+            return model;
+        }
+
+        [Fact]
+        public void CachedIndexModels_CreatedAfterASearch_AreFoundByTheirFields()
+        {
+            var models = new TorroVan.Services.Cache.PresentationIndexModelService(Open("admin").GetService<IIndexModelService>());
+            models.Create(IndexModel("INVOICE", "AMOUNT"));
+            models.Search();
+
+            models.Create(IndexModel("ORDER", "ORDERNO"));
+
+            Assert.Equal("ORDER", models.GetIndexModelDefiningField(new MCode("ORDERNO")).Code.Code);
+        }
+
         [Fact]
         public void Users_CreatedByTheAdministrator_CanLogIn()
         {

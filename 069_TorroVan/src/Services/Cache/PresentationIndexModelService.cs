@@ -8,8 +8,8 @@ namespace TorroVan.Services.Cache
 {
 	/// <summary>
 	/// Decorator over the real index model service. Single models are cached by code, and the full
-	/// model list is cached under one empty-string key. Updates and state changes drop only the
-	/// single-model entry, so the cached full list is never refreshed by this class.
+	/// model list is cached under one empty-string key. A creation drops the full list, so the next
+	/// Search reads it again; updates and state changes drop only the single-model entry.
 	/// </summary>
 	public class PresentationIndexModelService : IIndexModelService , IService
 	{
@@ -87,7 +87,9 @@ namespace TorroVan.Services.Cache
 		#region Actions
 		public MCode Create(MIndexModelCreateData tmpparamdefinition)
 		{
-			return this.indexModelService.Create(tmpparamdefinition);
+			MCode result = this.indexModelService.Create(tmpparamdefinition);
+			this.cacheFull.Remove(string.Empty);
+			return result;
 		}
 		#endregion
 		#region State
@@ -115,8 +117,8 @@ namespace TorroVan.Services.Cache
 		}
 		public IList<MIndexModelInfo> Search()
 		{
-			// The full list is stored under the single key string.Empty. Search() therefore always
-			// returns that same list once it has been filled.
+			// The full list is stored under the single key string.Empty. Search() therefore
+			// returns that same list once it has been filled, until a creation drops it.
 			IList<MIndexModelInfo> result = this.cacheFull.Get(string.Empty);
 			if (result != null)
 			{
