@@ -109,6 +109,19 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void CachedIndexModels_DeletedAfterASearch_AreNoLongerListed()
+        {
+            var models = new TorroVan.Services.Cache.PresentationIndexModelService(Open("admin").GetService<IIndexModelService>());
+            MCode invoice = models.Create(IndexModel("INVOICE", "AMOUNT"));
+            models.Create(IndexModel("ORDER", "ORDERNO"));
+            models.Search();
+
+            models.Delete(invoice);
+
+            Assert.Equal(new[] { "ORDER" }, models.Search().Select(m => m.Code.Code));
+        }
+
+        [Fact]
         public void Users_CreatedByTheAdministrator_CanLogIn()
         {
             Open("admin").GetService<IUserService>().Create(new MUserCreateData { Code = new MCode("bob"), Email = "bob@example.org" });

@@ -8,8 +8,9 @@ namespace TorroVan.Services.Cache
 {
 	/// <summary>
 	/// Decorator over the real index model service. Single models are cached by code, and the full
-	/// model list is cached under one empty-string key. A creation drops the full list, so the next
-	/// Search reads it again; updates and state changes drop only the single-model entry.
+	/// model list is cached under one empty-string key. A creation drops the full list, and updates
+	/// and state changes drop the single-model entry and the full list, so the next Search reads
+	/// it again.
 	/// </summary>
 	public class PresentationIndexModelService : IIndexModelService , IService
 	{
@@ -105,8 +106,7 @@ namespace TorroVan.Services.Cache
 			{
 				return result;
 			}
-			// Reached only on a cache miss. This covers a model removed from the per-code cache by
-			// an update or state change, and a code that is absent from the full list.
+			// Reached only on a cache miss, such as for a code that is absent from the full list.
 			result = this.indexModelService.Load(tmpparaminstance);
 			this.cache.Put(tmpparaminstance,result);
 			return result;
@@ -118,7 +118,7 @@ namespace TorroVan.Services.Cache
 		public IList<MIndexModelInfo> Search()
 		{
 			// The full list is stored under the single key string.Empty. Search() therefore
-			// returns that same list once it has been filled, until a creation drops it.
+			// returns that same list once it has been filled, until a change drops it.
 			IList<MIndexModelInfo> result = this.cacheFull.Get(string.Empty);
 			if (result != null)
 			{
@@ -152,6 +152,7 @@ namespace TorroVan.Services.Cache
 		{
 			this.indexModelService.Update(tmpthisinstance,tmpparammodel);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		#endregion
 		#region Changing State
@@ -159,16 +160,19 @@ namespace TorroVan.Services.Cache
 		{
 			this.indexModelService.Desactivate(tmpthisinstance);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		public void Reactivate(MCode tmpthisinstance)
 		{
 			this.indexModelService.Reactivate(tmpthisinstance);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		public void Delete(MCode tmpthisinstance)
 		{
 			this.indexModelService.Delete(tmpthisinstance);
 			this.cache.Remove(tmpthisinstance);
+			this.cacheFull.Remove(string.Empty);
 		}
 		#endregion
 		#endregion
