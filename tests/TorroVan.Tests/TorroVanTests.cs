@@ -109,6 +109,17 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void IndexCard_Copied_ThenAGroupChanged_LeavesTheSourceAlone()
+        {
+            var card = new MLTAIndexCard();
+            card.Groups.Add(new MLTAIndexGroup { Code = new MCode("G1") });
+
+            new MLTAIndexCard(card).Groups[0].Code = new MCode("G2");
+
+            Assert.Equal("G1", card.Groups[0].Code.Code);
+        }
+
+        [Fact]
         public void Login_OfAnUnknownUser_IsAUserError()
         {
             UserException e = Assert.Throws<UserException>(() => Open("nobody"));

@@ -36,9 +36,10 @@ namespace TorroVan.Messages
 		/// </summary>
 		public MLTAIndexCard(MLTAIndexCard toCopy)
 		{
-			// A new list is built, but the group objects in it are the same instances as in the
-			// source.
-			this.Groups = new System.Collections.Generic.List<TorroVan.Messages.MLTAIndexGroup>(toCopy.Groups);
+			// A new list is built, and it holds copies of the source's groups.
+			this.Groups = new System.Collections.Generic.List<TorroVan.Messages.MLTAIndexGroup>();
+			foreach (TorroVan.Messages.MLTAIndexGroup entry in toCopy.Groups)
+				this.Groups.Add(entry != null ? (TorroVan.Messages.MLTAIndexGroup)Activator.CreateInstance(entry.GetType(), new object[] { entry }) : null);
 		}
 
 		/// <summary>
