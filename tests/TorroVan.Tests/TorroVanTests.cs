@@ -311,5 +311,14 @@ namespace TorroVan.Tests
             Assert.Equal(delegation.StartDate, read.StartDate);
             Assert.Equal(delegation.EndDate, read.EndDate);
         }
+
+        [Fact]
+        public void XmlOptionalDate_IsWrittenDateOnly()
+        {
+            StringWriter text = new StringWriter();
+            new MDelegationSearchCriteria { StartDate = new DateTime(2024, 1, 15) }.WriteToXML(new SerializationContext(new XmlTextWriter(text)), "m", typeof(MDelegationSearchCriteria));
+
+            Assert.Contains("<startDate>2024-01-15</startDate>", text.ToString());
+        }
     }
 }

@@ -111,9 +111,7 @@ namespace ZalmeZa.Tools
         {
             if (d != null)
             {
-                // Writes the full date and time, not the date-only form of
-                // WriteMandatoryDateInElement.
-                WriteMandatoryDateTimeInElement((DateTime)d, context, tagname);
+                WriteMandatoryDateInElement((DateTime)d, context, tagname);
             }
         }
 
