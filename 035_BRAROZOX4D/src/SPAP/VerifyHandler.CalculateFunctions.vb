@@ -264,8 +264,8 @@ Namespace SPAP
                                     Catch ex As Exception
                                     End Try
                                 End If
-                                ' All row cases rest on one relation: total = (quantity × price,
-                                ' less the discount amount or reduced by the rate) / pricing unit
+                                ' All row cases rest on one relation: total = quantity × price /
+                                ' pricing unit, less the discount amount or reduced by the rate,
                                 ' + extra charge. A non-zero discount amount always wins over the
                                 ' rate, and the rate is used only when the discount amount is
                                 ' zero.
@@ -306,7 +306,7 @@ Namespace SPAP
                                         ' charge 2 gives 100 × 0.9 = 90, then 92.
                                         Gross = (PosQuantity1 * SinglePrice1)
                                         If Discount1 <> Decimal.Zero Then
-                                            Gross = Gross - Discount1
+                                            Gross = Gross - Discount1 * PricingUnit
                                         Else
                                             If DiscountRate1 <> Decimal.Zero Then
                                                 Gross = Gross * (100 - DiscountRate1) / 100
