@@ -158,7 +158,7 @@ namespace IPSxServiceApi
 			var targetDirectory = System.IO.Path.Combine(systemDirectory, name);
 			//sets the new project directory
 			var projectMoved = Directory.Exists(currentDirectory);
-			if (Directory.Exists(currentDirectory))
+			if (projectMoved)
 			{
 				try
 				{
