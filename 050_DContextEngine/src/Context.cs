@@ -1717,15 +1717,19 @@ namespace DContextEngine
             if (Field == null)
                 return null;
 
-            // The value and the alternatives are cleared before the search, even when WriteResult
-            // is false.
-            Field.Value.Clear();            
-            Field.Alternatives.Clear();
+            // The value and the alternatives are cleared before the search only when WriteResult
+            // is true.
+            if (WriteResult)
+            {
+                Field.Value.Clear();            
+                Field.Alternatives.Clear();
+            }
 
             if (PageSD == null)
                 return null;
 
-            Field.Alternatives.Clear();
+            if (WriteResult)
+                Field.Alternatives.Clear();
             var FTBase = Externals.FreeText.FromSD(PageSD, ContextGlobals.gClassifierPrefix);
             var Ft = new Finders.CFreeText(FTBase);
             List<Finders.IRecoItem> Items = PeekField(Ft, ClassifierPrefix, PageSD.Index, x, y, Field.Name);

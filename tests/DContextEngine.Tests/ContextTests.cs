@@ -3,6 +3,7 @@ using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
 using System.Reflection;
+using Microsoft.Win32;
 using Microsoft.VisualBasic;
 using Xunit;
 using DContextEngine;
@@ -99,6 +100,43 @@ public class ContextTests
             typeof(Context).Assembly.GetType("DContextEngine.ContextEnvironment").GetMethod("Init", BindingFlags.NonPublic | BindingFlags.Static, null, new[] { typeof(RID), typeof(SuperDoc) }, null).Invoke(null, new object[] { rid, doc });
             Assert.True(new FieldFinder(doc).SearchField(doc, rid, sf, null, true));
             Assert.Equal("ABC", orderNo.Value.Text);
+        }
+    }
+
+    /// <summary>The verifier's component: shows the page and the field the user is on.</summary>
+    class Verifier : System.Runtime.Remoting.Proxies.RealProxy, System.Runtime.Remoting.IRemotingTypeInfo
+    {
+        public object Page, Field;
+        public Verifier() : base(typeof(MarshalByRefObject)) { }
+        public string TypeName { get; set; }
+        public bool CanCastTo(Type t, object o) { return t == typeof(Zendelor.Verify.Interop.IVerifyCore); }
+        public override System.Runtime.Remoting.Messaging.IMessage Invoke(System.Runtime.Remoting.Messaging.IMessage msg)
+        {
+            var call = (System.Runtime.Remoting.Messaging.IMethodCallMessage)msg;
+            return new System.Runtime.Remoting.Messaging.ReturnMessage(call.MethodName == "get_CurrentPage" ? Page : call.MethodName == "get_CurrentRegion" ? Field : null, null, 0, null, call);
+        }
+    }
+
+    [Fact]
+    public void APeekThatMustNotWriteKeepsTheFieldValue()
+    {
+        using (var h = new Host())
+        {
+            using (RegistryKey cp = Registry.LocalMachine.CreateSubKey(@"Software\Zendelor\Jalnevo\DCore\Profiles\Verify\CtxPeek\ConnectorProfile"))
+                cp.SetValue("Root", h.Root);
+            var verifier = new Verifier();
+            h.Controller.Attach(@"Verify\CtxPeek", verifier.GetTransparentProxy());
+            var ctx = new Context();
+            Assert.Throws<ApplicationException>(() => ctx.Connect(h.Controller));   // no licence; the core is connected before
+            var doc = Host.Document(Host.FreeText(100, "Invoice No 4711"));
+            verifier.Page = ((Sheet)doc.Children[0].ClassData).FrontPage;
+            RID rid = new RIDClass { Name = "Invoice" };
+            var field = (IField)rid.Regions.Create("InvoiceNo", ERegionType.riField);
+            field.Value.Text = "0815";
+            verifier.Field = field;
+
+            Assert.Equal("4711", ctx.PeekFieldText(null, 330, 110, false).Value);   // the word under the click
+            Assert.Equal("0815", field.Value.Text);
         }
     }
 }
