@@ -207,6 +207,15 @@ public class ViewerTests : IDisposable
         Assert.False(_viewer.IsAnnotationListExists("marks", -1));
     }
 
+    [Fact] // no page yet, or none after Clear: there is nothing to copy
+    public void ClipboardCopyWithoutPageDoesNothing()
+    {
+        _viewer.SaveContentToClipboard();
+        _viewer.LoadDocument(Page());
+        _viewer.Clear();
+        _viewer.SaveContentToClipboard();
+    }
+
     [Fact]
     public void RotatesCurrentPageByQuarterTurn()
     {

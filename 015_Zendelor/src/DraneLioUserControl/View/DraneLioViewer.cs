@@ -1622,7 +1622,7 @@ namespace Zendelor.DraneLioUserControl.View
         {
             // The clipboard copy has the current view size without scrollbars, so it holds what
             // the user sees.
-            if (_xPage.PageImage != null)
+            if (_xPage != null && _xPage.PageImage != null)
             {
                 Bitmap mappedBitmap = new Bitmap(this.size.Width, this.size.Height);
 
