@@ -217,6 +217,12 @@ public class ViewerTests : IDisposable
     }
 
     [Fact]
+    public void ToBitmapWithoutPageIsNull()
+    {
+        Assert.Null(_viewer.ToBitmap());
+    }
+
+    [Fact]
     public void RotatesCurrentPageByQuarterTurn()
     {
         _viewer.LoadDocument(Page());

@@ -1600,9 +1600,9 @@ namespace Zendelor.DraneLioUserControl.View
         {
             Bitmap mappedBitmap = null;
 
-            // _xPage must be set; the bitmap has the page image size, but the drawing still uses
-            // the current zoom and scroll position.
-            if (_xPage.PageImage != null)
+            // Without a page (nothing loaded, or after Clear) null is returned; the bitmap has the
+            // page image size, but the drawing still uses the current zoom and scroll position.
+            if (_xPage != null && _xPage.PageImage != null)
             {
                 mappedBitmap = new Bitmap(_xPage.PageImage.Width, _xPage.PageImage.Height);
                 using (Graphics graphics = Graphics.FromImage(mappedBitmap))
