@@ -25,6 +25,8 @@ namespace Zendelor.Imaging.WindowsAPI
 		int nRightRect, int nBottomRect);
 		[System.Runtime.InteropServices.DllImport("gdi32")]
 		public static extern IntPtr CreateCompatibleDC(IntPtr hDC);
+		[System.Runtime.InteropServices.DllImport("gdi32")]
+		public static extern bool DeleteDC(IntPtr hdc);
 
 		[System.Runtime.InteropServices.DllImport("gdi32.dll")]
 		public static extern bool BitBlt(IntPtr hdcDest, int nXDest, int nYDest,

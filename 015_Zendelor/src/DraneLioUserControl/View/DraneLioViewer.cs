@@ -411,7 +411,7 @@ namespace Zendelor.DraneLioUserControl.View
                 }
 
                 GDI32.ReleaseDC(this.Handle, _sourceHDC);
-                GDI32.DeleteObject(_sourceHDC);
+                GDI32.DeleteDC(_sourceHDC);
 
                 _sourceHDC = IntPtr.Zero;
                 initialSelectedObject = IntPtr.Zero;
