@@ -648,7 +648,11 @@ namespace Zendelor.DraneLioUserControl.View
                 _hBitmap = (IntPtr)lBitmap;
 
                 if (_sourceHDC == IntPtr.Zero)
-                    _sourceHDC = GDI32.CreateCompatibleDC(Graphics.FromHwnd(this.Handle).GetHdc());
+                    using (Graphics graphics = Graphics.FromHwnd(this.Handle))
+                    {
+                        _sourceHDC = GDI32.CreateCompatibleDC(graphics.GetHdc());
+                        graphics.ReleaseHdc();
+                    }
 
                 if (initialSelectedObject == IntPtr.Zero)
                     initialSelectedObject = GDI32.SelectObject(_sourceHDC, _hBitmap);
