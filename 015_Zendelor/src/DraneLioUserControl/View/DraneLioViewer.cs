@@ -689,7 +689,11 @@ namespace Zendelor.DraneLioUserControl.View
                 _hBitmap = hbitmap;
 
                 if (_sourceHDC == IntPtr.Zero)
-                    _sourceHDC = GDI32.CreateCompatibleDC(Graphics.FromHwnd(this.Handle).GetHdc());
+                    using (Graphics graphics = Graphics.FromHwnd(this.Handle))
+                    {
+                        _sourceHDC = GDI32.CreateCompatibleDC(graphics.GetHdc());
+                        graphics.ReleaseHdc();
+                    }
 
                 initialSelectedObject = GDI32.SelectObject(_sourceHDC, _hBitmap);
             }
