@@ -122,6 +122,18 @@ namespace TorroVan.Tests
         }
 
         [Fact]
+        public void CachedImportJob_DeactivatedAfterALoad_LoadsAsInactive()
+        {
+            var jobs = new TorroVan.Services.Cache.PresentationImportService(Open("admin").GetService<IImportService>());
+            MCode job = jobs.Create(new MImportJobCreateData());
+            jobs.Load(job);
+
+            jobs.Desactivate(job);
+
+            Assert.Equal("Inactive", jobs.Load(job).State.Value);
+        }
+
+        [Fact]
         public void Users_CreatedByTheAdministrator_CanLogIn()
         {
             Open("admin").GetService<IUserService>().Create(new MUserCreateData { Code = new MCode("bob"), Email = "bob@example.org" });

@@ -6,8 +6,8 @@ using System.Collections.Generic;
 namespace TorroVan.Services.Cache
 {
     /// <summary>
-    /// Caching wrapper for import jobs: Load results are cached per job code, and Update and Delete
-    /// drop the entry.
+    /// Caching wrapper for import jobs: Load results are cached per job code, and Update, Delete,
+    /// Desactivate and Reactivate drop the entry.
     /// </summary>
     public class PresentationImportService : IImportService
     {
@@ -89,7 +89,8 @@ namespace TorroVan.Services.Cache
         }
 
         /// <summary>
-        /// Running, deactivating or reactivating a job leaves any cached job info unchanged.
+        /// Running a job leaves any cached job info unchanged; deactivating or reactivating it drops
+        /// the entry, so the next Load shows the new state.
         /// </summary>
         public void Run(MCode tmpthisinstance)
         {
@@ -99,11 +100,13 @@ namespace TorroVan.Services.Cache
         public void Desactivate(MCode tmpthisinstance)
         {
             this.importService.Desactivate(tmpthisinstance);
+            this.cache.Remove(tmpthisinstance);
         }
 
         public void Reactivate(MCode tmpthisinstance)
         {
             this.importService.Reactivate(tmpthisinstance);
+            this.cache.Remove(tmpthisinstance);
         }
 
         /// <summary>
