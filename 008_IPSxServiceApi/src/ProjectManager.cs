@@ -1993,7 +1993,7 @@ namespace IPSxServiceApi
                             return group.Members.Contains(userId);
                         });
 
-                    return true;
+                    return authorizedGroups != Guid.Empty;
                 });
         }
 

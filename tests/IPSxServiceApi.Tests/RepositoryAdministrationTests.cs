@@ -147,6 +147,24 @@ public class RepositoryAdministrationTests : IDisposable
         Assert.Equal(toCapture.Id, pm.AllBatches.Single().Id);
     }
 
+    [Fact]
+    public void UsersProjectBatchesAreThoseOfTheirGroups()
+    {
+        var pm = Load();
+        var scanners = pm.AddGroup("Scanners", "", new ObservableCollection<Guid>());
+        var anna = pm.AddUser("anna", "", default(UserStatus), new ObservableCollection<Guid> { Group.AllUserId });
+        var bob = pm.AddUser("bob", "", default(UserStatus), new ObservableCollection<Guid> { Group.AllUserId });
+        pm.AddUserToGroup(scanners, anna);
+        var project = SaveProject(pm, "Invoices", scanners.Id, scanners.Id);
+        pm.LoadManagedProjects(false);
+        var loaded = pm.FindProject(project.Id);
+        var scan = new ManagedBatch { Id = Guid.NewGuid(), Name = "scan", CurrentActivity = loaded.Capture, CurrentActivityStatus = ActivityStatus.Ready };
+        loaded.Batches.Add(scan);
+
+        Assert.Same(scan, pm.FindUserManagedProjectBatches(anna.Id, project.Id).Single());
+        Assert.Empty(pm.FindUserManagedProjectBatches(bob.Id, project.Id));
+    }
+
     // The repository's settings: values out of range keep their defaults, the mail settings are kept on saving.
     [Fact]
     public void LocalSettingsAreReadAndSavedWithTheConfiguration()
