@@ -1990,7 +1990,7 @@ namespace IPSxServiceApi
                         FirstOrDefault(g =>
                         {
                             var group = FindGroup(g);
-                            return group.Members.Contains(userId);
+                            return g == Group.AllUserId || (null != group && group.Members.Contains(userId));
                         });
 
                     return authorizedGroups != Guid.Empty;

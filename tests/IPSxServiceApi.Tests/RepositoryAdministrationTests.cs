@@ -165,6 +165,21 @@ public class RepositoryAdministrationTests : IDisposable
         Assert.Empty(pm.FindUserManagedProjectBatches(bob.Id, project.Id));
     }
 
+    // The default flow: capture and validation for all users, exportation for the service.
+    [Fact]
+    public void UsersProjectBatchesIncludeThoseForAllUsers()
+    {
+        var pm = Load();
+        var bob = pm.AddUser("bob", "", default(UserStatus), new ObservableCollection<Guid> { Group.AllUserId });
+        var project = SaveProject(pm, "Invoices", Group.AllUserId, Group.AllUserId);
+        pm.LoadManagedProjects(false);
+        var loaded = pm.FindProject(project.Id);
+        loaded.Batches.Add(new ManagedBatch { Id = Guid.NewGuid(), Name = "out", CurrentActivity = loaded.Exportation });
+        loaded.Batches.Add(new ManagedBatch { Id = Guid.NewGuid(), Name = "scan", CurrentActivity = loaded.Capture });
+
+        Assert.Equal("scan", pm.FindUserManagedProjectBatches(bob.Id, project.Id).Single().Name);
+    }
+
     // The repository's settings: values out of range keep their defaults, the mail settings are kept on saving.
     [Fact]
     public void LocalSettingsAreReadAndSavedWithTheConfiguration()
