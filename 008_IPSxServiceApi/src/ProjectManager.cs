@@ -3298,9 +3298,9 @@ namespace IPSxServiceApi
             if (null == project)
                 throw new Exception(string.Format(Babl.GetString("ManagedProjectFoundError"), projectId));
 
-            // The batch list is cleared, and the downloaded collection is not attached here.
+            // The batch list is cleared and replaced by the downloaded collection.
             project.Batches.Clear();
-            service.GetBatchCollection(project.Id);
+            DownloadBatches(service, project);
         }
 
         public HashSet<string> GetUserPermissions(User user)

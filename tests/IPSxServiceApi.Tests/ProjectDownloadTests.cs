@@ -13,6 +13,11 @@ public class ProjectDownloadTests
         public override dynamic GetBatchCollection(params object[] args) { return new BatchCollection(); }
     }
 
+    class ServerWithABatch : Server
+    {
+        public override dynamic GetBatchCollection(params object[] args) { return new BatchCollection { new ManagedBatch { Id = Guid.NewGuid(), Name = "scan" } }; }
+    }
+
     [Fact]
     public void DownloadedProjectsAreTheManagersProjects()
     {
@@ -23,5 +28,17 @@ public class ProjectDownloadTests
 
         Assert.Equal(new[] { id }, pm.ManagedProjectIds);
         Assert.Same(pm, pm.ManagedProjects.Parent);
+    }
+
+    [Fact]
+    public void DownloadedBatchesAreTheProjectsBatches()
+    {
+        var id = Guid.NewGuid();
+        var server = new ServerWithABatch { Projects = new ObservableCollectionEx<ManagedProjectTO> { new ManagedProjectTO { Id = id, Name = "Invoices" } } };
+        var pm = ProjectManager.Download(server);
+
+        pm.DownloadBatches(server, id);
+
+        Assert.Equal("scan", pm.FindProject(id).Batches.Single().Name);
     }
 }
