@@ -449,13 +449,14 @@ namespace Zendelor.Imaging
 			switch (srcBitsPerPixel)
 			{
 				case 1:
+				case 4:
 					{
-						byte shiftRight = (byte)(intersection.Left % 8);
+						byte shiftRight = (byte)(intersection.Left * srcBitsPerPixel % 8);
 						byte shiftLeft = (byte)(8 - shiftRight);
-						int width = (int)Math.Round(intersection.Width / 8.0 + 0.5);
+						int width = (int)Math.Round(intersection.Width * srcBitsPerPixel / 8.0 + 0.5);
 						pSrc = (byte*)(srcData.Scan0.ToPointer()) +
 							intersection.Top * srcStride +
-							intersection.Left / 8;
+							intersection.Left * srcBitsPerPixel / 8;
 						for (int h = 0; h < intersection.Height; h++)
 						{
 							byte* pByteSrc = pSrc;
@@ -469,6 +470,7 @@ namespace Zendelor.Imaging
 						}
 						srcBmp.UnlockBits(srcData);
 						bmp.UnlockBits(bmpData);
+						bmp.Palette = srcBmp.Palette;
 					}
 					break;
 				case 8:
@@ -507,7 +509,7 @@ namespace Zendelor.Imaging
 						srcBmp.UnlockBits(srcData);
 						bmp.UnlockBits(bmpData);
 						Graphics gr = Graphics.FromImage(bmp);
-						gr.DrawImageUnscaled(srcBmp, region);
+						gr.DrawImageUnscaled(srcBmp, -intersection.X, -intersection.Y);
 						gr.Dispose();
 					}
 					break;

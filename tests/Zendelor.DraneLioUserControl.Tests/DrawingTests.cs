@@ -33,6 +33,22 @@ public class DrawingTests
     }
 
     [Fact]
+    public void Cuts4BitRegionFromItsOffset()
+    {
+        var src = new Bitmap(8, 1, PixelFormat.Format4bppIndexed);
+        src.SetResolution(300, 300);
+        BitmapData d = src.LockBits(new Rectangle(0, 0, 8, 1), ImageLockMode.WriteOnly, src.PixelFormat);
+        Marshal.Copy(new byte[] { 0x01, 0x23, 0x45, 0x67 }, 0, d.Scan0, 4);
+        src.UnlockBits(d);
+        var pal = src.Palette; pal.Entries[3] = Color.FromArgb(1, 2, 3); src.Palette = pal;
+
+        var part = (Bitmap)Tools.BitmapFromBitmap(src, new Rectangle(3, 0, 4, 1));
+
+        Assert.Equal(Color.FromArgb(1, 2, 3).ToArgb(), part.GetPixel(0, 0).ToArgb());
+        Assert.Equal(src.Palette.Entries[6].ToArgb(), part.GetPixel(3, 0).ToArgb());
+    }
+
+    [Fact]
     public void InsertsNarrowBinaryBitmapAcrossAByteBoundary()
     {
         var target = new Bitmap(16, 1, PixelFormat.Format1bppIndexed);

@@ -133,6 +133,19 @@ public class ImagingTests
         AssertColor(Color.Blue, part.GetPixel(2, 1));
     }
 
+    [Fact]
+    public void Cuts4BitRegionFromItsOffset()
+    {
+        var bmp = Page(8, 1, PixelFormat.Format4bppIndexed);
+        var data = bmp.LockBits(new Rectangle(0, 0, 8, 1), ImageLockMode.WriteOnly, bmp.PixelFormat);
+        System.Runtime.InteropServices.Marshal.Copy(new byte[] { 0x01, 0x23, 0x45, 0x67 }, 0, data.Scan0, 4);
+        bmp.UnlockBits(data);
+        var pal = bmp.Palette; pal.Entries[3] = Color.FromArgb(1, 2, 3); bmp.Palette = pal;
+        Bitmap part = (Bitmap)Editing.BitmapFromBitmap(bmp, new Rectangle(3, 0, 4, 1));
+        AssertColor(Color.FromArgb(1, 2, 3), part.GetPixel(0, 0));
+        AssertColor(bmp.Palette.Entries[6], part.GetPixel(3, 0));
+    }
+
     // 1bpp, each row the same bytes.
     static Bitmap Bits1(int w, int h, params byte[] row)
     {

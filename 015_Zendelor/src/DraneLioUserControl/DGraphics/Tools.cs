@@ -728,18 +728,19 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
             int offsetResult = resultbmpdata.Stride;
             int pixelSize = Image.GetPixelFormatSize(srcBmp.PixelFormat); //Bilder haben diese Pixelformate: 1, 16, 24, 32, 48, 64
             switch (pixelSize) {
-                case 1: { //monochrom
+                case 1: //monochrom
+                case 4: {
                     #region
                     byte shiftLeft, shiftRight;
                     int width;
-                    // The source bits are shifted left by Left % 8, so the copy starts at bit 7 of
+                    // The source bits are shifted left by Left * pixelSize % 8, so the copy starts at bit 7 of
                     // each result byte.
-                    shiftLeft = (byte)(bmpRegion.Left % 8);
+                    shiftLeft = (byte)(bmpRegion.Left * pixelSize % 8);
                     shiftRight = (byte)(8 - shiftLeft);
-                    // This is the byte count per row. For example, width 20 gives Math.Round(3.0)
+                    // This is the byte count per row. For example, 1 bpp width 20 gives Math.Round(3.0)
                     // = 3 bytes. Width 16 gives Math.Round(2.5), which rounds to even and gives 2.
-                    width = (int)Math.Round(bmpRegion.Width / 8d + 0.5d);
-                    scan0Source += bmpRegion.Top * offsetSource + bmpRegion.Left / 8;		//shift rows
+                    width = (int)Math.Round(bmpRegion.Width * pixelSize / 8d + 0.5d);
+                    scan0Source += bmpRegion.Top * offsetSource + bmpRegion.Left * pixelSize / 8;		//shift rows
                     for (int y = 0; y < bmpRegion.Height; y++) {
                         byte* ptrSource = scan0Source;
                         byte* ptrResult = scan0Result;
@@ -753,6 +754,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
                     }
                     srcBmp.UnlockBits(srcbmpdata);
                     resultBmp.UnlockBits(resultbmpdata);
+                    resultBmp.Palette = srcBmp.Palette;
                     break;
                     #endregion
                 }
@@ -793,7 +795,7 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
                     srcBmp.UnlockBits(srcbmpdata);
                     resultBmp.UnlockBits(resultbmpdata);
                     Graphics gr = Graphics.FromImage(resultBmp);
-                    gr.DrawImageUnscaled(srcBmp, region);
+                    gr.DrawImageUnscaled(srcBmp, -bmpRegion.X, -bmpRegion.Y);
                     gr.Dispose();
                     break;
                     #endregion
