@@ -322,8 +322,8 @@ namespace ObdaRia
 
             // create a new bitmap
             byte[] res = new byte[size];
-            // The byte array backs the returned bitmap directly, so it stays pinned for as long as
-            // the bitmap is used; this method never frees the handle.
+            // The byte array backs this bitmap only while it is filled; a copy is returned and the
+            // handle freed.
             GCHandle gch = GCHandle.Alloc(res, GCHandleType.Pinned); 
             Bitmap resultBitmap = new Bitmap(width, height, stride, PixelFormat.Format8bppIndexed, Marshal.UnsafeAddrOfPinnedArrayElement(res,0));
             resultBitmap.SetResolution(musterBitmap.HorizontalResolution, musterBitmap.VerticalResolution);
@@ -353,7 +353,10 @@ namespace ObdaRia
                     y++;
                 }
             }
-            return resultBitmap;
+            Bitmap copy = resultBitmap.Clone(new Rectangle(0, 0, width, height), resultBitmap.PixelFormat);
+            resultBitmap.Dispose();
+            gch.Free();
+            return copy;
         }
 
         /// <summary>

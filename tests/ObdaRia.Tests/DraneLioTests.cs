@@ -76,6 +76,16 @@ public class DraneLioTests
     }
 
     [Fact]
+    public void MaskArrayIsFreedWithItsBitmap()
+    {
+        var muster = Make(2000, 1000, PixelFormat.Format8bppIndexed);
+        var data = new byte[2000 * 1000];
+        long before = System.GC.GetTotalMemory(true);
+        for (int i = 0; i < 10; i++) DraneLio.CreateBitmapFromArray(muster, data).Dispose();
+        Assert.True(System.GC.GetTotalMemory(true) - before < 10000000);
+    }
+
+    [Fact]
     public void RescalePadsWithWhite()
     {
         var big = DraneLio.RescaleBitmap(HalfBlack(), 32, 8);
