@@ -367,6 +367,11 @@ namespace Zendelor.Imaging
 							for (int h = 0; h < intersection.Height; h++)
 							{
 								*pByte = (byte)((*pByte & dynamicLeftEdge) | (*pInsertByte >> shiftLeft));
+								if (insertWidth + shiftLeft > 8)
+								{
+									byte spillMask = (byte)(255 >> insertRemains);
+									*(pByte + 1) = (byte)((*(pByte + 1) & spillMask) | ((byte)(*pInsertByte << shiftRight) & ~spillMask));
+								}
 								pByte += picStride;
 								pInsertByte += insertStride;
 							}

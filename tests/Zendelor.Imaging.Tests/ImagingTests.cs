@@ -169,6 +169,15 @@ public class ImagingTests
     }
 
     [Fact]
+    public void NarrowInsertAcrossAByteBoundaryKeepsItsRightPart()
+    {
+        Bitmap page = Bits1(16, 1, 0x00, 0x00);
+        Editing.InsertBitmap(page, new Point(4, 0), Bits1(8, 1, 0xFF));
+        AssertColor(Color.White, page.GetPixel(10, 0));
+        AssertColor(Color.Black, page.GetPixel(12, 0));
+    }
+
+    [Fact]
     public void InsertOffThePageChangesNothing()
     {
         Bitmap page = Bits1(16, 4, 0x00, 0x00);
