@@ -391,7 +391,8 @@ namespace Zendelor.Imaging
 								{
 									*(pData++) = (byte)((*pInsData++ << shiftRight) | (*pInsData >> shiftLeft));
 								}
-								*(pData) = (byte)(*pData & rootTest | (byte)(*pInsData++ << shiftRight) | (byte)(*pInsData >> shiftLeft));
+								if (insertRemains > 0)
+									*(pData) = (byte)(*pData & rootTest | (byte)(*pInsData++ << shiftRight) | (byte)(*pInsData >> shiftLeft));
 								pByte += picStride;
 								pInsertByte += insertStride;
 							}

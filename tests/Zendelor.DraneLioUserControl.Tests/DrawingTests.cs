@@ -49,6 +49,23 @@ public class DrawingTests
     }
 
     [Fact]
+    public void InsertEndingOnAByteBoundaryLeavesTheNextByte()
+    {
+        var target = new Bitmap(64, 2, PixelFormat.Format1bppIndexed);
+        var insert = new Bitmap(32, 2, PixelFormat.Format1bppIndexed);
+        BitmapData d = insert.LockBits(new Rectangle(0, 0, 32, 2), ImageLockMode.WriteOnly, insert.PixelFormat);
+        Marshal.WriteByte(d.Scan0, d.Stride, 0xFF);   // second row's first byte
+        insert.UnlockBits(d);
+
+        Tools.InsertBitmap(target, new Point(8, 0), insert);
+
+        d = target.LockBits(new Rectangle(0, 0, 64, 1), ImageLockMode.ReadOnly, target.PixelFormat);
+        byte after = Marshal.ReadByte(d.Scan0, 5);
+        target.UnlockBits(d);
+        Assert.Equal(0, after);
+    }
+
+    [Fact]
     public void InsertsNarrowBinaryBitmapAcrossAByteBoundary()
     {
         var target = new Bitmap(16, 1, PixelFormat.Format1bppIndexed);

@@ -178,6 +178,14 @@ public class ImagingTests
     }
 
     [Fact]
+    public void InsertEndingOnAByteBoundaryLeavesTheNextByte()
+    {
+        Bitmap page = Bits1(64, 2, 0, 0, 0, 0, 0, 0, 0, 0);
+        Editing.InsertBitmap(page, new Point(8, 0), Bits1(32, 2, 0xFF, 0, 0, 0));
+        AssertColor(Color.Black, page.GetPixel(40, 0));
+    }
+
+    [Fact]
     public void InsertOffThePageChangesNothing()
     {
         Bitmap page = Bits1(16, 4, 0x00, 0x00);

@@ -686,7 +686,8 @@ namespace Zendelor.DraneLioUserControl.DGraphics {
                                 *ptr++ = (byte)((byte)((*(ptr1)) << r0) | (byte)((*(ptr1 + 1)) >> l0));
                                 ptr1++;
                             }
-                            *ptr = (byte)((*ptr & andmask0) | (byte)((*(ptr1)) << r0) | (byte)((*(ptr1 + 1)) >> l0));
+                            if (end0 > 0)
+                                *ptr = (byte)((*ptr & andmask0) | (byte)((*(ptr1)) << r0) | (byte)((*(ptr1 + 1)) >> l0));
                             scan0Target += offsetTarget;
                             scan0Source += offsetSource;
                         }
