@@ -85,4 +85,13 @@ Public Class ValutaAndDateTests
         Assert.False(Near("IsInYDistance", Anchor, New BRAROZO.ALRITO.SPAP.CDic3Item() With {.Left = 50, .Right = 200, .Top = 40, .Bottom = 60}))
     End Sub
 
+    <Fact>
+    Public Sub AYearMonthDayPaymentDateIsStoredAsThatDate()
+        Dim Iso = ""
+        For Each D In {"2024.02.01", "2024/2/1", "2024,02,01"}
+            Assert.True(New BRAROZO.ALRITO.SPAP.CValuta().String_MakeIDate(D, True, Iso))
+            Assert.Equal("2024-02-01", Iso)
+        Next
+    End Sub
+
 End Class

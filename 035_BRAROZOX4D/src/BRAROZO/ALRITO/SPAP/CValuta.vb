@@ -2034,8 +2034,10 @@ Found_SERIENGRUPPEN:
 
         avDatumsTeile = Split(sCleaned, ".")
         ' Three dot-separated parts are padded to two-digit day and month and then joined without
-        ' separators. Example: "5.3.24" becomes "050324".
+        ' separators. Example: "5.3.24" becomes "050324". A four-digit first part is the year of a
+        ' year-month-day date, so the parts are turned round first: "2024.2.1" becomes "01022024".
         If UBound(avDatumsTeile) = 2 Then
+          If Len(avDatumsTeile(0)) = 4 Then Array.Reverse(avDatumsTeile)
           sTag = avDatumsTeile(0)
           sTag = Right("00" & sTag, 2)
           sMonth = avDatumsTeile(1)
