@@ -94,4 +94,13 @@ Public Class ValutaAndDateTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ADayMonthYearPaymentDateWithDashesIsStoredAsThatDate()
+        Dim Iso = ""
+        For Each D In {"01-02-2024", "1-2-24", "2024-02-01"}
+            Assert.True(New BRAROZO.ALRITO.SPAP.CValuta().String_MakeIDate(D, True, Iso))
+            Assert.Equal("2024-02-01", Iso)
+        Next
+    End Sub
+
 End Class

@@ -2013,9 +2013,9 @@ Found_SERIENGRUPPEN:
     End Function
 
     ''' <summary>
-    ''' Normalises a date text to "DD.MM.YYYY". Spaces are removed, slash and comma become dots, and
-    ''' month names become numbers. Texts that cannot be read come back cleaned but otherwise
-    ''' unchanged.
+    ''' Normalises a date text to "DD.MM.YYYY". Spaces are removed, slash, comma and dash become
+    ''' dots, and month names become numbers. Texts that cannot be read come back cleaned but
+    ''' otherwise unchanged.
     ''' </summary>
     Public Function String_MakeDate(ByVal value As String, ByVal fl_newdate As Boolean) As String
       Dim sTag As String, sMonth As String, sJahr As String
@@ -2031,6 +2031,7 @@ Found_SERIENGRUPPEN:
         sCleaned = UCase(Replace(value, " ", ""))
         sCleaned = Replace(sCleaned, "/", ".")
         sCleaned = Replace(sCleaned, ",", ".")
+        sCleaned = Replace(sCleaned, "-", ".")
 
         avDatumsTeile = Split(sCleaned, ".")
         ' Three dot-separated parts are padded to two-digit day and month and then joined without
