@@ -103,4 +103,14 @@ Public Class ValutaAndDateTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub ASlashDateWithAZeroOnBothSidesOfASlashKeepsItsSlashes()
+        BehindTheCheck.App()
+        Dim Clean = Function(T As String) CStr(GetType(BRAROZO.ALRITO.SPAP.CValuta).GetMethod("PreFormatFunc", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(New BRAROZO.ALRITO.SPAP.CValuta(), New Object() {T}))
+        Assert.Equal("10/05/2024", Clean("10/05/2024"))
+        Assert.Equal("2024/10/05", Clean("2024/10/05"))
+        ' a percent sign read as "0/0" is still one
+        Assert.Equal("2%14Tage/3%7Tage", Clean("2 0/0 14 Tage/3 0/0 7 Tage"))
+    End Sub
+
 End Class

@@ -576,14 +576,16 @@ Namespace Global.BRAROZO.ALRITO.SPAP
         sValueOriginal = Replace(sValueOriginal, " ", "")
 
         aRepList(0) = New String() {",", "."}
-        aRepList(1) = New String() {"0/0", "%"}
+        ' A "0/0" inside a date (a slash with digits on both sides before or after it, as in
+        ' "10/05/2024") stays.
+        aRepList(1) = New String() {"(?<![0-9]/[0-9]*)0/0(?![0-9]*/[0-9])", "%"}
         aRepList(2) = New String() {"%-", "%"}
 
         'replacement of typicall spacers to standardize the value.
         For i = LBound(aRepList) To UBound(aRepList)
           ' Comma becomes dot, and "0/0" and "%-" become "%". Example: "2 0/0" becomes "20/0"
           ' after removing spaces, then "2%".
-          sValueOriginal = Replace(sValueOriginal, aRepList(i)(0), aRepList(i)(1))
+          sValueOriginal = Regex.Replace(sValueOriginal, aRepList(i)(0), aRepList(i)(1))
         Next i
 
         'Take away all Dirt.
