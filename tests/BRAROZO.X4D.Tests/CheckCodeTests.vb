@@ -36,4 +36,16 @@ Public Class CheckCodeTests
         Next
     End Sub
 
+    <Fact>
+    Public Sub AReferenceWithAOneReadAsUpperCaseIGivesItsReferenceInDigits()
+        For Each M In {GetType(AccPayGlobals).Assembly.GetType("BRAROZO.X4D.SPAP.modRE"), GetType(AccPayGlobals).Assembly.GetType("BRAROZO.X4D.SPCore.modRE")}
+            ' the reference alone, and after the 13-digit block of a code line
+            For Each Ref In {"I2OOOOOOOOOO2344789432I6899", "0100003949753>I2OOOOOOOOOO2344789432I6899"}
+                Dim Args = New Object() {Ref, ""}
+                Assert.True(CBool(M.GetMethod("ESR_FormatESRReferenz", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, Args)))
+                Assert.Equal("120000000000234478943216899", Args(1))
+            Next
+        Next
+    End Sub
+
 End Class

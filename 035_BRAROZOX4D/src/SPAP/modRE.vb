@@ -892,7 +892,7 @@ Module modRE
                         sTemp = Left(sTemp, InStr(sTemp, "+"))
                         sESRReferenzout = Left(sTemp, 27)
                     Else
-                        sTemp = Filter_ReplaceChars(sTemp, "iloOQC", "110000")
+                        sTemp = Filter_ReplaceChars(sTemp, "IiloOQC", "1110000")
                         sESRReferenzout = Left(sTemp, 27)
                     End If
                 End If
@@ -900,7 +900,7 @@ Module modRE
                 ' Without ">", spaces, "+" and punctuation are removed and lookalike letters are
                 ' turned into digits before cutting to 27 characters.
                 sTemp = Filter_DustChars(sESRReferenzin, " +.>:;'")
-                sTemp = Filter_ReplaceChars(sTemp, "iloOQC", "110000")
+                sTemp = Filter_ReplaceChars(sTemp, "IiloOQC", "1110000")
                 sESRReferenzout = Left(sTemp, 27)
             End If
             'Gültige Referenzen haben 27 oder 16 Stellen

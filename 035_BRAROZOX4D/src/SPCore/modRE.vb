@@ -920,14 +920,14 @@ Module modRE
                         sEin = Left(sEin, InStr(sEin, "+"))
                         sESRReferenzout = Left(sEin, 27)
                     Else
-                        sEin = modBooster.Filter_ReplaceChars(sEin, "iloOQC", "110000") 'Zulaessige Ersatzmassnahmen
+                        sEin = modBooster.Filter_ReplaceChars(sEin, "IiloOQC", "1110000") 'Zulaessige Ersatzmassnahmen
                         sESRReferenzout = Left(sEin, 27)
                     End If
                 End If
 
             Else
                 sEin = modBooster.Filter_DustChars(sESRReferenzin, " +.>:;'")
-                sEin = modBooster.Filter_ReplaceChars(sEin, "iloOQC", "110000") 'Zulaessige Ersatzmassnahmen
+                sEin = modBooster.Filter_ReplaceChars(sEin, "IiloOQC", "1110000") 'Zulaessige Ersatzmassnahmen
                 sESRReferenzout = Left(sEin, 27)
             End If
 
