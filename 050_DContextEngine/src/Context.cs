@@ -1728,8 +1728,6 @@ namespace DContextEngine
             if (PageSD == null)
                 return null;
 
-            if (WriteResult)
-                Field.Alternatives.Clear();
             var FTBase = Externals.FreeText.FromSD(PageSD, ContextGlobals.gClassifierPrefix);
             var Ft = new Finders.CFreeText(FTBase);
             List<Finders.IRecoItem> Items = PeekField(Ft, ClassifierPrefix, PageSD.Index, x, y, Field.Name);
